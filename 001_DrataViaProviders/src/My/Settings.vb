@@ -1,0 +1,2 @@
+Namespace My
+End Namespace

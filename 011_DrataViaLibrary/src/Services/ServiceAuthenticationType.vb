@@ -1,0 +1,12 @@
+Namespace Services
+    ''' <summary>
+    ''' Explicit values fix each member's number whatever the declaration order.
+    ''' </summary>
+    Public Enum ServiceAuthenticationType As Short
+        None = 0
+        Basic = 1
+        WindowsAuthentication = 2
+        WSSE = 3
+        Certificate = 4
+    End Enum
+End Namespace

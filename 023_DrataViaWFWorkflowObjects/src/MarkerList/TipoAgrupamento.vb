@@ -1,0 +1,14 @@
+Namespace MarkerList
+    ''' <summary>
+    ''' Lista dos diferentes tipos de agrupamento possiveis.
+    ''' </summary>
+    Public Enum TipoAgrupamento As Short
+        ''' <summary>
+        ''' Values are implicit from 0, so reordering members changes stored codes.
+        ''' </summary>
+        Nenhum
+        Contador
+        Soma
+        Media
+    End Enum
+End Namespace

@@ -1,0 +1,18 @@
+Namespace MarkerList
+    ''' <summary>
+    ''' Lista dos diferentes tipos de busca possiveis.
+    ''' </summary>
+    Public Enum TipoBusca As Short
+        Nenhuma = 0
+        Selecao
+        Texto
+        Valor
+        RangeNumero
+        RangeData
+        SimNao
+        ''' <summary>
+        ''' Tile is fixed at 10; SimNao is 6, leaving 7 to 9 unused.
+        ''' </summary>
+        Tile = 10
+    End Enum
+End Namespace

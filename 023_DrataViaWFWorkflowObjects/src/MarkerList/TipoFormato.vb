@@ -1,0 +1,19 @@
+Namespace MarkerList
+    ''' <summary>
+    ''' Lista dos diferentes formatos de campo possiveis.
+    ''' </summary>
+    Public Enum TipoFormato As Short
+        ''' <summary>
+        ''' Nenhum is 0, so an unassigned TipoFormato equals Nenhum.
+        ''' </summary>
+        Nenhum = 0
+        Inteiro = 1
+        [Decimal] = 2
+        Data = 3
+        DataHora = 4
+        Financeiro = 5
+        Link = 6
+        Replaceþ = 7
+        UserName = 8
+    End Enum
+End Namespace

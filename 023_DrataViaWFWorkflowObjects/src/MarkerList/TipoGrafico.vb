@@ -1,0 +1,14 @@
+Namespace MarkerList
+    ''' <summary>
+    ''' Lista dos diferentes tipos de gráfico possiveis.
+    ''' </summary>
+    Public Enum TipoGrafico As Short
+        ''' <summary>
+        ''' Nenhum is 0, so an unassigned TipoGrafico equals Nenhum.
+        ''' </summary>
+        Nenhum = 0
+        Pizza = 1
+        Coluna = 2
+        Barra = 3
+    End Enum
+End Namespace

@@ -1,0 +1,9 @@
+using System.Collections.Generic;
+
+namespace Lorvavex.APIs.Models.Interfaces
+{
+    public interface IChield<T>
+    {
+        List<T> Children { get; set; }
+    }
+}

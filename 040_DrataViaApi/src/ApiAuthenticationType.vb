@@ -1,0 +1,10 @@
+''' <summary>
+''' Values are powers of two so they combine, e.g. Basic Or Token = 3.
+''' </summary>
+<Flags>
+Public Enum ApiAuthenticationType As Integer
+    None = 0
+    Basic = 1
+    Token = 2
+    Web = 4
+End Enum

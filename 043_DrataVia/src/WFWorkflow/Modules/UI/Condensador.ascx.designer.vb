@@ -1,0 +1,76 @@
+Namespace WFWorkflow.Modules.UI
+Partial Public Class Condensador
+
+    '''<summary>
+    '''lblModuleName control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblModuleName As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblnome control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblnome As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtnome control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtnome As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''obrnome control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents obrnome As Global.System.Web.UI.WebControls.RequiredFieldValidator
+
+    '''<summary>
+    '''lblEtapas control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblEtapas As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''selEtapas control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents selEtapas As Global.DrataVia.ServerControls.SelectList
+
+    '''<summary>
+    '''btnok control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btnok As Global.System.Web.UI.WebControls.Button
+
+    '''<summary>
+    '''btncancel control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btncancel As Global.System.Web.UI.HtmlControls.HtmlInputButton
+End Class
+End Namespace

@@ -1,0 +1,39 @@
+using DrataVia.Objects.BusinessEntity;
+using DrataVia.WFWorkflow.Objects.Schema;
+using Newtonsoft.Json;
+using System;
+
+namespace Lorvavex.Workflow.Rules.Objects
+{
+    /// <summary>
+    /// Parameters are matched by name ignoring case.
+    /// </summary>
+    [Serializable]
+    public class RuleParameter
+    {
+        public string Name { get; set; }
+
+        public object DefaultValue { get; set; }
+
+        public SchemaPropertyType Type { get; set; }
+
+        public override bool Equals(object obj)
+        {
+            RuleParameter parameter = obj as RuleParameter;
+
+            if (parameter == null)
+                return false;
+
+            return Name.Equals(parameter.Name, StringComparison.OrdinalIgnoreCase);
+        }
+
+        /// <summary>
+        /// The hash is case-sensitive while Equals is not, so "A" and "a" compare equal but can
+        /// hash differently.
+        /// </summary>
+        public override int GetHashCode()
+        {
+            return Name.GetHashCode();
+        }
+    }
+}

@@ -1,0 +1,37 @@
+Imports DrataVia.WFWorkflow.Objects
+Imports DrataVia.WFWorkflow.Domain
+Namespace ObjectDataSources
+Public Class EtapaSla
+
+    Public Function GetItems(ByVal Column As String, ByVal MaximumRows As Integer, ByVal StartRowIndex As Integer) As IEnumerable(Of DrataVia.WFWorkflow.Objects.EtapaSla)
+
+        Dim Colecao As IEnumerable(Of DrataVia.WFWorkflow.Objects.EtapaSla)
+
+        Dim Ordenar_Por As String
+        Dim Ordenacao_Crescente As Boolean = True
+
+        If Column.LastIndexOf(".") <> -1 Then Column = Column.Substring(Column.LastIndexOf("."))
+
+        If (Column.LastIndexOf(" ") <> -1) Then
+            Dim ColSort() As String = Column.Split(" "c)
+            Ordenar_Por = ColSort(0)
+            If (ColSort(1) = "DESC") Then Ordenacao_Crescente = False
+        Else
+            Ordenar_Por = Column
+        End If
+
+        If Ordenar_Por = "" Then
+            Ordenar_Por = "Nome"
+        End If
+
+        Colecao = Domain.EtapaSla.List()
+
+        Return Colecao
+
+    End Function
+
+    Public Function CountItems() As Integer
+        Return Domain.EtapaSla.ListCount()
+    End Function
+End Class
+End Namespace

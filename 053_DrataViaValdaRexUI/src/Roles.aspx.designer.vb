@@ -1,0 +1,158 @@
+Option Strict On
+Option Explicit On
+
+Partial Public Class Roles
+    
+    '''<summary>
+    '''Control lnkadd.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents lnkadd As Global.System.Web.UI.WebControls.HyperLink
+    
+    '''<summary>
+    '''Control lnkedit.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents lnkedit As Global.System.Web.UI.WebControls.HyperLink
+    
+    '''<summary>
+    '''Control lnkdelete.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents lnkdelete As Global.System.Web.UI.WebControls.HyperLink
+    
+    '''<summary>
+    '''Control lnkrefresh.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents lnkrefresh As Global.System.Web.UI.WebControls.HyperLink
+    
+    '''<summary>
+    '''Control lnkExport.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents lnkExport As Global.System.Web.UI.WebControls.LinkButton
+    
+    '''<summary>
+    '''Control lblname.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents lblname As Global.System.Web.UI.WebControls.Label
+    
+    '''<summary>
+    '''Control txtname.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents txtname As Global.System.Web.UI.WebControls.TextBox
+    
+    '''<summary>
+    '''Control portalpicker.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents portalpicker As Global.DrataVia.ValdaRex.UI.WFPagePicker
+    
+    '''<summary>
+    '''Control btnbuscar.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents btnbuscar As Global.System.Web.UI.WebControls.Button
+    
+    '''<summary>
+    '''Control RoleODS.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents RoleODS As Global.System.Web.UI.WebControls.ObjectDataSource
+    
+    '''<summary>
+    '''Control UpdateProgress1.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents UpdateProgress1 As Global.System.Web.UI.UpdateProgress
+    
+    '''<summary>
+    '''Control updateform.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents updateform As Global.System.Web.UI.UpdatePanel
+    
+    '''<summary>
+    '''Control grdRole.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents grdRole As Global.Telerik.Web.UI.RadGrid
+    
+    '''<summary>
+    '''Control PostBackHidden.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents PostBackHidden As Global.System.Web.UI.WebControls.HiddenField
+    
+    '''<summary>
+    '''Control SelectedPortalId.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents SelectedPortalId As Global.System.Web.UI.WebControls.HiddenField
+    
+    '''<summary>
+    '''Control EditWindow.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents EditWindow As Global.DrataVia.ServerControls.WindowManager
+    
+    '''<summary>
+    '''Control EditDialog.
+    '''</summary>
+    '''<remarks>
+    '''Campo generado automáticamente.
+    '''Para modificarlo, mueva la declaración del campo del archivo del diseñador al archivo de código subyacente.
+    '''</remarks>
+    Protected WithEvents EditDialog As Global.Telerik.Web.UI.RadWindow
+End Class

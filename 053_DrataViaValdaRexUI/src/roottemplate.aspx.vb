@@ -1,0 +1,4 @@
+Public Partial Class roottemplate
+    Inherits PortalCore.Page
+
+End Class

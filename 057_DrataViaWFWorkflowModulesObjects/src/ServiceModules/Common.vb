@@ -1,0 +1,22 @@
+Option Explicit On
+Option Strict On
+
+Imports DrataVia.DataMapper
+Imports DrataVia.Library.Validation
+
+Namespace ServiceModules
+
+    ''' <summary>
+    ''' Settings for a service step that sends failures to error outputs and may attach the
+    ''' response.
+    ''' </summary>
+    Public Interface IServiceExceptionsConfig
+        Property AttachErrorResponse As Boolean
+        Property ErrorOutputs As IList(Of ServiceModules.ServiceExceptionConfig)
+    End Interface
+
+    Interface IOutputActivityConfiguration
+        Property Title As String
+    End Interface
+
+End Namespace

@@ -1,0 +1,2 @@
+Partial Public Class MenuView
+End Class

@@ -1,0 +1,78 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class DelegaGrupo
+
+    '''<summary>
+    '''lblModuleName control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblModuleName As Global.System.Web.UI.WebControls.Label
+    
+    '''<summary>
+    '''lblnome control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblnome As Global.System.Web.UI.WebControls.Label
+    
+    '''<summary>
+    '''txtnome control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtnome As Global.System.Web.UI.WebControls.TextBox
+    
+    '''<summary>
+    '''lblrole control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblrole As Global.System.Web.UI.WebControls.Label
+    
+    '''<summary>
+    '''listaAcesso control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents listaAcesso As Global.DrataVia.ServerControls.AccessList
+    
+    '''<summary>
+    '''lstcampos control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lstcampos As Global.System.Web.UI.WebControls.DropDownList
+    
+    '''<summary>
+    '''btnok control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btnok As Global.System.Web.UI.WebControls.Button
+    
+    '''<summary>
+    '''btncancel control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btncancel As Global.System.Web.UI.HtmlControls.HtmlInputButton
+End Class

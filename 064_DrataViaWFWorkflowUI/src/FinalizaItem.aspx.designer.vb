@@ -1,0 +1,60 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class FinalizaItem
+
+    '''<summary>
+    '''lblModuleName control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblModuleName As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblnome control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblnome As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtnome control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtnome As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''chkRelated control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkRelated As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''btnok control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btnok As Global.System.Web.UI.WebControls.Button
+
+    '''<summary>
+    '''btncancel control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btncancel As Global.System.Web.UI.HtmlControls.HtmlInputButton
+End Class

@@ -1,0 +1,20 @@
+Imports DrataVia.WFWorkflow.Objects
+Imports DrataVia.WFWorkflow.Services
+Imports DrataVia.WFWorkflow.Services.Analytics
+Imports DrataVia.AccessManagement.AdvancedManagement
+
+Partial Public Class PreloadLibraries
+    Inherits System.Web.UI.Page
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+
+        ' Both results are discarded. The calls run only for their side effect of loading these
+        ' libraries.
+        Dim m = New Manager(1, 3)
+        ' Put user code to initialize the page here
+
+        UserInfoManager.GetUser(1)
+
+    End Sub
+
+End Class

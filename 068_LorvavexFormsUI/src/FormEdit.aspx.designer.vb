@@ -1,0 +1,32 @@
+Option Strict On
+Option Explicit On
+
+Partial Public Class FormEdit
+
+    '''<summary>
+    '''TagHeadAdmin control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents TagHeadAdmin As Global.DrataVia.ValdaRex.UI.TagHeadAdmin
+
+    '''<summary>
+    '''ltTitle control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ltTitle As Global.System.Web.UI.WebControls.Literal
+
+    '''<summary>
+    '''FormSettings control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents FormSettings As Global.Lorvavex.Forms.UI.FormSettings
+End Class
