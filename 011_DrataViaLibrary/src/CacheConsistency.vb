@@ -110,7 +110,7 @@ Public Class CacheConsistencyHandler
 
     Public Sub ProcessRequest(context As HttpContext) Implements IHttpHandler.ProcessRequest
         ' Get the HttpRequest and HttpResponse objects.
-        Dim request As HttpRequest = context.Request
+        Dim request As System.Web.HttpRequest = context.Request
         Dim response As HttpResponse = context.Response
         Dim app As HttpApplication = context.ApplicationInstance
 

@@ -27,11 +27,11 @@ Public Class Context
     ' with whitespace inside, such as "%%a b%%", is not matched.
     Dim objRegX As String = "%% *[A-Za-z0-9]*[^%\s]*[A-Za-z0-9]*%%"
 
-    Return Text.RegularExpressions.Regex.Replace(ReplaceText, objRegX, AddressOf ReplacePattern)
+    Return System.Text.RegularExpressions.Regex.Replace(ReplaceText, objRegX, AddressOf ReplacePattern)
 
   End Function
 
-  Private Shared Function ReplacePattern(objMatch As Text.RegularExpressions.Match) As String
+  Private Shared Function ReplacePattern(objMatch As System.Text.RegularExpressions.Match) As String
 
     Return GetContextPropertyValue(objMatch.ToString)
 
@@ -46,11 +46,11 @@ Public Class Context
 
     ' Every substituted value goes through EncQueryStr, including the empty string given for
     ' unknown keys.
-    Return Text.RegularExpressions.Regex.Replace(ReplaceText, objRegX, AddressOf EncriptPattern)
+    Return System.Text.RegularExpressions.Regex.Replace(ReplaceText, objRegX, AddressOf EncriptPattern)
 
   End Function
 
-  Private Shared Function EncriptPattern(objMatch As Text.RegularExpressions.Match) As String
+  Private Shared Function EncriptPattern(objMatch As System.Text.RegularExpressions.Match) As String
 
     Return Encryption.EncQueryStr(GetContextPropertyValue(objMatch.ToString))
 

@@ -240,7 +240,7 @@ Public Module Security
     Private Sub AddToCache(cacheKey As String, cacheValue As Object)
         Dim timeout As TimeSpan = GetAuthTimeout()
         If (IsSlidingExpiration) Then
-            HttpContext.Current.Cache.Add(cacheKey, cacheValue, Nothing, DateTime.MaxValue, timeout, Caching.CacheItemPriority.Normal, Nothing)
+            HttpContext.Current.Cache.Add(cacheKey, cacheValue, Nothing, Date.MaxValue, timeout, Caching.CacheItemPriority.Normal, Nothing)
         Else
             Dim offset As Double = timeout.TotalMinutes + 1
             HttpContext.Current.Cache.Add(cacheKey, cacheValue, Nothing, Now.AddMinutes(offset), TimeSpan.Zero, Caching.CacheItemPriority.Normal, Nothing)

@@ -8,7 +8,7 @@ Imports System.Web.Configuration
 ''' CurrentOwner need a current request; BaseAppUrl, AppPath and IsWindowsAuthentication fall back
 ''' when there is none.
 ''' </summary>
-Public Class Settings
+Partial Public Class Settings
 
     ''' <summary>
     ''' Obtém a aplicação atual no BrowserType

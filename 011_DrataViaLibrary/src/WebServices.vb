@@ -97,7 +97,7 @@ Public Class WebServices
         End If
 
         Dim wsdlChecker As String = "(?is)^http(s){0,1}://[\w]{2,}.+\?.*(?:\b(?<wsdl>(?:WSDL|SINGLEWSDL))\b)"
-        If Not Text.RegularExpressions.Regex.IsMatch(uri, wsdlChecker) Then
+        If Not System.Text.RegularExpressions.Regex.IsMatch(uri, wsdlChecker) Then
             If uri.ToUpperInvariant.EndsWith(".SVC") Then
                 uri += $"{queryChar}singleWsdl"
             Else
@@ -855,7 +855,7 @@ Public Class WebServices
             prefix = "ns:"
         End If
 
-        Dim xml As New Text.StringBuilder
+        Dim xml As New System.Text.StringBuilder
         xml.AppendLine(String.Concat("<soapenv:Envelope xmlns:soapenv=""http://schemas.xmlsoap.org/soap/envelope/"" ", ns, ">"))
         xml.AppendLine("<soapenv:Header d1p1:mustUnderstand=""1"" xmlns:d1p1=""http://www.w3.org/2003/05/soap-envelope"" xmlns=""http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd"">")
         xml.AppendLine("<wsse:Security xmlns:wsse=""http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd"">")
@@ -902,7 +902,7 @@ Public Class WebServices
         Next
 
         lastParentValue = ""
-        Dim xml As New Text.StringBuilder
+        Dim xml As New System.Text.StringBuilder
         Dim mainNode As ItemXml = itens.ElementAt(0)
         xml.AppendLine("<soapenv:Body>")
         xml.AppendLine(String.Format("<{0}{1}>", prefix, mainNode.Nome))

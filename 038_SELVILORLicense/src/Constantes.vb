@@ -7,6 +7,10 @@ Public Module Constantes
         Invalid
         OK
         NotFound
+        ' Names the callers use for a licence in force.
+        Active = OK
+        Valid = OK
+        Legitimate = OK
     End Enum
 
     Public Enum LicenseTypes As Short
@@ -15,6 +19,11 @@ Public Module Constantes
         Demo = 2
         Development = 3
         Homolog = 4
+        ' Names the callers use for the types above.
+        PrintStyle = Full
+        LICENSE_TYPE_TRIAL = Demo
+        Developer = Development
+        DevForNonProd = Homolog
     End Enum
 
 #End Region

@@ -148,7 +148,7 @@ Public Class SOAPServices
                     WriteTraceInfo($"SOAPServices", $"Returned MOCK result [{_Configuration.Url}]")
                     Return result
                 Catch ex As Exception
-                    Dim sb As New Text.StringBuilder
+                    Dim sb As New System.Text.StringBuilder
                     sb.AppendLine("ERROR MOCKING SOAP RESPONSE")
                     sb.AppendLine(String.Join("", Enumerable.Repeat("-", 32)))
                     sb.AppendLine(_Configuration.MockReturn)

@@ -5,7 +5,7 @@ Imports System.Web
 Imports System.Configuration
 Imports System.Web.Configuration
 
-Namespace Library
+Namespace Global.DrataVia.Library
 Public Class Encryption
 
     Public Shared Sub EncryptWebConfigSection(Optional SectionName As String = "connectionStrings")
@@ -304,9 +304,9 @@ Public Class Encryption
     ''' <param name="Message">String to encrypt</param>
     ''' <returns>Encrypted string</returns>
     Public Shared Function Encrypt(Message As String, Optional caseSensitive As Boolean = True) As String
-        Dim Crypt = New SELVILOR.License.Library.Encryption.Crypt(SELVILOR.License.Library.Encryption.CryptProvider.TripleDES)
+        Dim Crypt = New Global.DrataVia.Library.Encryption.Crypt(Global.DrataVia.Library.Encryption.CryptProvider.TripleDES)
         Crypt.Key = "YOUR_ENCRYPTION_KEY"
-        Dim result As String = Text.RemoveAccents(Message)
+        Dim result As String = SELVILOR.License.Library.Text.RemoveAccents(Message)
         If Not caseSensitive Then
             result = result.ToLower()
         End If
@@ -320,7 +320,7 @@ Public Class Encryption
     ''' <returns>Returns the string as it was before the encryption.</returns>
     Public Shared Function Decrypt(encryptedMessage As String) As String
         If encryptedMessage.StartsWith("!@7!") Then
-            Dim Crypt = New SELVILOR.License.Library.Encryption.Crypt(SELVILOR.License.Library.Encryption.CryptProvider.TripleDES)
+            Dim Crypt = New Global.DrataVia.Library.Encryption.Crypt(Global.DrataVia.Library.Encryption.CryptProvider.TripleDES)
             Crypt.Key = "YOUR_ENCRYPTION_KEY"
             Return Crypt.Decrypt(encryptedMessage.Replace("!@7!", String.Empty))
         Else

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Security.Permissions
 
-Namespace Library
+Namespace Global.DrataVia.Library
 Public Class Files
 
     Public Shared Function WriteFile(fileName As String, fileContent As String, Optional ErrInfo As String = Nothing, Optional Encoding As System.Text.Encoding = Nothing) As Boolean

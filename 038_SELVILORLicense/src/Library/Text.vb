@@ -49,7 +49,7 @@ Namespace Library
                 Dim c As Char = normalizedString(i)
 
                 ' CHECK IF IT IS SUITABLE FOR 
-                If Globalization.CharUnicodeInfo.GetUnicodeCategory(c) <> Globalization.UnicodeCategory.NonSpacingMark Then
+                If System.Globalization.CharUnicodeInfo.GetUnicodeCategory(c) <> System.Globalization.UnicodeCategory.NonSpacingMark Then
                     stringBuilder.Append(c)
                 End If
 

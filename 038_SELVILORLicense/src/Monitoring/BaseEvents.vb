@@ -1,7 +1,7 @@
 Imports System.Web.Management
 Imports System.Web
 
-Namespace Monitoring
+Namespace Global.DrataVia.Monitoring
 
     Public MustInherit Class BaseEvents
 

@@ -1,4 +1,4 @@
-Namespace Monitoring
+Namespace Global.DrataVia.Monitoring
 
     Public Class CriticalError
 

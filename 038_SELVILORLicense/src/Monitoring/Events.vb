@@ -1,4 +1,4 @@
-Namespace Monitoring
+Namespace Global.DrataVia.Monitoring
 
     Public Class Events
 
@@ -7,7 +7,43 @@ Namespace Monitoring
         End Sub
 
 
+        ''' <summary>
+        ''' Security audit: who or what was concerned (user, URL, ...) and the outcome, raised as an
+        ''' audit event.
+        ''' </summary>
+        Public Shared Sub RaiseSecurity(ByVal EventCategory As String, ByVal Identity As String, ByVal EventMessage As String)
+            Raise(EventTypes.Security, EventCategory, Identity & " : " & EventMessage, EventCodes.Security)
+        End Sub
+
+        ''' <summary>
+        ''' The event goes to ASP.NET health monitoring. A runtime whose System.Web has no health
+        ''' monitoring (Mono: no WebAuditEvent) writes it to the trace listeners instead, and throws
+        ''' the same errors when WFFramework.Monitoring.RaiseAllErrors is set.
+        ''' </summary>
         Public Shared Sub RaiseDetailed(ByVal EventType As EventTypes, ByVal EventCategory As String, ByVal EventMessage As String, ByVal EventCode As EventCodes, ByVal DetailCode As Integer, Optional ByVal EventSource As Object = Nothing)
+
+            If Not _NoWebEvents Then
+                Try
+                    RaiseWebEvent(EventType, EventCategory, EventMessage, EventCode, DetailCode, EventSource)
+                    Return
+                Catch ex As TypeLoadException
+                    _NoWebEvents = True
+                End Try
+            End If
+
+            Trace.WriteLine(String.Format("{0} {1} {2}: {3}", CInt(EventCode), DetailCode, CInt(EventType), EventMessage), EventCategory)
+
+            Select Case EventType
+                Case EventTypes.Audit, EventTypes.Warning, EventTypes.PerformanceMonitor, EventTypes.Tracking, EventTypes.Messaging, EventTypes.Trace, EventTypes.Information
+                Case Else
+                    If Not String.IsNullOrEmpty(Configuration.ConfigurationManager.AppSettings("WFFramework.Monitoring.RaiseAllErrors")) AndAlso Convert.ToBoolean(Configuration.ConfigurationManager.AppSettings("WFFramework.Monitoring.RaiseAllErrors")) Then ThrowError(EventCategory, EventMessage, EventCode, DetailCode, EventSource)
+            End Select
+
+        End Sub
+
+        Private Shared _NoWebEvents As Boolean = False
+
+        Private Shared Sub RaiseWebEvent(ByVal EventType As EventTypes, ByVal EventCategory As String, ByVal EventMessage As String, ByVal EventCode As EventCodes, ByVal DetailCode As Integer, Optional ByVal EventSource As Object = Nothing)
 
             ' THROW ERROR
             Dim ThrowCriticalError As Boolean = False

@@ -16,14 +16,14 @@ namespace System
 
 
     [StandardModule()]
-    public sealed class StringExtensions
+    public static class StringExtensions
     {
         public static string RemoveAccents(string aString)
         {
             return global::DrataVia.Library.Text.RemoveAccents(aString);
         }
 
-        public static string ClearString(string aString)
+        public static string ClearString(this string aString)
         {
             return global::DrataVia.Library.Text.ClearString(aString);
         }
@@ -38,18 +38,18 @@ namespace System
             return global::DrataVia.Library.Text.HTMLEncode(aString);
         }
 
-        public static string ReturnValue(string aString)
+        public static string ReturnValue(this string aString)
         {
             return aString ?? string.Empty;
         }
 
-        public static string ReturnValue(string aString, string defaultValue)
+        public static string ReturnValue(this string aString, string defaultValue)
         {
             // Only null is replaced; an empty or whitespace string is returned as given.
             return aString ?? defaultValue;
         }
 
-        public static string GetMaxLengthValue(string aString, int length)
+        public static string GetMaxLengthValue(this string aString, int length)
         {
             // Null, empty or whitespace-only input always yields an empty string. A length of zero
             // or less leaves the text uncut; otherwise it keeps the first length characters, so
