@@ -30,5 +30,51 @@ Public MustInherit Class ConnectionStringProvider
         OracleODP = 5
         SQLServer2005 = 6
         Sybase = 7
+        Access = 8
+        DB2 = 9
+        SQLCompact = 10
+        XmlFast = 11
+
+        ' The names callers use for the kinds above. Where callers name two kinds of one engine
+        ' side by side, the second stands for the engine's other member (SQLServer2005, OracleODP).
+        None = Undefined
+        Undefined_v1 = Undefined
+        [ERROR] = Undefined
+        setOnDemand = Undefined
+        [Default] = SQLServer
+        SqlClient = SQLServer
+        MSSqlServer = SQLServer
+        MSSQL = SQLServer
+        SqlServer_v2000 = SQLServer
+        SqlServer_v1 = SQLServer2005
+        SqlClientEF6 = SQLServer2005
+        SQL_ODBC = SQLServer2005
+        AzureMSSQLServer = SQLServer2005
+        MSSQL_Azure = SQLServer2005
+        MSSQL2012 = SQLServer2005
+        MSSqlCompatibility = SQLServer2005
+        MssqlNative = SQLServer2005
+        OracleClient = Oracle
+        OracleNative = Oracle
+        OracleOLEDB = Oracle
+        Oracle_v1 = Oracle
+        Oracle_MS = Oracle
+        Oracle_OLE_DB = Oracle
+        OracleManaged = Oracle
+        OracleDataAccess = Oracle
+        Oracle_v2 = OracleODP
+        Oracle_NET = OracleODP
+        Oracle_ODBC = OracleODP
+        OracleOdbc = OracleODP
+        OracleNetManaged = OracleODP
+        OracleManagedClient = OracleODP
+        ManagedDataAccessOracle = OracleODP
+        Informix_v1 = Informix
+        InformixSqlNet = Informix
+        Odbc = OleDb
+        OleDb_v1 = OleDb
+        MySQL_v1 = MySQL
+        SybaseClient = Sybase
+        Sybase_v1 = Sybase
     End Enum
 End Class

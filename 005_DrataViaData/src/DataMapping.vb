@@ -214,7 +214,7 @@ Public Class DataMapping
     <Serializable()>
     Public Class Expressions
 
-        Public Shared Function CreateSortCriteria(ByVal PropertyName As String, ByVal Ascending As Boolean) As DrataVia.Data.ORMEngine.ISortCriteria
+        Public Shared Function CreateSortCriteria(ByVal PropertyName As String, ByVal Ascending As Boolean) As DrataVia.Data.ISortCriteria
             ' In VB a Nothing string also equals "", so a missing name returns Nothing as
             ' well. That Nothing is the same value ListAllItems uses as its default
             ' SortProperty.
@@ -222,33 +222,33 @@ Public Class DataMapping
             Return New SortCriteria(PropertyName, Ascending)
         End Function
 
-        Public Shared Function CreateRangeFilter(ByVal PropertyName As String, ByVal LowValue As Object, ByVal HighValue As Object) As DrataVia.Data.ORMEngine.IListRangeFilter
+        Public Shared Function CreateRangeFilter(ByVal PropertyName As String, ByVal LowValue As Object, ByVal HighValue As Object) As DrataVia.Data.IListRangeFilter
             If PropertyName = "" Then Return Nothing
             ' LowValue and HighValue are passed on exactly as given; their order is not
             ' checked here.
             Return New RangeFilter(PropertyName, LowValue, HighValue)
         End Function
 
-        Public Shared Function CreateCompare(ByVal PropertyName As String, ByVal CompareToPropertyName As String, ByVal Type As IListCompareFilter.CompareType) As DrataVia.Data.ORMEngine.IListCompareFilter
+        Public Shared Function CreateCompare(ByVal PropertyName As String, ByVal CompareToPropertyName As String, ByVal Type As IListCompareFilter.CompareType) As DrataVia.Data.IListCompareFilter
             ' If either name is empty or Nothing, the method returns Nothing. Or does not
             ' short-circuit, so both sides are always tested.
             If PropertyName = "" Or CompareToPropertyName = "" Then Return Nothing
             Return New CompareFilter(PropertyName, CompareToPropertyName, Type)
         End Function
 
-        Public Shared Function CreateFilter(ByVal PropertyName As String, ByVal Type As IListFilter.CompareType, ByVal Value As Object, Optional ByVal IgnoreCase As Boolean = True) As DrataVia.Data.ORMEngine.IListFilter
+        Public Shared Function CreateFilter(ByVal PropertyName As String, ByVal Type As IListFilter.CompareType, ByVal Value As Object, Optional ByVal IgnoreCase As Boolean = True) As DrataVia.Data.IListFilter
             If PropertyName = "" Then Return Nothing
             ' The constructor takes IgnoreCase before Value, which is the reverse of this
             ' method's parameter order. IgnoreCase stays True unless the caller passes False.
             Return New ListFilter(PropertyName, Type, IgnoreCase, Value)
         End Function
 
-        Public Shared Function CreateInFilter(ByVal PropertyName As String, ByVal Values As System.Collections.ArrayList, Optional ByVal NotIn As Boolean = False) As DrataVia.Data.ORMEngine.IListInFilter
+        Public Shared Function CreateInFilter(ByVal PropertyName As String, ByVal Values As System.Collections.ArrayList, Optional ByVal NotIn As Boolean = False) As DrataVia.Data.IListInFilter
             If PropertyName = "" Then Return Nothing
             Return New InFilter(PropertyName, Values, NotIn)
         End Function
 
-        Public Shared Function CreateInFilter(ByVal PropertyName As String, ByVal ValuesString As String, Optional ByVal Delimiter As String = ";", Optional ByVal NotIn As Boolean = False) As DrataVia.Data.ORMEngine.IListInFilter
+        Public Shared Function CreateInFilter(ByVal PropertyName As String, ByVal ValuesString As String, Optional ByVal Delimiter As String = ";", Optional ByVal NotIn As Boolean = False) As DrataVia.Data.IListInFilter
             ' If any of the three is empty or Nothing, the method returns Nothing instead of a
             ' filter.
             If PropertyName = "" Or ValuesString = "" Or Delimiter = "" Then Return Nothing

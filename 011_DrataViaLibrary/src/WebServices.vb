@@ -42,6 +42,10 @@ Public Class WebServices
         Serialized
         XML
         Objects
+        ' the names other callers use for the result as it comes
+        DataSet = Objects
+        Text = Objects
+        eString = Objects
     End Enum
 
     Public Enum WebServiceAuthenticationType As Int16

@@ -9,6 +9,7 @@ Imports DrataVia.Monitoring
 Imports DrataVia.Providers
 Imports DrataVia.AccessManagement
 Imports DrataVia.Library
+Imports User = DrataVia.Objects.User
 
 ''' <summary>
 ''' Base class for access control. Implements a complete generic filter using role and user conditions.

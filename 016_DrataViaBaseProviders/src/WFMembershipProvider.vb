@@ -14,6 +14,7 @@ Imports DrataVia.Monitoring
 Imports DrataVia.Objects
 Imports DrataVia.AccessManagement
 Imports Membership = DrataVia.Objects.Membership
+Imports User = DrataVia.Library.User
 
 Partial Public Class WFMembershipProvider
 	Inherits MembershipProvider
@@ -267,7 +268,7 @@ Partial Public Class WFMembershipProvider
 			If Info Is Nothing OrElse Info.UserId = 0 Then Return
 			With Info
 				Dim curCount As Integer
-				Dim curDate As DateTime = DateTime.MinValue
+				Dim curDate As Date = Date.MinValue
 				If Info Is Nothing Then Return
 				If Answer = False Then
 					curCount = Info.FailedPwdCount
@@ -277,8 +278,8 @@ Partial Public Class WFMembershipProvider
 					If Info.FailedAnswerDate.HasValue Then curDate = Info.FailedAnswerDate
 				End If
 
-				Dim passFail As DateTime = curDate.AddMinutes(PasswordAttemptWindow)
-				If curCount = 0 OrElse DateTime.Now > passFail Then
+				Dim passFail As Date = curDate.AddMinutes(PasswordAttemptWindow)
+				If curCount = 0 OrElse Date.Now > passFail Then
 					If Answer = False Then
 						.FailedPwdCount = 1
 						.FailedPwdDate = Now()
@@ -386,7 +387,7 @@ Partial Public Class WFMembershipProvider
 		Dim toReturn As New MembershipUserCollection
 		Try
 			'This gets all of the matching UserBase records
-			Dim iusers As IEnumerable(Of Interfaces.IUserBase) = ListUsers(Sort.CreateSortList(fieldToMatch, True), Filter.CreateFilter(Expressions.CreateFilter(fieldToMatch, DMPAttributes.Interfaces.IListFilter.CompareType.IsLike, fieldValueToMatch, True)), pageSize, pageSize * pageIndex, Nothing)
+			Dim iusers As IEnumerable(Of Interfaces.IUserBase) = UserBaseManager.ListUsers(Sort.CreateSortList(fieldToMatch, True), Filter.CreateFilter(Expressions.CreateFilter(fieldToMatch, DMPAttributes.Interfaces.IListFilter.CompareType.IsLike, fieldValueToMatch, True)), pageSize, pageSize * pageIndex, Nothing)
 			'Use this to return totalRecords - based on number selected from UserBase
 			Dim allMembership As New List(Of Membership)
 			'now, iterate through the users list and get their membership records
@@ -615,12 +616,12 @@ Partial Public Class WFMembershipProvider
 
 	Partial Public Class PasswordExpiredException
 		Inherits ApplicationException
-		Sub New(ByVal expiration As DateTime)
+		Sub New(ByVal expiration As Date)
 			MyBase.New(String.Format(LocalGlossary.Text("pwdexpired", Nothing), expiration, WFMembershipProvider.PasswordLifetime))
 			_expirationDate = expiration
 		End Sub
 
-		Public ReadOnly Property ExpirationDate As DateTime
+		Public ReadOnly Property ExpirationDate As Date
 			Get
 				Return _expirationDate
 			End Get
@@ -825,7 +826,7 @@ Partial Public Class WFMembershipProvider
 			Dim interval As Integer = System.Web.Security.Membership.UserIsOnlineTimeWindow
 			If interval < 1 Then interval = 1
 			Dim allowedTime As New TimeSpan(0, interval, 0)
-			Dim dateCutOff As DateTime = DateTime.Now.Subtract(allowedTime)
+			Dim dateCutOff As Date = Date.Now.Subtract(allowedTime)
 			'Gets the number of users online (b/w database and cache)
 			Dim siteUsers As IEnumerable(Of Membership) = DBContext.ListItems(Of Membership)(Nothing, Filter.CreateFilter(Expressions.CreateFilter("LastActivityDate", DMPAttributes.Interfaces.IListFilter.CompareType.GreaterThanEqual, dateCutOff, True)), Nothing, 0, 0, Nothing, True, CacheManagement.CacheType.Default)
 			Events.Raise(EventTypes.Debug, "Membership Provider", "End GetNumberOfUsersOnline", EventCodes.General, Nothing)
@@ -897,7 +898,7 @@ Partial Public Class WFMembershipProvider
 				If updActivityDate Then  ' Let caller know if it should update the activity date
 					Dim interval As Integer = System.Web.Security.Membership.UserIsOnlineTimeWindow
 					interval = interval + 4 'everything in the cache won't be updated
-					If Not Info.LastActivityDate.HasValue OrElse DateDiff(DateInterval.Minute, Info.LastActivityDate, Now()) >= interval Then
+					If Not Info.LastActivityDate.HasValue OrElse DateDiff(DateInterval.Minute, Info.LastActivityDate.Value, Now()) >= interval Then
 						'only need to update for the absence of activity, not the presence
 						toReturn.LastActivityDate = Now()
 						Info.LastActivityDate = Now()
@@ -974,7 +975,7 @@ Partial Public Class WFMembershipProvider
 		Dim toReturn As String = String.Empty
 		Try
 			If String.IsNullOrEmpty(email) Then Return String.Empty 'probability of a real email address being blank, very low
-			Dim objUser As Interfaces.IUserBase = FindUser("Email", email)
+			Dim objUser As Interfaces.IUserBase = UserBaseManager.FindUser("Email", email)
 			If objUser Is Nothing OrElse objUser.Id = 0 Then Return String.Empty
 			If Settings.IsWindowsAuthentication Then
 				toReturn = objUser.WinLogon
@@ -1088,7 +1089,7 @@ Partial Public Class WFMembershipProvider
 
 		Events.Raise(EventTypes.Debug, "Membership Provider", "Init ValidateUser", EventCodes.General, Nothing)
 		Dim bValid As Boolean = False
-		Dim dittoExpired As Nullable(Of DateTime) = Nothing
+		Dim dittoExpired As Nullable(Of Date) = Nothing
 		Try
 			Dim Info As Membership = LoadMembership(username, False)
 			If Info Is Nothing OrElse Info.UserId = 0 Then

@@ -116,7 +116,7 @@ Public Class WFProfileProvider
         End Try
     End Function
 
-    Private Function ListProfiles(pageIndex As Integer, pageSize As Integer, ByRef totalRecords As Integer, Optional ByVal authenticationOption As ProfileAuthenticationOption = ProfileAuthenticationOption.All, Optional ByVal usernameToMatch As String = Nothing, Optional ByVal userInactiveSinceDate As DateTime? = Nothing) As ProfileInfoCollection
+    Private Function ListProfiles(pageIndex As Integer, pageSize As Integer, ByRef totalRecords As Integer, Optional ByVal authenticationOption As ProfileAuthenticationOption = ProfileAuthenticationOption.All, Optional ByVal usernameToMatch As String = Nothing, Optional ByVal userInactiveSinceDate As Date? = Nothing) As ProfileInfoCollection
         ' Anonymous profiles are not listed. The caller receives Nothing, not an empty
         ' collection.
         If (authenticationOption = ProfileAuthenticationOption.Anonymous) Then
@@ -253,7 +253,7 @@ Public Class WFProfileProvider
     ''' <param name="userInactiveSinceDate"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Overrides Function DeleteInactiveProfiles(authenticationOption As ProfileAuthenticationOption, userInactiveSinceDate As DateTime) As Integer
+    Public Overrides Function DeleteInactiveProfiles(authenticationOption As ProfileAuthenticationOption, userInactiveSinceDate As Date) As Integer
         Try
             ' Only LastUpdate is filtered. Every profile older than userInactiveSinceDate is
             ' deleted, whatever authenticationOption is.

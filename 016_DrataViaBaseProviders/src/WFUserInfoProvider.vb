@@ -42,9 +42,9 @@ Public Class WFUserInfoProvider
                 ' MaximumRows of 0 or less means no limit. For example, with 25 rows fetched, 12
                 ' of them enabled, and MaximumRows 10, the first 10 enabled users are returned.
                 If MaximumRows > 0 Then
-                    enabledUsers = enabledList.Where(Function(userInfo) isEnabled(userInfo)).Take(MaximumRows).ToList()
+                    enabledUsers = enabledList.Where(Function(userInfo) isEnabled(userInfo)).Take(MaximumRows).Cast(Of IUserInfo).ToList()
                 Else
-                    enabledUsers = enabledList.Where(Function(userInfo) isEnabled(userInfo)).ToList()
+                    enabledUsers = enabledList.Where(Function(userInfo) isEnabled(userInfo)).Cast(Of IUserInfo).ToList()
                 End If
                 Return enabledUsers
 
@@ -283,7 +283,7 @@ Public Class WFUserInfoProvider
             ' selects activity after 10:10.
             If timeWindow < 1 Then timeWindow = 1
             Dim timeSpan = New TimeSpan(0, timeWindow, 0)
-            Dim testDate = DateTime.Now.Subtract(timeSpan)
+            Dim testDate = Date.Now.Subtract(timeSpan)
             Dim members = DataMapper.DBContext.ListItems(Of Objects.Membership)(Nothing, Filter.CreateFilter(Expressions.CreateFilter("LastActivityDate", Interfaces.IListFilter.CompareType.GreatorThan, testDate, True)), Nothing, 0, 0, Nothing, True, Library.CacheManagement.CacheType.Both)
 
             For Each mem As Objects.Membership In members

@@ -124,7 +124,7 @@ Public Class Log
     Public Shared Function PurgeDatabaseOutdatedLogs(ByVal cutdate As DateTimeOffset, Optional ByVal logger As Action(Of String, String, Exception) = Nothing) As Integer
         ' The fixed lower bound makes the range cover every earlier record. DeleteLog extends
         ' the end date to 23:59:59, so records from the cut day itself are also removed.
-        Return DeleteLog(New DateTime(1900, 1, 1), cutdate.DateTime)
+        Return DeleteLog(New Date(1900, 1, 1), cutdate.DateTime)
     End Function
 
     Public Shared Function PurgeOudatedLogFiles(ByVal cutdate As DateTimeOffset, Optional ByVal logger As Action(Of String, String, Exception) = Nothing) As Integer

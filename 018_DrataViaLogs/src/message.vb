@@ -14,12 +14,12 @@ Public Class Message
             ' If the setting is blank, no mapping is added for Message.
             Dim conn As String = DrataVia.Library.Settings.GetSetting(Of String)("WFFramework.ConnectionAlias", String.Empty)
             If Not String.IsNullOrWhiteSpace(conn) Then
-                DrataVia.DataMapper.DBContext.AddConnStringMapping(Gettype(Objects.Message).FullName, conn)
+                DrataVia.DataMapper.DBContext.AddConnStringMapping(Gettype(Objects.WFMessage).FullName, conn)
             End If
         End Sub
-        Public Function AddMessage(ByVal MessageInfo As Objects.Message) As Integer
+        Public Function AddMessage(ByVal MessageInfo As Objects.WFMessage) As Integer
             Try
-                DataMapper.DBContext.AddItem(Of Objects.Message)(MessageInfo)
+                DataMapper.DBContext.AddItem(Of Objects.WFMessage)(MessageInfo)
                 ' The new Id is read from MessageInfo after AddItem. On failure the method returns
                 ' -1 instead.
                 Return MessageInfo.Id
@@ -33,22 +33,22 @@ Public Class Message
         ''' </summary>
         Public Function DeleteMessage(ByVal MessageId As Integer) As Boolean
             Try
-                DataMapper.DBContext.DeleteItem(Of Objects.Message)(MessageId.ToString)
+                DataMapper.DBContext.DeleteItem(Of Objects.WFMessage)(MessageId.ToString)
                 Return True
             Catch ex As Exception
                DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.ErrorEvt, "Message Management", "DeleteMessage Error : " & ex.Message, Monitoring.EventCodes.ManagementError, ex)
                 Return False
             End Try
         End Function
-        Public Function GetMessage(ByVal Id As Integer) As Objects.Message
+        Public Function GetMessage(ByVal Id As Integer) As Objects.WFMessage
             Try
-                Return DataMapper.DBContext.GetItem(Of Objects.Message)(Id)
+                Return DataMapper.DBContext.GetItem(Of Objects.WFMessage)(Id)
             Catch ex As Exception
                 DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.ErrorEvt, "Message Management", "GetMessage Error : " & ex.Message, Monitoring.EventCodes.ManagementError, ex)
                 Return Nothing
             End Try
         End Function
-        Public Function UpdateMessage(ByVal MessageInfo As Objects.Message) As Boolean
+        Public Function UpdateMessage(ByVal MessageInfo As Objects.WFMessage) As Boolean
             Try
                 DataMapper.DBContext.UpdateItem(MessageInfo)
                 Return True
@@ -57,7 +57,7 @@ Public Class Message
                 Return False
             End Try
         End Function
-        Public Function ListMessage(Optional ByVal Category As String = Nothing, Optional ByVal StartDate As DateTime? = Nothing, Optional ByVal EndDate As DateTime? = Nothing, Optional ByVal MaximumRows As Integer = 0, Optional ByVal StartRowIndex As Integer = 0) As IEnumerable(Of Objects.Message)
+        Public Function ListMessage(Optional ByVal Category As String = Nothing, Optional ByVal StartDate As DateTime? = Nothing, Optional ByVal EndDate As DateTime? = Nothing, Optional ByVal MaximumRows As Integer = 0, Optional ByVal StartRowIndex As Integer = 0) As IEnumerable(Of Objects.WFMessage)
             Try
                 ' With no dates given, the range covers today only, from 00:00:00 to 23:59:59.
                 If StartDate Is Nothing OrElse StartDate.HasValue = False Then
@@ -70,7 +70,7 @@ Public Class Message
                 ' When a category is given, its filter is ANDed with the date range. A blank
                 ' category leaves only the date range.
                 If Not String.IsNullOrEmpty(Category) Then filters.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Category", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, Category, True)))
-                Dim msgs As IEnumerable(Of Objects.Message) = DrataVia.DataMapper.DBContext.ListItems(Of Objects.Message)(DataMapper.Sort.CreateSortList("PublishDate", True), filters, , MaximumRows, StartRowIndex)
+                Dim msgs As IEnumerable(Of Objects.WFMessage) = DrataVia.DataMapper.DBContext.ListItems(Of Objects.WFMessage)(DataMapper.Sort.CreateSortList("PublishDate", True), filters, , MaximumRows, StartRowIndex)
                 Return msgs
             Catch ex As Exception
                 DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.ErrorEvt, "Message Management", "ListMessage Error : " & ex.Message, Monitoring.EventCodes.ManagementError, ex)
@@ -85,7 +85,7 @@ Public Class Message
                 If Not String.IsNullOrWhiteSpace(SearchPattern) Then
                     filters = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Category", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, SearchPattern, True))
                 End If
-                Dim cats As IEnumerable = DrataVia.DataMapper.DBContext.ListDistinctValues(Of Objects.Message)("Category", True, filters)
+                Dim cats As IEnumerable = DrataVia.DataMapper.DBContext.ListDistinctValues(Of Objects.WFMessage)("Category", True, filters)
                 Return cats
             Catch ex As Exception
                 Monitoring.Events.Raise(Monitoring.EventTypes.ErrorEvt, "Message Management", "ListMessageCategories Error : " & ex.Message, Monitoring.EventCodes.ManagementError, ex)
@@ -107,7 +107,7 @@ Public Class Message
             If Not String.IsNullOrEmpty(CategoryName) Then
                 filters = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Category", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, CategoryName, True))
             End If
-            Dim msgs As IEnumerable(Of Objects.Message) = DrataVia.DataMapper.DBContext.ListItems(Of Objects.Message)(DataMapper.Sort.CreateSortList("PublishDate", True), filters, , RecordCount, 0)
+            Dim msgs As IEnumerable(Of Objects.WFMessage) = DrataVia.DataMapper.DBContext.ListItems(Of Objects.WFMessage)(DataMapper.Sort.CreateSortList("PublishDate", True), filters, , RecordCount, 0)
 
             Dim rssDoc As String = "<?xml version=""1.0"" encoding=""UTF-8"" ?>" & vbNewLine
             rssDoc &= "<rss version=""2.0"">" & vbNewLine & "<channel>" & vbNewLine
@@ -119,7 +119,7 @@ Public Class Message
             End If
             rssDoc &= "<generator>WFFramework RSS Generator</generator>" & vbNewLine
             rssDoc &= "<ttl>3</ttl>" & vbNewLine
-            For Each msg As Objects.Message In msgs
+            For Each msg As Objects.WFMessage In msgs
                 ' A message with a blank Readers list goes to everyone. Otherwise it goes only to
                 ' a named user who is in one of its reader roles, so anonymous callers see public
                 ' messages only.
@@ -145,19 +145,19 @@ Public Class Message
             Return rssDoc
         End Function
     End Class
-    Public Shared Function AddMessage(ByVal MessageInfo As Objects.Message) As Integer
+    Public Shared Function AddMessage(ByVal MessageInfo As Objects.WFMessage) As Integer
         Return _MsgManagement.AddMessage(MessageInfo)
     End Function
     Public Shared Function DeleteMessage(ByVal MessageId As Integer) As Boolean
         Return _MsgManagement.DeleteMessage(MessageId)
     End Function
-    Public Shared Function GetMessage(ByVal Id As Integer) As Objects.Message
+    Public Shared Function GetMessage(ByVal Id As Integer) As Objects.WFMessage
         Return _MsgManagement.GetMessage(Id)
     End Function
-    Public Shared Function UpdateMessage(ByVal MessageInfo As Objects.Message) As Boolean
+    Public Shared Function UpdateMessage(ByVal MessageInfo As Objects.WFMessage) As Boolean
         Return _MsgManagement.UpdateMessage(MessageInfo)
     End Function
-    Public Shared Function ListMessage(Optional ByVal Category As String = Nothing, Optional ByVal StartDate As DateTime? = Nothing, Optional ByVal EndDate As DateTime? = Nothing, Optional ByVal MaximumRows As Integer = 0, Optional ByVal StartRowIndex As Integer = 0) As IEnumerable(Of Objects.Message)
+    Public Shared Function ListMessage(Optional ByVal Category As String = Nothing, Optional ByVal StartDate As DateTime? = Nothing, Optional ByVal EndDate As DateTime? = Nothing, Optional ByVal MaximumRows As Integer = 0, Optional ByVal StartRowIndex As Integer = 0) As IEnumerable(Of Objects.WFMessage)
         Return _MsgManagement.ListMessage(Category, StartDate, EndDate, MaximumRows, StartRowIndex)
     End Function
     Public Shared Function ListMessageCategories(ByVal SearchPattern As String) As IEnumerable

@@ -26,6 +26,10 @@ Public Class UserDeviceInfo
     Active = 1
     ChangedUser = 2
     InvalidPushId = 3
+    ' Other names callers use: a registration in use, and one switched off because the device
+    ' was registered by another user.
+    Enabled = Active
+    DisabledByUser = ChangedUser
   End Enum
   Private _Id As Int32
   <DMPIdProperty("USD_N_ID", 0, False)> _

@@ -50,11 +50,11 @@ Public Class AcaoItem
     ''' Unmapped enum view of TipoInt. Only the integer is persisted, and numbers without a matching
     ''' enum member pass through unchanged.
     ''' </summary>
-    Public Property Tipo As WFWorkflow.Constantes.TipoAcao
+    Public Property Tipo As Objects.Constantes.TipoAcao
         Get
             Return TipoInt
         End Get
-        Set(value As WFWorkflow.Constantes.TipoAcao)
+        Set(value As Objects.Constantes.TipoAcao)
             TipoInt = value
         End Set
     End Property
@@ -62,11 +62,11 @@ Public Class AcaoItem
     ''' <summary>
     ''' Same pattern over StatusInt, which is stored in the ACI_B_EXECUTING column.
     ''' </summary>
-    Public Property Status As WFWorkflow.Constantes.StatusAcao
+    Public Property Status As Objects.Constantes.StatusAcao
         Get
             Return StatusInt
         End Get
-        Set(value As WFWorkflow.Constantes.StatusAcao)
+        Set(value As Objects.Constantes.StatusAcao)
             StatusInt = value
         End Set
     End Property

@@ -477,6 +477,51 @@ Public Module Constantes
             Modulo = 108
             SLA = 109
             EventNodeLink = 300
+            NotSet = -1
+
+            ' Outros nomes dados pelos importadores e pelos módulos aos mesmos itens: cada um
+            ' tem o valor do item acima, para que o mapeamento gravado sob um nome seja lido
+            ' sob o outro.
+            [Step] = Etapa
+            MDE = Etapa
+            md_OBJETO = Etapa
+            Activity = Atividade
+            [Alias] = Atividade
+            Anexo = Atividade
+            Attachment = Atividade
+            Atividades = Atividade
+            md_ATIVIDADE_OBJ = Atividade
+            Decision = Decisao
+            MD = Decisao
+            EventObserver = Observador
+            EntryPoint = PontoEntrada
+            SaidaAtividade = AtividadeSaida
+            Saidas = AtividadeSaida
+            Actor = Node
+            PortalPart = Node
+            EventPart = Node
+            md_NODE = Node
+            Priority = Prioridade
+            [Module] = Modulo
+            Deadline = Prazo
+            SLAID = SLA
+
+            ' Itens relacionados que os módulos informam e o usuário mapeia na importação.
+            Usuario = 110
+            Papel = 111
+            GrupoPapeis = Papel
+            Perfil = Papel
+            ATTRIBUTE = Papel
+            AcessoUsuario = 112
+            Permissoes = 113
+            RegraDeAcesso_Destino = 114
+            RecordIdReadOnly = 115
+            COLECAO = 116
+            ListaObjetos = 117
+            MDG = 118
+            FluxoSubprocessoEntrada = 119
+            NewId = 120
+            CodDestino = 121
         End Enum
 
     End Class

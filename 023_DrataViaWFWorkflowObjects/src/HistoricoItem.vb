@@ -1,4 +1,4 @@
-Imports DrataVia.WFWorkflow.Interfaces
+Imports DrataVia.WFWorkflow.Objects.Interfaces
 Imports DrataVia.DataMapper.DMPAttributes
 
 ''' <summary>

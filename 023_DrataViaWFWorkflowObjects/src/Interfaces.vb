@@ -61,6 +61,8 @@ Public Class Interfaces
 		''' the cache entry was created with.
 		''' </summary>
 		Property CacheCreationDate As DateTimeOffset
+		Property ItemSteps As String
+		Property MarkerCount As Integer
 	End Interface
 
 	''' <summary>
@@ -87,6 +89,7 @@ Public Class Interfaces
 	End Interface
 
 	Public Interface IWItemProcesso
+		Property Id As Integer
 		Property ProcessoId As Integer
 		Property CounterId As Integer
 		Property Prioridade As Integer
@@ -108,6 +111,7 @@ Public Class Interfaces
 	End Interface
 
 	Public Interface IWItemWorkflow
+		Property Id As Integer
 		Property Nome As String
 		Property Status As String
 		Property DataInicio As Nullable(Of Date)
@@ -274,6 +278,7 @@ Public Class Interfaces
 
 	End Interface
 	Public Interface IWSubprocess
+		Property Id As Integer
 		Property ItemProcessId As Integer
 		Property ParentSubprocessId As Integer
 		Property ActivityId As Integer
@@ -393,6 +398,18 @@ Public Class Interfaces
 		Property SubProcessId As Integer
 		Property Oculto As Boolean
 		Property EtapaId As Integer
+	End Interface
+
+	''' <summary>
+	''' Item de contexto que o editor de regras oferece para inserção.
+	''' </summary>
+	Public Interface IContextInformation
+		Property Value As String
+		Property RuleText As String
+		Property DropDownText As String
+		Property ItemType As String
+		Property ImageURL As String
+		Property ModuleName As String
 	End Interface
 
 	Public Interface IWMessage

@@ -44,6 +44,16 @@ Public Class ItemProcessoMin
     Public Overrides Property Readers As IEnumerable(Of IWItemReaders)
 
     Public Overrides Property Item As IWItemWorkflow
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Cria a variante Min com os valores mapeados de um ItemProcesso.
+    ''' </summary>
+    Public Sub New(source As ItemProcesso)
+        CopyFrom(source)
+    End Sub
 End Class
 
 <Serializable()> _
@@ -52,8 +62,9 @@ Public Class ItemProcessoFinalizado
     Inherits ItemProcessoBase
 
     ''' <summary>
-    ''' Id is overridden only in this class, without a mapping attribute.
+    ''' Id is overridden only in this class, mapped as the id of the finished table.
     ''' </summary>
+    <DMPIdProperty("IPR_N_CODIGO")>
     Public Overrides Property Id As Integer
 
     Public Overrides Property Acessos As IEnumerable(Of ItemAcesso)
@@ -86,4 +97,14 @@ Public Class ItemProcessoFinalizadoMin
     Public Overrides Property Readers As IEnumerable(Of IWItemReaders)
 
     Public Overrides Property Item As IWItemWorkflow
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Cria a variante Min com os valores mapeados de um ItemProcessoFinalizado.
+    ''' </summary>
+    Public Sub New(source As ItemProcessoFinalizado)
+        CopyFrom(source)
+    End Sub
 End Class

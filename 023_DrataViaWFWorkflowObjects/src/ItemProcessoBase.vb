@@ -3,7 +3,7 @@ Imports DrataVia.WFDomain.Interfaces
 Imports DrataVia.WFDomain.Objects
 Imports DrataVia.DataMapper
 Imports DrataVia.DataMapper.DMPAttributes
-Imports DrataVia.Library
+Imports Library = DrataVia.Library
 Imports DrataVia.WFWorkflow.Objects.Interfaces
 
 #End Region
@@ -22,7 +22,7 @@ Public MustInherit Class ItemProcessoBase
     ''' Identificador único.
     ''' <para>Mapeado para a coluna IPR_N_CODIGO</para>
     ''' </summary>
-    <DMPProperty("IPR_N_CODIGO")>
+    <DMPIdProperty("IPR_N_CODIGO")>
     Overridable Property Id As Integer Implements IWItemProcesso.Id
 
     ''' <summary>
@@ -96,13 +96,20 @@ Public MustInherit Class ItemProcessoBase
     Public MustOverride Property Item As IWItemWorkflow Implements IWItemProcesso.Item
 
     ''' <summary>
+    ''' Coleção dos acessos, das restrições e dos leitores do processo.
+    ''' </summary>
+    Public MustOverride Property Acessos As IEnumerable(Of ItemAcesso)
+    Public MustOverride Property Restricoes As IEnumerable(Of ItemRestricao)
+    Public MustOverride Property Readers As IEnumerable(Of IWItemReaders)
+
+    ''' <summary>
     ''' This is derived from Id on every read, has no setter and no column, so it always follows
     ''' the current Id.
     ''' </summary>
     <Ignore>
     Public Overridable ReadOnly Property IdCrypt() As String Implements IWItemProcesso.IdCrypt
         Get
-            Return Encryption.EncNumber(Me.Id)
+            Return Library.Encryption.EncNumber(Me.Id)
         End Get
     End Property
 
@@ -218,6 +225,25 @@ Public MustInherit Class ItemProcessoBase
 
         End Set
     End Property
+
+    ''' <summary>
+    ''' Copia os valores mapeados de outro item (usado pelas variantes Min).
+    ''' </summary>
+    Protected Sub CopyFrom(source As ItemProcessoBase)
+        Me.Id = source.Id
+        Me.ProcessoId = source.ProcessoId
+        Me.CounterId = source.CounterId
+        Me.Prioridade = source.Prioridade
+        Me.Localidade = source.Localidade
+        Me.DataInicio = source.DataInicio
+        Me.StatusColor = source.StatusColor
+        Me.ListaAcesso = source.ListaAcesso
+        Me.Finalizado = source.Finalizado
+        Me.SLAAtual = source.SLAAtual
+        Me.DataLimite = source.DataLimite
+        Me.Metadados = source.Metadados
+        Me.Item = source.Item
+    End Sub
 
 #End Region
 #Region "Sobrescrita de Funçôes Herdadas"

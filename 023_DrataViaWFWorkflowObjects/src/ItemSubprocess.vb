@@ -9,6 +9,7 @@ Public Class ItemSubprocess
     Inherits ItemSubprocessBase
     Implements Interfaces.IWSubprocess
 
+    <DMPIdProperty("ISP_N_ID")>
     Public Overrides Property Id As Integer
 
 End Class

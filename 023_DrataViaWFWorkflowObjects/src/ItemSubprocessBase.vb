@@ -21,7 +21,7 @@ Public MustInherit Class ItemSubprocessBase
     ''' <summary>
     ''' Each subclass declares its own Id; GetHashCode and Equals below depend on it.
     ''' </summary>
-    Public MustOverride Property Id As Integer
+    Public MustOverride Property Id As Integer Implements Interfaces.IWSubprocess.Id
 
     <DMPProperty("ISP_N_IPR_N_CODIGO")>
     Public Property ItemProcessId As Integer Implements Interfaces.IWSubprocess.ItemProcessId

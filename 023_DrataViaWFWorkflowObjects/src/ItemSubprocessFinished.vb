@@ -9,6 +9,7 @@ Public Class ItemSubprocessFinished
     Inherits ItemSubprocessBase
     Implements Interfaces.IWSubprocess
 
+    <DMPIdProperty("ISP_N_ID")>
     Public Overrides Property Id As Integer
 
 End Class

@@ -1,7 +1,7 @@
 Imports DrataVia.DataMapper
 Imports System.Web
 Imports System.Web.Script.Serialization
-Imports DrataVia.WFWorkflow.Interfaces
+Imports DrataVia.WFWorkflow.Objects.Interfaces
 Imports WFLibrary = DrataVia.Library
 
 ''' <summary>
@@ -13,7 +13,12 @@ Public MustInherit Class ItemWorkflowBase
 
     Implements IWItemWorkflow
 
-    Public Overridable Property Id As Integer
+    Public Overridable Property Id As Integer Implements IWItemWorkflow.Id
+
+    ''' <summary>
+    ''' Processos associados ao item.
+    ''' </summary>
+    Public MustOverride Property Processos As IEnumerable(Of IWItemProcesso)
 
     <DMPAttributes.DMPProperty("IWF_C_NOME")>
     Public Overridable Property Nome As String Implements IWItemWorkflow.Nome
@@ -123,12 +128,13 @@ Public Class ItemWorkflowFinalizado
     Implements IWItemWorkflow
 
     ''' <summary>
-    ''' Overrides Id with its own auto-property backing.
+    ''' Overrides Id with its own auto-property backing, mapped to IWF_N_CODIGO.
     ''' </summary>
+    <DMPAttributes.DMPIdProperty("IWF_N_CODIGO")>
     Public Overrides Property Id As Integer
 
     ''' <summary>
     ''' Has no column attribute, so it is not stored in the item table.
     ''' </summary>
-    Public Overridable Property Processos As IEnumerable(Of IWItemProcesso)
+    Public Overrides Property Processos As IEnumerable(Of IWItemProcesso)
 End Class

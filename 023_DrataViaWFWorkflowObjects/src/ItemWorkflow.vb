@@ -15,6 +15,12 @@ Public Class ItemWorkflow
     Implements IWItemWorkflow
 
     ''' <summary>
+    ''' Identificador único, mapeado para a coluna IWF_N_CODIGO.
+    ''' </summary>
+    <DMPIdProperty("IWF_N_CODIGO")>
+    Public Overrides Property Id As Integer
+
+    ''' <summary>
     ''' Processos associados ao item.
     ''' </summary>
     Public Overrides Property Processos As IEnumerable(Of Interfaces.IWItemProcesso)

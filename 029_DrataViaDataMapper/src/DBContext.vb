@@ -1,4 +1,3 @@
-Imports NHibernate
 Imports DrataVia.DataMapper.Adapter
 Imports DrataVia.Library.CacheManagement
 Imports DrataVia.Monitoring
@@ -97,7 +96,7 @@ Public Module DBContext
         WriteLog(String.Format("DataMapper DeleteItem End [{0}]", PersistentObject.GetType().FullName))
     End Sub
 
-    Public Sub DeleteItem(Of T)(ByVal PrimaryKeyValue As String, ByVal SessionId As String, Optional ByVal ThrowExceptionIfNotFound As Boolean = False)
+    Public Sub DeleteItem(Of T)(ByVal PrimaryKeyValue As String, Optional ByVal SessionId As String = Nothing, Optional ByVal ThrowExceptionIfNotFound As Boolean = False)
         Dim PersistentObjectType As Type = GetType(T)
         WriteLog(String.Format("DataMapper DeleteItem Start [{0}]", PersistentObjectType.FullName))
 
@@ -122,6 +121,15 @@ Public Module DBContext
         ClearItemCache(PersistentObjectType, KeyValues)
 
         WriteLog(String.Format("DataMapper DeleteItem End [{0}]", PersistentObjectType.FullName))
+    End Sub
+
+    ''' <summary>
+    ''' Deletes by primary key when the class is known only at run time. The item is read first, so
+    ''' a key that is not found deletes nothing.
+    ''' </summary>
+    Public Sub DeleteItem(ByVal PersistentObjectType As Type, ByVal PrimaryKeyValue As Object, ByVal SessionId As String)
+        Dim PersistentObject As Object = GetItem(PersistentObjectType, PrimaryKeyValue, SessionId, Nothing, CacheType.NoCache)
+        If PersistentObject IsNot Nothing Then DeleteItem(PersistentObject, SessionId)
     End Sub
 
     Public Sub UpdateItem(Of T)(ByVal PersistentObject As T, Optional ByVal SessionId As String = Nothing)
@@ -371,7 +379,7 @@ Public Module DBContext
 
             ' The inner ListItems call keeps its own list entry, so a miss on the XML entry can
             ' still be served from the cached list.
-            XMLString = Objects.ConvertObjectToXML(ListItems(Of T)(SortFields, ListFilter, SessionId, MaximumRows, StartRowIndex, PreloadProperties, Distinct, Cache), PersistentObjectType.Name)
+            XMLString = Library.Objects.ConvertObjectToXML(ListItems(Of T)(SortFields, ListFilter, SessionId, MaximumRows, StartRowIndex, PreloadProperties, Distinct, Cache), PersistentObjectType.Name)
             ' cacheKey stays empty when Cache is NoCache, which is what skips the save here.
             If (Not String.IsNullOrWhiteSpace(cacheKey)) Then SaveToCache(cacheKey, XMLString.ToString, Cache)
         Catch ex As Exception
@@ -407,7 +415,7 @@ Public Module DBContext
                 If (CSVString IsNot Nothing) Then Return CSVString
             End If
 
-            CSVString = Objects.ConvertListToCSV(ListItems(Of T)(SortFields, ListFilter, SessionId, MaximumRows, StartRowIndex, PreloadProperties, Distinct, Cache), AddHeader)
+            CSVString = Library.Objects.ConvertListToCSV(ListItems(Of T)(SortFields, ListFilter, SessionId, MaximumRows, StartRowIndex, PreloadProperties, Distinct, Cache), AddHeader)
             If (Not String.IsNullOrWhiteSpace(cacheKey)) Then SaveToCache(cacheKey, CSVString.ToString, Cache)
         Catch ex As Exception
             Events.Raise(EventTypes.Critical, "ListCSV (" & PersistentObjectType.ToString & ")", ex.Message, EventCodes.UnexpectedError, ex)

@@ -4,6 +4,13 @@ Imports DrataVia.DataMapper.DMPAttributes.Interfaces
 <Serializable>
 Public Module Expressions
 	''' <summary>
+	''' The comparison callers name here for CreateFilter; it stands for IListFilter.CompareType.
+	''' </summary>
+	Public Enum CompareType As Short
+		Equal = IListFilter.CompareType.Equal
+	End Enum
+
+	''' <summary>
 	''' Returns Nothing when the field name is blank. The low and high values are passed through
 	''' unchecked, so either may be Nothing.
 	''' </summary>

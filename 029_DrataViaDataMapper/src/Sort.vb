@@ -1,12 +1,12 @@
 <System.Serializable> Public Module Sort
-    Public Function CreateSortCriteria(PropertyName As String, Ascending As Boolean) As DMPAttributes.Interfaces.ISortCriteria
+    Public Function CreateSortCriteria(PropertyName As String, Optional Ascending As Boolean = True) As DMPAttributes.Interfaces.ISortCriteria
         ' A blank or whitespace-only name gives Nothing instead of a criteria, so callers must
         ' check for Nothing.
         If String.IsNullOrWhiteSpace(PropertyName) Then Return Nothing
         Return New SortCriteria(PropertyName, Ascending)
     End Function
 
-    Public Function CreateSortList(PropertyName As String, Ascending As Boolean) As List(Of DMPAttributes.Interfaces.ISortCriteria)
+    Public Function CreateSortList(PropertyName As String, Optional Ascending As Boolean = True) As List(Of DMPAttributes.Interfaces.ISortCriteria)
         ' A blank name gives Nothing, not an empty list.
         If String.IsNullOrWhiteSpace(PropertyName) Then Return Nothing
         Dim Ret As New List(Of DMPAttributes.Interfaces.ISortCriteria)

@@ -43,7 +43,7 @@ Public Module AnexoFinalizado
         If Not dados Then
             ' Unless dados is True, only attachments of type Anexo are counted and other TipoAnexo
             ' rows are left out.
-            filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAnexoInt", IListFilter.CompareType.InList, TipoAnexoEnum.Anexo)))
+            filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAnexoInt", IListFilter.CompareType.InList, Constantes.TipoAnexo.Arquivo)))
         End If
         Count = DBContext.CountItems(Of Objects.AnexoFinalizado)(filtro)
     End Function
@@ -71,7 +71,7 @@ Public Module AnexoFinalizado
             filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Ativo", IListFilter.CompareType.Equal, True)))
         End If
         If Not incluirDados Then
-            filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAnexoInt", IListFilter.CompareType.InList, TipoAnexoEnum.Anexo)))
+            filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAnexoInt", IListFilter.CompareType.InList, Constantes.TipoAnexo.Arquivo)))
         End If
         Dim ret = DBContext.ListItems(Of Objects.AnexoFinalizado)(sortExpression, filtro)
         ' An empty result is returned as Nothing, not as an empty sequence, so callers must check
@@ -100,7 +100,7 @@ Public Module AnexoFinalizado
             filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Ativo", IListFilter.CompareType.Equal, True)))
         End If
         If Not incluirDados Then
-            filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAnexoInt", IListFilter.CompareType.InList, TipoAnexoEnum.Anexo)))
+            filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAnexoInt", IListFilter.CompareType.InList, Constantes.TipoAnexo.Arquivo)))
         End If
         ' No sort is passed, so the row order is not fixed.
         Dim ret = DBContext.ListItems(Of Objects.AnexoFinalizado)(Nothing, filtro)
@@ -122,14 +122,14 @@ Public Module AnexoFinalizado
     ''' [anexoStartDate, anexoEndDate). Inactive rows are included. Unlike the other List overloads,
     ''' an empty result comes back as is, not as Nothing.
     ''' </summary>
-    Public Function List(ByVal itemWorkflowId As Integer, ByVal idRangeStart As Integer, ByVal anexoStartDate As DateTime, ByVal anexoEndDate As DateTime) As IEnumerable(Of Objects.AnexoFinalizado)
+    Public Function List(ByVal itemWorkflowId As Integer, ByVal idRangeStart As Integer, ByVal anexoStartDate As Date, ByVal anexoEndDate As Date) As IEnumerable(Of Objects.AnexoFinalizado)
         Dim sortExpression As New List(Of ISortCriteria)
         'The id works as a watermark on the application
         sortExpression.Add(Sort.CreateSortCriteria("Inclusao", False))
         sortExpression.Add(Sort.CreateSortCriteria("AtividadeId", True))
 
         Dim filtro As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemWorkflowId", IListFilter.CompareType.Equal, itemWorkflowId))
-        filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAnexoInt", IListFilter.CompareType.Equal, TipoAnexoEnum.Anexo)))
+        filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAnexoInt", IListFilter.CompareType.Equal, Constantes.TipoAnexo.Arquivo)))
         filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Id", IListFilter.CompareType.GreaterThan, idRangeStart)))
         filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Inclusao", IListFilter.CompareType.GreaterThanOrEqual, anexoStartDate)))
         filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Inclusao", IListFilter.CompareType.LessThan, anexoEndDate)))

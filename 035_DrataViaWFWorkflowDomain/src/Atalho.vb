@@ -15,7 +15,7 @@ Public Module Atalho
     End Function
 
     Public Function ListChildren(parentId As Integer) As IEnumerable(Of DrataVia.WFWorkflow.Objects.Atalho)
-        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("ParentId", DataAccess.Base.IDataBaseAccess.FilterType.eEqual, parentId))
+        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("ParentId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, parentId))
         Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.Atalho)(Nothing, filterItem)
     End Function
 
@@ -54,13 +54,13 @@ Public Module Atalho
 
     Public Function List(processoId As Integer) As IEnumerable(Of Objects.Atalho)
         Dim sortList = Sort.CreateSortList("Nome", True)
-        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", DataAccess.Base.IDataBaseAccess.FilterType.eEqual, processoId))
+        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, processoId))
         Return DBContext.ListItems(Of Objects.Atalho)(sortList, filterItem)
     End Function
 
     Public Function ListParents(ProcessoId As Integer) As IEnumerable(Of Objects.Atalho)
-        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", DataAccess.Base.IDataBaseAccess.FilterType.eEqual, ProcessoId))
-        filterItem.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("ParentId", DataAccess.Base.IDataBaseAccess.FilterType.eEqual, 0)))
+        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, ProcessoId))
+        filterItem.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("ParentId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, 0)))
 
         Dim sortList = Sort.CreateSortList("Nome", True)
         Return DBContext.ListItems(Of Objects.Atalho)(sortList, filterItem)

@@ -17,7 +17,7 @@ Public Module Atividade
         ' Obtém o ProcessoId para limpeza do contexto
         Dim item = Atividade.GetInfo(itemId)
         If item IsNot Nothing Then
-            ContextManager.ClearAttachmentContext(item.ProcessoId)
+            Tools.ContextManager.ClearAttachmentContext(item.ProcessoId)
         End If
 
         ' Remove a entidade, sem testar dependencias, pois os trechos do legado não tem relations implementadas
@@ -35,7 +35,7 @@ Public Module Atividade
         Dim filterItem As DataMapper.DMPAttributes.FilterItem = Nothing
         ' Zero means no process filter. With no filters at all, every activity is listed by Nome.
         If processoId <> 0 Then
-            filterItem = Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", DataAccess.Base.IDataBaseAccess.FilterType.eEqual, processoId))
+            filterItem = Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, processoId))
         End If
 
         If Not String.IsNullOrWhiteSpace(moduloGuid) Then
@@ -44,7 +44,7 @@ Public Module Atividade
                 ' An unknown module guid returns Nothing, not an empty list.
                 Return Nothing
             End If
-            Dim moduleFilter = Filter.CreateFilter(Expressions.CreateFilter("ModuloId", DataAccess.Base.IDataBaseAccess.FilterType.eEqual, moduleInfo.Id))
+            Dim moduleFilter = Filter.CreateFilter(Expressions.CreateFilter("ModuloId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, moduleInfo.Id))
             If filterItem Is Nothing Then
                 filterItem = moduleFilter
             Else
@@ -55,7 +55,7 @@ Public Module Atividade
         ' Atividades com anexos com o aliasAnexo
         If Not String.IsNullOrWhiteSpace(aliasAnexo) Then
             ' Gera o filtro
-            Dim filtroAnexo As DataMapper.DMPAttributes.FilterItem = Filter.CreateFilter(Expressions.CreateFilter("Anexos.AliasAnexo", DataAccess.Base.IDataBaseAccess.FilterType.eEqual, aliasAnexo))
+            Dim filtroAnexo As DataMapper.DMPAttributes.FilterItem = Filter.CreateFilter(Expressions.CreateFilter("Anexos.AliasAnexo", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, aliasAnexo))
 
             If filterItem Is Nothing Then
                 filterItem = filtroAnexo
@@ -111,7 +111,7 @@ Public Module Atividade
         ' insert object in database
         DBContext.AddItem(Of Objects.Atividade)(ItemInfo)
         ' The context is cleared after AddItem, so it does not keep data from before the insert.
-        ContextManager.ClearAttachmentContext(ItemInfo.ProcessoId)
+        Tools.ContextManager.ClearAttachmentContext(ItemInfo.ProcessoId)
         Return ItemInfo.Id
     End Function
 
@@ -125,7 +125,7 @@ Public Module Atividade
         ' attachments that were removed.
         RemoveOrphans(ItemInfo)
         DBContext.UpdateItem(Of Objects.Atividade)(ItemInfo)
-        ContextManager.ClearAttachmentContext(ItemInfo.ProcessoId)
+        Tools.ContextManager.ClearAttachmentContext(ItemInfo.ProcessoId)
     End Sub
 
     Private Sub ClearNames(ByRef ItemInfo As Objects.Atividade)

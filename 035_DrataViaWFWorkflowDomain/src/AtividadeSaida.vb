@@ -28,7 +28,7 @@ Public Module AtividadeSaida
         Dim sortList As New List(Of DataMapper.DMPAttributes.Interfaces.ISortCriteria)
         sortList.Add(Sort.CreateSortCriteria("Titulo", False))
 
-        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("Atividade.Id", DataAccess.Base.IDataBaseAccess.FilterType.eEqual, atividadeId))
+        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("Atividade.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, atividadeId))
 
         Return DBContext.ListItems(Of Objects.AtividadeSaida)(sortList, filterItem)
     End Function

@@ -16,7 +16,7 @@ Public Module CaixadeEntrada
         parameters.ListType = cota.ListType.caixadeentrada
         Dim sortParams As List(Of ISortCriteria) = Nothing
         If (useSort) Then
-            sortParams = GetSortParams(parameters.SortFields, "UserPriority", False)
+            sortParams = SearchTools.GetSortParams(parameters.SortFields, "UserPriority", False)
         End If
         Dim maxRows As Integer = parameters.MaximumRows
         Dim maxPage As Integer = parameters.StartRowIndex
@@ -26,11 +26,11 @@ Public Module CaixadeEntrada
             maxRows = 0
             maxPage = 0
         End If
-        Return DataMapper.DBContext.ListItems(Of wfl.CaixadeEntrada)(sortParams, CreateFilter(parameters), Nothing, maxRows, maxPage, Nothing, True, CacheType.Sql)
+        Return DataMapper.DBContext.ListItems(Of wfl.CaixadeEntrada)(sortParams, SearchTools.CreateFilter(parameters), Nothing, maxRows, maxPage, Nothing, True, CacheType.Sql)
     End Function
 
     Friend Function Count(ByVal parameters As wfo.AreadeTrabalho.ListParameters) As Integer
-        Return DataMapper.DBContext.CountItems(Of wfl.CaixadeEntrada)(CreateFilter(parameters), True, CacheType.Sql)
+        Return DataMapper.DBContext.CountItems(Of wfl.CaixadeEntrada)(SearchTools.CreateFilter(parameters), True, CacheType.Sql)
 
     End Function
 

@@ -24,7 +24,7 @@ Public Module Decisao
     ''' List Decisao
     ''' </summary>
     Public Function List(etapaId As Integer) As IEnumerable(Of Objects.Decisao)
-        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("Etapa.Id", DataAccess.Base.IDataBaseAccess.FilterType.eEqual, etapaId))
+        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("Etapa.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaId))
         ' Both lists are ordered by Ordem.
         Return DBContext.ListItems(Of Objects.Decisao)(Sort.CreateSortList("Ordem", True), filterItem)
     End Function
@@ -34,7 +34,7 @@ Public Module Decisao
     ''' </summary>
     Public Function ListAll(processId As Integer) As IEnumerable(Of Objects.Decisao)
         ' This matches through Etapa, so it covers the decisions of every step in the process.
-        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("Etapa.ProcessoId", DataAccess.Base.IDataBaseAccess.FilterType.eEqual, processId))
+        Dim filterItem = Filter.CreateFilter(Expressions.CreateFilter("Etapa.ProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, processId))
         Return DBContext.ListItems(Of Objects.Decisao)(Sort.CreateSortList("Ordem", True), filterItem)
     End Function
 

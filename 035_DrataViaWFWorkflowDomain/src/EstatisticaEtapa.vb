@@ -187,7 +187,7 @@ Public Module EstatisticaEtapa
         ' ArrayList.AddRange throws if processIds is Nothing.
         listOfProcs.AddRange(processIds)
 
-        Dim newFilter As FilterItem = CreateFilter(CreateInFilter("Processo.Id", listOfProcs, False))
+        Dim newFilter As DataMapper.DMPAttributes.FilterItem = CreateFilter(CreateInFilter("Processo.Id", listOfProcs, False))
 
         ' With both dates the filter is a range on Fim, with one date it is open-ended, and
         ' with neither there is no date filter. A stage therefore counts in the period in
@@ -214,7 +214,7 @@ Public Module EstatisticaEtapa
     ''' </summary>
     Public Function List(processId As Integer, startDate As Nullable(Of Date), endDate As Nullable(Of Date), Optional etapaId As Integer = 0, Optional itemProcessoId As Integer = 0) As Collections.Generic.IEnumerable(Of Objects.EstatisticaEtapa)
 
-        Dim newFilter As FilterItem = CreateFilter(CreateFilter("Processo.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, processId, True))
+        Dim newFilter As DataMapper.DMPAttributes.FilterItem = CreateFilter(CreateFilter("Processo.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, processId, True))
 
         If startDate.HasValue And endDate.HasValue Then
             newFilter.AndFilter.Add(CreateFilter(CreateRangeFilter("Fim", startDate.Value, endDate.Value)))
@@ -244,7 +244,7 @@ Public Module EstatisticaEtapa
     Public Function GetItemEtapa(etapaItemId As Integer) As Objects.EstatisticaEtapa
 
 
-        Dim newFilter As FilterItem = CreateFilter(CreateFilter("ItemEtapaId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaItemId, True))
+        Dim newFilter As DataMapper.DMPAttributes.FilterItem = CreateFilter(CreateFilter("ItemEtapaId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaItemId, True))
 
         ' When several rows share one stage item, this sort on Id decides which one is
         ' returned.

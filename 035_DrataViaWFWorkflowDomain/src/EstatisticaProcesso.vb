@@ -34,9 +34,9 @@ Public Module EstatisticaProcesso
         If startDate.HasValue And endDate.HasValue Then
             ifilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateRangeFilter("Fim", startDate.Value, endDate.Value)))
         ElseIf startDate.HasValue Then
-            ifilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Fim", ListFilter.CompareType.GreatherOrEqualsThan, startDate.Value)))
+            ifilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Fim", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.GreatherOrEqualsThan, startDate.Value)))
         ElseIf endDate.HasValue Then
-            ifilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Fim", ListFilter.CompareType.LessOrEqualsThan, endDate.Value)))
+            ifilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Fim", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.LessOrEqualsThan, endDate.Value)))
         End If
         Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.EstatisticaProcesso)(Sort.CreateSortList("Processo.Nome", True), ifilter)
     End Function
@@ -61,7 +61,7 @@ Public Module EstatisticaProcesso
         End If
         For Each item As Objects.ItemProcessoFinalizado In ItemProcessoFinalizado.List(0, -1, -1, "")
             If Not deleteExisting Then
-                Dim ifilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessoId", ListFilter.CompareType.Like, item.Id))
+                Dim ifilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, item.Id))
                 Dim stats = DBContext.ListItems(Of Objects.EstatisticaProcesso)(Nothing, ifilter)
                 If stats.Any Then
                     Continue For
@@ -76,7 +76,7 @@ Public Module EstatisticaProcesso
     ''' the Id-sorted list wins.
     ''' </summary>
     Public Function GetItemProcess(ByVal itemProcessoId As Integer) As DrataVia.WFWorkflow.Objects.EstatisticaProcesso
-        Dim ifilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessoId", ListFilter.CompareType.Like, itemProcessoId))
+        Dim ifilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, itemProcessoId))
         Dim stats = DBContext.ListItems(Of Objects.EstatisticaProcesso)(Sort.CreateSortList("Id", False), ifilter)
         If Not stats Is Nothing AndAlso stats.Count > 0 Then
             Return stats(0)

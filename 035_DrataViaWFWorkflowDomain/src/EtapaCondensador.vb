@@ -16,11 +16,11 @@ Imports DrataVia.WFWorkflow.Objects
 Public Module EtapaCondensador
 
     Public Function ListAll(ByVal processId As Integer) As System.Collections.Generic.IEnumerable(Of  DrataVia.WFWorkflow.Objects.EtapaCondensador)
-        Dim ifilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("Condensador.ProcessId", ListFilter.CompareType.Like, processId))
+        Dim ifilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("Condensador.ProcessId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, processId))
         Return GetReturnList(DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.EtapaCondensador)(Nothing, ifilter))
     End Function
     Public Function List(ByVal condensadorId As Integer) As System.Collections.Generic.IEnumerable(Of  DrataVia.WFWorkflow.Objects.EtapaCondensador)
-        Dim ifilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("Condensador.Id", ListFilter.CompareType.Like, condensadorId))
+        Dim ifilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("Condensador.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, condensadorId))
         Return GetReturnList(DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.EtapaCondensador)(Nothing, ifilter))
     End Function
 

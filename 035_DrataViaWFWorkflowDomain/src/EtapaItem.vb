@@ -82,7 +82,7 @@ Public Module EtapaItem
 
 
     Public Function ListAttached( ByVal userId As Integer) As System.Collections.Generic.IEnumerable(Of DrataVia.WFWorkflow.Objects.EtapaItem)
-        Dim ifilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("UsuVinculado", ListFilter.CompareType.Like, userId))
+        Dim ifilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("UsuVinculado", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, userId))
         Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.EtapaItem)(Nothing, ifilter)
     End Function
 
@@ -92,9 +92,9 @@ Public Module EtapaItem
     ''' </summary>
     Public Function List(Optional ByVal itemProcessoId As Integer = -1, Optional ByVal etapaId As Integer = -1, Optional ByVal ativas As Boolean = False, Optional ByVal usuCriador As Integer = 0, Optional ByVal includeUsers As Boolean = False) As System.Collections.Generic.IEnumerable(Of  DrataVia.WFWorkflow.Objects.EtapaItem)
         Dim ifilter As FilterItem = Nothing
-        If ativas Then ifilter = Filter.CreateFilter(Expressions.CreateFilter("Enabled", ListFilter.CompareType.Like, True))
+        If ativas Then ifilter = Filter.CreateFilter(Expressions.CreateFilter("Enabled", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, True))
         If itemProcessoId <> -1 Then
-            Dim xfilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessoId", ListFilter.CompareType.Like, itemProcessoId))
+            Dim xfilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, itemProcessoId))
             If ifilter Is Nothing Then
                 ifilter = xfilter
             Else
@@ -102,7 +102,7 @@ Public Module EtapaItem
             End If
         End If
         If etapaId <> -1 Then
-            Dim xfilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("EtapaId", ListFilter.CompareType.Like, etapaId))
+            Dim xfilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("EtapaId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, etapaId))
             If ifilter Is Nothing Then
                 ifilter = xfilter
             Else
@@ -110,7 +110,7 @@ Public Module EtapaItem
             End If
         End If
         If usuCriador > 0 Then
-            Dim xfilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("UsuCriador", ListFilter.CompareType.Like, usuCriador))
+            Dim xfilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("UsuCriador", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, usuCriador))
             If ifilter Is Nothing Then
                 ifilter = xfilter
             Else
@@ -124,10 +124,10 @@ Public Module EtapaItem
         End If
 
     End Function
-    Public Function GetLastExec(ByVal stepId As Integer) As DateTime
+    Public Function GetLastExec(ByVal stepId As Integer) As Date
         ' Sorted on DataInicio with False and limited to one row, so only the first row of
         ' that ordering is checked.
-        Dim icheck As Objects.EtapaItem = (DBContext.ListItems(Of Objects.EtapaItem)(Sort.CreateSortList("DataInicio", False), Filter.CreateFilter(Expressions.CreateFilter("EtapaId", ListFilter.CompareType.Like, stepId)), , 1)).FirstOrDefault
+        Dim icheck As Objects.EtapaItem = (DBContext.ListItems(Of Objects.EtapaItem)(Sort.CreateSortList("DataInicio", False), Filter.CreateFilter(Expressions.CreateFilter("EtapaId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like, stepId)), , 1)).FirstOrDefault
         If icheck Is Nothing OrElse icheck.DataInicio Is Nothing Then
             ' Returning Nothing from a DateTime function gives DateTime.MinValue. Callers get
             ' that value, not Nothing, when the step never ran or has no start date.

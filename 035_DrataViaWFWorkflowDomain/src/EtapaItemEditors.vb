@@ -35,7 +35,7 @@ Public Module EtapaItemEditors
 
         Dim f = Filter.CreateFilter(Expressions.CreateFilter("EtapaItem.Id", IListFilter.CompareType.Equals, etapaItemId))
 
-        Return DBContext.ListItems(Of WFWorkflow.Objects.EtapaItemEditors)(filters:=f)
+        Return DBContext.ListItems(Of WFWorkflow.Objects.EtapaItemEditors)(ListFilter:=f)
 
     End Function
 

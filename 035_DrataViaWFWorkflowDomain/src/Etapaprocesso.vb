@@ -9,17 +9,17 @@ Imports DrataVia.DataAccess.Controls
 Public Module EtapaProcesso
 
     Public Function [GetInfo](ItemId As Integer, Optional preloadProperties As List(Of String) = Nothing) As WFWorkflow.Objects.EtapaProcesso
-        Return DBContext.GetItem(Of WFWorkflow.Objects.EtapaProcesso)(ItemId, preloadProperties:=preloadProperties, cacheType:=CacheType.System)
+        Return DBContext.GetItem(Of WFWorkflow.Objects.EtapaProcesso)(ItemId, preloadProperties:=preloadProperties, Cache:=CacheType.System)
     End Function
 
     Public Function FindInfo(PropertyName As String, PropertyValue As String) As WFWorkflow.Objects.EtapaProcesso
-        Return DBContext.FindItem(Of WFWorkflow.Objects.EtapaProcesso)(PropertyName, PropertyValue, cacheType:=CacheType.System)
+        Return DBContext.FindItem(Of WFWorkflow.Objects.EtapaProcesso)(PropertyName, PropertyValue, Cache:=CacheType.System)
     End Function
 
     Public Sub [Delete](ItemId As Integer)
 
         'NAO PODERÁ SER EXCLUÍDA CASO EXISTA ALGUM ITEM COM TAL ETAPA DO PROCESSO
-        Dim items = EtapaItem.List(etapaItemId:=-1, etapaProcessoId:=ItemId, activeOnly:=False, sortBy:=0, includeEtapaProcesso:=False)
+        Dim items = EtapaItem.List(-1, ItemId, False, 0, False)
 
         ' Any item that uses this step, active or not, blocks the delete with InUseError before
         ' decisions, the row or the cache are touched.
@@ -28,7 +28,7 @@ Public Module EtapaProcesso
         End If
 
         'Deve-se re-atribuir para Inicial as etapas da Decisao que esta sendo excluida
-        Dim dec = Decisao.List(decisaoProcessoId:=ItemId)
+        Dim dec = Decisao.List(ItemId)
         ' Decisions that point at this step are moved to the step with id 1 before the row is
         ' deleted. Each is saved on its own, so a failure midway leaves the earlier ones already
         ' moved while the step still exists.
@@ -122,7 +122,7 @@ Public Module EtapaProcesso
         Dim s = Sort.CreateSortList("Nome")
         Dim f = Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", IListFilter.CompareType.Equals, processoId))
 
-        Return DBContext.ListItems(Of WFWorkflow.Objects.EtapaProcesso)(sorts:=s, filters:=f, preloadProperties:=preloadProperties)
+        Return DBContext.ListItems(Of WFWorkflow.Objects.EtapaProcesso)(SortFields:=s, ListFilter:=f, preloadProperties:=preloadProperties)
 
     End Function
 
@@ -132,7 +132,7 @@ Public Module EtapaProcesso
     ''' </summary>
     Public Function ListOnScope(activityId As Integer) As IEnumerable(Of WFWorkflow.Objects.EtapaProcesso)
 
-        Dim activityInfo = Atividade.GetInfo(activityId:=activityId)
+        Dim activityInfo = Atividade.GetInfo(activityId)
         If activityInfo Is Nothing Then
             Return Nothing
 
@@ -150,7 +150,7 @@ Public Module EtapaProcesso
         ' An activity without a PartId takes its part and step from its first Prazo; that step is
         ' then left out of the result too.
         If partId = 0 Then
-            Dim prazoInfo = Prazo.List(Id:=0, activityId:=activityId).FirstOrDefault()
+            Dim prazoInfo = Prazo.List(0, activityId).FirstOrDefault()
             partId = prazoInfo.Etapa.PartId
             stepId = prazoInfo.Etapa.Id
         End If
@@ -188,7 +188,7 @@ Public Module EtapaProcesso
 
     Public Function List() As IEnumerable(Of WFWorkflow.Objects.EtapaProcesso)
 
-        Return DBContext.ListItems(Of WFWorkflow.Objects.EtapaProcesso)(sorts:=Sort.CreateSortList("Nome"))
+        Return DBContext.ListItems(Of WFWorkflow.Objects.EtapaProcesso)(SortFields:=Sort.CreateSortList("Nome"))
 
     End Function
 

@@ -32,7 +32,7 @@ Public Module EtapaSla
 
     Public Function GetInfo(itemId As Integer) As WFWorkflow.Objects.EtapaSla
 
-        Dim o = DBContext.GetItem(Of WFWorkflow.Objects.EtapaSla)(itemId, cacheType:=CacheType.System)
+        Dim o = DBContext.GetItem(Of WFWorkflow.Objects.EtapaSla)(itemId, Cache:=CacheType.System)
 
         ' A missing row yields an empty EtapaSla with Id 0 instead of Nothing; Delete uses Id 0 to
         ' detect it.
@@ -77,13 +77,13 @@ Public Module EtapaSla
 
         Dim f = Filter.CreateFilter(Expressions.CreateFilter("Ativo", IListFilter.CompareType.Equals, True))
 
-        Return DBContext.ListItems(Of WFWorkflow.Objects.EtapaSla)(sorts:=Sort.CreateSortList("Ordem"), filters:=f, cacheType:=CacheType.System)
+        Return DBContext.ListItems(Of WFWorkflow.Objects.EtapaSla)(SortFields:=Sort.CreateSortList("Ordem"), ListFilter:=f, Cache:=CacheType.System)
 
     End Function
 
     Public Function ListCount() As Integer
 
-        Return DBContext.CountItems(Of WFWorkflow.Objects.EtapaSla)(cacheType:=CacheType.System)
+        Return DBContext.CountItems(Of WFWorkflow.Objects.EtapaSla)(Cache:=CacheType.System)
 
     End Function
 

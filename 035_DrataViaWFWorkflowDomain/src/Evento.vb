@@ -47,7 +47,7 @@ Public Module Evento
 
         End If
 
-        Return DBContext.ListItems(Of WFWorkflow.Objects.Evento)(filters:=l)
+        Return DBContext.ListItems(Of WFWorkflow.Objects.Evento)(ListFilter:=l)
 
     End Function
 

@@ -25,14 +25,14 @@ Public Module EventoPendente
     ''' when etapaItemId is positive.
     ''' </summary>
     Public Function List(itemProcessoId As Integer, etapaItemId As Integer, Optional ByVal identiFier As String = "") As IEnumerable(Of DrataVia.WFWorkflow.Objects.EventoPendente)
-        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ItemProcessoId", Interfaces.IListFilter.CompareType.Equal, itemProcessoId))
+        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ItemProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, itemProcessoId))
         If etapaItemId > 0 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaItemId", Interfaces.IListFilter.CompareType.Equal, etapaItemId)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaItemId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaItemId)))
         End If
         If String.IsNullOrWhiteSpace(identiFier) Then
             Return DataMapper.ListItems(Of DrataVia.WFWorkflow.Objects.EventoPendente)(DataMapper.Sort.CreateSortList("ExecOrder"), filterItem)
         Else
-            Dim identifierFilter = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Identifier", Interfaces.IListFilter.CompareType.Equal, identiFier))
+            Dim identifierFilter = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Identifier", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, identiFier))
             filterItem.AndFilter.Add(identifierFilter)
             Dim eventList = DataMapper.ListItems(Of DrataVia.WFWorkflow.Objects.EventoPendente)(DataMapper.Sort.CreateSortList("ExecOrder"), filterItem)
             ' An identifier with no matching events falls back to the unfiltered item/step list,

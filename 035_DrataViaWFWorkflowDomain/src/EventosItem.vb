@@ -1,6 +1,7 @@
 Imports DrataVia.WFWorkflow.Domain.Tools
 Imports DrataVia.WFWorkflow.Objects
 
+Namespace Listagens
 ''' <summary>
 ''' Builds the list of events already executed for a process item, each event id appearing at
 ''' most once.
@@ -149,3 +150,4 @@ Public Class EventosItem
     End Sub
 
 End Class
+End Namespace

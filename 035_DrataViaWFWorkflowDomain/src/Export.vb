@@ -6,6 +6,7 @@ Imports DrataVia.ValdaRex.Management
 Imports DrataVia.WFWorkflow.Objects
 Imports DrataVia.Objects
 Imports DrataVia.Library
+Imports DrataVia.Library.Objects
 Imports DrataVia.WFWorkflow.Domain.Engine
 Imports DrataVia.WFWorkflow.Domain.Engine.Utl
 Imports System.Reflection
@@ -22,7 +23,7 @@ Public Module Export
 
 #Region "Exportação"
 
-    Public Function GetExportPath(processoInfo As Processo) As String
+    Public Function GetExportPath(processoInfo As Objects.Processo) As String
         Return System.IO.Path.Combine(Area.GetDataPhysicalPath(processoInfo.AreaId), "Workflow")
     End Function
 
@@ -30,7 +31,7 @@ Public Module Export
     ''' The area data path is concatenated without a separator, so it has to end with one for the
     ''' result to be a valid path.
     ''' </summary>
-    Public Function GetRelativeExportPath(processoInfo As Processo) As String
+    Public Function GetRelativeExportPath(processoInfo As Objects.Processo) As String
         Return $"{Area.GetDataPath(processoInfo.AreaId)}Workflow/"
     End Function
 
@@ -45,7 +46,7 @@ Public Module Export
             'processa consistencia do processo
             FixProcessData(processoId)
 
-            Dim processoInfo As Processo = DrataVia.WFWorkflow.Objects.Processo.GetInfo(processoId)
+            Dim processoInfo As Objects.Processo = Domain.Processo.GetInfo(processoId)
             ' Ids below 2 are treated as not found. The exception is caught below, so the caller
             ' gets an empty string.
             If processoInfo Is Nothing OrElse processoInfo.Id < 2 Then Throw New Exception($"Process not found [{processoId}]!")
@@ -109,7 +110,7 @@ Public Module Export
     ''' archive or catch exceptions, so failures reach the caller.
     ''' </summary>
     Public Function ExportarWex(processoId As Int32) As String
-        Dim processoInfo As Processo = DrataVia.WFWorkflow.Objects.Processo.GetInfo(processoId)
+        Dim processoInfo As Objects.Processo = Domain.Processo.GetInfo(processoId)
         ' The folder is not created here; whatever module exporters place under it is discarded
         ' below.
         Dim tempZipDirectory As String = System.IO.Path.Combine(GetExportPath(processoInfo), $"{DrataVia.Library.Text.ClearString(processoInfo.Nome).ToUpper}.{Date.Now.Ticks}")
@@ -137,7 +138,7 @@ Public Module Export
     ''' ExportaObservadores and ExportaEtapas, so ExportaRelated and ExportaGrupos must run after
     ''' all of them or they miss entries.
     ''' </summary>
-    Private Function ExportaConfig(processoInfo As Processo, tempZipDirectory As String) As String
+    Private Function ExportaConfig(processoInfo As Objects.Processo, tempZipDirectory As String) As String
         Dim sb As New System.Text.StringBuilder
         Dim relatedItems As New List(Of RelatedItemsInfo)
 
@@ -183,7 +184,7 @@ Public Module Export
 
     Private Function ExportaNodes(processoId As Int32) As String
         Dim result As String = Nothing
-        Dim nodes As IEnumerable(Of Node) = Node.List(processoId)
+        Dim nodes As IEnumerable(Of Objects.Node) = Node.List(processoId)
 
         If Not nodes Is Nothing Then
             ' An empty list gives an empty NODES element, while a Nothing list gives an empty
@@ -197,7 +198,7 @@ Public Module Export
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Private Function ToXElement(item As Node) As XElement
+    Private Function ToXElement(item As Objects.Node) As XElement
         ' A Nothing result inside LINQ content is ignored by XElement, so null items simply vanish
         ' from the output.
         If item Is Nothing Then Return Nothing
@@ -252,7 +253,7 @@ Public Module Export
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Private Function ToXElements(items As IEnumerable(Of NodeLink)) As IEnumerable(Of XElement)
+    Private Function ToXElements(items As IEnumerable(Of Objects.NodeLink)) As IEnumerable(Of XElement)
         Dim result As IEnumerable(Of XElement) = Nothing
 
         If Not items Is Nothing Then
@@ -263,7 +264,7 @@ Public Module Export
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Private Function ToXElement(item As NodeLink) As XElement
+    Private Function ToXElement(item As Objects.NodeLink) As XElement
         If item Is Nothing Then Return Nothing
 
         Return New XElement(
@@ -278,27 +279,27 @@ Public Module Export
     End Function
 
     Private Function ExportaPrioridades(processoId As Int32) As String
-        Dim prioridades As IEnumerable(Of Prioridade) = Prioridade.List()
+        Dim prioridades As IEnumerable(Of Objects.Prioridade) = Prioridade.List()
         If prioridades.Count = 0 Then Return String.Empty
 
         Dim sb As New System.Text.StringBuilder
-        For Each prioridadeInfo As Prioridade In prioridades
+        For Each prioridadeInfo As Objects.Prioridade In prioridades
             sb.AppendLine(GetInnerXML(ConvertObjectToString(prioridadeInfo)))
         Next
         Return sb.ToString
     End Function
 
     Private Function ExportaAtalhos(processoId As Int32) As String
-        Dim atalhos As IEnumerable(Of Atalho) = Atalho.ListParents(processoId)
+        Dim atalhos As IEnumerable(Of Objects.Atalho) = Atalho.ListParents(processoId)
         If atalhos.Count = 0 Then Return ""
 
         Dim sb As New System.Text.StringBuilder
 
         ' The children of each parent shortcut are written immediately after it.
-        For Each wfl_Atalho As Atalho In atalhos
+        For Each wfl_Atalho As Objects.Atalho In atalhos
             sb.AppendLine(GetInnerXML(ConvertObjectToString(wfl_Atalho)))
-            Dim acessos As IEnumerable(Of Atalho) = Atalho.ListChildren(wfl_Atalho.Id)
-            For Each acesso As Atalho In acessos
+            Dim acessos As IEnumerable(Of Objects.Atalho) = Atalho.ListChildren(wfl_Atalho.Id)
+            For Each acesso As Objects.Atalho In acessos
                 sb.AppendLine(GetInnerXML(ConvertObjectToString(acesso)))
             Next
         Next
@@ -307,12 +308,12 @@ Public Module Export
     End Function
 
     Private Function ExportaEventos(processoId As Int32) As String
-        Dim eventos As IEnumerable(Of Evento) = Evento.List(processoId, 0, Nothing, 0, Nothing)
+        Dim eventos As IEnumerable(Of Objects.Evento) = Evento.List(processoId, 0, Nothing, 0, Nothing)
         If eventos.Count = 0 Then Return ""
 
         Dim sb As New System.Text.StringBuilder
 
-        For Each eventoInfo As Evento In eventos
+        For Each eventoInfo As Objects.Evento In eventos
             sb.AppendLine(GetInnerXML(ConvertObjectToString(eventoInfo)))
         Next
 
@@ -320,12 +321,12 @@ Public Module Export
     End Function
 
     Private Function ExportaPontoEntrada(processoId As Int32) As String
-        Dim pontos As IEnumerable(Of PontoEntrada) = PontoEntrada.List(processoId, 0)
+        Dim pontos As IEnumerable(Of Objects.PontoEntrada) = PontoEntrada.List(processoId, 0)
         If pontos.Count = 0 Then Return ""
 
         Dim sb As New System.Text.StringBuilder
 
-        For Each pontoInfo As PontoEntrada In pontos
+        For Each pontoInfo As Objects.PontoEntrada In pontos
             sb.AppendLine(GetInnerXML(ConvertObjectToString(pontoInfo)))
         Next
 
@@ -347,12 +348,12 @@ Public Module Export
     End Function
 
     Private Function ExportaObservadores(processoId As Int32, ByRef relatedItems As List(Of RelatedItemsInfo)) As String
-        Dim observadores As IEnumerable(Of Observador) = DrataVia.WFWorkflow.Objects.Observador.List(processoId)
+        Dim observadores As IEnumerable(Of Objects.Observador) = Domain.Observador.List(processoId)
         If observadores.Count = 0 Then Return ""
 
         Dim sb As New System.Text.StringBuilder
 
-        For Each observadorInfo As Observador In observadores
+        For Each observadorInfo As Objects.Observador In observadores
             sb.AppendLine(GetInnerXML(ConvertObjectToString(observadorInfo)))
 
             'trata acesso
@@ -372,7 +373,7 @@ Public Module Export
         Dim etapas As IEnumerable(Of DrataVia.WFWorkflow.Objects.EtapaProcesso) = EtapaProcesso.List(processoId, etapaProps)
 
         Dim sb As New System.Text.StringBuilder
-        For Each etapa As EtapaProcesso In etapas
+        For Each etapa As Objects.EtapaProcesso In etapas
             sb.AppendLine(GetInnerXML(ConvertObjectToString(etapa)))
 
             'trata acessos
@@ -394,7 +395,7 @@ Public Module Export
                     ' Only deadlines whose action is Email carry an Email record, looked up by the
                     ' deadline's own Id.
                     If prazo.Acao = Constantes.TipoAcao.Email Then
-                        Dim emailInfo As Email = DrataVia.WFWorkflow.Objects.Email.GetInfo(prazo.Id)
+                        Dim emailInfo As Objects.Email = Domain.Email.GetInfo(prazo.Id)
                         sb.AppendLine(GetInnerXML(ConvertObjectToString(emailInfo)))
                     End If
                 Next
@@ -405,28 +406,28 @@ Public Module Export
         Return sb.ToString
     End Function
 
-    Private Function ExportaAtividades(processoInfo As Processo, ByRef relatedItems As List(Of RelatedItemsInfo), tempZipDirectory As String) As String
+    Private Function ExportaAtividades(processoInfo As Objects.Processo, ByRef relatedItems As List(Of RelatedItemsInfo), tempZipDirectory As String) As String
         'saidas
         Dim atividadesProp As New List(Of String)
         atividadesProp.Add("Saidas(0).Titulo")
-        Dim atividades As IEnumerable(Of Atividade) = DrataVia.WFWorkflow.Objects.Atividade.List(processoInfo.Id, "", "", atividadesProp)
+        Dim atividades As IEnumerable(Of Objects.Atividade) = Domain.Atividade.List(processoInfo.Id, "", "", atividadesProp)
 
         Dim sb As New System.Text.StringBuilder
         If Not atividades Is Nothing Then
             'inclui primeiramente as tarefas sem configuração ou com configuração modularizada para poder identificar os itens relacionados adicionais
-            For Each atividadeInfo As Atividade In atividades
-                Dim moduloInfo As Modulo = DrataVia.WFWorkflow.Objects.Modulo.GetInfo(atividadeInfo.ModuloId)
+            For Each atividadeInfo As Objects.Atividade In atividades
+                Dim moduloInfo As Objects.Modulo = Domain.Modulo.GetInfo(atividadeInfo.ModuloId)
                 atividadeInfo.ModuloGUID = moduloInfo.Guid 'forçar a recuperação do GUID para a exportação já que após a mudança para portal o atributo módulo no nodo de atividade é descontinuado
                 sb.AppendLine(GetInnerXML(ConvertObjectToString(atividadeInfo)))
             Next
 
             'as tarefas legadas são importadas
-            For Each atividadeInfo As Atividade In atividades
+            For Each atividadeInfo As Objects.Atividade In atividades
                 ' Each activity is exported in its own Try, so a module that throws is logged and
                 ' the export goes on with the next activity. The archive is then produced without
                 ' that module's config or files.
                 Try
-                    Dim moduloInfo As Modulo = DrataVia.WFWorkflow.Objects.Modulo.GetInfo(atividadeInfo.ModuloId)
+                    Dim moduloInfo As Objects.Modulo = Domain.Modulo.GetInfo(atividadeInfo.ModuloId)
 
                     ' Registered workflow modules export their own files. Only when none is found
                     ' does the ASCX control path below apply.
@@ -441,7 +442,7 @@ Public Module Export
                             ' The Page exists only to call LoadControl; the control is never
                             ' rendered.
                             Dim p As New Page
-                            Dim Module_ As UserControl = p.LoadControl(Settings.AppSettings.Paths.Modules & "WFWorkflow/Modules/" & moduloInfo.ASCXFile)
+                            Dim Module_ As UserControl = p.LoadControl(ValdaRex.Management.Settings.AppSettings.Paths.Modules & "WFWorkflow/Modules/" & moduloInfo.ASCXFile)
 
                             Dim mdl As IWFLModule
                             If Not Module_.GetType().GetInterface("IWFLModule") Is Nothing Then
@@ -482,7 +483,7 @@ Public Module Export
 
     Private Function ExportaCondensadores(processoId As Int32) As String
         'condensadores
-        Dim condensadores As IEnumerable(Of EtapaCondensador) = EtapaCondensador.ListAll(processoId)
+        Dim condensadores As IEnumerable(Of Objects.EtapaCondensador) = EtapaCondensador.ListAll(processoId)
         If condensadores.Count = 0 Then Return String.Empty
 
         Dim result As String = New XElement(
@@ -493,7 +494,7 @@ Public Module Export
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Private Function ToXElement(item As EtapaCondensador) As XElement
+    Private Function ToXElement(item As Objects.EtapaCondensador) As XElement
 
         Return New XElement(
                 "CONDENSADOR",
@@ -505,7 +506,7 @@ Public Module Export
 
     Private Function ExportaMarcadores(processoId As Int32) As String
         'marcadores
-        Dim itens As IEnumerable(Of Marker) = Marker.List(processoId)
+        Dim itens As IEnumerable(Of Objects.Marker) = Marker.List(processoId)
         If itens.Count = 0 Then Return String.Empty
 
         Dim result As String = New XElement(
@@ -516,7 +517,7 @@ Public Module Export
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Private Function ToXElement(item As Marker) As XElement
+    Private Function ToXElement(item As Objects.Marker) As XElement
 
         Return New XElement(
                 "MARCADOR",
@@ -542,7 +543,7 @@ Public Module Export
     End Function
 
     Private Function ExportaGPSViews(id As Int32) As String
-        Dim views As IEnumerable(Of ProcessGPSView) = ProcessGPSView.List(id)
+        Dim views As IEnumerable(Of Objects.ProcessGPSView) = ProcessGPSView.List(id)
 
         If Not views.Any Then Return String.Empty
 
@@ -762,8 +763,8 @@ Public Module Export
         ' The identifier holds two parts separated by ";", and they are passed in reverse order:
         ' for "A;B" the call is GetInfobyGuid("B", "A"). An identifier without ";" throws
         ' IndexOutOfRangeException.
-        Dim peInfo As PontoEntrada = PontoEntrada.GetInfobyGuid(identifier.Split(";"c)(1), identifier.Split(";"c)(0))
-        Dim procObj As Processo = Processo.GetInfo(peInfo.ProcessoId)
+        Dim peInfo As Objects.PontoEntrada = PontoEntrada.GetInfobyGuid(identifier.Split(";"c)(1), identifier.Split(";"c)(0))
+        Dim procObj As Objects.Processo = Processo.GetInfo(peInfo.ProcessoId)
 
         ' Produces "process name::entry point name".
         Return $"{procObj.Nome}::{peInfo.Nome}"

@@ -30,15 +30,15 @@ Public Module Feriado
         ' holidays with LocalId 0 are returned for every location.
         Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateInFilter("LocalId", "0;" & localidadeId, ";"))
         If dia <> -1 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Dia", Interfaces.IListFilter.CompareType.Equal, dia)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Dia", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, dia)))
         End If
         If mes <> -1 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Mes", Interfaces.IListFilter.CompareType.Equal, mes)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Mes", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, mes)))
         End If
         If ano <> -1 Then
-            Dim anoFilter As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Ano", Interfaces.IListFilter.CompareType.Equal, ano))
+            Dim anoFilter As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Ano", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, ano))
             ' Rows with Ano 0 match any requested year, e.g. ano 7 returns Ano 7 and Ano 0 rows.
-            anoFilter.OrFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Ano", Interfaces.IListFilter.CompareType.Equal, 0S)))
+            anoFilter.OrFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Ano", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, 0S)))
             filterItem.AndFilter.Add(anoFilter)
         End If
         ' Uses the second-level cache, the same as GetInfo.

@@ -30,21 +30,21 @@ Public Module HistoricoFinalizado
         Dim sortList As List(Of DataMapper.DMPAttributes.Interfaces.ISortCriteria) = DataMapper.Sort.CreateSortList("Gravacao")
         ' Id breaks ties between entries with the same Gravacao.
         sortList.Add(DataMapper.Sort.CreateSortCriteria("Id"))
-        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ItemWorkflowId", Interfaces.IListFilter.CompareType.Equal, itemWorkflowId))
+        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ItemWorkflowId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, itemWorkflowId))
         If etapaId <> -1 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaId", Interfaces.IListFilter.CompareType.Equal, etapaId)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaId)))
         End If
         If etapaItemId <> -1 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaItemId", Interfaces.IListFilter.CompareType.Equal, etapaItemId)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaItemId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaItemId)))
         End If
         If eventoId <> -1 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EventoId", Interfaces.IListFilter.CompareType.Equal, eventoId)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EventoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, eventoId)))
         End If
         If processoId <> -1 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ProcessoId", Interfaces.IListFilter.CompareType.Equal, processoId)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, processoId)))
         End If
         ' The level is compared as an integer, so the enum order defines which entries pass.
-        filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("LogLevelInt", Interfaces.IListFilter.CompareType.GreaterOrEqual, CInt(nivel))))
+        filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("LogLevelInt", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.GreaterOrEqual, CInt(nivel))))
         Return DataMapper.ListItems(Of DrataVia.WFWorkflow.Objects.HistoricoFinalizado)(sortList, filterItem)
     End Function
 
@@ -61,8 +61,8 @@ Public Module HistoricoFinalizado
     ''' Returns the distinct steps in which this executor has finished history for the item.
     ''' </summary>
     Public Function EtapasUsuario(ItemWorkflowId As Integer, UsrExecutor As Integer) As List(Of DrataVia.WFWorkflow.Objects.EtapaProcesso)
-        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ItemWorkflowId", Interfaces.IListFilter.CompareType.Equal, ItemWorkflowId))
-        filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("UsrExecutor", Interfaces.IListFilter.CompareType.Equal, UsrExecutor)))
+        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ItemWorkflowId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, ItemWorkflowId))
+        filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("UsrExecutor", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, UsrExecutor)))
         Dim distinctList = DataMapper.ListDistinctValues(Of DrataVia.WFWorkflow.Objects.HistoricoFinalizado)("EtapaId", True, filterItem)
         Dim returnList As New List(Of DrataVia.WFWorkflow.Objects.EtapaProcesso)
         ' Each distinct value is converted to Integer here.

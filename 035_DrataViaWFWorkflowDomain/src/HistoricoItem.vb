@@ -17,7 +17,7 @@ Public Module HistoricoItem
             Throw New Exception("Cannot record history information without stepItem or process Item information!")
         End If
         If itemProcesso Is Nothing AndAlso Not etapaItem Is Nothing Then
-            itemProcesso = Domain.ItemProcess.GetInfo(etapaItem.ItemProcessoId, Nothing)
+            itemProcesso = Domain.ItemProcess.GetInfo(etapaItem.ItemProcessoId)
         End If
         Dim historyInfo As New WFWorkflow.Objects.HistoricoItem
         With historyInfo
@@ -78,23 +78,23 @@ Public Module HistoricoItem
     Public Function List(itemWorkflowId As Integer, Optional ByVal etapaId As Integer = -1, Optional etapaItemId As Integer = -1, Optional ByVal eventoId As Integer = -1, Optional ByVal processoId As Integer = -1, Optional ByVal somenteAtivos As Boolean = False, Optional ByVal nivel As Constantes.HistoryLogLevel = Constantes.HistoryLogLevel.Information) As IEnumerable(Of WFWorkflow.Objects.HistoricoItem)
         Dim sortList As List(Of DataMapper.DMPAttributes.Interfaces.ISortCriteria) = DataMapper.Sort.CreateSortList("Gravacao")
         sortList.Add(DataMapper.Sort.CreateSortCriteria("Id"))
-        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Item.Id", Interfaces.IListFilter.CompareType.Equal, itemWorkflowId))
+        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Item.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, itemWorkflowId))
         If etapaId <> -1 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaId", Interfaces.IListFilter.CompareType.Equal, etapaId)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaId)))
         End If
         If etapaItemId <> -1 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaItemId", Interfaces.IListFilter.CompareType.Equal, etapaItemId)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaItemId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaItemId)))
         End If
         If eventoId <> -1 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EventoId", Interfaces.IListFilter.CompareType.Equal, eventoId)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EventoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, eventoId)))
         End If
         If processoId <> -1 Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ProcessoId", Interfaces.IListFilter.CompareType.Equal, processoId)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, processoId)))
         End If
         If somenteAtivos Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Ativo", Interfaces.IListFilter.CompareType.Equal, True)))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Ativo", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, True)))
         End If
-        filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("LogLevelInt", Interfaces.IListFilter.CompareType.GreaterOrEqual, CInt(nivel))))
+        filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("LogLevelInt", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.GreaterOrEqual, CInt(nivel))))
         Return DataMapper.ListItems(Of WFWorkflow.Objects.HistoricoItem)(sortList, filterItem)
     End Function
 
@@ -105,7 +105,7 @@ Public Module HistoricoItem
     Public Function GetLastExecution(itemWorkflowId As Integer) As WFWorkflow.Objects.HistoricoItem
         Dim sortList As List(Of DataMapper.DMPAttributes.Interfaces.ISortCriteria) = DataMapper.Sort.CreateSortList("Gravacao", False)
         sortList.Add(DataMapper.Sort.CreateSortCriteria("Id", False))
-        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Item.Id", Interfaces.IListFilter.CompareType.Equal, itemWorkflowId))
+        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Item.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, itemWorkflowId))
         Dim list = DataMapper.ListItems(Of WFWorkflow.Objects.HistoricoItem)(sortList, filterItem, , 1)
         Return list.FirstOrDefault
     End Function

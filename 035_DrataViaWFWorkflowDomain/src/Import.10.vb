@@ -25,7 +25,7 @@ Partial Public Module Import
                                                               Where d.Type = ImportComponent.NodeLink).Select(Function(d) d))
         Dim portInfo As NodePort = Nothing
         Dim nodePorts As List(Of NodePort) = Nothing
-        Dim linkList As New List(Of NodeLink)
+        Dim linkList As New List(Of Objects.NodeLink)
         Dim msgToLog As String
         Dim executionText As String = String.Empty
 
@@ -40,12 +40,12 @@ Partial Public Module Import
 
 
                     ' Looked up before the delete check but only used for add and update.
-                    Dim nodeInfo As Node = (From n As Node In importDefs.ImportedInfo.ImpNodes
+                    Dim nodeInfo As Objects.Node = (From n As Objects.Node In importDefs.ImportedInfo.ImpNodes
                                             Where n.Id = executionItem.Id).Select(Function(n) n).FirstOrDefault
 
                     ' Deletes use the target node id and add no mapping entry.
                     If executionItem.Operation = OperationType.Delete Then
-                        DBContext.DeleteItem(Of Node)(Node.GetInfo(executionItem.Id))
+                        DBContext.DeleteItem(Of Objects.Node)(Node.GetInfo(executionItem.Id))
                         Continue For
                     End If
 
@@ -67,13 +67,13 @@ Partial Public Module Import
 
                     If executionItem.Operation = OperationType.Add Then
                         nodeInfo.Id = 0
-                        DBContext.AddItem(Of Node)(nodeInfo)
+                        DBContext.AddItem(Of Objects.Node)(nodeInfo)
                         ' Must follow AddItem, since some modules copy the new node Id into
                         ' ActivityId.
                         UpdateActivityId(nodeInfo)
                     ElseIf executionItem.Operation = OperationType.Update Then
                         nodeInfo.Id = executionItem.MappedId
-                        DBContext.UpdateItem(Of Node)(nodeInfo)
+                        DBContext.UpdateItem(Of Objects.Node)(nodeInfo)
                     End If
 
                     ' Maps the source node id to its id in the target process.
@@ -171,7 +171,7 @@ Partial Public Module Import
 
                     executionText = (String.Format("NODELINK: {0} [{1}] / {2}", executionItem.Name, executionItem.Id, executionItem.Operation))
 
-                    Dim linkInfo = (From nl As NodeLink In linkList
+                    Dim linkInfo = (From nl As Objects.NodeLink In linkList
                                     Where nl.Id = executionItem.Id).Select(Function(nl) nl).FirstOrDefault
 
                     linkInfo = CloneObject(linkInfo)
@@ -185,10 +185,10 @@ Partial Public Module Import
 
                     If executionItem.Operation = OperationType.Add Then
                         linkInfo.Id = 0
-                        DBContext.AddItem(Of NodeLink)(linkInfo)
+                        DBContext.AddItem(Of Objects.NodeLink)(linkInfo)
                     ElseIf executionItem.Operation = OperationType.Update Then
                         linkInfo.Id = executionItem.MappedId
-                        DBContext.UpdateItem(Of NodeLink)(linkInfo)
+                        DBContext.UpdateItem(Of Objects.NodeLink)(linkInfo)
                     End If
 
                     mappingInfo.AddMappedValue(TipoMapeamento.NodeLink, currentNodeId, linkInfo.Id)
@@ -213,7 +213,7 @@ Partial Public Module Import
     ''' Only the listed modules take their own node Id as ActivityId; others keep the imported
     ''' value.
     ''' </summary>
-    Private Sub UpdateActivityId(nodeInfo As Node)
+    Private Sub UpdateActivityId(nodeInfo As Objects.Node)
 
         Select Case nodeInfo.ModuleGuid.ToLower
 
@@ -238,7 +238,7 @@ Partial Public Module Import
             Exit Sub
         End If
 
-        Dim nodeInfo As Node = DBContext.GetItem(Of Node)(nodeId)
+        Dim nodeInfo As Objects.Node = DBContext.GetItem(Of Objects.Node)(nodeId)
 
         nodeInfo.ActivityId = activityId
 
@@ -261,7 +261,7 @@ Partial Public Module Import
             For Each executionItem In linkExecutionInfo
 
                 Dim linkId As Integer = mappingInfo.GetMappedValue(TipoMapeamento.NodeLink, executionItem.Id)
-                Dim linkData As NodeLink = NodeLink.GetInfo(linkId)
+                Dim linkData As Objects.NodeLink = NodeLink.GetInfo(linkId)
 
                 ' A link whose mapped id is not found is skipped.
                 If linkData IsNot Nothing Then

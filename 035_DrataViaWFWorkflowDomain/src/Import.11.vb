@@ -50,7 +50,7 @@ Partial Public Module Import
     Private Sub ImportActivities(ByVal importDefs As DrataVia.WFWorkflow.Objects.Execucao.Export.ImportParameters _
                                 , ByRef mappingInfo As ImportMapping, ByRef returnValue As ImportResult)
 
-        Dim activityInfo As Atividade
+        Dim activityInfo As Objects.Atividade
         Dim processComponent As ImportExecution
         Dim currentProcess As String = Nothing
         Dim oldValue As Int32
@@ -83,7 +83,7 @@ Partial Public Module Import
                         ' When PartId is 0, the node is matched by the parent GUID. If nothing
                         ' matches, currentNode stays 0, so a later error cannot mark any node as
                         ' unconfigured.
-                        Dim fnode As Node = (From n In importDefs.ImportedInfo.ImpNodes Where n.Guid = activityInfo.ParentGUID Select n).FirstOrDefault()
+                        Dim fnode As Objects.Node = (From n In importDefs.ImportedInfo.ImpNodes Where n.Guid = activityInfo.ParentGUID Select n).FirstOrDefault()
                         If (Not fnode Is Nothing) Then
                             ' This sets PartId on the shared imported info before the clone, so
                             ' the value stays on importDefs as well.
@@ -100,7 +100,7 @@ Partial Public Module Import
                     newId = mappingInfo.GetMappedValue(Constantes.Importacao.TipoMapeamento.Modulo, oldId)
                     If (newId = 0) Then
                         'Try to get the module again
-                        Dim m As Modulo = Modulo.GetInfobyGuid(activityInfo.ModuloGUID)
+                        Dim m As Objects.Modulo = Modulo.GetInfobyGuid(activityInfo.ModuloGUID)
                         If Not (m Is Nothing) AndAlso (m.Id > 0) Then
                             'Add the new id to the mapping object
                             mappingInfo.AddMappedValue(Constantes.Importacao.TipoMapeamento.Modulo, activityInfo.ModuloId, m.Id)
@@ -248,7 +248,7 @@ Partial Public Module Import
                     If (currentNode > 0) Then
                         ' currentNode is the source node id and is translated through the mapping
                         ' before the lookup.
-                        Dim nodeinfo As Node = Node.GetInfo(mappingInfo.GetMappedValue(Constantes.Importacao.TipoMapeamento.Node, currentNode))
+                        Dim nodeinfo As Objects.Node = Node.GetInfo(mappingInfo.GetMappedValue(Constantes.Importacao.TipoMapeamento.Node, currentNode))
                         If (Not nodeinfo Is Nothing) Then
                             nodeinfo.IsConfigured = False
                             Node.Update(nodeinfo)
@@ -267,9 +267,9 @@ Partial Public Module Import
     ''' Existing outputs are matched to imported ones by Identifier. Matches are updated, unmatched
     ''' imported outputs are created, and existing outputs left unmatched are deleted.
     ''' </summary>
-    Private Sub UpdateAtividadeSaidas(ByVal atividadeId As Int32, ByVal activityInfo As Atividade, ByRef mappingInfo As ImportMapping)
+    Private Sub UpdateAtividadeSaidas(ByVal atividadeId As Int32, ByVal activityInfo As Objects.Atividade, ByRef mappingInfo As ImportMapping)
 
-        Dim atividadeSaidasNaoMapeadas As List(Of AtividadeSaida)
+        Dim atividadeSaidasNaoMapeadas As List(Of Objects.AtividadeSaida)
         Dim anonOldid As Int32
 
         'If the activity has no saidas, there is nothing to do on saidas
@@ -283,7 +283,7 @@ Partial Public Module Import
             'Get the old number
             anonOldid = item.Id
             'TRY TO GET AN EXISTENT ACTIVITY OUTPUT INFO WITH THE SAME IDENTIFIER
-            Dim actualOutput As AtividadeSaida = (From s In atividadeSaidasNaoMapeadas Where s.Identifier = item.Identifier Select s).FirstOrDefault()
+            Dim actualOutput As Objects.AtividadeSaida = (From s In atividadeSaidasNaoMapeadas Where s.Identifier = item.Identifier Select s).FirstOrDefault()
             'If exists, update the current and remove from the list
             If (Not actualOutput Is Nothing) Then
                 item.Id = actualOutput.Id
@@ -306,7 +306,7 @@ Partial Public Module Import
         If Not (atividadeSaidasNaoMapeadas Is Nothing) AndAlso atividadeSaidasNaoMapeadas.Any() Then
             ' The delete runs after the loop, so every port has already been re-pointed before the
             ' leftover outputs are removed.
-            DataMapper.DBContext.BulkDelete(Of AtividadeSaida)(atividadeSaidasNaoMapeadas)
+            DataMapper.DBContext.BulkDelete(Of Objects.AtividadeSaida)(atividadeSaidasNaoMapeadas)
         End If
     End Sub
 
@@ -316,7 +316,7 @@ Partial Public Module Import
     ''' </summary>
     Private Sub UpdateActivityConfigs(ByVal processId As Int32, ByRef mappingInfo As ImportMapping, ByRef returnValue As ImportResult, ByVal tempZipDirectory As String)
 
-        Dim activities As IEnumerable(Of Atividade) = Atividade.List(processId)
+        Dim activities As IEnumerable(Of Objects.Atividade) = Atividade.List(processId)
         'Page to create controls
         Dim p As System.Web.UI.Page
         Dim control As System.Web.UI.UserControl
@@ -325,9 +325,9 @@ Partial Public Module Import
         Dim workflowModule As BaseWorkflowModule
 
 
-        For Each activity As Atividade In activities
+        For Each activity As Objects.Atividade In activities
             Try
-                Dim m As Modulo = Modulo.GetInfo(activity.ModuloId)
+                Dim m As Objects.Modulo = Modulo.GetInfo(activity.ModuloId)
                 If (m Is Nothing) OrElse (m.Id < 1) Then Throw New Exception($"Module not found : {activity.ModuloGUID}")
                 ' GET THE MODULE INSTANCE AND TRY TO UPDATE ITS CONFIGURATION
                 'Try to get the workflow gmodule

@@ -34,7 +34,7 @@ Partial Public Module Import
             Call EtapaProcesso.Delete(up.Id)
 
           Else
-            Dim stpInfo As EtapaProcesso = importDefs.ImportedInfo.ImpSteps.Where(Function(s) s.Id = up.Id).
+            Dim stpInfo As Objects.EtapaProcesso = importDefs.ImportedInfo.ImpSteps.Where(Function(s) s.Id = up.Id).
                                                                           Select(Function(n) n).
                                                                           FirstOrDefault
             stpInfo = CloneObject(stpInfo)
@@ -96,7 +96,7 @@ Partial Public Module Import
     Call returnValue.AddMessage(ImportResult.MessageType.Info, MngGlossary.GetText("impsteps"))
   End Sub
 
-  Private Function GetStepItemBackup(ByVal stpItem As EtapaItem) As EtapaItemBackup
+  Private Function GetStepItemBackup(ByVal stpItem As Objects.EtapaItem) As EtapaItemBackup
     Dim itemBackup As EtapaItemBackup
 
     ' The user list is flattened into distinct user ids, so the backup holds ids only.
@@ -106,14 +106,14 @@ Partial Public Module Import
     itemBackup.BackupTime = Now
     itemBackup.EtapaItemInfo = stpItem
 
-    Dim actions As IEnumerable(Of AcaoItem) = AcaoItem.List(stpItem.Id)
+    Dim actions As IEnumerable(Of Objects.AcaoItem) = AcaoItem.List(stpItem.Id)
     ' AcoesItem is set only when the item has actions.
     If actions?.Any Then itemBackup.AcoesItem = actions.ToList
 
     Return itemBackup
   End Function
 
-  Private Sub AddDecisions(ByVal stpInfo As EtapaProcesso, ByRef mappingInfo As ImportMapping)
+  Private Sub AddDecisions(ByVal stpInfo As Objects.EtapaProcesso, ByRef mappingInfo As ImportMapping)
     Dim decId As Integer
     If stpInfo.Decisoes IsNot Nothing Then
       For Each dec In stpInfo.Decisoes
@@ -129,9 +129,9 @@ Partial Public Module Import
 
   End Sub
 
-  Private Sub UpdateDecisions(ByVal stpInfo As EtapaProcesso, ByRef mappingInfo As ImportMapping)
-    Dim dbDec As List(Of Decisao) = GetList(Of Decisao)(Decisao.List(stpInfo.Id))
-    Dim mapDec As Decisao
+  Private Sub UpdateDecisions(ByVal stpInfo As Objects.EtapaProcesso, ByRef mappingInfo As ImportMapping)
+    Dim dbDec As List(Of Objects.Decisao) = GetList(Of Objects.Decisao)(Decisao.List(stpInfo.Id))
+    Dim mapDec As Objects.Decisao
 
     If stpInfo.Decisoes IsNot Nothing Then
       For Each dec In stpInfo.Decisoes
@@ -154,7 +154,7 @@ Partial Public Module Import
       Next
 
       ' remove as decisoes que não estão no pacote
-      dbDec = GetList(Of Decisao)(Decisao.List(stpInfo.Id))
+      dbDec = GetList(Of Objects.Decisao)(Decisao.List(stpInfo.Id))
       If dbDec?.Any Then
         For Each d In dbDec
           If Not stpInfo.Decisoes.Any(Function(t) t.Id = d.Id) Then Call Decisao.Delete(d.Id)
@@ -170,9 +170,9 @@ Partial Public Module Import
     Dim logInfo As String = String.Empty
     Dim valueUpdate As Boolean = False
     Dim mappedStp As Integer
-    Dim updActivities As EtapaProcesso
-    Dim impActivity As EtapaProcesso
-    Dim stpDeadlines As IList(Of Prazo)
+    Dim updActivities As Objects.EtapaProcesso
+    Dim impActivity As Objects.EtapaProcesso
+    Dim stpDeadlines As IList(Of Objects.Prazo)
 
     If actStps IsNot Nothing AndAlso actStps.Any Then
       For Each up As ImportExecution In actStps
@@ -225,7 +225,7 @@ Partial Public Module Import
                                                          Select(Function(n) n).
                                                          FirstOrDefault
 
-          stpDeadlines = GetList(Of Prazo)(Prazo.List(updActivities.Id))
+          stpDeadlines = GetList(Of Objects.Prazo)(Prazo.List(updActivities.Id))
           If impActivity.Prazos?.Any Then
             Dim filterId As Integer
             For Each d In impActivity.Prazos
@@ -236,7 +236,7 @@ Partial Public Module Import
                 d = CloneObject(d)
 
                 d.Id = 0
-                Dim exist As Prazo = Nothing
+                Dim exist As Objects.Prazo = Nothing
                 ' Existing deadlines are matched by Acao. A match is removed from the list, so it
                 ' is reused once and is not deleted below.
                 If stpDeadlines?.Any Then exist = stpDeadlines.Where(Function(s) s.Acao = d.Acao).

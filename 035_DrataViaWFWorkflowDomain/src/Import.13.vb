@@ -90,7 +90,7 @@ Partial Public Module Import
             ' Modules receive only this key and read the mapping from the context, so it is stored
             ' before the loop. The key holds the process id and the current second.
             Dim mappingKey As String = $"LORVAVEX_IMPORT_MAPPING_PROCESS:{returnValue.ProcessId}_TIMESTAMP:{Now.Second.ToString}"
-            Context.SetContextValue(mappingKey, mappingInfo)
+            Library.Context.SetContextValue(mappingKey, mappingInfo)
 
             For Each config In actConfigs
                 Try

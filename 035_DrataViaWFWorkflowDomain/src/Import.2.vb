@@ -54,12 +54,12 @@ Partial Public Module Import
                 ' and steps before observers and steps are added and UpdateOperations runs.
                 If (importData.ImpCondensers?.Any()).GetValueOrDefault() Then
                     Dim stepId = 0
-                    Dim allNodes As IEnumerable(Of Node) = Node.List(existingProcessId)
+                    Dim allNodes As IEnumerable(Of Objects.Node) = Node.List(existingProcessId)
                     ' Only nodes of the module with this GUID are candidates, so an imported
                     ' condenser node cannot be matched to another kind of node at the same
                     ' position.
                     allNodes = allNodes.Where(Function(x) x.ModuleGuid = "ec6b2d08-54bc-40d2-b0f8-97151ef8b3ce")
-                    Dim allSteps As IEnumerable(Of EtapaProcesso) = EtapaProcesso.List(existingProcessId, Nothing)
+                    Dim allSteps As IEnumerable(Of Objects.EtapaProcesso) = EtapaProcesso.List(existingProcessId, Nothing)
                     For Each impcter In importData.ImpCondensers
                         Dim theNode = importData.ImpNodes.FirstOrDefault(Function(x) x.Id = impcter.Id)
                         If theNode IsNot Nothing Then
@@ -91,7 +91,7 @@ Partial Public Module Import
             ' Runs once every item has been collected, including node port links and steps.
             CheckNodelinksAndEvents(executionData)
             Dim result = New ImportParameters() With {.AreaId = areaId, .FileName = fileName, .UpdateProcessId = existingProcessId, .ExecutionData = executionData, .ImportedInfo = importData}
-            result.AddSummary()
+            AddSummary(result)
             Return result
         Catch ex As FileXMLException
             Dim res = New ImportParameters() With {.AreaId = areaId, .FileName = fileName, .UpdateProcessId = existingProcessId, .ExecutionData = Nothing, .ActionSummary = Nothing}
@@ -122,7 +122,7 @@ Partial Public Module Import
             If importDefs.UpdateProcessId > 0 Then
                 ' Declared outside the Try so the Catch can still name the process if GetInfo
                 ' succeeded before the error.
-                Dim p As Processo = Nothing
+                Dim p As Objects.Processo = Nothing
                 Try
                     p = Processo.GetInfo(importDefs.UpdateProcessId)
                     ' If the process is no longer found, no restore is attempted and no

@@ -7,8 +7,9 @@ Imports DrataVia.WFWorkflow.Objects.Execucao.Export
 Imports DrataVia.DataAccess
 Imports DrataVia.DataAccess.Controls
 Imports DrataVia.Library
+Imports DrataVia.Library.Objects
 
-Public Module Import
+Partial Public Module Import
 
 #Region "XML Parsing - Process"
     ''' <summary>
@@ -16,11 +17,11 @@ Public Module Import
     ''' either form lookup, discards the deserialized object and switches to the element-by-element
     ''' parse below.
     ''' </summary>
-    Private Function ToActivity(ByVal linkXML As Object) As Atividade
+    Private Function ToActivity(ByVal linkXML As Object) As Objects.Atividade
         Dim xml As String = DirectCast(linkXML, XmlNode).OuterXml
-        Dim oActivity As Atividade
+        Dim oActivity As Objects.Atividade
         Try
-            oActivity = CType(GetObjectFromString(GetType(Atividade), xml), Atividade)
+            oActivity = CType(GetObjectFromString(GetType(Objects.Atividade), xml), Objects.Atividade)
 
             If oActivity.ModuloGUID = "35e01b6f-b88c-4499-a320-a8fa2d72992f" Then
 
@@ -63,7 +64,7 @@ Public Module Import
             'Taticamente efetuar parsing manual.
             Dim _xml As XElement = XElement.Parse(xml)
 
-            oActivity = New Atividade()
+            oActivity = New Objects.Atividade()
             Dim _xAnexos As XElement = Nothing
 
             ' Elements are matched by name suffix, so namespace prefixes do not matter. The first
@@ -145,10 +146,10 @@ Public Module Import
             _xAnexos = _xml.Elements().FirstOrDefault(Function(x) x.Name.ToString().EndsWith("Saidas"))
 
             If _xAnexos IsNot Nothing Then
-                Dim aatividades As New List(Of AtividadeSaida)()
+                Dim aatividades As New List(Of Objects.AtividadeSaida)()
                 For _index As Integer = 0 To _xAnexos.Elements.Count - 1
                     Dim xAtividades As XElement = _xAnexos.Elements().ElementAt(_index)
-                    Dim oSaida As New AtividadeSaida()
+                    Dim oSaida As New Objects.AtividadeSaida()
                     ' Each output links back to the activity being built.
                     oSaida.Atividade = oActivity
 
@@ -282,32 +283,32 @@ Public Module Import
 
     End Function
 
-    Private Function ParseObservers(ByVal processData As XmlDocument) As IEnumerable(Of Observador)
+    Private Function ParseObservers(ByVal processData As XmlDocument) As IEnumerable(Of Objects.Observador)
         Try
-            Return GetArray(Of Observador)(processData.ChildNodes(1).ChildNodes.Cast(Of Object)().Where(Function(node) DirectCast(node, XmlNode).Name.Equals("OBSERVADOR", StringComparison.InvariantCultureIgnoreCase)).Select(Function(node) ToObserver(node)))
+            Return GetArray(Of Objects.Observador)(processData.ChildNodes(1).ChildNodes.Cast(Of Object)().Where(Function(node) DirectCast(node, XmlNode).Name.Equals("OBSERVADOR", StringComparison.InvariantCultureIgnoreCase)).Select(Function(node) ToObserver(node)))
         Catch ex As Exception
             Events.Raise(EventTypes.Error, "Process Import", "Error Reading Observer Information:" & vbCrLf & ex.ToString(), EventCodes.ImportParse, Nothing)
             Throw New FileXMLException("imperrcontent")
         End Try
     End Function
 
-    Private Function ToObserver(ByVal linkXML As Object) As Observador
-        Return CType(GetObjectFromString(GetType(Observador), DirectCast(linkXML, XmlNode).OuterXml), Observador)
+    Private Function ToObserver(ByVal linkXML As Object) As Objects.Observador
+        Return CType(GetObjectFromString(GetType(Objects.Observador), DirectCast(linkXML, XmlNode).OuterXml), Objects.Observador)
     End Function
 
 #End Region
 #Region "XML Parsing: Steps"
 
-    Private Function ParseSteps(ByVal processData As XmlDocument) As IEnumerable(Of EtapaProcesso)
+    Private Function ParseSteps(ByVal processData As XmlDocument) As IEnumerable(Of Objects.EtapaProcesso)
         Try
-            Return GetArray(Of EtapaProcesso)(processData.ChildNodes(1).ChildNodes.Cast(Of Object)().Where(Function(node) DirectCast(node, XmlNode).Name.Equals("ETAPAPROCESSO", StringComparison.InvariantCultureIgnoreCase)).Select(Function(node) ToStep(node)))
+            Return GetArray(Of Objects.EtapaProcesso)(processData.ChildNodes(1).ChildNodes.Cast(Of Object)().Where(Function(node) DirectCast(node, XmlNode).Name.Equals("ETAPAPROCESSO", StringComparison.InvariantCultureIgnoreCase)).Select(Function(node) ToStep(node)))
         Catch ex As Exception
             Events.Raise(EventTypes.Error, "Process Import", "Error Reading Steps Information:" & vbCrLf & ex.ToString(), EventCodes.ImportParse, Nothing)
             Throw New FileXMLException("imperrcontent")
         End Try
     End Function
 
-    Private Function ToStep(ByVal linkXML As Object) As EtapaProcesso
+    Private Function ToStep(ByVal linkXML As Object) As Objects.EtapaProcesso
 
         Dim foundIdentifier As Boolean = False
 
@@ -324,7 +325,7 @@ Public Module Import
             Try
                 ' Exit Function keeps the deserialized step. If deserialization throws, the error
                 ' is swallowed and the fallback parser runs instead.
-                ToStep = CType(GetObjectFromString(GetType(EtapaProcesso), DirectCast(linkXML, XmlNode).OuterXml), EtapaProcesso)
+                ToStep = CType(GetObjectFromString(GetType(Objects.EtapaProcesso), DirectCast(linkXML, XmlNode).OuterXml), Objects.EtapaProcesso)
                 Exit Function
             Catch
                 ' save JIC

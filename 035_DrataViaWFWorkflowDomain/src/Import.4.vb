@@ -15,8 +15,8 @@ Partial Public Module Import
     ''' Builds a step from child nodes named "_" plus the property name, such as "_Nome". Absent
     ''' values fall back to 0, an empty string or False.
     ''' </summary>
-    Private Function ToStepFallback(ByVal nodeInfo As XmlNode) As EtapaProcesso
-        Dim regs As New EtapaProcesso
+    Private Function ToStepFallback(ByVal nodeInfo As XmlNode) As Objects.EtapaProcesso
+        Dim regs As New Objects.EtapaProcesso
         With regs
             .Id = ReadInteger(nodeInfo, $"_{NameOf(.Id)}")
             .PartId = ReadInteger(nodeInfo, $"_{NameOf(.PartId)}")
@@ -71,8 +71,8 @@ Partial Public Module Import
     ''' <summary>
     ''' Reads a deadline from "_"-prefixed child nodes, with the same defaults as a step.
     ''' </summary>
-    Public Function ToPrazo(ByVal nodeInfo As XmlNode) As Prazo
-        Dim regs As New Prazo
+    Public Function ToPrazo(ByVal nodeInfo As XmlNode) As Objects.Prazo
+        Dim regs As New Objects.Prazo
         With regs
             .AcaoInt = ReadInteger(nodeInfo, $"_{NameOf(.AcaoInt)}")
             .Cor = ReadString(nodeInfo, $"_{NameOf(.Cor)}")
@@ -95,8 +95,8 @@ Partial Public Module Import
     ''' Reads a decision from "_"-prefixed child nodes. Missing values become 0, an empty string or
     ''' False.
     ''' </summary>
-    Public Function ToDecisao(ByVal nodeInfo As XmlNode) As Decisao
-        Dim regs As New Decisao
+    Public Function ToDecisao(ByVal nodeInfo As XmlNode) As Objects.Decisao
+        Dim regs As New Objects.Decisao
         With regs
             .Assinar = ReadBoolean(nodeInfo, $"_{NameOf(.Assinar)}")
             .Id = ReadInteger(nodeInfo, $"_{NameOf(.Id)}")
@@ -184,14 +184,14 @@ Partial Public Module Import
     ''' </summary>
     ''' <param name="processData"> O documento XML que se deseja analisar</param>
     ''' <returns>Uma coleção de Email com os nós encontrados</returns>
-    Private Function ParseEmails(ByVal processData As XmlDocument) As IEnumerable(Of Email)
+    Private Function ParseEmails(ByVal processData As XmlDocument) As IEnumerable(Of Objects.Email)
         Try
             ' Assumes the document's second child node is the root element, as when an XML
             ' declaration comes before it. Only direct children of that node are matched, and tag
             ' names are compared ignoring case.
             Dim ElementList = (From node In processData.ChildNodes(1).ChildNodes
                                Where CType(node, XmlNode).Name.Equals("EMAIL", StringComparison.InvariantCultureIgnoreCase))
-            Return GetArray(Of Email)(ElementList.Select(Function(node) ToEMail(node)))
+            Return GetArray(Of Objects.Email)(ElementList.Select(Function(node) ToEMail(node)))
         Catch ex As Exception
             ' The original exception survives only in the logged text. Callers receive a
             ' FileXMLException carrying "imperrcontent".
@@ -205,10 +205,10 @@ Partial Public Module Import
     ''' </summary>
     ''' <param name="linkXML"> O node XML que será lido </param>
     ''' <returns> Um objeto Email hidratado </returns>
-    Private Function ToEMail(ByVal linkXML As Object) As Email
+    Private Function ToEMail(ByVal linkXML As Object) As Objects.Email
         ' The whole element, its own tag included, is handed to GetObjectFromString, not just its
         ' children.
-        Return CType(Library.Objects.GetObjectFromString(GetType(Email), CType(linkXML, Xml.XmlNode).OuterXml), Email)
+        Return CType(Library.Objects.GetObjectFromString(GetType(Objects.Email), CType(linkXML, Xml.XmlNode).OuterXml), Objects.Email)
     End Function
 
 
@@ -221,11 +221,11 @@ Partial Public Module Import
     ''' </summary>
     ''' <param name="processData"> O documento XML que se deseja analisar</param>
     ''' <returns>Uma coleção de PontoEntrada com os nós encontrados</returns>
-    Private Function ParseEntryPoints(ByVal processData As XmlDocument) As IEnumerable(Of PontoEntrada)
+    Private Function ParseEntryPoints(ByVal processData As XmlDocument) As IEnumerable(Of Objects.PontoEntrada)
         Try
             Dim ElementList = (From node In processData.ChildNodes(1).ChildNodes
                                Where CType(node, XmlNode).Name.Equals("PONTOENTRADA", StringComparison.InvariantCultureIgnoreCase))
-            Return GetArray(Of PontoEntrada)(ElementList.Select(Function(node) ToEntryPoint(node)))
+            Return GetArray(Of Objects.PontoEntrada)(ElementList.Select(Function(node) ToEntryPoint(node)))
         Catch ex As Exception
             ' Same failure path as e-mails: log the full exception, then report the file as
             ' invalid.
@@ -239,8 +239,8 @@ Partial Public Module Import
     ''' </summary>
     ''' <param name="linkXML"> O node XML que será lido </param>
     ''' <returns> Um objeto PontoEntrada hidratado </returns>
-    Private Function ToEntryPoint(ByVal linkXML As Object) As PontoEntrada
-        Return CType(Library.Objects.GetObjectFromString(GetType(PontoEntrada), CType(linkXML, Xml.XmlNode).OuterXml), PontoEntrada)
+    Private Function ToEntryPoint(ByVal linkXML As Object) As Objects.PontoEntrada
+        Return CType(Library.Objects.GetObjectFromString(GetType(Objects.PontoEntrada), CType(linkXML, Xml.XmlNode).OuterXml), Objects.PontoEntrada)
     End Function
 
 #End Region
@@ -280,11 +280,11 @@ Partial Public Module Import
     ''' </summary>
     ''' <param name="processData"> O documento XML que se deseja analisar</param>
     ''' <returns>Uma coleção de Evento com os nós encontrados</returns>
-    Private Function ParseEvents(ByVal processData As XmlDocument) As IEnumerable(Of Evento)
+    Private Function ParseEvents(ByVal processData As XmlDocument) As IEnumerable(Of Objects.Evento)
         Try
             Dim ElementList = (From node In processData.ChildNodes(1).ChildNodes
                                Where CType(node, XmlNode).Name.Equals("EVENTO", StringComparison.InvariantCultureIgnoreCase))
-            Return GetArray(Of Evento)(ElementList.Select(Function(node) ToEvent(node)))
+            Return GetArray(Of Objects.Evento)(ElementList.Select(Function(node) ToEvent(node)))
         Catch ex As Exception
             DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Error, "Process Import", "Error Reading Events Information:" & vbCrLf & ex.ToString, DrataVia.Monitoring.EventCodes.ImportError, Nothing)
             Throw New FileXMLException("imperrcontent")
@@ -296,8 +296,8 @@ Partial Public Module Import
     ''' </summary>
     ''' <param name="linkXML"> O node XML que será lido </param>
     ''' <returns> Um objeto Evento hidratado </returns>
-    Private Function ToEvent(ByVal linkXML As Object) As Evento
-        Return CType(Library.Objects.GetObjectFromString(GetType(Evento), CType(linkXML, Xml.XmlNode).OuterXml), Evento)
+    Private Function ToEvent(ByVal linkXML As Object) As Objects.Evento
+        Return CType(Library.Objects.GetObjectFromString(GetType(Objects.Evento), CType(linkXML, Xml.XmlNode).OuterXml), Objects.Evento)
     End Function
 #End Region
 
@@ -305,9 +305,9 @@ Partial Public Module Import
     ''' <summary>
     ''' Lê uma coleção de EtapaCondensador baseado no documento informado.
     ''' </summary>
-    Private Function ParseCondensers(ByVal processData As XmlDocument) As IEnumerable(Of EtapaCondensador)
+    Private Function ParseCondensers(ByVal processData As XmlDocument) As IEnumerable(Of Objects.EtapaCondensador)
         Try
-            Dim result As IEnumerable(Of EtapaCondensador) = Nothing
+            Dim result As IEnumerable(Of Objects.EtapaCondensador) = Nothing
             Dim contentString As String = processData.OuterXml
             If Not String.IsNullOrWhiteSpace(contentString) Then
                 ' The content is parsed a second time with LINQ to XML. "CONDENSADORES" is matched
@@ -335,8 +335,8 @@ Partial Public Module Import
     ''' </summary>
     ''' <param name="item"> O node XML (XElement) que será lido </param>
     ''' <returns> Um objeto EtapaCondensador hidratado </returns>
-    Private Function ToCondenser(ByVal item As XElement) As EtapaCondensador
-        Dim result As New EtapaCondensador
+    Private Function ToCondenser(ByVal item As XElement) As Objects.EtapaCondensador
+        Dim result As New Objects.EtapaCondensador
         With result
             ' These names carry no "_" prefix, for example "Id" rather than "_Id".
             .Id = ReadInteger(item, NameOf(result.Id))
@@ -351,9 +351,9 @@ Partial Public Module Import
     ''' <summary>
     ''' Lê uma coleção de Marker baseado no documento informado.
     ''' </summary>
-    Private Function ParseMarkers(ByVal processData As XmlDocument) As IEnumerable(Of Marker)
+    Private Function ParseMarkers(ByVal processData As XmlDocument) As IEnumerable(Of Objects.Marker)
         Try
-            Dim result As IEnumerable(Of Marker) = Nothing
+            Dim result As IEnumerable(Of Objects.Marker) = Nothing
             Dim contentString As String = processData.OuterXml
             If Not String.IsNullOrWhiteSpace(contentString) Then
                 ' Matches "MARCADORES" only as a direct child of the root and with exact case.
@@ -379,8 +379,8 @@ Partial Public Module Import
     ''' </summary>
     ''' <param name="item"> O node XML (XElement) que será lido </param>
     ''' <returns> Um objeto Marker hidratado </returns>
-    Private Function ToMarker(ByVal item As XElement) As Marker
-        Dim result As New Marker
+    Private Function ToMarker(ByVal item As XElement) As Objects.Marker
+        Dim result As New Objects.Marker
         With result
             ' Marker fields are read by plain property name without the "_" prefix. Identifier,
             ' Nome and Valor are read as text, and the rest as integers.

@@ -11,7 +11,7 @@ Partial Public Module Import
 
   Private Sub UpdateActivities(processId As Integer, ByRef operations As List(Of ImportExecution))
 
-    Dim activities = GetList(Of Atividade)(Atividade.List(processId, "", "", Nothing))
+    Dim activities = GetList(Of Objects.Atividade)(Atividade.List(processId, "", "", Nothing))
 
     ' update activities
     Dim actOp = GetArray(operations.Where(Function(o) o.Type = ImportComponent.Activity).Select(Function(o) o))
@@ -62,14 +62,14 @@ Partial Public Module Import
       actOp = GetArray(operations.Where(Function(o) o.Type = ImportComponent.Step).Select(Function(o) o))
     End If
 
-    Dim steps As Collections.Generic.List(Of EtapaProcesso) = New List(Of EtapaProcesso)
-    Dim stepColl As IEnumerable(Of EtapaProcesso) = EtapaProcesso.List(processId, CType(Nothing, List(Of String)))
+    Dim steps As Collections.Generic.List(Of Objects.EtapaProcesso) = New List(Of Objects.EtapaProcesso)
+    Dim stepColl As IEnumerable(Of Objects.EtapaProcesso) = EtapaProcesso.List(processId, CType(Nothing, List(Of String)))
 
     ' update steps
     If actOp?.Any AndAlso stepColl?.Any Then
       steps = stepColl.ToList
       For Each op In actOp
-        Dim step_ As EtapaProcesso = steps.Where(Function(a) OpExistsIn(op, a)).FirstOrDefault
+        Dim step_ As Objects.EtapaProcesso = steps.Where(Function(a) OpExistsIn(op, a)).FirstOrDefault
         If step_ IsNot Nothing Then
           operations.Remove(op)
           op.Operation = OperationType.Update
@@ -101,8 +101,8 @@ Partial Public Module Import
     ' before this.
     Dim parallelOps = GetArray(operations.Where(Function(o) o.Type = ImportComponent.Parallel And o.Operation = OperationType.Update).Select(Function(o) o))
 
-    Dim steps As List(Of EtapaProcesso) = New List(Of EtapaProcesso)
-    Dim stepColl As IEnumerable(Of EtapaProcesso) = EtapaProcesso.List(processId, CType(Nothing, List(Of String)))
+    Dim steps As List(Of Objects.EtapaProcesso) = New List(Of Objects.EtapaProcesso)
+    Dim stepColl As IEnumerable(Of Objects.EtapaProcesso) = EtapaProcesso.List(processId, CType(Nothing, List(Of String)))
 
     ' update identifiers for steps
     If parallelOps?.Any AndAlso actOpStep?.Any AndAlso stepColl?.Any Then
@@ -112,7 +112,7 @@ Partial Public Module Import
         If pOp IsNot Nothing Then
           ' A database step is picked by the parallel's identifier, and that identifier is
           ' copied onto the step.
-          Dim step_ As EtapaProcesso = steps.Where(Function(a) a.Identifier = pOp.Identifier).FirstOrDefault
+          Dim step_ As Objects.EtapaProcesso = steps.Where(Function(a) a.Identifier = pOp.Identifier).FirstOrDefault
           If step_ IsNot Nothing Then
             operations.Remove(op)
             op.Identifier = step_.Identifier

@@ -11,7 +11,7 @@ Partial Public Module Import
 
         'SOLUÇÃO DO PROBLEMA DOS Process GPS MASSIVOS PARTE 2
 
-        Dim processGps = GetList(Of ProcessGPSView)(ProcessGPSView.[List](processId))
+        Dim processGps = GetList(Of Objects.ProcessGPSView)(ProcessGPSView.[List](processId))
 
         ' The delete pass below runs even when the package holds no GPS items, so then every
         ' stored GPS item is queued for deletion.
@@ -103,7 +103,7 @@ Partial Public Module Import
     ''' </summary>
     Private Sub UpdateEntryPoints(processId As Integer, ByRef operations As List(Of ImportExecution))
 
-        Dim repositoryEntrypoints = GetList(Of PontoEntrada)(PontoEntrada.[List](processId, 0))
+        Dim repositoryEntrypoints = GetList(Of Objects.PontoEntrada)(PontoEntrada.[List](processId, 0))
 
         If GetArray(operations.Where(Function(o) o.Type = ImportComponent.EntryPoint).Select(Function(o) o))?.Any Then
 
@@ -146,7 +146,7 @@ Partial Public Module Import
     End Sub
     Private Sub UpdateLinks(processId As Integer, ByRef operations As List(Of ImportExecution))
 
-        Dim repositoryLinks = GetList(Of Atalho)(Atalho.[List](processId))
+        Dim repositoryLinks = GetList(Of Objects.Atalho)(Atalho.[List](processId))
 
         If GetArray(operations.Where(Function(o) o.Type = ImportComponent.Link).Select(Function(o) o))?.Any Then
 
@@ -198,7 +198,7 @@ Partial Public Module Import
     ''' </summary>
     Private Sub UpdateCondensers(processId As Integer, operations As List(Of ImportExecution))
 
-        Dim repositoryCondensers = GetList(Of EtapaCondensador)(EtapaCondensador.ListAll(processId))
+        Dim repositoryCondensers = GetList(Of Objects.EtapaCondensador)(EtapaCondensador.ListAll(processId))
 
         ' Needs process operations already mapped to stored records. If none are, no condenser is
         ' matched and every stored condenser is queued for deletion below.

@@ -23,7 +23,7 @@ Partial Public Module Import
                 dirPath = dirPath.Substring(0, dirPath.LastIndexOf("\"))
                 ' A tick-named subfolder beside the archive keeps each extraction apart from
                 ' earlier ones.
-                dirPath = Path.Combine(dirPath, DateTime.Now.Ticks.ToString())
+                dirPath = Path.Combine(dirPath, Date.Now.Ticks.ToString())
                 Directory.CreateDirectory(dirPath)
 
                 Using archive As ZipFile = New ZipFile(filename, Encoding.UTF8)
@@ -76,7 +76,7 @@ Partial Public Module Import
 
             For i As Integer = 0 To doc.ChildNodes(1).ChildNodes.Count - 1
                 If doc.ChildNodes(1).ChildNodes(i).Name = "Processo" Then
-                    Dim proc As Processo = CType(Library.Objects.GetObjectFromString(GetType(Processo), doc.ChildNodes(1).ChildNodes(i).OuterXml), Processo)
+                    Dim proc As Objects.Processo = CType(Library.Objects.GetObjectFromString(GetType(Objects.Processo), doc.ChildNodes(1).ChildNodes(i).OuterXml), Objects.Processo)
                     retorno.Name = proc.Nome
                     retorno.Identifier = proc.Identifier
                 ElseIf doc.ChildNodes(1).ChildNodes(i).Name = "ROLES" Then

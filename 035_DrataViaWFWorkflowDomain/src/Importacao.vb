@@ -164,7 +164,7 @@ Partial Public Module Import
     ''' source id to its target id. A parent must already be mapped, or this throws.
     ''' </summary>
     Private Sub ImportEvent(ByVal lnkExec As ImportExecution,
-                            ByVal lnkInfo As Atalho,
+                            ByVal lnkInfo As Objects.Atalho,
                             ByVal importDefs As ImportParameters,
                             ByRef mappingInfo As ImportMapping)
 

@@ -18,13 +18,13 @@ Public Module ItemAcesso
     ''' Acesso must not be Nothing.
     ''' </summary>
     Public Function Create(ByRef ItemInfo As DrataVia.WFWorkflow.Objects.ItemAcesso) As Integer
-        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Item.Id", Interfaces.IListFilter.CompareType.Equal, Iteminfo.Item.Id))
-        filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaId", Interfaces.IListFilter.CompareType.Equal, Iteminfo.EtapaId)))
-        filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("SubProcessId", Interfaces.IListFilter.CompareType.Equal, Iteminfo.SubProcessId)))
+        Dim filterItem As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Item.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, Iteminfo.Item.Id))
+        filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, Iteminfo.EtapaId)))
+        filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("SubProcessId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, Iteminfo.SubProcessId)))
         If ItemInfo.Acesso.StartsWith("MNG!") Then
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Acesso", Interfaces.IListFilter.CompareType.StartsWith, "MNG!%")))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Acesso", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.StartsWith, "MNG!%")))
         Else
-            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Acesso", Interfaces.IListFilter.CompareType.NotLike, "MNG!%")))
+            filterItem.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Acesso", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.NotLike, "MNG!%")))
         End If
         Dim existingItems = DataMapper.ListItems(Of DrataVia.WFWorkflow.Objects.ItemAcesso)(Nothing, filterItem, Nothing, 0, 0, Nothing, True, CacheType.SecondLevel)
         If Not existingItems Is Nothing Then

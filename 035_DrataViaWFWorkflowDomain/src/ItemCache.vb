@@ -475,7 +475,7 @@ Public Class ItemCache
 
             ' EtapaItem is set only for a positive subprocess id.
             If subProcessId > 0 Then
-                itemParams.EtapaItem = New EtapaItem() With {
+                itemParams.EtapaItem = New Objects.EtapaItem() With {
                                                                     .SubProcessId = subProcessId
                                                             }
             End If
@@ -530,7 +530,7 @@ Public Class ItemCache
 
                     For idx = 0 To files.Length - 1
                         'Item componentes
-                        files(idx) = String.Format("<a href=""{0}"">{1}</a>", DownloadHandler.GetLink(Tools.Dados.GetItemPath(itemWorkflowId, False) & If(files(idx), "NULLFILE"), DateTime.MinValue, String.Empty), files(idx))
+                        files(idx) = String.Format("<a href=""{0}"">{1}</a>", DownloadHandler.GetLink(Tools.Dados.GetItemPath(itemWorkflowId, False) & If(files(idx), "NULLFILE"), Date.MinValue, String.Empty), files(idx))
                         If idx < files.Length - 1 Then
                             fieldValue &= files(idx) & "<br />"
                         Else
@@ -562,7 +562,7 @@ Public Class ItemCache
                             .ActivityId = attachInfo.AtividadeId,
                             .ItemId = itemWorkflowId,
                             .OriginModuleGuid = moduleGuid
-                            }, DateTime.MinValue, attachInfo.ListaAcesso), fieldValue)
+                            }, Date.MinValue, attachInfo.ListaAcesso), fieldValue)
                     End If
                 End If
             End If

@@ -49,7 +49,7 @@ Public Module ItemProcessoAtivo
     ''' so callers must treat MinValue as "never run".
     ''' </summary>
     Public Function GetLastExec(ByVal processId As Integer) As DateTime
-        Dim item = DBContext.ListItems(Of ItemProcessoMin)(Sort.CreateSortList("DataInicio", False), Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", DMPAttributes.Interfaces.IListFilter.CompareType.Igual, processId)), top:=1).FirstOrDefault()
+        Dim item = DBContext.ListItems(Of ItemProcessoMin)(Sort.CreateSortList("DataInicio", False), Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", DMPAttributes.Interfaces.IListFilter.CompareType.Igual, processId)), MaximumRows:=1).FirstOrDefault()
         If item Is Nothing OrElse Not item.DataInicio.HasValue Then
             Return DateTime.MinValue
         Else
@@ -95,7 +95,7 @@ Public Module ItemProcessoAtivo
         If dateStart <> Nothing And dateEnd <> Nothing Then
             _filter.AndFilter.Add(
                 Filter.CreateFilter(
-                    Expressions.CreateRangeFilter(propName:="DataInicio", valMin:=dateStart, valMax:=dateEnd)))
+                    Expressions.CreateRangeFilter(PropertyName:="DataInicio", LowValue:=dateStart, HighValue:=dateEnd)))
         ElseIf dateStart <> Nothing Then
             _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("DataInicio", DMPAttributes.Interfaces.IListFilter.CompareType.MaiorOuIgual, dateStart)))
         ElseIf dateEnd <> Nothing Then
@@ -107,7 +107,7 @@ Public Module ItemProcessoAtivo
         If Not String.IsNullOrWhiteSpace(itemName) Then _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Item.Nome", DMPAttributes.Interfaces.IListFilter.CompareType.Contem, "%" & itemName & "%")))
         If Not String.IsNullOrWhiteSpace(txtStatus) Then _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Item.Status", DMPAttributes.Interfaces.IListFilter.CompareType.Contem, "%" & txtStatus & "%")))
         If ownerId <> 0 Then _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Item.UsuOwner", DMPAttributes.Interfaces.IListFilter.CompareType.Igual, ownerId)))
-        Return DBContext.ListItems(Of ItemProcesso)(filter:=_filter)
+        Return DBContext.ListItems(Of ItemProcesso)(ListFilter:=_filter)
     End Function
 
     ''' <summary>
@@ -119,10 +119,10 @@ Public Module ItemProcessoAtivo
         ' The count is uncached so the threshold uses the current total. Above 5000 the database
         ' sorts on DataFim and returns the top rows. Otherwise all closed rows are loaded and
         ' sorted in memory on DataFimExec.
-        If DBContext.CountItems(Of ItemProcesso)(filter:=_filter, cacheType:=Library.CacheManagement.CacheType.NoCache) > 5000 Then
-            Return DBContext.ListItems(Of ItemProcesso)(sort:=Sort.CreateSortList("DataFim", False), filter:=_filter, top:=itemCount)
+        If DBContext.CountItems(Of ItemProcesso)(ListFilter:=_filter, Cache:=Library.CacheManagement.CacheType.NoCache) > 5000 Then
+            Return DBContext.ListItems(Of ItemProcesso)(SortFields:=Sort.CreateSortList("DataFim", False), ListFilter:=_filter, MaximumRows:=itemCount)
         Else
-            Return (From a In DBContext.ListItems(Of ItemProcesso)(filter:=_filter)
+            Return (From a In DBContext.ListItems(Of ItemProcesso)(ListFilter:=_filter)
                     Select a
                    Order By a.DataFimExec
                    Descending Take itemCount)
@@ -145,7 +145,7 @@ Public Module ItemProcessoAtivo
         If processoId <> -1 Then _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", DMPAttributes.Interfaces.IListFilter.CompareType.Igual, processoId)))
         If counterId <> -1 Then _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("CounterId", DMPAttributes.Interfaces.IListFilter.CompareType.Igual, counterId)))
         If Not String.IsNullOrWhiteSpace(status) Then _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Item.Status", DMPAttributes.Interfaces.IListFilter.CompareType.Igual, status)))
-        Return DBContext.CountItems(Of ItemProcesso)(filter:=_filter)
+        Return DBContext.CountItems(Of ItemProcesso)(ListFilter:=_filter)
     End Function
 
     ''' <summary>
@@ -168,6 +168,19 @@ Public Module ItemProcessoAtivo
         ' BulkUpdate takes a list, so the single item is wrapped.
         Dim lst = New List(Of ItemProcessoMin) From {itemInfo}
         DBContext.BulkUpdate(lst)
+    End Sub
+
+    ''' <summary>
+    ''' For callers holding the interface (the execution parameters): the overload of the item's
+    ''' own type does the update.
+    ''' </summary>
+    Public Sub Update(itemInfo As Interfaces.IWItemProcesso)
+        If TypeOf itemInfo Is ItemProcessoMin Then
+            Update(DirectCast(itemInfo, ItemProcessoMin))
+        Else
+            Dim item = DirectCast(itemInfo, ItemProcesso)
+            Update(item)
+        End If
     End Sub
 
 End Module

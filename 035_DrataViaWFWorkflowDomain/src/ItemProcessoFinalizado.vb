@@ -79,7 +79,7 @@ Public Module ItemProcessoFinalizado
         If dateStart <> Nothing And dateEnd <> Nothing Then
             _filter.AndFilter.Add(
                 Filter.CreateFilter(
-                    Expressions.CreateRangeFilter(propName:="DataInicio", valMin:=dateStart, valMax:=dateEnd)))
+                    Expressions.CreateRangeFilter(PropertyName:="DataInicio", LowValue:=dateStart, HighValue:=dateEnd)))
         ElseIf dateStart <> Nothing Then
             _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("DataInicio", DMPAttributes.Interfaces.IListFilter.CompareType.MaiorOuIgual, dateStart)))
         ElseIf dateEnd <> Nothing Then
@@ -89,7 +89,7 @@ Public Module ItemProcessoFinalizado
         If Not String.IsNullOrWhiteSpace(itemName) Then _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Item.Nome", DMPAttributes.Interfaces.IListFilter.CompareType.Contem, "%" & itemName & "%")))
         If Not String.IsNullOrWhiteSpace(txtStatus) Then _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Item.Status", DMPAttributes.Interfaces.IListFilter.CompareType.Contem, "%" & txtStatus & "%")))
         If ownerId <> 0 Then _filter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Item.UsuOwner", DMPAttributes.Interfaces.IListFilter.CompareType.Igual, ownerId)))
-        Return DBContext.ListItems(Of Objects.ItemProcessoFinalizado)(filter:=_filter)
+        Return DBContext.ListItems(Of Objects.ItemProcessoFinalizado)(ListFilter:=_filter)
     End Function
 
     Public Function Create(ByRef itemInfo As Objects.ItemProcessoFinalizado) As Integer

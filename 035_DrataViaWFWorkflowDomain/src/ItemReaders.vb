@@ -140,8 +140,8 @@ Module ItemReaders
         Public Property ProcessId As Integer
         Public Property AccessList As String
         Public Property IncludeFinished As Boolean
-        Public Property StartDate As DateTime
-        Public Property EndDate As DateTime
+        Public Property StartDate As Date
+        Public Property EndDate As Date
         Public Property SleepSeconds As Integer
         Public Property Context As HttpContext
     End Class

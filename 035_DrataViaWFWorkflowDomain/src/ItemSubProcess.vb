@@ -36,7 +36,7 @@ Public Module ItemSubProcess
   Public Function UpdateAllAntecessors(ByVal itemLevel As Integer) As Integer
 
     ' CacheType.Null reads current rows, since ActivityId is written back from them.
-    Dim listSubprocess = DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocess)(CacheType:=Library.CacheManagement.CacheType.Null)
+    Dim listSubprocess = DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocess)(Cache:=Library.CacheManagement.CacheType.Null)
 
     Dim active = From s In listSubprocess Where s.ActivityId = 0 AndAlso Not String.IsNullOrWhiteSpace(s.Antecessors) Select s
 
@@ -57,7 +57,7 @@ Public Module ItemSubProcess
 
   Public Function GetActive(ByVal itemId As Integer) As DrataVia.WFWorkflow.Objects.ItemSubprocess
 
-    Dim retorno As DrataVia.WFWorkflow.Objects.ItemSubprocess = DBContext.GetItem(Of DrataVia.WFWorkflow.Objects.ItemSubprocess)(itemId, CacheType:=Library.CacheManagement.CacheType.Null)
+    Dim retorno As DrataVia.WFWorkflow.Objects.ItemSubprocess = DBContext.GetItem(Of DrataVia.WFWorkflow.Objects.ItemSubprocess)(itemId, Cache:=Library.CacheManagement.CacheType.Null)
     ' ActivityId 0 means not resolved yet. Resolving also saves the record, so this read can
     ' write.
     If retorno IsNot Nothing AndAlso retorno.ActivityId = 0 Then
@@ -150,7 +150,7 @@ Public Module ItemSubProcess
     If impProcessInfo.Finalizado Then
       history = HistoricoFinalizado.List(impProcessInfo.Item.Id, , , , impProcessInfo.ProcessoId)
     Else
-      history = HistoricoItem.List(impProcessInfo.Item.Id, , , , impProcessInfo.ProcessoId, ipOrdemDecrescente:=False)
+      history = HistoricoItem.List(impProcessInfo.Item.Id, , , , impProcessInfo.ProcessoId)
     End If
 
     'montar lista de inicializadores de subprocesso
@@ -228,16 +228,16 @@ Public Module ItemSubProcess
 
   Public Function GetFinished(ByVal itemId As Integer) As IWSubprocess
     ' Finished rows go through the long-lived cache, while active reads bypass it.
-    Return DBContext.GetItem(Of DrataVia.WFWorkflow.Objects.ItemSubprocessFinished)(itemId, CacheType:=Library.CacheManagement.CacheType.LongTime)
+    Return DBContext.GetItem(Of DrataVia.WFWorkflow.Objects.ItemSubprocessFinished)(itemId, Cache:=Library.CacheManagement.CacheType.LongTime)
   End Function
 
   Public Function GetInfo(ByVal itemId As Integer) As IWSubprocess
     ' Active rows are checked first, and the finished table is read only when none has this id.
-    Dim retorno As IWSubprocess = DBContext.GetItem(Of DrataVia.WFWorkflow.Objects.ItemSubprocess)(itemId, CacheType:=Library.CacheManagement.CacheType.Null)
+    Dim retorno As IWSubprocess = DBContext.GetItem(Of DrataVia.WFWorkflow.Objects.ItemSubprocess)(itemId, Cache:=Library.CacheManagement.CacheType.Null)
     If retorno IsNot Nothing Then
       Return retorno
     End If
-    Return DBContext.GetItem(Of DrataVia.WFWorkflow.Objects.ItemSubprocessFinished)(itemId, CacheType:=Library.CacheManagement.CacheType.LongTime)
+    Return DBContext.GetItem(Of DrataVia.WFWorkflow.Objects.ItemSubprocessFinished)(itemId, Cache:=Library.CacheManagement.CacheType.LongTime)
 
   End Function
 
@@ -255,7 +255,7 @@ Public Module ItemSubProcess
   ''' <returns>List of items</returns>
   Public Function ListActive(ByVal itemProcessId As Integer) As IEnumerable(Of IWSubprocess)
     Dim filter1 As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessId", IListFilter.CompareType.Equals, itemProcessId))
-    Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocess)(filter:=filter1)
+    Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocess)(ListFilter:=filter1)
   End Function
   ''' <summary>
   ''' List all sub-processes of a specific item
@@ -264,7 +264,7 @@ Public Module ItemSubProcess
   ''' <returns>List of items</returns>
   Public Function ListFinished(ByVal itemProcessId As Integer) As IEnumerable(Of IWSubprocess)
     Dim filter1 As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessId", IListFilter.CompareType.Equals, itemProcessId))
-    Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocessFinished)(filter:=filter1)
+    Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocessFinished)(ListFilter:=filter1)
   End Function
 
   Public Function ListAllByScope(ByVal itemProcessId As Integer, ByVal scope As String) As IEnumerable(Of IWSubprocess)
@@ -274,9 +274,9 @@ Public Module ItemSubProcess
     filter1.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Scope", IListFilter.CompareType.Equals, scope)))
     ' The item's Finalizado flag picks the table.
     If itemInfo.Finalizado Then
-      Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocessFinished)(filter:=filter1)
+      Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocessFinished)(ListFilter:=filter1)
     Else
-      Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocess)(filter:=filter1)
+      Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocess)(ListFilter:=filter1)
     End If
 
   End Function
@@ -285,7 +285,7 @@ Public Module ItemSubProcess
 
     Dim filter1 As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessId", IListFilter.CompareType.Equals, itemProcessId))
     filter1.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Scope", IListFilter.CompareType.Equals, scope)))
-    Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocessStatus)(filter:=filter1)
+    Return DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.ItemSubprocessStatus)(ListFilter:=filter1)
 
   End Function
 
@@ -563,7 +563,7 @@ Public Module ItemSubProcess
     Dim history As IEnumerable(Of IWHistorico)
 
     If Not itemProcessInfo.Finalizado Then
-      history = HistoricoItem.List(itemProcessInfo.Item.Id, , , , itemProcessInfo.ProcessoId, ipOrdemDecrescente:=False)
+      history = HistoricoItem.List(itemProcessInfo.Item.Id, , , , itemProcessInfo.ProcessoId)
     Else
       history = HistoricoFinalizado.List(itemProcessInfo.Item.Id, , , , itemProcessInfo.ProcessoId)
     End If

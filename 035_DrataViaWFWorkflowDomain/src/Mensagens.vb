@@ -79,7 +79,7 @@ Public Module Mensagens
     Public Function Save(ByRef itemMensagem As Objects.Mensagens) As Integer
         If itemMensagem.ProcessId < 1 Then
             If itemMensagem.ItemProcessId.HasValue AndAlso itemMensagem.ItemProcessId.Value > 0 Then
-                Dim itemProcesso As IWItemProcesso = ItemProcess.GetInfo(itemMensagem.ItemProcessId.Value, Nothing)
+                Dim itemProcesso As IWItemProcesso = ItemProcess.GetInfo(itemMensagem.ItemProcessId.Value)
                 itemMensagem.ProcessId = itemProcesso.ProcessoId
             End If
         End If

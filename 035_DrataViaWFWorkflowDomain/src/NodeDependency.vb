@@ -12,7 +12,7 @@ Public Module NodeDependency
         ' as the dependent side, not the one depended on.
         Dim filtro = Filter.CreateFilter(
             Expressions.CreateFilter("DependentNodeId",
-                Interfaces.IListFilter.CompareType.Equals, nodeId))
+                DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equals, nodeId))
         Return DBContext.ListItems(Of Objects.NodeDependency)(Nothing, filtro)
     End Function
 End Module

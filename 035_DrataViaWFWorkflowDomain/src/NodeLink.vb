@@ -78,8 +78,8 @@ Public Module NodeLink
         Dim f1 As FilterItem
         Dim iLinks As IEnumerable(Of NodeLinkProcess)
 
-        f1 = Filter.CreateFilter(Expressions.CreateFilter("OriginPortId", Interfaces.IListFilter.CompareType.Equals, fromPort))
-        f1.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("DestinationPortId", Interfaces.IListFilter.CompareType.Equals, toPort)))
+        f1 = Filter.CreateFilter(Expressions.CreateFilter("OriginPortId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equals, fromPort))
+        f1.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("DestinationPortId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equals, toPort)))
 
         iLinks = DBContext.ListItems(Of NodeLinkProcess)(Nothing, f1)
         If iLinks IsNot Nothing AndAlso iLinks.Count > 0 Then
@@ -93,18 +93,18 @@ Public Module NodeLink
     Public Function List(processId As Integer) As IEnumerable(Of NodeLinkProcess)
         Dim filtro = Filter.CreateFilter(
             Expressions.CreateFilter("ProcessId",
-                                     Interfaces.IListFilter.CompareType.Equals, processId))
+                                     DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equals, processId))
         Return DBContext.ListItems(Of NodeLinkProcess)(Nothing, filtro)
     End Function
 
     Private Function ListAllByPort(portid As Integer) As IEnumerable(Of Objects.NodeLink)
         Dim filtro = Filter.CreateFilter(
             Expressions.CreateFilter("OriginPortId",
-                                     Interfaces.IListFilter.CompareType.Equals, portid))
+                                     DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equals, portid))
         filtro.OrFilter.Add(
             Filter.CreateFilter(
                 Expressions.CreateFilter("DestinationPortId",
-                                         Interfaces.IListFilter.CompareType.Equals, portid)))
+                                         DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equals, portid)))
         Return DBContext.ListItems(Of NodeLinkProcess)(Nothing, filtro)
     End Function
 

@@ -32,7 +32,7 @@ Public Module Observador
     ''' </summary>
     ''' <returns>Uma coleção de objetos Observador</returns>
     Public Function List(ByVal processoId As Integer) As IEnumerable(Of Objects.Observador)
-        Dim f = Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", Interfaces.IListFilter.CompareType.Equals, processoId))
+        Dim f = Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equals, processoId))
         ' Results are sorted by Nome.
         Return DBContext.ListItems(Of Objects.Observador)(Sort.CreateSortList("Nome", True), f)
     End Function

@@ -15,10 +15,10 @@ Public Module Observadores
         Dim sortItems As List(Of DataMapper.DMPAttributes.Interfaces.ISortCriteria) = Nothing
 
         If useSort = True Then
-            sortItems = GetSortParams(parameters.SortFields, "UserPriority", False)
+            sortItems = SearchTools.GetSortParams(parameters.SortFields, "UserPriority", False)
         End If
 
-        Dim filter As DataMapper.DMPAttributes.FilterItem = CreateFilter(parameters)
+        Dim filter As DataMapper.DMPAttributes.FilterItem = SearchTools.CreateFilter(parameters)
 
         Dim rowCount As Integer = parameters.MaximumRows
         Dim startRow As Integer = parameters.StartRowIndex
@@ -65,7 +65,7 @@ Public Module Observadores
 
     Public Function Count(ByVal parameters As ListParameters) As Integer
         If Library.Settings.GetSetting(Of Boolean)("WFWorkflow.UseDynamicObservers", False) = False Then
-            Dim filter As DataMapper.DMPAttributes.FilterItem = CreateFilter(parameters)
+            Dim filter As DataMapper.DMPAttributes.FilterItem = SearchTools.CreateFilter(parameters)
             Dim Result As Integer
             If parameters.AddFinished = False Then
                 Result = DataMapper.DBContext.CountItems(Of Objects.Listagem.Observadores)(filter, True, CacheType.None)
@@ -85,7 +85,7 @@ Public Module Observadores
         End If
     End Function
 
-    Public Function ListProcessos(userId As Integer, areaId As Integer) As IEnumerable(Of Processo)
+    Public Function ListProcessos(userId As Integer, areaId As Integer) As IEnumerable(Of Objects.Processo)
         Dim spName As String = "wpr_GetObserverProcesses"
         Dim com As New DataAccess.Controls.DACommand() With {
             .CommandText = spName,
@@ -95,7 +95,7 @@ Public Module Observadores
         com.Parameters("@IN_USERID").Value = userId
 
         Dim dt As DataTable = DataAccess.DAContext.ExecuteDataTable("WFWorkflow", com, "")
-        Dim processos As New List(Of Processo)
+        Dim processos As New List(Of Objects.Processo)
         ' All processes are loaded once and each returned id is matched against them in
         ' memory.
         Dim allProcessos = Processo.List(0, False)
@@ -129,7 +129,7 @@ Public Module Observadores
             ToArray()
     End Function
 
-    Public Function ListEtapas(userId As Integer, processoId As Integer) As IEnumerable(Of EtapaProcesso)
+    Public Function ListEtapas(userId As Integer, processoId As Integer) As IEnumerable(Of Objects.EtapaProcesso)
         Dim spName As String = "wpr_GetObserverSteps"
         Dim com As New DataAccess.Controls.DACommand() With {
             .CommandText = spName,
@@ -141,7 +141,7 @@ Public Module Observadores
         com.Parameters("@IN_PROCESSID").Value = processoId
 
         Dim dt As DataTable = DataAccess.DAContext.ExecuteDataTable("WFWorkflow", com, "")
-        Dim etapas As New List(Of EtapaProcesso)
+        Dim etapas As New List(Of Objects.EtapaProcesso)
         ' Only steps of processoId are searched, so ids from other processes are dropped.
         Dim allEtapas = EtapaProcesso.List(processoId, Nothing)
 

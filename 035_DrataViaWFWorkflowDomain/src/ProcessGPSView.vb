@@ -9,7 +9,7 @@ Imports DrataVia.WFWorkflow.Objects
 Public Module ProcessGPSView
 
     Public Function GetDefaultGPSName() As String
-        Return My.Resources.LocalGlossary.gpsdefaultname
+        Return MngGlossary.GetText("gpsdefaultname")
     End Function
 
     ''' <summary>

@@ -16,7 +16,7 @@ Public Module ProcessVerify
         Dim processResult As New List(Of VerifyResult)
 
         'Initializing events
-        Dim processLinks As IEnumerable(Of NodeLinkProcess) = NodeLink.List(processId)
+        Dim processLinks As IEnumerable(Of NodeLinkProcess) = Domain.NodeLink.List(processId)
         ' Duplicates must go first, so eventLinks and the later checks see only one link per port
         ' pair.
         RemoveDuplicated(processLinks, processResult)
@@ -24,7 +24,7 @@ Public Module ProcessVerify
         ' before processLinks is reassigned.
         Dim eventLinks() As Int32 = processLinks.Where(Function(l) l.EventId <> 0).Select(Function(l) l.EventId).Distinct.ToArray
 
-        Dim processNodes As IEnumerable(Of Node) = Node.List(processId)
+        Dim processNodes As IEnumerable(Of Objects.Node) = Node.List(processId)
 
         ' ContainPort reads Ports, so every node needs them set before VerifyEvents and CheckLinks
         ' run.
@@ -33,7 +33,7 @@ Public Module ProcessVerify
         Next
 
         'Events needed to be processed
-        Dim processEvents As IEnumerable(Of Evento) = Evento.List(processId, 0, 0, 0, 0)
+        Dim processEvents As IEnumerable(Of Objects.Evento) = Evento.List(processId, 0, 0, 0, 0)
 
         VerifyEvents(processLinks, processResult, processNodes, processEvents)
 
@@ -83,7 +83,7 @@ Public Module ProcessVerify
             For Each item In eventsNeedsFix
                 ' The record is read before it is deleted, so the copy written to disk shows it as
                 ' it was.
-                Dim info As Evento = Evento.GetInfo(CType(item.Key, Int32))
+                Dim info As Objects.Evento = Evento.GetInfo(CType(item.Key, Int32))
                 Dim X As New XmlSerializer(GetType(Evento))
                 Dim destiny As String = String.Empty
                 If item.Value.Equals(DELETE) Then
@@ -100,8 +100,8 @@ Public Module ProcessVerify
         'Remove links (delete/update)
         If Not IsNothing(linksNeedsFix) Then
             For Each item In linksNeedsFix
-                Dim info As NodeLink = NodeLink.GetInfo(CType(item.Key, Int32))
-                Dim X As New XmlSerializer(GetType(NodeLink))
+                Dim info As Objects.NodeLink = Domain.NodeLink.GetInfo(CType(item.Key, Int32))
+                Dim X As New XmlSerializer(GetType(Objects.NodeLink))
                 Dim destiny As String = String.Empty
                 If item.Value.Equals(DELETE) Then
                     destiny = DeleteNodeLink(processId, CType(item.Key, Int32))
@@ -135,7 +135,7 @@ Public Module ProcessVerify
     End Function
 
     Private Function DeleteNodeLink(processId As Int32, id As Int32) As String
-        NodeLink.Delete(id)
+        Domain.NodeLink.Delete(id)
         Return BuildXMLPath(processId, NODELINK, DELETE, id.ToString)
     End Function
 
@@ -183,23 +183,23 @@ Public Module ProcessVerify
         processLinks = validLinks
     End Sub
 
-    Private Sub VerifyEvents(ByRef processLinks As IEnumerable(Of NodeLinkProcess), ByRef result As List(Of VerifyResult), processNodes As IEnumerable(Of Node), processEvents As IEnumerable(Of Evento))
+    Private Sub VerifyEvents(ByRef processLinks As IEnumerable(Of NodeLinkProcess), ByRef result As List(Of VerifyResult), processNodes As IEnumerable(Of Objects.Node), processEvents As IEnumerable(Of Objects.Evento))
         If Not processLinks Is Nothing AndAlso processLinks.Any Then
             Dim validLinks As New List(Of NodeLinkProcess)
             ' The process id is read from the first link, so every link passed in is taken to
             ' belong to that same process.
-            Dim processSteps As IEnumerable(Of EtapaProcesso) = EtapaProcesso.List(processLinks(0).ProcessId, Nothing)
-            Dim processDecisions As IEnumerable(Of Decisao) = Decisao.ListAll(processLinks(0).ProcessId)
+            Dim processSteps As IEnumerable(Of Objects.EtapaProcesso) = EtapaProcesso.List(processLinks(0).ProcessId, Nothing)
+            Dim processDecisions As IEnumerable(Of Objects.Decisao) = Decisao.ListAll(processLinks(0).ProcessId)
 
             For Each processLink In processLinks
-                Dim nodeSource As Node = processNodes.Where(Function(n) ContainPort(n, processLink.OriginPortId)).Select(Function(n) n).FirstOrDefault
-                Dim nodeTarget As Node = processNodes.Where(Function(n) ContainPort(n, processLink.DestinationPortId)).Select(Function(n) n).FirstOrDefault
+                Dim nodeSource As Objects.Node = processNodes.Where(Function(n) ContainPort(n, processLink.OriginPortId)).Select(Function(n) n).FirstOrDefault
+                Dim nodeTarget As Objects.Node = processNodes.Where(Function(n) ContainPort(n, processLink.DestinationPortId)).Select(Function(n) n).FirstOrDefault
 
                 ' A link whose origin node has this module is checked against the process steps.
                 ' Its target must then be a node of the decision module, and that decision must
                 ' exist. Any other target is reported for deletion.
                 If nodeSource.ModuleGuid.Equals("CA4F303D-F89E-4B92-9D4B-D8071358C57F", StringComparison.InvariantCultureIgnoreCase) Then
-                    Dim originActivity As EtapaProcesso = processSteps.Where(Function(s) s.Id = nodeSource.ActivityId).Select(Function(s) s).FirstOrDefault
+                    Dim originActivity As Objects.EtapaProcesso = processSteps.Where(Function(s) s.Id = nodeSource.ActivityId).Select(Function(s) s).FirstOrDefault
                     If originActivity Is Nothing Then
                         result.Add(New VerifyResult With {.Id = processLink.Id, .Name = String.Format("ORIGIN STEP {0}", nodeSource.ActivityId), .Type = NODELINK, .Action = DELETE, .Description = "STEP NOT FOUND!"})
                     Else
@@ -207,7 +207,7 @@ Public Module ProcessVerify
                             result.Add(New VerifyResult With {.Id = processLink.Id, .Name = String.Format("STEP {0}[{1}] -> DESTINATIO PORT ID {2}", originActivity.Nome, originActivity.Id, processLink.DestinationPortId), .Type = NODELINK, .Action = DELETE, .Description = "LINK NOT FOUND!"})
                         Else
                             If nodeTarget.ModuleGuid.Equals("BBBC9B8A-85BE-4046-AF9B-E5FEAE6912C3", StringComparison.InvariantCultureIgnoreCase) Then
-                                Dim decision As Decisao = processDecisions.Where(Function(d) d.Id = nodeTarget.ActivityId).Select(Function(d) d).FirstOrDefault
+                                Dim decision As Objects.Decisao = processDecisions.Where(Function(d) d.Id = nodeTarget.ActivityId).Select(Function(d) d).FirstOrDefault
                                 If decision Is Nothing Then
                                     result.Add(New VerifyResult With {.Id = processLink.Id, .Name = String.Format("STEP {0}[{1}] -> DECISION {2}", originActivity.Nome, originActivity.Id, nodeTarget.ActivityId), .Type = NODELINK, .Action = DELETE, .Description = "DECISION NOT FOUND!"})
                                 End If
@@ -229,24 +229,24 @@ Public Module ProcessVerify
         End If
     End Sub
 
-    Private Function ContainPort(nodeInfo As Node, portId As Int32) As Boolean
+    Private Function ContainPort(nodeInfo As Objects.Node, portId As Int32) As Boolean
         Return nodeInfo.Ports.Where(Function(p) p.Id = portId).Select(Function(p) p).Any
     End Function
 
-    Private Function CheckLinkEvent(processLink As NodeLinkProcess, processEvents As IEnumerable(Of Evento)) As Boolean
+    Private Function CheckLinkEvent(processLink As NodeLinkProcess, processEvents As IEnumerable(Of Objects.Evento)) As Boolean
         Return processEvents.Where(Function(p) p.Id = processLink.EventId).Select(Function(p) p).Any
     End Function
 
-    Private Sub CheckLinks(ByRef processLinks As IEnumerable(Of NodeLinkProcess), ByRef processEvents As IEnumerable(Of Evento), ByRef result As List(Of VerifyResult), processNodes As IEnumerable(Of Node))
+    Private Sub CheckLinks(ByRef processLinks As IEnumerable(Of NodeLinkProcess), ByRef processEvents As IEnumerable(Of Objects.Evento), ByRef result As List(Of VerifyResult), processNodes As IEnumerable(Of Objects.Node))
         If Not processLinks Is Nothing AndAlso processLinks.Any Then
             ' This starts as every event that no link references. Each event matched to a link
             ' below is taken out, so it is relinked rather than deleted. List.Remove does nothing
             ' when two links match the same event.
-            Dim eventsToDelete As List(Of Evento) = processEvents.ToList
+            Dim eventsToDelete As List(Of Objects.Evento) = processEvents.ToList
 
             For Each processLink In processLinks
-                Dim nodeSource As Node = processNodes.Where(Function(n) ContainPort(n, processLink.OriginPortId)).Select(Function(n) n).FirstOrDefault
-                Dim nodeTarget As Node = processNodes.Where(Function(n) ContainPort(n, processLink.DestinationPortId)).Select(Function(n) n).FirstOrDefault
+                Dim nodeSource As Objects.Node = processNodes.Where(Function(n) ContainPort(n, processLink.OriginPortId)).Select(Function(n) n).FirstOrDefault
+                Dim nodeTarget As Objects.Node = processNodes.Where(Function(n) ContainPort(n, processLink.DestinationPortId)).Select(Function(n) n).FirstOrDefault
 
                 If Not nodeSource Is Nothing AndAlso Not nodeTarget Is Nothing Then
                     Dim sourceEventType As ComponenteProcesso = GetEventType(nodeSource, True)
@@ -254,7 +254,7 @@ Public Module ProcessVerify
 
                     ' All four fields must match: origin type and id, successor type and id. If
                     ' several events match, the first one is used.
-                    Dim LinkEvent As Evento = processEvents.Where(Function(e) e.OrigemTipo = sourceEventType AndAlso e.OrigemId = nodeSource.ActivityId AndAlso e.SucessorTipo = targetEventType AndAlso e.SucessorId = nodeTarget.ActivityId).Select(Function(e) e).FirstOrDefault
+                    Dim LinkEvent As Objects.Evento = processEvents.Where(Function(e) e.OrigemTipo = sourceEventType AndAlso e.OrigemId = nodeSource.ActivityId AndAlso e.SucessorTipo = targetEventType AndAlso e.SucessorId = nodeTarget.ActivityId).Select(Function(e) e).FirstOrDefault
                     If Not LinkEvent Is Nothing Then
                         processLink.EventId = LinkEvent.Id
                         eventsToDelete.Remove(LinkEvent)
@@ -272,7 +272,7 @@ Public Module ProcessVerify
         End If
     End Sub
 
-    Private Function GetEventType(nodeInfo As Node, isOrigin As Boolean) As ComponenteProcesso
+    Private Function GetEventType(nodeInfo As Objects.Node, isOrigin As Boolean) As ComponenteProcesso
         Dim result As ComponenteProcesso
         Dim moduleGuid As String = nodeInfo.ModuleGuid.ToLower
         Select Case moduleGuid
@@ -309,7 +309,7 @@ Public Module ProcessVerify
     ''' <summary>
     ''' Origin is checked first, so when both ends are missing only the origin message is added.
     ''' </summary>
-    Private Function CheckNodes(nodeLinkInfo As NodeLinkProcess, ByRef fromNodeInfo As Node, ByRef toNodeInfo As Node, ByRef result As List(Of VerifyResult)) As Boolean
+    Private Function CheckNodes(nodeLinkInfo As NodeLinkProcess, ByRef fromNodeInfo As Objects.Node, ByRef toNodeInfo As Objects.Node, ByRef result As List(Of VerifyResult)) As Boolean
         fromNodeInfo = Node.GetByNodePort(nodeLinkInfo.OriginPortId)
         toNodeInfo = Node.GetByNodePort(nodeLinkInfo.DestinationPortId)
         If fromNodeInfo Is Nothing Then
@@ -325,7 +325,7 @@ Public Module ProcessVerify
         Return True
     End Function
 
-    Private Function CheckStepLinks(nodeLinkInfo As NodeLinkProcess, fromNodeInfo As Node, toNodeInfo As Node, ByRef result As List(Of VerifyResult)) As Boolean
+    Private Function CheckStepLinks(nodeLinkInfo As NodeLinkProcess, fromNodeInfo As Objects.Node, toNodeInfo As Objects.Node, ByRef result As List(Of VerifyResult)) As Boolean
         ' A link that already has an event passes. A link without one must run from a step to a
         ' decision.
         If nodeLinkInfo.EventId <> 0 Then
@@ -354,21 +354,21 @@ Public Module ProcessVerify
         End If
     End Sub
 
-    Private Function CheckLinkEvent(nodeLinkInfo As NodeLinkProcess, fromNodeInfo As Node, toNodeInfo As Node, ByRef result As List(Of VerifyResult)) As Int32
-        Dim linkEventInfo As Evento = Evento.GetInfo(nodeLinkInfo.EventId)
+    Private Function CheckLinkEvent(nodeLinkInfo As NodeLinkProcess, fromNodeInfo As Objects.Node, toNodeInfo As Objects.Node, ByRef result As List(Of VerifyResult)) As Int32
+        Dim linkEventInfo As Objects.Evento = Evento.GetInfo(nodeLinkInfo.EventId)
         If Not linkEventInfo Is Nothing Then
             ' -1 means the link's stored event still exists. 0 means no event could be found for
             ' it. A positive value is the id of the event the link should point to.
             Return -1
         Else
-            Dim event1 As Evento = GetEventFromNodes(nodeLinkInfo, fromNodeInfo, toNodeInfo, result)
+            Dim event1 As Objects.Evento = GetEventFromNodes(nodeLinkInfo, fromNodeInfo, toNodeInfo, result)
             If event1 Is Nothing Then
                 result.Add(New VerifyResult With {.Id = nodeLinkInfo.Id, .Name = If(String.IsNullOrWhiteSpace(nodeLinkInfo.Title), "NO TITLE", nodeLinkInfo.Title), .Type = NODELINK, .Action = DELETE, .Description = "Event definition not found!"})
                 Return 0
             End If
 
             If event1 Is Nothing Then
-                event1 = New Evento With {.Id = 0}
+                event1 = New Objects.Evento With {.Id = 0}
             End If
 
             If linkEventInfo.Id = 0 AndAlso event1.Id = 0 Then
@@ -382,7 +382,7 @@ Public Module ProcessVerify
         End If
     End Function
 
-    Private Function GetEventFromNodes(nodeLinkInfo As NodeLinkProcess, fromNodeInfo As Node, toNodeInfo As Node, ByRef result As List(Of VerifyResult)) As Evento
+    Private Function GetEventFromNodes(nodeLinkInfo As NodeLinkProcess, fromNodeInfo As Objects.Node, toNodeInfo As Objects.Node, ByRef result As List(Of VerifyResult)) As Objects.Evento
         ' A node without an activity cannot be matched to an event.
         If fromNodeInfo.ActivityId = 0 OrElse toNodeInfo.ActivityId = 0 Then
             Return Nothing
@@ -396,7 +396,7 @@ Public Module ProcessVerify
         ' output by OutputActivityId or by a case-insensitive Valor/Title.
         If sourceTypeId = ComponenteProcesso.Etapa Then 'Has price of origin activity
             sourceTypeId = ComponenteProcesso.Cenario
-            Dim originActivities As IEnumerable(Of AtividadeSaida) = AtividadeSaida.List(originId)
+            Dim originActivities As IEnumerable(Of Objects.AtividadeSaida) = AtividadeSaida.List(originId)
             If Not originActivities.Any Then
                 Return Nothing
             End If
@@ -416,7 +416,7 @@ Public Module ProcessVerify
         End If
 
         'Get events fromNode - toNode
-        Dim j As IEnumerable(Of Evento) = Evento.List(processId, originId, sourceTypeId, toNodeInfo.ActivityId, GetTypeByGuid(toNodeInfo.ModuleGuid))
+        Dim j As IEnumerable(Of Objects.Evento) = Evento.List(processId, originId, sourceTypeId, toNodeInfo.ActivityId, GetTypeByGuid(toNodeInfo.ModuleGuid))
         If Not j.Any Then
             Return Nothing
         ElseIf result.Count = 0 Then 'Get fist event in the list

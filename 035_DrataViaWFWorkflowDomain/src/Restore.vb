@@ -380,7 +380,7 @@ Public Module Restore
 
                 Dim dbparams As New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreNode")
 
-                dbparams.CommandType = Data.CommandType.StoredProcedure
+                dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", nodeInfo.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_IDENTIFIER", nodeInfo.Identifier, DrataVia.DataAccess.Controls.DATypes.dbString))
@@ -394,7 +394,7 @@ Public Module Restore
 
                         dbparams = New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreNodePort")
 
-                        dbparams.CommandType = Data.CommandType.StoredProcedure
+                        dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                         dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", port.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                         dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_IDENTIFIER", port.Identifier, DrataVia.DataAccess.Controls.DATypes.dbString))
@@ -424,7 +424,7 @@ Public Module Restore
 
                 Dim dbparams = New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreNodeLink")
 
-                dbparams.CommandType = Data.CommandType.StoredProcedure
+                dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", _link.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_IDENTIFIER", _link.Identifier, DrataVia.DataAccess.Controls.DATypes.dbString))
@@ -452,7 +452,7 @@ Public Module Restore
 
                 Dim dbparams As New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreStep")
 
-                dbparams.CommandType = Data.CommandType.StoredProcedure
+                dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", step_.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
 
@@ -478,7 +478,7 @@ Public Module Restore
 
                             dbparams = New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreDecision")
 
-                            dbparams.CommandType = Data.CommandType.StoredProcedure
+                            dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                             dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", item.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                             dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_STEPID", step_.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
@@ -506,7 +506,7 @@ Public Module Restore
 
                 Dim dbparams As New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreActivity")
 
-                dbparams.CommandType = Data.CommandType.StoredProcedure
+                dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", node.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_IDENTIFIER", node.Identifier, DrataVia.DataAccess.Controls.DATypes.dbString))
@@ -517,11 +517,11 @@ Public Module Restore
 
                 If node.Saidas?.Any Then
 
-                    For Each exit_ As AtividadeSaida In node.Saidas
+                    For Each exit_ As Objects.AtividadeSaida In node.Saidas
 
                         dbparams = New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreActivityExit")
 
-                        dbparams.CommandType = Data.CommandType.StoredProcedure
+                        dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                         dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", exit_.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                         dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_IDENTIFIER", exit_.Identifier, DrataVia.DataAccess.Controls.DATypes.dbString))
@@ -539,7 +539,7 @@ Public Module Restore
 
                         dbparams = New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreActivityAtt")
 
-                        dbparams.CommandType = Data.CommandType.StoredProcedure
+                        dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                         dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", item.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                         dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ACTIVITYID", node.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
@@ -564,7 +564,7 @@ Public Module Restore
 
                 Dim dbparams As New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreEvent")
 
-                dbparams.CommandType = Data.CommandType.StoredProcedure
+                dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", node.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_PROCESSID", node.ProcessoId, DrataVia.DataAccess.Controls.DATypes.dbInt32))
@@ -586,7 +586,7 @@ Public Module Restore
 
                 Dim dbparams As New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreCondenser")
 
-                dbparams.CommandType = Data.CommandType.StoredProcedure
+                dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", cond.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_STEPID", cond.EtapaId, DrataVia.DataAccess.Controls.DATypes.dbInt32))
@@ -612,7 +612,7 @@ Public Module Restore
 
                 Dim dbparams As New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreEntryPnt")
 
-                dbparams.CommandType = Data.CommandType.StoredProcedure
+                dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", pnt.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_STEPID", pnt.EtapaID, DrataVia.DataAccess.Controls.DATypes.dbInt32))
@@ -636,7 +636,7 @@ Public Module Restore
 
                 Dim dbparams As New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreLink")
 
-                dbparams.CommandType = Data.CommandType.StoredProcedure
+                dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", link.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_NODEID", link.PartId, DrataVia.DataAccess.Controls.DATypes.dbInt32))
@@ -659,7 +659,7 @@ Public Module Restore
 
                 Dim dbparams As New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreObserver")
 
-                dbparams.CommandType = Data.CommandType.StoredProcedure
+                dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", obs.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_NODEID", obs.PartId, DrataVia.DataAccess.Controls.DATypes.dbInt32))
@@ -766,7 +766,7 @@ Public Module Restore
     Private Sub RestoreStepItem(bkpInfo As EtapaItemBackup)
 
         ' Finished item processes, and ones not found, are left as they are.
-        Dim iprocess As IWItemProcesso = ItemProcess.GetInfo(bkpInfo.EtapaItemInfo.ItemProcessoId, Nothing)
+        Dim iprocess As IWItemProcesso = ItemProcess.GetInfo(bkpInfo.EtapaItemInfo.ItemProcessoId)
 
         'Encontra e substitui os registros que foram alterados
 
@@ -783,7 +783,7 @@ Public Module Restore
 
                 Dim dbparams As New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreStepItem")
 
-                dbparams.CommandType = Data.CommandType.StoredProcedure
+                dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_ID", bkpInfo.EtapaItemInfo.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                 dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_STEPID", bkpInfo.EtapaItemInfo.EtapaId, DrataVia.DataAccess.Controls.DATypes.dbInt32))
@@ -795,7 +795,7 @@ Public Module Restore
                 ' then writes the saved field values onto it.
                 DrataVia.DataAccess.DAContext.ExecuteNonQuery("WFWorkflow", dbparams, "")
 
-                DrataVia.DataMapper.DBContext.UpdateItem(Of EtapaItem)(bkpInfo.EtapaItemInfo, Nothing)
+                DrataVia.DataMapper.DBContext.UpdateItem(Of Objects.EtapaItem)(bkpInfo.EtapaItemInfo, Nothing)
 
                 ' Editors are added back with one row per user id.
                 If bkpInfo.EtapaItemInfo.UsersArray?.Any Then
@@ -804,7 +804,7 @@ Public Module Restore
 
                         dbparams = New DrataVia.DataAccess.Controls.DACommand("wrest_RestoreStepItemEditor")
 
-                        dbparams.CommandType = Data.CommandType.StoredProcedure
+                        dbparams.CommandType = System.Data.CommandType.StoredProcedure
 
                         dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_STEPITEMID", bkpInfo.EtapaItemInfo.Id, DrataVia.DataAccess.Controls.DATypes.dbInt32))
                         dbparams.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@IN_USERID", item, DrataVia.DataAccess.Controls.DATypes.dbInt32))

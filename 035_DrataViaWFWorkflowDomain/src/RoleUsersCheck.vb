@@ -67,7 +67,7 @@ Public Class RoleUsersCheck
 	''' <param name="roleId"></param>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public Shared Function GetDependentStepIds(roleId As Integer) As IEnumerable(Of EtapaProcesso)
+	Public Shared Function GetDependentStepIds(roleId As Integer) As IEnumerable(Of Objects.EtapaProcesso)
 		Return EtapaProcesso.List().Where(Function(s) IsRoleDependent(s, roleId)).Select(Function(s) s).ToArray()
 	End Function
 	''' <summary>
@@ -77,7 +77,7 @@ Public Class RoleUsersCheck
 	''' <param name="roleId"></param>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public Shared Function IsRoleDependent(ByVal stepInfo As EtapaProcesso, roleId As Integer) As Boolean
+	Public Shared Function IsRoleDependent(ByVal stepInfo As Objects.EtapaProcesso, roleId As Integer) As Boolean
 		' Acesso is split on semicolons and compared as exact text. Entry "12" does not match
 		' role 1, and blank entries are ignored.
 		If String.IsNullOrWhiteSpace(stepInfo.Acesso) OrElse stepInfo.Acesso.Split(";"c).Where(Function(r) Not String.IsNullOrWhiteSpace(r) AndAlso r.ToString.Equals(roleId.ToString)).Any = False Then
@@ -86,7 +86,7 @@ Public Class RoleUsersCheck
 			Return True
 		End If
 	End Function
-	Public Shared Sub UpdateStepItems(stepInfo As EtapaProcesso)
+	Public Shared Sub UpdateStepItems(stepInfo As Objects.EtapaProcesso)
 		'Recupera os itens pendentes cujo usu?rio n?o mais pertence a etapa.
 		Dim stepItems = EtapaItem.List(-1, stepInfo.Id, False, 0, False)
 
@@ -96,7 +96,7 @@ Public Class RoleUsersCheck
 			Events.Raise(EventTypes.AuditSuccess, "Lorvavex StepItemsUpdate", $"Step {stepInfo.Nome} updated", EventCodes.MixPanelInternalError, Nothing)
 			' Only items with UsuVinculado = 0 are passed to DesvinculaEtapaItem. All others
 			' are left unchanged.
-			Dim UnAttendedEtapaItens As EtapaItem() = stepItems.Where(Function(r) r.UsuVinculado = 0).Select(Function(r) r).ToArray()
+			Dim UnAttendedEtapaItens As Objects.EtapaItem() = stepItems.Where(Function(r) r.UsuVinculado = 0).Select(Function(r) r).ToArray()
 
 			If UnAttendedEtapaItens IsNot Nothing AndAlso UnAttendedEtapaItens.Any() Then
 				For Each pendingItem In UnAttendedEtapaItens

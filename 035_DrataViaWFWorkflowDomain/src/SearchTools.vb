@@ -5,11 +5,11 @@ Imports DrataVia.Monitoring
 Imports DrataVia.WFWorkflow.Objects
 Imports IFilter = DrataVia.DataMapper.DMPAttributes.Interfaces.IFilter
 
-Public Module SearchTools
+Public NotInheritable Class SearchTools
 
 #Region "Methods"
 
-    Public Function CreateFilter(parameters As Objects.AreadeTrabalho.ListParameters) As FilterItem
+    Public Shared Function CreateFilter(parameters As Objects.AreadeTrabalho.ListParameters) As FilterItem
 
         Dim resultFilter As FilterItem = Nothing
         Dim subFilter As FilterItem = Nothing
@@ -129,7 +129,7 @@ Public Module SearchTools
     ''' Values are converted with CInt with no error handling, so non-numeric entries throw
     ''' here.
     ''' </summary>
-    Private Sub ApplyFilterFields(ByRef listFilter As FilterItem, parameters As Objects.AreadeTrabalho.ListParameters)
+    Private Shared Sub ApplyFilterFields(ByRef listFilter As FilterItem, parameters As Objects.AreadeTrabalho.ListParameters)
 
         If parameters.FilterFields IsNot Nothing Then
 
@@ -161,7 +161,7 @@ Public Module SearchTools
 
     End Sub
 
-    Private Sub ApplySearch(ByRef listFilter As FilterItem, parameters As Objects.AreadeTrabalho.ListParameters)
+    Private Shared Sub ApplySearch(ByRef listFilter As FilterItem, parameters As Objects.AreadeTrabalho.ListParameters)
 
         Dim searchFilter As FilterItem = Nothing
 
@@ -214,7 +214,7 @@ Public Module SearchTools
     ''' Expects "field|operator|value", for example "GERADOR|=|42". Any failure is logged and
     ''' swallowed, so the list is still returned, just without this pre-filter.
     ''' </summary>
-    Private Sub ApplyPreFilters(preFilterValue As String, ByRef listFilter As FilterItem)
+    Private Shared Sub ApplyPreFilters(preFilterValue As String, ByRef listFilter As FilterItem)
 
         Try
 
@@ -348,7 +348,7 @@ Public Module SearchTools
 
     End Sub
 
-    Private Sub AddParamFilters(paramNum As Integer, itemParamValue As String, ByRef listFilter As FilterItem)
+    Private Shared Sub AddParamFilters(paramNum As Integer, itemParamValue As String, ByRef listFilter As FilterItem)
 
         Dim intFilter As FilterItem
 
@@ -389,7 +389,7 @@ Public Module SearchTools
 
     End Sub
 
-    Public Function IsSpecialSort(sortField As String) As Boolean
+    Public Shared Function IsSpecialSort(sortField As String) As Boolean
 
         ' A field with no ":" direction part always counts as special.
         If Not sortField.Contains(":") Then
@@ -418,7 +418,7 @@ Public Module SearchTools
 
     End Function
 
-    Public Function GetSortParams(sortFields As Generic.List(Of String), mainFieldName As String, ascending As Boolean) As Generic.List(Of DataMapper.DMPAttributes.Interfaces.ISortCriteria)
+    Public Shared Function GetSortParams(sortFields As Generic.List(Of String), mainFieldName As String, ascending As Boolean) As Generic.List(Of DataMapper.DMPAttributes.Interfaces.ISortCriteria)
 
         Dim orderBy As List(Of ISortCriteria) = Nothing
 
@@ -485,4 +485,4 @@ Public Module SearchTools
 
 #End Region
 
-End Module
+End Class

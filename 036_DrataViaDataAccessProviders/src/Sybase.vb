@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Adds no members and uses the OLE DB behaviour unchanged.
 ''' </summary>
-Public Class Sybase : Inherits OLEDb
+Public Class Sybase : Inherits DrataVia.DataAccess.Providers.OLEDb
 
 End Class

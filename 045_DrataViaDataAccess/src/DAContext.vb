@@ -503,7 +503,7 @@ Public Class DAContext
 				Dim dastring As New ConnectionString.Connection
 				dastring.GetConnectionString(connectionAlias)
 
-				If dastring.ProviderType = Providers.ConnectionStringProvider.ProviderTypes.MSSQL Or dastring.ProviderType = Providers.ConnectionStringProvider.ProviderTypes.MSSQL_Azure Then
+				If dastring.ProviderType = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.MSSQL Or dastring.ProviderType = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.MSSQL_Azure Then
 					paramCmd.Parameters.Add(New DAParameter("@PROCNAME", DATypes.Varchar) With {.Value = ProcedureName})
 					sourceCmd.Parameters.Add(New DAParameter("@PROCNAME", DATypes.Varchar) With {.Value = ProcedureName})
 					existsCmd.Parameters.Add(New DAParameter("@PROCNAME", DATypes.Varchar) With {.Value = ProcedureName})
@@ -524,7 +524,7 @@ Public Class DAContext
 					End If
 
 					paramRegexPatter = "(?is){name}\s+(as\s+){0,1}{type}[^@]*?=\s*(?<d>(\w+|('.*?'))).*?(,|\)|AS)"
-				ElseIf dastring.ProviderType = Providers.ConnectionStringProvider.ProviderTypes.Oracle OrElse dastring.ProviderType = Providers.ConnectionStringProvider.ProviderTypes.Odbc Then
+				ElseIf dastring.ProviderType = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.Oracle OrElse dastring.ProviderType = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.Odbc Then
 					paramCmd.CommandText =
 						String.Format("SELECT ARGUMENT_NAME AS PARAM_NAME, DATA_TYPE AS PARAM_TYPE FROM USER_ARGUMENTS WHERE UPPER(OBJECT_NAME) = '{0}'", ProcedureName.ToUpper.Replace("'", "''"))
 					sourceCmd.CommandText =

@@ -65,7 +65,7 @@ Public Class DataAccessProxy
     ''' </summary>
     Function StartSession(ByVal connectionStringAlias As String, ByVal sessionPrefix As String) As String Implements IDataAccess.StartSession
         Dim activeConnection As New Connection(connectionStringAlias)
-        If activeConnection.ProviderType = Providers.ConnectionStringProvider.ProviderTypes.setOnDemand Then
+        If activeConnection.ProviderType = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.setOnDemand Then
             Raise(EventTypes.Error, "DataAccessStart", "Cannot retrieve Provider Type from " + connectionStringAlias, EventCodes.DataAccess_Performance, activeConnection)
         End If
 
@@ -447,8 +447,8 @@ Public Class DataAccessProxy
                     ' We need to cleanup the white spaces
                     ' if we are working against Access (Providers.ODBC(1))
                     ' or Oracle (Providers.Oracle(5))
-                    If myConfig.provider = Providers.ConnectionStringProvider.ProviderTypes.ODBC Or
-                       myConfig.provider = Providers.ConnectionStringProvider.ProviderTypes.Oracle Then
+                    If myConfig.provider = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.ODBC Or
+                       myConfig.provider = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.Oracle Then
 
                         Dim recItm As Integer
                         Dim colItm As Integer
@@ -533,8 +533,8 @@ Public Class DataAccessProxy
                 ' We need to cleanup the white spaces
                 ' if we are working against Access (Providers.ODBC(1))
                 ' or Oracle (Providers.Oracle(5))
-                If myConfig.provider = Providers.ConnectionStringProvider.ProviderTypes.ODBC Or
-                   myConfig.provider = Providers.ConnectionStringProvider.ProviderTypes.Oracle Then
+                If myConfig.provider = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.ODBC Or
+                   myConfig.provider = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.Oracle Then
 
                     Dim recItm As Integer
                     Dim tblItm As Integer

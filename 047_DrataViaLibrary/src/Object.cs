@@ -121,7 +121,7 @@ namespace DrataVia.Library
         {
             if (TargetType == null)
             {
-                DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.ERROR, "Library", "Can't load type (basetype not set)", DrataVia.Monitoring.EventCodes.lib_object_type_not_found, null);
+                DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Error, "Library", "Can't load type (basetype not set)", DrataVia.Monitoring.EventCodes.lib_object_type_not_found, null);
                 return null;
             }
             else if (Operators.CompareString(TargetType.FullName, "System.String", false) == 0)
@@ -159,7 +159,7 @@ namespace DrataVia.Library
                     object objectValue = ObjConstructor == null ? null : RuntimeHelpers.GetObjectValue(ObjConstructor.Invoke(null));
                     if (objectValue == null)
                     {
-                        DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.ERROR, "Library", "Can't instantiate type : " + TargetType.FullName, DrataVia.Monitoring.EventCodes.lib_object_not_instantiated, null);
+                        DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Error, "Library", "Can't instantiate type : " + TargetType.FullName, DrataVia.Monitoring.EventCodes.lib_object_not_instantiated, null);
                         return null;
                     }
                     else

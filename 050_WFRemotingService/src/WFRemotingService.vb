@@ -106,7 +106,7 @@ Partial Public Class WFRemotingService
     ''' rethrown.
     ''' </summary>
     Private Sub LogErrorInfo(ByVal exceptionInfo As System.Exception)
-        Events.Raise(EventTypes.Error, _
+        Monitoring.Events.Raise(EventTypes.Error, _
                                    "Remoting Service", _
                                    exceptionInfo.ToString, _
                                     EventCodes.RemotingImportantError, _

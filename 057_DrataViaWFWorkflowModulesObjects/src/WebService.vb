@@ -25,6 +25,8 @@ Public Class WebService
     Private _NivelXml As String
     Dim _attachErrorResponse As Boolean
 
+    Friend Property Description As String Implements IServiceWithExceptionOutputsActivity.Description
+
     Friend Property ErrorOutputs As IList(Of ServiceModules.ServiceExeptionOutputConfiguration) Implements IServiceWithExceptionOutputsActivity.ErrorOutputs
 
     Friend Property AttachErrorResponse() As Boolean Implements IServiceWithExceptionOutputsActivity.AttachErrorResponse

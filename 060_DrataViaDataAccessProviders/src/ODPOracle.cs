@@ -90,7 +90,7 @@ namespace DrataVia.DataAccess.Providers
 
 				// ODP.NET does not like "" as the value - the calling package
 				// expects a SPACE, so pass a space instead
-				if (command.Parameters[i].DbType == DATypes.Char | command.Parameters[i].DbType == DATypes.NChar | command.Parameters[i].DbType == DATypes.NVarChar | command.Parameters[i].DbType == DATypes.VarChar)
+				if (command.Parameters[i].DbType == DATypes.Char | command.Parameters[i].DbType == DATypes.NChar | command.Parameters[i].DbType == DATypes.NVarchar | command.Parameters[i].DbType == DATypes.Varchar)
 				{
 					// Null converts to an empty string here too, so a null string value is also
 					// sent as a single space.
@@ -211,12 +211,12 @@ namespace DrataVia.DataAccess.Providers
 					switch (command.Parameters[intCounter].DbType)
 					{
 						case DATypes.Char:
-						case DATypes.VarChar:
+						case DATypes.Varchar:
 						// Only string types are mapped back, because only they get the
 						// empty-to-space swap on the way in. A real one-space output therefore
 						// also comes back as "".
 						case DATypes.NChar:
-						case DATypes.NVarChar:
+						case DATypes.NVarchar:
 							if ((((IDataParameter)dbCommand.Parameters[intCounter]).Value != null) && (!Information.IsDBNull(((IDataParameter)dbCommand.Parameters[intCounter]).Value)) && (((IDataParameter)dbCommand.Parameters[intCounter]).Value.ToString() == " "))
 							{
 								command.Parameters[intCounter].Value = "";
@@ -335,7 +335,7 @@ namespace DrataVia.DataAccess.Providers
 			switch (type)
 			{
 				// Bool has no own type here and is carried as a single byte.
-				case DATypes.Bool:
+				case DATypes.Boolean:
 					retType = OracleDbType.Byte;
 					break;
 				case DATypes.Binary:
@@ -356,68 +356,65 @@ namespace DrataVia.DataAccess.Providers
 				case DATypes.Double:
 					retType = OracleDbType.Double;
 					break;
-				case DATypes.Float:
+				case DATypes.Single:
 					retType = OracleDbType.Single;
 					break;
-				case DATypes.VarChar:
+				case DATypes.Varchar:
 					retType = OracleDbType.Varchar2;
 					break;
-				case DATypes.NVarChar:
+				case DATypes.NVarchar:
 					// NVarChar is sent as Varchar2, not NVarchar2.
 					retType = OracleDbType.Varchar2;
 					break;
-				case DATypes.LVarChar:
+				case DATypes.Text:
 					retType = OracleDbType.Clob;
 					break;
 				case DATypes.Byte:
 					retType = OracleDbType.Byte;
 					break;
-				case DATypes.RefCursor:
+				case DATypes.Cursor:
 					retType = OracleDbType.RefCursor;
 					break;
-				case DATypes.String:
-					retType = OracleDbType.Varchar2;
-					break;
-				case DATypes.Long:
+				case DATypes.Int64:
 					retType = OracleDbType.Int64;
 					break;
-				case DATypes.Short:
+				case DATypes.Int16:
 					retType = OracleDbType.Int16;
 					break;
-				case DATypes.Clob:
+				case DATypes.NText:
 					retType = OracleDbType.Clob;
 					break;
 				case DATypes.Object:
 					retType = OracleDbType.Blob;
 					break;
-				case DATypes.Integer:
+				case DATypes.Int32:
 					retType = OracleDbType.Int32;
 					break;
-				case DATypes.Byte_Unsigned:
+				case DATypes.SByte:
 					retType = OracleDbType.Byte;
 					break;
-				case DATypes.Integer_Unsigned:
+				case DATypes.UInt32:
 					retType = OracleDbType.Int32;
 					break;
-				case DATypes.Long_Unsigned:
+				case DATypes.UInt64:
 					retType = OracleDbType.Int64;
 					break;
-				case DATypes.Short_Unsigned:
+				case DATypes.UInt16:
 					retType = OracleDbType.Int16;
 					break;
 				case DATypes.DateTime:
 					retType = OracleDbType.Date;
 					break;
-				case DATypes.Money:
+				case DATypes.Currency:
 					retType = OracleDbType.Double;
 					break;
 				case DATypes.Time:
 					retType = OracleDbType.Date;
 					break;
-				case DATypes.Real:
+				case DATypes.VarNumeric:
 					retType = OracleDbType.Double;
 					break;
-				case DATypes.TimeStamp:
+				case DATypes.Timestamp:
 					retType = OracleDbType.TimeStamp;
 					break;
 				default:
@@ -466,52 +463,52 @@ namespace DrataVia.DataAccess.Providers
 					break;
 				case "float":
 				case "single":
-					retValue = DATypes.Float;
+					retValue = DATypes.Single;
 					break;
 				case "varchar":
 				case "varchar2":
-					retValue = DATypes.VarChar;
+					retValue = DATypes.Varchar;
 					break;
 				case "int16":
-					retValue = DATypes.Short;
+					retValue = DATypes.Int16;
 					break;
 				case "int32":
 				case "int":
 				case "integer":
-					retValue = DATypes.Integer;
+					retValue = DATypes.Int32;
 					break;
 				// Every "number" maps to Long, whatever its scale.
 				case "number":
 				case "int64":
-					retValue = DATypes.Long;
+					retValue = DATypes.Int64;
 					break;
 				case "blob":
 				case "object":
 					retValue = DATypes.Object;
 					break;
 				case "uint16":
-					retValue = DATypes.Short_Unsigned;
+					retValue = DATypes.UInt16;
 					break;
 				case "uint32":
-					retValue = DATypes.Integer_Unsigned;
+					retValue = DATypes.UInt32;
 					break;
 				case "uint64":
-					retValue = DATypes.Long_Unsigned;
+					retValue = DATypes.UInt64;
 					break;
 				// This matches only the literal text "[sbyte]", brackets included.
 				case "[sbyte]":
-					retValue = DATypes.Byte_Unsigned;
+					retValue = DATypes.SByte;
 					break;
 				case "nchar":
 					retValue = DATypes.NChar;
 					break;
 				case "clob":
 				case "text":
-					retValue = DATypes.Clob;
+					retValue = DATypes.NText;
 					break;
                 case "cursor":
                 case "ref cursor":
-                    retValue = DATypes.RefCursor;
+                    retValue = DATypes.Cursor;
                     break;
 				default:
 					throw new System.SystemException("Value is of unknown data type [" + nativeDBType + "]");

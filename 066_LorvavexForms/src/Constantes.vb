@@ -86,6 +86,14 @@ Public Class Constantes
         [Decimal] = 2
         [Date] = 4
         FormField = 5
+        TimeSpan = 6
+        ' Other names the formulas use for the same types.
+        Text = [String]
+        Texto = [String]
+        Number = [Decimal]
+        Numerico = [Decimal]
+        DateTime = [Date]
+        Data = [Date]
     End Enum
     Public Shared ReadOnly Property TablesPrefix As String
         Get

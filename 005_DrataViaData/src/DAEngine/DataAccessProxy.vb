@@ -1,6 +1,9 @@
 Imports DrataVia.Monitoring
 Imports DrataVia.Providers
 Imports DrataVia.Library
+Imports DrataVia.DataAccess
+Imports DrataVia.DataAccess.Provider
+Imports DAControls = DrataVia.DataAccess.Controls
 
 Namespace DAEngine
     ''' <summary>
@@ -30,10 +33,10 @@ Namespace DAEngine
         End Sub
 
 #Region "Session Management"
-        Public Function GetCommand(SessionId As String) As DrataVia.Providers.DAControls.DACommand Implements IDataAccess.GetCommand
+        Public Function GetCommand(SessionId As String) As DAControls.DACommand Implements IDataAccess.GetCommand
             ' Holds the command stored by the last ExecuteNonQuery on this session, with output
             ' parameters filled by PrepareOutput.
-            Return DAControls.ConfigCollection.GetConfig(SessionId).cmdOutput
+            Return DAConfigCollection.GetConfig(SessionId).cmdOutput
         End Function
 
         Public Function StartSession(ConnectionStringAlias As String) As String Implements IDataAccess.StartSession
@@ -52,11 +55,11 @@ Namespace DAEngine
             config.strConnectingString = cnObj.ConnectionString
 
             ' The returned session id is the key for every later call, including Close.
-            Return DAControls.ConfigCollection.Add(SessionPrefix, config)
+            Return DAConfigCollection.Add(SessionPrefix, config)
         End Function
 
         Public Sub Close(SessionId As String) Implements IDataAccess.Close
-            Dim config As DAControls.DAConfiguration = DAControls.ConfigCollection.GetConfig(SessionId)
+            Dim config As DAControls.DAConfiguration = DAConfigCollection.GetConfig(SessionId)
             ' An empty connection string marks an unknown or already closed session, so Close then
             ' does nothing.
             If Not String.IsNullOrEmpty(config.strConnectingString) Then
@@ -74,23 +77,23 @@ Namespace DAEngine
                     cnObj.Dispose()
                 End If
                 ' The entry is removed only when the session was found.
-                DAControls.ConfigCollection.RemoveItem(SessionId)
+                DAConfigCollection.RemoveItem(SessionId)
             End If
         End Sub
 
         Public Sub BeginTransaction(SessionId As String) Implements IDataAccess.BeginTransaction
-            Dim config As DAControls.DAConfiguration = DAControls.ConfigCollection.GetConfig(SessionId)
+            Dim config As DAControls.DAConfiguration = DAConfigCollection.GetConfig(SessionId)
             If Not String.IsNullOrEmpty(config.strConnectingString) Then
-                Dim provider As DataAccessProvider = DataAccessProviderManagement.GetProvider(config.provider)
+                Dim provider As DAProvider = DAProviderManagement.GetProvider(config.provider)
                 ' Keeps the connection the transaction runs on, so Close can roll back and dispose
                 ' both.
                 config.trManager = provider.GetConnection(config).BeginTransaction()
                 config.connManager = config.trManager.Connection
-                DAControls.ConfigCollection.Update(SessionId, config)
+                DAConfigCollection.Update(SessionId, config)
             End If
         End Sub
         Public Sub CommitTransaction(SessionId As String) Implements IDataAccess.CommitTransaction
-            Dim config As DAControls.DAConfiguration = DAControls.ConfigCollection.GetConfig(SessionId)
+            Dim config As DAControls.DAConfiguration = DAConfigCollection.GetConfig(SessionId)
             If Not String.IsNullOrEmpty(config.strConnectingString) Then
                 Dim trObj As IDbTransaction = config.trManager
                 ' Does nothing when no transaction is open.
@@ -100,12 +103,12 @@ Namespace DAEngine
                     ' Cleared so Close will not roll back a committed transaction and a new
                     ' BeginTransaction can start.
                     config.trManager = Nothing
-                    DAControls.ConfigCollection.Update(SessionId, config)
+                    DAConfigCollection.Update(SessionId, config)
                 End If
             End If
         End Sub
         Public Sub RollbackTransaction(SessionId As String) Implements IDataAccess.RollbackTransaction
-            Dim config As DAControls.DAConfiguration = DAControls.ConfigCollection.GetConfig(SessionId)
+            Dim config As DAControls.DAConfiguration = DAConfigCollection.GetConfig(SessionId)
             If Not String.IsNullOrEmpty(config.strConnectingString) Then
                 Dim trObj As IDbTransaction = config.trManager
                 If Not IsNothing(trObj) Then
@@ -113,7 +116,7 @@ Namespace DAEngine
                     config.trManager.Dispose()
                     ' Cleared so Close will not roll back this transaction a second time.
                     config.trManager = Nothing
-                    DAControls.ConfigCollection.Update(SessionId, config)
+                    DAConfigCollection.Update(SessionId, config)
                 End If
             End If
 
@@ -122,13 +125,13 @@ Namespace DAEngine
 
 #Region "DataType Management"
         Public Function GetDAType(NativeDBType As String, SessionId As String) As DAControls.DATypes Implements IDataAccess.GetDAType
-            Dim config As DAControls.DAConfiguration = DAControls.ConfigCollection.GetConfig(SessionId)
+            Dim config As DAControls.DAConfiguration = DAConfigCollection.GetConfig(SessionId)
             If String.IsNullOrEmpty(config.strConnectingString) Then
                 Events.Raise(EventTypes.FatalError, "WFDataAccess Session", "Configuration not found for " & SessionId)
                 ' An unknown session yields daNull rather than an exception.
-                Return DAControls.DATypes.daNull
+                Return DAControls.DATypes.None
             Else
-                Dim provider As Providers.DataAccessProvider = DataAccessProviderManagement.GetProvider(config.provider)
+                Dim provider As DAProvider = DAProviderManagement.GetProvider(config.provider)
                 Return provider.GetDAType(NativeDBType)
             End If
         End Function
@@ -144,7 +147,7 @@ Namespace DAEngine
             If retryCounter > 20 Then
                 Return -1
             End If
-            Dim config As DAControls.DAConfiguration = DAControls.ConfigCollection.GetConfig(SessionId)
+            Dim config As DAControls.DAConfiguration = DAConfigCollection.GetConfig(SessionId)
             If String.IsNullOrEmpty(config.strConnectingString) Then
                 Events.Raise(EventTypes.FatalError, command.CommandText, "Configuration not found for " & SessionId)
                 Return -1
@@ -153,7 +156,7 @@ Namespace DAEngine
             Dim counter As Integer
             counter = 0
             Try
-                Dim provider As DataAccessProvider = DataAccessProviderManagement.GetProvider(config.provider)
+                Dim provider As DAProvider = DAProviderManagement.GetProvider(config.provider)
                 Dim providerCommand As IDbCommand = provider.GetCommand(command, config)
                 providerCommand.Connection = provider.GetConnection(config)
                 ' Only a positive setting overrides the provider's default timeout. A non-numeric
@@ -186,7 +189,7 @@ Namespace DAEngine
             Finally
                 ' Runs on every attempt, including one that retried, so the session entry is
                 ' written back even after an error.
-                DAControls.ConfigCollection.Update(SessionId, config)
+                DAConfigCollection.Update(SessionId, config)
             End Try
             WriteLog("ENQEnd " & command.CommandText)
             Return counter
@@ -201,7 +204,7 @@ Namespace DAEngine
             If retryCounter > 20 Then
                 Return Nothing
             End If
-            Dim config As DAControls.DAConfiguration = DAControls.ConfigCollection.GetConfig(SessionId)
+            Dim config As DAControls.DAConfiguration = DAConfigCollection.GetConfig(SessionId)
             If String.IsNullOrEmpty(config.strConnectingString) Then
                 Events.Raise(EventTypes.FatalError, command.CommandText, "Configuration not found for " & SessionId)
                 Return Nothing
@@ -209,7 +212,7 @@ Namespace DAEngine
             WriteLog("ESCStart " & command.CommandText)
             Dim output As Object = Nothing
             Try
-                Dim provider As DataAccessProvider = DataAccessProviderManagement.GetProvider(config.provider)
+                Dim provider As DAProvider = DAProviderManagement.GetProvider(config.provider)
                 ' ReturnCursor stays True only when no parameter has Direction Output; InputOutput
                 ' and ReturnValue parameters do not clear it.
                 command.ReturnCursor = True
@@ -239,7 +242,7 @@ Namespace DAEngine
                     Events.Raise(EventTypes.FatalError, command.CommandText, ex.Message, EventCodes.Application, ex)
                 End If
             Finally
-                DAControls.ConfigCollection.Update(SessionId, config)
+                DAConfigCollection.Update(SessionId, config)
             End Try
             WriteLog("ESCEnd " & command.CommandText)
             Return output
@@ -254,7 +257,7 @@ Namespace DAEngine
             If retryCounter > 20 Then
                 Return Nothing
             End If
-            Dim config As DAControls.DAConfiguration = DAControls.ConfigCollection.GetConfig(SessionId)
+            Dim config As DAControls.DAConfiguration = DAConfigCollection.GetConfig(SessionId)
             If String.IsNullOrEmpty(config.strConnectingString) Then
                 Events.Raise(EventTypes.FatalError, command.CommandText, "Configuration not found for " & SessionId)
                 Return Nothing
@@ -262,7 +265,7 @@ Namespace DAEngine
             WriteLog("ESCStart " & command.CommandText)
             Dim output As Object = Nothing
             Try
-                Dim provider As DataAccessProvider = DataAccessProviderManagement.GetProvider(config.provider)
+                Dim provider As DAProvider = DAProviderManagement.GetProvider(config.provider)
                 command.ReturnCursor = True
                 For counter = 0 To command.Parameters.Count - 1
                     If command.Parameters.Item(counter).Direction = ParameterDirection.Output Then
@@ -289,7 +292,7 @@ Namespace DAEngine
                     Events.Raise(EventTypes.FatalError, command.CommandText, ex.Message, EventCodes.Application, ex)
                 End If
             Finally
-                DAControls.ConfigCollection.Update(SessionId, config)
+                DAConfigCollection.Update(SessionId, config)
             End Try
             WriteLog("ESCEnd " & command.CommandText)
             Return output
@@ -309,7 +312,7 @@ Namespace DAEngine
             If retryCounter > 20 Then
                 Return New DataTable
             End If
-            Dim config As DAControls.DAConfiguration = DAControls.ConfigCollection.GetConfig(SessionId)
+            Dim config As DAControls.DAConfiguration = DAConfigCollection.GetConfig(SessionId)
             If String.IsNullOrEmpty(config.strConnectingString) Then
                 Events.Raise(EventTypes.FatalError, command.CommandText, "Configuration not found for " & SessionId)
                 Return Nothing
@@ -317,7 +320,7 @@ Namespace DAEngine
             WriteLog("EDTStart " & command.CommandText)
             Dim output As New DataTable
             Try
-                Dim provider As DataAccessProvider = DataAccessProviderManagement.GetProvider(config.provider)
+                Dim provider As DAProvider = DAProviderManagement.GetProvider(config.provider)
                 Dim adapter As System.Data.IDbDataAdapter = provider.GetDataAdapter()
                 Dim data As New DataSet
                 Dim providerCommand As IDbCommand = provider.GetNativeCommand(command, config)
@@ -365,7 +368,7 @@ Namespace DAEngine
                     output = Nothing
                 End If
             Finally
-                DAControls.ConfigCollection.Update(SessionId, config)
+                DAConfigCollection.Update(SessionId, config)
             End Try
             WriteLog("EDTEnd " & command.CommandText)
             Return output
@@ -382,7 +385,7 @@ Namespace DAEngine
                 ' Nothing.
                 Return New DataSet
             End If
-            Dim config As DAControls.DAConfiguration = DAControls.ConfigCollection.GetConfig(SessionId)
+            Dim config As DAControls.DAConfiguration = DAConfigCollection.GetConfig(SessionId)
             If String.IsNullOrEmpty(config.strConnectingString) Then
                 Events.Raise(EventTypes.FatalError, command.CommandText, "Configuration not found for " & SessionId)
                 Return Nothing
@@ -390,7 +393,7 @@ Namespace DAEngine
             WriteLog("EDSStart " & command.CommandText)
             Dim output As New DataSet
             Try
-                Dim provider As DataAccessProvider = DataAccessProviderManagement.GetProvider(config.provider)
+                Dim provider As DAProvider = DAProviderManagement.GetProvider(config.provider)
                 Dim adapter As System.Data.IDbDataAdapter = provider.GetDataAdapter()
                 Dim providerCommand As IDbCommand = provider.GetNativeCommand(command, config)
                 providerCommand.Connection = provider.GetConnection(config)
@@ -428,7 +431,7 @@ Namespace DAEngine
                     Events.Raise(EventTypes.FatalError, command.CommandText, ex.Message, EventCodes.Application, ex)
                 End If
             Finally
-                DAControls.ConfigCollection.Update(SessionId, config)
+                DAConfigCollection.Update(SessionId, config)
             End Try
             WriteLog("EDSEnd " & command.CommandText)
             Return output

@@ -1,4 +1,5 @@
 Imports NHibernate
+Imports Type = System.Type
 Imports NHibernate.Metadata
 Imports System.Text
 Imports System.Reflection
@@ -541,7 +542,7 @@ Public Class HibernateAdapter
         If _HibernateConfigurations.ContainsKey(ConnectionStringAlias) Then
             config = _HibernateConfigurations(ConnectionStringAlias)
         Else
-            Dim dbInstance = New Connection(ConnectionStringAlias)
+            Dim dbInstance = New ConnectionString.Connection(ConnectionStringAlias)
             If dbInstance.ProviderType = ConnectionStringProvider.ProviderTypes.ERROR Then
                 Events.Raise(EventTypes.ERROR, "ORMCreateConfig", "Cannot retrieve Provider Type from " & ConnectionStringAlias, EventCodes.FAILED_DB_CONNECTION, dbInstance.ProviderType)
             End If

@@ -1,6 +1,7 @@
 Option Explicit On
 
 Imports NHibernate
+Imports Type = System.Type
 Imports NHibernate.Criterion
 Imports NHibernate.Transform
 Imports System.Reflection
@@ -196,7 +197,7 @@ Public Class ORMProxy
             ' The blank instance must be created before Get, because after Get the reference may
             ' be Nothing and its type can no longer be read.
             If FullLoad Or KeepBaseTypes Then
-                BaseObject = Objects.GetObjectFromType(PersistentObject.GetType())
+                BaseObject = Library.Objects.GetObjectFromType(PersistentObject.GetType())
             End If
 
             PersistentObject = HibernateSession.Get(PersistentObject.GetType(), PrimaryKey)
@@ -483,7 +484,7 @@ Public Class ORMProxy
 
             ' Same FullLoad and KeepBaseTypes handling as GetItem.
             If Not PersistentObject Is Nothing And FullLoad Then
-                ClonedObject = Objects.GetObjectFromType(PersistentObject.GetType())
+                ClonedObject = Library.Objects.GetObjectFromType(PersistentObject.GetType())
                 DrataVia.Library.[Object].CloneObject(ClonedObject, PersistentObject, 0)
 
                 If KeepBaseTypes Then
@@ -565,7 +566,7 @@ Public Class ORMProxy
             PersistentObject = objList(0)
 
             If Not PersistentObject Is Nothing And FullLoad Then
-                Dim ClonedObject As Object = Objects.GetObjectFromType(PersistentObject.GetType())
+                Dim ClonedObject As Object = Library.Objects.GetObjectFromType(PersistentObject.GetType())
                 DrataVia.Library.[Object].CloneObject(ClonedObject, PersistentObject, 0)
 
                 If KeepBaseTypes Then

@@ -1,6 +1,6 @@
 Imports System.Collections.Generic
 Imports System.Linq
-Imports DrataVia.WFProcesso.Objects
+Imports DrataVia.WFWorkflow.Objects
 
 Namespace Execucao
 ''' <summary>
@@ -40,10 +40,10 @@ Public Class ExecParametros
         ' The shorter constructors default to the Browser interface and user id 0.
         Me.New(item, tipoOrigem, idOrigem, skipDuplicate, Constantes.InterfaceType.Browser, 0)
     End Sub
-    Public Sub New(item As ItemParametro, tipoOrigem As Constantes.ComponenteProcesso, idOrigem As Integer, skipDuplicate As Boolean, deviceInterface As WFProcesso.Objects.Constantes.InterfaceType)
+    Public Sub New(item As ItemParametro, tipoOrigem As Constantes.ComponenteProcesso, idOrigem As Integer, skipDuplicate As Boolean, deviceInterface As WFWorkflow.Objects.Constantes.InterfaceType)
         Me.New(item, tipoOrigem, idOrigem, skipDuplicate, deviceInterface, 0)
     End Sub
-    Public Sub New(item As ItemParametro, tipoOrigem As Constantes.ComponenteProcesso, idOrigem As Integer, skipDuplicate As Boolean, deviceInterface As WFProcesso.Objects.Constantes.InterfaceType, userId As Integer)
+    Public Sub New(item As ItemParametro, tipoOrigem As Constantes.ComponenteProcesso, idOrigem As Integer, skipDuplicate As Boolean, deviceInterface As WFWorkflow.Objects.Constantes.InterfaceType, userId As Integer)
         Me.ItemInfo = item
         Me.Origem = tipoOrigem
         Me.OrigemId = idOrigem

@@ -1,4 +1,4 @@
-Imports DrataVia.WFProcesso.Objects
+Imports DrataVia.WFWorkflow.Objects
 
 Namespace Execucao
 ''' <summary>
@@ -187,7 +187,7 @@ Public Class ItemParametro
     ''' <summary>
     ''' The step where the item is executing
     ''' </summary>
-    Public ReadOnly Property Etapa As WFProcesso.Objects.EtapaProcesso
+    Public ReadOnly Property Etapa As WFWorkflow.Objects.EtapaProcesso
         Get
             Return _etapa
         End Get
@@ -195,7 +195,7 @@ Public Class ItemParametro
     ''' <summary>
     ''' The underlying process
     ''' </summary>
-    Public ReadOnly Property Processo As WFProcesso.Objects.Processo
+    Public ReadOnly Property Processo As WFWorkflow.Objects.Processo
         Get
             Return _processo
         End Get

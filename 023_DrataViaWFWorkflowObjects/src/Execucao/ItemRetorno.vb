@@ -1,5 +1,5 @@
 Imports System.Collections.Generic
-Imports DrataVia.WFProcesso.Objects.Constantes
+Imports DrataVia.WFWorkflow.Objects.Constantes
 Namespace Execucao
 <Serializable>
 Public Class RetornoProcessamento
@@ -20,7 +20,7 @@ End Class
 Public Class ItemRetorno
     Public Property ItemId As Integer
     Public Property ItemName As String
-    Public Property StatusRetorno As WFProcesso.Objects.Constantes.StatusProcessamento
+    Public Property StatusRetorno As WFWorkflow.Objects.Constantes.StatusProcessamento
     Public Property ReturnParams As String
 End Class
 End Namespace

@@ -1,5 +1,5 @@
 Imports System.Collections.Generic
-Imports DrataVia.WFProcesso.Objects.Constantes
+Imports DrataVia.WFWorkflow.Objects.Constantes
 Namespace Execucao
 ''' <summary>
 ''' Return type for workflow execution operations

@@ -1,4 +1,4 @@
-Imports DrataVia.WFProcesso.Objects.Constantes
+Imports DrataVia.WFWorkflow.Objects.Constantes
 Namespace Execucao
 ''' <summary>
 ''' Return type for item generation operations
@@ -6,11 +6,11 @@ Namespace Execucao
 Public Class RetornoGeracao
     Public ItemWorkflowId As Integer
     Public ItemProcessoId As Integer
-    Public Resultado As DrataVia.WFProcesso.Objects.Constantes.RetornoGeracao
+    Public Resultado As DrataVia.WFWorkflow.Objects.Constantes.RetornoGeracao
     ''' <summary>
     ''' Only the outcome is set here, and both ids start at 0.
     ''' </summary>
-    Sub New(Retorno As DrataVia.WFProcesso.Objects.Constantes.RetornoGeracao)
+    Sub New(Retorno As DrataVia.WFWorkflow.Objects.Constantes.RetornoGeracao)
         Me.Resultado = Retorno
         Me.ItemProcessoId = 0
         Me.ItemWorkflowId = 0

@@ -1,5 +1,5 @@
 Imports System.Collections.Generic
-Imports DrataVia.WFProcesso.Objects.Constantes
+Imports DrataVia.WFWorkflow.Objects.Constantes
 Namespace Execucao
 <Serializable>
 Public Class SLAExecInfo

@@ -56,7 +56,7 @@ Namespace Listagem
     ''' <summary>
     ''' Not mapped from a column. The constructor sets it to 1, and derived classes may override it.
     ''' </summary>
-    Public Overridable Property MarkerCount As Integer
+    Public Overridable Property MarkerCount As Integer Implements IWMarker.MarkerCount
     ''' <summary>
     ''' Returns a property's value by its name, so callers can read fields without reflection.
     ''' ItemSteps, ProcessSLAOrder and StepSLAOrder have no case here, so asking for them returns
@@ -193,7 +193,7 @@ Namespace Listagem
     ''' them from columns. They keep their defaults until something sets them, for example StepId 0
     ''' and StepFinished False.
     ''' </summary>
-    Public Overridable Property ItemSteps As String
+    Public Overridable Property ItemSteps As String Implements IWMarker.ItemSteps
     Public Property ProcessTime As Double? Implements IWMarker.ProcessTime
     Public Property StepId As Integer Implements IWMarker.StepId
     Public Property StepName As String Implements IWMarker.StepName

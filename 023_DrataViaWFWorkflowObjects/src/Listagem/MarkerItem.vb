@@ -47,13 +47,13 @@ Namespace Listagem
         Public Property ExecUserId As Integer Implements Interfaces.IWMarker.ExecUserId
         Public Property Finished As Boolean Implements Interfaces.IWMarker.Finished
         Public Property FinishedText As String Implements Interfaces.IWMarker.FinishedText
-        Public Property MarkerCount As Integer
+        Public Property MarkerCount As Integer Implements Interfaces.IWMarker.MarkerCount
         Public Property ProcessId As Integer Implements Interfaces.IWMarker.ProcessId
         Public Property ProcessName As String Implements Interfaces.IWMarker.ProcessName
         Public Property SubProcessName As String Implements Interfaces.IWMarker.SubProcessName
         Public Property SubProcessId As Integer Implements Interfaces.IWMarker.SubProcessId
         Public Property IsLoopSubProcess As Boolean Implements Interfaces.IWMarker.IsLoopSubProcess
-        Public Property ItemSteps As String
+        Public Property ItemSteps As String Implements Interfaces.IWMarker.ItemSteps
         Public Property LocationId As Integer Implements Interfaces.IWMarker.LocationId
         Public Property ProcessDeadline As Date? Implements Interfaces.IWMarker.ProcessDeadline
         Public Property ProcessSLA As Integer Implements Interfaces.IWMarker.ProcessSLA

@@ -1,4 +1,5 @@
 Imports NHibernate
+Imports Type = System.Type
 Imports DrataVia.ConnectionString
 Imports System.Text
 Imports System.ComponentModel.DataAnnotations
@@ -743,7 +744,7 @@ Namespace Adapter
             Else
                 Dim ConnectionStringInfo As New ConnectionString.Connection(ConnectionStringAlias)
 
-                If (ConnectionStringInfo.ProviderType = ProviderTypes.None) Then ThrowError("CreateConfiguration", String.Format("Cannot retrieve provider type from [{0}]", ConnectionStringAlias))
+                If (ConnectionStringInfo.ProviderType = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.None) Then ThrowError("CreateConfiguration", String.Format("Cannot retrieve provider type from [{0}]", ConnectionStringAlias))
 
                 ' This is a process-wide NHibernate setting and affects every configuration, not
                 ' just this one.
@@ -752,15 +753,15 @@ Namespace Adapter
 
                 Select Case (ConnectionStringInfo.ProviderType)
 
-                    Case DrataVia.ConnectionString.ProviderTypes.MySql
+                    Case DrataVia.Providers.ConnectionStringProvider.ProviderTypes.MySql
                         config.SetProperty("dialect", "NHibernate.Dialect.MySQL5Dialect")
-                        config.SetProperty("connection.driver_class", "NHibernate.Driver.MySqlDataDriver")
+                        config.SetProperty("connection.driver_class", "NHibernate.Driver.MySqlConnector.MySqlConnectorDriver, NHibernate.Driver.MySqlConnector")
 
-                    Case DrataVia.ConnectionString.ProviderTypes.OleDb
+                    Case DrataVia.Providers.ConnectionStringProvider.ProviderTypes.OleDb
                         config.SetProperty("dialect", "NHibernate.Dialect.GenericDialect")
                         config.SetProperty("driver_class", "NHibernate.Driver.OleDbDriver")
 
-                    Case DrataVia.ConnectionString.ProviderTypes.OracleClient, DrataVia.ConnectionString.ProviderTypes.OracleODP
+                    Case DrataVia.Providers.ConnectionStringProvider.ProviderTypes.OracleClient, DrataVia.Providers.ConnectionStringProvider.ProviderTypes.OracleODP
                         config.SetProperty("dialect", "NHibernate.Dialect.Oracle10gDialect")
                         ' hbm2ddl.keywords "none" stops NHibernate from reading reserved words
                         ' from the database while building the factory, so no connection is opened
@@ -769,15 +770,15 @@ Namespace Adapter
                         '-- Use the config variable to modify the hdm2ddl.keywords parameter
                         config.SetProperty("hbm2ddl.keywords", "none")
 
-                    Case DrataVia.ConnectionString.ProviderTypes.Odbc, DrataVia.ConnectionString.ProviderTypes.SqlClient
+                    Case DrataVia.Providers.ConnectionStringProvider.ProviderTypes.Odbc, DrataVia.Providers.ConnectionStringProvider.ProviderTypes.SqlClient
                         config.SetProperty("dialect", "NHibernate.Dialect.MsSql2005Dialect")
                         config.SetProperty("connection.driver_class", "NHibernate.Driver.SqlClientDriver")
 
-                    Case DrataVia.ConnectionString.ProviderTypes.SybaseClient
+                    Case DrataVia.Providers.ConnectionStringProvider.ProviderTypes.SybaseClient
                         config.SetProperty("dialect", "NHibernate.Dialect.SybaseDialect")
                         config.SetProperty("connection.driver_class", "NHibernate.Driver.SybaseClientDriver")
 
-                    Case DrataVia.ConnectionString.ProviderTypes.None
+                    Case DrataVia.Providers.ConnectionStringProvider.ProviderTypes.None
                         ThrowError("CreateConfiguration", String.Format("Cannot detect provider type for [{0}]", ConnectionStringAlias))
 
                     Case Else
@@ -790,7 +791,7 @@ Namespace Adapter
                 ' WFFramework.FetchDepth limits how many outer joins one query may chain, and the
                 ' default is 4.
                 config.SetProperty("max_fetch_depth", Library.Settings.GetSetting(Of String)("WFFramework.FetchDepth", "4"))
-                config.SetProperty("proxyfactory.factory_class", "NHibernate.ByteCode.Castle.ProxyFactoryFactory, NHibernate.ByteCode.Castle")
+                config.SetProperty("proxyfactory.factory_class", "NHibernate.Bytecode.StaticProxyFactoryFactory, NHibernate")
 
                 ' command_timeout is only set for a positive setting. With 0 or no setting, the
                 ' driver default applies.
@@ -1014,7 +1015,7 @@ Namespace Adapter
             For Each rel As RelationshipDescription In ClassDescription.Relationships
                 Select Case (rel.RelationshipType)
                     Case DMPAttributes.DMPRelationships.OneToOne
-                        ConfigXML.AppendLine(OneToOneDefinition(rel.Inverse, (rel.CascadeType <> DMPAttributes.DMPCascade.None)))
+                        ConfigXML.AppendLine(OneToOneDefinition(rel.Constrained, (rel.CascadeType <> DMPAttributes.DMPCascade.None)))
 
                     Case DMPAttributes.DMPRelationships.OneToMany
                         ConfigXML.AppendLine(OneToManyDefinition(rel.Inverse, rel.LazyLoad, (rel.CascadeType <> DMPAttributes.DMPCascade.None)))

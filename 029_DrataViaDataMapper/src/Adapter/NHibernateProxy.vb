@@ -73,6 +73,13 @@ Namespace Adapter
             CreatedSessions.CommitTransaction(SessionId)
         End Sub
 
+        ''' <summary>
+        ''' False for a lazy proxy or collection that has not been loaded yet.
+        ''' </summary>
+        Public Function IsInitialized(ByVal PersistentObject As Object) As Boolean
+            Return NHibernate.NHibernateUtil.IsInitialized(PersistentObject)
+        End Function
+
 #Region "Private Methods"
 
         ''' <summary>
@@ -578,7 +585,7 @@ Namespace Adapter
             Dim session As NHibernate.ISession = Nothing
             Dim result As Object
             Try
-                result = Objects.GetObjectFromType(PersistentObjectType)
+                result = Library.Objects.GetObjectFromType(PersistentObjectType)
                 session = GetSession(PersistentObjectType, SessionId)
                 result = session.Get(PersistentObjectType, PrimaryKeyValue)
 
@@ -753,7 +760,7 @@ Namespace Adapter
             Dim mappingPaths As New List(Of String)
             Dim Type As Type = GetType(T)
             Try
-                result = DirectCast(Objects.CreateGenericList(Type), IEnumerable(Of T))
+                result = DirectCast(Library.Objects.CreateGenericList(Type), IEnumerable(Of T))
 
                 session = GetSession(Type, SessionId)
 
@@ -871,7 +878,7 @@ Namespace Adapter
                 If KeyProperty.Count > 1 Then
                     rc.SetProjection(Projections.Count(KeyProperty(0)))
                 Else
-                    rc.SetProjection(Projections.Count("*"))
+                    rc.SetProjection(Projections.RowCount())
                 End If
                 ' The count projection returns a single row that holds the count.
                 result = DirectCast(rc.List()(0), Integer)
@@ -970,7 +977,7 @@ Namespace Adapter
                     Throw New Exception("ListProcedure must receive a procedure related class to execute.")
                 End If
 
-                result = DirectCast(Objects.CreateGenericList(Type), IEnumerable(Of T))
+                result = DirectCast(Library.Objects.CreateGenericList(Type), IEnumerable(Of T))
 
                 session = GetSession(Type, String.Empty)
 

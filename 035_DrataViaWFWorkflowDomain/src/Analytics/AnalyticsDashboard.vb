@@ -8,31 +8,31 @@ Namespace Analytics
         ''' <summary>
         ''' processIds is a semicolon-separated list of ids, parsed by GetProcesses.
         ''' </summary>
-        Friend Shared Function ListStepsTime(processIds As String, Optional startDate As DateTime? = Nothing, Optional endDate As DateTime? = Nothing) As IEnumerable(Of StepsExec)
+        Friend Shared Function ListStepsTime(processIds As String, Optional startDate As Date? = Nothing, Optional endDate As Date? = Nothing) As IEnumerable(Of StepsExec)
             Return AnalyticsManager.ListStepsTime(startDate, endDate, GetProcesses(processIds))
         End Function
-        Friend Shared Function ListStepsTime(Optional startDate As DateTime? = Nothing, Optional endDate As DateTime? = Nothing, Optional processIds As IEnumerable(Of Integer) = Nothing) As IEnumerable(Of StepsExec)
+        Friend Shared Function ListStepsTime(Optional startDate As Date? = Nothing, Optional endDate As Date? = Nothing, Optional processIds As IEnumerable(Of Integer) = Nothing) As IEnumerable(Of StepsExec)
             Return AnalyticsManager.ListStepsTime(startDate, endDate, processIds)
         End Function
 
-        Friend Shared Function ListStepsReexec(processIds As String, Optional startDate As DateTime? = Nothing, Optional endDate As DateTime? = Nothing) As IEnumerable(Of StepsReexec)
+        Friend Shared Function ListStepsReexec(processIds As String, Optional startDate As Date? = Nothing, Optional endDate As Date? = Nothing) As IEnumerable(Of StepsReexec)
             Return AnalyticsManager.ListStepsReexec(startDate, endDate, GetProcesses(processIds))
         End Function
-        Friend Shared Function ListStepsReexec(Optional startDate As DateTime? = Nothing, Optional endDate As DateTime? = Nothing, Optional processIds As IEnumerable(Of Integer) = Nothing) As IEnumerable(Of StepsReexec)
+        Friend Shared Function ListStepsReexec(Optional startDate As Date? = Nothing, Optional endDate As Date? = Nothing, Optional processIds As IEnumerable(Of Integer) = Nothing) As IEnumerable(Of StepsReexec)
             Return AnalyticsManager.ListStepsReexec(startDate, endDate, processIds)
         End Function
 
-        Friend Shared Function ListStartedItems(processIds As String, Optional startDate As DateTime? = Nothing, Optional endDate As DateTime? = Nothing) As IEnumerable(Of StartedItems)
+        Friend Shared Function ListStartedItems(processIds As String, Optional startDate As Date? = Nothing, Optional endDate As Date? = Nothing) As IEnumerable(Of StartedItems)
             Return AnalyticsManager.ListStartedItems(startDate, endDate, GetProcesses(processIds))
         End Function
-        Friend Shared Function ListStartedItems(Optional startDate As DateTime? = Nothing, Optional endDate As DateTime? = Nothing, Optional processIds As IEnumerable(Of Integer) = Nothing) As IEnumerable(Of StartedItems)
+        Friend Shared Function ListStartedItems(Optional startDate As Date? = Nothing, Optional endDate As Date? = Nothing, Optional processIds As IEnumerable(Of Integer) = Nothing) As IEnumerable(Of StartedItems)
             Return AnalyticsManager.ListStartedItems(startDate, endDate, processIds)
         End Function
 
-        Friend Shared Function ListClosedItems(processIds As String, Optional startDate As DateTime? = Nothing, Optional endDate As DateTime? = Nothing) As IEnumerable(Of ClosedItems)
+        Friend Shared Function ListClosedItems(processIds As String, Optional startDate As Date? = Nothing, Optional endDate As Date? = Nothing) As IEnumerable(Of ClosedItems)
             Return AnalyticsManager.ListClosedItems(startDate, endDate, GetProcesses(processIds))
         End Function
-        Friend Shared Function ListClosedItems(Optional startDate As DateTime? = Nothing, Optional endDate As DateTime? = Nothing, Optional processIds As IEnumerable(Of Integer) = Nothing) As IEnumerable(Of ClosedItems)
+        Friend Shared Function ListClosedItems(Optional startDate As Date? = Nothing, Optional endDate As Date? = Nothing, Optional processIds As IEnumerable(Of Integer) = Nothing) As IEnumerable(Of ClosedItems)
             Return AnalyticsManager.ListClosedItems(startDate, endDate, processIds)
         End Function
 

@@ -234,7 +234,7 @@ Public Class Import
 	''' <summary>
 	''' There is no Try here, so a failure reaches the caller and the row stays unprocessed.
 	''' </summary>
-	Public Shared Sub CreateActiveStepAnalytics(itemInfo As IWItemProcesso, eti As EtapaItem)
+	Public Shared Sub CreateActiveStepAnalytics(itemInfo As IWItemProcesso, eti As Objects.EtapaItem)
 		Dim Analytics = New StepsAnalytics With {
 			.ItemWorkflowId = itemInfo.Item.Id,
 			.ItemProcessId = itemInfo.Id,

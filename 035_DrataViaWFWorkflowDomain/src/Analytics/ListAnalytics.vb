@@ -147,7 +147,7 @@ Public Class ListAnalytics
 
             ' The ordered query is not run here. Sorting happens each time the returned or cached
             ' object is enumerated, over the same list.
-            Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.ProcessItem) = processList.AsQueryable().OrderBy(Of DrataVia.WFWorkflow.Objects.Analytics.List.ProcessItem)(orderbyPropertyName)
+            Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.ProcessItem) = processList.AsQueryable().OrderBy(orderbyPropertyName)
             AnalyticsManager.SaveToCache(cacheKey, orderedList)
             Return orderedList
         End If
@@ -317,7 +317,7 @@ Public Class ListAnalytics
 
             Next
 
-            Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.StepItem) = processList.AsQueryable().OrderBy(Of DrataVia.WFWorkflow.Objects.Analytics.List.StepItem)(orderbyPropertyName)
+            Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.StepItem) = processList.AsQueryable().OrderBy(orderbyPropertyName)
             AnalyticsManager.SaveToCache(cacheKey, orderedList)
             Return orderedList
         End If
@@ -386,7 +386,7 @@ Public Class ListAnalytics
             If Not sr Is Nothing AndAlso sr.Any Then
 
 
-                Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem) = sr.AsQueryable().OrderBy(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem)(orderbyPropertyName)
+                Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem) = sr.AsQueryable().OrderBy(orderbyPropertyName)
                 AnalyticsManager.SaveToCache(cacheKey, orderedList)
                 Return orderedList
 
@@ -496,7 +496,7 @@ Public Class ListAnalytics
 
             Next
 
-            Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.RoleItem) = sr.AsQueryable().OrderBy(Of DrataVia.WFWorkflow.Objects.Analytics.List.RoleItem)(orderbyPropertyName)
+            Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.RoleItem) = sr.AsQueryable().OrderBy(orderbyPropertyName)
             AnalyticsManager.SaveToCache(cacheKey, orderedList)
             Return orderedList
         End If
@@ -574,7 +574,7 @@ Public Class ListAnalytics
                     ' A user is listed only while still in the role, and only when the first row
                     ' has a non-zero attached user or the user is active. Users who fail this are
                     ' dropped even though their rows matched the filter.
-                    If Security.IsUserInRoles(AdvancedManagement.UserInfoManager.GetUser(grp.usrId).Id.ToString, roleId.ToString()) Then
+                    If AccessManagement.Security.IsUserInRoles(AdvancedManagement.UserInfoManager.GetUser(grp.usrId).Id.ToString, roleId.ToString()) Then
                         If userInfo.AttachedUserId OrElse userInfo.UserActive Then
 
                             Dim rI As New DrataVia.WFWorkflow.Objects.Analytics.List.UserItem With
@@ -605,7 +605,7 @@ Public Class ListAnalytics
 
             Next
 
-            Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.UserItem) = sr.AsQueryable().OrderBy(Of DrataVia.WFWorkflow.Objects.Analytics.List.UserItem)(orderbyPropertyName)
+            Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.UserItem) = sr.AsQueryable().OrderBy(orderbyPropertyName)
             AnalyticsManager.SaveToCache(cacheKey, orderedList)
             Return orderedList
 
@@ -702,7 +702,7 @@ Public Class ListAnalytics
 
             Next
 
-            Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.UserItem) = sr.AsQueryable().OrderBy(Of DrataVia.WFWorkflow.Objects.Analytics.List.UserItem)(orderbyPropertyName)
+            Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.UserItem) = sr.AsQueryable().OrderBy(orderbyPropertyName)
             AnalyticsManager.SaveToCache(cacheKey, orderedList)
             Return orderedList
 
@@ -765,7 +765,7 @@ Public Class ListAnalytics
 
             If Not sr Is Nothing AndAlso sr.Any Then
 
-                Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem) = sr.AsQueryable().OrderBy(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem)(orderbyPropertyName)
+                Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem) = sr.AsQueryable().OrderBy(orderbyPropertyName)
                 AnalyticsManager.SaveToCache(cacheKey, orderedList)
                 Return orderedList
 
@@ -829,7 +829,7 @@ Public Class ListAnalytics
 
             If Not sr Is Nothing AndAlso sr.Any Then
 
-                Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem) = sr.AsQueryable().OrderBy(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem)(orderbyPropertyName)
+                Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem) = sr.AsQueryable().OrderBy(orderbyPropertyName)
                 AnalyticsManager.SaveToCache(cacheKey, orderedList)
                 Return orderedList
 
@@ -870,7 +870,7 @@ Public Class ListAnalytics
 
             If Not sr Is Nothing AndAlso sr.Any Then
 
-                Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem) = sr.AsQueryable().OrderBy(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem)(orderbyPropertyName)
+                Dim orderedList As IOrderedQueryable(Of DrataVia.WFWorkflow.Objects.Analytics.List.ReqDetailItem) = sr.AsQueryable().OrderBy(orderbyPropertyName)
                 Return orderedList
 
             End If
@@ -889,12 +889,12 @@ Public Class ListAnalytics
         If userId = 0 Then
             Return True
         Else
-            Return Security.isUserInRoles(userID.ToString(), accessList)
+            Return AccessManagement.Security.isUserInRoles(userID.ToString(), accessList)
         End If
     End Function
 
     Public Shared Function GetUsers(accessList As String) As IEnumerable(Of DrataVia.Objects.User)
-        Return GetUsers(Security.GetUserIds(accessList))
+        Return GetUsers(AccessManagement.Security.GetUserIds(accessList))
     End Function
 
     ''' <summary>

@@ -106,7 +106,7 @@ Namespace Context
                     End If
 
 
-                    Dim act As Atividade = Atividade.GetInfo(currentAttachment.AtividadeId)
+                    Dim act As Objects.Atividade = Atividade.GetInfo(currentAttachment.AtividadeId)
 
                     Dim attachmentInfo As AtividadeAnexo
 

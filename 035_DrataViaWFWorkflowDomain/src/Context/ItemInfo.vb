@@ -127,12 +127,12 @@ Namespace Context
                     If ContextManager.CurrentExecParams IsNot Nothing AndAlso ContextManager.CurrentExecParams.EtapaItem.Id = ContextManager.CurrentStepItemId Then
                         wflParams = ContextManager.CurrentExecParams
                     Else
-                        Dim EtapaItem = DrataVia.WFWorkflow.Objects.EtapaItem.GetInfo(ContextManager.CurrentStepItemId, False)
+                        Dim EtapaItem = Domain.EtapaItem.GetInfo(ContextManager.CurrentStepItemId, False)
                         If EtapaItem IsNot Nothing Then
-                            Dim processoItem = DrataVia.WFWorkflow.Objects.ItemProcessoAtivo.GetInfo(EtapaItem.ItemProcessoId, Nothing)
-                            Dim processo As Processo = Nothing
+                            Dim processoItem = Domain.ItemProcessoAtivo.GetInfo(EtapaItem.ItemProcessoId, Nothing)
+                            Dim processo As Objects.Processo = Nothing
                             If processoItem IsNot Nothing Then
-                                processo = Processo.GetInfo(processoItem.ProcessoId)
+                                processo = Domain.Processo.GetInfo(processoItem.ProcessoId)
                             End If
                             Dim etapaBase = EtapaProcesso.GetInfo(EtapaItem.EtapaId, Nothing)
                             ' All three records must load. If any is missing, wflParams stays
@@ -140,7 +140,7 @@ Namespace Context
                             If processoItem IsNot Nothing AndAlso processo IsNot Nothing AndAlso etapaBase IsNot Nothing Then
                                 wflParams = New DrataVia.WFWorkflow.Objects.Execucao.ItemParametro(processoItem, EtapaItem, processo, etapaBase)
                                 If EtapaItem.SubProcessId > 0 Then
-                                    wflParams.SubProcessInfo = DrataVia.WFWorkflow.Objects.ItemSubProcess.GetInfo(EtapaItem.SubProcessId)
+                                    wflParams.SubProcessInfo = Domain.ItemSubProcess.GetInfo(EtapaItem.SubProcessId)
                                 End If
                                 ' Inside a web request the rebuilt parameters are cached for the
                                 ' rest of that request. Outside one they are kept on

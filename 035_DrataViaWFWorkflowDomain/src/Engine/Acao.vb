@@ -47,7 +47,7 @@ Public Module Acao
         'Pega definição das ações programadas
         Dim definitionFields As New List(Of String)
         definitionFields.Add("Prazos(0).Nome")
-        Dim etapaDef As Objects.EtapaProcesso = Objects.EtapaProcesso.GetInfo(etapaItem.EtapaId, definitionFields)
+        Dim etapaDef As Objects.EtapaProcesso = Domain.EtapaProcesso.GetInfo(etapaItem.EtapaId, definitionFields)
         If (etapaDef IsNot Nothing) Then
             If (etapaDef.Prazos.Any) Then
                 GetAcoes(New ItemParametro(itemParams.ItemProcesso, etapaItem, itemParams.Processo, etapaDef), imediatas, futuras)
@@ -66,7 +66,7 @@ Public Module Acao
         If (futuras.Count() > 0) Then
             ' Immediate actions may have removed the step item (redirect, finish), so future
             ' actions are stored only while it still exists.
-            If (Objects.EtapaItem.GetInfo(etapaItem.Id, False) IsNot Nothing) Then
+            If (Domain.EtapaItem.GetInfo(etapaItem.Id, False) IsNot Nothing) Then
                 TrataPrazosFuturos(etapaItem, futuras, itemParams)
             End If
         End If
@@ -75,7 +75,7 @@ Public Module Acao
     Private Sub GetAcoes(ByVal itemParams As ItemParametro, ByRef imediatas As List(Of Objects.Prazo), ByRef futuras As List(Of AcaoPrazo))
 
         'Pega o Id do modulo interAction
-        Dim moduleInteract = Objects.Modulo.GetInfobyGuid("B190949D-2519-4A59-BE72-3DD0F1033810")
+        Dim moduleInteract = Domain.Modulo.GetInfobyGuid("B190949D-2519-4A59-BE72-3DD0F1033810")
         Dim interactId As Integer = IIf(moduleInteract IsNot Nothing, moduleInteract.Id, 0)
 
         Dim acaoInfo As AcaoPrazo
@@ -157,7 +157,7 @@ Public Module Acao
                 Select Case actionInfo.Prazo.Acao
                     Case TipoAcao.EmailNotificacao
                         'parâmetro já possui os destinatários. Se tiver tokens então será necessário atualizá-los
-                        Dim lNotif As Objects.Email = Objects.Email.GetInfo(actionInfo.Prazo.Id)
+                        Dim lNotif As Objects.Email = Domain.Email.GetInfo(actionInfo.Prazo.Id)
                         Dim lEmail As New Objects.Email
                         With lEmail
                             ' Recipients are resolved now with replaceExecUsers True, so agent
@@ -204,7 +204,7 @@ Public Module Acao
                 End If
             End With
 
-            Objects.AcaoItem.Create(acaoInfo)
+            Domain.AcaoItem.Create(acaoInfo)
         Next
     End Sub
 
@@ -216,7 +216,7 @@ Public Module Acao
     Private Function GetActivityConfig(atividadeId As Integer, itemParams As ItemParametro) As String
         Trace.Write("PRAZO", $"AtividadeId : {atividadeId}")
         Dim result As String
-        Dim lActivity As Objects.Atividade = Objects.Atividade.GetInfo(atividadeId)
+        Dim lActivity As Objects.Atividade = Domain.Atividade.GetInfo(atividadeId)
         If (Tools.HasModuleInterface(lActivity.ModuloId, "IWFLDueExec")) Then
             Dim lModule As Object = Tools.GetModuleInstance(lActivity.ModuloId)
             Dim lParams As New ItemParametro(itemParams.ItemProcesso,
@@ -265,7 +265,7 @@ Public Module Acao
         If (reexecute) Then
             result = {GetProcessActionRunner(0)}
         Else
-            Dim processesWithActions = Objects.AcaoItem.ListProcessesWithPendingSchedules()
+            Dim processesWithActions = Domain.AcaoItem.ListProcessesWithPendingSchedules()
             If (processesWithActions IsNot Nothing AndAlso processesWithActions.Any()) Then
                 result = (From p In processesWithActions Select GetProcessActionRunner(p)).ToArray()
             Else
@@ -281,7 +281,7 @@ Public Module Acao
     ''' </summary>
     Private Sub ExecutaAcaoItem(actionInfo As Objects.AcaoItem)
         Try
-            Dim lEtapaItem As Objects.EtapaItem = Objects.EtapaItem.GetInfo(actionInfo.EtapaItemId, True)
+            Dim lEtapaItem As Objects.EtapaItem = Domain.EtapaItem.GetInfo(actionInfo.EtapaItemId, True)
             ' The step item may be gone. A transient one built from the action's ids lets the
             ' action still run against the item.
             If (lEtapaItem Is Nothing) OrElse (lEtapaItem.Id < 1) Then
@@ -296,9 +296,9 @@ Public Module Acao
                     }
             End If
 
-            Dim lItemProcesso As Objects.ItemProcesso = Objects.ItemProcessoAtivo.GetInfo(actionInfo.ItemProcessoId, Nothing)
-            Dim lProcesso As Objects.Processo = Objects.Processo.GetInfo(lItemProcesso.ProcessoId)
-            Dim lEtapa As Objects.EtapaProcesso = Objects.EtapaProcesso.GetInfo(lEtapaItem.EtapaId, Nothing)
+            Dim lItemProcesso As Objects.ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(actionInfo.ItemProcessoId, Nothing)
+            Dim lProcesso As Objects.Processo = Domain.Processo.GetInfo(lItemProcesso.ProcessoId)
+            Dim lEtapa As Objects.EtapaProcesso = Domain.EtapaProcesso.GetInfo(lEtapaItem.EtapaId, Nothing)
             Dim lParams As New ItemParametro(lItemProcesso, lEtapaItem, lProcesso, lEtapa)
 
             ' This must run before the payload is used. It applies and strips the color/status
@@ -349,27 +349,27 @@ Public Module Acao
 
             ' when the action is not recurring, it is removed
             If (Not actionInfo.Loop) Then
-                actionInfo = Objects.AcaoItem.GetInfo(actionInfo.Id)
+                actionInfo = Domain.AcaoItem.GetInfo(actionInfo.Id)
                 If (actionInfo IsNot Nothing) Then
-                    Objects.AcaoItem.Delete(actionInfo.Id)
+                    Domain.AcaoItem.Delete(actionInfo.Id)
                 End If
 
             Else
 
                 ' try to get the7 due original definition. If it is not available
                 ' the schedule is deleted
-                Dim prazoInfo As Objects.Prazo = Objects.Prazo.GetInfo(actionInfo.PrazoId)
+                Dim prazoInfo As Objects.Prazo = Domain.Prazo.GetInfo(actionInfo.PrazoId)
                 ' If the due definition was removed, the loop ends and the schedule is deleted.
                 If (prazoInfo Is Nothing) OrElse (prazoInfo.Id < 1) Then
-                    actionInfo = Objects.AcaoItem.GetInfo(actionInfo.Id)
+                    actionInfo = Domain.AcaoItem.GetInfo(actionInfo.Id)
                     If (actionInfo IsNot Nothing) Then
-                        Objects.AcaoItem.Delete(actionInfo.Id)
+                        Domain.AcaoItem.Delete(actionInfo.Id)
                     End If
 
                 Else
 
                     ' check if the action item is still available
-                    Dim acaoAtual As Objects.AcaoItem = Objects.AcaoItem.GetInfo(actionInfo.Id)
+                    Dim acaoAtual As Objects.AcaoItem = Domain.AcaoItem.GetInfo(actionInfo.Id)
                     If (acaoAtual IsNot Nothing) Then
 
                         ' since it is available, then deal with it accordingly
@@ -401,13 +401,13 @@ Public Module Acao
                                 $"Due {prazoInfo.Etapa.Id}/{prazoInfo.Id} configured to repeat with a value that does not move forward. Action {actionInfo.Id} finished after a single execution.",
                                 Monitoring.EventCodes.WorkflowExecution,
                                 Nothing)
-                            Objects.AcaoItem.Delete(actionInfo.Id)
+                            Domain.AcaoItem.Delete(actionInfo.Id)
                         Else
                             actionInfo.Execucao = nextExecution
                             ' The row stays and becomes pending again for its new date.
                             actionInfo.Status = StatusAcao.Pendente
                             ' AVISO: NÃO PODEMOS PERMITIR LOOPS INFINITOS, POIS O PROCESSO SERIA BLOQUEADO CASO CAIA EM UM.
-                            Objects.AcaoItem.Update(actionInfo)
+                            Domain.AcaoItem.Update(actionInfo)
                         End If
                     End If
                 End If
@@ -416,16 +416,16 @@ Public Module Acao
             ' The row is reread so the error status is written onto current data. If it no longer
             ' exists, nothing is updated and only the exception is logged.
             If (actionInfo IsNot Nothing) Then
-                Dim acaoAtual As Objects.AcaoItem = Objects.AcaoItem.GetInfo(actionInfo.Id)
+                Dim acaoAtual As Objects.AcaoItem = Domain.AcaoItem.GetInfo(actionInfo.Id)
                 If (acaoAtual IsNot Nothing) Then
                     acaoAtual.Parametro = actionInfo.Parametro
                 End If
                 actionInfo = acaoAtual
             End If
             If (actionInfo IsNot Nothing) Then
-                Objects.AcaoItem.GetInfo(actionInfo.Id)
+                Domain.AcaoItem.GetInfo(actionInfo.Id)
                 actionInfo.Status = StatusAcao.Erro
-                Objects.AcaoItem.Update(actionInfo)
+                Domain.AcaoItem.Update(actionInfo)
                 Monitoring.Events.Raise(Monitoring.EventTypes.Critical, "Workflow Service Execution", $"[thread:{If(Thread.CurrentThread.Name, String.Empty)} ]Workflow error executing item {actionInfo.Id} : {ex.ToString()}", Monitoring.EventCodes.WorkflowExecution, Nothing)
             Else
                 Monitoring.Events.Raise(Monitoring.EventTypes.Critical, "Workflow Service Execution", $"[thread:{If(Thread.CurrentThread.Name, String.Empty)} ]Workflow error executing item {ex.ToString()}", Monitoring.EventCodes.WorkflowExecution, Nothing)
@@ -448,13 +448,13 @@ Public Module Acao
             Dim newStatus As String = Library.Text.GetEnclosedContent(result, "<CHSTATUS>", "</CHSTATUS>", 0, True)
             result = result.Replace(newStatus, String.Empty)
             itemProcesso.Item.Status = newStatus.Replace("<CHSTATUS>", String.Empty).Replace("</CHSTATUS>", String.Empty)
-            Objects.ItemWorkflowAtivo.Update(itemProcesso.Item)
+            Domain.ItemWorkflowAtivo.Update(itemProcesso.Item)
         End If
         If (result.Contains("<CHCOLOR>")) Then
             Dim newCor As String = Library.Text.GetEnclosedContent(result, "<CHCOLOR>", "</CHCOLOR>", 0, True)
             result = result.Replace(newCor, String.Empty)
             itemProcesso.StatusColor = newCor.Replace("<CHCOLOR>", String.Empty).Replace("</CHCOLOR>", String.Empty)
-            Objects.ItemProcessoAtivo.Update(itemProcesso)
+            Domain.ItemProcessoAtivo.Update(itemProcesso)
         End If
 
         Return result
@@ -466,10 +466,10 @@ Public Module Acao
     ''' config in that case instead.
     ''' </summary>
     Private Sub ExecDueActivity(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, executeParams As String)
-        Dim lActivity As Objects.Atividade = Objects.Atividade.GetInfo(atividadeId)
+        Dim lActivity As Objects.Atividade = Domain.Atividade.GetInfo(atividadeId)
 
         If (Not Tools.HasModuleInterface(lActivity.ModuloId, "IWFLDueExec")) Then
-            With Objects.Modulo.GetInfo(lActivity.ModuloId)
+            With Domain.Modulo.GetInfo(lActivity.ModuloId)
                 Throw New Exception($"Module [{ .Titulo }] does not implement IWFLDueExec.")
             End With
         End If
@@ -488,7 +488,7 @@ Public Module Acao
 
         Dim prazo As Objects.Prazo
         Dim processaEmails As New List(Of Objects.Prazo)
-        Dim interactModule = Objects.Modulo.GetInfobyGuid("ACFDE8CE-9386-4C0D-A6B5-E6E8FA7EC3C7")
+        Dim interactModule = Domain.Modulo.GetInfobyGuid("ACFDE8CE-9386-4C0D-A6B5-E6E8FA7EC3C7")
 
         'Roda Atividades
         For Each prazo In (From p In prazos
@@ -520,11 +520,11 @@ Public Module Acao
             ' due is handled.
             If (Not String.IsNullOrEmpty(prazo.Cor)) Then
                 itemParams.ItemProcesso.StatusColor = prazo.Cor
-                Objects.ItemProcessoAtivo.Update(itemParams.ItemProcesso)
+                Domain.ItemProcessoAtivo.Update(itemParams.ItemProcesso)
             End If
             If (Not String.IsNullOrEmpty(prazo.Status)) Then
                 itemParams.ItemProcesso.Item.Status = prazo.Status
-                Objects.ItemWorkflowAtivo.Update(itemParams.ItemProcesso.Item)
+                Domain.ItemWorkflowAtivo.Update(itemParams.ItemProcesso.Item)
             End If
         Next
         'Trata notificações imediatas - em segundo plano, para deixar centralizada a execução das outras ações imediatas
@@ -552,7 +552,7 @@ Public Module Acao
                     .Parametro = ""
                     .PrazoProcesso = False
                     'parâmetro já possui os destinatários. Se tiver tokens então será necessário atualizá-los
-                    Dim lNotif As Objects.Email = Objects.Email.GetInfo(processaEmails(i).Id)
+                    Dim lNotif As Objects.Email = Domain.Email.GetInfo(processaEmails(i).Id)
                     Dim lEmail As New Objects.Email
                     With lEmail
                         .Destinatarios = getDestinatarios(itemParams, lNotif.Destinatarios, True)
@@ -575,7 +575,7 @@ Public Module Acao
                     End If
                 End With
 
-                Objects.AcaoItem.Create(lFutureActionInfo)
+                Domain.AcaoItem.Create(lFutureActionInfo)
             End Try
         Next
     End Sub
@@ -613,7 +613,7 @@ Public Module Acao
                     Dim ultimoAgendamento As Date
                     Dim limiteBloqueio As Date
 
-                    Dim bloqueioInfo = Objects.LorvavexConfig.GetbyAlias("NOTIFICAR.ITENS.AREATRABALHO", $"PRAZO{ acaoInfo.Prazo.Id }")
+                    Dim bloqueioInfo = Domain.LorvavexConfig.GetbyAlias("NOTIFICAR.ITENS.AREATRABALHO", $"PRAZO{ acaoInfo.Prazo.Id }")
                     If (bloqueioInfo IsNot Nothing) Then
                         ' The last run time is stored as dd/MM/yyyy HH:mm and parsed with the
                         ' thread culture. An unreadable value leaves Date.MinValue, so the block
@@ -640,7 +640,7 @@ Public Module Acao
                     ' then allows a new schedule to be created
                     If (Now() >= limiteBloqueio) Then
                         bloqueioInfo.ConfigData = Now().ToString("dd/MM/yyyy HH:mm")
-                        Objects.LorvavexConfig.SaveInfo(bloqueioInfo)
+                        Domain.LorvavexConfig.SaveInfo(bloqueioInfo)
                         ' One minute in the past falls inside the immediate window of GetAcoes.
                         Return Now.AddMinutes(-1)
                     Else
@@ -662,9 +662,9 @@ Public Module Acao
 
             ' look for scheduled actions
             If (origem = "PRAZO") Then
-                futureDateInfo = Objects.AgendamentoItem.List(itemParams.ItemProcesso.Id, itemParams.SubProcessId, origem, prazoId)
+                futureDateInfo = Domain.AgendamentoItem.List(itemParams.ItemProcesso.Id, itemParams.SubProcessId, origem, prazoId)
             Else
-                futureDateInfo = Objects.AgendamentoItem.List(itemParams.ItemProcesso.Id, itemParams.SubProcessId, origem, 0, $"{etapaId}_{prazoId}")
+                futureDateInfo = Domain.AgendamentoItem.List(itemParams.ItemProcesso.Id, itemParams.SubProcessId, origem, 0, $"{etapaId}_{prazoId}")
             End If
 
             Dim nextDateInfo = futureDateInfo.FirstOrDefault()
@@ -814,12 +814,12 @@ Public Module Acao
     ''' </summary>
     Private Sub AtribuiEtapaItem(ByVal etapaItem As Objects.EtapaItem, ByVal UserId As Integer)
         Dim lEtapaItem As Objects.EtapaItem
-        lEtapaItem = Objects.EtapaItem.GetInfo(etapaItem.Id, False)
+        lEtapaItem = Domain.EtapaItem.GetInfo(etapaItem.Id, False)
         If (lEtapaItem.UsuVinculado <> UserId) Then
             lEtapaItem.UsuVinculado = UserId
-            Objects.EtapaItem.Update(lEtapaItem)
-            Execucao.HistoricoUsuarioVinculado(lEtapaItem, ItemProcess.GetInfo(etapaItem.ItemProcessoId, Nothing))
-            Objects.HistoricoItem.Create(etapaItem, Nothing, String.Format(MngGlossary.GetText("itemattached"), UserId), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
+            Domain.EtapaItem.Update(lEtapaItem)
+            Execucao.HistoricoUsuarioVinculado(lEtapaItem, ItemProcess.GetInfo(etapaItem.ItemProcessoId))
+            Domain.HistoricoItem.Create(etapaItem, Nothing, String.Format(MngGlossary.GetText("itemattached"), UserId), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
         End If
 
     End Sub
@@ -829,19 +829,19 @@ Public Module Acao
     ''' process finalization with the caller's step item.
     ''' </summary>
     Private Sub FinalizaItem(ByVal etapaItem As Objects.EtapaItem)
-        Dim lEtapasItem = Objects.EtapaItem.List(etapaItem.ItemProcessoId, -1, False, 0, False)
+        Dim lEtapasItem = Domain.EtapaItem.List(etapaItem.ItemProcessoId, -1, False, 0, False)
         For i = 0 To lEtapasItem.Count - 1
-            Objects.EtapaItem.Delete(lEtapasItem(i).Id)
+            Domain.EtapaItem.Delete(lEtapasItem(i).Id)
         Next
-        Dim lItemProcesso As Objects.ItemProcesso = Objects.ItemProcessoAtivo.GetInfo(etapaItem.ItemProcessoId, Nothing)
+        Dim lItemProcesso As Objects.ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(etapaItem.ItemProcessoId, Nothing)
         lItemProcesso.Finalizado = True
-        Objects.ItemProcessoAtivo.Update(lItemProcesso)
+        Domain.ItemProcessoAtivo.Update(lItemProcesso)
 
-        Objects.HistoricoItem.Create(etapaItem, Nothing, MngGlossary.GetText("actionended"), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
+        Domain.HistoricoItem.Create(etapaItem, Nothing, MngGlossary.GetText("actionended"), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
 
         'Finaliza o processo
-        Dim lProcesso As Objects.Processo = Objects.Processo.GetInfo(lItemProcesso.ProcessoId)
-        Dim lEtapa As Objects.EtapaProcesso = Objects.EtapaProcesso.GetInfo(etapaItem.EtapaId, Nothing)
+        Dim lProcesso As Objects.Processo = Domain.Processo.GetInfo(lItemProcesso.ProcessoId)
+        Dim lEtapa As Objects.EtapaProcesso = Domain.EtapaProcesso.GetInfo(etapaItem.EtapaId, Nothing)
         Dim lParams As New ExecParametros(New ItemParametro(lItemProcesso, etapaItem, lProcesso, lEtapa), ComponenteProcesso.Finalizacao, 0, False)
         ControleItem.Finaliza(lParams)
     End Sub
@@ -853,7 +853,7 @@ Public Module Acao
     Private Sub DelegaEtapaItem(ByVal etapaItem As Objects.EtapaItem, ByVal listaAcesso As String)
 
         For i As Integer = 0 To etapaItem.Users.Count - 1
-            Objects.EtapaItemEditors.Delete(etapaItem.Users(i).Id)
+            Domain.EtapaItemEditors.Delete(etapaItem.Users(i).Id)
         Next
         Dim lUsers As List(Of Integer)
         lUsers = Execucao.GetAllUsers(listaAcesso)
@@ -862,8 +862,8 @@ Public Module Acao
         etapaItem.ListaEdicao = listaAcesso
         etapaItem.UsuVinculado = 0
 
-        Objects.EtapaItem.Update(etapaItem)
-        Objects.HistoricoItem.Create(etapaItem, Nothing, String.Format(MngGlossary.GetText("itemdelegated"), listaAcesso), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
+        Domain.EtapaItem.Update(etapaItem)
+        Domain.HistoricoItem.Create(etapaItem, Nothing, String.Format(MngGlossary.GetText("itemdelegated"), listaAcesso), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
     End Sub
 
     ''' <summary>
@@ -886,8 +886,8 @@ Public Module Acao
 
         'Inclui todos os usuários do nó à lista de execução, caso já não esteja definido
         etapaItem.ListaEdicao = listaAcesso
-        Objects.EtapaItem.Update(etapaItem)
-        Objects.HistoricoItem.Create(etapaItem, Nothing, String.Format(MngGlossary.GetText("roleadded"), listaAcesso), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
+        Domain.EtapaItem.Update(etapaItem)
+        Domain.HistoricoItem.Create(etapaItem, Nothing, String.Format(MngGlossary.GetText("roleadded"), listaAcesso), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
     End Sub
 
     ''' <summary>
@@ -895,20 +895,20 @@ Public Module Acao
     ''' not restore it.
     ''' </summary>
     Private Sub DesviaItem(ByVal etapaItem As Objects.EtapaItem, ByVal etapaId As Integer)
-        Objects.EtapaItem.Delete(etapaItem.Id)
+        Domain.EtapaItem.Delete(etapaItem.Id)
         'Desvia item para outra etapa
-        Dim lEtapaItem As Objects.EtapaProcesso = Objects.EtapaProcesso.GetInfo(etapaItem.EtapaId, Nothing)
-        Dim lProcesso As Objects.Processo = Objects.Processo.GetInfo(lEtapaItem.ProcessoId)
-        Dim lParams As New ItemParametro(Objects.ItemProcessoAtivo.GetInfo(etapaItem.ItemProcessoId, Nothing), etapaItem, lProcesso, lEtapaItem)
+        Dim lEtapaItem As Objects.EtapaProcesso = Domain.EtapaProcesso.GetInfo(etapaItem.EtapaId, Nothing)
+        Dim lProcesso As Objects.Processo = Domain.Processo.GetInfo(lEtapaItem.ProcessoId)
+        Dim lParams As New ItemParametro(Domain.ItemProcessoAtivo.GetInfo(etapaItem.ItemProcessoId, Nothing), etapaItem, lProcesso, lEtapaItem)
         Dim lExecParams As New ExecParametros(lParams, ComponenteProcesso.Acao, etapaId, False)
         If (Execucao.ExecutaWF(lExecParams).Retorno = RetornoExecucao.TpRetorno.NaoExecutado) Then
             Throw New Exception("Error on item redirection - exec workflow returned error")
         End If
-        Objects.HistoricoItem.Create(etapaItem, Nothing, String.Format(MngGlossary.GetText("stepchanged"), etapaId), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
+        Domain.HistoricoItem.Create(etapaItem, Nothing, String.Format(MngGlossary.GetText("stepchanged"), etapaId), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
     End Sub
 
     Private Sub Notifica(ByVal etapaItem As Objects.EtapaItem, ByVal itemParams As ItemParametro, ByVal notificacaoId As Integer)
-        Dim enviar As Objects.Email = Objects.Email.GetInfo(notificacaoId)
+        Dim enviar As Objects.Email = Domain.Email.GetInfo(notificacaoId)
         Dim destinatariosFinal As New Objects.Email
         destinatariosFinal.Destinatarios = getDestinatarios(itemParams, enviar.Destinatarios, True)
         destinatariosFinal.PrazoId = 0
@@ -978,7 +978,7 @@ Public Module Acao
                 Throw New Exception($"Email not sent. SMTP failure, check application logs.")
             End If
             ' History records To and CC only; BCC stays out of the log.
-            Objects.HistoricoItem.Create(etapaItem, Nothing, String.Format(MngGlossary.GetText("emailsent"), email.Titulo, $"[{ email.Destinatarios }] - CC: [{ IIf(String.IsNullOrWhiteSpace(email.DestinatariosCopia), "-", email.DestinatariosCopia) }]"), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
+            Domain.HistoricoItem.Create(etapaItem, Nothing, String.Format(MngGlossary.GetText("emailsent"), email.Titulo, $"[{ email.Destinatarios }] - CC: [{ IIf(String.IsNullOrWhiteSpace(email.DestinatariosCopia), "-", email.DestinatariosCopia) }]"), HistoryLogLevel.Info, ComponenteProcesso.Acao, etapaItem.EtapaId, 0, 0)
         Catch lEx As FormatException
             DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Error, "Email format error", lEx.ToString, DrataVia.Monitoring.EventCodes.WorkflowExecution, Nothing)
         Catch lEx As Exception
@@ -1045,7 +1045,7 @@ Public Module Acao
 
         'Gestor do workflow
         If result.IndexOf(Objects.Constantes.AgentesProcesso.GestorProcesso) > -1 Then
-            Dim lProcesso As Objects.Processo = Objects.Processo.GetInfo(itemParams.ItemProcesso.ProcessoId)
+            Dim lProcesso As Objects.Processo = Domain.Processo.GetInfo(itemParams.ItemProcesso.ProcessoId)
             Dim newListaGestores As New System.Text.StringBuilder
             For Each userId As Integer In Execucao.GetAllUsers(lProcesso.Gestores)
                 lUser = UserInfoManager.GetUser(userId)
@@ -1067,7 +1067,7 @@ Public Module Acao
 
             Dim fields As New List(Of String)
             fields.Add("Readers(0).UserId")
-            Dim itemProcessoInfo As Objects.ItemProcesso = Objects.ItemProcessoAtivo.GetInfo(itemParams.ItemProcesso.Id, fields)
+            Dim itemProcessoInfo As Objects.ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(itemParams.ItemProcesso.Id, fields)
 
             Dim newListaGestores As String = ""
             For Each acesso As Objects.ItemReaders In itemProcessoInfo.Readers
@@ -1095,7 +1095,7 @@ Public Module Acao
                 ' looks fo related users used by the step manager
                 ' try as a member of MNG! group as clarified with customer
 
-                Dim item = Objects.ItemProcessoAtivo.
+                Dim item = Domain.ItemProcessoAtivo.
                                     GetInfo(itemParams.ItemProcesso.Id, New List(Of String) _
                                         From {"Acessos(0).EtapaId"}).
                                     Acessos.
@@ -1115,7 +1115,7 @@ Public Module Acao
                     managers = item.Acesso.Substring(4)
                 Else
                     ' Without such an entry, the managers from the step definition are used.
-                    managers = Objects.EtapaProcesso.GetInfo(lStepId, Nothing).Gestores
+                    managers = Domain.EtapaProcesso.GetInfo(lStepId, Nothing).Gestores
                 End If
                 ' combines all user matching with the access rights into a single users
                 ' rights for the step instance
@@ -1172,7 +1172,7 @@ Public Module Acao
                 Dim lUsers As List(Of Integer) = GetResponsaveis(lStepId, itemParams.EtapaItem.ItemProcessoId, itemParams.ItemProcesso.Item.UsuOwner, itemParams.SubProcessId)
                 ' If nobody is responsible, the step's managers are used.
                 If lUsers.Count = 0 Then
-                    Dim lEtapa As Objects.EtapaProcesso = Objects.EtapaProcesso.GetInfo(lStepId, Nothing)
+                    Dim lEtapa As Objects.EtapaProcesso = Domain.EtapaProcesso.GetInfo(lStepId, Nothing)
                     lUsers.AddRange(Execucao.GetAllUsers(lEtapa.Gestores))
                 End If
                 email = ""
@@ -1226,7 +1226,7 @@ Public Module Acao
             ' in this scenario, where the workflow design did not produce
             ' any valid endpoint for the email (all were cleared, then
             ' emails are sent to process managers
-            Dim lProcesso As Objects.Processo = Objects.Processo.GetInfo(processoId)
+            Dim lProcesso As Objects.Processo = Domain.Processo.GetInfo(processoId)
             Dim hasRecipient As Boolean = False
             Dim lUser As DrataVia.Objects.Interfaces.IUserInfo
             For Each userId As Integer In Execucao.GetAllUsers(lProcesso.Gestores)
@@ -1255,7 +1255,7 @@ Public Module Acao
         Try
             lEtapasItem = GetStepItemInfo(ItemProcessoId, EtapaId, subProcessId)
             If ((lEtapasItem Is Nothing)) Then
-                Dim lEtapaInfo As Objects.EtapaProcesso = Objects.EtapaProcesso.GetInfo(EtapaId, Nothing)
+                Dim lEtapaInfo As Objects.EtapaProcesso = Domain.EtapaProcesso.GetInfo(EtapaId, Nothing)
                 lEtapasItem = New Objects.EtapaItem() With {
                 .EtapaId = EtapaId,
                 .ItemProcessoId = ItemProcessoId,
@@ -1289,7 +1289,7 @@ Public Module Acao
     Private Function GetStepItemInfo(itemProcessId As Integer, stepId As Integer, subProcessId As Integer) As Objects.EtapaItem
 
         Dim stepInfo As Objects.EtapaItem
-        Dim allstepInfo As IEnumerable(Of Objects.EtapaItem) = Objects.EtapaItem.List(itemProcessId, stepId, False, 0, True)
+        Dim allstepInfo As IEnumerable(Of Objects.EtapaItem) = Domain.EtapaItem.List(itemProcessId, stepId, False, 0, True)
 
         If (allstepInfo Is Nothing) OrElse (allstepInfo.Count = 0) Then
             Return Nothing
@@ -1447,8 +1447,8 @@ Public Module Acao
             Dim result As Objects.AcaoItem
             Dim actionInfo As Objects.AcaoItem =
                     If(Me.ProcessId > 0,
-                       Objects.AcaoItem.GetNextByProcess(Me.ProcessId),
-                       Objects.AcaoItem.GetNextReexecution(last))
+                       Domain.AcaoItem.GetNextByProcess(Me.ProcessId),
+                       Domain.AcaoItem.GetNextReexecution(last))
             If (actionInfo IsNot Nothing) Then
                 Acao.ExecutaAcaoItem(actionInfo)
                 result = actionInfo

@@ -138,7 +138,7 @@ Public Module ControleItem
       ' Salva o item no banco de dados
       If ItemWorkflowAtivo.Create(itemInfo) < 1 Then
 
-        Dim errorMessage As New Text.StringBuilder("Create workflow item error.")
+        Dim errorMessage As New System.Text.StringBuilder("Create workflow item error.")
         errorMessage.AppendFormat(" ItemName : {0}", itemName)
         errorMessage.AppendFormat(" AreaOrigem : {0}", areaOrigem)
         errorMessage.AppendFormat(" ItemOrigem : {0}", itemOrigem)
@@ -160,7 +160,7 @@ Public Module ControleItem
       If prioridade = 0 Then
         ' Zero means "use the first listed priority". An empty list makes this throw, which the
         ' catch turns into UnknowError.
-        prioridade = Engine.Prioridade.List().FirstOrDefault.Valor
+        prioridade = Domain.Prioridade.List().FirstOrDefault.Valor
       End If
 
       With itemProcessoInfo
@@ -278,9 +278,9 @@ Public Module ControleItem
     Dim params As New Objects.Execucao.ItemParametro(itemInfo, etapaItem, processo, etapaProcesso)
     ' The context key must match the "WFLParams" prefix used in the name templates above, or the
     ' placeholders stay unresolved.
-    Context.SetContextValue("WFLParams", params)
+    Library.Context.SetContextValue("WFLParams", params)
 
-    Return Context.ReplaceContextStrs(itemInfo.Item.Nome)
+    Return Library.Context.ReplaceContextStrs(itemInfo.Item.Nome)
 
   End Function
 
@@ -339,7 +339,7 @@ Public Module ControleItem
 
       ' Defineo a prioridade de acordo com a default
       If prioridade = 0 Then
-        prioridade = Engine.Prioridade.List().FirstOrDefault.Valor
+        prioridade = Domain.Prioridade.List().FirstOrDefault.Valor
       End If
 
       Dim itemProcessoInfo As New Objects.ItemProcesso
@@ -432,7 +432,7 @@ Public Module ControleItem
 
     End If
 
-    Dim itemsNoSons = Engine.ItemWorkflow.List(0, Nothing, Nothing, itemWorkflow.Id, True)
+    Dim itemsNoSons = Domain.ItemWorkflow.List(0, Nothing, Nothing, itemWorkflow.Id, True)
     For index = 0 To itemsNoSons.Count - 1
       returnedItem = GetReturnItem(ItemProcess.List(itemsNoSons(index).Id, -1, -1, ""), processoId, somenteAtivo)
       If returnedItem IsNot Nothing Then
@@ -442,7 +442,7 @@ Public Module ControleItem
     Next
 
     If itemWorkflow.ItemOrigem > 0 Then
-      Dim otherSons = Engine.ItemWorkflow.List(0, Nothing, Nothing, itemWorkflow.ItemOrigem, True)
+      Dim otherSons = Domain.ItemWorkflow.List(0, Nothing, Nothing, itemWorkflow.ItemOrigem, True)
       For index = 0 To otherSons.Count - 1
         returnedItem = GetReturnItem(ItemProcess.List(otherSons(index).Id, -1, -1, ""), processoId, somenteAtivo)
         If returnedItem IsNot Nothing Then
@@ -649,12 +649,12 @@ Public Module ControleItem
 
       ' One file per day, named with the yyyyMMdd pattern. Concurrent closings append to the same
       ' file.
-      Dim fileName As String = String.Concat(path, "\", DateTime.Now.ToString("yyyyMMdd"), ".txt")
+      Dim fileName As String = String.Concat(path, "\", Date.Now.ToString("yyyyMMdd"), ".txt")
       Dim logContent As New System.Text.StringBuilder
 
       logContent.AppendLine("-------------------------------------")
       logContent.AppendLine("-------------------------------------")
-      logContent.AppendLine(DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"))
+      logContent.AppendLine(Date.Now.ToString("yyyy-MM-dd HH:mm:ss"))
       logContent.AppendLine(eventCode.ToString)
       logContent.AppendLine(eventType.ToString)
       logContent.AppendLine(category)
@@ -748,7 +748,7 @@ Public Module ControleItem
 
       ' History is attributed to UserInfoManager.CurrentUser, not to a passed-in id, so a current
       ' user must be available.
-      Engine.HistoricoItem.Create(
+      Domain.HistoricoItem.Create(
           CType(itemInfo.Item, Objects.ItemWorkflow),
           String.Format(MngGlossary.GetText("msgrestartpr"), processoInfoAtual.Nome, DrataVia.AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.FullName),
           Objects.Constantes.HistoryLogLevel.INFO,
@@ -835,7 +835,7 @@ Public Module ControleItem
 
       ItemWorkflowAtivo.Update(itemInfo)
 
-      Engine.HistoricoItem.Create(
+      Domain.HistoricoItem.Create(
       itemInfo,
         String.Format(MngGlossary.GetText("msgrestart"), DrataVia.AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.FullName),
       Objects.Constantes.HistoryLogLevel.INFO,
@@ -958,7 +958,7 @@ Public Module ControleItem
 
       Catch ex As Exception
 
-        Dim sb As New Text.StringBuilder
+        Dim sb As New System.Text.StringBuilder
 
         sb.AppendLine("ControleItem.FinalizaItemProcesso() Execution Error")
         sb.AppendFormat("Item Name: {0}", itemProcesso.Item.Nome)
@@ -1046,7 +1046,7 @@ Public Module ControleItem
 
       Catch ex As Exception
 
-        Dim sb As New Text.StringBuilder
+        Dim sb As New System.Text.StringBuilder
 
         sb.AppendLine("ControleItem.FinalizaItemWorkflow() Execution Error")
         sb.AppendFormat("Item Name: {0}", itemProcesso.Item.Nome)

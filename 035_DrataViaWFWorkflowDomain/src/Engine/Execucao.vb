@@ -738,7 +738,7 @@ Public Module Execucao
                 ' By now EventoId holds whatever routing left in execParams. After a successor or
                 ' a resumed pending event has been assigned, that event's status is applied, not
                 ' the status of the event that started this Run.
-                Dim eventoInfo As Evento = Evento.GetInfo(execParams.EventoId)
+                Dim eventoInfo As Objects.Evento = Evento.GetInfo(execParams.EventoId)
 
                 If String.IsNullOrWhiteSpace(eventoInfo.Status) = False Then
                     If execParams.ItemInfo.SubProcessId > 0 Then
@@ -803,7 +803,7 @@ Public Module Execucao
         Dim macroEval As Boolean = True
 
         'preparando eventos após Saídas
-        Dim listaEventos As New List(Of EventoPendente)
+        Dim listaEventos As New List(Of Objects.EventoPendente)
         ' For an Atividade origin, the AtividadeDuplicada call above can replace Saidas with
         ' recorded exits, or empty it, before this loop reads them.
         For Each saida In execParams.Saidas
@@ -832,8 +832,8 @@ Public Module Execucao
             Return False
         End If
 
-        Dim atalhoInfo As Atalho = Atalho.GetInfo(execParams.OrigemId)
-        Dim listaEventos As New List(Of EventoPendente)
+        Dim atalhoInfo As Objects.Atalho = Atalho.GetInfo(execParams.OrigemId)
+        Dim listaEventos As New List(Of Objects.EventoPendente)
 
         If PegaProximaExecucao(execParams, listaEventos, atalhoInfo.ParentId, execParams.Origem, True) = False Then
             Throw New Exception(String.Format("Destination link not found for : {0}[{1}]", atalhoInfo.Nome, atalhoInfo.Id))
@@ -853,10 +853,10 @@ Public Module Execucao
     ''' <remarks>If more than one successor is to be found true is returned and the successors will 
     ''' be created by the caller function, based on the params provided. Failure to locate a 
     ''' successor event will return the method with False</remarks>
-    Private Function PegaProximaExecucao(ByRef execParams As WFExec.ExecParametros, ByRef eventosPendentes As List(Of EventoPendente), ByVal origemId As Int32, ByVal origemTipo As Constantes.ComponenteProcesso, ByVal execSet As Boolean) As Boolean
+    Private Function PegaProximaExecucao(ByRef execParams As WFExec.ExecParametros, ByRef eventosPendentes As List(Of Objects.EventoPendente), ByVal origemId As Int32, ByVal origemTipo As Constantes.ComponenteProcesso, ByVal execSet As Boolean) As Boolean
 
         'pegando próximo evento
-        Dim eventos As IEnumerable(Of Evento) = Nothing
+        Dim eventos As IEnumerable(Of Objects.Evento) = Nothing
         ' A zero origin id skips the lookup and returns False, the same as an origin without
         ' events.
         If origemId Then
@@ -870,7 +870,7 @@ Public Module Execucao
 
 
         'executa ou cria pendências de acordo com os eventos sucessores
-        For Each ProximoEvento As Evento In eventos
+        For Each ProximoEvento As Objects.Evento In eventos
             ' The completion record is written before Origem and OrigemId are overwritten, so it
             ' names the component just finished.
             If execSet Then
@@ -881,7 +881,7 @@ Public Module Execucao
                 execParams.EventoId = ProximoEvento.Id
             Else
 
-                Dim _eventoPendente As New EventoPendente
+                Dim _eventoPendente As New Objects.EventoPendente
                 With _eventoPendente
 
                     .ItemProcessoId = execParams.ItemInfo.ItemProcesso.Id
@@ -915,7 +915,7 @@ Public Module Execucao
     ''' </summary>
     ''' <param name="execParams">Parameters used for the execution workflow</param>
     ''' <param name="eventosPendentes">List of events that should happen on the database</param>
-    Private Sub AjustaPendencias(ByVal execParams As WFExec.ExecParametros, ByVal eventosPendentes As IEnumerable(Of EventoPendente))
+    Private Sub AjustaPendencias(ByVal execParams As WFExec.ExecParametros, ByVal eventosPendentes As IEnumerable(Of Objects.EventoPendente))
 
 #Region "Pending Execs"
         ' New events take ExecOrder 1..n, and existing pending events of this step item are
@@ -964,7 +964,7 @@ Public Module Execucao
             execParams.Origem = Constantes.ComponenteProcesso.DDP
         End If
 
-        Dim _eventosPendentes As New List(Of EventoPendente)
+        Dim _eventosPendentes As New List(Of Objects.EventoPendente)
 
         Dim _defined As Boolean
 
@@ -1044,7 +1044,7 @@ Public Module Execucao
 
         End If
 
-        Dim listaEventos As New List(Of EventoPendente)
+        Dim listaEventos As New List(Of Objects.EventoPendente)
         'preparando execução dos eventos encadeados
 
         For i As Integer = 0 To execParams.Atividades.Count - 1
@@ -1056,7 +1056,7 @@ Public Module Execucao
                 execParams.ItemInfo.EtapaItem.SubProcessId = execParams.Atividades(i).SubProcessId
 
             Else
-                Dim _Pendencia As New EventoPendente()
+                Dim _Pendencia As New Objects.EventoPendente()
                 _Pendencia.ItemProcessoId = execParams.ItemInfo.ItemProcesso.Id
                 ' OrigemId was switched to the first chained activity at i = 0, so that activity
                 ' is the trigger recorded for the rest.
@@ -1151,7 +1151,7 @@ Public Module Execucao
             onb_EtapaId = execParams.OrigemId
 
             If execParams.Origem = Constantes.ComponenteProcesso.PontoEntrada Then
-                Dim pontoEntrada As PontoEntrada = PontoEntrada.GetInfo(execParams.OrigemId)
+                Dim pontoEntrada As Objects.PontoEntrada = Domain.PontoEntrada.GetInfo(execParams.OrigemId)
 
                 If pontoEntrada Is Nothing OrElse pontoEntrada.Id < 1 Then
                     Throw New Exception("Entry point information not found : " & execParams.OrigemId)
@@ -1227,7 +1227,7 @@ Public Module Execucao
                                         onb_EtapaId,
                                         execParams.ItemInfo.EtapaItem.SubProcessId)
 
-            Dim etapaInfo As EtapaProcesso = EtapaProcesso.GetInfo(onb_EtapaId)
+            Dim etapaInfo As Objects.EtapaProcesso = EtapaProcesso.GetInfo(onb_EtapaId)
 
             If etapaInfo Is Nothing OrElse etapaInfo.Id < 1 Then
                 Throw New Exception("Step not found : " & onb_EtapaId & " - Execution halted")
@@ -1257,7 +1257,7 @@ Public Module Execucao
             execParams.DeleteEtapaItemId = execParams.ItemInfo.EtapaItem.Id
 
             'Criando nova etapaItem
-            Dim NewStepItemInfo As New EtapaItem()
+            Dim NewStepItemInfo As New Objects.EtapaItem()
 
             With NewStepItemInfo
                 .EtapaId = onb_EtapaId
@@ -1332,7 +1332,7 @@ Public Module Execucao
                 ' Writes the end entry of the step item being left, at most once per call because
                 ' of criaEtapaItem.
                 If criaEtapaItem Then
-                    Dim GonItem As EtapaItem = EtapaItem.GetInfo(execParams.DeleteEtapaItemId, False)
+                    Dim GonItem As Objects.EtapaItem = EtapaItem.GetInfo(execParams.DeleteEtapaItemId, False)
                     If GonItem IsNot Nothing Then
                         Dim GonEtapa = EtapaProcesso.GetInfo(GonItem.EtapaId)
                         If GonEtapa IsNot Nothing Then
@@ -1393,14 +1393,14 @@ Public Module Execucao
 
                 If _stepLimits IsNot Nothing Then
 
-                    Dim InfoSLA As New SLAExecInfo
+                    Dim InfoSLA As New WFExec.SLAExecInfo
 
                     InfoSLA.EtapaId = NewStepItemInfo.EtapaId
                     InfoSLA.IsProcessSLA = isProcessSLA
-                    InfoSLA.SLAValues = New List(Of SLAExecInfo.SLAValueDefinition)
+                    InfoSLA.SLAValues = New List(Of WFExec.SLAExecInfo.SLAValueDefinition)
 
 
-                    Dim slaDef As SLAExecInfo.SLAValueDefinition
+                    Dim slaDef As WFExec.SLAExecInfo.SLAValueDefinition
                     For Each limit In _stepLimits
 
                         slaDef.SLAId = limit.Id
@@ -1469,7 +1469,7 @@ Public Module Execucao
     ''' </summary>
     ''' <param name="itemWorkflowId">Item workflow ID</param>
     ''' <param name="infoEtapaProcesso">Step definition</param>
-    Public Sub CheckWipeData(ByVal itemWorkflowId As Int32, ByVal infoEtapaProcesso As EtapaProcesso)
+    Public Sub CheckWipeData(ByVal itemWorkflowId As Int32, ByVal infoEtapaProcesso As Objects.EtapaProcesso)
         ' Each deletion needs both the global setting and the step's own flag.
         If Library.Settings.GetSetting(Of Boolean)("Lorvavex.Steps.AllowWipeExecData", False) Then
             If infoEtapaProcesso.DelStepHistory Then
@@ -1486,7 +1486,7 @@ Public Module Execucao
     ''' <summary>
     ''' Writes nothing for a step item with no bound user.
     ''' </summary>
-    Friend Sub HistoricoUsuarioVinculado(ByVal etapaItemInfo As EtapaItem, ByVal itemProcessoInfo As Interfaces.IWItemProcesso)
+    Friend Sub HistoricoUsuarioVinculado(ByVal etapaItemInfo As Objects.EtapaItem, ByVal itemProcessoInfo As Interfaces.IWItemProcesso)
         If etapaItemInfo.UsuVinculado <> 0 Then
             HistoricoItem.Create(etapaItemInfo, itemProcessoInfo, MngGlossary.GetText("usrattached"), Constantes.HistoryLogLevel.Verbose, Constantes.ComponenteProcesso.Etapa, etapaItemInfo.EtapaId, 0, etapaItemInfo.UsuVinculado)
         End If
@@ -1498,9 +1498,9 @@ Public Module Execucao
     ''' filtered by restrictions, and finally the step managers. Users is reset first, so a repeated
     ''' call starts from scratch.
     ''' </summary>
-    Public Sub VerificaRestricoes(ByRef etapaItem As EtapaItem, ByVal etapa As EtapaProcesso, ByVal userExec As Int32)
+    Public Sub VerificaRestricoes(ByRef etapaItem As Objects.EtapaItem, ByVal etapa As Objects.EtapaProcesso, ByVal userExec As Int32)
 
-        etapaItem.Users = New List(Of EtapaItemEditors)
+        etapaItem.Users = New List(Of Objects.EtapaItemEditors)
 
 #Region "Acessos / Restrições do Item"
         Dim Datafields As New List(Of String)
@@ -1570,7 +1570,7 @@ Public Module Execucao
     ''' Removes users excluded for this item process, step and subprocess. The loop walks backwards
     ''' so RemoveAt does not shift entries not yet visited.
     ''' </summary>
-    Private Sub TrataExclusoes(ByRef etapaItem As EtapaItem)
+    Private Sub TrataExclusoes(ByRef etapaItem As Objects.EtapaItem)
 
         If etapaItem.Users.Any = False Then Exit Sub
 
@@ -1591,11 +1591,11 @@ Public Module Execucao
         Next
 
     End Sub
-    Private Sub TestaAcessosItem(ByRef etapaItem As EtapaItem, ByVal dadosItem As ItemProcesso)
+    Private Sub TestaAcessosItem(ByRef etapaItem As Objects.EtapaItem, ByVal dadosItem As ItemProcesso)
 
         'verificando acesso do item relacionado a etapa em execução
 
-        Dim listaAcesso As New List(Of ItemAcesso)
+        Dim listaAcesso As New List(Of Objects.ItemAcesso)
 
         Dim etapaId As Int32 = etapaItem.EtapaId
         Dim subProcessId As Int32 = etapaItem.SubProcessId
@@ -1674,12 +1674,12 @@ Public Module Execucao
     ''' Only tokens starting with "u" are taken as user ids here. For example, "u12;7;u12" adds user
     ''' 12 once; numeric tokens are used by TestaListaAcesso.
     ''' </summary>
-    Private Sub TestaRestricoesUsuario(ByRef etapaItem As EtapaItem, ByVal dadosItem As ItemProcesso)
+    Private Sub TestaRestricoesUsuario(ByRef etapaItem As Objects.EtapaItem, ByVal dadosItem As ItemProcesso)
 
         Dim etapaId As Int32 = etapaItem.EtapaId
         Dim subProcessId As Int32 = etapaItem.SubProcessId
 
-        Dim listaRestricao As New List(Of ItemRestricao)
+        Dim listaRestricao As New List(Of Objects.ItemRestricao)
 
         If dadosItem.Restricoes IsNot Nothing AndAlso dadosItem.Restricoes.Any Then
             listaRestricao = (From rest In dadosItem.Restricoes _
@@ -1726,7 +1726,7 @@ Public Module Execucao
     ''' steps, then the last executor of the step named after the AcessoExecEtapa prefix. A result
     ''' of 0 adds nobody.
     ''' </summary>
-    Private Sub TestaVinculoUsuario(ByRef etapaItem As EtapaItem, ByVal etapa As EtapaProcesso, ByVal userExec As Int32, ByVal itemWorkflowId As Int32, ByVal itemOwner As Int32)
+    Private Sub TestaVinculoUsuario(ByRef etapaItem As Objects.EtapaItem, ByVal etapa As Objects.EtapaProcesso, ByVal userExec As Int32, ByVal itemWorkflowId As Int32, ByVal itemOwner As Int32)
 
         Dim vinculado As Int32 = 0
 
@@ -1758,7 +1758,7 @@ Public Module Execucao
         End If
 
         If vinculado Then
-            Dim Restricao As New EtapaItemEditors()
+            Dim Restricao As New Objects.EtapaItemEditors()
             With Restricao
                 .UserId = vinculado
                 .EtapaItem = etapaItem
@@ -1773,12 +1773,12 @@ Public Module Execucao
     ''' tokens joined with ";". For example, "3;u9;5" gives "3;5". Without restrictions, the access
     ''' list is used as is.
     ''' </summary>
-    Private Sub TestaListaAcesso(ByRef etapaItem As EtapaItem, ByVal dadosItem As ItemProcesso, ByVal allUserIds As List(Of Integer))
+    Private Sub TestaListaAcesso(ByRef etapaItem As Objects.EtapaItem, ByVal dadosItem As ItemProcesso, ByVal allUserIds As List(Of Integer))
 
         Dim etapaId As Int32 = etapaItem.EtapaId
         Dim subProcessId As Int32 = etapaItem.SubProcessId
 
-        Dim listaRestricao As New List(Of ItemRestricao)
+        Dim listaRestricao As New List(Of Objects.ItemRestricao)
 
         If dadosItem.Restricoes IsNot Nothing AndAlso dadosItem.Restricoes.Any Then
             listaRestricao = (From rest In dadosItem.Restricoes _
@@ -1847,7 +1847,7 @@ Public Module Execucao
 
     End Sub
 
-    Private Sub AddUserList(ByRef etapaItem As EtapaItem, ByVal acessos As List(Of ItemAcesso))
+    Private Sub AddUserList(ByRef etapaItem As Objects.EtapaItem, ByVal acessos As List(Of Objects.ItemAcesso))
         Dim ListaAcesso As String = String.Empty
         For i As Int32 = 0 To acessos.Count - 1
             If acessos(i).Acesso.StartsWith("MNG!") = False Then
@@ -1862,11 +1862,11 @@ Public Module Execucao
     ''' <summary>
     ''' Appends without checking for users already present.
     ''' </summary>
-    Public Sub AddUsuarios(ByRef etapaItem As EtapaItem, ByVal usuarios As List(Of Int32))
+    Public Sub AddUsuarios(ByRef etapaItem As Objects.EtapaItem, ByVal usuarios As List(Of Int32))
 
         For i As Int32 = 0 To usuarios.Count - 1
 
-            Dim Restricao As New EtapaItemEditors()
+            Dim Restricao As New Objects.EtapaItemEditors()
 
             With Restricao
                 .UserId = usuarios(i)
@@ -1917,10 +1917,10 @@ Public Module Execucao
     ''' before saving.
     ''' </summary>
     Public Sub DesvinculaEtapaItem(ByVal etapaItemId As Int32, ByVal UserId As Integer)
-        Dim etapaItemInfo As EtapaItem = EtapaItem.GetInfo(etapaItemId, False)
+        Dim etapaItemInfo As Objects.EtapaItem = EtapaItem.GetInfo(etapaItemId, False)
         If etapaItemInfo IsNot Nothing AndAlso etapaItemInfo.Id >= 1 Then
 
-            Dim etapa As EtapaProcesso = EtapaProcesso.GetInfo(etapaItemInfo.EtapaId, Nothing)
+            Dim etapa As Objects.EtapaProcesso = EtapaProcesso.GetInfo(etapaItemInfo.EtapaId, Nothing)
 
             etapaItemInfo.UsuVinculado = 0
             etapaItemInfo.ListaEdicao = etapa.Acesso
@@ -1934,12 +1934,12 @@ Public Module Execucao
     ''' Opens the statistics record with the creation time and zero durations; CalculaEstatistica
     ''' closes it when the step item is deleted.
     ''' </summary>
-    Private Sub CriaEstatisticaEtapaItem(ByVal novaEtapaItem As EtapaItem, _
+    Private Sub CriaEstatisticaEtapaItem(ByVal novaEtapaItem As Objects.EtapaItem, _
                                         ByVal processoId As Int32, ByVal userId As Integer, _
                                         ByVal itemEtapaId As Integer)
         'criando Estatística para a Etapa
 
-        Dim estatisticaInfo As New EstatisticaEtapa()
+        Dim estatisticaInfo As New Objects.EstatisticaEtapa()
         With estatisticaInfo
             .Processo = Processo.GetInfo(processoId)
             .ItemProcessoId = novaEtapaItem.ItemProcessoId
@@ -1970,7 +1970,7 @@ Public Module Execucao
     ''' </summary>
     Private Function ExecutaDecisao(ByVal execParams As WFExec.ExecParametros) As WFExec.RetornoExecucao
 
-        Dim decisaoInfo As Decisao = Decisao.GetInfo(execParams.OrigemId)
+        Dim decisaoInfo As Objects.Decisao = Decisao.GetInfo(execParams.OrigemId)
 
         If decisaoInfo.Assinar = True And execParams.Origem <> Constantes.ComponenteProcesso.ConditionalGate Then
 
@@ -2022,7 +2022,7 @@ Public Module Execucao
             ' Counts distinct executors of entries for this decision in this step item, and any
             ' DDP entry for another decision clears ItemFinalizado. For example, QtdUsers 3 with
             ' entries by users 4, 4 and 7 counts 2, so the decision waits.
-            For Each Historico As HistoricoItem In ListaHistorico
+            For Each Historico As Objects.HistoricoItem In ListaHistorico
                 If Historico.TipoAcao = Constantes.ComponenteProcesso.DDP Then
 
                     If Historico.AcaoId <> execParams.OrigemId Then
@@ -2084,7 +2084,7 @@ Public Module Execucao
     ''' Binds the deciding user, logging the binding only when it changes, then applies the decision
     ''' status to the reloaded item.
     ''' </summary>
-    Private Function RetornaDecisaoOK(decisaoInfo As Decisao, ByVal execParams As WFExec.ExecParametros) As WFExec.RetornoExecucao
+    Private Function RetornaDecisaoOK(decisaoInfo As Objects.Decisao, ByVal execParams As WFExec.ExecParametros) As WFExec.RetornoExecucao
 
         If execParams.ItemInfo.EtapaItem.UsuVinculado <> execParams.UserId Then
             execParams.ItemInfo.EtapaItem.UsuVinculado = execParams.UserId
@@ -2106,7 +2106,7 @@ Public Module Execucao
     End Function
     Private Function ExecutaAtividadeSaida(ByVal ExecParams As WFExec.ExecParametros) As WFExec.RetornoExecucao
 
-        Dim Saida As AtividadeSaida
+        Dim Saida As Objects.AtividadeSaida
 
         ' The history entry is written only with the trace setting on. The exit itself is routed
         ' afterwards in TrataSaidas.
@@ -2127,14 +2127,14 @@ Public Module Execucao
     End Function
 
     Private Function ExecutaAtividade(ByVal execParams As WFExec.ExecParametros) As WFExec.RetornoExecucao
-        Dim ModuloInfo As Modulo = Nothing
+        Dim ModuloInfo As Objects.Modulo = Nothing
         Try
 
             ' When exits are supplied on entry, the activity is not run again and
             ' PreparaEventoSucessor routes them.
             If execParams.Saidas.Count > 0 Then Return (New WFExec.RetornoExecucao(WFExec.RetornoExecucao.TpRetorno.OK))
 
-            Dim AtividadeInfo As Atividade = Atividade.GetInfo(execParams.OrigemId)
+            Dim AtividadeInfo As Objects.Atividade = Atividade.GetInfo(execParams.OrigemId)
 
             HistoricoItem.Create(execParams.ItemInfo.EtapaItem, execParams.ItemInfo.ItemProcesso, _
                                     AtividadeInfo.Nome, _
@@ -2233,7 +2233,7 @@ Public Module Execucao
                         'verificando saída somente caso este método não tenha sido chamado por uma execução de saída
                         If execParams.Saidas.Count = 0 Then
 
-                            Dim saidas As IEnumerable(Of AtividadeSaida) = AtividadeSaida.List(AtividadeInfo.Id)
+                            Dim saidas As IEnumerable(Of Objects.AtividadeSaida) = AtividadeSaida.List(AtividadeInfo.Id)
 
                             ' Without exits from the caller, exactly one exit must exist; none or
                             ' several throw.
@@ -2309,9 +2309,9 @@ Public Module Execucao
             'eliminando pendências
             EliminaPendencias(Processos(i).Id)
 
-            Dim processoInfo As Processo = Processo.GetInfo(Processos(i).ProcessoId)
-            Dim Etapas As IEnumerable(Of EtapaItem) = EtapaItem.List(Processos(i).Id, -1, False, 0, False)
-            Dim Etapa As EtapaProcesso
+            Dim processoInfo As Objects.Processo = Processo.GetInfo(Processos(i).ProcessoId)
+            Dim Etapas As IEnumerable(Of Objects.EtapaItem) = EtapaItem.List(Processos(i).Id, -1, False, 0, False)
+            Dim Etapa As Objects.EtapaProcesso
 
             'historico de cancelamento
             HistoricoItem.Create(execParams.ItemInfo.EtapaItem, execParams.ItemInfo.ItemProcesso, _
@@ -2392,7 +2392,7 @@ Public Module Execucao
             End If
 
             'se tem pendencias, forçando uma execução para o fimprocesso   
-            Dim PendenciaWF As New EventoPendente
+            Dim PendenciaWF As New Objects.EventoPendente
             With PendenciaWF
                 If execParams.ItemInfo.EtapaItem IsNot Nothing Then
                     .EtapaId = execParams.ItemInfo.EtapaItem.EtapaId
@@ -2414,8 +2414,8 @@ Public Module Execucao
         End If
 
         ' Code to finish the item starts HERE
-        Dim AllItens As IEnumerable(Of EtapaItem) = EtapaItem.List(execParams.ItemInfo.ItemProcesso.Id, -1, False, 0, False)
-        Dim processoInfo As Processo
+        Dim AllItens As IEnumerable(Of Objects.EtapaItem) = EtapaItem.List(execParams.ItemInfo.ItemProcesso.Id, -1, False, 0, False)
+        Dim processoInfo As Objects.Processo
         If AllItens Is Nothing Then
             Return New WFExec.RetornoExecucao(WFExec.RetornoExecucao.TpRetorno.OK)
         End If
@@ -2462,12 +2462,12 @@ Public Module Execucao
         ' Fetch the Condensador item condition for the current executing workflow item
         ' Need to wait until all parallel steps are concluded to release the exec to a subsequent activity
 
-        Dim CondensadorSteps As IEnumerable(Of EtapaCondensador) = EtapaCondensador.List(execParams.OrigemId)
+        Dim CondensadorSteps As IEnumerable(Of Objects.EtapaCondensador) = EtapaCondensador.List(execParams.OrigemId)
 
         If CondensadorSteps IsNot Nothing AndAlso CondensadorSteps.Count > 0 Then
 
             'se tem sub células abertas e em execução, verifica e não prossegue o fluxo.
-            Dim ListaEtapaItem As IEnumerable(Of EtapaItem) = EtapaItem.List(execParams.ItemInfo.ItemProcesso.Id, -1, False, 0, False)
+            Dim ListaEtapaItem As IEnumerable(Of Objects.EtapaItem) = EtapaItem.List(execParams.ItemInfo.ItemProcesso.Id, -1, False, 0, False)
 
             For Each Sub_Celula In CondensadorSteps 'temos ALL SUBCELL in there (left join)
                 ' The branch's own step never blocks the join.
@@ -2487,7 +2487,7 @@ Public Module Execucao
             'pegando eventos para todos os observadores da etapa em execução
             'porém removendo os ATALHOS do select para processar posteriormente para poder prosseguir com a execução
             'caso encontre um fluxo que esteja executado ou em execução
-            Dim Eventosx As IEnumerable(Of Evento) = Evento.List(execParams.ItemInfo.ItemProcesso.ProcessoId, _
+            Dim Eventosx As IEnumerable(Of Objects.Evento) = Evento.List(execParams.ItemInfo.ItemProcesso.ProcessoId, _
                                                                 0, Constantes.ComponenteProcesso.Nenhum, execParams.OrigemId, execParams.Origem)
 
             'processando eventos e removendo os ATALHOS e tentando segui-lo, caso não chegue a um entendimento, 
@@ -2533,13 +2533,13 @@ Public Module Execucao
     ''' children, looked up the same way as the join's own events. Repeats until no event comes from
     ''' a shortcut; without shortcuts the list is returned unchanged.
     ''' </summary>
-    Private Function TrataEventosAtalho(ByVal eventosCondensador As IEnumerable(Of Evento), ByVal processoId As Int32) As IEnumerable(Of Evento)
+    Private Function TrataEventosAtalho(ByVal eventosCondensador As IEnumerable(Of Objects.Evento), ByVal processoId As Int32) As IEnumerable(Of Objects.Evento)
         'verifica se tem atalho envolvido nos eventos de condensador e se sim, 
         'enfileira todos os atalhos de destino para retorno dos eventos sucessores esperados
 
         If (From e In eventosCondensador Where CType(e.OrigemTipo, Constantes.ComponenteProcesso) = Constantes.ComponenteProcesso.Atalho).Any = False Then Return eventosCondensador
 
-        Dim retorno As New List(Of Evento)
+        Dim retorno As New List(Of Objects.Evento)
 
         For i As Int32 = 0 To eventosCondensador.Count - 1
 
@@ -2551,7 +2551,7 @@ Public Module Execucao
                 'buscando sucessores do sucessor de atalho
                 Dim Atalhos = Atalho.ListChildren(eventosCondensador(i).OrigemId)
 
-                For Each atalhoFilho As Atalho In Atalhos
+                For Each atalhoFilho As Objects.Atalho In Atalhos
                     'pegando evento filho do atalho de destino AtalhoDestId
                     Dim _eventosAtalho = Evento.List(processoId, 0, Constantes.ComponenteProcesso.Nenhum, atalhoFilho.Id, Constantes.ComponenteProcesso.Atalho)
                     retorno.AddRange(_eventosAtalho)
@@ -2613,7 +2613,7 @@ Public Module Execucao
     Private Function ExecutaObservador(ByVal execParams As WFExec.ExecParametros) As WFExec.RetornoExecucao
 
         'obtem lista de usuários observadores
-        Dim restrLista As New List(Of ItemRestricao)
+        Dim restrLista As New List(Of Objects.ItemRestricao)
 
         Dim Datafields As New List(Of String)
         Datafields.Add("Restricoes(0).AcaoId")
@@ -2631,7 +2631,7 @@ Public Module Execucao
         Dim usuarios As New List(Of Integer)
         Dim RestrStr As String()
         If restrLista.Count > 0 Then
-            For Each restricao As ItemRestricao In restrLista
+            For Each restricao As Objects.ItemRestricao In restrLista
 
                 RestrStr = restricao.Restricao.Split(";"c)
 
@@ -2669,7 +2669,7 @@ Public Module Execucao
         Else
             'se não tiver usuário selecionado, verificar no cadastro dos observadores a configuração do observador ao processo pai
 
-            Dim observadorInfo As Observador = Observador.GetInfo(execParams.OrigemId)
+            Dim observadorInfo As Objects.Observador = Observador.GetInfo(execParams.OrigemId)
             ' The observer's access list goes through TrataCamposDinamicos with this item before
             ' it is stored on the item process and resolved to users.
             observadorInfo.ListaAcesso = Tools.Dados.TrataCamposDinamicos(observadorInfo.ListaAcesso, execParams.ItemInfo)
@@ -2687,7 +2687,7 @@ Public Module Execucao
                 'e analisando acesso já foi concedido para este item "álèm".
                 Dim _restrTemp As New List(Of Integer)
                 Dim _restrString As String = String.Empty
-                For Each restricao As ItemRestricao In restrLista
+                For Each restricao As Objects.ItemRestricao In restrLista
                     RestrStr = restricao.Restricao.Split(";"c)
 
                     For idx As Integer = 0 To UBound(RestrStr)
@@ -2748,7 +2748,7 @@ Public Module Execucao
 
 
         ' compose Exec Info for Save
-        Dim execInfo As New ItemExecucao()
+        Dim execInfo As New Objects.ItemExecucao()
 
         With execInfo
             .TipoAcao = actionType
@@ -2980,7 +2980,7 @@ Public Module Execucao
     Private Sub CalculaEstatistica(ByVal execParams As WFExec.ExecParametros)
         'atualizando Estatística da Etapa
 
-        Dim estatisticaInfo As New EstatisticaEtapa()
+        Dim estatisticaInfo As New Objects.EstatisticaEtapa()
         estatisticaInfo = EstatisticaEtapa.GetItemEtapa(execParams.DeleteEtapaItemId)
 
         If estatisticaInfo IsNot Nothing Then

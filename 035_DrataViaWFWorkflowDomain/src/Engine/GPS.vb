@@ -36,7 +36,7 @@ Namespace Engine
 			End If
 
 			'Prepara o Processo alvo
-			Dim target = ItemProcess.GetInfo(itemProcessoId, Nothing)
+			Dim target = ItemProcess.GetInfo(itemProcessoId)
 			' When no case info is found, the negated case id is passed on in place of a process
 			' id.
 			Dim processoId = -itemProcessoId
@@ -135,7 +135,7 @@ Namespace Engine
 		''' <param name="ignoreFinished">If true, the method will ignore the finished processes and will not generate (eventually delete the image), otherwise the image will be generated for any process</param>
 		Friend Sub Generate(ByVal itemProcessoId As Integer, contentPath As String, ByVal createFilename As String, ByVal ignoreFinished As Boolean)
 			' Generation is skipped only when the case is finished and ignoreFinished is true.
-			If Not (ItemProcess.GetInfo(itemProcessoId, Nothing).Finalizado And ignoreFinished) Then
+			If Not (ItemProcess.GetInfo(itemProcessoId).Finalizado And ignoreFinished) Then
 				Dim bmp As System.Drawing.Bitmap = GPS.Generate(itemProcessoId, contentPath)
 				Using ms As New MemoryStream()
 					Dim imageCodec = Imaging.ImageCodecInfo.GetImageEncoders().Where(Function(e) e.MimeType = "image/jpeg").Select(Function(e) e).FirstOrDefault()
@@ -151,9 +151,9 @@ Namespace Engine
 			End If
 		End Sub
 
-		Private Sub ProcessElements(ByVal g As Graphics, ByVal links As IEnumerable(Of NodeLinkViewModel), ByVal ports As Dictionary(Of Integer, NodeViewModel), ByVal history As IEnumerable(Of ViewModels.ProcessItemHistory), ByVal nodes As IEnumerable(Of NodeViewModel), ByVal etapas As IEnumerable(Of EtapaItem))
+		Private Sub ProcessElements(ByVal g As Graphics, ByVal links As IEnumerable(Of NodeLinkViewModel), ByVal ports As Dictionary(Of Integer, NodeViewModel), ByVal history As IEnumerable(Of ViewModels.ProcessItemHistory), ByVal nodes As IEnumerable(Of NodeViewModel), ByVal etapas As IEnumerable(Of Objects.EtapaItem))
 			history = If(history, New ViewModels.ProcessItemHistory() {})
-			etapas = If(etapas, New EtapaItem() {})
+			etapas = If(etapas, New Objects.EtapaItem() {})
 
 			For Each link In links
 				' Both ports of every link must belong to a drawn node, or this lookup throws

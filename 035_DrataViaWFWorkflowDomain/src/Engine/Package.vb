@@ -25,7 +25,7 @@ Public Module Package
             Dim fields As New List(Of String) From {
                 "Processos(0).CounterId"
             }
-            Dim iwf As ItemWorkflowFinalizado = ItemWorkflowFinalizado.GetInfo(itemWorkflowId, fields)
+            Dim iwf As Objects.ItemWorkflowFinalizado = ItemWorkflowFinalizado.GetInfo(itemWorkflowId, fields)
 
             'garante que o diretorio existe
             Folders.Create(itemPath, Nothing)
@@ -76,7 +76,7 @@ Public Module Package
                 ' item process Id, so the zip picks it up.
                 GPSWriter.GeneratePackageGpsImage(iwp.Id, System.IO.Path.Combine(itemPath, String.Format("ITEM_{0}_GPS.jpg", iwp.Id)))
 
-                Dim prc As DrataVia.WFWorkflow.Objects.Processo = DrataVia.WFWorkflow.Objects.Processo.GetInfo(iwp.ProcessoId)
+                Dim prc As DrataVia.WFWorkflow.Objects.Processo = Domain.Processo.GetInfo(iwp.ProcessoId)
 
                 writer.WriteStartElement("PROCESSO")
 
@@ -114,7 +114,7 @@ Public Module Package
 
                 writer.WriteStartElement("MENSAGENS")
 
-                For Each message As Mensagens In Mensagens.List(0, iwp.Id, False, 0)
+                For Each message As Objects.Mensagens In Mensagens.List(0, iwp.Id, False, 0)
                     writer.WriteStartElement("MENSAGEM")
                     With message
                         writer.WriteAttributeString("ID", .Id)
@@ -142,7 +142,7 @@ Public Module Package
 
             writer.WriteStartElement("ANEXOS")
 
-            For Each anexo As AnexoFinalizado In AnexoFinalizado.List(iwf.Id, -1, False, True)
+            For Each anexo As Objects.AnexoFinalizado In AnexoFinalizado.List(iwf.Id, -1, False, True)
                 writer.WriteStartElement("ANEXO")
                 With anexo
                     writer.WriteAttributeString("ALIASATIV", .AliasAtiv)
@@ -173,9 +173,9 @@ Public Module Package
             ' Sorting by Id after Gravacao keeps entries with the same timestamp in a fixed order.
             Dim lst = HistoricoFinalizado.List(iwf.Id, -1, -1, -1, -1, HistoryLogLevel.outras).Select(Function(h) h).OrderBy(Function(h) h.Gravacao).ThenBy(Function(h) h.Id)
 
-            Dim etapa As EtapaProcesso
+            Dim etapa As Objects.EtapaProcesso
 
-            For Each historico As HistoricoFinalizado In lst
+            For Each historico As Objects.HistoricoFinalizado In lst
                 etapa = EtapaProcesso.GetInfo(historico.EtapaId, Nothing)
                 writer.WriteStartElement("HISTORICO")
                 With historico
@@ -272,7 +272,7 @@ Public Module Package
     ''' Converte uma data no formato esperado: dd/MM/yyyy hh:mm pois o formato default
     ''' é dependente das configurações regionais do sistema (máquina/webserver)
     ''' </summary>
-    Private Function GetDateString(ByVal Dateval As Nullable(Of DateTime)) As String
+    Private Function GetDateString(ByVal Dateval As Nullable(Of Date)) As String
 
         ' A missing date is written as an empty attribute rather than omitted.
         If Not Dateval.HasValue Then

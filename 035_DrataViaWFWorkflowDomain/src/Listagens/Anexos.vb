@@ -172,10 +172,10 @@ Namespace Listagens
         End Function
 
         Private Function GetViewerId(ByVal activityId As Integer) As String
-            Dim atividade As WFWorkflow.Objects.Atividade = WFWorkflow.Objects.Atividade.GetInfo(activityId)
+            Dim atividade As WFWorkflow.Objects.Atividade = Domain.Atividade.GetInfo(activityId)
 
             If atividade IsNot Nothing Then
-                Dim modulo As Objects.Modulo = Objects.Modulo.GetInfo(atividade.ModuloId)
+                Dim modulo As Objects.Modulo = Domain.Modulo.GetInfo(atividade.ModuloId)
 
                 If modulo IsNot Nothing Then
                     Return modulo.ViewerIdentifier
@@ -188,10 +188,10 @@ Namespace Listagens
         Friend Function GetOriginModuleGuid(ByVal activityId As Integer) As Guid
             Try
                 If activityId > 0 Then
-                    Dim atividade As WFWorkflow.Objects.Atividade = WFWorkflow.Objects.Atividade.GetInfo(activityId)
+                    Dim atividade As WFWorkflow.Objects.Atividade = Domain.Atividade.GetInfo(activityId)
 
                     If atividade IsNot Nothing AndAlso atividade.ModuloId > 0 Then
-                        Dim modulo As WFWorkflow.Objects.Modulo = WFWorkflow.Objects.Modulo.GetInfo(atividade.ModuloId)
+                        Dim modulo As WFWorkflow.Objects.Modulo = Domain.Modulo.GetInfo(atividade.ModuloId)
 
                         If modulo IsNot Nothing AndAlso Not String.IsNullOrEmpty(modulo.Guid) Then
                             Return New Guid(modulo.Guid)
@@ -250,13 +250,13 @@ Namespace Listagens
 
         Public Function GetAttachment(ByVal itemWorkflowId As Integer, ByVal atividadeId As String, ByVal subProcessId As Integer, ByVal dataOnly As Boolean) As WFWorkflow.Objects.Interfaces.IWAnexo
 
-            Dim anexoItemInfo As AnexoItem = AnexoItem.GetInfo(itemWorkflowId, atividadeId, subProcessId, dataOnly, True)
+            Dim anexoItemInfo As Objects.AnexoItem = AnexoItem.GetInfo(itemWorkflowId, atividadeId, subProcessId, dataOnly, True)
 
             If anexoItemInfo IsNot Nothing AndAlso anexoItemInfo.Id > 0 Then
                 Return anexoItemInfo
             Else
 
-                Dim anexoFinalizadoInfo As AnexoFinalizado = AnexoFinalizado.GetInfo(itemWorkflowId, atividadeId, subProcessId, dataOnly, True)
+                Dim anexoFinalizadoInfo As Objects.AnexoFinalizado = AnexoFinalizado.GetInfo(itemWorkflowId, atividadeId, subProcessId, dataOnly, True)
 
                 If anexoFinalizadoInfo IsNot Nothing AndAlso anexoFinalizadoInfo.Id > 0 Then
                     Return anexoFinalizadoInfo
@@ -267,15 +267,15 @@ Namespace Listagens
 
         End Function
 
-        Public Function GetAttachment(ByVal itemWorkflowId As Integer, ByVal atividadeId As String, ByVal subProcessId As Integer, ByVal dataOnly As Boolean, ByVal activeOnly As Boolean, ByVal attachDateTime As DateTime) As WFWorkflow.Objects.Interfaces.IWAnexo
+        Public Function GetAttachment(ByVal itemWorkflowId As Integer, ByVal atividadeId As String, ByVal subProcessId As Integer, ByVal dataOnly As Boolean, ByVal activeOnly As Boolean, ByVal attachDateTime As Date) As WFWorkflow.Objects.Interfaces.IWAnexo
 
-            Dim anexoItemInfo As AnexoItem = AnexoItem.GetInfo(itemWorkflowId, atividadeId, subProcessId, dataOnly, activeOnly, attachDateTime)
+            Dim anexoItemInfo As Objects.AnexoItem = AnexoItem.GetInfo(itemWorkflowId, atividadeId, subProcessId, dataOnly, activeOnly, attachDateTime)
 
             If anexoItemInfo IsNot Nothing AndAlso anexoItemInfo.Id > 0 Then
                 Return anexoItemInfo
             Else
 
-                Dim anexoFinalizadoInfo As AnexoFinalizado = AnexoFinalizado.GetInfo(itemWorkflowId, atividadeId, subProcessId, dataOnly, activeOnly, attachDateTime)
+                Dim anexoFinalizadoInfo As Objects.AnexoFinalizado = AnexoFinalizado.GetInfo(itemWorkflowId, atividadeId, subProcessId, dataOnly, activeOnly, attachDateTime)
 
                 If anexoFinalizadoInfo IsNot Nothing AndAlso anexoFinalizadoInfo.Id > 0 Then
                     Return anexoFinalizadoInfo

@@ -835,7 +835,7 @@ Namespace Listagens
 			Return New PainelControleResumo With {
 				.ItemKey = p.ItemKey,
 				.ListType = "PAINELCONTROLEETAPA",
-				.IsProcessManager = Security.IsInRoles(p.ProcessManagers),
+				.IsProcessManager = AccessManagement.Security.IsInRoles(p.ProcessManagers),
 				.ProcessId = p.ProcessId,
 				.ProcessName = p.ProcessName,
 				.ProcessManagers = p.ProcessManagers,
@@ -863,7 +863,7 @@ Namespace Listagens
 			Return New PainelControleResumo With {
 				.ItemKey = p.ItemKey,
 				.ListType = "PAINELCONTROLEPROCESSO",
-				.IsProcessManager = Security.IsInRoles(p.ProcessManagers),
+				.IsProcessManager = AccessManagement.Security.IsInRoles(p.ProcessManagers),
 				.ProcessId = p.ProcessId,
 				.ProcessName = p.ProcessName,
 				.ProcessManagers = p.ProcessManagers,
@@ -887,7 +887,7 @@ Namespace Listagens
 			Return New PainelControleResumo With {
 				.ItemKey = p.ItemKey,
 				.ListType = "PROCESSMANAGEMENTUSERS",
-				.IsProcessManager = Security.IsInRoles(p.ProcessManagers),
+				.IsProcessManager = AccessManagement.Security.IsInRoles(p.ProcessManagers),
 				.ProcessId = p.ProcessId,
 				.ProcessName = p.ProcessName,
 				.ProcessManagers = p.ProcessManagers,
@@ -901,12 +901,12 @@ Namespace Listagens
 			Try
 				' Process managers are checked first. A blank stepManagers value is never passed
 				' to IsInRoles.
-				If Security.IsInRoles(processManagers) Then
+				If AccessManagement.Security.IsInRoles(processManagers) Then
 					Return True
 				End If
 
 				If Not String.IsNullOrWhiteSpace(stepManagers) Then
-					If Security.IsInRoles(stepManagers) Then
+					If AccessManagement.Security.IsInRoles(stepManagers) Then
 						Return True
 					End If
 				End If

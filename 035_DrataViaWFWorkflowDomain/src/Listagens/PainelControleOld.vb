@@ -413,7 +413,7 @@ Namespace Listagens
 
         Private Function GetFullList(processId As Integer, stepId As Integer, stepSLAId As Integer, itemSLAId As Integer, userId As Integer, itemId As Integer, maximumRows As Integer, startRowIndex As Integer, sortFields As List(Of String)) As IEnumerable(Of PainelListagem)
 
-            Dim cacheKey As New Text.StringBuilder()
+            Dim cacheKey As New System.Text.StringBuilder()
 
             cacheKey.Append("WFWorkflow.ControlPanel.ListDetItems")
             ' Every argument, paging included, is part of the key, so each page and sort order is
@@ -607,7 +607,7 @@ Namespace Listagens
 
         Private Function GetItensList(processList As IEnumerable(Of Integer)) As IEnumerable(Of PainelSLA)
 
-            Dim cacheKey As New Text.StringBuilder("WFControlPanel.GetItensList")
+            Dim cacheKey As New System.Text.StringBuilder("WFControlPanel.GetItensList")
 
             ' The key is built from the ids as given, before the fallback below, and order counts:
             ' {3, 7} gives WFControlPanel.GetItensList.3.7, a different entry from {7, 3}.
@@ -684,7 +684,7 @@ Namespace Listagens
 
                 Return False
             Catch ex As Exception
-                Dim logMsg As New Text.StringBuilder("Error processing CheckAccess method for ")
+                Dim logMsg As New System.Text.StringBuilder("Error processing CheckAccess method for ")
                 logMsg.AppendFormat("PM:[{0}] and ", ProcessManagers)
                 logMsg.AppendFormat("SM:[{0}].", StepManagers)
                 logMsg.AppendLine()

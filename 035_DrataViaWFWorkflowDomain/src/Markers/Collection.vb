@@ -18,7 +18,7 @@ Imports DrataVia.WFWorkflow.Objects.MarkerList
 
 Namespace Markers
     Module Collection
-        Private _SLAList As IEnumerable(Of EtapaSla) = Nothing
+        Private _SLAList As IEnumerable(Of Objects.EtapaSla) = Nothing
 
         Friend Function ListLastValues(ByVal markerName As String, Optional ByVal markerValue As String = Nothing, Optional ByVal itemIds As IEnumerable(Of Int32) = Nothing, Optional ByVal processIDs As IEnumerable(Of Int32) = Nothing, Optional ByVal addFinished As Boolean = False) As IEnumerable(Of IWMarkerResult)
             'Tenta atualizar valores
@@ -79,7 +79,7 @@ Namespace Markers
 
                 MarkersUpdate.CheckOnlineUpdate(markerConfig, True)
 
-                Dim values = Values.List(identificador)
+                Dim values = Markers.Values.List(identificador)
 
                 If values Is Nothing OrElse values.Count = 0 Then Return New List(Of String)()
 
@@ -528,7 +528,7 @@ Namespace Markers
         ''' Loaded on first use and then kept in the module-level field for every later call in the
         ''' process. It is never reloaded.
         ''' </summary>
-        Private ReadOnly Property SLAList As IEnumerable(Of EtapaSla)
+        Private ReadOnly Property SLAList As IEnumerable(Of Objects.EtapaSla)
             Get
                 If _SLAList IsNot Nothing Then Return _SLAList
                 _SLAList = EtapaSla.List()
@@ -561,7 +561,7 @@ Namespace Markers
                     groupItem.GroupSortValue = "0"
                 End If
             ElseIf groupIdentifier = "ITEM:ETAPA" Then
-                Dim oEtapa As EtapaProcesso = Nothing
+                Dim oEtapa As Objects.EtapaProcesso = Nothing
                 If IsNumeric(groupItem.GroupSortValue) Then
                     oEtapa = EtapaProcesso.GetInfo(CInt(groupItem.GroupSortValue), Nothing)
                 End If
@@ -616,8 +616,8 @@ Namespace Markers
                     ' thread, before the work moves to the background task. This changes the
                     ' caller's markerConfig.Filtros in place.
                     For Each filtro As FiltroListagem In markerConfig.Filtros
-                        filtro.Operador1 = ContextManager.ReplaceContextValues(filtro.Operador1)
-                        filtro.Operador2 = ContextManager.ReplaceContextValues(filtro.Operador2)
+                        filtro.Operador1 = Library.ContextManagement.ContextManager.ReplaceContextValues(filtro.Operador1)
+                        filtro.Operador2 = Library.ContextManagement.ContextManager.ReplaceContextValues(filtro.Operador2)
                     Next
 
                     Dim config = New ListConfig With {

@@ -407,7 +407,7 @@ Namespace Markers
         ''' one being filtered.
         ''' </summary>
         Public Function IsMakerLastValue(campos As List(Of CampoListagem), markerName As String) As Boolean
-            Return (From c In (From f In campos Where f.Identificador.StartsWith("MKR:") AndAlso GetMarkerName(f.Identificador) = GetMarkerName(markerName) AndAlso f.Unico()) Select c).Any
+            Return (From c In (From f In campos Where f.Identificador.StartsWith("MKR:") AndAlso GetMarkerName(f.Identificador) = GetMarkerName(markerName) AndAlso f.Unico) Select c).Any
         End Function
         ''' <summary>
         ''' Applies only filters that have no database field name. The others are expected to have

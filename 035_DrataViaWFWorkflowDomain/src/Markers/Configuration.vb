@@ -87,7 +87,7 @@ Namespace Markers
         ''' </summary>
         Public Sub SaveInfo(configInfo As Configuracao)
             ItemCache.Observers.Update(configInfo)
-            Dim zc = New LorvavexConfig With {
+            Dim zc = New Objects.LorvavexConfig With {
                 .ConfigType = "MARKERLIST",
                 .ConfigData = GetConfig(configInfo),
                 .ConfigId = configInfo.ContentId
@@ -378,8 +378,8 @@ Namespace Markers
         ''' other process. The result is sorted by Nome and keeps the first marker of each Nome.
         ''' processos must not be Nothing, and it is enumerated again for each index.
         ''' </summary>
-        Public Function ListCommonMarkers(processos As IEnumerable(Of Integer)) As IEnumerable(Of Marker)
-            Dim mgrmkrout As New List(Of Marker)
+        Public Function ListCommonMarkers(processos As IEnumerable(Of Integer)) As IEnumerable(Of Objects.Marker)
+            Dim mgrmkrout As New List(Of Objects.Marker)
             If processos.Count = 0 Then
                 Return mgrmkrout
             Else
@@ -404,7 +404,7 @@ Namespace Markers
             End If
         End Function
 
-        Private Function MarcadorComum(marcadorOrigem As Marker, marcadores As IEnumerable(Of Marker)) As Boolean
+        Private Function MarcadorComum(marcadorOrigem As Objects.Marker, marcadores As IEnumerable(Of Objects.Marker)) As Boolean
             Return marcadores.Where(Function(m) m.Nome.ToUpper = marcadorOrigem.Nome.ToUpper).Select(Function(m) m).Any
         End Function
 

@@ -29,7 +29,7 @@ Namespace Markers
             Return Collection.Count(markerConfig, filtros)
         End Function
 
-        Public Function rv(ByVal markerConfig As MarkerList.Configuracao, ByVal filtros As IEnumerable(Of MarkerList.FiltroListagem), maximumRows As Integer, startRowIndex As Integer) As IEnumerable(Of Listagem.MarkerItem)
+        Public Function ListItems(ByVal markerConfig As MarkerList.Configuracao, ByVal filtros As IEnumerable(Of MarkerList.FiltroListagem), maximumRows As Integer, startRowIndex As Integer) As IEnumerable(Of Listagem.MarkerItem)
             ' This changes the caller's configuration object, and the flag stays False after the
             ' call.
             markerConfig.CarregarAgrupamento = False

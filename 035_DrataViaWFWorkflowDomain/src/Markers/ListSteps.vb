@@ -2,6 +2,7 @@ Imports DrataVia.WFWorkflow.Domain.Analytics
 Imports DrataVia.WFWorkflow.Objects.Analytics
 Imports DrataVia.WFWorkflow.Objects.Listagem
 Imports DrataVia.WFWorkflow.Objects.MarkerList
+Imports Configuracao = DrataVia.WFWorkflow.Objects.MarkerList.Configuracao
 Imports DrataVia.ValdaRex.PortalCore
 
 Imports System.Data.Common
@@ -416,7 +417,7 @@ Public Module ListSteps
                     newMrk.ItemSteps = String.Format("<STEPITEM><ID>{0}</ID></STEPITEM>", itemhObj.StepItemId)
 
                     ' Get firstly all active Step Info
-                    Dim actualstep As EtapaProcesso = EtapaProcesso.GetInfo(itemhObj.StepId, Nothing)
+                    Dim actualstep As Objects.EtapaProcesso = EtapaProcesso.GetInfo(itemhObj.StepId, Nothing)
                     ' "-" is shown when the step can no longer be found by its id.
                     Dim stepname As String = "-"
 
@@ -785,7 +786,7 @@ Public Module ListSteps
                         If Settings.UseTotalHours = True Then
                             stepElapsedTime = DateDiff(DateInterval.Second, markerInfo.StepItems.Item(stn).StepStart, stEnd) / 60
                         Else
-                            Dim ppd As New Markers.Prazo.CalcPrazo(markerInfo.ProcessId, markerInfo.ItemProcessId, markerInfo.LocationId, markerInfo.StepItems.Item(stn).StepStart)
+                            Dim ppd As New CalcPrazo(markerInfo.ProcessId, markerInfo.ItemProcessId, markerInfo.LocationId, markerInfo.StepItems.Item(stn).StepStart)
                             stepElapsedTime = ppd.ElapsedTime(stEnd).Time.TotalSeconds / 60
                         End If
 
@@ -829,7 +830,7 @@ Public Module ListSteps
                 processElapsedTime = DateDiff(DateInterval.Second, markerInfo.ItemStart.Value, itStEnd) / 60
             Else
 
-                Dim ppd As New Markers.Prazo.CalcPrazo(markerInfo.ProcessId, markerInfo.ItemProcessId, markerInfo.LocationId, markerInfo.ItemStart.Value)
+                Dim ppd As New CalcPrazo(markerInfo.ProcessId, markerInfo.ItemProcessId, markerInfo.LocationId, markerInfo.ItemStart.Value)
 
                 If markerInfo.Finished AndAlso markerInfo.ItemFinish.HasValue Then
 
@@ -1000,7 +1001,7 @@ Public Module ListSteps
 
             ' Dictionary.Add throws on a repeated key, so markerConfig.Processos must not list the
             ' same process id twice.
-            Dim process As WFWorkflow.Objects.Processo = WFWorkflow.Objects.Processo.GetInfo(procId)
+            Dim process As WFWorkflow.Objects.Processo = Domain.Processo.GetInfo(procId)
             processos.Add(procId, process.Nome)
 
         Next
@@ -1868,9 +1869,9 @@ Public Module ListSteps
     ''' <remarks>Used to clone list info items</remarks>
     Public Function CloneObject(Of T)(objectInfo As T) As T
         ' serialize and deserialize object to create a duplicate instance
-        Dim sobj As String = Library.Objects.ConvertObjectToString(objectInfo, Configuration.SettingsSerializeAs.Binary)
+        Dim sobj As String = Library.Objects.ConvertObjectToString(objectInfo, System.Configuration.SettingsSerializeAs.Binary)
         ' The copy is made by a binary round trip, so T must be serializable in that form.
-        Return CType(Library.Objects.GetObjectFromString(GetType(T), Configuration.SettingsSerializeAs.Binary, sobj), T)
+        Return CType(Library.Objects.GetObjectFromString(GetType(T), System.Configuration.SettingsSerializeAs.Binary, sobj), T)
     End Function
 
     ''' <summary>

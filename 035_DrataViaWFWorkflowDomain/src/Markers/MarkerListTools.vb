@@ -148,7 +148,7 @@ Namespace Markers
             ' from the request stays alongside it.
             Select Case (filterType)
 
-                Case FilterSelection.MainMarker
+                Case FilterSelection.Main
                     Dim marker As CampoListagem = GetMainMarker(markerConfig)
                     'adds the main marker identifier filter
                     allFilters.Add(New FiltroListagem With {

@@ -43,7 +43,7 @@ Namespace Markers
             SyncLock objMakerUpdate
                 ' Checamos se a tarefa de atualização já está em execução
                 If runAsync Then
-                    If CacheManagement.CacheContains(String.Format("LORVAVEX.MARKERUPDATE.EXEC.{0}", markerName)) Then
+                    If Library.CacheManagement.CacheContains(String.Format("LORVAVEX.MARKERUPDATE.EXEC.{0}", markerName)) Then
                         Dim updateTask As Task = DirectCast(CacheManagement.GetFromCache(String.Format("LORVAVEX.MARKERUPDATE.EXEC.{0}", markerName)), Task)
 
                         ' Only a task in Running status blocks a new start. A finished or faulted
@@ -98,12 +98,12 @@ Namespace Markers
         Private Sub ExecUpdateMarker(markerName As String)
             ' This key differs from the "LORVAVEX.MARKERUPDATE.EXEC" task key. It limits how often
             ' the procedure runs, not whether a task is running.
-            If Not CacheManagement.CacheContains(String.Format("Exec.MarkerUpdate.{0}", markerName)) Then
+            If Not Library.CacheManagement.CacheContains(String.Format("Exec.MarkerUpdate.{0}", markerName)) Then
 
 
                 ' The key is set before the procedure runs, so a failed run still blocks retries
                 ' until it expires. With the default of 15 minutes the lifetime is 900 seconds.
-                CacheManagement.SaveToCache($"Exec.MarkerUpdate.{markerName}", True, CInt(Settings.MinUpdateInterval().TotalSeconds), Nothing)
+                Library.CacheManagement.SaveToCache($"Exec.MarkerUpdate.{markerName}", True, CInt(Settings.MinUpdateInterval().TotalSeconds), Nothing)
 
                 Dim commandDB As New DACommand
                 With commandDB
@@ -152,7 +152,7 @@ Namespace Markers
             Dim configInfo = LorvavexConfig.GetInfo("ZURIMARKERUPDATECONFIG", 1)
 
             If configInfo Is Nothing Then
-                configInfo = New LorvavexConfig
+                configInfo = New Objects.LorvavexConfig
             End If
 
             With configInfo

@@ -46,7 +46,7 @@ Public Module Values
 
         ' Results come from the memory cache, so values written after the cache was filled may not
         ' appear yet.
-        Dim markersList As IEnumerable(Of MarkerValue) = DBContext.ListItems(Of MarkerValue)(Nothing, fieldFilter, Nothing, 0, 0, Nothing, True, CacheManagement.CacheType.Memory)
+        Dim markersList As IEnumerable(Of MarkerValue) = DBContext.ListItems(Of MarkerValue)(Nothing, fieldFilter, Nothing, 0, 0, Nothing, True, Library.CacheManagement.CacheType.Memory)
         Return markersList
     End Function
 #End Region
@@ -71,10 +71,10 @@ Public Module Values
 
         ' With no stored start record, lastStart stays Now, so the elapsed time is 0 on the first
         ' call of a run.
-        Dim lastStart As DateTime = Now
+        Dim lastStart As Date = Now
         ' The start record is read with no cache, so each call sees the time written by the first
         ' call of the run.
-        Dim RunInfo As MarkerExec = DBContext.GetItem(Of MarkerExec)("MARKEREXEC:STARTTIME:", Nothing, Nothing, CacheManagement.CacheType.None)
+        Dim RunInfo As MarkerExec = DBContext.GetItem(Of MarkerExec)("MARKEREXEC:STARTTIME:", Nothing, Nothing, Library.CacheManagement.CacheType.None)
 
         If RunInfo Is Nothing Then
             UpdateStartTime()
@@ -102,7 +102,7 @@ Public Module Values
     ''' </summary>
     Sub CheckRemoveDeleted()
         ' Verifica se já rodou hoje. Se sim sai...
-        Dim runInfo As MarkerExec = DBContext.GetItem(Of MarkerExec)("MARKERS.REMOVEDELETEDMKRS", Nothing, Nothing, CacheManagement.CacheType.Memory)
+        Dim runInfo As MarkerExec = DBContext.GetItem(Of MarkerExec)("MARKERS.REMOVEDELETEDMKRS", Nothing, Nothing, Library.CacheManagement.CacheType.Memory)
 
         ' Compares dates only, so the purge runs again on the first call after midnight, whatever
         ' the time of the last run.
@@ -152,7 +152,7 @@ Public Module Values
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub UpdateEndTime()
-        Dim runInfo As MarkerExec = DBContext.GetItem(Of MarkerExec)("MARKEREXEC:STARTTIME:", Nothing, Nothing, CacheManagement.CacheType.None)
+        Dim runInfo As MarkerExec = DBContext.GetItem(Of MarkerExec)("MARKEREXEC:STARTTIME:", Nothing, Nothing, Library.CacheManagement.CacheType.None)
 
         ' Se não existir nada em execução sai
         If runInfo Is Nothing Then
@@ -207,7 +207,7 @@ Public Module Values
             End If
 
             ' Marca como executado
-            Dim execInfo As MarkerExec = DBContext.GetItem(Of MarkerExec)(fieldName, Nothing, Nothing, CacheManagement.CacheType.Memory)
+            Dim execInfo As MarkerExec = DBContext.GetItem(Of MarkerExec)(fieldName, Nothing, Nothing, Library.CacheManagement.CacheType.Memory)
 
 
             If execInfo Is Nothing Then
@@ -250,7 +250,7 @@ Public Module Values
         Dim execFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ExecType", DMPAttributes.Interfaces.IListFilter.CompareType.Equals, markerType, True))
         execFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Identifier", DMPAttributes.Interfaces.IListFilter.CompareType.Equals, identifier, True)))
 
-        Return DBContext.ListItems(Of MarkerExec)(Nothing, execFilter, Nothing, 0, 0, Nothing, True, CacheManagement.CacheType.Memory).FirstOrDefault
+        Return DBContext.ListItems(Of MarkerExec)(Nothing, execFilter, Nothing, 0, 0, Nothing, True, Library.CacheManagement.CacheType.Memory).FirstOrDefault
     End Function
 
     ''' <summary>
@@ -267,7 +267,7 @@ Public Module Values
         Dim existingItems As IEnumerable(Of String) = Marker.ListNames()
 
         Dim execFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ExecType", DMPAttributes.Interfaces.IListFilter.CompareType.Equals, "MARKER", True))
-        Dim pendingItems As IEnumerable(Of MarkerExec) = DBContext.ListItems(Of MarkerExec)(Nothing, execFilter, Nothing, 0, 0, Nothing, True, CacheManagement.CacheType.None)
+        Dim pendingItems As IEnumerable(Of MarkerExec) = DBContext.ListItems(Of MarkerExec)(Nothing, execFilter, Nothing, 0, 0, Nothing, True, Library.CacheManagement.CacheType.None)
 
         Return GetPendingItem(existingItems, pendingItems, "MARKER")
     End Function
@@ -276,7 +276,7 @@ Public Module Values
         Dim existingItems As IEnumerable(Of String) = GetAllFilters()
 
         Dim execFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ExecType", DMPAttributes.Interfaces.IListFilter.CompareType.Equals, "FILTER", True))
-        Dim pendingItems As IEnumerable(Of MarkerExec) = DBContext.ListItems(Of MarkerExec)(Nothing, execFilter, Nothing, 0, 0, Nothing, True, CacheManagement.CacheType.None)
+        Dim pendingItems As IEnumerable(Of MarkerExec) = DBContext.ListItems(Of MarkerExec)(Nothing, execFilter, Nothing, 0, 0, Nothing, True, Library.CacheManagement.CacheType.None)
 
         Return GetPendingItem(existingItems, pendingItems, "FILTER")
     End Function

@@ -13,7 +13,7 @@ Namespace MixPanel
             End Try
         End Function
 
-        Public Shared Function CreateItem(Optional ByVal proccess As Processo = Nothing) As String
+        Public Shared Function CreateItem(Optional ByVal proccess As Objects.Processo = Nothing) As String
             Try
                 If proccess Is Nothing Then Return AccessManagement.MixPanel.Events.Track("Item Created")
                 If proccess IsNot Nothing Then

@@ -12,7 +12,7 @@ Namespace Published
         ''' Publishes only when the process is both active and in edition; otherwise nothing is
         ''' stored.
         ''' </summary>
-        Public Shared Sub Add(iteminfo As Processo)
+        Public Shared Sub Add(iteminfo As Objects.Processo)
             Try
                 If iteminfo.Ativo AndAlso iteminfo.Edicao Then
                     Dim publishedItem = New Objects.Published.PublishedProcess With {

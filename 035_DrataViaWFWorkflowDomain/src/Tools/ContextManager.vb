@@ -44,7 +44,7 @@ Namespace Tools
 			Dim AttachsAdded As New List(Of String)
 
 			' Percorre sua lista
-			For Each act As Atividade In (From a As Atividade In acts Where Not a.Anexos Is Nothing AndAlso a.Anexos.Count > 0 Select a).ToArray()
+			For Each act As Objects.Atividade In (From a As Objects.Atividade In acts Where Not a.Anexos Is Nothing AndAlso a.Anexos.Count > 0 Select a).ToArray()
 				' A failure here drops the remaining attachments of this activity only; other
 				' activities still contribute.
 				Try
@@ -72,7 +72,7 @@ Namespace Tools
 						ctxItem.ModuleGUID = act.ModuloGUID
 
 						' Obtem as informacoes do modulo
-						Dim infMod As Modulo = Modulo.GetInfo(act.ModuloId)
+						Dim infMod As Objects.Modulo = Modulo.GetInfo(act.ModuloId)
 						If (Not (infMod Is Nothing)) Then
 							ctxItem.ModuleName = infMod.Titulo
 							ctxItem.ModuleImageURL = infMod.Icone

@@ -88,12 +88,12 @@ Public Module Dados
 
     Public Function ListAttachmentsWithValue(ByVal processoId As Integer) As Dictionary(Of String, String)
         ' Lista os anexos do processo e suas etapas
-        Dim ListAtividade As IEnumerable(Of Atividade) = Atividade.List(processoId, "", "", Nothing)
+        Dim ListAtividade As IEnumerable(Of Objects.Atividade) = Atividade.List(processoId, "", "", Nothing)
         Dim retVal As New Dictionary(Of String, String)
         If Not ListAtividade.Any() Then Return retVal
 
         ' Varre todas as atividade que possuem anexos
-        For Each Etapa As Atividade In (From a In ListAtividade Where a.Anexos IsNot Nothing AndAlso a.Anexos.Count > 0 Select a Order By a.Nome).ToArray
+        For Each Etapa As Objects.Atividade In (From a In ListAtividade Where a.Anexos IsNot Nothing AndAlso a.Anexos.Count > 0 Select a Order By a.Nome).ToArray
             For Iterator As Integer = 0 To Etapa.Anexos.Count - 1 ' Para cada anexo da etapa
                 If String.IsNullOrWhiteSpace(Etapa.Anexos(Iterator).AliasAnexo) Then
                     retVal.Add(CStr(Etapa.Id), Etapa.Anexos.ElementAt(Iterator).Nome)
@@ -107,7 +107,7 @@ Public Module Dados
     End Function
 
     Public Function GetValueList(ByVal ProcessoId As Integer) As Dictionary(Of String, String)
-        Dim ListAtividade As IEnumerable(Of Atividade) = Atividade.List(ProcessoId, "", "", Nothing)
+        Dim ListAtividade As IEnumerable(Of Objects.Atividade) = Atividade.List(ProcessoId, "", "", Nothing)
         If Not ListAtividade.Any() Then Return New Dictionary(Of String, String)
         Dim tmpDoc As New XmlDocument
         Dim tmpIndex As New Dictionary(Of String, Integer)
@@ -118,7 +118,7 @@ Public Module Dados
         Dim AnexoKey As String
         Dim tmpText As String
 
-        For Each Etapa As Atividade In (From a In ListAtividade Where a.Anexos IsNot Nothing AndAlso a.Anexos.Count > 0).Select(Function(a) a).ToArray
+        For Each Etapa As Objects.Atividade In (From a In ListAtividade Where a.Anexos IsNot Nothing AndAlso a.Anexos.Count > 0).Select(Function(a) a).ToArray
             Try
 
                 ' Varre todos os Anexos da tarefa 
@@ -271,7 +271,7 @@ Public Module Dados
 
                 If WFLParams Is Nothing Then WFLParams = GetEmptyParams()
                 Library.Context.SetContextValue("WFLParams", UpdateSubProcessInfo(WFLParams))
-                Context.ContextManager.CurrentExecParams = WFLParams
+                Domain.Context.ContextManager.CurrentExecParams = WFLParams
                 ' Adiciona o usuário atual no contexto
                 If UserInfoManager.CurrentUser IsNot Nothing Then
                     Library.Context.SetContextValue("WFUser", UserInfoManager.CurrentUser)
@@ -299,9 +299,9 @@ Public Module Dados
     ''' <returns>Retorna o objeto ItemParams vazio</returns>
     Private Function GetEmptyParams() As ItemParametro
         Dim objParams As New ItemParametro()
-        objParams.EtapaItem = New EtapaItem()
+        objParams.EtapaItem = New Objects.EtapaItem()
         objParams.ItemProcesso = New ItemProcesso()
-        objParams.ItemProcesso.Item = New ItemWorkflow()
+        objParams.ItemProcesso.Item = New Objects.ItemWorkflow()
 
         Return objParams
     End Function
@@ -367,7 +367,7 @@ Public Module Dados
                 Dim AttCode As String = Library.Text.GetEnclosedContent(ValuePath, "%%[", "]", 0, False)
                 Dim AttName As String = ValuePath.Replace("%%[" & AttCode & "]", String.Empty).Replace("%%", String.Empty)
 
-                Return If(CStr(Context.AttachmentData.ReadAttachmentValue(WFLParams.ItemProcesso.Item.Id, AttCode, WFLParams.SubProcessId, AttName, WFLParams.AtividadeId)), String.Empty)
+                Return If(CStr(Domain.Context.AttachmentData.ReadAttachmentValue(WFLParams.ItemProcesso.Item.Id, AttCode, WFLParams.SubProcessId, AttName, WFLParams.AtividadeId)), String.Empty)
             End If
         Catch ex As Exception
             Events.Raise(EventTypes.Warning, "GetItemValue", ex.ToString, EventCodes.Workflow, Nothing)
@@ -461,7 +461,7 @@ Public Module Dados
 
     Public Function GetItemPath(ByVal Item As IWItemWorkflow, Optional ByVal Fisico As Boolean = False) As String
         Try
-            Dim processInfo As Processo = Processo.GetInfo(Item.ProcessoOrigem)
+            Dim processInfo As Objects.Processo = Processo.GetInfo(Item.ProcessoOrigem)
             Dim pathBuilder As New StringBuilder
 
             If Fisico = True Then
@@ -491,7 +491,7 @@ Public Module Dados
     End Function
 
     Public Function GetItemPath(ByVal ItemWorkflowId As Integer, Optional ByVal Fisico As Boolean = False) As String
-        Dim Item As ItemWorkflow = ItemWorkflow.GetInfo(ItemWorkflowId, Nothing)
+        Dim Item As Objects.ItemWorkflow = ItemWorkflow.GetInfo(ItemWorkflowId, Nothing)
         Return GetItemPath(Item, Fisico)
     End Function
 

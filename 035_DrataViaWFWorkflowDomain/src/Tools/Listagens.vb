@@ -151,7 +151,7 @@ Namespace Tools
             End If
 
             ' Text search runs only when this setting is on, and it is off by default.
-            If Settings.GetSetting(Of Boolean)("Lorvavex.EnableDeepSearch", False) Then
+            If Library.Settings.GetSetting(Of Boolean)("Lorvavex.EnableDeepSearch", False) Then
                 If Not String.IsNullOrWhiteSpace(parameters.SearchText) Then
                     SearchText(itemsList, parameters.SearchText)
                 End If

@@ -19,7 +19,7 @@ Namespace Versioning
                 tempData.DataSources = versionToRestore.DataSources
                 tempData.Configuration = versionToRestore.Configuration
                 tempData.ExecConfig = versionToRestore.ExecConfig
-                tempData.DataPublicacao = DateTime.Now
+                tempData.DataPublicacao = Date.Now
                 tempData.Publicador = AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id
                 DataMapper.DBContext.UpdateItem(Of WFWorkflow.Objects.Published.Form)(tempData, Nothing)
                 Return True

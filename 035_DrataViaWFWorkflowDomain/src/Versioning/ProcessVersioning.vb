@@ -18,12 +18,12 @@ Namespace Versioning
         Private Shared Function GetExportPath(processInfo As WFWorkflow.Objects.Processo) As String
             ' This is the physical folder <area data path>\Workflow, shared by the staging folder
             ' and the zip.
-            Return Path.Combine(Area.GetDataPhysicalPath(processInfo.AreaId), "Workflow")
+            Return Path.Combine(ValdaRex.Management.Area.GetDataPhysicalPath(processInfo.AreaId), "Workflow")
         End Function
 
         Private Shared Function GetRelativeExportPath(ByVal processId As Integer, ByVal version As Integer) As String
             Dim processInfo As WFWorkflow.Objects.Processo = Processo.GetInfo(processId)
-            Dim exportPath As String = $"{Area.GetDataPath(processInfo.AreaId)}Workflow/"
+            Dim exportPath As String = $"{ValdaRex.Management.Area.GetDataPath(processInfo.AreaId)}Workflow/"
             ' Example: alias "Compras" at version 3 gives a path ending in "Compras.v3.zip".
             Return exportPath & "/" & processInfo.Alias & ".v" & CStr(version) & ".zip"
         End Function

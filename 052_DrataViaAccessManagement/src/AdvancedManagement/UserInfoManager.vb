@@ -172,10 +172,10 @@ Public Module UserInfoManager
 
         ' Matches a FullName containing userName, sorted by FullName, enabled users only. An
         ' ownerId of 0 adds no owner restriction.
-        Dim userFilter = Filter.CreateFilter(Expressions.CreateFilter("FullName", IListFilter.CompareType.Contains, userName), True)
+        Dim userFilter = Filter.CreateFilter(Expressions.CreateFilter("FullName", IListFilter.CompareType.Contains, userName, True))
         If Not ownerId = 0 Then
 
-            Dim ownerFilter = Filter.CreateFilter(Expressions.CreateFilter("Owner", IListFilter.CompareType.EqualTo, ownerId), True)
+            Dim ownerFilter = Filter.CreateFilter(Expressions.CreateFilter("Owner", IListFilter.CompareType.EqualTo, ownerId, True))
             ' includeGlobal also accepts Owner -1. It is skipped when ownerId is already -1,
             ' because the first owner filter matches that value.
             If includeGlobal AndAlso ownerId <> -1 Then

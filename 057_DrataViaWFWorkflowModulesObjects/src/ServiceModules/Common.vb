@@ -19,4 +19,13 @@ Namespace ServiceModules
         Property Title As String
     End Interface
 
+    ''' <summary>
+    ''' Atividade de serviço com saídas de erro configuradas por faixa de status.
+    ''' </summary>
+    Interface IServiceWithExceptionOutputsActivity
+        Property Description As String
+        Property ErrorOutputs As IList(Of ServiceExeptionOutputConfiguration)
+        Property AttachErrorResponse As Boolean
+    End Interface
+
 End Namespace

@@ -75,7 +75,7 @@ Namespace Objects
     End Property
 
     <DMPProperty("PFR_C_LAYOUT")>
-    Public Property FormLayout As String
+    Public Property FormLayout As String Implements Interfaces.IFormConfigInfo.FormLayout
         Get
             Return _FormLayout
         End Get
@@ -86,7 +86,7 @@ Namespace Objects
 
 
     <DMPProperty("PFR_C_DATASOURCES")>
-    Public Property DataSources As String
+    Public Property DataSources As String Implements Interfaces.IFormConfigInfo.DataSources
         Get
             Return _DataSources
         End Get
@@ -97,7 +97,7 @@ Namespace Objects
 
 
     <DMPProperty("PFR_C_CONFIGURATION")>
-    Public Property Configuration As String
+    Public Property Configuration As String Implements Interfaces.IFormConfigInfo.Configuration
         Get
             Return _Configuration
         End Get
@@ -162,7 +162,7 @@ Namespace Objects
     End Property
 
     <DMPProperty("PFR_C_EXECCONFIG")>
-    Public Property ExecConfig As String
+    Public Property ExecConfig As String Implements Interfaces.IFormConfigInfo.ExecConfig
         Get
             Return _ExecConfig
         End Get

@@ -22,12 +22,39 @@ Namespace Providers
 <InheritedExport>
 Public MustInherit Class ControlProviderBase
 
+    ''' <summary>
+    ''' How a module's value can be used by other fields, data sources and expressions. The toolbox
+    ''' definitions and the engine's pickers name the same five uses in their own words, so those names
+    ''' stand for the five values.
+    ''' </summary>
     Public Enum ControlContextUsage
         NotAvailable
         Value
         ValueandText
         TextOnly
         AfterSave
+        ' Not usable: layout, buttons, files, child forms.
+        Invisible = NotAvailable
+        None = NotAvailable
+        Container = NotAvailable
+        KeepOriginal = NotAvailable
+        FormFields = NotAvailable
+        ' The control's value.
+        Visible = Value
+        Controle = Value
+        ModuleHandled = Value
+        Local = Value
+        ' The value and the shown text (lists); the text is kept when the record is saved.
+        ALL = ValueandText
+        Both = ValueandText
+        Anywhere = ValueandText
+        ValueAndControle = ValueandText
+        CRUD = ValueandText
+        ' The shown text only.
+        Text = TextOnly
+        ' Only once the record is saved (hidden key fields).
+        Hidden = AfterSave
+        Backend = AfterSave
     End Enum
 
     Public MustOverride ReadOnly Property Identifier As String
@@ -38,8 +65,17 @@ Public MustInherit Class ControlProviderBase
     Public MustOverride ReadOnly Property ControlDeclarations As IEnumerable(Of String)
     Public MustOverride ReadOnly Property ControlTag As String
     Public MustOverride ReadOnly Property ContextMode As ControlContextUsage
-    Public MustOverride Sub SetupConfiguration(controlsCollection As Dictionary(Of String, Control))
-    Public MustOverride Function GetFieldConfig(configuration As Interfaces.IControlConfig) As Object
+    ''' <summary>
+    ''' By default no settings panel is shown.
+    ''' </summary>
+    Public Overridable Sub SetupConfiguration(controlsCollection As Dictionary(Of String, Control))
+    End Sub
+    ''' <summary>
+    ''' By default the control's settings are the configuration itself.
+    ''' </summary>
+    Public Overridable Function GetFieldConfig(configuration As Interfaces.IControlConfig) As Object
+        Return configuration
+    End Function
 
 
     ''' <summary>

@@ -7,7 +7,7 @@ Imports DrataVia.Objects
 Imports DrataVia.Library
 Imports Newtonsoft.Json
 
-Namespace Global.DrataVia.ElvaNo.Objects
+Namespace Global.DrataVia.WFWorkflow.Objects
 
     ''' <summary>
     ''' Deadline rule row. Tipo and Acao are enum views over the integer columns PRZ_N_TIPO and

@@ -7,7 +7,7 @@ Imports System.ComponentModel.Composition
 Imports System.Web.Script.Serialization
 Imports Newtonsoft.Json
 
-Namespace Global.DrataVia.ElvaNo.Objects
+Namespace Global.DrataVia.WFWorkflow.Objects
 
     ''' <summary>
     ''' Maps only the Id and Ativo columns of WPRO_PROCESSO, the same table as Processo, so the

@@ -1,10 +1,10 @@
 Imports DrataVia.WFWorkflow.Domain
-Imports DrataVia.ElvaNo.Objects
-Imports DrataVia.ElvaNo.Objects.Execucao
-Imports DrataVia.ElvaNo.Objects.Execucao.Export
-Imports DrataVia.ElvaNo.Objects.Abstractions
+Imports DrataVia.WFWorkflow.Objects
+Imports DrataVia.WFWorkflow.Objects.Execucao
+Imports DrataVia.WFWorkflow.Objects.Execucao.Export
+Imports DrataVia.WFWorkflow.Objects.Abstractions
 
-Namespace Global.DrataVia.ElvaNo.Domain
+Namespace Global.DrataVia.WFWorkflow.Domain
 Partial Public Module Import
 
 #Region "import manager - complete process"
@@ -77,7 +77,7 @@ Partial Public Module Import
                         markerInfo.NodeId = mappingInfo.GetMappedValue(Constantes.Importacao.TipoMapeamento.md_NODE, markerInfo.NodeId)
                         ' The marker's own Componente picks which mapping table is used for
                         ' IdComponente.
-                        markerInfo.IdComponente = mappingInfo.GetMappedValue(markerInfo.Componente, markerInfo.IdComponente)
+                        markerInfo.IdComponente = mappingInfo.GetMappedValue(CType(markerInfo.Componente, Constantes.Importacao.TipoMapeamento), markerInfo.IdComponente)
                         ' For type 9, when no component id is mapped, the marker's mapped node id
                         ' is used as its component id.
                         If (markerInfo.TipoInt = 9) AndAlso (markerInfo.IdComponente = 0) Then
@@ -118,7 +118,7 @@ Partial Public Module Import
                         Dim gps = (From g In importDefs.ImportedInfo.ImpGPS Where g.Id = comp.Id Select g).FirstOrDefault()
                         ' A new object is built for every item. Create and Update differ only in
                         ' whether Id is set from MappedId before Save.
-                        Dim info As New DrataVia.ElvaNo.Objects.ProcessGPSView With {
+                        Dim info As New DrataVia.WFWorkflow.Objects.ProcessGPSView With {
                             .AccessList = ReplaceAccessList(gps.Access, mappingInfo, $"GPS {gps.Name}", returnValue),
                             .Configuration = gps.Config,
                             .Identifier = gps.Identifier,
@@ -158,7 +158,7 @@ Partial Public Module Import
                         dep.AtividadeId = mappingInfo.GetMappedValue(Constantes.Importacao.TipoMapeamento.md_ATIVIDADE_OBJ, dep.AtividadeId)
                         ' DependenteTipo picks the mapping table for DependenteId. For example, an
                         ' object dependency is remapped like EtapaId.
-                        dep.DependenteId = mappingInfo.GetMappedValue(dep.DependenteTipo, dep.DependenteId)
+                        dep.DependenteId = mappingInfo.GetMappedValue(CType(dep.DependenteTipo, Constantes.Importacao.TipoMapeamento), dep.DependenteId)
                         dep.ProcessoId = importDefs.ProcessId
                         If comp.Operation = OperationType.Create Then
                             Dependencias.Create(dep)

@@ -2,9 +2,9 @@ Imports DrataVia.WFWorkflow.Domain
 Imports DrataVia.DataMapper
 Imports DrataVia.DataMapper.DMPAttributes
 Imports DrataVia.DataMapper.DMPAttributes.Interfaces
-Imports W = DrataVia.ElvaNo.Objects
+Imports W = DrataVia.WFWorkflow.Objects
 
-Namespace Global.DrataVia.ElvaNo.Domain
+Namespace Global.DrataVia.WFWorkflow.Domain
 
     Public Module ItemExclusao
 

@@ -1,5 +1,5 @@
 Imports DrataVia.WFWorkflow.Domain
-Namespace Global.DrataVia.ElvaNo.Domain.Markers
+Namespace Global.DrataVia.WFWorkflow.Domain.Markers
 
     ''' <summary>
     ''' Backed by Int16; an unset value defaults to Main (0).

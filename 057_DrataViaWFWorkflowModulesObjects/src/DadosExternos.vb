@@ -1,0 +1,12 @@
+Imports DrataVia.DataMapper.DMPAttributes
+
+''' <summary>
+''' Anexo de outro processo lido por uma atividade, gravado em MWDEX_DADOSEXTERNOS.
+''' </summary>
+<Serializable()>
+<DMPTableClass("WFWorkflow", "MWDEX_DADOSEXTERNOS")>
+Public Class DadosExternos
+    <DMPIdProperty("DEX_N_ATV_N_CODIGO", Nothing, True)> Public Property AtividadeId As Integer
+    <DMPProperty("DEX_N_PRO_N_CODIGO", Nothing, Nothing, False, False)> Public Property ProcessoId As Integer
+    <DMPProperty("DEX_C_ALIASANEXO", Nothing, Nothing, False, False)> Public Property AliasAnexo As String
+End Class

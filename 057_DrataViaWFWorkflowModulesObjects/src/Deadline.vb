@@ -1,0 +1,20 @@
+Imports DrataVia.DataMapper.DMPAttributes
+
+''' <summary>
+''' Prazo definido por uma atividade a partir de um valor do contexto, gravado em
+''' MWDLN_DEADLINE. Uma atividade pode ter vários.
+''' </summary>
+<Serializable()>
+<DMPTableClass("WFWorkflow", "MWDLN_DEADLINE")>
+Public Class Deadline
+    <DMPIdProperty("DLN_N_CODIGO", Nothing, False)> Public Property Id As Integer
+    <DMPProperty("DLN_N_ATV_N_CODIGO", Nothing, Nothing, False, False)> Public Property AtividadeId As Integer
+    <DMPProperty("DLN_N_PRZ_N_CODIGO", Nothing, Nothing, False, False)> Public Property PrazoId As Integer
+    <DMPProperty("DLN_N_OBRIGATORIO", Nothing, Nothing, False, False)> Public Property Obrigatorio As Boolean
+    <DMPProperty("DLN_C_VALORDINAMICO", Nothing, Nothing, False, False)> Public Property ValorDinamico As String
+
+    ''' <summary>
+    ''' Nome do prazo, preenchido pela tela para exibição; não é gravado.
+    ''' </summary>
+    Public Property NomePrazo As String
+End Class
