@@ -43,6 +43,18 @@ Namespace DataAccess
         End Sub
 
         <Fact>
+        Public Sub ProcedureParameterLeftOutIsPassedAsNull()
+            Dim prefix As String = "np-" & Guid.NewGuid().ToString("N")
+            DAContext.ExecuteNonQuery(ConnectionAlias, AddCommand(prefix))
+
+            Dim list As New DACommand("wfr_DACheckList") With {.CommandType = CommandType.StoredProcedure}
+            list.Parameters.Add(New DAParameter("NAME_PREFIX", prefix, DATypes.Varchar))
+            Dim table As DataTable = DAContext.ExecuteDataTable(ConnectionAlias, list)
+
+            Assert.Equal(1, table.Rows.Count)
+        End Sub
+
+        <Fact>
         Public Sub RolledBackSessionLeavesNothingCommittedSessionKeepsRows()
             Dim prefix As String = "tr-" & Guid.NewGuid().ToString("N")
 

@@ -62,6 +62,23 @@ Namespace Providers
                 retCommand.Parameters.Add(param)
             Next
 
+            ' MariaDB procedures have no parameter defaults: a declared parameter that the command
+            ' leaves out is passed as NULL, as the SQL Server procedures' defaults do.
+            If retCommand.CommandType = CommandType.StoredProcedure Then
+                Using lookup As New MySqlCommand("SELECT PARAMETER_NAME, PARAMETER_MODE FROM information_schema.PARAMETERS WHERE SPECIFIC_SCHEMA = DATABASE() AND SPECIFIC_NAME = @NAME AND PARAMETER_NAME IS NOT NULL", CType(GetConnection(config), MySqlConnection), retCommand.Transaction)
+                    lookup.Parameters.AddWithValue("@NAME", retCommand.CommandText)
+                    Using reader As MySqlDataReader = lookup.ExecuteReader()
+                        While reader.Read()
+                            If Not retCommand.Parameters.Contains("@" & reader.GetString(0)) Then
+                                Dim missing As MySqlParameter = retCommand.Parameters.AddWithValue("@" & reader.GetString(0), DBNull.Value)
+                                If reader.GetString(1) = "OUT" Then missing.Direction = ParameterDirection.Output
+                                If reader.GetString(1) = "INOUT" Then missing.Direction = ParameterDirection.InputOutput
+                            End If
+                        End While
+                    End Using
+                End Using
+            End If
+
             Return retCommand
         End Function
 
