@@ -58,7 +58,19 @@ Public Class Atividade
     ''' Processo
     ''' </summary>
     <DMPProperty("ATV_N_PRO_N_CODIGO")> _
-    Public Overridable Property FlowId() As Int32 Implements DrataVia.WFWorkflow.Objects.Abstractions.IActivity.FlowId
+    Public Overridable Property ProcessoId() As Int32 Implements DrataVia.WFWorkflow.Objects.Abstractions.IActivity.FlowId
+        Get
+            Return _ProcessoId
+        End Get
+        Set(ByVal value As Int32)
+            _ProcessoId = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The IActivity name of ProcessoId. Not mapped: queries name "ProcessoId".
+    ''' </summary>
+    Public Overridable Property FlowId() As Int32
         Get
             Return _ProcessoId
         End Get
@@ -86,7 +98,19 @@ Public Class Atividade
     ''' Nome da Atividade
     ''' </summary>
     <DMPProperty("ATV_C_NOME")> _
-    Public Overridable Property Title() As String Implements DrataVia.WFWorkflow.Objects.Abstractions.IActivity.Title
+    Public Overridable Property Nome() As String Implements DrataVia.WFWorkflow.Objects.Abstractions.IActivity.Title
+        Get
+            Return _Nome
+        End Get
+        Set(ByVal value As String)
+            _Nome = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The IActivity name of Nome. Not mapped: queries name "Nome".
+    ''' </summary>
+    Public Overridable Property Title() As String
         Get
             Return _Nome
         End Get
@@ -231,6 +255,25 @@ Public Class Atividade
             Me._ModuloGUID = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' GUID do módulo da atividade (o mesmo valor de ComponentIdentifier); é gravado na exportação
+    ''' e lido na importação.
+    ''' </summary>
+    Public Overridable Property ModuloGUID() As String
+        Get
+            Return Me._ModuloGUID
+        End Get
+        Set(ByVal value As String)
+            Me._ModuloGUID = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Identificador do nó pai da atividade no arquivo de importação; usado quando o PartId não vem
+    ''' preenchido. Não é mapeado.
+    ''' </summary>
+    Public Overridable Property ParentGUID() As String
 
 
     Public Sub New()

@@ -13,6 +13,13 @@ Public Module Constantes
         VinculadaExecutor = 2
         VinculadaGerador = 3
         OriginadorAcao = 4
+
+        ' Outros nomes usados pelo motor para os mesmos tipos.
+        Etapa = Normal
+        PontoDeSaida = Normal
+        Executor = VinculadaExecutor
+        Dono = VinculadaGerador
+        Historico = OriginadorAcao
     End Enum
 
     Public Enum TipoInclusao As Short '(short (int16)
@@ -34,6 +41,10 @@ Public Module Constantes
         ''' </summary>
         SaidasConfiguradas = 3
         SaidasIlimitadas = 4
+
+        ' Nomes usados na criação de atividades (Domain.Node): módulos que recebem a saída padrão.
+        Anexos = SaidaUnica
+        Registros = SaidasIlimitadas
     End Enum
 
     Public Enum TipoEntrada As Short '(short (int16)
@@ -60,6 +71,16 @@ Public Module Constantes
         PendenteExecucao = 0
         EmExecucao = 1
         FinalizadaErro = 2
+        ''' <summary>
+        ''' Falhou e volta a ser executada (AcaoItem.ListReexecute / GetNextReexecution).
+        ''' </summary>
+        FalhaTentarNovamente = 3
+
+        ' Outros nomes usados pelo motor (Domain.AcaoItem, Engine.Acao) para os mesmos estados.
+        Nova = PendenteExecucao
+        Pendente = PendenteExecucao
+        Selecionada = EmExecucao
+        Erro = FinalizadaErro
     End Enum
 
     Public Enum ApresentacaoControle As Short
@@ -96,6 +117,13 @@ Public Module Constantes
         Observers
         ControlPanel
         Creation
+
+        ' Outros nomes usados pelas listagens para os mesmos tipos.
+        caixadeentrada = Inbox
+        ListMyItems = MyItems
+        Observer = Observers
+        GESTOR = ControlPanel
+        SUPERVISOR = Observers
     End Enum
 
     Public Enum InterfaceType As Integer
@@ -123,8 +151,7 @@ Public Module Constantes
     Public Enum ComponenteProcesso As Short
         ''' <summary>
         ''' Importacao.TipoMapeamento repeats values 0 to 18 under the same names, so change both
-        ''' together. Values 14 and 19 to 21 are unused, and SaidaEtapa (22) has no TipoMapeamento
-        ''' counterpart.
+        ''' together. Value 14 is unused, and 19 to 22 have no TipoMapeamento counterpart.
         ''' </summary>
         Qualquer = 0
         Decisao = 1
@@ -145,6 +172,65 @@ Public Module Constantes
         PontodeParada = 17
         DelegaItem = 18
         SaidaEtapa = 22
+
+        ' Componentes sem correspondente nos valores acima.
+        SubProcesso = 19
+        MacroAtividade = 20
+        TemplateBloco = 21
+        SLA = Importacao.TipoMapeamento.SLA
+
+        ' Outros nomes dados pelo motor, pelas listagens e pela verificação de processos aos mesmos
+        ' componentes (ProcessVerify liga cada ClassId a um destes nomes).
+        Nenhum = Qualquer
+        Undefined = Qualquer
+        DDP = Decisao
+        Decision = Decisao
+        ConditionalGate = AssinaDecisao
+        DecisionLibrary = AssinaDecisao
+        RoteamentoDecisao = AssinaDecisao
+        MergeGateway = AssinaDecisao
+        Process = Etapa
+        Fork = Etapa
+        Item = Etapa
+        Task = Atividade
+        Cenario = Atividade
+        TaskLibrary = AtividadeSaida
+        CampoUpdate = AtividadeSaida
+        [Event] = Observador
+        FiltroOrigem = Filtro
+        Gateway = Filtro
+        EventoTimer = Distribuidor
+        DelimitadorInicioPM = Inicio
+        Escalonamento = Inicio
+        EscalonamentoEtapa = Inicio
+        PortalClass = Inicio
+        Evento = PontoSemVolta
+        Wait = PontoSemVolta
+        SemRetorno = PontoSemVolta
+        FimProcesso = Fim
+        Finalizacao = Fim
+        FinalizeWorkflow = Fim
+        EndEvent = Fim
+        Mensagem = Fim
+        PontoDeEntrada = PontoEntrada
+        EntryPoint = PontoEntrada
+        StartPoint = PontoEntrada
+        SaidaDados = PontoEntrada
+        DocumentoModelo = PontoEntrada
+        CondensadorC = Condensador
+        Condenser = Condensador
+        ServicoAbstrato = Condensador
+        CPS = Atalho
+        Cancelar = CancelaItem
+        IntermediateCancel = CancelaItem
+        Digitacao = CancelaItem
+        PontoParada = PontodeParada
+        Servico = PontodeParada
+        FimEtapa = SaidaEtapa
+        empItemSubprocesso = SubProcesso
+        SubprocessoLibrary = SubProcesso
+        ' Ação agendada que move o item para uma etapa (Engine.Acao.DesviaItem): executada como etapa.
+        Acao = MacroAtividade
     End Enum
 
     'TIPOS DE ACAO
@@ -158,6 +244,26 @@ Public Module Constantes
         Finalizar = 6
         Atividade = 7
         SLA = 8
+
+        ' Outros nomes usados pelo motor (Engine.Acao, SLAExec, Dependencias, Importação).
+        EscalarItem = Escalar
+        DelegarItem = Delegar
+        EmailNotificacao = Notificar
+        Email = Notificar
+        Notificacao = Notificar
+        DesviarItem = Desviar
+        MudancaPerfil = Desviar
+        IniciaEtapa = Desviar
+        AtribuirItem = Atribuir
+        AtribuicaoTarefa = Atribuir
+        ExecuacaoJavascript = Escalar
+        GeracaoDocumento = Delegar
+        FinalizaItem = Finalizar
+        ActivityExec = Atividade
+        SubProcesso = Atividade
+        DeleteObjectoOficio = Atividade
+        ExecuteSLA = SLA
+        ProcessActionExec = SLA
     End Enum
 
     'TIPOS DE PRAZO
@@ -173,6 +279,12 @@ Public Module Constantes
         DiasCorridos = 6
         DataHoraCorte = 4
         ItensAreaTrabalho = 7
+        Minutos = 5
+
+        ' Outros nomes usados pelo motor (Engine.Acao.GetDateTimeExec).
+        Horas = HorasUteis
+        Segundos = HorasCorridas
+        Form_Submission = ItensAreaTrabalho
     End Enum
 
     Public Enum HistoryLogLevel As Short
@@ -180,10 +292,27 @@ Public Module Constantes
         Messages = 2
         Detailed = 3
         Trace = 4
-        ''' <summary>
-        ''' Execution jumps to 7, leaving 5 and 6 without names.
-        ''' </summary>
         Execution = 7
+
+        ' As listagens (HistoricoItem.List, HistoricoFinalizado.List) devolvem as entradas de nível
+        ' maior ou igual ao pedido: quanto maior o valor, mais importante a entrada.
+        All = 0
+        Information = 5
+        Warning = 6
+        Important = 8
+        Essential = 9
+
+        ' Outros nomes usados pelo motor para os mesmos níveis.
+        outras = All
+        ClientComplete = All
+        Verbose = Basic
+        Info = Information
+        Normal = Information
+        GeneralInfo = Information
+        User = Information
+        UserSimple = Information
+        Operational = Information
+        EventosEtapas = Important
     End Enum
 
     Public Enum SpecialRoles As Integer
@@ -202,11 +331,23 @@ Public Module Constantes
         Arquivo
         Formulario
         Dados
+
+        ' Outros nomes usados para os mesmos tipos.
+        Dado = Dados
+        Conteudo = Dados
+        FormularioHTML = Formulario
     End Enum
 
     Public Enum DirecaoLink As Short
         Origem = 1
         Destino = 2
+        Bidirecional = 3
+
+        ' Outros nomes usados para as mesmas direções.
+        Saida = Origem
+        OutPut = Origem
+        Entrada = Destino
+        Input = Destino
     End Enum
 
     ''' <summary>
@@ -219,6 +360,13 @@ Public Module Constantes
         PausarProcessamento = 3
         EncadearAtividade = 4
         FinalizarProcessamento = 5
+
+        ' Nomes lidos pelo motor no retorno dos módulos (Engine.Execucao.ExecutaAtividade).
+        OK_WithReturn = OK
+        [Error] = Erro
+        OK_NoAction = PausarProcessamento
+        Chained = EncadearAtividade
+        OK_NoAutomation = FinalizarProcessamento
     End Enum
 
     Public Enum RetornoGeracao As Short
@@ -227,6 +375,12 @@ Public Module Constantes
         ProcessoInativo = 2
         UsuarioInvalido = 3
         ErroGeracao = 4
+
+        ' Outros nomes usados na geração de itens (Engine.ControleItem).
+        NoError = GeracaoOK
+        ProcessoNaoEncontrado = ProcessoInvalido
+        AcessoNegado = UsuarioInvalido
+        UnknowError = ErroGeracao
     End Enum
 
     Public NotInheritable Class ClassIds

@@ -29,7 +29,19 @@ Public Class EtapaItemBase
     End Property
 
     Private _EtapaId As Integer
-    <DataMapper.DMPAttributes.DMPProperty("ETI_N_ETA_N_CODIGO", 0, Nothing, False, False)> Public Overridable Property StepId As Integer Implements IStepExecution.StepId
+    <DataMapper.DMPAttributes.DMPProperty("ETI_N_ETA_N_CODIGO", 0, Nothing, False, False)> Public Overridable Property EtapaId As Integer Implements IStepExecution.StepId
+        Get
+            Return _EtapaId
+        End Get
+        Set(value As Integer)
+            _EtapaId = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The IStepExecution name of EtapaId. Not mapped: queries name "EtapaId".
+    ''' </summary>
+    Public Overridable Property StepId As Integer
         Get
             Return _EtapaId
         End Get
@@ -39,7 +51,19 @@ Public Class EtapaItemBase
     End Property
 
     Private _UsuVinculado As Integer
-    <DataMapper.DMPAttributes.DMPProperty("ETI_N_USU_VINCULADO", 0, Nothing, False, False)> Public Overridable Property AttachedUserId As Integer Implements IStepExecution.AttachedUserId
+    <DataMapper.DMPAttributes.DMPProperty("ETI_N_USU_VINCULADO", 0, Nothing, False, False)> Public Overridable Property UsuVinculado As Integer Implements IStepExecution.AttachedUserId
+        Get
+            Return _UsuVinculado
+        End Get
+        Set(value As Integer)
+            _UsuVinculado = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The IStepExecution name of UsuVinculado. Not mapped: queries name "UsuVinculado".
+    ''' </summary>
+    Public Overridable Property AttachedUserId As Integer
         Get
             Return _UsuVinculado
         End Get
@@ -50,10 +74,21 @@ Public Class EtapaItemBase
 
     Private _ListaEdicao As String
     ''' <summary>
-    ''' Assignees is backed by the ETI_C_LISTAEDICAO column. Queries against the table must use
-    ''' the column name, not the interface name.
+    ''' ListaEdicao is backed by the ETI_C_LISTAEDICAO column; Assignees is its interface name.
     ''' </summary>
-    <DataMapper.DMPAttributes.DMPProperty("ETI_C_LISTAEDICAO", 100, Nothing, False, False)> Public Overridable Property Assignees As String Implements IStepExecution.Assignees
+    <DataMapper.DMPAttributes.DMPProperty("ETI_C_LISTAEDICAO", 100, Nothing, False, False)> Public Overridable Property ListaEdicao As String Implements IStepExecution.Assignees
+        Get
+            Return _ListaEdicao
+        End Get
+        Set(value As String)
+            _ListaEdicao = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The IStepExecution name of ListaEdicao. Not mapped: queries name "ListaEdicao".
+    ''' </summary>
+    Public Overridable Property Assignees As String
         Get
             Return _ListaEdicao
         End Get
@@ -73,7 +108,19 @@ Public Class EtapaItemBase
     End Property
 
     Private _UsuCriador As Integer
-    <DataMapper.DMPAttributes.DMPProperty("ETI_N_USU_CRIADOR", 0, Nothing, False, False)> Public Overridable Property Creator As Integer Implements IStepExecution.Creator
+    <DataMapper.DMPAttributes.DMPProperty("ETI_N_USU_CRIADOR", 0, Nothing, False, False)> Public Overridable Property UsuCriador As Integer Implements IStepExecution.Creator
+        Get
+            Return _UsuCriador
+        End Get
+        Set(value As Integer)
+            _UsuCriador = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The IStepExecution name of UsuCriador. Not mapped: queries name "UsuCriador".
+    ''' </summary>
+    Public Overridable Property Creator As Integer
         Get
             Return _UsuCriador
         End Get
@@ -128,10 +175,21 @@ Public Class EtapaItemBase
 
     Private _SubProcessId As Integer
     ''' <summary>
-    ''' RequestSequenceId reads and writes the ETI_ISP_N_ID column through the _SubProcessId
-    ''' field. Renaming the property or the field leaves the stored column unchanged.
+    ''' SubProcessId (RequestSequenceId in IStepExecution) reads and writes the ETI_ISP_N_ID column.
     ''' </summary>
-    <DataMapper.DMPAttributes.DMPProperty("ETI_ISP_N_ID", 0, Nothing, False, False)> Public Overridable Property RequestSequenceId As Integer Implements IStepExecution.RequestSequenceId
+    <DataMapper.DMPAttributes.DMPProperty("ETI_ISP_N_ID", 0, Nothing, False, False)> Public Overridable Property SubProcessId As Integer Implements IStepExecution.RequestSequenceId
+        Get
+            Return _SubProcessId
+        End Get
+        Set(value As Integer)
+            _SubProcessId = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The IStepExecution name of SubProcessId. Not mapped: queries name "SubProcessId".
+    ''' </summary>
+    Public Overridable Property RequestSequenceId As Integer
         Get
             Return _SubProcessId
         End Get

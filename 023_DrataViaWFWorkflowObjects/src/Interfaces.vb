@@ -112,6 +112,7 @@ Public Class Interfaces
 
 	Public Interface IWItemWorkflow
 		Property Id As Integer
+		Property Processos As IEnumerable(Of IWItemProcesso)
 		Property Nome As String
 		Property Status As String
 		Property DataInicio As Nullable(Of Date)

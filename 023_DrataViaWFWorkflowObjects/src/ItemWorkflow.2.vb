@@ -18,7 +18,7 @@ Public MustInherit Class ItemWorkflowBase
     ''' <summary>
     ''' Processos associados ao item.
     ''' </summary>
-    Public MustOverride Property Processos As IEnumerable(Of IWItemProcesso)
+    Public MustOverride Property Processos As IEnumerable(Of IWItemProcesso) Implements IWItemWorkflow.Processos
 
     <DMPAttributes.DMPProperty("IWF_C_NOME")>
     Public Overridable Property Nome As String Implements IWItemWorkflow.Nome

@@ -21,6 +21,8 @@
         Map = 4
         OfflineForms = 5
         StartItem = 6
+        Subtitle = 7
+        Link = 8
     End Enum
 
 

@@ -44,7 +44,7 @@ Public Module Social
 
 #Region " Atualizações "
     <Serializable, DMPProcedureClass("WFWorkflow", "wpr_ListSocialMessages", "@USER;@START;@UNREAD;@UNREAD_COMMENTS;@FLAGGED;@PROCESS;@PAGE;@PARENT")>
-    Public Class SocialMessage
+    Public Class Message
         <DMPIdProperty("ID", 0, False)> Public Overridable Property Id As Integer
         <DMPProperty("CREATED", 0, Nothing, False, False)> Public Overridable Property Created As Date
         <DMPProperty("PROCESS", 0, Nothing, False, False)> Public Overridable Property ProcessId As Integer

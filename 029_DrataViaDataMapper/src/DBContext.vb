@@ -888,6 +888,13 @@ Public Module DBContext
         Dim KeyValues As Dictionary(Of String, String) = GetItemKeyValues(PersistentItem)
 
         ClearItemCache(PersistentItem.GetType, KeyValues)
+
+        ' An item of a subclass is read and listed under its mapped base class too.
+        Dim BaseClass As Type = PersistentItem.GetType.BaseType
+        While BaseClass IsNot Nothing AndAlso BaseClass IsNot GetType(Object)
+            ClearItemCache(BaseClass, KeyValues)
+            BaseClass = BaseClass.BaseType
+        End While
     End Sub
 
     Private Sub ClearItemCache(ByVal PersistentClass As Type, ByVal Values As Dictionary(Of String, String))

@@ -15,7 +15,7 @@ Public Class BasePage
     Response.Cache.SetValidUntilExpires(False)
     Response.Cache.SetNoStore()
 
-    Dim objUser As ValueObjects.User = Management.Settings.CurrentUser
+    Dim objUser As DrataVia.Objects.Interfaces.IUserInfo = Management.Settings.CurrentUser
     Dim objExtraUserInfo As ValueObjects.UserComplement = Management.Settings.CurrentUserComplement
 
   End Sub

@@ -4,7 +4,7 @@ Imports System.Security.Permissions
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.Configuration
-<AspNetHostingPermission(Security.Permissions.SecurityAction.Demand, Level:=AspNetHostingPermissionLevel.Minimal)> _
+<AspNetHostingPermission(SecurityAction.Demand, Level:=AspNetHostingPermissionLevel.Minimal)> _
 Public Class CompressedStatePersister
   Inherits Web.UI.HiddenFieldPageStatePersister
 

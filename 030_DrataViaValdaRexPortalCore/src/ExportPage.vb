@@ -8,7 +8,7 @@ Public Class ExportPage
   ''' </summary>
   ''' <param name="PageInfo"></param>
   ''' <remarks></remarks>
-  Public Shared Sub ExportPage(PageInfo As ValueObjects.PortalPage)
+  Public Shared Sub Export(PageInfo As ValueObjects.PortalPage)
     Try
 
       If (Management.PortalPage.IsHeaderFooter(PageInfo)) Then
@@ -58,7 +58,7 @@ Public Class ExportPage
         End If
         ImplementedContent.ContentIndex = List(idx).ContentIndex
 
-        CurrentContent = "<WFC:ExportedLoader id=""CONTENT_" & List(idx).ContentId & """ runat=""server"" Configuration=""" & Library.Objects.ConvertObjectToString(ImplementedContent, Configuration.SettingsSerializeAs.Binary) & """/>"
+        CurrentContent = "<WFC:ExportedLoader id=""CONTENT_" & List(idx).ContentId & """ runat=""server"" Configuration=""" & Library.Objects.ConvertObjectToString(ImplementedContent, System.Configuration.SettingsSerializeAs.Binary) & """/>"
       End If
       Result &= CurrentContent
     Next

@@ -10,6 +10,7 @@ Imports DrataVia.ValdaRex.ValueObjects
 Imports SELVILOR.License.Objects
 Imports Convert = DrataVia.Library.Convert
 Imports PortalSettings = DrataVia.ValdaRex.Management.Settings
+Imports DateTime = System.DateTime
 
 Public Class Page
     Inherits System.Web.UI.Page
@@ -116,8 +117,8 @@ Public Class Page
             Response.Cache.SetNoStore()
 
 
-            Dim dummy As Management.User = Management.Settings.CurrentUser
-            Dim dummy2 As Management.International.UserComplement = Management.Settings.CurrentUserComplement
+            Dim dummy As DrataVia.Objects.Interfaces.IUserInfo = Management.Settings.CurrentUser
+            Dim dummy2 As ValueObjects.UserComplement = Management.Settings.CurrentUserComplement
 
             ' Push info to Mixpanel
             MixPanel.Control.InitializeMixPanel(Header, "Lorvavex.Pages")
@@ -195,7 +196,7 @@ Public Class Page
     End Property
 
     Protected Overrides Sub Render(ByVal writer As System.Web.UI.HtmlTextWriter)
-        Events.Raise(EventTypes.Information, "Page Render", "Start Render Replacement", EventCodes.DefaultEventId, Nothing)
+        Monitoring.Events.Raise(EventTypes.Information, "Page Render", "Start Render Replacement", EventCodes.DefaultEventId, Nothing)
 
         Dim html As StringBuilder = New StringBuilder()
 
@@ -210,7 +211,7 @@ Public Class Page
 
         writer.Write(newHtml)
 
-        Events.Raise(EventTypes.Information, "Page Render", "End Render Replacement", EventCodes.DefaultEventId, Nothing)
+        Monitoring.Events.Raise(EventTypes.Information, "Page Render", "End Render Replacement", EventCodes.DefaultEventId, Nothing)
 
 
         ' The time covers OnInit through the end of Render. With WatchLoadTime 3 and a 4.2
@@ -221,7 +222,7 @@ Public Class Page
                 Dim _Delta As TimeSpan
                 _Delta = _EndTime - _StartTime
                 If _Delta.TotalSeconds > _MinTime Then
-                    Events.RaiseDetailed(EventTypes.Information, "PAGELOAD", PortalSettings.Request.CurrentPage.Alias & " - LoadTime - " & _Delta.ToString, EventCodes.Null, 200001, Nothing)
+                    Monitoring.Events.RaiseDetailed(EventTypes.Information, "PAGELOAD", PortalSettings.Request.CurrentPage.Alias & " - LoadTime - " & _Delta.ToString, EventCodes.Null, 200001, Nothing)
 
 
                 End If
@@ -241,7 +242,7 @@ Public Class Page
 
         Dim serverErr As Exception = HttpContext.Current.Server.GetLastError()
 
-        Events.Raise(EventTypes.Error, "LoadModule Error", serverErr.ToString, EventCodes.DefaultEventId, serverErr)
+        Monitoring.Events.Raise(EventTypes.Error, "LoadModule Error", serverErr.ToString, EventCodes.DefaultEventId, serverErr)
 
         ' clear the error
         Server.ClearError()

@@ -10,6 +10,7 @@ Imports DrataVia.Monitoring
 
 Imports DrataVia.ValdaRex.Management
 Imports DrataVia.ValdaRex.ValueObjects
+Imports PortalPage = DrataVia.ValdaRex.Management.PortalPage
 
 
 ''' <summary>

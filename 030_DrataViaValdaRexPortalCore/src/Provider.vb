@@ -8,6 +8,8 @@ Imports DrataVia.AccessManagement.UserManager
 Imports DrataVia.AccessManagement.AdvancedManagement
 Imports DrataVia.ValdaRex.PortalCore.Security
 Imports DrataVia.Objects.Interfaces
+Imports User = DrataVia.ValdaRex.PortalCore.Security.User
+Imports Settings = DrataVia.ValdaRex.Management.Settings
 ''' <summary>
 ''' Supplies the portal's substitution values and helper functions. Plain values are written as
 ''' %%NAME%% and are resolved by GetContextValue. Functions are written as %#NAME(args)#% and are
@@ -82,7 +84,7 @@ Public Class Provider
             ' %%WFUser.<PropertyName>%%, and GetContextValue sends any name starting with "wfuser"
             ' to ReplaceUser. The property name keeps its exact casing because ReplaceUser matches
             ' names case-sensitively.
-            If Not prop.PropertyType.IsObjectType Then
+            If Not Library.Objects.IsObjectType(prop.PropertyType) Then
                 response.Add(New ContextVariable With {.Icon = "data:image/png;base64,iVBORw0KGgoAAAANSUhEUgAAAEYAAABGCAMAAABG8BK2AAAAK3RFWHRDcmVhdGlvbiBUaW1lAHF1aSAxIGZldiAyMDI0IDA5OjQ3OjU4IC0wMzAwgmZhQwAAAAd0SU1FB+gCAQwxDDJOtbcAAAAJcEhZcwAAHsEAAB7BAcNpVFMAAAAEZ0FNQQAAsY8L/GEFAAAAaVBMVEXW1tbU3N8tV2VhfojL1dg1XmogTVtIbXk/ZXKKoajT297Fz9OUqa+vvcN0jpeBmaHf5eeAmKBQcnwyWmfM1dhDaXVuipIxWme4xcpKb3qnt71lgouuvMLf5Ob///9Sc31OcHrG0NPI0tXHLO7yAAAAAXRSTlMAQObYZgAAAZBJREFUeNrtluuSgjAMhaGlENyLy01FAcX3f8jVFhyQtibQ3Z2d4fxsM1+Tkzbgeav+WIckzbI0OSxhXNOiCKWKIr3OpZz34UD787xyyjIcqSxnlHZk4UTsSM5FQ7lxqPn0BZ2qumnq6tQXRqPsFObSNp3ai8LsKJRc9ejUDKQS2ucETKpyaUZS+aQEjLp07RjTqouIp/jFpKRHWYWPxiTy3OoZU8nlhGhN/YypieZkMr6ZSC5nv41xVJQjiw+2hhNep5vr5+oxXM1PkzSSz6ZBQRzIbsaWqyHqaKS7+sDctBt/7khjeKh8+PGlDOGJfPUrgB95q/6fgpgzkziPP1AMJkRoFQAPXlEYCxFidlAAgKHcQRZOjEql4xgtCnoKgNFiAVH0Ih/oC/+y2rfpTov025+AcE9mrXoZbc0liRhzK96F0R5JAYGheJ6QBnHNjtwAHMUcvZEbqJLuiiXmTb8evbT34SToT+WWHuoEenNUn/AYYcEwPMYQv2J+HMOJGEN8IOyTERvvIybNkvhVy/QNRfw67oo+2pMAAAAASUVORK5CYII=", .IsBase64Icon = True, .Category = MngGlossary.GetText("user"), .Name = $"User.{prop.Name}", .Path = $"%%WFUser.{prop.Name}%%", .ContextIdentifier = "USERINFO", .Description = $"Valor de {prop.Name} do usuário"})
             End If
         Next

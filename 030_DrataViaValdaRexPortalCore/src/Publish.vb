@@ -1,16 +1,19 @@
 Imports System.Web
 Imports DrataVia.ValdaRex.Management
 Imports DrataVia.ValdaRex.ValueObjects
+Imports Settings = DrataVia.ValdaRex.Management.Settings
 
 Public Class Publish
 
     Public Enum PublishMode As Byte
         Bypass = 0
         Flow = 1
+        AuditAndPublish = Bypass
     End Enum
     Public Enum ApprovalStatus As Byte
         Pending = 0
         Ended = 1
+        Approve = Ended
     End Enum
 
 
@@ -33,16 +36,16 @@ Public Class Publish
     End Function
 
     Public Shared Sub StartPublish(ByVal PageId As Integer)
-        Content.Published.MarkDeleteAll(PageId)
+        Management.Content.Published.MarkDeleteAll(PageId)
     End Sub
 
     Public Shared Sub RollbackPublish(ByVal PageId As Integer)
-        Content.Published.UnMarkDeleteAll(PageId)
+        Management.Content.Published.UnMarkDeleteAll(PageId)
     End Sub
 
     Public Shared Sub EndPublish(ByVal PageId As Integer)
 
-        Content.Published.DeleteAllMarked(PageId)
+        Management.Content.Published.DeleteAllMarked(PageId)
 
         Dim pageInfo As ValueObjects.PortalPage = Management.PortalPage.GetInfo(PageId)
 
@@ -60,7 +63,7 @@ Public Class Publish
 
         Dim updated As Boolean = False
         Management.PortalPage.Update(pageInfo, updated)
-        Content.Config.RemoveDeleted(PageId)
+        Management.Content.Config.RemoveDeleted(PageId)
 
         If Management.PortalPage.IsHeaderFooter(pageInfo) Then
             Library.CacheManagement.RemoveFromCache("HEADER_" + pageInfo.Alias.Replace("WFHF_", ""))
@@ -186,7 +189,7 @@ Public Class Publish
 
     Public Shared Sub EndApproval(ByVal PageId As Integer)
 
-        Content.Published.MarkDeleteAll(PageId)
+        Management.Content.Published.MarkDeleteAll(PageId)
 
         ' Log Aprovation
         Dim approvalflow1 As ApprovalFlow = Approval.Flow.GetInfo(PageId)

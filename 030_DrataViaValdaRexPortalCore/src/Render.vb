@@ -286,14 +286,14 @@ Public Class Render
                     If TestBrowser(TiposStr, "FIREFOX") Then should_hide = False
                 Case Library.Settings.BrowserType.IE
                     If TestBrowser(TiposStr, "IE") Then should_hide = False
-                Case Library.Settings.BrowserType.IE_5
+                Case Library.Settings.BrowserType.IE5
                     If TestBrowser(TiposStr, "IE5") Then should_hide = False
                     If TestBrowser(TiposStr, "IE") Then should_hide = False
                 Case Library.Settings.BrowserType.NETSCAPE
                     If TestBrowser(TiposStr, "NETSCAPE") Then should_hide = False
                 Case Library.Settings.BrowserType.OPERA
                     If TestBrowser(TiposStr, "OPERA") Then should_hide = False
-                Case Library.Settings.BrowserType.OTHER_BROWSER
+                Case Library.Settings.BrowserType.Other
                     If Web.HttpContext.Current.Request.Browser.Browser.ToUpper <> "NETSCAPE" And
                     Web.HttpContext.Current.Request.Browser.Browser.ToUpper <> "IE" And
                     Web.HttpContext.Current.Request.Browser.Browser.ToUpper <> "OPERA" And

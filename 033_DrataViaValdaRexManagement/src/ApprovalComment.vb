@@ -116,18 +116,18 @@ Public Class ApprovalComment
         Dim hasaccess As Nullable(Of Boolean)
 
         If Not IsDBNull(dr("PAG_C_READERS")) AndAlso Not dr("PAG_C_READERS").ToString.Trim = "" Then
-          hasaccess = Security.IsInRoles(dr("PAG_C_READERS").ToString.Trim)
+          hasaccess = AccessManagement.Security.IsInRoles(dr("PAG_C_READERS").ToString.Trim)
         End If
 
         If Not hasaccess.HasValue Then
           If Not IsDBNull(dr("ARE_C_READERS")) AndAlso Not dr("ARE_C_READERS").ToString.Trim = "" Then
-            hasaccess = Security.IsInRoles(dr("ARE_C_READERS").ToString.Trim)
+            hasaccess = AccessManagement.Security.IsInRoles(dr("ARE_C_READERS").ToString.Trim)
           End If
         End If
 
         If Not hasaccess.HasValue Then
           If Not IsDBNull(dr("POR_C_READERS")) AndAlso Not dr("POR_C_READERS").ToString.Trim = "" Then
-            hasaccess = Security.IsInRoles(dr("POR_C_READERS").ToString.Trim)
+            hasaccess = AccessManagement.Security.IsInRoles(dr("POR_C_READERS").ToString.Trim)
           End If
         End If
 

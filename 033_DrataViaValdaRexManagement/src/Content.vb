@@ -3,7 +3,7 @@
 Imports DrataVia.ValdaRex.ValueObjects
 Imports DrataVia.ValdaRex.ValueObjects.RequestSettings
 Imports DrataVia.ValdaRex.ValueObjects.Modules
-Imports DrataVia.ValdaRex.Settings
+Imports DrataVia.ValdaRex.Management.Settings
 
 Imports DrataVia.Monitoring
 Imports DrataVia.Logs
@@ -30,7 +30,7 @@ Public Class Content
     Public Shared Function Delete(ByVal ContentId As Integer) As Boolean
         Dim oPage As System.Web.UI.Page
         Dim oPortalModule As PortalModule
-        Dim confirm As [Object]
+        Dim confirm As Object
         Try
             Dim oContent As ValueObjects.Content = DBContext.GetItem(Of ValueObjects.Content)(ContentId, Nothing, Nothing, CacheType.TemporaryCache)
             If oContent Is Nothing OrElse oContent.Id < 1 Then Return True
@@ -209,7 +209,7 @@ Public Class Content
 
     Public Shared Function GetMetaValues(ByVal ContentId As Integer) As Hashtable
 
-        If (DrataVia.ValdaRex.Settings.Request.IsEditMode OrElse DrataVia.ValdaRex.Settings.Request.Action = RequestAction.ContentSettings) OrElse DrataVia.ValdaRex.Settings.Request.Action = RequestAction.Edit Then
+        If (DrataVia.ValdaRex.Management.Settings.Request.IsEditMode OrElse DrataVia.ValdaRex.Management.Settings.Request.Action = RequestAction.ContentSettings) OrElse DrataVia.ValdaRex.Management.Settings.Request.Action = RequestAction.Edit Then
             ' Get Info for Content
             Dim oContentInfo As ContentConfig = Config.GetInfo(ContentId)
 

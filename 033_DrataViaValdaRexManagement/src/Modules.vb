@@ -191,6 +191,48 @@ Public Class Modules
 #End If
     End Function
 
+    ''' ----------------------------------------------------------------------------
+    ''' <summary>
+    ''' Registers the module control found at ModuleFile (relative to Paths.Modules, e.g.
+    ''' "News/List.ascx") from what its IAutoInstall interface tells. A module already
+    ''' registered under the same Guid is updated.
+    ''' </summary>
+    ''' -----------------------------------------------------------------------------
+    Public Shared Sub ImportModule(ByVal ModuleFile As String, ByRef Result As ValueObjects.Constants.ModuleImportResult)
+
+        Try
+            Dim component As String = ModuleFile.Replace("\", "/").TrimStart("/"c)
+            Dim moduleControl As Object = New System.Web.UI.Page().LoadControl(Settings.AppSettings.Paths.Modules & component)
+            Dim installInfo As ValueObjects.Modules.IAutoInstall = TryCast(moduleControl, ValueObjects.Modules.IAutoInstall)
+            If installInfo Is Nothing Then
+                Result = ValueObjects.Constants.ModuleImportResult.WithoutInterface
+                Return
+            End If
+
+            Dim moduleInfo As PortalModule = GetByGuid(installInfo.ModuleGUID)
+            If moduleInfo Is Nothing Then moduleInfo = New PortalModule
+            With moduleInfo
+                .Guid = installInfo.ModuleGUID
+                .Name = installInfo.ModuleName
+                .Owner = installInfo.ModuleOwner
+                .Category = installInfo.Category
+                .Interactive = installInfo.Interactive
+                .LocalOnly = installInfo.LocalOnly
+                .Component = component
+            End With
+
+            If moduleInfo.Id = 0 Then
+                Result = If(Create(moduleInfo) > 0, ValueObjects.Constants.ModuleImportResult.Imported, ValueObjects.Constants.ModuleImportResult.Errors)
+            Else
+                Result = If(Update(moduleInfo), ValueObjects.Constants.ModuleImportResult.Updated, ValueObjects.Constants.ModuleImportResult.Errors)
+            End If
+        Catch ex As Exception
+            Events.Raise(DrataVia.Monitoring.EventTypes.EventError, "Management.Modules.ImportModule", ModuleFile & " : " & ex.ToString, EventCodes.PortalManagement_GenericError, ex)
+            Result = ValueObjects.Constants.ModuleImportResult.Errors
+        End Try
+
+    End Sub
+
 #End Region
 
 End Class

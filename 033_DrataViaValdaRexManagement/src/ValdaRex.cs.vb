@@ -374,19 +374,27 @@ Public Class Settings
 
 #End Region
 
+    ''' <summary>
+    ''' Names of fixed folders under the application root.
+    ''' </summary>
+    Public Class FolderName
+        Public Const ContentRoot As String = "WFContent"
+        Public Const Logs As String = "Logs"
+    End Class
+
     Public Class Readers
         Public Shared Function GetReaders() As Dictionary(Of String, Reader)
 
             ' The merged reader list is built once and kept in Application state until
             ' SaveReaders removes it.
             If System.Web.HttpContext.Current.Application("WFREADERS") Is Nothing Then
-                Dim ReadersListPath As String = Settings.AppSettings.Paths.RootPhysical + "WFRESOURCES\Common\Readers\Readers.xml"
+                Dim ReadersListPath As String = Settings.AppSettings.Paths.RootPhysical + "WFResources/Common/Readers/Readers.xml"
                 Dim ListContent As String = Files.ReadFile(ReadersListPath, Nothing, Nothing)
                 Dim ReadersFound As Dictionary(Of String, Reader) = New Dictionary(Of String, Reader)()
                 ' An empty or whitespace-only file contributes no readers.
                 If Not String.IsNullOrWhiteSpace(ListContent) Then AddValuesToReaders(ReadersFound, ListContent)
 
-                Dim ReadersCustomListPath As String = Settings.AppSettings.Paths.RootPhysical + "WFRESOURCES\Common\Readers\CustomReaders.xml"
+                Dim ReadersCustomListPath As String = Settings.AppSettings.Paths.RootPhysical + "WFResources/Common/Readers/CustomReaders.xml"
                 ListContent = Files.ReadFile(ReadersCustomListPath, Nothing, Nothing)
                 If Not String.IsNullOrWhiteSpace(ListContent) Then AddValuesToReaders(ReadersFound, ListContent)
 
@@ -409,7 +417,7 @@ Public Class Settings
         End Sub
 
         Public Shared Sub SaveReaders(ByVal ReadersList As List(Of Reader))
-            Dim ReadersListPath As String = Settings.AppSettings.Paths.RootPhysical + "WFRESOURCES\Common\Readers\Readers.xml"
+            Dim ReadersListPath As String = Settings.AppSettings.Paths.RootPhysical + "WFResources/Common/Readers/Readers.xml"
             ' Only Readers.xml is written. Removing the cached list makes the next GetReaders
             ' rebuild it from both files.
             Files.WriteFile(ReadersListPath, Library.Objects.ConvertObjectToString(ReadersList, SettingsSerializeAs.Xml), Nothing, Nothing)

@@ -187,19 +187,19 @@ Public Module EstatisticaEtapa
         ' ArrayList.AddRange throws if processIds is Nothing.
         listOfProcs.AddRange(processIds)
 
-        Dim newFilter As DataMapper.DMPAttributes.FilterItem = CreateFilter(CreateInFilter("Processo.Id", listOfProcs, False))
+        Dim newFilter As DataMapper.DMPAttributes.FilterItem = Filter.CreateFilter(CreateInFilter("Processo.Id", listOfProcs, False))
 
         ' With both dates the filter is a range on Fim, with one date it is open-ended, and
         ' with neither there is no date filter. A stage therefore counts in the period in
         ' which it ended.
         If startDate.HasValue And endDate.HasValue Then
-            newFilter.AndFilter.Add(CreateFilter(CreateRangeFilter("Fim", startDate.Value, endDate.Value)))
+            newFilter.AndFilter.Add(Filter.CreateFilter(CreateRangeFilter("Fim", startDate.Value, endDate.Value)))
         Else
             If startDate.HasValue Then
-                newFilter.AndFilter.Add(CreateFilter(CreateFilter("Fim", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.GreaterOrEqual, startDate.Value, True)))
+                newFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Fim", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.GreaterOrEqual, startDate.Value, True)))
             Else
                 If endDate.HasValue Then
-                    newFilter.AndFilter.Add(CreateFilter(CreateFilter("Fim", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.LesserOrEqual, endDate.Value, True)))
+                    newFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Fim", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.LesserOrEqual, endDate.Value, True)))
                 End If
             End If
         End If
@@ -214,27 +214,27 @@ Public Module EstatisticaEtapa
     ''' </summary>
     Public Function List(processId As Integer, startDate As Nullable(Of Date), endDate As Nullable(Of Date), Optional etapaId As Integer = 0, Optional itemProcessoId As Integer = 0) As Collections.Generic.IEnumerable(Of Objects.EstatisticaEtapa)
 
-        Dim newFilter As DataMapper.DMPAttributes.FilterItem = CreateFilter(CreateFilter("Processo.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, processId, True))
+        Dim newFilter As DataMapper.DMPAttributes.FilterItem = Filter.CreateFilter(Expressions.CreateFilter("Processo.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, processId, True))
 
         If startDate.HasValue And endDate.HasValue Then
-            newFilter.AndFilter.Add(CreateFilter(CreateRangeFilter("Fim", startDate.Value, endDate.Value)))
+            newFilter.AndFilter.Add(Filter.CreateFilter(CreateRangeFilter("Fim", startDate.Value, endDate.Value)))
         Else
             If startDate.HasValue Then
-                newFilter.AndFilter.Add(CreateFilter(CreateFilter("Fim", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.GreaterOrEqual, startDate.Value, True)))
+                newFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Fim", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.GreaterOrEqual, startDate.Value, True)))
             Else
                 If endDate.HasValue Then
-                    newFilter.AndFilter.Add(CreateFilter(CreateFilter("Fim", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.LesserOrEqual, endDate.Value, True)))
+                    newFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Fim", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.LesserOrEqual, endDate.Value, True)))
                 End If
             End If
         End If
 
         ' An etapaId or itemProcessoId of 0 or less adds no filter.
         If etapaId > 0 Then
-            newFilter.AndFilter.Add(CreateFilter(CreateFilter("Etapa.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaId, True)))
+            newFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Etapa.Id", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaId, True)))
         End If
 
         If itemProcessoId > 0 Then
-            newFilter.AndFilter.Add(CreateFilter(CreateFilter("ItemProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, itemProcessoId, True)))
+            newFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("ItemProcessoId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, itemProcessoId, True)))
         End If
 
         Return (ListItems(Of Objects.EstatisticaEtapa)(CreateSortList("Processo.Nome", True), newFilter, Nothing, 0, 0, Nothing, True, CacheManagement.CacheType.None))
@@ -244,7 +244,7 @@ Public Module EstatisticaEtapa
     Public Function GetItemEtapa(etapaItemId As Integer) As Objects.EstatisticaEtapa
 
 
-        Dim newFilter As DataMapper.DMPAttributes.FilterItem = CreateFilter(CreateFilter("ItemEtapaId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaItemId, True))
+        Dim newFilter As DataMapper.DMPAttributes.FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemEtapaId", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, etapaItemId, True))
 
         ' When several rows share one stage item, this sort on Id decides which one is
         ' returned.

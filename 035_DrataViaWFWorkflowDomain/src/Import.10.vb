@@ -65,7 +65,7 @@ Partial Public Module Import
 
                     nodeInfo.ProcessId = importDefs.ProcessId
 
-                    If executionItem.Operation = OperationType.Add Then
+                    If executionItem.Operation = OperationType.Insert Then
                         nodeInfo.Id = 0
                         DBContext.AddItem(Of Objects.Node)(nodeInfo)
                         ' Must follow AddItem, since some modules copy the new node Id into
@@ -183,7 +183,7 @@ Partial Public Module Import
                     linkInfo.OriginPortId = mappingInfo.GetMappedValue(TipoMapeamento.NodePort, linkInfo.OriginPortId)
                     linkInfo.DestinationPortId = mappingInfo.GetMappedValue(TipoMapeamento.NodePort, linkInfo.DestinationPortId)
 
-                    If executionItem.Operation = OperationType.Add Then
+                    If executionItem.Operation = OperationType.Insert Then
                         linkInfo.Id = 0
                         DBContext.AddItem(Of Objects.NodeLink)(linkInfo)
                     ElseIf executionItem.Operation = OperationType.Update Then

@@ -60,7 +60,7 @@ Partial Public Module Import
         Dim newId As Int32
 
         'FILTER THE ITEMS TO BE IMPORTED
-        Dim executionItens = GetArray(From d In importDefs.ExecutionData Where d.Type = Execucao.Export.ImportComponent.Atividade Select d)
+        Dim executionItens = GetArray(From d In importDefs.ExecutionData Where d.Type = Execucao.Export.ImportComponent.Activity Select d)
 
         If (Not executionItens Is Nothing) AndAlso executionItens.Any() Then
             For Each processComponent In executionItens
@@ -74,7 +74,7 @@ Partial Public Module Import
                         Continue For
                     End If
 
-                    activityInfo = (From n In importDefs.ImportedInfo.ImpActivities Where n.AtividadeGUID = processComponent.Guid Select n).FirstOrDefault()
+                    activityInfo = (From n In importDefs.ImportedInfo.ImpActivities Where n.Identifier = processComponent.Identifier Select n).FirstOrDefault()
 
                     'Get it's node guid id ----------------------------------------------------------------------------------------------
                     currentNode = activityInfo.PartId
@@ -83,7 +83,7 @@ Partial Public Module Import
                         ' When PartId is 0, the node is matched by the parent GUID. If nothing
                         ' matches, currentNode stays 0, so a later error cannot mark any node as
                         ' unconfigured.
-                        Dim fnode As Objects.Node = (From n In importDefs.ImportedInfo.ImpNodes Where n.Guid = activityInfo.ParentGUID Select n).FirstOrDefault()
+                        Dim fnode As Objects.Node = (From n In importDefs.ImportedInfo.ImpNodes Where n.Identifier = activityInfo.ParentGUID Select n).FirstOrDefault()
                         If (Not fnode Is Nothing) Then
                             ' This sets PartId on the shared imported info before the clone, so
                             ' the value stays on importDefs as well.
@@ -147,7 +147,7 @@ Partial Public Module Import
                     End If
 
                     'Create the activity
-                    If (processComponent.Operation = OperationType.Create) Then
+                    If (processComponent.Operation = OperationType.Insert) Then
                         activityInfo.Id = Atividade.Create(activityInfo)
 
                         ' Create returns the new id, and any value below 1 is treated as a failed
@@ -259,7 +259,7 @@ Partial Public Module Import
         End If
 
         ' This success message is added even when individual activities failed.
-        returnValue.AddMessage(ImportResult.MessageType.Success, MngGlossary.GetText("impatvs"))
+        returnValue.AddMessage(ImportResult.MessageType.OK, MngGlossary.GetText("impatvs"))
 
     End Sub
 

@@ -53,7 +53,7 @@ Partial Public Module Import
               stpInfo.Acesso = ReplaceAccessList(stpInfo.Acesso, mappingInfo, $"{MngGlossary.GetText("step")} {stpInfo.Nome}", returnValue)
             End If
 
-            If up.Operation = OperationType.Create Then
+            If up.Operation = OperationType.Insert Then
               ' An Id of 0 makes AddItem insert a new row. The lines below read stpInfo.Id as the
               ' new target id.
               stpInfo.Id = 0
@@ -72,7 +72,7 @@ Partial Public Module Import
 
             ' Decisions are saved after the step, because each decision points to the saved step
             ' through Etapa.
-            If up.Operation = OperationType.Create Then
+            If up.Operation = OperationType.Insert Then
               Call Import.AddDecisions(stpInfo, mappingInfo)
             ElseIf up.Operation = OperationType.Update Then
               Call Import.UpdateDecisions(stpInfo, mappingInfo)
@@ -93,7 +93,7 @@ Partial Public Module Import
     End If
 
     ' This info message is added even when some steps failed.
-    Call returnValue.AddMessage(ImportResult.MessageType.Info, MngGlossary.GetText("impsteps"))
+    Call returnValue.AddMessage(ImportResult.MessageType.OK, MngGlossary.GetText("impsteps"))
   End Sub
 
   Private Function GetStepItemBackup(ByVal stpItem As Objects.EtapaItem) As EtapaItemBackup
@@ -141,7 +141,7 @@ Partial Public Module Import
         dec.PartId = mappingInfo.GetMappedValue(TipoMapeamento.Actor, dec.PartId)
         ' Package decisions are matched to existing ones by name, not by id. A matched decision is
         ' removed from dbDec, so a second package decision with the same name cannot reuse it.
-        If dbDec?.Any Then mapDec = dbDec.Where(Function(d) d.Name = dec.Name).Select(Function(d) d).FirstOrDefault
+        If dbDec?.Any Then mapDec = dbDec.Where(Function(d) d.Nome = dec.Nome).Select(Function(d) d).FirstOrDefault
         If mapDec IsNot Nothing Then
           dec.Id = mapDec.Id
           dbDec.Remove(mapDec)

@@ -29,7 +29,7 @@ Partial Public Module Import
                     refInfo = $"EMAIL: {emailItem.Name} [{emailItem.Id}] / {emailItem.Operation}"
                     ' Items without a positive id are skipped.
                     If emailItem.Id < 1 Then Continue For
-                    Dim newMail = (From n In importDefs.ImportedInfo.ImpEmails Where n.Id = emailItem.Id Select n).FirstOrDefault
+                    Dim newMail = (From n In importDefs.ImportedInfo.ImpEmails Where n.PrazoId = emailItem.Id Select n).FirstOrDefault
                     ' E-mails are keyed by their deadline. One whose deadline does not map to a
                     ' positive id is skipped.
                     newMail.PrazoId = mappingInfo.GetMappedValue(Importacao.TipoMapeamento.Prazo, newMail.PrazoId)
@@ -84,7 +84,7 @@ Partial Public Module Import
     End Sub
     Private Sub ImportActivityConfigs(ByVal importDefs As ImportParameters, ByRef mappingInfo As ImportMapping, ByRef returnValue As ImportResult)
         'Import (Module) Activity Configs
-        Dim actConfigs() = GetArray((From m In importDefs.ExecutionData Where m.Type = ImportComponent.ProcessModuleConfig Select m))
+        Dim actConfigs() = GetArray((From m In importDefs.ExecutionData Where m.Type = ImportComponent.ModuleConfig Select m))
         Dim refInfo As String = Nothing
         If actConfigs IsNot Nothing AndAlso actConfigs.Any() Then
             ' Modules receive only this key and read the mapping from the context, so it is stored
@@ -95,7 +95,7 @@ Partial Public Module Import
             For Each config In actConfigs
                 Try
                     refInfo = $"CONFIG: {config.Name} [{config.Id}] / {config.Operation}"
-                    Dim selectedConfig = (From iConfig In importDefs.ImportedInfo.ImpModuleConfigs Where iConfig.Id = config.Id Select iConfig).FirstOrDefault
+                    Dim selectedConfig = (From iConfig In importDefs.ImportedInfo.ImpModuleConfigs Where iConfig.AtividadeId = config.Id Select iConfig).FirstOrDefault
                     Dim moduloImportado = Modulo.GetInfobyGuid(selectedConfig.GUID)
                     If moduloImportado Is Nothing OrElse moduloImportado.Id < 1 Then
                         Throw New Exception("Module not found : " & selectedConfig.Name)

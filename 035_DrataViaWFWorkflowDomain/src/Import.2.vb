@@ -66,7 +66,7 @@ Partial Public Module Import
                             ' Nodes are matched by canvas position, not by id. If several
                             ' share Left and Top, the first wins; with no match, the imported
                             ' ActivityId stays unchanged.
-                            Dim theCorrectNod = allNodes.FirstOrDefault(Function(x) x.Left = theNode.Left AndAlso x.Top = theNode.Top)
+                            Dim theCorrectNod = allNodes.FirstOrDefault(Function(x) x.X = theNode.X AndAlso x.Y = theNode.Y)
                             If theCorrectNod IsNot Nothing Then theNode.ActivityId = theCorrectNod.ActivityId
                         End If
                         Dim theStep = importData.ImpSteps.FirstOrDefault(Function(x) x.Id = impcter.EtapaId)
@@ -117,7 +117,7 @@ Partial Public Module Import
         'create restore point
         If importDefs.UpdateProcessId > 0 Then importDefs.BackupFileName = Restore.CreateRestorePoint(importDefs.UpdateProcessId, importPath)
         Dim resp = ImportarProcesso(importDefs)
-        If resp.Result = ImportResult.ImportResult.Failure Then
+        If resp.Result = ImportResult.ResultType.Errors Then
             'restore the process to state before import
             If importDefs.UpdateProcessId > 0 Then
                 ' Declared outside the Try so the Catch can still name the process if GetInfo
@@ -128,14 +128,14 @@ Partial Public Module Import
                     ' If the process is no longer found, no restore is attempted and no
                     ' message is added.
                     If p IsNot Nothing Then
-                        resp.AddMessage(MessageType.Success, String.Format(MngGlossary.GetText("reststarted"), String.Format("{0} [{1}]", p.Nome, p.Id)))
+                        resp.AddMessage(MessageType.OK, String.Format(MngGlossary.GetText("reststarted"), String.Format("{0} [{1}]", p.Nome, p.Id)))
                         Dim restResp = Restore.RestoreProcess(importDefs.BackupFileName, importDefs.UpdateProcessId)
-                        If restResp.Result = ImportResult.ImportResult.Failure Then
+                        If restResp.Result = ImportResult.ResultType.Errors Then
                             ' Restore errors are appended to the import's messages, and the
                             ' overall result stays Failure.
                             resp.Messages.AddRange(restResp.Messages)
                         Else
-                            resp.AddMessage(MessageType.Success, String.Format(MngGlossary.GetText("restcompleted"), String.Format("{0} [{1}]", p.Nome, p.Id)))
+                            resp.AddMessage(MessageType.OK, String.Format(MngGlossary.GetText("restcompleted"), String.Format("{0} [{1}]", p.Nome, p.Id)))
                         End If
                     End If
                 Catch ex As Exception

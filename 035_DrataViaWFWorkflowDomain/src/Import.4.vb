@@ -121,14 +121,14 @@ Partial Public Module Import
                 Where p.Name.Equals(name, StringComparison.InvariantCultureIgnoreCase)
                 Let node = CType(p, XmlNode) Select node).FirstOrDefault
         ' Verifica propriedades particulares
-        If readResult Is Nothing AndAlso name = $"_{NameOf(Prazo.AcaoInt)}" Then
+        If readResult Is Nothing AndAlso name = $"_{NameOf(Objects.Prazo.AcaoInt)}" Then
             ' Deadline action and type may also be stored under "_tipoAcao" and "_tipoPrazo".
             ' These names are tried only when "_AcaoInt" or "_TipoInt" is absent, and that name
             ' check is case-sensitive.
             readResult = (From p In item.ChildNodes
                     Where CType(p, XmlNode).Name.Equals("_tipoAcao", StringComparison.InvariantCultureIgnoreCase)
                     Let node = CType(p, XmlNode) Select node).FirstOrDefault
-        ElseIf readResult Is Nothing AndAlso name = $"_{NameOf(Prazo.TipoInt)}" Then
+        ElseIf readResult Is Nothing AndAlso name = $"_{NameOf(Objects.Prazo.TipoInt)}" Then
             readResult = (From p In item.ChildNodes
                     Where CType(p, XmlNode).Name.Equals("_tipoPrazo", StringComparison.InvariantCultureIgnoreCase)
                     Let node = CType(p, XmlNode) Select node).FirstOrDefault

@@ -43,7 +43,7 @@ Partial Public Module Import
                                               .Identifier = a.Identifier,
                                               .Name = a.Nome,
                                               .Operation = OperationType.Insert,
-                                              .Source = SourceType.Database,
+                                              .Source = SourceType.Existing,
                                               .Type = ImportComponent.Activity})
       Next
     End If
@@ -52,14 +52,14 @@ Partial Public Module Import
 
   Private Sub UpdateSteps(processId As Integer, ByRef operations As List(Of ImportExecution))
 
-    Dim actOp = GetArray(operations.Where(Function(o) o.Type = ImportComponent.Step).Select(Function(o) o))
+    Dim actOp = GetArray(operations.Where(Function(o) o.Type = ImportComponent.StepInfo).Select(Function(o) o))
 
     ' update identifiers for steps
     If String.IsNullOrWhiteSpace(actOp.First.Identifier) Then
       UpdateStepIdentifier(processId, operations)
       ' Re-read after the call, since identifiers changed and steps were moved to the end of the
       ' list.
-      actOp = GetArray(operations.Where(Function(o) o.Type = ImportComponent.Step).Select(Function(o) o))
+      actOp = GetArray(operations.Where(Function(o) o.Type = ImportComponent.StepInfo).Select(Function(o) o))
     End If
 
     Dim steps As Collections.Generic.List(Of Objects.EtapaProcesso) = New List(Of Objects.EtapaProcesso)
@@ -87,8 +87,8 @@ Partial Public Module Import
                                               .Identifier = s.Identifier,
                                               .Name = s.Nome,
                                               .Operation = OperationType.Insert,
-                                              .Source = SourceType.Database,
-                                              .Type = ImportComponent.Step})
+                                              .Source = SourceType.Existing,
+                                              .Type = ImportComponent.StepInfo})
       Next
     End If
 
@@ -96,10 +96,10 @@ Partial Public Module Import
 
   Private Sub UpdateStepIdentifier(processId As Integer, ByRef operations As List(Of ImportExecution))
 
-    Dim actOpStep = GetArray(operations.Where(Function(o) o.Type = ImportComponent.Step).Select(Function(o) o))
+    Dim actOpStep = GetArray(operations.Where(Function(o) o.Type = ImportComponent.StepInfo).Select(Function(o) o))
     ' Only parallels already marked Update give identifiers, so parallel matching has to run
     ' before this.
-    Dim parallelOps = GetArray(operations.Where(Function(o) o.Type = ImportComponent.Parallel And o.Operation = OperationType.Update).Select(Function(o) o))
+    Dim parallelOps = GetArray(operations.Where(Function(o) o.Type = ImportComponent.StepInfo And o.Operation = OperationType.Update).Select(Function(o) o))
 
     Dim steps As List(Of Objects.EtapaProcesso) = New List(Of Objects.EtapaProcesso)
     Dim stepColl As IEnumerable(Of Objects.EtapaProcesso) = EtapaProcesso.List(processId, CType(Nothing, List(Of String)))

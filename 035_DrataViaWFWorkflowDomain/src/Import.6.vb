@@ -14,8 +14,8 @@ Partial Public Module Import
 
         Dim events = GetList(Evento.List(processId, 0, Nothing, 0, Nothing))
 
-        Dim eventOperations = GetArray(From o In operations Where o.Type = ImportComponent.Event Select o)
-        Dim nodeLinks = GetArray(From o In operations Where o.Type = ImportComponent.FlowNodeLink Select o)
+        Dim eventOperations = GetArray(From o In operations Where o.Type = ImportComponent.EventInfo Select o)
+        Dim nodeLinks = GetArray(From o In operations Where o.Type = ImportComponent.NodeLink Select o)
 
         ' If there are no event operations, no existing events or no node links, no matching
         ' happens and every existing event becomes an insert.
@@ -28,7 +28,7 @@ Partial Public Module Import
                 If nodelink IsNot Nothing Then
 
                     ' Only end-type events whose origin is that link's target node can match.
-                    Dim remoteEvent = events.FirstOrDefault(Function(e2) e2.OrigemId = nodelink.FlowNodesTargetId AndAlso e2.TipoEvento = Evento.Tipo.Fim)
+                    Dim remoteEvent = events.FirstOrDefault(Function(e2) e2.OrigemId = nodelink.FlowNodesTargetId AndAlso e2.SucessorTipo = Constantes.ComponenteProcesso.Fim)
 
                     If remoteEvent IsNot Nothing Then
 
@@ -36,7 +36,7 @@ Partial Public Module Import
                         ' This is safe because the loop walks the eventOperations snapshot, not
                         ' operations.
                         operations.Remove(item)
-                        item.Operation = OperationType.Sincronized
+                        item.Operation = OperationType.Update
                         item.MappedId = remoteEvent.Id
                         operations.Add(item)
                         ' Each existing event can match only one operation. Removing it here also
@@ -57,9 +57,9 @@ Partial Public Module Import
                                .Id = item.Id,
                                .Identifier = item.PartId.ToString(),
                                .Name = String.Format("{0}-{1}", item.OrigemId, item.OrigemTipo),
-                               .Operation = OperationType.Inserted,
-                               .Source = SourceType.SourceA,
-                               .Type = ImportComponent.Event})
+                               .Operation = OperationType.Insert,
+                               .Source = SourceType.Existing,
+                               .Type = ImportComponent.EventInfo})
 
             Next
         End If
@@ -68,8 +68,8 @@ Partial Public Module Import
 
     Private Sub CheckNodelinksAndEvents(ByRef operations As List(Of ImportExecution))
 
-        Dim events = GetArray(From e In operations Where e.Type = ImportComponent.Event Select e)
-        Dim flowNodeLinks = GetArray(From nl In operations Where nl.Type = ImportComponent.FlowNodeLink Select nl)
+        Dim events = GetArray(From e In operations Where e.Type = ImportComponent.EventInfo Select e)
+        Dim flowNodeLinks = GetArray(From nl In operations Where nl.Type = ImportComponent.NodeLink Select nl)
 
         If flowNodeLinks?.Any() AndAlso events?.Any() Then
 
@@ -105,12 +105,12 @@ Partial Public Module Import
 
     ''' <summary>
     ''' Returns true only when dataInfo is an updated event or node link and the sequence holds an
-    ''' inserted FlowNode from SourceA.
+    ''' inserted Node from an existing item.
     ''' </summary>
     Private Function IsRelated(dataInfo As ImportExecution, related As IEnumerable(Of ImportExecution)) As Boolean
 
-        Return related.Where(Function(e) (dataInfo.Type = ImportComponent.FlowNodeLink AndAlso dataInfo.Operation = OperationType.Updated AndAlso (e.Type = ImportComponent.FlowNode) AndAlso e.Source = SourceType.SourceA AndAlso e.Operation = OperationType.Inserted) OrElse
-                              (dataInfo.Type = ImportComponent.Event AndAlso dataInfo.Operation = OperationType.Updated AndAlso (e.Type = ImportComponent.FlowNode) AndAlso e.Source = SourceType.SourceA AndAlso e.Operation = OperationType.Inserted)).Any()
+        Return related.Where(Function(e) (dataInfo.Type = ImportComponent.NodeLink AndAlso dataInfo.Operation = OperationType.Update AndAlso (e.Type = ImportComponent.Node) AndAlso e.Source = SourceType.Existing AndAlso e.Operation = OperationType.Insert) OrElse
+                              (dataInfo.Type = ImportComponent.EventInfo AndAlso dataInfo.Operation = OperationType.Update AndAlso (e.Type = ImportComponent.Node) AndAlso e.Source = SourceType.Existing AndAlso e.Operation = OperationType.Insert)).Any()
 
     End Function
 
@@ -129,8 +129,8 @@ Partial Public Module Import
                                .Id = item.Id,
                                .Identifier = [String].Format("{0}-{1}", item.DependenteId, item.AtividadeId),
                                .Name = item.DependenteTipo.ToString(),
-                               .Operation = OperationType.Inserted,
-                               .Source = SourceType.SourceA,
+                               .Operation = OperationType.Insert,
+                               .Source = SourceType.Existing,
                                .Type = ImportComponent.Dependency})
 
 
@@ -160,7 +160,7 @@ Partial Public Module Import
                 ' snapshot, so this is safe.
                 operations.Remove(item)
 
-                item.Operation = OperationType.Sincronized
+                item.Operation = OperationType.Update
                 item.MappedId = remoteMarker.Id
 
                 operations.Add(item)
@@ -177,8 +177,8 @@ Partial Public Module Import
                                .Id = item.Id,
                                .Identifier = item.Identifier,
                                .Name = item.Nome,
-                               .Operation = OperationType.Inserted,
-                               .Source = SourceType.SourceA,
+                               .Operation = OperationType.Insert,
+                               .Source = SourceType.Existing,
                                .Type = ImportComponent.Marker})
 
             Next

@@ -53,7 +53,7 @@ Partial Public Module Import
                     .Identifier = vo.Identifier,
                     .Name = vo.Name,
                     .Operation = OperationType.Delete,
-                    .Source = SourceType.Repository,
+                    .Source = SourceType.Existing,
                     .Type = ImportComponent.GPS
                 })
 
@@ -72,13 +72,13 @@ Partial Public Module Import
     Private Sub UpdateModuleConfigs(processId As Integer, ByRef operations As List(Of ImportExecution))
 
         ' Configs with MappedId 0 are left out, so a server whose MappedId is 0 never matches.
-        Dim operationConfigs = GetArray(operations.Where(Function(o) o.Type = ImportComponent.Module_Config And o.MappedId <> 0).Select(Function(o) o))
+        Dim operationConfigs = GetArray(operations.Where(Function(o) o.Type = ImportComponent.ModuleConfig And o.MappedId <> 0).Select(Function(o) o))
 
-        If GetArray(operations.Where(Function(o) o.Type = ImportComponent.Server).Select(Function(o) o))?.Any Then
+        If GetArray(operations.Where(Function(o) o.Type = ImportComponent.ModuleConfig).Select(Function(o) o))?.Any Then
 
             If operationConfigs?.Any Then
 
-                For Each operation In GetArray(operations.Where(Function(o) o.Type = ImportComponent.Server).Select(Function(o) o))
+                For Each operation In GetArray(operations.Where(Function(o) o.Type = ImportComponent.ModuleConfig).Select(Function(o) o))
 
                     Dim moduleConfig = operationConfigs.Where(Function(cfg) cfg.MappedId = operation.MappedId).FirstOrDefault
 
@@ -135,7 +135,7 @@ Partial Public Module Import
                    .Identifier = vo.Identifier,
                    .Name = vo.Nome,
                    .Operation = OperationType.Delete,
-                   .Source = SourceType.Repository,
+                   .Source = SourceType.Existing,
                    .Type = ImportComponent.EntryPoint
                })
 
@@ -182,7 +182,7 @@ Partial Public Module Import
                        .Identifier = vo.NodeIdentifier,
                        .Name = vo.Nome,
                        .Operation = OperationType.Delete,
-                       .Source = SourceType.Repository,
+                       .Source = SourceType.Existing,
                        .Type = ImportComponent.Link
                    })
 
@@ -209,7 +209,7 @@ Partial Public Module Import
 
                 For Each operation In GetArray(operations.Where(Function(o) o.Type = ImportComponent.Condenser).Select(Function(o) o))
 
-                    Dim processCondo = GetArray(operations.Where(Function(o) o.Type = ImportComponent.Process And o.MappedId <> 0).Select(Function(o) o)).Where(Function(p) p.MappedId = operation.ProcessId).FirstOrDefault
+                    Dim processCondo = GetArray(operations.Where(Function(o) o.Type = ImportComponent.Process And o.MappedId <> 0).Select(Function(o) o)).Where(Function(p) p.MappedId = operation.RelatedId).FirstOrDefault
                     If processCondo IsNot Nothing Then
 
                         ' The chain amounts to NodeId = operation.ProcessId. For example,
@@ -246,7 +246,7 @@ Partial Public Module Import
                                 .Identifier = vo.NodeId.ToString,
                                 .Name = String.Format("Condenser [{0}]", vo.Id),
                                 .Operation = OperationType.Delete,
-                                .Source = SourceType.Repository,
+                                .Source = SourceType.Existing,
                                 .Type = ImportComponent.Condenser
                             })
 

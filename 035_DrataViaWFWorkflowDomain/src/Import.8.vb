@@ -19,18 +19,18 @@ Partial Public Module Import
             ' reported as a warning. A new process is only information.
             params.AddSummary(ImportResult.MessageType.Warning, String.Format(MngGlossary.GetText("impsumupdate"), params.ImportedInfo.ProcessInfo.Nome, params.ImportedInfo.ProcessInfo.Id))
         Else
-            params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumcreate"), params.ImportedInfo.ProcessInfo.Nome, params.ProcessName))
+            params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumcreate"), params.ImportedInfo.ProcessInfo.Nome, params.ProcessName))
         End If
 
-        ' Steps are counted from execution entries of type TranslationResources. Create, update
+        ' Steps are counted from execution entries of type StepInfo. Create, update
         ' and remove each get their own message.
-        Dim tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Create And e.Type = ImportComponent.TranslationResources)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumcrstep"), tCount))
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.TranslationResources)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumupstep"), tCount))
+        Dim tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Insert And e.Type = ImportComponent.StepInfo)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumcrstep"), tCount))
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.StepInfo)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumupstep"), tCount))
         ' Removed steps are materialised once, because each one is looked up again below and may
         ' be annotated.
-        Dim tSteps As ImportExecution() = GetArray(params.ExecutionData.Where(Function(e) e.Operation = OperationType.Remove And e.Type = ImportComponent.TranslationResources))
+        Dim tSteps As ImportExecution() = GetArray(params.ExecutionData.Where(Function(e) e.Operation = OperationType.Delete And e.Type = ImportComponent.StepInfo))
         ' The null-conditional check skips the block when GetArray returns Nothing as well as when
         ' it returns an empty array.
         If tSteps?.Any Then
@@ -45,83 +45,83 @@ Partial Public Module Import
                 If tp.OrphansCount > 0 Then params.AddSummary(ImportResult.MessageType.Warning, String.Format(MngGlossary.GetText("impsumsteporphan"), tp.Name, tp.OrphansCount))
             Next
             If tSteps.Count > 0 Then
-                params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumdelstep"), tSteps.Count))
+                params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumdelstep"), tSteps.Count))
             End If
 
         End If
 
 
         ' fc, fu and fd add up six component types into one form-element total per operation. For
-        ' example, 2 created Forms, 1 FieldGroup and 3 Campos give fc = 6.
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Create And e.Type = ImportComponent.Forms)
+        ' example, 2 created Activity, 1 ModuleConfig and 3 Observer entries give fc = 6.
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Insert And e.Type = ImportComponent.Activity)
         Dim fc As Integer = tCount
-        Dim fu As Integer = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Forms)
-        Dim fd As Integer = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Remove And e.Type = ImportComponent.Forms)
+        Dim fu As Integer = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Activity)
+        Dim fd As Integer = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Delete And e.Type = ImportComponent.Activity)
 
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Create And e.Type = ImportComponent.FieldGroup)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Insert And e.Type = ImportComponent.ModuleConfig)
         fc += tCount
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.FieldGroup)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.ModuleConfig)
         fu += tCount
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Remove And e.Type = ImportComponent.FieldGroup)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Delete And e.Type = ImportComponent.ModuleConfig)
         fd += tCount
 
-        ' StepJumps entries are included in the form-element totals here. They are also reported
+        ' Link entries are included in the form-element totals here. They are also reported
         ' separately as links below, so each one appears in both messages.
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Create And e.Type = ImportComponent.StepJumps)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Insert And e.Type = ImportComponent.Link)
         fc += tCount
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.StepJumps)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Link)
         fu += tCount
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Remove And e.Type = ImportComponent.StepJumps)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Delete And e.Type = ImportComponent.Link)
         fd += tCount
 
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Create And e.Type = ImportComponent.PropriedadesAvancadas)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Insert And e.Type = ImportComponent.Dependency)
         fc += tCount
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.PropriedadesAvancadas)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Dependency)
         fu += tCount
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Remove And e.Type = ImportComponent.PropriedadesAvancadas)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Delete And e.Type = ImportComponent.Dependency)
         fd += tCount
 
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Create And e.Type = ImportComponent.Campos)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Insert And e.Type = ImportComponent.Observer)
         fc += tCount
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Campos)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Observer)
         fu += tCount
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Remove And e.Type = ImportComponent.Campos)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Delete And e.Type = ImportComponent.Observer)
         fd += tCount
 
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Create And e.Type = ImportComponent.Masks)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Insert And e.Type = ImportComponent.Email)
         fc += tCount
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Masks)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Email)
         fu += tCount
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Remove And e.Type = ImportComponent.Masks)
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Delete And e.Type = ImportComponent.Email)
         fd += tCount
 
         ' Each total is reported only when it is greater than zero.
-        If fc > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumcratv"), fc))
-        If fu > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumupatv"), fu))
-        If fd > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumdelatv"), fd))
+        If fc > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumcratv"), fc))
+        If fu > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumupatv"), fu))
+        If fd > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumdelatv"), fd))
 
 
-        ' These link counts use the same StepJumps filters as the form-element totals above.
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Create And e.Type = ImportComponent.StepJumps)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumcrlnk"), tCount))
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.StepJumps)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumuplnk"), tCount))
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Remove And e.Type = ImportComponent.StepJumps)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumdellnk"), tCount))
+        ' These link counts use the same Link filters as the form-element totals above.
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Insert And e.Type = ImportComponent.Link)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumcrlnk"), tCount))
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Link)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumuplnk"), tCount))
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Delete And e.Type = ImportComponent.Link)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumdellnk"), tCount))
 
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Create And e.Type = ImportComponent.Events)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumcrevt"), tCount))
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Events)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumupevt"), tCount))
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Remove And e.Type = ImportComponent.Events)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumdelevt"), tCount))
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Insert And e.Type = ImportComponent.EventInfo)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumcrevt"), tCount))
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.EventInfo)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumupevt"), tCount))
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Delete And e.Type = ImportComponent.EventInfo)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumdelevt"), tCount))
 
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Create And e.Type = ImportComponent.Markers)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumcrmkr"), tCount))
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Markers)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumupmkr"), tCount))
-        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Remove And e.Type = ImportComponent.Markers)
-        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.Information, String.Format(MngGlossary.GetText("impsumdelmkr"), tCount))
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Insert And e.Type = ImportComponent.Marker)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumcrmkr"), tCount))
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Update And e.Type = ImportComponent.Marker)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumupmkr"), tCount))
+        tCount = params.ExecutionData.Count(Function(e) e.Operation = OperationType.Delete And e.Type = ImportComponent.Marker)
+        If tCount > 0 Then params.AddSummary(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impsumdelmkr"), tCount))
 
 
     End Sub

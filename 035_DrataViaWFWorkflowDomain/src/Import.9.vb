@@ -29,7 +29,7 @@ Partial Public Module Import
 				zip.ExtractAll(importDefs.TempImportFolder, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
 			End Using
 
-			retval.AddMessage(ImportResult.MessageType.Info, MngGlossary.GetText("impstart"))
+			retval.AddMessage(ImportResult.MessageType.OK, MngGlossary.GetText("impstart"))
 			Dim mappingInfo As New DrataVia.WFWorkflow.Objects.Abstractions.ImportMapping
 
 			For Each relItem In importDefs.RelatedMapping
@@ -56,7 +56,7 @@ Partial Public Module Import
 				' The record is reloaded so later stages work with the stored process and its
 				' new Id.
 				importDefs.ImportedInfo.ProcessInfo = Processo.GetInfo(retval.ProcessId)
-				retval.AddMessage(ImportResult.MessageType.Info, String.Format(MngGlossary.GetText("impcreated"), importDefs.ProcessName, retval.ProcessId))
+				retval.AddMessage(ImportResult.MessageType.OK, String.Format(MngGlossary.GetText("impcreated"), importDefs.ProcessName, retval.ProcessId))
 			End If
 
 			' UpdateStartStep maps whatever value this holds at the end through the Etapa
@@ -216,7 +216,7 @@ Partial Public Module Import
 			Dim newProcessStartNode = (From n In Node.List(returnValue.ProcessId) Where n.ModuleGuid.Equals("36d24f1d-15de-47f8-9300-f85057d28737", StringComparison.InvariantCultureIgnoreCase) Select n).FirstOrDefault()
 
 			If Not newProcessStartNode Is Nothing Then
-				importedStepInfo = (From e In ExistingSteps Where e.NodeId = newProcessStartNode.Id Select e).FirstOrDefault()
+				importedStepInfo = (From e In ExistingSteps Where e.PartId = newProcessStartNode.Id Select e).FirstOrDefault()
 				If importedStepInfo Is Nothing Then
 					' When no step sits on the start node, the step with Id 1 is tried.
 					importedStepInfo = (From e In ExistingSteps Where e.Id = 1 Select e).FirstOrDefault
@@ -233,7 +233,7 @@ Partial Public Module Import
 		' The saved process is written back so the parameters reflect the final start step.
 		importDefs.ImportedInfo.ProcessInfo = processInfo
 		importDefs.ImportedStartStepId = importedStepInfo.Id
-		returnValue.AddMessage(ImportResult.MessageType.Info, MngGlossary.GetText("impstartupd"))
+		returnValue.AddMessage(ImportResult.MessageType.OK, MngGlossary.GetText("impstartupd"))
 	End Sub
 
 

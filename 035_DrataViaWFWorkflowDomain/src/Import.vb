@@ -45,7 +45,7 @@ Partial Public Module Import
                 If files IsNot Nothing AndAlso files.Any() Then
                     ' Only top-level files are searched, and the match is case-sensitive, so
                     ' ".WEX" is not found. Without a match, filename still points at the zip, its
-                    ' load as XML throws, and the result is GeneralFail.
+                    ' load as XML throws, and the result is Error.
                     Dim filePath = files.Where(Function(x) x.EndsWith(".wex")).FirstOrDefault
 
                     If Not String.IsNullOrWhiteSpace(filePath) Then
@@ -54,7 +54,7 @@ Partial Public Module Import
                 End If
             Else
                 ' A non-zip file returns before any folder is created.
-                retorno.Result = PrepareResult.WrongFile
+                retorno.Result = PrepareResult.WrongRelease
                 Return retorno
             End If
 
@@ -62,7 +62,7 @@ Partial Public Module Import
             Dim doc As New XmlDocument()
             doc.Load(filename)
             ' The root element is expected as the second node, after the XML declaration. A
-            ' missing node or attribute throws and ends as GeneralFail.
+            ' missing node or attribute throws and ends as Error.
             Dim product = doc.ChildNodes(1).Attributes("PRODUCT").Value
             Dim exportVersion As String = doc.ChildNodes(1).Attributes("Version").Value
             Dim cFileVersion = System.Diagnostics.FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly().Location)
@@ -70,7 +70,7 @@ Partial Public Module Import
             ' The export version must equal the running assembly's major file version, e.g. "4" is
             ' accepted by 4.2.1. A non-numeric value throws.
             If product <> "WFWorkflow" OrElse CInt(exportVersion) <> cFileVersion.FileMajorPart Then
-                retorno.Result = PrepareResult.WrongFile
+                retorno.Result = PrepareResult.WrongRelease
                 Return retorno
             End If
 
@@ -117,7 +117,7 @@ Partial Public Module Import
             Return retorno
         Catch ex As Exception
             Events.Raise(EventTypes.Error, "Process Import", ex.ToString(), EventCodes.FileNotFound, Nothing)
-            retorno.Result = PrepareResult.GeneralFail
+            retorno.Result = PrepareResult.Error
             Return retorno
         Finally
             ' This runs after every Return as well, so the extracted files never outlive the call.

@@ -211,6 +211,10 @@ Partial Public Module Import
         Return IsSameItem(op, item.Identifier, item.Nome)
     End Function
 
+    Private Function OpExistsIn(op As ImportExecution, item As ImportExecution) As Boolean
+        Return IsSameItem(op, item.Identifier, item.Name)
+    End Function
+
     Private Function IsSameItem(op As ImportExecution, identifier As String, name As String) As Boolean
         If Not String.IsNullOrWhiteSpace(op.Identifier) Then Return op.Identifier.Equals(identifier, StringComparison.InvariantCultureIgnoreCase)
         Return Not String.IsNullOrWhiteSpace(op.Name) AndAlso op.Name.Equals(name, StringComparison.InvariantCultureIgnoreCase)

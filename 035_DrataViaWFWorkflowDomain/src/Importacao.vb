@@ -16,7 +16,7 @@ Partial Public Module Import
                              ByRef mappingInfo As ImportMapping,
                              ByRef returnValue As ImportResult)
         Dim events = importDefs.ExecutionData _
-                                             .Where(Function(d) d.Type = ImportComponent.Events) _
+                                             .Where(Function(d) d.Type = ImportComponent.EventInfo) _
                                              .Select(Function(d) d)
         Dim exec = GetArray(events)
         Dim msgDesc As String = Nothing
@@ -55,7 +55,7 @@ Partial Public Module Import
                         If evi.SucessorId > 0 Then
                             evi.SucessorId = GetMappedItemId(mappingInfo, evi.SucessorTipo, evi.SucessorId)
                         End If
-                        If evExec.Operation = OperationType.Create Then
+                        If evExec.Operation = OperationType.Insert Then
                             evi.Id = Evento.Create(evi)
                         ElseIf evExec.Operation = OperationType.Update Then
                             evi.Id = evExec.MappedId
@@ -78,7 +78,7 @@ Partial Public Module Import
         End If
 
         ' This information message is added even when there are no events to import.
-        returnValue.AddMessage(ImportResult.MessageType.Information, MngGlossary.GetText("impevents"))
+        returnValue.AddMessage(ImportResult.MessageType.OK, MngGlossary.GetText("impevents"))
 
     End Sub
 
@@ -92,7 +92,7 @@ Partial Public Module Import
 
         'order links to create parents first
         Dim exec = importDefs.ExecutionData _
-                                             .Where(Function(d) d.Type = ImportComponent.Links) _
+                                             .Where(Function(d) d.Type = ImportComponent.Link) _
                                              .Select(Function(d) d)
         Dim lnks = GetArray(exec)
         Dim msgDesc As String = Nothing
@@ -183,7 +183,7 @@ Partial Public Module Import
             lnkInfo.ParentId = mappedParentId
         End If
 
-        If lnkExec.Operation = OperationType.Create Then
+        If lnkExec.Operation = OperationType.Insert Then
             lnkInfo.Id = Atalho.Create(lnkInfo)
             ' Create returning an id below 1 counts as a failed insert. Throwing here stops the
             ' Atalho mapping from pointing at id 0.
@@ -211,7 +211,7 @@ Partial Public Module Import
                                 ByRef returnValue As ImportResult)
 
         Dim observers = importDefs.ExecutionData _
-                                             .Where(Function(d) d.Type = ImportComponent.Observers) _
+                                             .Where(Function(d) d.Type = ImportComponent.Observer) _
                                              .Select(Function(d) d)
         Dim exec = GetArray(observers)
         Dim msgDesc As String = Nothing
@@ -237,7 +237,7 @@ Partial Public Module Import
                                                             String.Format("{0} {1}", MngGlossary.GetText("observer"), ovi.Nome),
                                                             returnValue)
 
-                        If ovExec.Operation = OperationType.Create Then
+                        If ovExec.Operation = OperationType.Insert Then
                             ovi.Id = Observador.Create(ovi)
                             ' An id below 1 is treated as a failed insert, so no mapping is
                             ' recorded for this observer.
@@ -277,7 +277,7 @@ Partial Public Module Import
 
 
         Dim entryPoints = importDefs.ExecutionData _
-                                             .Where(Function(d) d.Type = ImportComponent.EntryPoints) _
+                                             .Where(Function(d) d.Type = ImportComponent.EntryPoint) _
                                              .Select(Function(d) d)
         Dim exec = GetArray(entryPoints)
         Dim msgDesc As String = Nothing
@@ -301,7 +301,7 @@ Partial Public Module Import
                         ' mappings must already be recorded when this runs.
                         entpi.EtapaID = mappingInfo.GetMappedValue(TipoMapeamento.Activity, entpi.EtapaID)
 
-                        If entExec.Operation = OperationType.Create Then
+                        If entExec.Operation = OperationType.Insert Then
                             entpi.Id = PontoEntrada.Create(entpi)
                             ' An id below 1 is treated as a failed insert, so no mapping is
                             ' recorded for this entry point.

@@ -159,7 +159,7 @@ Module ItemReaders
             ' returning EmProcessamento with an ExecIdentifier for GetReassignResult.
             Dim execWait As Integer = Settings.GetSetting(Of Integer)("Lorvavex.Observers.BatchReassignWait", 0)
             If (execWait = 0) Then
-                r.ExecutionStatus = ItemReassignResult.ExecStatus.Concluido
+                r.ExecutionStatus = ItemReassignResult.ExecStatus.Completed
                 r.Items = ExecReassign(processId, accessList, includeFinished, startDate, endDate)
             Else
                 Dim cfg As New ExecCfg With {
@@ -177,7 +177,7 @@ Module ItemReaders
                 Threading.Tasks.Task.Factory.StartNew(AddressOf ReassignItems, cfg, Threading.CancellationToken.None, Threading.Tasks.TaskCreationOptions.LongRunning, Threading.Tasks.TaskScheduler.Default)
 
 
-                r.ExecutionStatus = ItemReassignResult.ExecStatus.EmProcessamento
+                r.ExecutionStatus = ItemReassignResult.ExecStatus.Pending
                 r.ExecIdentifier = cfg.ExecIdentifier
 
                 'aguarda o tempo de espera por processamento do script
@@ -188,7 +188,7 @@ Module ItemReaders
                     Dim resultadoExec = CacheManagement.GetFromCache(GetCacheTag(cfg.ExecIdentifier))
                     If (resultadoExec IsNot Nothing) Then
                         r.Items = CType(resultadoExec, IEnumerable(Of DrataVia.WFWorkflow.Objects.ItemReadersModified))
-                        r.ExecutionStatus = ItemReassignResult.ExecStatus.Concluido
+                        r.ExecutionStatus = ItemReassignResult.ExecStatus.Completed
                         Exit For
                     End If
                 Next
@@ -196,7 +196,7 @@ Module ItemReaders
         Catch ex As Exception
             ' Failures are reported through Erro status rather than rethrown.
             Events.Raise(EventTypes.Fatal, "ItemReaders.Reassign", ex.ToString, EventCodes.ObserverReassignError, Nothing)
-            r.ExecutionStatus = ItemReassignResult.ExecStatus.Erro
+            r.ExecutionStatus = ItemReassignResult.ExecStatus.Error
         End Try
         Return r
     End Function
@@ -218,14 +218,14 @@ Module ItemReaders
             ' A cache miss cannot be told apart from unfinished work. An unknown identifier or an
             ' expired entry also reads as EmProcessamento.
             If (resultadoExec Is Nothing) Then
-                r.ExecutionStatus = ItemReassignResult.ExecStatus.EmProcessamento
+                r.ExecutionStatus = ItemReassignResult.ExecStatus.Pending
             Else
-                r.ExecutionStatus = ItemReassignResult.ExecStatus.Concluido
+                r.ExecutionStatus = ItemReassignResult.ExecStatus.Completed
                 r.Items = CType(resultadoExec, IEnumerable(Of DrataVia.WFWorkflow.Objects.ItemReadersModified))
             End If
         Catch ex As Exception
             Events.Raise(EventTypes.Fatal, "ItemReaders.GetReassignResult", ex.ToString, EventCodes.ObserverReassignError, Nothing)
-            r.ExecutionStatus = ItemReassignResult.ExecStatus.Erro
+            r.ExecutionStatus = ItemReassignResult.ExecStatus.Error
         End Try
         Return r
     End Function

@@ -150,7 +150,7 @@ Public Module NodeLink
 
         ' An Etapa feeding a Decisao records no event; the decision's Etapa is set to the
         ' origin stage instead.
-        If CType(itemInfo.OrigemTipo, Constantes.TiposAtividade) = Constantes.TiposAtividade.Etapa AndAlso CType(itemInfo.SucessorTipo, Constantes.TiposAtividade) = Constantes.TiposAtividade.Decisao Then
+        If CType(itemInfo.OrigemTipo, Constantes.ComponenteProcesso) = Constantes.ComponenteProcesso.Etapa AndAlso CType(itemInfo.SucessorTipo, Constantes.ComponenteProcesso) = Constantes.ComponenteProcesso.Decisao Then
             Dim decision = Decisao.GetInfo(itemInfo.SucessorId)
             Dim etapa = EtapaProcesso.GetInfo(itemInfo.OrigemId, Nothing)
             If Not decision Is Nothing Then
@@ -158,12 +158,12 @@ Public Module NodeLink
                 Decisao.Update(decision)
             End If
         Else
-            ' A Condicao origin is recorded as Alternativa and a Resultado origin as Etapa.
-            If CType(itemInfo.OrigemTipo, Constantes.TiposAtividade) = Constantes.TiposAtividade.Condicao Then
-                itemInfo.OrigemTipo = Constantes.TiposAtividade.Alternativa
-            ElseIf CType(itemInfo.OrigemTipo, Constantes.TiposAtividade) = Constantes.TiposAtividade.Resultado Then
-                itemInfo.OrigemTipo = Constantes.TiposAtividade.Etapa
-            ElseIf CType(itemInfo.OrigemTipo, Constantes.TiposAtividade) = Constantes.TiposAtividade.PontoEntrada Then
+            ' An Atividade origin is recorded as AtividadeSaida and an Inicio origin as Etapa.
+            If CType(itemInfo.OrigemTipo, Constantes.ComponenteProcesso) = Constantes.ComponenteProcesso.Atividade Then
+                itemInfo.OrigemTipo = Constantes.ComponenteProcesso.AtividadeSaida
+            ElseIf CType(itemInfo.OrigemTipo, Constantes.ComponenteProcesso) = Constantes.ComponenteProcesso.Inicio Then
+                itemInfo.OrigemTipo = Constantes.ComponenteProcesso.Etapa
+            ElseIf CType(itemInfo.OrigemTipo, Constantes.ComponenteProcesso) = Constantes.ComponenteProcesso.PontoEntrada Then
                 Dim entrada = PontoEntrada.GetInfo(itemInfo.OrigemId)
                 ' A PontoEntrada origin needs an entry point with a nonzero EtapaID, otherwise
                 ' creation stops with an exception.

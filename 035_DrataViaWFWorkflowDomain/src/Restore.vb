@@ -347,7 +347,7 @@ Public Module Restore
 
         ' Step items are restored after any result other than Error, so results with warnings
         ' still go ahead.
-        If Not restoreResult.Result = ImportResult.ImportResult.Error Then
+        If Not restoreResult.Result = ImportResult.ResultType.Errors Then
 
             If Not insertdata Is Nothing AndAlso insertdata.Any Then
 
@@ -440,7 +440,7 @@ Public Module Restore
 
         End If
 
-        IDs = (From e In insertEvents Where e.Type = Execucao.Export.ImportComponent.Step Select e.Id)
+        IDs = (From e In insertEvents Where e.Type = Execucao.Export.ImportComponent.StepInfo Select e.Id)
 
         If IDs?.Any Then
 
@@ -556,7 +556,7 @@ Public Module Restore
 
         End If
 
-        IDs = (From e In insertEvents Where e.Type = Execucao.Export.ImportComponent.Event Select e.Id)
+        IDs = (From e In insertEvents Where e.Type = Execucao.Export.ImportComponent.EventInfo Select e.Id)
 
         If IDs?.Any Then
 
@@ -604,7 +604,7 @@ Public Module Restore
 
         End If
 
-        IDs = (From e In insertEvents Where e.Type = Execucao.Export.ImportComponent.EntryPnt Select e.Id)
+        IDs = (From e In insertEvents Where e.Type = Execucao.Export.ImportComponent.EntryPoint Select e.Id)
 
         If IDs?.Any Then
 
@@ -721,7 +721,7 @@ Public Module Restore
 
             If insertdata?.Any Then
 
-                Dim IDs = (From e In insertdata Where e.Type = Execucao.Export.ImportComponent.Step Select e.Id)
+                Dim IDs = (From e In insertdata Where e.Type = Execucao.Export.ImportComponent.StepInfo Select e.Id)
 
                 If IDs?.Any Then
 

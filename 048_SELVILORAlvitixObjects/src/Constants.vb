@@ -37,6 +37,7 @@ Public Class Constants
         Success
         Warning
         [Error]
+        Info
     End Enum
 
     Public Structure ConfigurationResultMessage
@@ -55,6 +56,26 @@ Public Class Constants
         [Decimal] = 3
         [Boolean] = 4
         [Date] = 5
+        ' Image references and other values have no column type of their own.
+        FieldImage = 6
+        OtherType = 7
+        ' Other names the callers use for the same types.
+        UserDefined = NotSet
+        CharacterField = Text
+        TextType = Text
+        IntegerField = [Integer]
+        Number = [Integer]
+        NumberType = [Integer]
+        DecimalField = [Decimal]
+        Currency = [Decimal]
+        Money = [Decimal]
+        MoneyType = [Decimal]
+        BooleanField = [Boolean]
+        Check = [Boolean]
+        DateTimeField = [Date]
+        DateTime = [Date]
+        Date_YMD = [Date]
+        DateType = [Date]
     End Enum
 
 End Class

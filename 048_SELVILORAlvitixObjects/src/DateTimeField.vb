@@ -14,6 +14,10 @@ Public Class DateTimeField
         [Time] = 2
         [DateTime] = 3
         DateTimeRange = 4
+        ' The names the web controls use for the same modes.
+        TimeOnly = [Time]
+        DateHourHour = [DateTime]
+        DateHourStartEnd = DateTimeRange
     End Enum
     Sub New()
 

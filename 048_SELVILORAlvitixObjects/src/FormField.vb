@@ -129,7 +129,9 @@ Public Class FormField
     End Set
   End Property
 
-  <DMPOneToMany(GetType(FieldDataConfig), "FDC_CFG_N_ID", DMPCascade.None, False, True)>
+  ' Saved and deleted with the field; a field left without data settings has its stored ones
+  ' removed by the management (FormField.UpdateDataFields).
+  <DMPOneToMany(GetType(FieldDataConfig), "FDC_CFG_N_ID", DMPCascade.All, False, True)>
   Public Overridable Property DataFields() As IList(Of FieldDataConfig)
     Get
       Return _DataFields

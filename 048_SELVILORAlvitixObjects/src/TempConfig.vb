@@ -34,9 +34,9 @@ Partial Public Class PublishedForm
                             'deserialize as base object and store any unique properties
                             Dim obj = JObj.ToObject(Of FormField)
                             Dim dataFields = obj.DataFields
-                            ' ControlClass must be the full type name. An unmatched name keeps the
-                            ' base FormField.
-                            Select Case obj.ControlClass
+                            ' ControlClass must be the full type name, under SELVILOR.Alvitix or
+                            ' WF.Alvitix. An unmatched name keeps the base FormField.
+                            Select Case If(obj.ControlClass, String.Empty).Replace("SELVILOR.Alvitix.", "WF.Alvitix.")
                                 Case "WF.Alvitix.Objects.ActionField"
                                     obj = JObj.ToObject(Of ActionField)
                                 Case "WF.Alvitix.Objects.AttachmentField"

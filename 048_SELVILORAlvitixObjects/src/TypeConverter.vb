@@ -7,8 +7,8 @@ Imports Newtonsoft.Json.Linq
 Public Module TypeConverter
 
 ''' <summary>
-''' Rebuilds the field through the concrete class's copy constructor. ControlClass must equal the
-''' full class name given in the cases.
+''' Rebuilds the field through the concrete class's copy constructor. ControlClass is the full class
+''' name, under SELVILOR.Alvitix (the class's own) or WF.Alvitix (the names in the cases).
 ''' </summary>
 Public Function GetTypedObj(ByVal fieldInfo As FormField) As FormField
 
@@ -18,7 +18,7 @@ Public Function GetTypedObj(ByVal fieldInfo As FormField) As FormField
 
     Else
 
-        Select Case fieldInfo.ControlClass
+        Select Case If(fieldInfo.ControlClass, String.Empty).Replace("SELVILOR.Alvitix.", "WF.Alvitix.")
 
             case "WF.Alvitix.Objects.ActionField"
                 Return New ActionField(fieldInfo)
@@ -77,7 +77,7 @@ Public Function GetTypedObj(ByVal fieldInfo As DataSource) As DataSource
 
     Else
 
-        Select Case fieldInfo.ControlClass
+        Select Case If(fieldInfo.ControlClass, String.Empty).Replace("SELVILOR.Alvitix.", "WF.Alvitix.")
 
             case "WF.Alvitix.Objects.AlvitixDS"
                  Return New AlvitixDS(fieldInfo)
@@ -113,7 +113,7 @@ Public Function GetTypedObj(ByVal fieldInfo As FormField, ByVal serializedValue 
 
     Else
 
-        Select Case fieldInfo.ControlClass
+        Select Case If(fieldInfo.ControlClass, String.Empty).Replace("SELVILOR.Alvitix.", "WF.Alvitix.")
 
             case "WF.Alvitix.Objects.ActionField"
                 Return serializedValue.ToObject(Of ActionField)()
@@ -174,7 +174,7 @@ Public Function GetTypedObj(ByVal fieldInfo As DataSource, ByVal serializedValue
 
     Else
 
-        Select Case fieldInfo.ControlClass
+        Select Case If(fieldInfo.ControlClass, String.Empty).Replace("SELVILOR.Alvitix.", "WF.Alvitix.")
 
             case "WF.Alvitix.Objects.AlvitixDS"
                 Return serializedValue.ToObject(Of AlvitixDS)()

@@ -94,7 +94,7 @@ Public Class WebServiceDS
 
         ' Endpoints starting with "/" are taken as relative to the site URL.
         If EndPointUrl.StartsWith("/") Then
-            Dim wsUrl As String = Settings.Request.SiteURL.ToLower & EndPointUrl
+            Dim wsUrl As String = DrataVia.ValdaRex.Management.Settings.Request.SiteURL.ToLower & EndPointUrl
             wsUrl = wsUrl.Substring(0, 10) & wsUrl.Substring(10).Replace("//", "/")
             wsHelper = New WebServices(wsUrl, "")
         Else
@@ -136,7 +136,7 @@ Public Class WebServiceDS
             End If
 
             'Ejecuta el metodo receptor del evento
-            wsResult = wsHelper.ExecuteMethod(MethodName, values, WebServices.ReturnTypeDef.Object)
+            wsResult = wsHelper.ExecuteMethod(MethodName, values, WebServices.ReturnTypeDef.Objects)
 
             tmpEnum = TryCast(wsResult, System.Collections.IEnumerable)
             ' Strings are enumerable as characters, so they are excluded here. Otherwise a

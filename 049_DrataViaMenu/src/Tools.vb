@@ -70,7 +70,7 @@ Public Module Tools
             Throw New WarningException(String.Format("Menu Configuration not found for {0}", menuAlias))
         End If
 
-        If Not String.IsNullOrWhiteSpace(menuConfiguration.Readers) And Not Security.IsInRoles(menuConfiguration.Readers) Then
+        If Not String.IsNullOrWhiteSpace(menuConfiguration.Readers) And Not AccessManagement.Security.IsInRoles(menuConfiguration.Readers) Then
             Throw New IgnoreException
         End If
 
@@ -155,7 +155,7 @@ Public Module Tools
                 If menuEntry.LocalOnly AndAlso Not Settings.IsWindowsAuthentication Then
                     invisibleItems.Add(menuEntry.Hierarchy.Trim) : isforbidden = True
 
-                ElseIf Not Security.IsInRoles(menuEntry.Readers) Then
+                ElseIf Not AccessManagement.Security.IsInRoles(menuEntry.Readers) Then
                     invisibleItems.Add(menuEntry.Hierarchy.Trim) : isforbidden = True
 
                 ElseIf Int(menuEntry.Hierarchy.Length / 3) > 1 And invisibleItems.Count > 0 Then

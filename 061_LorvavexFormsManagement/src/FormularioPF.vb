@@ -44,7 +44,7 @@ Public Class FormActions
                 End Using
 
             Catch ex As ReflectionTypeLoadException
-                Dim sb As New Text.StringBuilder()
+                Dim sb As New System.Text.StringBuilder()
                 sb.AppendLine()
                 sb.AppendLine("Error caught when loading the library information.")
                 sb.AppendLine("Error details --->")
@@ -150,7 +150,7 @@ Public Class FormModule
                 End Using
 
             Catch ex As ReflectionTypeLoadException
-                Dim sb As New Text.StringBuilder()
+                Dim sb As New System.Text.StringBuilder()
                 sb.AppendLine()
                 sb.AppendLine("Error caught when loading the library information.")
                 sb.AppendLine("Error details --->")
@@ -225,7 +225,7 @@ Public Class FormsDataSources
                 End Using
 
             Catch ex As ReflectionTypeLoadException
-                Dim sb As New Text.StringBuilder()
+                Dim sb As New System.Text.StringBuilder()
                 sb.AppendLine()
                 sb.AppendLine("Error caught when loading the library information.")
                 sb.AppendLine("Error details --->")

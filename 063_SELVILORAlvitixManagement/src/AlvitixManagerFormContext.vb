@@ -10,7 +10,7 @@ Public MustInherit Class AlvitixManagerFormContext(Of T As {DBBaseObject, New})
     Inherits DbContext
     Implements IAlvitixManagerForm
 
-    Public MustOverride Function GetObject(pkValue As Integer, values As Dictionary(Of String, Object), formFields As IEnumerable(Of FormField)) As DBBaseObject _
+    Public MustOverride Function GetObject(pkValue As Integer, values As Dictionary(Of String, Object), formFields As IEnumerable(Of Objects.FormField)) As DBBaseObject _
       Implements Objects.IAlvitixManagerForm.GetObject
 
     Public MustOverride Function GetXMLData(loadedItem As DBBaseObject) As String Implements Objects.IAlvitixManagerForm.GetXMLData
@@ -45,8 +45,8 @@ Public MustInherit Class AlvitixManagerFormContext(Of T As {DBBaseObject, New})
         End If
 
         If (connectionSettings Is Nothing) _
-            AndAlso Configuration.ConfigurationManager.ConnectionStrings.Count > 0 Then
-            connectionSettings = Configuration.ConfigurationManager.ConnectionStrings(0)
+            AndAlso System.Configuration.ConfigurationManager.ConnectionStrings.Count > 0 Then
+            connectionSettings = System.Configuration.ConfigurationManager.ConnectionStrings(0)
         End If
 
         If Not (connectionSettings Is Nothing) Then
@@ -74,7 +74,7 @@ Public MustInherit Class AlvitixManagerFormContext(Of T As {DBBaseObject, New})
         End Get
     End Property
 
-    Public Function ItemType() As Type
+    Public Function ItemType() As Type Implements IAlvitixManagerForm.ItemType
         Return GetType(T)
     End Function
 
@@ -107,6 +107,21 @@ Public MustInherit Class AlvitixManagerFormContext(Of T As {DBBaseObject, New})
         End If
         Return item
     End Function
+
+    ''' <summary>
+    ''' Saves a changed item at once. An item read by another context (each FormManagement has
+    ''' its own) is attached first and saved whole, so it must hold every column, as GetInfo and
+    ''' GetObject with a key give it.
+    ''' </summary>
+    Public Overridable Sub Update(itemInfo As DBBaseObject) Implements IAlvitixManagerForm.Update
+        Dim item As T = TryCast(itemInfo, T)
+        If item Is Nothing Then Return
+        If Me.Entry(item).State = EntityState.Detached Then
+            Me.Items.Attach(item)
+            Me.Entry(item).State = EntityState.Modified
+        End If
+        Me.SaveChanges()
+    End Sub
 
     ''' <summary>
     ''' Move attachments from old form stored to the new ones

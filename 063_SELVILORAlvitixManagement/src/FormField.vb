@@ -26,8 +26,8 @@ Public Class FormField
     ''' Order is returned.
     ''' </summary>
     Public Shared Function GetbyColumnName(formId As Integer, columnName As String) As Objects.FormField
-        Dim fFilter As FilterItem = CreateFilter(CreateFilter("FormId", IListFilter.CompareType.Equal, formId))
-        fFilter.AndFilter.Add(CreateFilter(CreateFilter("ColumnName", DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, columnName)))
+        Dim fFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("FormId", IListFilter.CompareType.Equal, formId))
+        fFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("ColumnName", DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, columnName)))
         Return DBContext.ListItems(Of Objects.FormField)(CreateSortList("Order", True), fFilter).FirstOrDefault
     End Function
 
@@ -42,8 +42,8 @@ Public Class FormField
     Public Shared Sub Create(itemInfo As Objects.FormField, compatible As Boolean)
         CheckItem(itemInfo, compatible)
 
-        Dim fFilter As FilterItem = CreateFilter(CreateFilter("FormId", IListFilter.CompareType.Equal, itemInfo.FormId))
-        fFilter.AndFilter.Add(CreateFilter(CreateFilter("ColumnName", DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, itemInfo.ColumnName)))
+        Dim fFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("FormId", IListFilter.CompareType.Equal, itemInfo.FormId))
+        fFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("ColumnName", DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, itemInfo.ColumnName)))
 
         Dim existsFields As IEnumerable(Of Objects.FormField) = DBContext.ListItems(Of Objects.FormField)(Nothing, fFilter)
         ' Another field on the same form may share the column name only when this item's default
@@ -76,7 +76,7 @@ Public Class FormField
     ''' </summary>
     Private Shared Sub UpdateDataFields(itemInfo As Objects.FormField)
         If itemInfo.DataFields Is Nothing OrElse itemInfo.DataFields.Count <= 0 Then
-            Dim iFields As IEnumerable(Of FieldDataConfig) = DBContext.ListItems(Of FieldDataConfig)(Nothing, CreateFilter(CreateFilter("Field.Id", DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, itemInfo.Id)), Nothing, 0, 0, Nothing, True, CacheType.FullObject)
+            Dim iFields As IEnumerable(Of FieldDataConfig) = DBContext.ListItems(Of FieldDataConfig)(Nothing, Filter.CreateFilter(Expressions.CreateFilter("Field.Id", DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, itemInfo.Id)), Nothing, 0, 0, Nothing, True, CacheType.FullObject)
             For Each dField As FieldDataConfig In iFields
                 DBContext.DeleteItem(Of FieldDataConfig)(dField)
             Next
@@ -184,7 +184,7 @@ Public Class FormField
     ''' ordered by Order, ascending.
     ''' </summary>
     Public Shared Function List(formId As Integer, Optional ByVal typedList As Boolean = True, Optional ByVal sortField As String = Nothing, Optional ByVal ascending As Boolean = True) As IEnumerable(Of Objects.FormField)
-        Dim fFilter As FilterItem = CreateFilter(CreateFilter("FormId", IListFilter.CompareType.Equal, formId))
+        Dim fFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("FormId", IListFilter.CompareType.Equal, formId))
 
         Dim fields As IEnumerable(Of Objects.FormField) = DBContext.ListItems(Of Objects.FormField)(CreateSortList("Order", True), fFilter)
         If fields Is Nothing OrElse Not fields.Any Then

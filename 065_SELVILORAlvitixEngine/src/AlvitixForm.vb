@@ -1,6 +1,8 @@
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports SELVILOR.Alvitix.Management
+' Objects and Management both hold a FormField; this is the object.
+Imports FormField = SELVILOR.Alvitix.Objects.FormField
 Imports SELVILOR.Alvitix.Engine.Execution
 Imports SELVILOR.Alvitix.Objects
 Imports DrataVia.AccessManagement.AdvancedManagement

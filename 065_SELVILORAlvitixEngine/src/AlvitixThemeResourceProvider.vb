@@ -9,13 +9,12 @@ Class AlvitixThemeResourceProvider
     ''' </summary>
     Public Overrides Function GetStyles(admin As Boolean) As IEnumerable(Of ThemeResourceProviderBase.ResourceInfo)
         Return New ThemeResourceProviderBase.ResourceInfo() {
-            New ThemeResourceProviderBase.EmbeddedResourceInfo(GetType(AlvitixThemeResourceProvider), "SELVILOR.Alvitix.Engine.alvitix.css")
+            New ThemeResourceProviderBase.EmbeddedResourceInfo(GetType(AlvitixThemeResourceProvider), "SELVILOR.Alvitix.Engine.alvitix.css", ThemeResourceProviderBase.ResourceInfo.ResourceFileType.CssStylesheet)
         }
     End Function
 
     ''' <summary>
-    ''' The script entry is marked as javascript explicitly. The stylesheet entry passes no file
-    ''' type.
+    ''' The script entry is marked as javascript, the stylesheet entry as a stylesheet.
     ''' </summary>
     Public Overrides Function GetScripts(admin As Boolean) As IEnumerable(Of ThemeResourceProviderBase.ResourceInfo)
         Return New ThemeResourceProviderBase.ResourceInfo() {

@@ -418,10 +418,11 @@ End Sub")
         ' DLL. The project assemblies are referenced from that folder.
         Dim binfolder As String = System.IO.Path.GetDirectoryName(New Uri(GetType(Build).Assembly.EscapedCodeBase).LocalPath)
         cp.ReferencedAssemblies.Add(System.IO.Path.Combine(binfolder, "EntityFramework.dll"))
-        cp.ReferencedAssemblies.Add(System.IO.Path.Combine(binfolder, "wf.alvitix.objects.dll"))
-        cp.ReferencedAssemblies.Add(System.IO.Path.Combine(binfolder, "wf.alvitix.management.dll"))
-        cp.ReferencedAssemblies.Add(System.IO.Path.Combine(binfolder, "wf.alvitix.engine.dll"))
-        cp.CompilerOptions = "/t:library"
+        cp.ReferencedAssemblies.Add(System.IO.Path.Combine(binfolder, "SELVILOR.Alvitix.Objects.dll"))
+        cp.ReferencedAssemblies.Add(System.IO.Path.Combine(binfolder, "SELVILOR.Alvitix.Management.dll"))
+        cp.ReferencedAssemblies.Add(System.IO.Path.Combine(binfolder, "SELVILOR.Alvitix.Engine.dll"))
+        ' The generated code names the classes as WF.Alvitix.*; WF stands for SELVILOR.
+        cp.CompilerOptions = "/t:library /imports:WF=SELVILOR"
         cp.IncludeDebugInformation = True
         Dim compiled As CompilerResults = vbProvider.CompileAssemblyFromSource(cp, sourceCode)
         ' Events are raised only when there is at least one error. Warnings are then logged

@@ -1,5 +1,7 @@
 Imports SELVILOR.Alvitix.Management
 Imports SELVILOR.Alvitix.Objects
+' Objects and Management both hold a PublishedForm; this is the management one.
+Imports PublishedForm = SELVILOR.Alvitix.Management.PublishedForm
 Imports System.Reflection
 
 Public Module ClassManagement

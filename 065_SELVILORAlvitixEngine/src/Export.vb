@@ -77,7 +77,7 @@ Public Module Export
   ''' CDATA. Returns Nothing when the form is missing or has Id 0.
   ''' </summary>
   Private Function ExportForm(formId as Integer) As String
-    Dim retVal As New Text.StringBuilder
+    Dim retVal As New System.Text.StringBuilder
     Dim thisForm = Management.Form.GetInfo(formId)
     If thisForm Is Nothing OrElse thisForm.Id = 0 Then Return Nothing
 

@@ -275,12 +275,13 @@ Namespace Global.DrataVia.DataMapper.DMPAttributes
     End Class
 
     ''' <summary>
-    ''' The property holds the related object whose key is stored in this class's IdColumn.
+    ''' The property holds the related object whose key is stored in this class's IdColumn. It is
+    ''' read with its owner unless LazyLoad is given True: callers read it after the session closed.
     ''' </summary>
     <Serializable, AttributeUsage(AttributeTargets.Property)>
     Public Class DMPManyToOne
         Inherits DMPBaseRelationship
-        Public Sub New(RelatedType As Type, IdColumn As String, Optional CascadeType As DMPCascade = DMPCascade.None, Optional LazyLoad As Boolean = True, Optional Constrained As Boolean = False)
+        Public Sub New(RelatedType As Type, IdColumn As String, Optional CascadeType As DMPCascade = DMPCascade.None, Optional LazyLoad As Boolean = False, Optional Constrained As Boolean = False)
             MyBase.New(DMPRelationships.ManyToOne, RelatedType, IdColumn, Nothing, Nothing, CascadeType, LazyLoad, False, Constrained, Nothing)
         End Sub
     End Class
@@ -288,7 +289,7 @@ Namespace Global.DrataVia.DataMapper.DMPAttributes
     <Serializable, AttributeUsage(AttributeTargets.Property)>
     Public Class DMPManyToOneAttribute
         Inherits DMPManyToOne
-        Public Sub New(RelatedType As Type, IdColumn As String, Optional CascadeType As DMPCascade = DMPCascade.None, Optional LazyLoad As Boolean = True, Optional Constrained As Boolean = False)
+        Public Sub New(RelatedType As Type, IdColumn As String, Optional CascadeType As DMPCascade = DMPCascade.None, Optional LazyLoad As Boolean = False, Optional Constrained As Boolean = False)
             MyBase.New(RelatedType, IdColumn, CascadeType, LazyLoad, Constrained)
         End Sub
     End Class

@@ -13,6 +13,16 @@ Public Class RetornoExecucao
         AcoesPendentes = 2
         Finalizar = 3
         Pausar = 4
+        ''' <summary>
+        ''' Nada mais a retomar no ramo (Engine.Execucao.PreparaEventoSucessor).
+        ''' </summary>
+        Vinculado = 5
+
+        ' Outros nomes usados pelo motor.
+        Executar = Processar
+        Interact = AcoesPendentes
+        Fim = Finalizar
+        ExecDiferida = Pausar
     End Enum
 
     ''' <summary>
@@ -26,6 +36,15 @@ Public Class RetornoExecucao
         CancelarProcessamento = RetornoEvento.Finalizar
         PausarProcessamento = RetornoEvento.Pausar
         EncadearAtividade = 5
+
+        ' Outros nomes usados pelo motor (Engine.Execucao, ControleItem, Acao).
+        OK = ExecucaoOK
+        Interact = AcoesPendentes
+        Chained = EncadearAtividade
+        Ocupado = CancelarProcessamento
+        Retomar = PausarProcessamento
+        Falha = Erro
+        NaoExecutado = Erro
     End Enum
 
     ''' <summary>

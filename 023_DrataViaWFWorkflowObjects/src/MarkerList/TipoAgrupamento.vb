@@ -10,5 +10,10 @@ Namespace MarkerList
         Contador
         Soma
         Media
+
+        ' Outros nomes usados para os mesmos tipos.
+        AgrupamentoItens = Nenhum
+        SEM_AGRUPAMENTO = Nenhum
+        Conta = Contador
     End Enum
 End Namespace

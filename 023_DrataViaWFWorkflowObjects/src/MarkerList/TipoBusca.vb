@@ -14,5 +14,9 @@ Namespace MarkerList
         ''' Tile is fixed at 10; SimNao is 6, leaving 7 to 9 unused.
         ''' </summary>
         Tile = 10
+
+        ' Buscas por seleção, obrigatória ou não (Markers.UpdateCheck.GetReportFilters).
+        SelectOptional = Selecao
+        SelectMandatory = Selecao
     End Enum
 End Namespace

@@ -15,5 +15,20 @@ Namespace MarkerList
         Link = 6
         Replaceþ = 7
         UserName = 8
+        Numero = 9
+
+        ' Outros nomes usados na formatação dos marcadores (Markers.MarkerListTools, ItemCache).
+        [String] = Nenhum
+        [Integer] = Inteiro
+        Date1 = Data
+        DataCurta = Data
+        Date2 = DataHora
+        Currency = Financeiro
+        Monetario = Financeiro
+        Textarea = Replaceþ
+        User = UserName
+        Number = Numero
+        Numerico = Numero
+        Porcentual = Numero
     End Enum
 End Namespace

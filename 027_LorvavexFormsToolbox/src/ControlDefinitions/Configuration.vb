@@ -195,6 +195,9 @@ Public Class ZFormChild
             InlineTop
             InlineOver
             Grid
+            ' The child form control's names for the same modes.
+            Inline = InlineTop
+            GridInline = Grid
         End Enum
     End Class
 

@@ -229,11 +229,11 @@ Namespace ControlDefinitions
       Dim tempMode As String = configuration.GetPropertyValue(Of String)(propertyName:="MsgBoardMode", defaultValue:="NORMAL")
 
       If tempMode.Trim.Equals("asc", StringComparison.OrdinalIgnoreCase) Then
-        tempResult.MsgBoardMode = Configuration.MSGBoardModes.Ascending
+        tempResult.MsgBoardMode = ZHTMLControl.Configuration.MSGBoardModes.Ascending
       ElseIf tempMode.Trim.Equals("desc", StringComparison.OrdinalIgnoreCase) Then
-        tempResult.MsgBoardMode = Configuration.MSGBoardModes.Descending
+        tempResult.MsgBoardMode = ZHTMLControl.Configuration.MSGBoardModes.Descending
       Else
-        tempResult.MsgBoardMode = Configuration.MSGBoardModes.Normal
+        tempResult.MsgBoardMode = ZHTMLControl.Configuration.MSGBoardModes.Normal
       End If
 
       Return tempResult
@@ -299,6 +299,9 @@ Namespace ControlDefinitions
         Normal = 0
         Ascending = 1
         Descending = 2
+        ' The message board control's names: no board, and the newest messages on top.
+        Off = Normal
+        Messages_On_Top = Descending
       End Enum
 
     End Class

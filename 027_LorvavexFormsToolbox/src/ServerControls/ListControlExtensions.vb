@@ -62,6 +62,7 @@ Namespace ServerControls
         ''' Blank, null or unknown input falls back to "Value". Matching ignores case and outer
         ''' spaces, so " TEXT " gives "Text".
         ''' </summary>
+        <Extension()>
         Public Function GetValidType(baseType As String) As String
             If String.IsNullOrWhiteSpace(baseType) Then
                 Return "Value"

@@ -45,6 +45,7 @@ Namespace ServerControls
         ''' then "|". Only the first character of sepChar is used. Example: "a; b|c" splits on ";"
         ''' into "a" and "b|c".
         ''' </summary>
+        <Runtime.CompilerServices.Extension()>
         Public Function GetValuesList(baseValue As String, Optional distinct As Boolean = False, Optional sepChar As String = Nothing) As String()
             Dim resultList As New List(Of String)
             ' Blank or whitespace input returns an empty array, never Nothing.

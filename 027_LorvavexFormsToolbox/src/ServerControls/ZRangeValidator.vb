@@ -42,7 +42,7 @@ Namespace ServerControls
         ElseIf IsDate(MinValue) Then
           Me.MinimumValue = CDate(MinValue).ToShortDateString
         Else
-          Me.MinimumValue = New DateTime(1900, 1, 1).ToShortDateString
+          Me.MinimumValue = New Date(1900, 1, 1).ToShortDateString
         End If
         If Not String.IsNullOrWhiteSpace(MaxValue) AndAlso MaxValue.Contains("%") Then
           Dim processedMaxValue As String = ContextManagement.ContextManager.ReplaceContextValues(MaxValue)

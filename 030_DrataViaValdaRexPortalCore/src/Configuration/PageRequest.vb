@@ -9,6 +9,7 @@ Imports DrataVia.ValdaRex.PortalCore.ExportPages
 Imports DrataVia.Library.Files
 Imports System.Configuration
 Imports Settings = DrataVia.ValdaRex.Management.Settings
+Imports HttpRequest = System.Web.HttpRequest
 
 Namespace Configuration
 

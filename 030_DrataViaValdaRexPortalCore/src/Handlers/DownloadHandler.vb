@@ -1,6 +1,7 @@
 Imports DrataVia.ValdaRex.ValueObjects
 Imports DrataVia.Providers
 Imports DrataVia.Library
+Imports Settings = DrataVia.Library.Settings
 
 Namespace Handlers
 

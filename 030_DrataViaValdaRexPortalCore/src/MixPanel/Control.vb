@@ -22,7 +22,7 @@ Public Module Control
             Dim script As New Literal() With {.Text = String.Format("<script type=""text/javascript"">//<![CDATA[{0}//]]></script>", GetMPScript)}
             head.Controls.Add(script)
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, String.Format("MixPanel.{0}", eventCategory), ex.ToString(), EventCodes.Mixpanel, Nothing)
+            Monitoring.Events.Raise(EventTypes.Error, String.Format("MixPanel.{0}", eventCategory), ex.ToString(), EventCodes.Mixpanel, Nothing)
         End Try
     End Sub
 
@@ -45,13 +45,13 @@ Public Module Control
                             ' twice on a page is emitted only once.
                             scriptManager.RegisterStartupScript(GetType(String), String.Format("MIXPANEL.{0}", identifier), script, True)
                         Catch ex As Exception
-                            Events.Raise(EventTypes.Error, String.Format("MixPanel.{0}.{1}.{2}", eventCategory, eventName, provider.ProviderName), ex.ToString(), EventCodes.Mixpanel, Nothing)
+                            Monitoring.Events.Raise(EventTypes.Error, String.Format("MixPanel.{0}.{1}.{2}", eventCategory, eventName, provider.ProviderName), ex.ToString(), EventCodes.Mixpanel, Nothing)
                         End Try
                     End If
                 Next
             End If
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, String.Format("MixPanel.{0}.{1}", eventCategory, eventName), ex.ToString(), EventCodes.Mixpanel, Nothing)
+            Monitoring.Events.Raise(EventTypes.Error, String.Format("MixPanel.{0}.{1}", eventCategory, eventName), ex.ToString(), EventCodes.Mixpanel, Nothing)
         End Try
     End Sub
 

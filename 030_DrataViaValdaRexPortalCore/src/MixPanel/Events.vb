@@ -139,7 +139,7 @@ Public Class Events
 
     Private Shared Function MixPanelEnabled() As Boolean
         ' Tracking is on when the setting is missing.
-        If Settings.GetSetting(Of Boolean)("ValdaRex.MixPanel.Enable", True) Then
+        If Library.Settings.GetSetting(Of Boolean)("ValdaRex.MixPanel.Enable", True) Then
             Return True
         Else
             Return False
@@ -147,7 +147,7 @@ Public Class Events
     End Function
 
     Private Shared Function GetConfigData(ByVal confData As ConfigData) As Integer
-        Dim config As WFWorkflow.Objects.LorvavexConfig = WFWorkflow.Domain.LorvavexConfig.GetInfo("LORVAVEX.MIXPANEL", 1)
+        Dim config As WFWorkflow.Objects.LorvavexConfig = DataMapper.DBContext.FindItem(Of WFWorkflow.Objects.LorvavexConfig)(New Dictionary(Of String, String) From {{"ConfigType", "LORVAVEX.MIXPANEL"}, {"ConfigId", "1"}}, Nothing, Nothing, CacheManagement.CacheType.NoCache)
         If config IsNot Nothing Then
             'valor que será retornado
             Dim retorno As Integer

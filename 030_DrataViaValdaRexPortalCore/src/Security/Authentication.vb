@@ -12,6 +12,7 @@ Imports DrataVia.Library
 Imports DrataVia.Monitoring
 Imports DrataVia.ValdaRex.Management
 Imports DrataVia.ValdaRex.Management.Settings.Request
+Imports DateTime = System.DateTime
 
 Namespace Security
 
@@ -299,6 +300,21 @@ Public Class Authentication
         If candidate.StartsWith("http") AndAlso Not candidate.StartsWith(SiteURL.ToLower()) Then Return True
         Return False
     End Function
+
+    ''' <summary>
+    ''' The current request's friendly page address and site address (Management.Settings.Request).
+    ''' </summary>
+    Private Shared ReadOnly Property ReturnURL As String
+        Get
+            Return Management.Settings.Request.ReturnURL
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property SiteURL As String
+        Get
+            Return Management.Settings.Request.SiteURL
+        End Get
+    End Property
 #End Region
 
 #Region " Change password Support "

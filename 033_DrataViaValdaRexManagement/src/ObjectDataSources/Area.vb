@@ -28,7 +28,7 @@ Public Class Area
         If sortColName = "" Then sortColName = "Name"
 
         Dim sort As New List(Of DMPAttributes.Interfaces.ISortCriteria)
-        sort.Add(Sort.CreateSortCriteria(sortColName, sortDirection))
+        sort.Add(DataMapper.Sort.CreateSortCriteria(sortColName, sortDirection))
 
 
         Dim exp1 As DMPAttributes.Interfaces.IExpression
@@ -40,7 +40,7 @@ Public Class Area
         ' Name is added as a second key, so rows with equal values in the chosen column keep a
         ' fixed order between pages.
         If sortColName <> "Name" Then
-            sort.Add(Sort.CreateSortCriteria("Name", True))
+            sort.Add(DataMapper.Sort.CreateSortCriteria("Name", True))
         End If
 
         Return DBContext.ListItems(Of ValueObjects.Area)(sort, filters, Nothing, MaximumRows, StartRowIndex)

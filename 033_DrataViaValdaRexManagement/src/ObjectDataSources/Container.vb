@@ -27,11 +27,11 @@ Public Class Container
         If sortColName = "" Then sortColName = "Title"
 
         Dim sort As New List(Of DMPAttributes.Interfaces.ISortCriteria)
-        sort.Add(Sort.CreateSortCriteria(sortColName, sortDirection))
+        sort.Add(DataMapper.Sort.CreateSortCriteria(sortColName, sortDirection))
         ' Title is added as a tie-breaker so repeated values in the chosen column keep a fixed
         ' order between pages.
         If sortColName <> "Title" Then
-            sort.Add(Sort.CreateSortCriteria("Title", True))
+            sort.Add(DataMapper.Sort.CreateSortCriteria("Title", True))
         End If
 
         Return DBContext.ListItems(Of ValueObjects.Container)(sort, Nothing, Nothing, MaximumRows, StartRowIndex)

@@ -23,9 +23,9 @@ Public Class HeaderFooter
         If sortColName = "" Then sortColName = "Alias"
 
         Dim sort As New List(Of DMPAttributes.Interfaces.ISortCriteria)
-        sort.Add(Sort.CreateSortCriteria(sortColName, sortDirection))
+        sort.Add(DataMapper.Sort.CreateSortCriteria(sortColName, sortDirection))
         If sortColName <> "Alias" Then
-            sort.Add(Sort.CreateSortCriteria("Alias", True))
+            sort.Add(DataMapper.Sort.CreateSortCriteria("Alias", True))
         End If
 
 

@@ -25,9 +25,9 @@ Public Class Location
         If String.IsNullOrWhiteSpace(sortColName) Then sortColName = "Name"
 
         Dim sort As New List(Of DMPAttributes.Interfaces.ISortCriteria)
-        sort.Add(Sort.CreateSortCriteria(sortColName, sortDirection))
+        sort.Add(DataMapper.Sort.CreateSortCriteria(sortColName, sortDirection))
         If sortColName <> "Name" Then
-            sort.Add(Sort.CreateSortCriteria("Name", True))
+            sort.Add(DataMapper.Sort.CreateSortCriteria("Name", True))
         End If
 
         ' Paging is passed to LocationManager and not applied here.

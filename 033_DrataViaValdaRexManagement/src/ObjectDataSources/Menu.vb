@@ -27,10 +27,10 @@ Public Class Menu
 
         If sortColName = "" Then sortColName = "MenuAlias"
 
-        Dim sort As List(Of DMPAttributes.Interfaces.ISortCriteria) = Sort.CreateSortList(sortColName, sortDirection)
+        Dim sort As List(Of DMPAttributes.Interfaces.ISortCriteria) = DataMapper.Sort.CreateSortList(sortColName, sortDirection)
 
         If sortColName <> "MenuAlias" Then
-            sort.Add(Sort.CreateSortCriteria("MenuAlias", True))
+            sort.Add(DataMapper.Sort.CreateSortCriteria("MenuAlias", True))
         End If
 
         Dim exp1 As DMPAttributes.Interfaces.IExpression

@@ -26,9 +26,9 @@ Public Class [Module]
         If sortColName = "" Then sortColName = "Name"
 
         Dim sort As New List(Of DMPAttributes.Interfaces.ISortCriteria)
-        sort.Add(Sort.CreateSortCriteria(sortColName, sortDirection))
+        sort.Add(DataMapper.Sort.CreateSortCriteria(sortColName, sortDirection))
         ' Name is the tie-breaker, so pages keep a fixed order when the chosen column repeats.
-        If sortColName <> "Name" Then sort.Add(Sort.CreateSortCriteria("Name", True))
+        If sortColName <> "Name" Then sort.Add(DataMapper.Sort.CreateSortCriteria("Name", True))
 
         Return DBContext.ListItems(Of PortalModule)(sort, Nothing, Nothing, MaximumRows, StartRowIndex)
 

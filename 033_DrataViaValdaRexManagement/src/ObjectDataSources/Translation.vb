@@ -31,9 +31,9 @@ Namespace ObjectDataSources
             If SortColumn = "" Then
                 SortColumn = "NameKey"
             End If
-            Dim sorts As List(Of ISortCriteria) = Sort.CreateSortList(SortColumn, Ascending)
+            Dim sorts As List(Of ISortCriteria) = DataMapper.Sort.CreateSortList(SortColumn, Ascending)
             If SortColumn <> "NameKey" Then
-                sorts.Add(Sort.CreateSortCriteria("NameKey", True))
+                sorts.Add(DataMapper.Sort.CreateSortCriteria("NameKey", True))
             End If
 
             Dim tempDataSource = MenuTranslation.List(sorts, Nothing, MaximumRows, StartRowIndex)

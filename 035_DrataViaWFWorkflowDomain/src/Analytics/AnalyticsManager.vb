@@ -550,7 +550,7 @@ Namespace Analytics
                         ' written back to the passed stepItemInfo, so the caller sees the changed
                         ' ListaEdicao. An empty string is not replaced: splitting it gives one
                         ' empty token that matches no branch, so no role is wanted.
-                        stepItemInfo.ListaEdicao = String.Format("{0};", SpecialRoles.Editor)
+                        stepItemInfo.ListaEdicao = String.Format("{0};", SpecialRoles.RegisteredUsers)
                     End If
                     Dim arr = stepItemInfo.ListaEdicao.Split(";")
                     'First, the roles - we will add the users after this

@@ -258,7 +258,7 @@ Public Class Import
 					' above.
 					Dim Permission = New StepsAnalyticsAccess With {
 						.StepsAnalyticsId = Analytics.Id,
-						.Type = RelationshipType.Permission,
+						.Type = RelationshipType.Role,
 						.RelatedId = CInt(PermissaoId)
 					}
 

@@ -774,7 +774,7 @@ Public Module Acao
     ''' <summary>
     ''' Throws when the value does not fit its type. Types not listed pass unchecked.
     ''' </summary>
-    Private Sub ValidaPrazo(valorExecucao As String, prazoTipo As TipoPrazo)
+    Friend Sub ValidaPrazo(valorExecucao As String, prazoTipo As TipoPrazo)
         'Valida o valor do prazo conforme o tipo
         Select Case prazoTipo
             Case TipoPrazo.Data 'Formato deve ser dd/mm/aaaa

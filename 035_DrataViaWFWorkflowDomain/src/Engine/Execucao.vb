@@ -34,7 +34,7 @@ Public Module Execucao
             ' Outside the service interface, a step item bound to another user rejects the request
             ' as Ocupado. This return comes before Run, so pending events stay, while the Finally
             ' block still closes monitoring and writes EXECEND.
-            If execParams.DeviceInterface <> Constantes.InterfaceType.ServiceInterface Then
+            If execParams.DeviceInterface <> Constantes.InterfaceType.Service Then
                 If execParams.ItemInfo.EtapaItem.UsuVinculado <> 0 Then
                     If execParams.ItemInfo.EtapaItem.UsuVinculado <> execParams.UserId Then
                         Return New WFExec.RetornoExecucao(WFExec.RetornoExecucao.TpRetorno.Ocupado)
@@ -1896,14 +1896,14 @@ Public Module Execucao
             If acesso.StartsWith("p") Then
                 'todos os users de um grupo
                 For Each role In AccessManagement.RoleManager.RoleGroupManagement.ListRolesinGroup(CInt(acesso.Replace("p", "")))
-                    If role.Id = Constantes.Roles.All Then
+                    If role.Id = Constantes.SpecialRoles.RegisteredUsers Then
 
                         usuarios = New List(Of Int32)
 
                         Return usuarios
                     End If
                 Next
-            ElseIf acesso <> "" AndAlso IsNumeric(acesso) AndAlso CInt(acesso) = Constantes.Roles.All Then
+            ElseIf acesso <> "" AndAlso IsNumeric(acesso) AndAlso CInt(acesso) = Constantes.SpecialRoles.RegisteredUsers Then
                 usuarios = New List(Of Int32)
 
                 Return usuarios
@@ -2163,7 +2163,7 @@ Public Module Execucao
                                                         userInfo)
 
                 Dim results = currentModule.Execute(param)
-                If results.Status = Abstractions.Enums.ModuleReturnStatus.Succeeded Then
+                If results.Status = Abstractions.Enums.ModuleReturnStatus.Completed Then
                     Dim success = CType(results, Abstractions.IModuleExecutionCompleted)
 
                     execParams.Saidas = success.ExitIds.ToList()

@@ -95,7 +95,7 @@ Namespace Listagens
 
                 If registro.TipoAnexo = TipoAnexo.Conteudo Then
                     If (From outro In listaOriginal
-                            Where (outro.IdAgrupamento = registro.IdAgrupamento And outro.TipoAnexo = TipoAnexo.Formulário) Select outro.Id).Count = 0 Then
+                            Where (outro.IdAgrupamento = registro.IdAgrupamento And outro.TipoAnexo = TipoAnexo.Formulario) Select outro.Id).Count = 0 Then
                         retList.Add(registro)
                     End If
                 Else
@@ -117,7 +117,7 @@ Namespace Listagens
                 Case TipoAnexo.Conteudo
                     Return MngGlossary.GetText("wfdata")
 
-                Case TipoAnexo.Formulário
+                Case TipoAnexo.Formulario
                     Return MngGlossary.GetText("zforms")
 
                 Case Else

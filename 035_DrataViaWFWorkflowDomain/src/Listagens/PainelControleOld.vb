@@ -165,11 +165,11 @@ Namespace Listagens
             End If
 
             ' Ids are joined with ";" for the IN filter, e.g. {3, 7, 12} gives "3;7;12".
-            Dim itemFilter As FilterItem = CreateFilter(CreateInFilter("ProcessoId", String.Join(Of Integer)(";", processList), ";"))
+            Dim itemFilter As FilterItem = DataMapper.Filter.CreateFilter(CreateInFilter("ProcessoId", String.Join(Of Integer)(";", processList), ";"))
 
             ' etapaId 0 leaves all steps in.
             If etapaId <> 0 Then
-                itemFilter.AndFilter.Add(CreateFilter(CreateFilter("EtapaId", IListFilter.CompareType.Equal, etapaId)))
+                itemFilter.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaId", IListFilter.CompareType.Equal, etapaId)))
             End If
 
             Return DrataVia.DataMapper.DBContext.ListItems(Of PainelSLAEtapa)(Nothing, itemFilter)
@@ -186,7 +186,7 @@ Namespace Listagens
                 Return result
             End If
 
-            result = DrataVia.DataMapper.DBContext.ListItems(Of Objects.Listagem.PainelControle)(Nothing, CreateFilter(CreateFilter("ProcessId", IListFilter.CompareType.Equal, processId)))
+            result = DrataVia.DataMapper.DBContext.ListItems(Of Objects.Listagem.PainelControle)(Nothing, DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ProcessId", IListFilter.CompareType.Equal, processId)))
 
             ' Grouping also keys on the manager strings so CheckAccess runs once per distinct
             ' pair, which means one step can come out in several rows; the merge below folds them
@@ -357,7 +357,7 @@ Namespace Listagens
                 Return 0
 
             ElseIf userId > 0 Then
-                itemFilter.AndFilter.Add(CreateFilter(CreateFilter("UserId", IListFilter.CompareType.Equal, userId)))
+                itemFilter.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("UserId", IListFilter.CompareType.Equal, userId)))
                 ' With a user, a negative processId counts as 0; without one it counts the
                 ' stopped-items view.
                 If processId >= 0 Then
@@ -465,7 +465,7 @@ Namespace Listagens
 
             ElseIf userId > 0 Then
 
-                itemFilter.AndFilter.Add(CreateFilter(CreateFilter("UserId", IListFilter.CompareType.Equal, userId)))
+                itemFilter.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("UserId", IListFilter.CompareType.Equal, userId)))
 
                 result = DrataVia.DataMapper.DBContext.ListItems(Of PainelListagemUser)(sortList, itemFilter, , maximumRows, startRowIndex)
 
@@ -487,7 +487,7 @@ Namespace Listagens
         Private Function GetListFilters(processId As Integer, stepId As Integer, stepSLAId As Integer, itemSLAId As Integer, itemId As Integer) As FilterItem
 
 
-            Dim itemFilter As FilterItem = CreateFilter(CreateFilter("ItemWorkflowId", IListFilter.CompareType.GreaterThan, 0))
+            Dim itemFilter As FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ItemWorkflowId", IListFilter.CompareType.GreaterThan, 0))
 
             Dim userProcesses = GetUserProcesses()
 
@@ -499,14 +499,14 @@ Namespace Listagens
                     End If
 
                     ' Replaces the starting ItemWorkflowId > 0 filter instead of adding to it.
-                    itemFilter = CreateFilter(CreateFilter("ProcessId", IListFilter.CompareType.Equal, processId))
+                    itemFilter = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ProcessId", IListFilter.CompareType.Equal, processId))
                 ElseIf processId < 0 Then
 
                     If Not userProcesses.Contains(Math.Abs(processId)) Then
                         Return Nothing
                     End If
 
-                    itemFilter = CreateFilter(CreateFilter("ProcessId", IListFilter.CompareType.Equal, Math.Abs(processId)))
+                    itemFilter = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ProcessId", IListFilter.CompareType.Equal, Math.Abs(processId)))
 
                     ' Returns at once, so step, SLA and item filters are never added for a
                     ' negative processId.
@@ -515,7 +515,7 @@ Namespace Listagens
                 Else
 
                     If stepId > 0 Then
-                        itemFilter = CreateFilter(CreateFilter("StepId", IListFilter.CompareType.Equal, stepId))
+                        itemFilter = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("StepId", IListFilter.CompareType.Equal, stepId))
                     Else
 
                         Dim userManagedProcesses = GetUserManagedProcesses()
@@ -526,17 +526,17 @@ Namespace Listagens
                         ' (ProcessId in 2;3 OR StepId in 8).
                         If userManagedProcesses?.Any() AndAlso (userManagedSteps IsNot Nothing AndAlso userManagedSteps.Any()) Then
 
-                            Dim subFilters As FilterItem = CreateFilter(CreateInFilter("ProcessId", String.Join(Of Integer)(";", GetUserManagedProcesses()), ";"))
-                            subFilters.OrFilter.Add(CreateFilter(CreateInFilter("StepId", String.Join(Of Integer)(";", GetUserManagedSteps()), ";")))
+                            Dim subFilters As FilterItem = DataMapper.Filter.CreateFilter(CreateInFilter("ProcessId", String.Join(Of Integer)(";", GetUserManagedProcesses()), ";"))
+                            subFilters.OrFilter.Add(DataMapper.Filter.CreateFilter(CreateInFilter("StepId", String.Join(Of Integer)(";", GetUserManagedSteps()), ";")))
 
                             itemFilter.AndFilter.Add(subFilters)
 
                         Else
 
                             If userManagedProcesses IsNot Nothing AndAlso userManagedProcesses.Any() Then
-                                itemFilter.AndFilter.Add(CreateFilter(CreateInFilter("ProcessId", String.Join(Of Integer)(";", GetUserManagedProcesses()), ";")))
+                                itemFilter.AndFilter.Add(DataMapper.Filter.CreateFilter(CreateInFilter("ProcessId", String.Join(Of Integer)(";", GetUserManagedProcesses()), ";")))
                             Else
-                                itemFilter.AndFilter.Add(CreateFilter(CreateInFilter("StepId", String.Join(Of Integer)(";", GetUserManagedSteps()), ";")))
+                                itemFilter.AndFilter.Add(DataMapper.Filter.CreateFilter(CreateInFilter("StepId", String.Join(Of Integer)(";", GetUserManagedSteps()), ";")))
                             End If
 
                         End If
@@ -546,20 +546,20 @@ Namespace Listagens
                 ' With processId 0 a positive stepId already replaced the filter above, so the
                 ' step condition is added here only alongside a process.
                 If processId <> 0 AndAlso stepId <> 0 Then
-                    itemFilter.AndFilter.Add(CreateFilter(CreateFilter("StepId", IListFilter.CompareType.Equal, stepId)))
+                    itemFilter.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("StepId", IListFilter.CompareType.Equal, stepId)))
                 End If
 
                 If stepSLAId > 0 Then
-                    itemFilter.AndFilter.Add(CreateFilter(CreateFilter("EtapaItemSLAId", IListFilter.CompareType.Equal, stepSLAId)))
+                    itemFilter.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("EtapaItemSLAId", IListFilter.CompareType.Equal, stepSLAId)))
                 End If
 
                 If itemSLAId > 0 Then
-                    itemFilter.AndFilter.Add(CreateFilter(CreateFilter("ItemSLAId", IListFilter.CompareType.Equal, itemSLAId)))
+                    itemFilter.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ItemSLAId", IListFilter.CompareType.Equal, itemSLAId)))
                 End If
 
                 If itemId > 0 Then
-                    Dim subFilters As FilterItem = CreateFilter(CreateFilter("ItemWorkflowId", IListFilter.CompareType.Equal, itemId))
-                    subFilters.OrFilter.Add(CreateFilter(CreateFilter("CounterId", IListFilter.CompareType.Equal, itemId)))
+                    Dim subFilters As FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ItemWorkflowId", IListFilter.CompareType.Equal, itemId))
+                    subFilters.OrFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("CounterId", IListFilter.CompareType.Equal, itemId)))
 
                     itemFilter.AndFilter.Add(subFilters)
                 End If
@@ -569,7 +569,7 @@ Namespace Listagens
             Else
                 ' A user with no processes gets a filter, not Nothing, so callers still run their
                 ' query, with ItemWorkflowId = 0.
-                Return CreateFilter(CreateFilter("ItemWorkflowId", IListFilter.CompareType.Equal, 0))
+                Return DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ItemWorkflowId", IListFilter.CompareType.Equal, 0))
             End If
 
         End Function
@@ -634,7 +634,7 @@ Namespace Listagens
                 Return New List(Of PainelSLA)
             End If
 
-            result = DrataVia.DataMapper.DBContext.ListItems(Of PainelSLA)(Nothing, CreateFilter(CreateInFilter("ProcessoId", String.Join(Of Integer)(";", processList), ";")))
+            result = DrataVia.DataMapper.DBContext.ListItems(Of PainelSLA)(Nothing, DataMapper.Filter.CreateFilter(CreateInFilter("ProcessoId", String.Join(Of Integer)(";", processList), ";")))
 
             result = (From p In result
                       Where CheckAccess(p.GestoresProcesso, p.GestoresEtapa)

@@ -18,7 +18,7 @@ Namespace MixPanel
                 If proccess Is Nothing Then Return AccessManagement.MixPanel.Events.Track("Item Created")
                 If proccess IsNot Nothing Then
                     Dim result As String = AccessManagement.MixPanel.Events.Track("Item Created", True)
-                    Dim parameters As New Text.StringBuilder
+                    Dim parameters As New System.Text.StringBuilder
                     parameters.Append(", proccessId: '" & Encryption.EncNumber(proccess.Id) & "'")
                     ' Escaping keeps quotes or line breaks in the name from ending the
                     ' single-quoted string.

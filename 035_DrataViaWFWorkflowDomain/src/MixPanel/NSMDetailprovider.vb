@@ -55,7 +55,7 @@ Namespace MixPanel
 			Catch ex As Exception
 				' Errors are logged and Nothing is returned instead of rethrown, so a failed read
 				' does not stop the page load.
-				Events.Raise(EventTypes.Errors, "MixPanel.WorkflowProvider", ex.ToString, EventCodes.MixPanelInternalError, Nothing)
+				Monitoring.Events.Raise(EventTypes.Errors, "MixPanel.WorkflowProvider", ex.ToString, EventCodes.MixPanelInternalError, Nothing)
 				Return Nothing
 			End Try
 		End Function

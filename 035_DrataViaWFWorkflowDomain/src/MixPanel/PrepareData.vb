@@ -43,7 +43,7 @@ Namespace MixPanel
 				ProcessCounters(NSMValues, result.Tables(2))
 
 				If NSMValues.Keys.Count > 0 Then
-					Dim Info As Processo
+					Dim Info As Objects.Processo
 					For Each ProcID In NSMValues.Keys
 						Info = Processo.GetInfo(ProcID)
 
@@ -61,7 +61,7 @@ Namespace MixPanel
 
 
 				' GetData reads with the same type and id, so the two must stay in step.
-				Dim Config As New LorvavexConfig() With {.ConfigType = "MIXPANEL_WORKFLOWDATA", .ConfigData = JsonConvert.SerializeObject(Data), .ConfigId = 999}
+				Dim Config As New Objects.LorvavexConfig() With {.ConfigType = "MIXPANEL_WORKFLOWDATA", .ConfigData = JsonConvert.SerializeObject(Data), .ConfigId = 999}
 				LorvavexConfig.SaveInfo(Config)
 			End If
 		End Sub

@@ -68,7 +68,7 @@ Namespace MixPanel
 				Return Result.ToString
 
 			Catch ex As Exception
-				Events.Raise(EventTypes.Errors, "MixPanel.WorkflowProvider", ex.ToString, EventCodes.MixPanelInternalError, Nothing)
+				Monitoring.Events.Raise(EventTypes.Errors, "MixPanel.WorkflowProvider", ex.ToString, EventCodes.MixPanelInternalError, Nothing)
 				Return Nothing
 			End Try
 		End Function

@@ -87,7 +87,7 @@ Namespace Versioning
 
                 exportedFilePath = ExportToDisk(processId, version)
                 If Not String.IsNullOrWhiteSpace(exportedFilePath) Then
-                    Return Domain.Restore.RestoreProcess(exportedFilePath, processId).Result <> WFWorkflow.Objects.ImportResult.ImportResult.Fail
+                    Return Domain.Restore.RestoreProcess(exportedFilePath, processId).Result <> WFWorkflow.Objects.ImportResult.ResultType.Errors
                 End If
                 Return False
             Catch ex As Exception

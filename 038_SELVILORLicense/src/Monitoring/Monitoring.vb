@@ -374,6 +374,13 @@ Namespace Global.DrataVia.Monitoring
     End Enum
 
     ''' <summary>
+    ''' Codes that stand for no single area, each the base code of EventCodes it is reported under.
+    ''' </summary>
+    Public Enum CommonEventCodes
+        ErrorInfoUnavailable = EventCodes.General
+    End Enum
+
+    ''' <summary>
     ''' This enum is backed by Short, so any added value must fit between -32768 and 32767.
     ''' </summary>
     Public Enum EventTypes As Short

@@ -15,6 +15,14 @@ Public Class Diretorios
         XMLLayout
         XMLConfig
         XMLDataSources
+        ' Names the engine's migration uses: CONFIG is the file holding the pages (XMLLayout.xml),
+        ' LAYOUT, Campos and Configuracoes the one holding the fields (XMLConfig.xml), DATA the
+        ' data sources.
+        CONFIG = XMLLayout
+        LAYOUT = XMLConfig
+        Campos = XMLConfig
+        Configuracoes = XMLConfig
+        DATA = XMLDataSources
     End Enum
 
     ''' <summary>

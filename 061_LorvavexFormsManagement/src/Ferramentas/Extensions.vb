@@ -8,6 +8,7 @@ Public Module Extensions
     ''' </summary>
     ''' <param name="finfo">FormInfo que chamou</param>
     ''' <returns>Retorna o caminho físico onde a publicação do formulário foi feita</returns>
+    <Runtime.CompilerServices.Extension()>
     Public Function PhysicalPath(ByVal finfo As Objects.Formulario) As String
         ' Physical and relative paths differ only in the Boolean passed to GetFormPath (False
         ' here, True in RelativePath). A null finfo throws NullReferenceException.
@@ -17,6 +18,7 @@ Public Module Extensions
     ''' <summary>
     ''' Retorna o caminho físico onde a publicação do formulário foi feita
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Function PhysicalPath(ByVal finfo As Objects.PublishedForm) As String
         Return FormManagement.GetFormPath(finfo.FormId, False)
     End Function
@@ -26,6 +28,7 @@ Public Module Extensions
     ''' </summary>
     ''' <param name="finfo">FormInfo que chamou</param>
     ''' <returns>Retorna o caminho virtual/relativo onde a publicação do formulário foi feita</returns>
+    <Runtime.CompilerServices.Extension()>
     Public Function RelativePath(ByVal finfo As Objects.Formulario) As String
         Return FormManagement.GetFormPath(finfo.Id, True)
     End Function

@@ -1,5 +1,8 @@
 Imports SELVILOR.Alvitix.Objects
 Imports SELVILOR.Alvitix.Management
+' Objects and Management both hold a FormField and a PublishedForm; these are the objects.
+Imports FormField = SELVILOR.Alvitix.Objects.FormField
+Imports PublishedForm = SELVILOR.Alvitix.Objects.PublishedForm
 Imports Newtonsoft.Json.Linq
 Imports System.Web
 Imports SELVILOR.Alvitix.Management.Tools

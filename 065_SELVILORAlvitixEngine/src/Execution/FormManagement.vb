@@ -31,7 +31,7 @@ Namespace Execution
         Public Function GetObject() As SELVILOR.Alvitix.Objects.DBBaseObject Implements IAlvitixEngine.GetObject
             Return itemManager.GetObject()
         End Function
-        Public Function GetObject(ByVal pkValue As Integer, ByVal fields As IEnumerable(Of FormField), ByVal values As Dictionary(Of String, Object)) As SELVILOR.Alvitix.Objects.DBBaseObject
+        Public Function GetObject(ByVal pkValue As Integer, ByVal fields As IEnumerable(Of FormField), ByVal values As Dictionary(Of String, Object)) As SELVILOR.Alvitix.Objects.DBBaseObject Implements IAlvitixEngine.GetObject
             ' The manager takes values before fields, the reverse of this method's parameter
             ' order.
             Return itemManager.GetObject(pkValue, values, fields)
@@ -57,13 +57,13 @@ Namespace Execution
         Public Sub Update(ByVal itemInfo As SELVILOR.Alvitix.Objects.DBBaseObject) Implements IAlvitixEngine.Update
             itemManager.Update(itemInfo)
         End Sub
-        Public Function GetFormFields() As IEnumerable(Of FormField)
+        Public Function GetFormFields() As IEnumerable(Of FormField) Implements IAlvitixEngine.GetFormFields
             ' Fields come from the last published config, so unpublished edits are not included.
             Dim publishedConfig = SELVILOR.Alvitix.Management.PublishedForm.GetLastPublishedConfig(Me._formId)
 
             Return SELVILOR.Alvitix.Management.FormField.ConvertToTypedFields(publishedConfig.Fields)
         End Function
-        Public Function GetDefinition(ByVal formFields As IEnumerable(Of FormField)) As IEnumerable(Of Object)
+        Public Function GetDefinition(ByVal formFields As IEnumerable(Of FormField)) As IEnumerable(Of Object) Implements IAlvitixEngine.GetDefinition
             Dim okButton As Boolean = False
             Dim ret As New List(Of Object)
             ' Only ungrouped fields and the group delimiters themselves are top-level entries.
@@ -114,7 +114,7 @@ Namespace Execution
             End If
             Return ret
         End Function
-        Public Function GetXMLData(ByVal loadedItem As SELVILOR.Alvitix.Objects.DBBaseObject) As String
+        Public Function GetXMLData(ByVal loadedItem As SELVILOR.Alvitix.Objects.DBBaseObject) As String Implements IAlvitixEngine.GetXMLData
             Return itemManager.GetXMLData(loadedItem)
         End Function
 

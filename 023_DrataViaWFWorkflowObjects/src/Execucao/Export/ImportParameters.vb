@@ -56,6 +56,12 @@ Namespace Execucao.Export
 		Public Property ExportedNodeId As Integer
 		Public Property RelatedId As Integer
 		''' <summary>
+		''' Nós de origem e de destino de um evento ou ligação, usados para casar eventos na
+		''' atualização de um processo (Domain.Import.UpdateEvents).
+		''' </summary>
+		Public Property FlowNodesSourceId As Integer
+		Public Property FlowNodesTargetId As Integer
+		''' <summary>
 		''' Example: Id 12, Identifier "abc", Type 3, Source 1 gives "12.abc.3.1". Operation,
 		''' Executed and the mapped ids play no part.
 		''' </summary>

@@ -15,7 +15,7 @@ Partial Public Module Import
     ''' </summary>
     Private Sub ImportCondensers(importDefs As ImportParameters, ByRef mappingInfo As ImportMapping, ByRef returnValue As ImportResult)
         Dim currComponent As String = Nothing
-        Dim condensers() = GetArray(From d In importDefs.ExecutionData Where d.Type = ImportComponent.IC_Condensador Select d)
+        Dim condensers() = GetArray(From d In importDefs.ExecutionData Where d.Type = ImportComponent.Condenser Select d)
         If (condensers IsNot Nothing) AndAlso (condensers.Any()) Then
             For Each comp In condensers
                 Try
@@ -33,7 +33,7 @@ Partial Public Module Import
                         ' NodeId must be remapped first, because the node info is read from the
                         ' target process.
                         condenser.Condensador = Node.GetInfo(condenser.NodeId)
-                        If comp.Operation = OperationType.Create Then
+                        If comp.Operation = OperationType.Insert Then
                             ' Only a create remaps EtapaId; an update keeps the value from the
                             ' imported data.
                             condenser.EtapaId = mappingInfo.GetMappedValue(Constantes.Importacao.TipoMapeamento.md_OBJETO, condenser.EtapaId)
@@ -60,7 +60,7 @@ Partial Public Module Import
     ''' </summary>
     Private Sub ImportMarkers(importDefs As ImportParameters, ByRef mappingInfo As ImportMapping, ByRef returnValue As ImportResult)
         Dim currComponent As String = Nothing
-        Dim markers() = GetArray(From d In importDefs.ExecutionData Where d.Type = ImportComponent.IC_Evento Select d)
+        Dim markers() = GetArray(From d In importDefs.ExecutionData Where d.Type = ImportComponent.Marker Select d)
         If (markers IsNot Nothing) AndAlso (markers.Any()) Then
             ' The target's markers are listed once, before the loop, so markers created during
             ' this import are not in this list.
@@ -86,9 +86,9 @@ Partial Public Module Import
                         ' An update for a marker that has no entry with comp.Id in the target list
                         ' is turned into a create.
                         If comp.Operation = OperationType.Update AndAlso Not (From m In allMarkers Where m.Id = comp.Id Select m).Any() Then
-                            comp.Operation = OperationType.Create
+                            comp.Operation = OperationType.Insert
                         End If
-                        If comp.Operation = OperationType.Create Then
+                        If comp.Operation = OperationType.Insert Then
                             Marker.Create(markerInfo)
                         ElseIf comp.Operation = OperationType.Update Then
                             markerInfo.Id = comp.MappedId
@@ -102,12 +102,12 @@ Partial Public Module Import
                 End Try
             Next
             ' Added once after the loop, whether or not any marker failed.
-            returnValue.AddMessage(ImportResult.MessageType.Information, MngGlossary.GetText("impmarkers"))
+            returnValue.AddMessage(ImportResult.MessageType.OK, MngGlossary.GetText("impmarkers"))
         End If
     End Sub
     Private Sub ImportGPS(importDefs As ImportParameters, ByRef mappingInfo As ImportMapping, ByRef returnValue As ImportResult)
         Dim currComponent As String = Nothing
-        Dim gpsInfo() = GetArray(From d In importDefs.ExecutionData Where d.Type = ImportComponent.IC_GPS Select d)
+        Dim gpsInfo() = GetArray(From d In importDefs.ExecutionData Where d.Type = ImportComponent.GPS Select d)
         If (gpsInfo IsNot Nothing) AndAlso (gpsInfo.Any()) Then
             For Each comp In gpsInfo
                 Try
@@ -115,7 +115,7 @@ Partial Public Module Import
                     If comp.Operation = OperationType.Delete Then
                         ProcessGPSView.Remove(comp.Id)
                     Else
-                        Dim gps = (From g In importDefs.ImportedInfo.ImpGPS Where g.Id = comp.Id Select g).FirstOrDefault()
+                        Dim gps = (From g In importDefs.ImportedInfo.ImpGPS Where g.Identifier = comp.Identifier Select g).FirstOrDefault()
                         ' A new object is built for every item. Create and Update differ only in
                         ' whether Id is set from MappedId before Save.
                         Dim info As New DrataVia.WFWorkflow.Objects.ProcessGPSView With {
@@ -127,7 +127,7 @@ Partial Public Module Import
                             .ProcessId = importDefs.ProcessId,
                             .ProviderIdentifier = gps.Provider
                         }
-                        If comp.Operation = OperationType.Create Then
+                        If comp.Operation = OperationType.Insert Then
                             ProcessGPSView.Save(info)
                         ElseIf comp.Operation = OperationType.Update Then
                             info.Id = comp.MappedId
@@ -144,7 +144,7 @@ Partial Public Module Import
     End Sub
     Private Sub ImportDependencies(importDefs As ImportParameters, ByRef mappingInfo As ImportMapping, ByRef returnValue As ImportResult)
         Dim currComponent As String = Nothing
-        Dim deps() = GetArray(From d In importDefs.ExecutionData Where d.Type = ImportComponent.IC_Dependencies Select d)
+        Dim deps() = GetArray(From d In importDefs.ExecutionData Where d.Type = ImportComponent.Dependency Select d)
         If (deps IsNot Nothing) AndAlso (deps.Any()) Then
             For Each comp In deps
                 Try
@@ -160,7 +160,7 @@ Partial Public Module Import
                         ' object dependency is remapped like EtapaId.
                         dep.DependenteId = mappingInfo.GetMappedValue(CType(dep.DependenteTipo, Constantes.Importacao.TipoMapeamento), dep.DependenteId)
                         dep.ProcessoId = importDefs.ProcessId
-                        If comp.Operation = OperationType.Create Then
+                        If comp.Operation = OperationType.Insert Then
                             Dependencias.Create(dep)
                         End If
                     End If
