@@ -41,7 +41,7 @@ Imports System.Web
 				Dim path As String = System.IO.Path.GetDirectoryName(New Uri(GetType(LorvavexGridDownloadProvider).Assembly.EscapedCodeBase).LocalPath)
 				If Not String.IsNullOrWhiteSpace(path) AndAlso Directory.Exists(path) Then
 					Using catalog As New AggregateCatalog()
-						catalog.Catalogs.Add(New DirectoryCatalog(path))
+						catalog.Catalogs.Add(DrataVia.Library.MEFHelper.BinCatalog(path))
 						Using container As New CompositionContainer(catalog)
 							container.ComposeParts(Me)
 						End Using

@@ -1,5 +1,6 @@
 Imports System.ComponentModel.Composition
 Imports System.ComponentModel.Composition.Hosting
+Imports System.ComponentModel.Composition.Primitives
 
 ''' <summary>
 ''' Discovers MEF exports in the folder that holds this assembly (the site's bin), as
@@ -21,13 +22,44 @@ Public NotInheritable Class MEFHelper
                 SyncLock syncObj
                     If _Container Is Nothing Then
                         Dim dir As String = System.IO.Path.GetDirectoryName(New Uri(GetType(MEFHelper).Assembly.EscapedCodeBase).LocalPath)
-                        _Container = New CompositionContainer(New DirectoryCatalog(dir))
+                        _Container = New CompositionContainer(BinCatalog(dir))
                     End If
                 End SyncLock
             End If
             Return _Container
         End Get
     End Property
+
+    ''' <summary>
+    ''' The exports of every assembly in the folder. An assembly with types that its runtime can't
+    ''' load (Mono's System.Web has no health-monitoring events) gives the exports of the others.
+    ''' </summary>
+    Public Shared Function BinCatalog(dir As String) As ComposablePartCatalog
+        Dim catalog As New AggregateCatalog()
+        For Each file As String In System.IO.Directory.GetFiles(dir, "*.dll")
+            Try
+                Dim asm As Reflection.Assembly = Reflection.Assembly.LoadFrom(file)
+                Try
+                    asm.GetTypes()
+                    catalog.Catalogs.Add(New AssemblyCatalog(asm))
+                Catch ex As Reflection.ReflectionTypeLoadException
+                    catalog.Catalogs.Add(New TypeCatalog(ex.Types.Where(AddressOf Loads)))
+                End Try
+            Catch ex As BadImageFormatException
+            End Try
+        Next
+        Return catalog
+    End Function
+
+    Private Shared Function Loads(t As Type) As Boolean
+        If t Is Nothing Then Return False
+        Try
+            t.GetMembers(Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static)
+            Return True
+        Catch ex As TypeLoadException
+            Return False
+        End Try
+    End Function
 
     ''' <summary>
     ''' Every export of T found in the bin folder. With useCache the first list found for T is kept

@@ -152,7 +152,7 @@ Public NotInheritable Class PortalConfigProviders
                     Dim dllPath As String = Path.GetDirectoryName(New Uri(GetType(ConfigProviderItems).Assembly.EscapedCodeBase).LocalPath)
                     ' InheritedExport means every subclass in that folder is picked up without
                     ' its own Export attribute.
-                    catalog.Catalogs.Add(New DirectoryCatalog(dllPath))
+                    catalog.Catalogs.Add(DrataVia.Library.MEFHelper.BinCatalog(dllPath))
 
                     ' Create the CompositionContainer with the parts in the catalog
                     Dim container = New CompositionContainer(catalog)

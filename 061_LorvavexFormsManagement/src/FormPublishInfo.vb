@@ -373,7 +373,7 @@ Public Class PublishProviders
                     ' defines FormPublishProvider. EscapedCodeBase is turned into a Uri so
                     ' that LocalPath yields a file path with escaped characters decoded.
                     Dim dirName As String = Path.GetDirectoryName(New Uri(GetType(FormPublishProvider).Assembly.EscapedCodeBase).LocalPath)
-                    catalog.Catalogs.Add(New DirectoryCatalog(dirName))
+                    catalog.Catalogs.Add(DrataVia.Library.MEFHelper.BinCatalog(dirName))
                     ' The container fills the ImportMany property with every
                     ' FormPublishProvider export found in that folder.
                     Dim container As New CompositionContainer(catalog)

@@ -24,7 +24,7 @@ Public Class FormsFormulas
                     ' Going through Uri.LocalPath turns the escaped file URI into a plain
                     ' path, so a folder name with spaces still resolves.
                     Dim sPathToFiles = IO.Path.GetDirectoryName(New Uri(GetType(FormulaProvider).Assembly.EscapedCodeBase).LocalPath)
-                    Catalog.Catalogs.Add(New DirectoryCatalog(sPathToFiles))
+                    Catalog.Catalogs.Add(DrataVia.Library.MEFHelper.BinCatalog(sPathToFiles))
                     Dim exportProviders As ExportProvider() = {}
                     Dim container = New CompositionContainer(Catalog, exportProviders)
                     container.ComposeParts(Me)

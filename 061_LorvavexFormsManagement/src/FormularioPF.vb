@@ -36,7 +36,7 @@ Public Class FormActions
                     Dim codeBasePath As String = System.IO.Path.GetDirectoryName(New Uri(GetType(Lorvavex.Forms.Providers.ActionProvider).Assembly.EscapedCodeBase).LocalPath)
                     ' DirectoryCatalog only scans that one folder, using its default "*.dll"
                     ' pattern, so plug-ins in subfolders are not found.
-                    catalog.Catalogs.Add(New DirectoryCatalog(codeBasePath))
+                    catalog.Catalogs.Add(DrataVia.Library.MEFHelper.BinCatalog(codeBasePath))
                     Dim container = New CompositionContainer(catalog, {})
                     ' Fills FormActionModules with every export of the provider type found in
                     ' the catalog, whether enabled or not.
@@ -144,7 +144,7 @@ Public Class FormModule
 
                 Using catalog = New AggregateCatalog()
                     Dim codeBasePath As String = System.IO.Path.GetDirectoryName(New Uri(GetType(Lorvavex.Forms.Providers.ControlProviderBase).Assembly.EscapedCodeBase).LocalPath)
-                    catalog.Catalogs.Add(New DirectoryCatalog(codeBasePath))
+                    catalog.Catalogs.Add(DrataVia.Library.MEFHelper.BinCatalog(codeBasePath))
                     Dim container = New CompositionContainer(catalog, {})
                     container.ComposeParts(Me)
                 End Using
@@ -219,7 +219,7 @@ Public Class FormsDataSources
 
                 Using catalog = New AggregateCatalog()
                     Dim codeBasePath As String = System.IO.Path.GetDirectoryName(New Uri(GetType(Lorvavex.Forms.Providers.DataSourceProvider).Assembly.EscapedCodeBase).LocalPath)
-                    catalog.Catalogs.Add(New DirectoryCatalog(codeBasePath))
+                    catalog.Catalogs.Add(DrataVia.Library.MEFHelper.BinCatalog(codeBasePath))
                     Dim container = New CompositionContainer(catalog, {})
                     container.ComposeParts(Me)
                 End Using

@@ -38,7 +38,7 @@ Namespace ContextManagement
                         ' assemblies must be deployed next to it. The code base URI is turned into
                         ' a local path first.
                         Dim dir As String = System.IO.Path.GetDirectoryName(New Uri(GetType(CTXProviders).Assembly.EscapedCodeBase).LocalPath)
-                        catalog.Catalogs.Add(New DirectoryCatalog(dir))
+                        catalog.Catalogs.Add(MEFHelper.BinCatalog(dir))
                         Dim container = New CompositionContainer(catalog)
                         ' ImportMany fills Providers with every exported
                         ' ContextReplacementProviderBase subclass found in the catalog.

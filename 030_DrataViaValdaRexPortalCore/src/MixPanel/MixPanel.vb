@@ -240,7 +240,7 @@ Public NotInheritable Class ProviderManager
       Try
         Using catalog As New AggregateCatalog()
           Dim path = System.IO.Path.GetDirectoryName(New Uri(GetType(MPProviders).Assembly.EscapedCodeBase).LocalPath)
-          catalog.Catalogs.Add(New DirectoryCatalog(path))
+          catalog.Catalogs.Add(DrataVia.Library.MEFHelper.BinCatalog(path))
           Dim container As New CompositionContainer(catalog)
           container.ComposeParts(Me)
         End Using

@@ -24,7 +24,7 @@ Public Class SensibleDataSources
                      GetType(SensibleDataSources).Assembly.EscapedCodeBase _
                     ).LocalPath)
 
-                    catalog.Catalogs.Add(New DirectoryCatalog(dllLocation))
+                    catalog.Catalogs.Add(DrataVia.Library.MEFHelper.BinCatalog(dllLocation))
 
                     Dim Providers As New CompositionContainer(catalog)
                     AttributedModelServices.ComposeParts(Providers, Me)

@@ -1,0 +1,71 @@
+Imports System.Web.Security
+Imports DrataVia.AccessManagement
+Imports DrataVia.AccessManagement.RoleManager
+Imports DrataVia.Objects.Interfaces
+Imports Xunit
+
+''' <summary>
+''' Access lists ("12;p3;u5": role ids, p+role group ids, u+user ids, -2 registered users,
+''' -6 anonymous) answered by Security through the access control provider it finds
+''' (WFFAccessControlProvider).
+''' </summary>
+Public Class AccessListTests
+    Inherits UsersTest
+
+    <Fact>
+    Public Sub RolesGroupsAndUsersInAccessLists()
+        Dim login As String = NewLogin("acl")
+        Dim userId As Integer = CInt(CreateUser(login, "Secret#123").ProviderUserKey)
+        Dim otherId As Integer = CInt(CreateUser(NewLogin("aco"), "Secret#123").ProviderUserKey)
+        Dim role As IRole = NewRole(NewLogin("AclRole"))
+        Dim groupRole As IRole = NewRole(NewLogin("AclGroupRole"))
+        Dim otherRole As IRole = NewRole(NewLogin("AclOther"))
+        Dim group As IRoleGroup = NewRoleGroup(NewLogin("AclGroup"), New List(Of Integer) From {groupRole.Id})
+        Dim emptyGroup As IRoleGroup = NewRoleGroup(NewLogin("AclEmpty"), New List(Of Integer))
+
+        NewRequest()
+        Roles.AddUserToRole(login, role.Name)
+        RoleGroupManagement.AppendUsersToRoleGroup(group.Id, New List(Of Integer) From {userId})
+
+        NewRequest()
+        Assert.True(Security.IsUserInRoles(login, String.Format("{0};p{1};u{2}", otherRole.Id, emptyGroup.Id, userId)))
+        Assert.True(Security.IsUserInRoles(login, String.Format("{0};{1}", otherRole.Id, role.Id)))
+        Assert.True(Security.IsUserInRoles(login, "p" & group.Id))
+        Assert.False(Security.IsUserInRoles(login, String.Format("{0};u{1}", otherRole.Id, otherId)))
+
+        Assert.True(Security.IsUserInAllRoles(login, String.Format("{0};{1}", role.Id, groupRole.Id)))
+        Assert.False(Security.IsUserInAllRoles(login, String.Format("{0};{1}", role.Id, otherRole.Id)))
+
+        Dim ids As IEnumerable(Of Integer) = Security.GetUserIds(String.Format("{0};p{1}", role.Id, group.Id))
+        Assert.Contains(userId, ids)
+        Assert.DoesNotContain(otherId, ids)
+    End Sub
+
+    <Fact>
+    Public Sub RegisteredAndAnonymousLevels()
+        Dim login As String = NewLogin("lvl")
+        CreateUser(login, "Secret#123")
+
+        NewRequest()
+        Assert.True(Security.IsUserInRoles(login, "-2"))
+        Assert.False(Security.IsUserInRoles(login, "-6"))
+        Assert.False(Security.IsUserInRoles(String.Empty, "-2"))
+
+        ' the current-request form: a signed-in user is registered, nobody is anonymous
+        NewRequest(login)
+        Assert.True(Security.IsInRoles("-2"))
+        Assert.False(Security.IsInRoles("-6"))
+        NewRequest(String.Empty)
+        Assert.False(Security.IsInRoles("-2"))
+        Assert.True(Security.IsInAllRoles("-6"))
+        Assert.False(Security.IsInAllRoles("-2"))
+    End Sub
+
+    <Fact>
+    Public Sub EmptyListGrantsEveryone()
+        NewRequest()
+        Assert.True(Security.IsUserInRoles("whoever", String.Empty))
+        Assert.True(Security.IsInRoles(String.Empty))
+    End Sub
+
+End Class

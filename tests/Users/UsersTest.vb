@@ -1,0 +1,69 @@
+Imports System.IO
+Imports System.Web
+Imports System.Web.Security
+Imports DrataVia.AccessManagement.RoleManager
+Imports DrataVia.Objects.Interfaces
+Imports Xunit
+
+''' <summary>
+''' What the tests under Users share: requests made the way the site makes them, new logins, users
+''' created through Membership. Each test ends outside any request.
+''' </summary>
+Public MustInherit Class UsersTest
+    Implements IDisposable
+
+    ''' <summary>
+    ''' Outside a web host, Mono's System.Web reads the configuration for a request only when the
+    ''' application's virtual and physical paths are known, as they are in the site.
+    ''' </summary>
+    Shared Sub New()
+        If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
+            AppDomain.CurrentDomain.SetData(".appVPath", "/")
+            AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+        End If
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        HttpContext.Current = Nothing
+    End Sub
+
+    ''' <summary>Each call stands for a new request (ValidateUser remembers its answer per request).</summary>
+    Protected Shared Sub NewRequest(Optional userName As String = Nothing)
+        HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/", ""), New HttpResponse(New StringWriter()))
+        If userName IsNot Nothing Then
+            HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(userName), New String() {})
+        End If
+    End Sub
+
+    Protected Shared Function NewLogin(prefix As String) As String
+        Return prefix & Guid.NewGuid().ToString("N").Substring(0, 10)
+    End Function
+
+    Protected Shared Function CreateUser(login As String, password As String) As MembershipUser
+        NewRequest()
+        Dim status As MembershipCreateStatus
+        Dim user As MembershipUser = Membership.CreateUser(login, password, login & "@example.test", "NOQUESTIONSET", "answer1", True, Nothing, status)
+        Assert.Equal(MembershipCreateStatus.Success, status)
+        Return user
+    End Function
+
+    Protected Shared Function NewRole(name As String) As IRole
+        Dim role As IRole = RoleManagement.GetObject()
+        role.Name = name
+        role.Enabled = True
+        role.Owner = 0
+        role.Id = RoleManagement.AddRole(role)
+        Return role
+    End Function
+
+    Protected Shared Function NewRoleGroup(name As String, roleIds As List(Of Integer)) As IRoleGroup
+        Dim group As IRoleGroup = RoleGroupManagement.GetObject()
+        group.Name = name
+        group.Enabled = True
+        group.Owner = 0
+        group.Id = RoleGroupManagement.AddRoleGroup(group)
+        RoleGroupManagement.AppendRolesToRoleGroup(group.Id, roleIds)
+        Return group
+    End Function
+
+End Class
