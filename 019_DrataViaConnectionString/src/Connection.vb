@@ -56,6 +56,13 @@ Public Class Connection
         _provider.GetConnectionString(ConnectionAlias)
     End Sub
 
+    ''' <summary>
+    ''' The alias of the default connection, the one the provider falls back to.
+    ''' </summary>
+    Public Shared Function GetDefaultCnString() As String
+        Return "ConnectionString"
+    End Function
+
     Public Function ListAliases() As ArrayList
         Return _provider.ListConnectionStringAlias
     End Function

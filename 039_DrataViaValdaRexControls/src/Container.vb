@@ -205,7 +205,7 @@ Public Class Container
         ' The lookup is skipped when the same module is already loaded. A lookup returning Id
         ' 0 counts as not found.
         If _ModuleInfo Is Nothing OrElse _ModuleInfo.Id <> ModuleId Then
-            _ModuleInfo = Modules.GetInfo(ModuleId)
+            _ModuleInfo = Management.Modules.GetInfo(ModuleId)
             If _ModuleInfo Is Nothing OrElse _ModuleInfo.Id = 0 Then
                 Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Error, "Container.LoadModuleInfo", String.Format("Module {0} not found!", ModuleId), DrataVia.Monitoring.EventCodes.ValdaRex, Nothing)
                 Return False
@@ -393,7 +393,7 @@ Public Class Container
                     If .MetadataCollection IsNot Nothing AndAlso .MetadataCollection.Count > 0 Then
                         ' Meta values are deserialized from their binary string only for
                         ' modules that declare metadata.
-                        .MetaValues = Library.Objects.GetObjectFromString(GetType(Collections.Hashtable), Configuration.SettingsSerializeAs.Binary, ContentConfig.MetaValues)
+                        .MetaValues = Library.Objects.GetObjectFromString(GetType(Collections.Hashtable), System.Configuration.SettingsSerializeAs.Binary, ContentConfig.MetaValues)
                         If Not .HideMetadataEditor Then
                             ModConfig.HasMetaData = True
                         End If
@@ -593,7 +593,7 @@ Public Class Container
             ContentConfig.ContentInfo.Published = True
             Management.Content.Update(ContentConfig.ContentInfo)
         Else
-            Dim ObjectAsString As String = Library.Objects.ConvertObjectToString(NewPublish, Configuration.SettingsSerializeAs.Binary)
+            Dim ObjectAsString As String = Library.Objects.ConvertObjectToString(NewPublish, System.Configuration.SettingsSerializeAs.Binary)
             Dim PublishPath As String = Management.Settings.AppSettings.Paths.PagesPhysical & "Publish\"
             Library.Folders.Create(PublishPath, Nothing)
 

@@ -13,25 +13,25 @@ Public MustInherit Class ModulesFactory
 
 #Region " Implemented Properties "
 
-    Public MustOverride ReadOnly Property ModuleGUID As String Implements IAutoInstall.ModuleGUID, IPortalModule.ModuleGUID
+    Public MustOverride ReadOnly Property ModuleGUID As String Implements IAutoInstall.ModuleGUID
 
-    Public MustOverride ReadOnly Property ModuleName As String Implements IAutoInstall.ModuleName, IPortalModule.ModuleName
+    Public MustOverride ReadOnly Property ModuleName As String Implements IAutoInstall.ModuleName
 
-    Public MustOverride ReadOnly Property Interactive As Boolean Implements IPortalModule.Interactive
+    Public MustOverride ReadOnly Property Interactive As Boolean Implements IAutoInstall.Interactive
 
-    Public Overridable ReadOnly Property Category() As String Implements IAutoInstall.Category, IPortalModule.Category
+    Public Overridable ReadOnly Property Category() As String Implements IAutoInstall.Category
         Get
             Return "Custom"
         End Get
     End Property
 
-    Public Overridable ReadOnly Property ModuleOwner() As String Implements IAutoInstall.Owner, IPortalModule.Owner
+    Public Overridable ReadOnly Property ModuleOwner() As String Implements IAutoInstall.ModuleOwner
         Get
             Return "B2F44F3D-4BCE-47A7-BB19-845DDFFCB168"
         End Get
     End Property
 
-    Public Overridable ReadOnly Property LocalOnly() As Boolean Implements IAutoInstall.LocalOnly, IPortalModule.LocalOnly
+    Public Overridable ReadOnly Property LocalOnly() As Boolean Implements IAutoInstall.LocalOnly
         Get
             Return False
         End Get
@@ -52,20 +52,20 @@ Public MustInherit Class ModulesFactory
     ''' <summary>
     ''' Returns the key unchanged, so a module without translations shows its keys as text.
     ''' </summary>
-    Public Overridable Function GetText(ByVal NameKey As String) As String Implements IPortalModule.GetText, IExportable.GetText
+    Public Overridable Function GetText(ByVal NameKey As String) As String Implements IPortalModule.GetText
         Return NameKey
     End Function
 
     ''' <summary>
     ''' Nothing means no metadata, and every GetMetaValue default is then Nothing.
     ''' </summary>
-    Public Overridable ReadOnly Property MetadataCollection() As System.Collections.Generic.List(Of ValueObjects.Modules.Metadata) Implements ValueObjects.Modules.IAutoInstall.MetadataCollection
+    Public Overridable ReadOnly Property MetadataCollection() As System.Collections.Generic.List(Of ValueObjects.Modules.Metadata) Implements ValueObjects.Modules.IPortalModule.MetadataCollection
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Overridable ReadOnly Property HideMetadataEditor() As Boolean
+    Public Overridable ReadOnly Property HideMetadataEditor() As Boolean Implements IPortalModule.HideMetadataEditor
         Get
             Return False
         End Get
@@ -178,13 +178,13 @@ Public MustInherit Class ModulesFactory
 #Region " Methods "
 
     'Delete content info and settings
-    Public Overridable Function DeleteContent(ByVal ContentId As Integer) As Boolean Implements IExportable.DeleteContent
+    Public Overridable Function DeleteContent(ByVal ContentId As Integer) As Boolean Implements IPortalModule.DeleteContent
         ' Default for modules with no stored content: nothing to delete, so report success.
         Return True
     End Function
 
     'Duplicate dynamic data
-    Public Overridable Function DuplicateContent(ByVal BaseContentId As Integer, ByVal NewContentId As Integer) As Boolean Implements IExportable.DuplicateContent
+    Public Overridable Function DuplicateContent(ByVal BaseContentId As Integer, ByVal NewContentId As Integer) As Boolean Implements IPortalModule.DuplicateContent
         Return True
     End Function
 
@@ -194,7 +194,7 @@ Public MustInherit Class ModulesFactory
         Return ""
     End Function
 
-    Public Overridable Function GetDependencies(ContentId As Integer) As ArrayList
+    Public Overridable Function GetDependencies(ContentId As Integer) As ArrayList Implements IExportable.GetDependencies
         ' Nothing means the content has no dependencies.
         Return Nothing
     End Function

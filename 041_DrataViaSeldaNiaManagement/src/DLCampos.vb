@@ -1,5 +1,5 @@
 Imports DrataVia.SeldaNia.Structs
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports DrataVia.Data
 Imports DrataVia.Monitoring
 
@@ -37,7 +37,7 @@ Public Class DLCampos
 		cmd.Parameters("@IN_CAM_N_VISIBLE").Value = parconfCampos.Visible
 		cmd.Parameters.Add(New DAParameter("@IN_CAM_N_ORDEM", DATypes.dtInt32))
 		cmd.Parameters("@IN_CAM_N_ORDEM").Value = parconfCampos.Ordem
-		Dim da As New DataAccess
+		Dim da As New Data.DataAccess
 		' StartSession sits outside the Try block. If it throws, the exception reaches the
 		' caller and the Finally below does not run.
 		Dim sessionName As String = da.StartSession(Constantes.GetConnectionAlias)
@@ -91,7 +91,7 @@ Public Class DLCampos
 		cmd.Parameters("@IN_CAM_N_VISIBLE").Value = parconfCampos.Visible
 		cmd.Parameters.Add(New DAParameter("@IN_CAM_N_ORDEM", DATypes.dtInt32))
 		cmd.Parameters("@IN_CAM_N_ORDEM").Value = parconfCampos.Ordem
-		Dim da As New DataAccess
+		Dim da As New Data.DataAccess
 		Dim sessionName As String = da.StartSession(Constantes.GetConnectionAlias)
 		Try
 			retVal = Convert.ToInt32(da.ExecuteScalar(cmd, sessionName))
@@ -114,7 +114,7 @@ Public Class DLCampos
 		cmd.Parameters.Add(New DAParameter("@IN_REP_N_CODIGO", DATypes.dtInt32))
 		cmd.Parameters("@IN_REP_N_CODIGO").Value = pintReportId
 		Dim retVal As Boolean = False
-		Dim da As New DataAccess
+		Dim da As New Data.DataAccess
 		Dim sessionName As String = da.StartSession(Constantes.GetConnectionAlias)
 		Try
 			da.ExecuteNonQuery(cmd, sessionName)
@@ -168,7 +168,7 @@ Public Class DLCampos
 		' object with its default field values.
 		Dim confCampos As New confCampos
 
-		Dim da As New DataAccess
+		Dim da As New Data.DataAccess
 		Dim sessionName As String = da.StartSession(Constantes.GetConnectionAlias)
 		Try
 			' The outputs are read only after ExecuteNonQuery has finished, since the values
@@ -241,7 +241,7 @@ Public Class DLCampos
 		' object with default values.
 		Dim confCampos As New confCampos
 
-		Dim da As New DataAccess
+		Dim da As New Data.DataAccess
 		Dim sessionName As String = da.StartSession(Constantes.GetConnectionAlias)
 		Try
 			da.ExecuteNonQuery(cmd, sessionName)
@@ -278,7 +278,7 @@ Public Class DLCampos
 		cmd.CommandType = CommandType.StoredProcedure
 		cmd.Parameters.Add(New DAParameter("@IN_REP_N_CODIGO", DATypes.dtInt32))
 		cmd.Parameters("@IN_REP_N_CODIGO").Value = pintReportsId
-		Dim da As New DataAccess
+		Dim da As New Data.DataAccess
 		Dim sessionName As String = da.StartSession(Constantes.GetConnectionAlias)
 		' Created before the Try block so that a failed call returns an empty table instead of
 		' Nothing.

@@ -3,7 +3,7 @@ Imports DrataVia.ConnectionString
 Imports DrataVia.DataAccess
 Imports DrataVia.SeldaNia.Structs
 Imports DrataVia.Monitoring
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 
 ''' <summary>
 ''' Each method opens its own session, logs any exception through Events instead of throwing,
@@ -39,7 +39,7 @@ Public Class DLFiltros
         daCmd.Parameters.Add(New DAParameter("@IN_FIL_C_TIPO_COMPARACAO", DATypes.dbChar, 10))
         daCmd.Parameters("@IN_FIL_C_TIPO_COMPARACAO").Value = parconfFiltros.TipoComparacao
 
-        With New DataAccess
+        With New Data.DataAccess
             Dim connKey As String = .StartSession(Constantes.GetConnectionAlias)
 
             Try
@@ -77,7 +77,7 @@ Public Class DLFiltros
 
         Dim listTable As New DataTable
 
-        With New DataAccess
+        With New Data.DataAccess
             Dim connKey As String = .StartSession(Constantes.GetConnectionAlias)
 
             Try
@@ -108,7 +108,7 @@ Public Class DLFiltros
 
         Dim ret As Boolean = False
 
-        With New DataAccess
+        With New Data.DataAccess
             Dim connKey As String = .StartSession(Constantes.GetConnectionAlias)
 
             Try
@@ -140,7 +140,7 @@ Public Class DLFiltros
 
         Dim ret As Boolean = False
 
-        With New DataAccess
+        With New Data.DataAccess
             Dim connKey As String = .StartSession(Constantes.GetConnectionAlias)
 
             Try
@@ -165,7 +165,7 @@ Public Class DLFiltros
 
         daCmd.CommandType = CommandType.StoredProcedure
 
-        With New DataAccess
+        With New Data.DataAccess
             Dim connKey As String = .StartSession(Constantes.GetConnectionAlias)
 
             Dim listTable As New DataTable

@@ -3,7 +3,7 @@ Imports DrataVia.ConnectionString
 Imports DrataVia.DataAccess
 Imports DrataVia.SeldaNia.Structs
 Imports DrataVia.Monitoring
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports System.Configuration
 Imports System.Text.RegularExpressions
 Imports System.Text
@@ -44,7 +44,7 @@ Public Class DLFiltrosProcedure
         daCmd.Parameters.Add(New DAParameter("@IN_FIP_B_NULO", DATypes.dbBit))
         daCmd.Parameters("@IN_FIP_B_NULO").Value = parconfFiltrosProcedure.ParametroNulo
 
-        With New DataAccess
+        With New Data.DataAccess
             Dim connKey As String = .StartSession(Constantes.GetConnectionAlias)
 
             Try
@@ -75,7 +75,7 @@ Public Class DLFiltrosProcedure
 
         Dim ret As Boolean = False
 
-        With New DataAccess
+        With New Data.DataAccess
             Dim connKey As String = .StartSession(Constantes.GetConnectionAlias)
 
             Try
@@ -109,7 +109,7 @@ Public Class DLFiltrosProcedure
 
         Dim ret As Boolean = False
 
-        With New DataAccess
+        With New Data.DataAccess
             Dim connKey As String = .StartSession(Constantes.GetConnectionAlias)
 
             Try
@@ -139,7 +139,7 @@ Public Class DLFiltrosProcedure
         daCmd.Parameters.Add(New DAParameter("@IN_FIP_N_MOI_N_CODIGO", DATypes.dbInteger))
         daCmd.Parameters("@IN_FIP_N_MOI_N_CODIGO").Value = intID
 
-        With New DataAccess
+        With New Data.DataAccess
             Dim connKey As String = .StartSession(Constantes.GetConnectionAlias)
 
             Dim listTable As New DataTable
@@ -169,12 +169,12 @@ Public Class DLFiltrosProcedure
 
         ' Both start as Nothing so Finally can tell whether a session was actually opened.
         Dim connKey As String = Nothing
-        Dim da As DataAccess = Nothing
+        Dim da As Data.DataAccess = Nothing
         Dim parametros As New List(Of ConfFiltrosProcedureParametros)
 
         Try
 
-            da = New DataAccess
+            da = New Data.DataAccess
             connKey = da.StartSession(ConnectionAlias)
 
             Dim paramsCmd = New DACommand

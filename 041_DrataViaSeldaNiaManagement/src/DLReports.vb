@@ -6,7 +6,7 @@ Imports DrataVia.Monitoring
 Imports DrataVia.SeldaNia.Structs
 Imports DrataVia.ConnectionString
 Imports DrataVia.Properties
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports DrataVia.Providers
 
 ''' <summary>
@@ -58,7 +58,7 @@ Public Class DLReports
         dac.Parameters("@IN_REP_C_TITULO").Value = parconfReports.Titulo
         dac.Parameters.Add(New DAParameter("@IN_REP_N_PAGECOUNT", DATypes.Int))
         dac.Parameters("@IN_REP_N_PAGECOUNT").Value = parconfReports.Pagecount
-        dac.Parameters.Add(New DAParameter("@IN_REP_N_TIPO", DATypes.Binary, 2))
+        dac.Parameters.Add(New DAParameter("@IN_REP_N_TIPO", DATypes.AnsiStringFixedLength, 2))
         dac.Parameters("@IN_REP_N_TIPO").Value = parconfReports.Tipo
         dac.Parameters.Add(New DAParameter("@IN_REP_C_PARAMETROS", DATypes.AnsiStringFixedLength, 2000))
         dac.Parameters("@IN_REP_C_PARAMETROS").Value = parconfReports.Parametros
@@ -209,7 +209,7 @@ Public Class DLReports
         dac.Parameters("@OUT_REP_C_TITULO").Direction = ParameterDirection.Output
         dac.Parameters.Add(New DAParameter("@OUT_REP_N_PAGECOUNT", DATypes.Int))
         dac.Parameters("@OUT_REP_N_PAGECOUNT").Direction = ParameterDirection.Output
-        dac.Parameters.Add(New DAParameter("@OUT_REP_N_TIPO", DATypes.Binary, 2))
+        dac.Parameters.Add(New DAParameter("@OUT_REP_N_TIPO", DATypes.AnsiStringFixedLength, 2))
         dac.Parameters("@OUT_REP_N_TIPO").Direction = ParameterDirection.Output
         dac.Parameters.Add(New DAParameter("@OUT_REP_C_PARAMETROS", DATypes.AnsiStringFixedLength, 2000))
         dac.Parameters("@OUT_REP_C_PARAMETROS").Direction = ParameterDirection.Output
@@ -451,7 +451,7 @@ Public Class DLReports
             Return listaProcedures
         End If
 
-        Dim dacCommand As New Providers.DAControls.DACommand(strSQL)
+        Dim dacCommand As New DataAccess.Controls.DACommand(strSQL)
         dacCommand.CommandType = CommandType.Text
 
         Dim da As New DrataVia.Data.DataAccess

@@ -129,7 +129,7 @@ Public Class AccessControlHandler
         Dim ms As IO.Stream = Nothing
 
         Dim application As HttpApplication = context.ApplicationInstance
-        Dim request As HttpRequest = context.Request
+        Dim request As System.Web.HttpRequest = context.Request
         Dim response As HttpResponse = context.Response
         Try
 
@@ -199,7 +199,7 @@ Public Class AccessControlHandler
 
         ' A past expiry together with NoCache keeps browsers and proxies from reusing a stale
         ' list.
-        response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+        response.Cache.SetExpires(Date.Now.AddMinutes(-1))
         response.Cache.SetCacheability(HttpCacheability.NoCache)
         response.Cache.SetValidUntilExpires(False)
         response.ContentType = "application/json"

@@ -229,6 +229,9 @@ namespace Telerik.Web.UI
         public string Value { get; set; } = "";
     }
 
+    /// <summary>The reply of an auto-complete web method; the program only declares a field of it.</summary>
+    public class AutoCompleteBoxData { }
+
     public class AutoCompleteEntryEventArgs : EventArgs
     {
         public AutoCompleteEntryEventArgs(AutoCompleteBoxEntry entry) { Entry = entry; }

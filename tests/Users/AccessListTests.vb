@@ -51,14 +51,17 @@ Public Class AccessListTests
         Assert.False(Security.IsUserInRoles(login, "-6"))
         Assert.False(Security.IsUserInRoles(String.Empty, "-2"))
 
-        ' the current-request form: a signed-in user is registered, nobody is anonymous
+        ' the current-request form of the base provider (the portal's own provider, chosen first
+        ' when the portal is loaded, also asks for a licence): a signed-in user is registered,
+        ' nobody is anonymous
+        Dim provider As New DrataVia.BaseProviders.WFFAccessControlProvider()
         NewRequest(login)
-        Assert.True(Security.IsInRoles("-2"))
-        Assert.False(Security.IsInRoles("-6"))
+        Assert.True(provider.IsInRoles("-2"))
+        Assert.False(provider.IsInRoles("-6"))
         NewRequest(String.Empty)
-        Assert.False(Security.IsInRoles("-2"))
-        Assert.True(Security.IsInAllRoles("-6"))
-        Assert.False(Security.IsInAllRoles("-2"))
+        Assert.False(provider.IsInRoles("-2"))
+        Assert.True(provider.IsInAllRoles("-6"))
+        Assert.False(provider.IsInAllRoles("-2"))
     End Sub
 
     <Fact>

@@ -36,7 +36,7 @@ Namespace Content
 
       ' _ContentId must be set by a constructor before this runs, because the editor check
       ' depends on it.
-      If Security.User.IsContentEditor(_ContentId) Then
+      If PortalCore.Security.User.IsContentEditor(_ContentId) Then
         ' AllowConfig is false when the content is published and approval is not bypassed. Even
         ' editors then get no buttons and no docking.
         If AllowConfig Then
@@ -80,7 +80,7 @@ Namespace Content
     Public Sub New(ByVal ContentConfig As ContentConfig)
 
       'Initialize Container
-      Dim p As New Page()
+      Dim p As New System.Web.UI.Page()
       Dim ci As ValueObjects.Container = Management.Container.GetInfo(ContentConfig.ContainerId)
 
       ' A separate Page is used only to load the container's user control. Its path is the

@@ -88,13 +88,13 @@ Namespace Content
         End Property
         Protected Overrides Sub CreateChildControls()
             MyBase.CreateChildControls()
-            Dim objManager As Management.Manager
+            Dim objManager As Manager
             ' One Manager is shared per request through HttpContext.Items. The first Manager found
             ' among the parent's form objects is cached. When none is found nothing is cached, so
             ' the search runs again on the next call.
             If HttpContext.Current.Items("WFManagerObject") Is Nothing Then
                 ' This instance is only used for its type name in the search below.
-                objManager = New Management.Manager
+                objManager = New Manager
                 Dim objMangers = Library.Objects.ListFormObjectsByType(Me.Parent, objManager.GetType().ToString)
                 If objMangers.Count <> 0 Then
                     objManager = objMangers(0)
@@ -103,7 +103,7 @@ Namespace Content
                     objManager = Nothing
                 End If
             Else
-                objManager = CType(HttpContext.Current.Items("WFManagerObject"), Management.Manager)
+                objManager = CType(HttpContext.Current.Items("WFManagerObject"), Manager)
             End If
             If objManager IsNot Nothing Then
                 objManager.InitControls()
@@ -135,9 +135,9 @@ Namespace Content
             ' Only in edit mode or on a Manage request. Otherwise no manager is looked up or
             ' initialized.
             If RenderComponent Then
-                Dim objManager As Management.Manager
+                Dim objManager As Manager
                 If HttpContext.Current.Items("WFManagerObject") Is Nothing Then
-                    objManager = New Management.Manager
+                    objManager = New Manager
                     Dim objMangers = Library.Objects.ListFormObjectsByType(Me.Parent, objManager.GetType().ToString)
                     If objMangers.Count <> 0 Then
                         objManager = objMangers(0)
@@ -145,10 +145,10 @@ Namespace Content
                     Else
                         objManager = Nothing
                         ' Unlike PageBanner, a missing manager is logged as a warning here.
-                        Events.Raise(EventTypes.Warning, "PageManager", "Page Manager missing", EventCodes.ExceptionInfo, Nothing)
+                        Monitoring.Events.Raise(EventTypes.Warning, "PageManager", "Page Manager missing", EventCodes.ExceptionInfo, Nothing)
                     End If
                 Else
-                    objManager = CType(HttpContext.Current.Items("WFManagerObject"), Management.Manager)
+                    objManager = CType(HttpContext.Current.Items("WFManagerObject"), Manager)
                 End If
                 If objManager IsNot Nothing Then
                     objManager.InitControls()
@@ -238,7 +238,7 @@ Namespace Content
             MyBase.CreateChildControls()
             ' The loaded template is looked up by "CT" plus this control's ID. If it is not found,
             ' no handlers are attached and nothing is hidden.
-            Dim objRegistration = CType(Me.FindControl("CT" & ID), ValdaRex.ValueObjects.IRegistrationEvents)
+            Dim objRegistration = CType(Me.FindControl("CT" & ID), IRegistrationEvents)
             If objRegistration IsNot Nothing Then
                 AddHandler objRegistration.UserRegistrationCompleted, AddressOf RegistrationCompleted
                 AddHandler objRegistration.SendRegistrationCompletedMessage, AddressOf SendRegistrationMessage

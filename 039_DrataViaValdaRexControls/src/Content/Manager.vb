@@ -7,6 +7,7 @@ Imports DrataVia.ValdaRex.ValueObjects
 Imports User = DrataVia.ValdaRex.PortalCore.Security.User
 Imports Publish = DrataVia.ValdaRex.PortalCore.Publish
 Imports WFGlossary = DrataVia.Globalization.Glossary
+Imports PortalPage = DrataVia.ValdaRex.Management.PortalPage
 
 Namespace Content
 
@@ -678,7 +679,7 @@ Namespace Content
                                 sortCriteria.Add(DrataVia.DataMapper.Sort.CreateSortCriteria("Name", True))
                                 FoundControl.DataTextField = "Name"
                                 FoundControl.DataValueField = "Id"
-                                FoundControl.DataSource = Modules.List(sortCriteria, Nothing)
+                                FoundControl.DataSource = Management.Modules.List(sortCriteria, Nothing)
                                 FoundControl.DataBind()
                             End If
                         End If

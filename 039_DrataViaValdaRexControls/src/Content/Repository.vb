@@ -195,7 +195,7 @@ Public Class Repository
                     LoadDynamic = False
                     Dim reg As String = "<%@ Register Assembly=""DrataVia.ValdaRex.Controls"" Namespace=""DrataVia.ValdaRex.Controls.Content"" TagPrefix=""WFC"" %>"
                     Dim MyLoader As String = "<WFC:DynamicLoader id=""CONTENT_" & ConfigItem.ContentId & """ runat=""server"" " &
-                                     "Configuration=""" & Library.Objects.ConvertObjectToString(ConfigItem, Configuration.SettingsSerializeAs.Binary) & """ " &
+                                     "Configuration=""" & Library.Objects.ConvertObjectToString(ConfigItem, System.Configuration.SettingsSerializeAs.Binary) & """ " &
                                      "Horizontal=""" & Horizontal & """/>"
                     Me.Controls.Add(New LiteralControl(reg & MyLoader))
                     'Agrega control en tabla contenidos
@@ -221,7 +221,7 @@ Public Class Repository
                         ConfigItem.ContentInfo.Published = True
                         Management.Content.Update(ConfigItem.ContentInfo)
                     Else
-                        Dim StringValue As String = Library.Objects.ConvertObjectToString(pubCntRecord, Configuration.SettingsSerializeAs.Binary)
+                        Dim StringValue As String = Library.Objects.ConvertObjectToString(pubCntRecord, System.Configuration.SettingsSerializeAs.Binary)
                         Dim MapPath As String = Settings.AppSettings.Paths.PagesPhysical & "Publish\"
                         Library.Folders.Create(MapPath, Nothing)
                         ' For page 12, order 3 and content 45 the file name is
@@ -238,7 +238,7 @@ Public Class Repository
                     Dim MyWrapper = New PublishLoader
                     MyWrapper.ID = "PNL" & ConfigItem.ContentId
                     MyModule.id = ConfigItem.ContentId
-                    If ConfigItem.MetaValues <> "" Then MyModule.MetaValues = Library.Objects.GetObjectFromString(GetType(Hashtable), Configuration.SettingsSerializeAs.Binary, ConfigItem.MetaValues)
+                    If ConfigItem.MetaValues <> "" Then MyModule.MetaValues = Library.Objects.GetObjectFromString(GetType(Hashtable), System.Configuration.SettingsSerializeAs.Binary, ConfigItem.MetaValues)
                     MyWrapper.LoadDynModule(MyModule)
                     Me.Controls.Add(MyWrapper)
                 End If
@@ -271,7 +271,7 @@ Public Class Repository
             Dim PathValue As String = PublishPath & FileList(i).Trim
             Dim StringValue As String = Library.Files.ReadFile(PathValue, Nothing, Nothing)
             Dim pubCntRecord As New ValueObjects.PublishedContent
-            pubCntRecord = Library.Objects.GetObjectFromString(pubCntRecord.GetType, Configuration.SettingsSerializeAs.Binary, StringValue)
+            pubCntRecord = Library.Objects.GetObjectFromString(pubCntRecord.GetType, System.Configuration.SettingsSerializeAs.Binary, StringValue)
             ' Approve creates the published records. Refuse only renders the pending content.
             If Settings.Request.Action = ValueObjects.RequestSettings.RequestAction.Approve Then
                 Management.Content.Published.Create(pubCntRecord)

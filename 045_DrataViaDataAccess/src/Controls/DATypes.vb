@@ -120,6 +120,8 @@ Namespace Controls
         dbGUID = [Guid]
         dtObject = [Object]
         dadbBoolean = [Boolean]
+        dbBit = [Boolean]
+        dtInt = [Int32]
         dadbInt = [Int32]
         dadbBigInt = [Int64]
         dadbLong = [Int64]

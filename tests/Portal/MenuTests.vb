@@ -1,0 +1,60 @@
+Imports System.IO
+Imports System.Web
+Imports Xunit
+Imports DrataVia.Objects
+
+Namespace Portal
+
+    ''' <summary>
+    ''' A stored menu (WFMEN_MENU, WFMEI_MENUITEM) rendered by DrataVia.Menu's Render.Tags as nested
+    ''' lists, the way the portal's menu controls show it.
+    ''' </summary>
+    Public Class MenuTests
+        Implements IDisposable
+
+        Shared Sub New()
+            If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
+                AppDomain.CurrentDomain.SetData(".appVPath", "/")
+                AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+            End If
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            HttpContext.Current = Nothing
+        End Sub
+
+        <Fact>
+        Public Sub MenuRendersItsItemsAsNestedLists()
+            HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/site/Home/home.ashx", ""), New HttpResponse(New StringWriter()))
+            Dim menuAlias As String = "mnu" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Dim menu As New Menu With {.MenuAlias = menuAlias, .Readers = "", .Editors = "", .Languages = ""}
+            menu.Id = DrataVia.Menu.Management.MenuConfig.Add(menu)
+            Dim items As New List(Of MenuItem) From {
+                New MenuItem With {.ParentMenu = menu, .Hierarchy = "001", .Name = "News", .Url = "/site/Home/news.ashx", .Readers = ""},
+                New MenuItem With {.ParentMenu = menu, .Hierarchy = "001001", .Name = "Sports", .Url = "/site/Home/sports.ashx", .Readers = ""},
+                New MenuItem With {.ParentMenu = menu, .Hierarchy = "002", .Name = "Contact", .Url = "/site/Home/contact.ashx", .Readers = ""}}
+            Try
+                For Each item In items
+                    item.Id = DrataVia.Menu.Management.MenuItem.Add(item)
+                Next
+
+                Dim html As String = DrataVia.Menu.Render.Tags.MenuTags(menuAlias, "topmenu")
+                Assert.StartsWith("<div id=""topmenu"">", html)
+                Assert.Contains("<ul id=""" & menuAlias & "_Menu"" class='wfmenu'>", html)
+                ' Sports is a child of News: its list opens after News and before Contact
+                Dim news As Integer = html.IndexOf("news.ashx")
+                Dim sports As Integer = html.IndexOf("sports.ashx")
+                Dim contact As Integer = html.IndexOf("contact.ashx")
+                Assert.True(news > 0 AndAlso news < sports AndAlso sports < contact)
+                Assert.True(html.IndexOf("<ul", news) < sports)
+            Finally
+                For Each item In items
+                    DrataVia.Menu.Management.MenuItem.Delete(item.Id)
+                Next
+                DrataVia.Menu.Management.MenuConfig.Delete(menu.Id)
+            End Try
+        End Sub
+
+    End Class
+
+End Namespace

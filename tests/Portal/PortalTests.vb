@@ -1,0 +1,153 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Web
+Imports System.Web.Security
+Imports DrataVia.ValdaRex.PortalCore
+Imports DrataVia.ValdaRex.PortalCore.Configuration
+Imports Xunit
+Imports Management = DrataVia.ValdaRex.Management
+Imports ValueObjects = DrataVia.ValdaRex.ValueObjects
+
+Namespace Portal
+
+    ''' <summary>
+    ''' The portal core (030) the way the site runs it: one request at a time, against the WFFramework
+    ''' database (db/40_portal.sql: portal "site", area "Home", page 1 "home"). Without a licence file
+    ''' the site stops every page request at PageRequest.BeginRequest; the other tests call the code
+    ''' that runs after that check.
+    ''' </summary>
+    Public Class PortalTests
+        Implements IDisposable
+
+        Shared Sub New()
+            If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
+                AppDomain.CurrentDomain.SetData(".appVPath", "/")
+                AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+            End If
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            HttpContext.Current = Nothing
+        End Sub
+
+        Private Shared Sub NewRequest(url As String, Optional userName As String = Nothing)
+            Dim uri As New Uri(url)
+            HttpContext.Current = New HttpContext(New HttpRequest("", uri.GetLeftPart(UriPartial.Path), uri.Query.TrimStart("?"c)), New HttpResponse(New StringWriter()))
+            If userName IsNot Nothing Then
+                HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(userName), New String() {})
+            End If
+        End Sub
+
+        ''' <summary>A new user (password Secret#123); returns its login.</summary>
+        Private Shared Function NewUser() As String
+            Dim login As String = "por" & Guid.NewGuid().ToString("N").Substring(0, 10)
+            NewRequest("http://localhost/")
+            Dim status As MembershipCreateStatus
+            Membership.CreateUser(login, "Secret#123", login & "@example.test", "NOQUESTIONSET", "answer1", True, Nothing, status)
+            Assert.Equal(MembershipCreateStatus.Success, status)
+            Return login
+        End Function
+
+        ''' <summary>Runs one of PageRequest's steps after the licence check.</summary>
+        Private Shared Sub RunPageRequestStep(name As String)
+            GetType(PageRequest).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        End Sub
+
+        <Fact>
+        Public Sub PageRequestWithoutLicenceGoesToMaintenance()
+            NewRequest("http://localhost/site/Home/home.ashx")
+            SELVILOR.License.Manager.ResetLicense()
+            Try
+                PageRequest.BeginRequest()
+            Catch ex As Threading.ThreadAbortException
+                Threading.Thread.ResetAbort()
+            End Try
+            Assert.EndsWith("maintenance.htm?ERROR=LICENSENOTFOUND", HttpContext.Current.Response.RedirectLocation)
+        End Sub
+
+        <Fact>
+        Public Sub FriendlyUrlResolvesToItsPage()
+            NewRequest("http://localhost/site/Home/home.ashx")
+            RunPageRequestStep("SetCurrentPage")
+            Assert.Equal(1, Management.Settings.Request.CurrentPage.Id)
+            Assert.EndsWith("/site/Home/home.ashx", Management.Settings.Request.ReturnURL)
+
+            RunPageRequestStep("RewriteURL")
+            Dim rewritten As String = CStr(HttpContext.Current.Items("URLREWRITED"))
+            Dim prefix As String = Management.Settings.AppSettings.Paths.Templates & "roottemplate.aspx?PAGEID="
+            Assert.StartsWith(prefix, rewritten)
+            Assert.Equal(1, DrataVia.Library.Encryption.DecNumber(rewritten.Substring(prefix.Length)))
+        End Sub
+
+        <Fact>
+        Public Sub UnknownPageFallsBackToHomePage()
+            NewRequest("http://localhost/site/Home/nosuchpage.ashx")
+            RunPageRequestStep("SetCurrentPage")
+            Assert.Equal(ValueObjects.RequestSettings.RequestAction.PageNotFound, Management.Settings.Request.Action)
+            Assert.Equal(Management.Settings.AppSettings.HomePageId, Management.Settings.Request.CurrentPage.Id)
+        End Sub
+
+        <Fact>
+        Public Sub LogInWithGoodAndBadPassword()
+            Dim login As String = NewUser()
+
+            NewRequest("http://localhost/login.aspx")
+            Assert.False(DrataVia.ValdaRex.PortalCore.Security.Authentication.AuthenticateUser(login, "wrong", "", False, False))
+            Assert.DoesNotContain(FormsAuthentication.FormsCookieName, HttpContext.Current.Response.Cookies.AllKeys)
+
+            NewRequest("http://localhost/login.aspx")
+            Try
+                Assert.True(DrataVia.ValdaRex.PortalCore.Security.Authentication.AuthenticateUser(login, "Secret#123", "", False, False))
+            Catch ex As Threading.ThreadAbortException
+                Threading.Thread.ResetAbort()
+            End Try
+            Dim ticket As FormsAuthenticationTicket = FormsAuthentication.Decrypt(HttpContext.Current.Response.Cookies(FormsAuthentication.FormsCookieName).Value)
+            Assert.Equal(login, ticket.Name)
+            Assert.EndsWith("/default.ashx", HttpContext.Current.Response.RedirectLocation)
+        End Sub
+
+        <Fact>
+        Public Sub PublishPageWithoutApprovalGroup()
+            ' Area 1 has no approval group, so the page is published at once (Manager.StartPublish).
+            Dim publisher As String = NewUser()
+            NewRequest("http://localhost/site/Home/home.ashx?PUBLISHLOGIN=" & publisher, publisher)
+            Assert.Equal(Publish.PublishMode.AuditAndPublish, Publish.VerifyPublishMode(1))
+            Publish.StartPublish(1)
+            Publish.EndPublish(1)
+            Dim page As ValueObjects.PortalPage = Management.PortalPage.GetInfo(1)
+            Assert.True(page.Published)
+            Assert.Equal(publisher, page.LastPublisher)
+        End Sub
+
+        <Fact>
+        Public Sub ApprovalWaitsForTheGroupAndItsRoleNeedsTheLicence()
+            ' Area 1 needs one approval of role R. Without a licence no role check passes, so the
+            ' page stays pending even for a member of R.
+            Dim publisher As String = NewUser()
+            Dim approver As String = NewUser()
+            Dim role As DrataVia.Objects.Interfaces.IRole = DrataVia.AccessManagement.RoleManager.RoleManagement.GetObject()
+            role.Name = "Approvers " & approver
+            role.Enabled = True
+            role.Id = DrataVia.AccessManagement.RoleManager.RoleManagement.AddRole(role)
+            DrataVia.AccessManagement.RoleManager.RoleManagement.AppendRolestoUser(CInt(Membership.GetUser(approver).ProviderUserKey), New List(Of Integer) From {role.Id})
+            Dim group As New ValueObjects.ApprovalGroup With {.AreaId = 1, .GroupId = role.Id, .Quantity = 1, .Order = 1}
+            Management.Approval.Group.Create(group)
+            Try
+                NewRequest("http://localhost/site/Home/home.ashx", publisher)
+                Assert.Equal(Publish.PublishMode.Flow, Publish.VerifyPublishMode(1))
+                Assert.Equal(Publish.ApprovalStatus.Pending, Publish.StartApproval(1))
+                Assert.Equal(role.Id, Management.Approval.Flow.GetInfo(1).RoleId)
+
+                NewRequest("http://localhost/site/Home/home.ashx", approver)
+                Assert.True(Roles.IsUserInRole(approver, role.Id.ToString))
+                Assert.Equal(Publish.ApprovalStatus.Pending, Publish.UpdateApproval(1))
+                Assert.Equal(2, Management.Approval.Flow.GetInfo(1).ApprovalDetails.Count)
+            Finally
+                Management.Approval.Group.Delete(group.Id)
+                Management.Approval.Flow.Delete(1)
+            End Try
+        End Sub
+
+    End Class
+
+End Namespace
