@@ -5,6 +5,7 @@ Imports System.Data
 Imports Telerik.Web.UI
 Imports DrataVia.ValdaRex.PortalCore.Security
 Imports DrataVia.ValdaRex.Management.Settings
+Imports DateTime = System.DateTime
 
 ''' <summary>
 ''' Page showing hits per site area for a date range as a grid and chart, with Excel export.

@@ -73,8 +73,8 @@ Partial Public Class AdmMaster
 
         ' Response.Redirect with only a URL ends the request, so nothing after a failed check
         ' runs; admin access is checked before the feature licence.
-        If Not PortalCore.Security.User.HasAdminAccess Then Response.Redirect(Settings.AppSettings.Paths.Root & "AccessDenied.htm")
-        If Not SELVILOR.License.Manager.IsFeatureLicensed("94FE5D41-99B9-44b1-B4C0-3EFE7205913B") Then Response.Redirect(Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=94FE5D41-99B9-44b1-B4C0-3EFE7205913B")
+        If Not PortalCore.Security.User.HasAdminAccess Then Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm")
+        If Not SELVILOR.License.Manager.IsFeatureLicensed("94FE5D41-99B9-44b1-B4C0-3EFE7205913B") Then Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=94FE5D41-99B9-44b1-B4C0-3EFE7205913B")
 
         'Trata as tags que devem ser alteradas com a data e o próprio usuário
         If Not IsPostBack Then TrataRegionalization()
@@ -102,11 +102,11 @@ Partial Public Class AdmMaster
         lbl = CType(FindControl("lbluser"), Label)
 
         ' A user without a full name is sent to logoff before any greeting is built.
-        If Settings.CurrentUser.FullName Is Nothing Then
-            Response.Redirect(Settings.AppSettings.Paths.Root & "logoff.aspx")
+        If Management.Settings.CurrentUser.FullName Is Nothing Then
+            Response.Redirect(Management.Settings.AppSettings.Paths.Root & "logoff.aspx")
         End If
 
-        If Not lbl Is Nothing Then lbl.Text = String.Format("{0}, {1}!", MngGlossary.GetText("hello"), Settings.CurrentUser.ToString)
+        If Not lbl Is Nothing Then lbl.Text = String.Format("{0}, {1}!", MngGlossary.GetText("hello"), Management.Settings.CurrentUser.ToString)
 
         If Not lblacoes Is Nothing Then lblacoes.Text = Globalization.Glossary.GetText("action", Nothing)
         If Not lblfiltros Is Nothing Then lblfiltros.Text = MngGlossary.GetText("filters")
@@ -133,9 +133,9 @@ Partial Public Class AdmMaster
 
         ' Runs on every render; the avatar file is read from disk each time, and File.ReadAllBytes
         ' throws if it is missing.
-        Dim currentUser As IUserInfo = AdvancedManagement.UserInfoManager.GetUser(Settings.CurrentUser.Id)
+        Dim currentUser As IUserInfo = AdvancedManagement.UserInfoManager.GetUser(Management.Settings.CurrentUser.Id)
         If Not String.IsNullOrWhiteSpace(currentUser.Image1) Then
-            imgUser.Src = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(File.ReadAllBytes(Server.MapPath("~/") & Settings.AppSettings.Paths.Users & currentUser.Id & "/" & currentUser.Image1)))
+            imgUser.Src = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(File.ReadAllBytes(Server.MapPath("~/") & Management.Settings.AppSettings.Paths.Users & currentUser.Id & "/" & currentUser.Image1)))
         Else
             imgUser.Src = "data:image/png;base64,iVBORw0KGgoAAAANSUhEUgAAAC0AAAAtCAQAAACQEyoRAAAAoklEQVR4Ae3WuQ0DMAxDUY6RWVxqCbfZfwmnSmd8EGbuCOqfb5la12fV79Jz1aamTQM71mVTY82Ennv2jvPcZcBUBXQE07YAXQaMuKI546aI59x00003/X467Xxv6NfBvOvkb6xkzjld7/rRg3nDdqR05ekpof15+6lPnE8583Fi1QFqDiAj9B4OoIO5mrFY0Vxx/gpZuD0KWcAVAlBNv46+AR5dvGwF+g/lAAAAAElFTkSuQmCC"
         End If

@@ -97,7 +97,7 @@ Public Class Areas
             Me.PostBackHidden.Value = ""
 
             ' verificam daca aceasta arie nu a fost definita ca sistem 
-            Dim existingItem As Area = Management.Area.GetInfo(ItemId)
+            Dim existingItem As ValueObjects.Area = Management.Area.GetInfo(ItemId)
             ' System areas are refused with the same message as a failed delete.
             If existingItem.SystemArea Then
                 ' arie de sistem - nu poate fi stearsa

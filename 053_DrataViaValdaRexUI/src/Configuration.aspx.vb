@@ -46,7 +46,7 @@ Public Class Configuration
         lstcontainer.DataValueField = "Id"
 
         oSorts.Add(DataMapper.Sort.CreateSortCriteria("Title", True))
-        lstcontainer.DataSource = Container.List(oSorts, Nothing)
+        lstcontainer.DataSource = Management.Container.List(oSorts, Nothing)
         lstcontainer.DataBind()
 
     End Sub

@@ -75,9 +75,9 @@ Partial Public Class Configuration2
         ' This handler has no Handles clause, so it runs only if the markup wires it to
         ' btnlicense. btnlicdet builds the same rows without the ResetLicense call and adds the
         ' feature list; keep both tables in step when changing a row.
-        License.Manager.ResetLicense()
-        Dim knd As License.Objects.License
-        knd = License.Manager.GetLicenseInfo
+        SELVILOR.License.Manager.ResetLicense()
+        Dim knd As SELVILOR.License.Objects.License
+        knd = SELVILOR.License.Manager.GetLicenseInfo
 
         Dim tbl As String = "<table border=""0"" cellpadding=""2"" cellspacing=""0"">" &
                             "<tr><td colspan=2 align=center>Licença ValdaRex </td></tr>"
@@ -89,7 +89,7 @@ Partial Public Class Configuration2
         tbl &= "<tr><td align=right valign=middle>Arquivo :</td><td align=center>" & knd.FileName & "</td></tr>"
 
         tbl &= "<tr><td align=center colspan=""2""><B>DADOS DA LICENCA</B></td></tr>"
-        If knd.Status <> License.Constantes.LicenseStatusValues.Valid Then
+        If knd.Status <> SELVILOR.License.Constantes.LicenseStatusValues.Valid Then
             tbl &= "<tr><td align=right>Status :</td><td style=""color:Red;""><b>" + knd.Status.ToString + "</b></td></tr>"
         Else
             tbl &= "<tr><td align=right>Status :</td><td><b>" + knd.Status.ToString + "</b></td></tr>"
@@ -109,8 +109,8 @@ Partial Public Class Configuration2
     End Sub
 
     Private Sub btnlicdet_Click(sender As Object, e As EventArgs) Handles btnlicdet.Click
-        Dim knd As License.Objects.License
-        knd = License.Manager.GetLicenseInfo
+        Dim knd As SELVILOR.License.Objects.License
+        knd = SELVILOR.License.Manager.GetLicenseInfo
 
         Dim tbl As String = "<table border=""0"" cellpadding=""2"" cellspacing=""0"">" &
                             "<tr><td colspan=2 align=center>Licença ValdaRex </td></tr>"
@@ -122,7 +122,7 @@ Partial Public Class Configuration2
         tbl &= "<tr><td align=right valign=middle>Arquivo :</td><td align=center>" & knd.FileName & "</td></tr>"
 
         tbl &= "<tr><td align=center colspan=""2""><B>DADOS DA LICENCA</B></td></tr>"
-        If knd.Status <> License.Constantes.LicenseStatusValues.Valid Then
+        If knd.Status <> SELVILOR.License.Constantes.LicenseStatusValues.Valid Then
             tbl &= "<tr><td align=right>Status :</td><td style=""color:Red;""><b>" + knd.Status.ToString + "</b></td></tr>"
         Else
             tbl &= "<tr><td align=right>Status :</td><td><b>" + knd.Status.ToString + "</b></td></tr>"
@@ -139,7 +139,7 @@ Partial Public Class Configuration2
 
         ' Detalhes da Licença
         tbl &= "<tr><td align=center colspan=""2""><B>DETALHES DA LICENCA</B></td></tr>"
-        Dim f As License.Objects.Feature
+        Dim f As SELVILOR.License.Objects.Feature
         For Each f In knd.Features
             ' A zero FeatureValue shows the feature name alone; a value of 5 is shown as "Name
             ' [5]".
@@ -405,7 +405,7 @@ Partial Public Class Configuration2
         If result IsNot Nothing Then
             ' A Nothing result or an empty message list adds nothing to the page.
             If result.Messages IsNot Nothing AndAlso result.Messages.Any Then
-                Dim sb As New Text.StringBuilder
+                Dim sb As New System.Text.StringBuilder
                 Dim itemListOpened As Boolean = False
 
                 For Each resultMsg As Configurator.ConfigurationResult.ConfigurationResultMessage In result.Messages

@@ -111,6 +111,16 @@ Friend Module Configurator
     End Class
 
     ''' <summary>
+    ''' The setupType values of Setup: Basic loads the basic content, CustomerContent the demo
+    ''' content of WFResources/Common/setup, Empty only the empty base.
+    ''' </summary>
+    Public Enum ConfigurationModes As Integer
+        Empty = 1
+        Basic = 2
+        CustomerContent = 3
+    End Enum
+
+    ''' <summary>
     ''' setupType 2 loads basic content, 3 loads demo content, and any other value loads only the
     ''' empty base. Each step runs only while result.Success holds.
     ''' </summary>
@@ -865,12 +875,12 @@ Friend Module Configurator
 
     Public Function ChangeLanguage(ByVal newLanguage As String)
 
-        Dim webConfig As New Xml.XmlDocument
+        Dim webConfig As New System.Xml.XmlDocument
         Dim webConfigVirtualPath As String = HttpContext.Current.Server.MapPath("~/web.config")
         webConfig.Load(webConfigVirtualPath)
 
         ' Requires a globalization element with both culture and uiCulture attributes.
-        Dim objNode As Xml.XmlNode = webConfig.SelectNodes("configuration/system.web/globalization")(0)
+        Dim objNode As System.Xml.XmlNode = webConfig.SelectNodes("configuration/system.web/globalization")(0)
 
         ' Case-insensitive compare, so web.config is saved only when the culture really differs.
         If objNode.Attributes("culture").Value.ToLower() <> newLanguage.ToLower() Then

@@ -18,7 +18,7 @@ Public Class FilePicker
             ' With nothing stored, this defaults to the physical folder of the current page's area
             ' and is recomputed on each read.
             If ViewState("DestinationPath") Is Nothing Then
-                Return Area.GetPhysicalPath(Settings.Request.CurrentPage.Area.Id)
+                Return Management.Area.GetPhysicalPath(Management.Settings.Request.CurrentPage.Area.Id)
             Else
                 Return CStr(ViewState("DestinationPath"))
             End If
@@ -160,7 +160,7 @@ Public Class FilePicker
 
     Private Sub GetDefaultExtentions()
 
-        Dim readers As Dictionary(Of String, Reader) = Settings.Readers.GetReaders
+        Dim readers As Dictionary(Of String, Reader) = Management.Settings.Readers.GetReaders
         Dim tmp As String
         ' This local shadows the property, so the loop never re-enters its getter.
         Dim Extentions As String = ""

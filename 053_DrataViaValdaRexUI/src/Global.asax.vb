@@ -10,6 +10,7 @@ Imports DrataVia.Monitoring
 Imports DrataVia.AccessManagement
 Imports DrataVia.AccessManagement.AdvancedManagement
 Imports System.Text
+Imports DateTime = System.DateTime
 
 Public Class Global_asax
     Inherits System.Web.HttpApplication
@@ -160,13 +161,13 @@ Public Class Global_asax
         If HttpContext.Current.Application("WFAppStarted") Is Nothing Then
             HttpContext.Current.Application.Lock()
             If HttpContext.Current.Application("WFAppStarted") Is Nothing Then
-                Configuration.Application.Start()
+                PortalCore.Configuration.Application.Start()
             End If
             HttpContext.Current.Application.Add("WFAppStarted", True)
             HttpContext.Current.Application.UnLock()
         End If
 
-        Configuration.PageRequest.BeginRequest()
+        PortalCore.Configuration.PageRequest.BeginRequest()
 
     End Sub
 
@@ -189,15 +190,15 @@ Public Class Global_asax
     End Function
 
     Public Sub Application_AuthenticateRequest(ByVal sender As Object, ByVal e As EventArgs)
-        Configuration.PageAuthentication.Authenticate()
+        PortalCore.Configuration.PageAuthentication.Authenticate()
     End Sub
 
     Public Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
-        Configuration.[Error].LogErrorMessage()
+        PortalCore.Configuration.[Error].LogErrorMessage()
     End Sub
 
     Public Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
-        Configuration.PageAuthentication.UpdateAuthentication()
+        PortalCore.Configuration.PageAuthentication.UpdateAuthentication()
     End Sub
 
     Public Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
@@ -209,7 +210,7 @@ Public Class Global_asax
     End Sub
 
     Protected Overridable Sub OnPreSendRequestHeaders(sender As Object, e As EventArgs) Handles Me.PreSendRequestHeaders
-        Configuration.PageRequest.OnPreSendRequestHeaders(Response, Request)
+        PortalCore.Configuration.PageRequest.OnPreSendRequestHeaders(Response, Request)
     End Sub
 
     Public Overrides Function GetVaryByCustomString(ByVal context As HttpContext, ByVal custom As String) As String

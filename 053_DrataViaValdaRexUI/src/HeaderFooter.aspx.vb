@@ -15,9 +15,9 @@ Public Class HeaderFooter
             ' Response.Redirect ends the response here, so the access check and setup run only for
             ' a licensed feature.
             If Not Manager.IsFeatureLicensed("F78CAF5A-2369-4a20-9E4A-F5B749B2EDFF") Then
-                Response.Redirect(Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=F78CAF5A-2369-4a20-9E4A-F5B749B2EDFF")
+                Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=F78CAF5A-2369-4a20-9E4A-F5B749B2EDFF")
             End If
-            Security.User.CheckAdminItemAccess("/WFAdmin/Pages/HeaderFooter.aspx")
+            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Pages/HeaderFooter.aspx")
             TrataRegionalization()
             InicializaScripts()
         End If
@@ -99,7 +99,7 @@ Public Class HeaderFooter
             ' A row click stores the encrypted id and preview URL in the client variables that
             ' ShowEditForm, CheckDelete and OpenPreview read. DataItem is set only while binding,
             ' not when rows are rebuilt from ViewState, hence the Nothing check.
-            e.Item.Attributes.Add("onclick", "javascript:MySelectedItem = '" & Encryption.EncNumber(e.Item.DataItem.Id) & "';MySelectedURL = '" & Settings.AppSettings.Paths.Templates() & "HeaderFooter.aspx?PAGEID=" & Encryption.EncNumber(e.Item.DataItem.PageId) & "&ACTION=" & Encryption.EncNumber(2) & "';")
+            e.Item.Attributes.Add("onclick", "javascript:MySelectedItem = '" & Encryption.EncNumber(e.Item.DataItem.Id) & "';MySelectedURL = '" & Management.Settings.AppSettings.Paths.Templates() & "HeaderFooter.aspx?PAGEID=" & Encryption.EncNumber(e.Item.DataItem.PageId) & "&ACTION=" & Encryption.EncNumber(2) & "';")
             e.Item.Attributes.Add("onDblClick", "return OpenPreview();")
         End If
     End Sub

@@ -32,7 +32,7 @@ Public Class HeaderFooterConfig
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not Page.IsPostBack Then
-            Security.User.CheckAdminItemAccess("/WFAdmin/Pages/HeaderFooter.aspx")
+            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Pages/HeaderFooter.aspx")
             If Not String.IsNullOrEmpty(Request("id")) Then
                 ' The query string is read only on the first request; later postbacks get both ids
                 ' from ViewState.
@@ -72,7 +72,7 @@ Public Class HeaderFooterConfig
             Return
         End If
         ' The current user must pass IsInRoles for the chosen groups; otherwise nothing is saved.
-        If Not Security.User.IsInRoles(lsteditors.SelectedValues, True, False) Then
+        If Not PortalCore.Security.User.IsInRoles(lsteditors.SelectedValues, True, False) Then
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & MngGlossary.GetText("errusereditor") & "');", True)
             Return
         End If

@@ -10,9 +10,9 @@ Public Class Indexer
     ''' request. With an empty setting, no control is added.
     ''' </summary>
     Private Sub Page_Init(sender As Object, e As EventArgs) Handles Me.Init
-        Dim ctlpath As String = Settings.GetSetting("ValdaRex.IndexerModule", "")
+        Dim ctlpath As String = Library.Settings.GetSetting("ValdaRex.IndexerModule", "")
         If Not String.IsNullOrEmpty(ctlpath) Then
-            ctlpath = Settings.AppSettings.Paths.Root & "WFControls/IndexControl/" & ctlpath
+            ctlpath = Management.Settings.AppSettings.Paths.Root & "WFControls/IndexControl/" & ctlpath
             phindexer.Controls.Add(Page.LoadControl(ctlpath))
         End If
     End Sub

@@ -40,13 +40,13 @@ Public Class LastPublished
     ''' Used by the licensing contract together with LicenseOK, which checks the feature by
     ''' ModuleGUID.
     ''' </summary>
-    Public ReadOnly Property Category() As String Implements ILicensedModule.Category
+    Public ReadOnly Property Category() As String
         Get
             Return "App Modules"
         End Get
     End Property
 
-    Public ReadOnly Property ModuleOwner() As String Implements ILicensedModule.ModuleOwner
+    Public ReadOnly Property ModuleOwner() As String
         Get
             Return "42D7AE1F-1750-4511-A882-C19DD52D4174"
         End Get

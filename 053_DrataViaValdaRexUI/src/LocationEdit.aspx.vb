@@ -31,7 +31,7 @@ Public Class LocationEdit
     End Sub
 
     Private Sub RestoreValues()
-        Dim MyLoc As Location
+        Dim MyLoc As Objects.Location
         MyLoc = LocationManager.GetLocation(LocID)
         If MyLoc IsNot Nothing Then
             ' A location with Id 0 is treated as not found, which leaves the fields empty.
@@ -53,7 +53,7 @@ Public Class LocationEdit
     End Sub
 
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
-        Dim MyLoc As New Location
+        Dim MyLoc As New Objects.Location
         MyLoc.Name = Me.txtname.Text
         ' CType throws if the text isn't an integer.
         MyLoc.TimeZone = CType(Me.txttimezone.Text, Integer)

@@ -167,7 +167,7 @@ Partial Public Class Menus2
         menuid = row.Cells(3).Text
 
         Dim path As String = Portal.GetPath(portalpicker.CurrentPortal)
-        path = path.Replace(Settings.AppSettings.Paths.SubPortal, Settings.AppSettings.Paths.AppData)
+        path = path.Replace(Management.Settings.AppSettings.Paths.SubPortal, Management.Settings.AppSettings.Paths.AppData)
         ' The file is written to the portal's app-data folder and named after the cell text.
         ' For example, "12" gives ".../12.info".
         path = path & String.Format("{0}.info", menuid)

@@ -54,7 +54,7 @@ Partial Class Messages
 
         lstcategory.DataTextField = "CATEGORY"
         lstcategory.DataValueField = "CATEGORY"
-        lstcategory.DataSource = Logs.Message.ListMessageCategories("")
+        lstcategory.DataSource = DrataVia.Logs.Message.ListMessageCategories("")
         lstcategory.DataBind()
         ' Inserted after DataBind, which would otherwise clear it. The empty value marks that no
         ' category is selected.
@@ -87,7 +87,7 @@ Partial Class Messages
     ''' </summary>
     Private Sub DeleteItem(ByVal ItemId As Integer)
         If ItemId = 0 Then Exit Sub
-        If Logs.Message.DeleteMessage(ItemId) Then
+        If DrataVia.Logs.Message.DeleteMessage(ItemId) Then
             ' Deleting the only row on page 3 moves the grid to page 2, so it does not show an
             ' empty page.
             If grdMessage.Items.Count = 1 And grdMessage.CurrentPageIndex > 0 Then grdMessage.CurrentPageIndex -= 1

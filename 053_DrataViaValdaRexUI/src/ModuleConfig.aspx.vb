@@ -96,7 +96,7 @@ Public Class ModuleConfig
 
         lstcontainer.DataTextField = "Title"
         lstcontainer.DataValueField = "Id"
-        lstcontainer.DataSource = Container.List(orders)
+        lstcontainer.DataSource = Management.Container.List(orders)
         lstcontainer.DataBind()
     End Sub
 
@@ -119,7 +119,7 @@ Public Class ModuleConfig
 
         ' With no indexer module configured, the index terms are neither loaded nor saved, since
         ' both paths check this Visible flag.
-        If String.IsNullOrEmpty(Settings.GetSetting(Of String)("ValdaRex.IndexerModule")) Then indexcontrol.Visible = False
+        If String.IsNullOrEmpty(Library.Settings.GetSetting(Of String)("ValdaRex.IndexerModule")) Then indexcontrol.Visible = False
     End Sub
 
     Private Sub RestoreValues()
@@ -181,7 +181,7 @@ Public Class ModuleConfig
             If ContentId = 0 Then Exit Sub
 
             'Gets Content Configuration
-            Dim conf As ContentConfig = Content.Config.GetInfo(ContentId)
+            Dim conf As ContentConfig = Management.Content.Config.GetInfo(ContentId)
 
             With conf
                 .Title = txttitle.Text
@@ -226,7 +226,7 @@ Public Class ModuleConfig
                 End If
             End With
 
-            If Content.Config.Update(conf) Then
+            If Management.Content.Config.Update(conf) Then
                 EditorManager1.CloseRefresh()
             Else
                 Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Error", "alert('" & String.Format(Glossary.GetText("errupdatef"), MngGlossary.GetText("configuration").ToLower) & "');", True)
@@ -236,7 +236,7 @@ Public Class ModuleConfig
         Catch ex As Exception
             ' Any failure, including unreadable date text, is only logged. The page stays open
             ' with no alert.
-            Events.Raise(EventTypes.Exception, "Content.ModuleConfig", ex.Message, EventCodes.CONTENT_CREATE, ex)
+            Monitoring.Events.Raise(EventTypes.Exception, "Content.ModuleConfig", ex.Message, EventCodes.CONTENT_CREATE, ex)
         End Try
     End Sub
 

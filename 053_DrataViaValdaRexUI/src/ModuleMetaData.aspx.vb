@@ -55,10 +55,10 @@ Public Class ModuleMetaData
          If (Not String.IsNullOrEmpty(Me.Request("ID"))) Then
             'Check Security
             If (Not ValdaRex.PortalCore.Security.User.IsContentEditor(Me.ContentId)) Then
-               Me.Response.Redirect(Settings.AppSettings.Paths.Root & "AccessDenied.htm")
+               Me.Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm")
             End If
          Else
-            Me.Response.Redirect(Settings.AppSettings.Paths.Root & "AccessDenied.htm")
+            Me.Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm")
          End If
 
          'Populate Values
@@ -81,9 +81,9 @@ Public Class ModuleMetaData
    ''' use to find it again. When AddDefaults is set, each input starts from Metadata.DefaultValue.
    ''' </summary>
    Private Sub LoadControls(ByVal AddDefaults As Boolean)
-      Dim ContentInfo As ValueObjects.Content = Content.GetInfo(ContentID)
-      Dim PortalModule As ValueObjects.PortalModule = Modules.GetInfo(ContentInfo.ModuleId)
-      Dim UserControl = Page.LoadControl(Settings.AppSettings.Paths.Modules & PortalModule.Component)
+      Dim ContentInfo As ValueObjects.Content = Management.Content.GetInfo(ContentID)
+      Dim PortalModule As ValueObjects.PortalModule = Management.Modules.GetInfo(ContentInfo.ModuleId)
+      Dim UserControl = Page.LoadControl(Management.Settings.AppSettings.Paths.Modules & PortalModule.Component)
 
       ' Opened before the interface check and closed at the end, so the markup stays balanced even
       ' when the component declares no fields.
@@ -103,8 +103,8 @@ Public Class ModuleMetaData
             Me.phmetadata.Controls.Add(New LiteralControl(String.Format("<div><span>{0}</span>", CType(UserControl, ValdaRex.ValueObjects.Modules.IPortalModule).GetText(Metadata.PropertyTitle))))
 
             Select Case Metadata.InputType
-               Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.ControlList
-                  Dim mylist As DrataVia.ServerControls.AccessList = CType(Page.LoadControl(Settings.AppSettings.Paths.Root & "WFControls/AccessList.ascx"), DrataVia.ServerControls.AccessList)
+               Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.AccessList
+                  Dim mylist As DrataVia.ServerControls.AccessList = CType(Page.LoadControl(Management.Settings.AppSettings.Paths.Root & "WFControls/AccessList.ascx"), DrataVia.ServerControls.AccessList)
                   mylist.ID = "META_" & Metadata.PropertyName
                   If (AddDefaults And Metadata.DefaultValue IsNot Nothing) Then
                      mylist.SelectedValues = Metadata.DefaultValue.ToString
@@ -112,12 +112,12 @@ Public Class ModuleMetaData
                   Me.phmetadata.Controls.Add(mylist)
 
                Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.ImagePicker
-                  Dim image As ImagePicker = CType(Page.LoadControl(Settings.AppSettings.Paths.Root & "WFControls/ImagePicker.ascx"), ImagePicker)
+                  Dim image As ImagePicker = CType(Page.LoadControl(Management.Settings.AppSettings.Paths.Root & "WFControls/ImagePicker.ascx"), ImagePicker)
                   image.ID = "META_" & Metadata.PropertyName
                   image.DestinationPath = ValdaRex.Management.Area.GetPath(ValdaRex.Management.Settings.Request.CurrentPage.Area.Id)
                   Me.phmetadata.Controls.Add(image)
                Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.FilePicker
-                  Dim file As FilePicker = CType(Page.LoadControl(Settings.AppSettings.Paths.Root & "WFControls/FilePicker.ascx"), FilePicker)
+                  Dim file As FilePicker = CType(Page.LoadControl(Management.Settings.AppSettings.Paths.Root & "WFControls/FilePicker.ascx"), FilePicker)
                   file.ID = "META_" & Metadata.PropertyName
                   ' "*.*" is the extension filter. For a FilePicker, the default value replaces
                   ' this filter rather than naming a file.
@@ -129,12 +129,12 @@ Public Class ModuleMetaData
                   Me.phmetadata.Controls.Add(file)
 
                Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.URLPicker
-                  Dim url As URLPicker = CType(Page.LoadControl(Settings.AppSettings.Paths.Root & "WFControls/URLPicker.ascx"), URLPicker)
+                  Dim url As URLPicker = CType(Page.LoadControl(Management.Settings.AppSettings.Paths.Root & "WFControls/URLPicker.ascx"), URLPicker)
                   url.ID = "META_" & Metadata.PropertyName
                   Me.phmetadata.Controls.Add(url)
 
-               Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.PagePicker
-                  Dim pagePicker As WFPagePicker = CType(Page.LoadControl(Settings.AppSettings.Paths.Root & "WFControls/WFPagePicker.ascx"), WFPagePicker)
+               Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.PortalPicker
+                  Dim pagePicker As WFPagePicker = CType(Page.LoadControl(Management.Settings.AppSettings.Paths.Root & "WFControls/WFPagePicker.ascx"), WFPagePicker)
                   pagePicker.ID = "META_" & Metadata.PropertyName
                   pagePicker.ShowArea = False
                   pagePicker.ShowPage = False
@@ -149,7 +149,7 @@ Public Class ModuleMetaData
                   End If
                   Me.phmetadata.Controls.Add(pagePicker)
                Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.AreaPicker
-                  Dim area As WFPagePicker = CType(Page.LoadControl(Settings.AppSettings.Paths.Root & "WFControls/WFPagePicker.ascx"), WFPagePicker)
+                  Dim area As WFPagePicker = CType(Page.LoadControl(Management.Settings.AppSettings.Paths.Root & "WFControls/WFPagePicker.ascx"), WFPagePicker)
                   area.ID = "META_" & Metadata.PropertyName
                   area.AddSelect = True
                   area.ShowArea = True
@@ -158,8 +158,8 @@ Public Class ModuleMetaData
                      area.InitializeValues(0, CType(Metadata.DefaultValue, Integer), 0)
                   End If
                   Me.phmetadata.Controls.Add(area)
-               Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.Page
-                  Dim pagePicker As WFPagePicker = CType(Page.LoadControl(Settings.AppSettings.Paths.Root & "WFControls/WFPagePicker.ascx"), WFPagePicker)
+               Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.PagePicker
+                  Dim pagePicker As WFPagePicker = CType(Page.LoadControl(Management.Settings.AppSettings.Paths.Root & "WFControls/WFPagePicker.ascx"), WFPagePicker)
                   pagePicker.ID = "META_" & Metadata.PropertyName
                   pagePicker.AddSelect = True
                   pagePicker.ShowArea = True
@@ -228,7 +228,7 @@ Public Class ModuleMetaData
                      End If
                   End If
                   Me.phmetadata.Controls.Add(myCheckBoxList)
-               Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.RadioButtonsList
+               Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.RadioButtonList
                   Dim myRadioButtonList As New System.Web.UI.WebControls.RadioButtonList
                   myRadioButtonList.CssClass = "checkbox"
                   myRadioButtonList.RepeatDirection = Web.UI.WebControls.RepeatDirection.Horizontal
@@ -327,7 +327,7 @@ Public Class ModuleMetaData
    ''' </summary>
    Private Sub RestoreValues()
       If (Not ValdaRex.PortalCore.Security.User.IsContentEditor(Me.ContentId)) Then
-         Me.Response.Redirect(Settings.AppSettings.Paths.Root & "AccessDenied.htm")
+         Me.Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm")
       End If
 
       Dim CurrentContent As ValueObjects.ContentConfig = Management.Content.Config.GetInfo(Me.ContentId)
@@ -335,7 +335,7 @@ Public Class ModuleMetaData
       If (CurrentContent.MetaValues.Trim <> "") Then
          ' MetaValues holds a binary-serialized Hashtable of PropertyName to value, as written by
          ' btnok_Click.
-         Dim Values As Hashtable = CType(Library.Objects.GetObjectFromString(GetType(Hashtable), Configuration.SettingsSerializeAs.Binary, CurrentContent.MetaValues), Hashtable)
+         Dim Values As Hashtable = CType(Library.Objects.GetObjectFromString(GetType(Hashtable), System.Configuration.SettingsSerializeAs.Binary, CurrentContent.MetaValues), Hashtable)
 
          ' With the new template, "menualias" is stored with an "_internal" suffix that is removed
          ' for editing. For example, "home_internal" is shown as "home".
@@ -436,7 +436,7 @@ Public Class ModuleMetaData
    Protected Sub btnok_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnok.Click
       ' The check is repeated here because Page_Load checks only on the first request.
       If (String.IsNullOrEmpty(Me.Request("ID")) OrElse Not ValdaRex.PortalCore.Security.User.IsContentEditor(Me.ContentId)) Then
-         Me.Response.Redirect(Settings.AppSettings.Paths.Root & "AccessDenied.htm")
+         Me.Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm")
          Return
       End If
 
@@ -546,7 +546,7 @@ Public Class ModuleMetaData
          End If
 
          ' Written in the binary format that RestoreValues reads back into a Hashtable.
-         CurrentContent.MetaValues = Library.Objects.ConvertObjectToString(Values, Configuration.SettingsSerializeAs.Binary)
+         CurrentContent.MetaValues = Library.Objects.ConvertObjectToString(Values, System.Configuration.SettingsSerializeAs.Binary)
          ' On success, the editor closes. A false result shows the write error without closing.
          If Management.Content.Config.Update(CurrentContent) Then
             Me.EditorManager1.ClosePostBack(CurrentContent.ContentId)

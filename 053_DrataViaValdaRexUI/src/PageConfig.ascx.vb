@@ -160,7 +160,7 @@ Public Partial Class PageConfig
         If readers.SelectedValues <> "" And PortalCore.Security.User.IsInRoles(readers.SelectedValues) = False Then
             If readers.SelectedValues.IndexOf("[") = -1 Then
                 If readers.SelectedValues.EndsWith(";") = False Then readers.SelectedValues &= ";"
-                readers.SelectedValues &= "u" & Settings.CurrentUser.Id
+                readers.SelectedValues &= "u" & Management.Settings.CurrentUser.Id
             End If
         End If
 
@@ -174,7 +174,7 @@ Public Partial Class PageConfig
             ' user or one of their groups.
             If editors.SelectedValues <> "" And PortalCore.Security.User.IsInRoles(editors.SelectedValues) = False Then
                 If editors.SelectedValues.EndsWith(";") = False Then editors.SelectedValues &= ";"
-                editors.SelectedValues &= "u" & Settings.CurrentUser.Id
+                editors.SelectedValues &= "u" & Management.Settings.CurrentUser.Id
             End If
         End If
 
@@ -209,7 +209,7 @@ Public Partial Class PageConfig
         With PageInfo
             .Area = MngArea.GetInfo(AreaId)
             .Creation = Now
-            .Creator = Settings.CurrentUser.ToString
+            .Creator = Management.Settings.CurrentUser.ToString
             .Published = False
             .Status = ValueObjects.Constants.PageStatus.Draft
             .SystemPage = False

@@ -60,13 +60,13 @@ Public Class PageExport
                 .Editors = mPage.Editors,
                 .LocalOnly = mPage.LocalOnly,
                 .SystemPage = mPage.SystemPage,
-                .ContentConfigList = Content.Config.List(ExportId, "")
+                .ContentConfigList = Management.Content.Config.List(ExportId, "")
             }
 
             ' The file holds Base64 of the UTF-8 JSON, so reading it back needs Base64 then UTF-8
             ' decoding before deserializing.
             Dim strPage As String = Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(mExportedPage)))
-            Dim strAreaPagesPath As String = Path.Combine(Area.GetDataPhysicalPath(AreaId), "Pages")
+            Dim strAreaPagesPath As String = Path.Combine(Management.Area.GetDataPhysicalPath(AreaId), "Pages")
             If (Not System.IO.Directory.Exists(strAreaPagesPath)) Then Directory.CreateDirectory(strAreaPagesPath)
 
             'Create the export file on Area/Data/Pages folder 
@@ -78,11 +78,11 @@ Public Class PageExport
             System.IO.File.WriteAllText(strAreaPagesFile, strPage)
 
             'Set link for download
-            Dim strLink As String = Handlers.DownloadHandler.GetLink(String.Format("{0}", Area.GetDataPath(AreaId)) & "Pages/" & strPageFile, Now.AddMinutes(5), "")
+            Dim strLink As String = Handlers.DownloadHandler.GetLink(String.Format("{0}", Management.Area.GetDataPath(AreaId)) & "Pages/" & strPageFile, Now.AddMinutes(5), "")
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Download", "Close('" & strLink & "');", True)
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "Lorvavex.PageExport", ex.ToString(), EventCodes.PageExport, Nothing)
+            Monitoring.Events.Raise(EventTypes.Error, "Lorvavex.PageExport", ex.ToString(), EventCodes.PageExport, Nothing)
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Lorvavex.PageExport", "alert('" & MngGlossary.GetText("pageexporterror") & "');CancelEdit();", True)
         End Try
     End Sub

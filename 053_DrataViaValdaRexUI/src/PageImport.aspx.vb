@@ -110,7 +110,7 @@ Partial Public Class PageImport
             ' The loop goes through every module, but only the first missing id is kept and shown
             ' in the message.
             For Each moduleid As Integer In ImportedPage.ContentConfigList.Select(Function(x) x.ContentInfo.ModuleId)
-                If Modules.GetInfo(moduleid) Is Nothing Then
+                If Management.Modules.GetInfo(moduleid) Is Nothing Then
                     If allModulesExists Then
                         allModulesExists = False
                         moduleNotFound = moduleid
@@ -169,7 +169,7 @@ Partial Public Class PageImport
     End Sub
 
     Private Function GetFilePath() As String
-        Dim filepath As String = Path.Combine(Portal.GetPhysicalPath(-1), "Pages\ImportTemp\")
+        Dim filepath As String = Path.Combine(Management.Portal.GetPhysicalPath(-1), "Pages\ImportTemp\")
         ' The folder is created on demand so the upload target and the read path always exist.
         If Not Directory.Exists(filepath) Then
             Directory.CreateDirectory(filepath)
@@ -220,9 +220,9 @@ Partial Public Class PageImport
             ' Imported pages start unpublished and in editing status, whether new or replaced.
             .Status = PageStatus.Alteracao
             .SystemPage = False
-            .Area = Area.GetInfo(SelectedArea)
+            .Area = Management.Area.GetInfo(SelectedArea)
             .Creation = Now
-            .Creator = Settings.CurrentUser.ToString
+            .Creator = Management.Settings.CurrentUser.ToString
             .Published = False
             .Id = Management.PortalPage.Create(pageInfo, False)
         End With
@@ -270,7 +270,7 @@ Partial Public Class PageImport
             Dim confInfo As New ContentConfig
             ' The clone copies the exported settings. The link fields are then replaced so the
             ' config points at the new content and not at the id from the export.
-            Objects.Clone(confInfo, conf)
+            Library.Objects.Clone(confInfo, conf)
             confInfo.ContentInfo = contentInfo
             confInfo.ContentId = contentInfo.Id
             Management.Content.Config.Create(confInfo)
@@ -280,7 +280,7 @@ Partial Public Class PageImport
     Private Sub OpenPreview(pageId As Integer)
         Dim pageUrl = Management.PortalPage.GetURL(pageId)
         ' The preview action is passed encrypted in the query string.
-        pageUrl += "?ACTION=" + Encryption.EncNumber(CInt(PageAction.Preview))
+        pageUrl += "?ACTION=" + Encryption.EncNumber(CInt(RequestType.Preview))
 
         Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "OpenPreview", "window.open('" + pageUrl + "', 'PREVIEW');CancelEdit();", True)
     End Sub

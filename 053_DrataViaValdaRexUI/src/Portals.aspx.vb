@@ -5,6 +5,7 @@ Imports DrataVia.Globalization
 Imports Telerik.Web.UI
 
 Imports SELVILOR.License
+Imports DateTime = System.DateTime
 
 Public Class Portals
     Inherits System.Web.UI.Page
@@ -15,7 +16,7 @@ Public Class Portals
         Title = MngGlossary.GetText("splogs")
         If Not IsPostBack Then
 
-            If Not Manager.IsFeatureLicensed("9C8908EF-1EA9-4ec4-B1F0-D2E86694E0D0") Then Response.Redirect(Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=9C8908EF-1EA9-4ec4-B1F0-D2E86694E0D0")
+            If Not Manager.IsFeatureLicensed("9C8908EF-1EA9-4ec4-B1F0-D2E86694E0D0") Then Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=9C8908EF-1EA9-4ec4-B1F0-D2E86694E0D0")
 
             TrataRegionalization()
             InicializaScripts()

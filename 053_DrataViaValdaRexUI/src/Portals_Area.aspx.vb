@@ -9,7 +9,7 @@ Imports DrataVia.Globalization
 
 
 Public Class AreaEdit
-    Inherits Page
+    Inherits System.Web.UI.Page
 
 
     ''' <summary>
@@ -68,7 +68,7 @@ Public Class AreaEdit
         ' The guard lets this run twice (from RestoreValues and from Page_Load) without adding the
         ' items again.
         If Me.lstpagetemplates IsNot Nothing AndAlso Me.lstpagetemplates.Items.Count <= 0 Then
-            For Each pageTemplate As String In Settings.ListPageTemplates()
+            For Each pageTemplate As String In Management.Settings.ListPageTemplates()
                 lstpagetemplates.Items.Add(pageTemplate)
             Next
             ' The empty value stands for the default template, and a missing TemplateFile maps to
@@ -181,7 +181,7 @@ Public Class AreaEdit
             ' and page caches so pages pick up the new menu.
             If (obj.MenuId <> lstmenu.SelectedValue) Then
                 Library.CacheManagement.ClearAllCache("PAGEMAP")
-                PortalPage.ClearPageCache()
+                Management.PortalPage.ClearPageCache()
             End If
 
             With obj

@@ -26,7 +26,7 @@ Partial Class RSSFeeds
         Me.Page.Title = MngGlossary.GetText("rsslist")
         lstcategory.DataTextField = "CATEGORY"
         lstcategory.DataValueField = "CATEGORY"
-        lstcategory.DataSource = Logs.Message.ListMessageCategories("")
+        lstcategory.DataSource = DrataVia.Logs.Message.ListMessageCategories("")
         lstcategory.DataBind()
         lstcategory.Items.Insert(0, New ListItem(Glossary.GetText("msgselect"), ""))
         lblcategory.Text = Glossary.GetText("category")

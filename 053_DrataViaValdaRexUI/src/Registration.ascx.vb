@@ -21,13 +21,14 @@ Imports DrataVia.ValdaRex.Management
 Imports DrataVia.Globalization
 Imports DrataVia.ValdaRex.Controls
 Imports DrataVia.Monitoring
+Imports Membership = System.Web.Security.Membership
 
 Public Partial Class Registration
     Inherits UserControl
-    Implements Content.IRegistrationEvents
+    Implements ValdaRex.Controls.Content.IRegistrationEvents
 
-    Public Event UserRegistrationCompleted(userId As Integer, isError As Boolean, message As String, isNewUser As Boolean) Implements Content.IRegistrationEvents.UserRegistrationCompleted
-    Public Event SendRegistrationCompletedMessage(isError As Boolean, message As String) Implements Content.IRegistrationEvents.SendRegistrationCompletedMessage
+    Public Event UserRegistrationCompleted(userId As Integer, isError As Boolean, message As String, isNewUser As Boolean) Implements ValdaRex.Controls.Content.IRegistrationEvents.UserRegistrationCompleted
+    Public Event SendRegistrationCompletedMessage(isError As Boolean, message As String) Implements ValdaRex.Controls.Content.IRegistrationEvents.SendRegistrationCompletedMessage
 
     ''' <summary>
     ''' PortalId becomes the new user's Owner. IsApproved is passed to Membership.CreateUser, and
@@ -266,7 +267,7 @@ Public Partial Class Registration
     ''' Blank names and names not found inside this control are skipped. FindControl searches only
     ''' this control's naming container.
     ''' </summary>
-    Public Sub HideControls(controlNames As IEnumerable(Of String))
+    Public Sub HideControls(controlNames As IEnumerable(Of String)) Implements ValdaRex.Controls.Content.IRegistrationEvents.HideControls
         If controlNames IsNot Nothing AndAlso controlNames.Any() Then
             For Each ctlName In controlNames
                 If (Not String.IsNullOrWhiteSpace(ctlName)) AndAlso Me.FindControl(ctlName) IsNot Nothing Then

@@ -63,7 +63,7 @@ Partial Class RoleEdit
 
     Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
         If Not IsPostBack Then
-            Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Roles.aspx")
+            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Roles.aspx")
             ' Both query values are encrypted numbers. Missing ones keep the 0 defaults.
             If Not String.IsNullOrEmpty(Request.Item("portalid")) Then
                 Me.PortalID = Encryption.DecNumber(Request.Item("portalid"))
@@ -88,7 +88,7 @@ Partial Class RoleEdit
     Private Sub SetOwner()
         ' Owner stays -1 unless owner encapsulation is on and a portal was given.
         Me.users.Owner = -1
-        If (Settings.GetSetting("WFFramework.Security.EncapsulateOwner", False) AndAlso Not Me.PortalID = 0) Then
+        If (Library.Settings.GetSetting("WFFramework.Security.EncapsulateOwner", False) AndAlso Not Me.PortalID = 0) Then
             Me.users.Owner = Me.PortalID
         End If
     End Sub

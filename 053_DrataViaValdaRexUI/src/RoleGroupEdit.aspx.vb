@@ -10,7 +10,7 @@ Imports DrataVia.ValdaRex.PortalCore
 Imports DrataVia.ValdaRex.ValueObjects
 
 Partial Class RoleGroupEdit
-    Inherits Page
+    Inherits System.Web.UI.Page
 
 #Region "Properties"
 
@@ -89,7 +89,7 @@ Partial Class RoleGroupEdit
         ' portal is known.
         Me.users.Owner = -1
 
-        If Settings.GetSetting(Of Boolean)("WFFramework.Security.EncapsulateOwner", False) Then
+        If Library.Settings.GetSetting(Of Boolean)("WFFramework.Security.EncapsulateOwner", False) Then
             ' With no portal, users stay at -1 and roles keep their default.
             If PortalID = 0 Then Return
             Me.roles.Owner = PortalID

@@ -61,7 +61,7 @@ Partial Public Class SubPortalEdit
         ' The empty-list guard lets both Page_Load and RestoreValues call this without adding the
         ' templates twice.
         If lstpagetemplates IsNot Nothing AndAlso lstpagetemplates.Items.Count() <= 0 Then
-            Dim Templates As IEnumerable(Of String) = Settings.ListPageTemplates()
+            Dim Templates As IEnumerable(Of String) = Management.Settings.ListPageTemplates()
             For Each Template As String In Templates
                 lstpagetemplates.Items.Add(Template)
             Next

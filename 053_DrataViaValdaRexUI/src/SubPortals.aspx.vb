@@ -8,7 +8,7 @@ Public Class SubPortals
   Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
     If Not IsPostBack Then
       If Not SELVILOR.License.Manager.IsFeatureLicensed("B2A67DE3-DC04-42b3-8401-FA3E0B9659A9") Then
-        Response.Redirect(Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=" & "B2A67DE3-DC04-42b3-8401-FA3E0B9659A9")
+        Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=" & "B2A67DE3-DC04-42b3-8401-FA3E0B9659A9")
       End If
       PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/SubPortals.aspx")
       'Trata la regionalizacion

@@ -18,7 +18,7 @@ Public Class TrackUser
 
         If Not Page.IsPostBack Then
             If Not Manager.IsFeatureLicensed("9C8908EF-1EA9-4ec4-B1F0-D2E86694E0D0") Then
-                Response.Redirect(Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=9C8908EF-1EA9-4ec4-B1F0-D2E86694E0D0")
+                Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=9C8908EF-1EA9-4ec4-B1F0-D2E86694E0D0")
             End If
 
             TrataRegionalization()

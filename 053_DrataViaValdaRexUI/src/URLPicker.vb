@@ -33,7 +33,7 @@ Public Class URLPicker
                 Value = ""
             End If
 
-            Dim p As PortalPage = PortalPage.GetPageFromURL(Value)
+            Dim p As ValueObjects.PortalPage = Management.PortalPage.GetPageFromURL(Value)
             ' A value that resolves to no portal page is kept as free text, and the picker is
             ' reset.
             If p Is Nothing Then

@@ -17,6 +17,7 @@ Imports DrataVia.Logs
 Imports DrataVia.Globalization
 Imports DrataVia.ValdaRex.Management.Settings
 Imports DrataVia.ServerControls
+Imports Membership = System.Web.Security.Membership
 
 Partial Public Class UserEdit
     Inherits System.Web.UI.Page

@@ -27,7 +27,7 @@ Public Class Users
             TrataRegionalization()
             'Genera Scripts
             InicializaScripts()
-            If Not Settings.Request.EncapsulateUsers Then phportal.Visible = False
+            If Not Management.Settings.Request.EncapsulateUsers Then phportal.Visible = False
         Else
             ' Every postback clears all caches before it deletes or rebinds.
             LoadUsers(True)
@@ -177,7 +177,7 @@ Public Class Users
     Private Sub Page_LoadComplete(sender As Object, e As EventArgs) Handles Me.LoadComplete
         ' LoadComplete runs after postback events, so the id reflects the portal picked in this
         ' request.
-        If Settings.Request.EncapsulateUsers Then
+        If Management.Settings.Request.EncapsulateUsers Then
             SelectedPortalId.Value = Encryption.EncNumber(portalpicker.CurrentPortal)
         Else
             SelectedPortalId.Value = Encryption.EncNumber(ValueObjects.Constants.MainSubPortal)

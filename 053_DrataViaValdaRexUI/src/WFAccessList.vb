@@ -15,7 +15,7 @@ Imports DrataVia.Globalization
 Public Class WFAccessList
     Inherits UserControl
 
-    Protected WithEvents CommonAccess As AccessList
+    Protected WithEvents CommonAccess As ServerControls.AccessList
 
     Public Property AllowCustom() As Boolean
         Get

@@ -199,11 +199,11 @@ Public Class WFPagePicker
     Public Property PageURL() As String
         Get
             If CurrentPage <> 0 Then
-                Return Settings.ClearSiteUrl(PortalPage.GetURL(CurrentPage), Settings.Request.SiteURL)
+                Return Management.Settings.ClearSiteUrl(Management.PortalPage.GetURL(CurrentPage), Management.Settings.Request.SiteURL)
             ElseIf CurrentArea <> 0 Then
-                Return Settings.ClearSiteUrl(Area.GetURL(CurrentArea), Settings.Request.SiteURL)
+                Return Management.Settings.ClearSiteUrl(Management.Area.GetURL(CurrentArea), Management.Settings.Request.SiteURL)
             ElseIf CurrentPortal <> 0 Then
-                Return Settings.ClearSiteUrl(Portal.GetURL(CurrentPortal), Settings.Request.SiteURL)
+                Return Management.Settings.ClearSiteUrl(Management.Portal.GetURL(CurrentPortal), Management.Settings.Request.SiteURL)
             Else
                 Return ""
             End If
@@ -229,10 +229,10 @@ Public Class WFPagePicker
             ' the list.
             LoadPortals()
             If PageId <> 0 Then
-                Dim p = PortalPage.GetInfo(PageId)
+                Dim p = Management.PortalPage.GetInfo(PageId)
                 Initialize(p)
             ElseIf (AreaId <> 0) Then
-                Dim a = Area.GetInfo(AreaId)
+                Dim a = Management.Area.GetInfo(AreaId)
                 Initialize(a)
                 TrySelectPortal(a.Portal.Id)
                 TrySelectArea(a)
@@ -241,7 +241,7 @@ Public Class WFPagePicker
             End If
         End If
     End Sub
-    Public Sub SelectArea(ByVal area As Area)
+    Public Sub SelectArea(ByVal area As ValueObjects.Area)
         LoadPortals()
         Initialize(area)
 
@@ -249,14 +249,14 @@ Public Class WFPagePicker
     Private Sub InitializePageURL(ByVal PageURL As String)
 
         LoadPortals()
-        Initialize(PortalPage.GetPageFromURL(PageURL))
+        Initialize(Management.PortalPage.GetPageFromURL(PageURL))
 
     End Sub
     ''' <summary>
     ''' Nothing or Id 0 falls back to the first portal entry, so the portal list must not be
     ''' empty here.
     ''' </summary>
-    Private Sub Initialize(ByVal objArea As Area)
+    Private Sub Initialize(ByVal objArea As ValueObjects.Area)
         If objArea Is Nothing OrElse objArea.Id = 0 Then
             SelectPortal(CInt(ddlPortal.Items(0).Value))
         Else
@@ -270,7 +270,7 @@ Public Class WFPagePicker
     ''' The fallback reads ddlArea.Items(0), so at least one area or the placeholder must exist
     ''' after the portal is selected.
     ''' </summary>
-    Private Sub Initialize(ByVal objpage As PortalPage)
+    Private Sub Initialize(ByVal objpage As ValueObjects.PortalPage)
         If objpage Is Nothing OrElse objpage.Id = 0 Then
             SelectPortal(CInt(ddlPortal.Items(0).Value))
             TrySelectArea(CInt(ddlArea.Items(0).Value))
@@ -401,7 +401,7 @@ Public Class WFPagePicker
         ' the user's selection on repeated calls.
         If ddlPortal.Items.Count <= 1 Then
             ClearLists(True, False, False)
-            For Each p As Portal In PortalCore.Lists.Portal.LoadPortals(ForceCheckEvenForSiteAdmin, AdminMode)
+            For Each p As ValueObjects.Portal In PortalCore.Lists.Portal.LoadPortals(ForceCheckEvenForSiteAdmin, AdminMode)
                 ' The main sub-portal is skipped when AddSitePortal is False.
                 If p.Id <> ValueObjects.Constants.MainSubPortal OrElse AddSitePortal Then
                     ddlPortal.Items.Add(New ListItem(p.Name, CStr(p.Id)))
@@ -425,17 +425,17 @@ Public Class WFPagePicker
         If AdminMode = False Then
             SelectPortal(portalId)
         Else
-            If Security.User.IsInRoles(Portal.GetInfo(portalId).AdminId, ForceCheckEvenForSiteAdmin) = True Then
+            If Security.User.IsInRoles(Management.Portal.GetInfo(portalId).AdminId, ForceCheckEvenForSiteAdmin) = True Then
                 SelectPortal(portalId)
             End If
         End If
     End Sub
     Private Sub TrySelectArea(ByVal areaId As Integer)
-        Dim objArea As Area = Area.GetInfo(areaId)
+        Dim objArea As ValueObjects.Area = Management.Area.GetInfo(areaId)
         If objArea IsNot Nothing Then TrySelectArea(objArea)
 
     End Sub
-    Private Sub TrySelectArea(ByVal objArea As Area)
+    Private Sub TrySelectArea(ByVal objArea As ValueObjects.Area)
         If ShowArea Or ShowPage Then
             If AdminMode = False Then
                 SelectArea(objArea.Id)
@@ -447,14 +447,14 @@ Public Class WFPagePicker
         End If
     End Sub
     Private Sub TrySelectPage(ByVal pageId As Integer)
-        Dim objPage As PortalPage = PortalPage.GetInfo(pageId)
+        Dim objPage As ValueObjects.PortalPage = Management.PortalPage.GetInfo(pageId)
         If objPage IsNot Nothing Then TrySelectPage(objPage)
 
     End Sub
     ''' <summary>
     ''' In admin mode the page's editors role decides, not its readers.
     ''' </summary>
-    Private Sub TrySelectPage(ByVal objPage As PortalPage)
+    Private Sub TrySelectPage(ByVal objPage As ValueObjects.PortalPage)
         If ShowPage Then
             If AdminMode = False Then
                 SelectPage(objPage.Id)
@@ -517,9 +517,9 @@ Public Class WFPagePicker
     ''' In admin mode only areas whose admin role the user holds are kept. The area with Id 1 is
     ''' also kept for members of the site administrator role.
     ''' </summary>
-    Private Function ListAreas() As IEnumerable(Of Area)
+    Private Function ListAreas() As IEnumerable(Of ValueObjects.Area)
         Dim loadmode = IIf(AdminMode, "AdminArea", "FullPage")
-        Dim allAreas = (From a As Area In PortalCore.Lists.Portal.GetAreas(loadmode, CurrentPortal)).ToArray()
+        Dim allAreas = (From a As ValueObjects.Area In PortalCore.Lists.Portal.GetAreas(loadmode, CurrentPortal)).ToArray()
         If loadmode = "AdminArea" Then
             Return (From a In allAreas
                     Where Security.User.IsInRoles(a.AdminId) OrElse (a.Id = 1 AndAlso Security.User.IsInRoles(ValueObjects.Constants.SiteAdministratorId))
@@ -532,7 +532,7 @@ Public Class WFPagePicker
         ClearLists(False, False, True)
         If CurrentArea <> 0 Then
             Dim loadmode = IIf(AdminMode, "AdminArea", "FullPage")
-            For Each p As PortalPage In PortalCore.Lists.Portal.GetPages(loadmode, CurrentArea)
+            For Each p As ValueObjects.PortalPage In PortalCore.Lists.Portal.GetPages(loadmode, CurrentArea)
                 If loadmode <> "AdminPage" OrElse Security.User.IsInRoles(p.Readers) = True Then
                     ddlPage.Items.Add(New ListItem(p.Title, CStr(p.Id)))
                 End If

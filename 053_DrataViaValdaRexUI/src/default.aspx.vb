@@ -29,11 +29,11 @@ Partial Public Class _Default
         ' The order sets precedence: pagid wins over areaid, which wins over portalid; each value
         ' is an encoded number decoded before lookup.
         If (Not Request("pagid") Is Nothing) AndAlso (Request("pagid") <> "") Then
-            Response.Redirect(PortalPage.GetURL(DrataVia.Library.Encryption.DecNumber(Request("pagid"))))
+            Response.Redirect(Management.PortalPage.GetURL(DrataVia.Library.Encryption.DecNumber(Request("pagid"))))
         ElseIf (Not Request("areaid") Is Nothing) AndAlso (Request("areaid") <> "") Then
-            Response.Redirect(Area.GetURL(DrataVia.Library.Encryption.DecNumber(Request("areaid"))))
+            Response.Redirect(Management.Area.GetURL(DrataVia.Library.Encryption.DecNumber(Request("areaid"))))
         ElseIf (Not Request("portalid") Is Nothing) AndAlso (Request("portalid") <> "") Then
-            Response.Redirect(Portal.GetURL(DrataVia.Library.Encryption.DecNumber(Request("portalid"))))
+            Response.Redirect(Management.Portal.GetURL(DrataVia.Library.Encryption.DecNumber(Request("portalid"))))
         ElseIf (Request.IsAuthenticated) Then
             'Redirect To Default Page
             Response.Redirect("default.ashx")

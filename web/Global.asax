@@ -1,0 +1,1 @@
+<%@ Application Language="C#" Inherits="DrataVia.ValdaRex.UI.Global_asax" %>

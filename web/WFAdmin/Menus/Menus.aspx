@@ -1,0 +1,25 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.Menus2" MasterPageFile="~/WFAdmin/AdmMaster.Master" %>
+<%@ Register Src="~/WFControls/WFPagePicker.ascx" TagPrefix="uc" TagName="WFPagePicker" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<asp:Content ContentPlaceHolderID="MainContent" runat="server">
+<asp:HyperLink ID="lnkadd" runat="server" />
+<asp:HyperLink ID="lnkedit" runat="server" />
+<asp:HyperLink ID="lnkdelete" runat="server" />
+<asp:HyperLink ID="lnkrefresh" runat="server" />
+<asp:HyperLink ID="lnkupload" runat="server" />
+<asp:LinkButton ID="lnkdownload" runat="server" />
+<asp:HyperLink ID="lnktranslations" runat="server" />
+<asp:LinkButton ID="lnkclearcache" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" />
+<asp:Button ID="btnbuscar" runat="server" />
+<asp:ObjectDataSource ID="MenuODS" runat="server" />
+<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<telerik:RadGrid ID="grdMenu" runat="server" />
+<asp:HiddenField ID="PostBackHidden" runat="server" />
+<asp:HiddenField ID="SelectedPortalId" runat="server" />
+<wf:WindowManager ID="EditWindow" runat="server" />
+<telerik:RadWindow ID="EditDialog" runat="server" />
+<telerik:RadWindow ID="ImportDialog" runat="server" />
+</asp:Content>

@@ -1,0 +1,20 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.Areas" MasterPageFile="~/WFAdmin/AdmMaster.Master" %>
+<%@ Register Src="~/WFControls/WFPagePicker.ascx" TagPrefix="uc" TagName="WFPagePicker" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<asp:Content ContentPlaceHolderID="MainContent" runat="server">
+<asp:HyperLink ID="lnkadd" runat="server" />
+<asp:HyperLink ID="lnkedit" runat="server" />
+<asp:HyperLink ID="lnkdelete" runat="server" />
+<asp:HyperLink ID="lnkrefresh" runat="server" />
+<asp:LinkButton ID="lnkExport" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" />
+<asp:Button ID="btnbuscar" runat="server" />
+<asp:ObjectDataSource ID="AreaODS" runat="server" />
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<telerik:RadGrid ID="grdArea" runat="server" />
+<asp:HiddenField ID="PostBackHidden" runat="server" />
+<asp:HiddenField ID="SelectedPortalId" runat="server" />
+<wf:WindowManager ID="EditWindow" runat="server" />
+<telerik:RadWindow ID="EditDialog" runat="server" />
+</asp:Content>

@@ -1,0 +1,23 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.LogsAudit" MasterPageFile="~/WFAdmin/AdmMaster.Master" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<asp:Content ContentPlaceHolderID="MainContent" runat="server">
+<asp:Label ID="lblcategory" runat="server" />
+<asp:DropDownList ID="lstcategory" runat="server" />
+<asp:Label ID="lbldatefrom" runat="server" />
+<wf:DatePicker ID="datefrom" runat="server" />
+<asp:Label ID="lbldateto" runat="server" />
+<wf:DatePicker ID="dateto" runat="server" />
+<asp:Button ID="btnbuscar" runat="server" />
+<asp:HyperLink ID="lnkdelete" runat="server" />
+<asp:HyperLink ID="lnkrefresh" runat="server" />
+<asp:LinkButton ID="lnkExport" runat="server" />
+<asp:ObjectDataSource ID="LogAuditODS" runat="server" />
+<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<telerik:RadGrid ID="grdLog" runat="server" />
+<asp:HiddenField ID="PostBackHidden" runat="server" />
+<telerik:RadGrid ID="printgrid" runat="server" />
+<wf:WindowManager ID="EditWindow" runat="server" />
+<telerik:RadWindow ID="EditDialog" runat="server" />
+</asp:Content>

@@ -1,0 +1,17 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.Menus1" MasterPageFile="~/WFAdmin/AdmMaster.Master" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<asp:Content ContentPlaceHolderID="MainContent" runat="server">
+<asp:Label ID="lbldatefrom" runat="server" />
+<wf:DatePicker ID="datefrom" runat="server" />
+<asp:Label ID="lbldateto" runat="server" />
+<wf:DatePicker ID="dateto" runat="server" />
+<asp:Button ID="btnbuscar" runat="server" />
+<asp:HyperLink ID="lnkrefresh" runat="server" />
+<asp:LinkButton ID="lnkExport" runat="server" />
+<asp:HiddenField ID="PostBackHidden" runat="server" />
+<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<telerik:RadHtmlChart ID="chtAccess" runat="server" />
+<telerik:RadGrid ID="grdLog" runat="server" />
+</asp:Content>

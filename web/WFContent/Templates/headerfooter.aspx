@@ -1,0 +1,12 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.HeaderFooter1" %>
+<%@ Register TagPrefix="WFC" Namespace="DrataVia.ValdaRex.Controls.Content" Assembly="DrataVia.ValdaRex.Controls" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"></head>
+<body>
+<form runat="server">
+<WFC:PageToolBar ID="WFPageToolBar" runat="server" />
+<WFC:Repository ID="headerfooter" runat="server" />
+</form>
+</body>
+</html>

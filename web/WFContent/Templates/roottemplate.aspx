@@ -1,0 +1,27 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.roottemplate" %>
+<%@ Register Src="~/WFControls/Tutorial.ascx" TagPrefix="uc" TagName="Tutorial" %>
+<%@ Register TagPrefix="WFC" Namespace="DrataVia.ValdaRex.Controls.Content" Assembly="DrataVia.ValdaRex.Controls" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"></head>
+<body>
+<form runat="server">
+<uc:Tutorial ID="Tutorial" runat="server" />
+<WFC:PageBanner ID="WFPageBanner" runat="server" />
+<WFC:Repository ID="Top" runat="server" />
+<WFC:Repository ID="Left" runat="server" />
+<WFC:Repository ID="Main" runat="server" />
+<WFC:Repository ID="Bottom" runat="server" />
+<telerik:RadWindow ID="BaseWindow" runat="server" />
+<wf:Menu ID="MainMenu" runat="server" />
+<input id="btnlogin" runat="server" type="button" />
+<asp:Button ID="btlogoff" runat="server" />
+<input id="btnedit" runat="server" type="button" />
+<asp:HyperLink ID="lnkapprove" runat="server" />
+<input id="btnadmin" runat="server" type="button" />
+<WFC:PageToolBar ID="WFPageToolBar" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,39 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.newtemplate" %>
+<%@ Register Src="~/WFControls/Tutorial.ascx" TagPrefix="uc" TagName="Tutorial" %>
+<%@ Register TagPrefix="WFC" Namespace="DrataVia.ValdaRex.Controls.Content" Assembly="DrataVia.ValdaRex.Controls" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"></head>
+<body>
+<form runat="server">
+<uc:Tutorial ID="Tutorial" runat="server" />
+<div id="registrationmodal" runat="server"></div>
+<asp:UpdatePanel ID="pnlRegistration" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<WFC:Registration ID="WFRegistration" runat="server" />
+<WFC:PageBanner ID="WFPageBanner" runat="server" />
+<img id="imagelogo" runat="server" />
+<img id="imagelogo2" runat="server" />
+<asp:PlaceHolder ID="phUserInfo" runat="server" />
+<img id="imgUser" runat="server" />
+<asp:Label ID="nomedapessoalabel" runat="server" />
+<asp:Label ID="meudadosbutton" runat="server" />
+<asp:Label ID="logoffbutton" runat="server" />
+<asp:Label ID="portalbuttonlabel" runat="server" />
+<asp:Label ID="studiobuttonlabel" runat="server" />
+<asp:Label ID="editarportallabel" runat="server" />
+<WFC:Repository ID="Top" runat="server" />
+<WFC:Repository ID="Left" runat="server" />
+<WFC:Repository ID="Main" runat="server" />
+<WFC:Repository ID="Bottom" runat="server" />
+<asp:PlaceHolder ID="phWorkflow" runat="server" />
+<wf:Menu ID="MainMenu" runat="server" />
+<input id="btnlogin" runat="server" type="button" />
+<asp:Button ID="btlogoff" runat="server" />
+<input id="btnedit" runat="server" type="button" />
+<asp:HyperLink ID="lnkapprove" runat="server" />
+<input id="btnadmin" runat="server" type="button" />
+<WFC:PageToolBar ID="WFPageToolBar" runat="server" />
+</form>
+</body>
+</html>

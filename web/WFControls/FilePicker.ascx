@@ -1,0 +1,3 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.FilePicker" %>
+<asp:DropDownList ID="lstfiles" runat="server" />
+<asp:FileUpload ID="fileuploader" runat="server" />
