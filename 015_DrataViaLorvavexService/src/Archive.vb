@@ -32,14 +32,14 @@ Public Class Archive
             Dim SampleProcessoInfo = WFWorkflow.Services.Processo.GetInfo(1)
 
             Dim ProcessoInfo As Processo
-            Dim ItemInfo As ItemWorkflow
+            Dim ItemInfo As ItemWorkflowFinalizado
             Dim HasProcessoFlag As Integer = 0
-            Dim ItemList As IEnumerable(Of ItemWorkflow) = Nothing
+            Dim ItemList As IEnumerable(Of ItemWorkflowFinalizado) = Nothing
             Dim ItemPath As String
             Dim ArchivePath As String
             Dim ArchiveZipFileName As String
             Dim ZipFn As String
-            Dim ItemProcessoList As IEnumerable(Of ItemProcesso) = Nothing
+            Dim ItemProcessoList As IEnumerable(Of WFWorkflow.Objects.Interfaces.IWItemProcesso) = Nothing
 
             If Not ProcessoList Is Nothing Then
                 For Each ProcessoInfo In ProcessoList
@@ -111,7 +111,7 @@ Public Class Archive
 
                                             ' Process The ProcessoList
                                             If Not ItemInfo.Processos Is Nothing Then
-                                                Dim sbProcessos As New Text.StringBuilder, svrProcessos As String
+                                                Dim sbProcessos As New System.Text.StringBuilder, svrProcessos As String
                                                 Dim UserList As New List(Of String)
 
                                                 ItemProcessoList = WFWorkflow.Services.ItemProcesso.List(ItemInfo.Id)
@@ -210,7 +210,7 @@ Public Class Archive
     ''' folder&gt;\Workflow\&lt;Alias&gt;_&lt;Id:000&gt;\Item_&lt;Id:0000&gt;\". For example,
     ''' process 7 and item 42 give "...\Workflow\Compras_007\Item_0042\".
     ''' </summary>
-    Private Shared Function GetItemPath(ProcessoInfo As Processo, ItemInfo As ItemWorkflow) As String
+    Private Shared Function GetItemPath(ProcessoInfo As Processo, ItemInfo As ItemWorkflowFinalizado) As String
 
         Dim sbPath As New System.Text.StringBuilder
         sbPath.Append(Settings.GetSetting("WFTools.AppDataPath", String.Empty))

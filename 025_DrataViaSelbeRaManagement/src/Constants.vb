@@ -1,6 +1,11 @@
 Public Class Constants
 
     ''' <summary>
+    ''' Joins the parts of one procedure parameter (name, type, length, value) that DataTools.Execute splits.
+    ''' </summary>
+    Public Const Separador As String = "þ"
+
+    ''' <summary>
     ''' An empty alias falls back to the configured connection alias. Each read builds a
     ''' Connection, and providers other than those listed throw instead of yielding a default
     ''' prefix.

@@ -1,4 +1,4 @@
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports DrataVia.SelbeRa.Structs.Constantes
 Imports DrataVia.SelbeRa.Structs
 Imports DrataVia.Monitoring.Events
@@ -12,7 +12,7 @@ Public Class DLFormModuloInfo
 
     Public Function Add(ByVal confFormModuloInfo As confFormModuloInfo, ByVal UserID As Integer) As Boolean
         Dim objCommand As New DACommand("frm_AddFormModuloInfo")
-        Dim objDataAccess As New DataAccess
+        Dim objDataAccess As New Data.DataAccess
         ' The session opens before the Try, so a failure here reaches the caller without logging
         ' or cleanup.
         Dim strSession As String = objDataAccess.StartSession(GetConnectionAlias)
@@ -45,7 +45,7 @@ Public Class DLFormModuloInfo
 
     Public Function GetInfo(ByVal intModuloInfoId As Integer, ByVal UserID As Integer) As confFormModuloInfo
         Dim objCommand As New DACommand("frm_GetFormModuloInfo")
-        Dim objDataAccess As New DataAccess
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(GetConnectionAlias)
 
         objCommand.CommandType = CommandType.StoredProcedure

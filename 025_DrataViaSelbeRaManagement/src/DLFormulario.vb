@@ -4,7 +4,7 @@ Imports DrataVia.Data
 Imports DrataVia.Library
 Imports DrataVia.Monitoring
 Imports DrataVia.Objects
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports DrataVia.SelbeRa.Structs
 Imports DrataVia.ConnectionString
 Imports DrataVia.Providers
@@ -22,8 +22,8 @@ Public Class DLFormulario
     ''' Returns the new form id read from the scalar result, or 0 when the call fails.
     ''' </summary>
     Public Function Add(ByVal confFormulario As confFormulario, ByVal UserID As Integer) As Integer
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand("frm_AddFormulario")
-        Dim objDataAccess As New DataAccess
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand("frm_AddFormulario")
+        Dim objDataAccess As New Data.DataAccess
         ' The session opens before the Try. Every path below closes and disposes it in
         ' Finally, the same pattern used by each method here.
         Dim strSession As String = objDataAccess.StartSession(Constantes.GetConnectionAlias)
@@ -66,8 +66,8 @@ Public Class DLFormulario
                          Optional ByVal pblnApenasAtivos As Boolean = True,
                          Optional ByVal pblnFormSistema As Boolean = True) As System.Data.DataTable
 
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand("frm_ListFormularios")
-        Dim objDataAccess As New DataAccess
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand("frm_ListFormularios")
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(Constantes.GetConnectionAlias)
         objCommand.CommandType = CommandType.StoredProcedure
 
@@ -87,9 +87,9 @@ Public Class DLFormulario
                 objCommand.Parameters("@IN_N_POR_ID").Value = System.DBNull.Value
             Else
                 'determina a informação do portal para uma determinada area
-                Dim objArea As Area
+                Dim objArea As ValdaRex.ValueObjects.Area
 
-                objArea = Area.GetInfo(pintAreaId)
+                objArea = ValdaRex.Management.Area.GetInfo(pintAreaId)
 
                 ' An area that cannot be resolved, or has Id 0 or less, falls through to the
                 ' unfiltered case below.
@@ -183,8 +183,8 @@ Public Class DLFormulario
             Return objConfFormulario
         End If
 
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand("frm_GetFormulario")
-        Dim objDataAccess As New DataAccess
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand("frm_GetFormulario")
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(Constantes.GetConnectionAlias)
 
         objCommand.CommandType = CommandType.StoredProcedure
@@ -244,8 +244,8 @@ Public Class DLFormulario
             Return objConfFormulario
         End If
 
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand("frm_GetFormulario_Apelido")
-        Dim objDataAccess As New DataAccess
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand("frm_GetFormulario_Apelido")
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(SelbeRa.Structs.Constantes.GetConnectionAlias)
 
         objCommand.CommandType = CommandType.StoredProcedure
@@ -293,15 +293,15 @@ Public Class DLFormulario
 
     Public Function GetCodigoByUser(ByVal strApelido As String, ByVal UserID As Integer) As String()
         Dim astrRetorno() As String
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand("frm_GetCodigoByUserOLD")
-        Dim objDataAccess As New DataAccess
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand("frm_GetCodigoByUserOLD")
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(SelbeRa.Structs.Constantes.GetConnectionAlias)
 
         ' Column names come from settings. The second argument is the value used when the
         ' setting is absent.
-        Dim pstrCampoAutomatico As String = Settings.GetSetting("SelbeRa.CampoChave", "CodigoAutomatico")
-        Dim pstrCampoUsuario As String = Settings.GetSetting("SelbeRa.CampoUsuario", "CodigoUsuario")
-        Dim pstrCampoGUID As String = Settings.GetSetting("SelbeRa.CampoGUID", "GUID")
+        Dim pstrCampoAutomatico As String = Library.Settings.GetSetting("SelbeRa.CampoChave", "CodigoAutomatico")
+        Dim pstrCampoUsuario As String = Library.Settings.GetSetting("SelbeRa.CampoUsuario", "CodigoUsuario")
+        Dim pstrCampoGUID As String = Library.Settings.GetSetting("SelbeRa.CampoGUID", "GUID")
         objCommand.CommandType = CommandType.StoredProcedure
         objCommand.Parameters.Add(New DAParameter("@IN_C_FORM_APELIDO", DATypes.dtString, 30))
         objCommand.Parameters("@IN_C_FORM_APELIDO").Value = strApelido
@@ -336,8 +336,8 @@ Public Class DLFormulario
 
     Public Function Del(ByVal pintFormId As Integer, ByVal UserID As Integer) As Boolean
 
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand("frm_DelFormulario")
-        Dim objDataAccess As New DataAccess
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand("frm_DelFormulario")
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(Constantes.GetConnectionAlias)
         Dim intResult As Boolean
 
@@ -369,8 +369,8 @@ Public Class DLFormulario
 
     Public Function Update(ByVal confFormulario As confFormulario, ByVal UserID As Integer) As Integer
 
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand("frm_UpdFormulario")
-        Dim objDataAccess As New DataAccess
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand("frm_UpdFormulario")
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(Constantes.GetConnectionAlias)
         Dim intResult As Integer
 
@@ -408,8 +408,8 @@ Public Class DLFormulario
 
     Public Function ExisteTitulo(ByVal pintFormID As Integer, ByVal pstrTitulo As String, ByVal UserID As Integer) As Boolean
 
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand("frm_ExisteTitulo")
-        Dim objDataAccess As New DataAccess
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand("frm_ExisteTitulo")
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(Constantes.GetConnectionAlias)
 
         objCommand.CommandType = CommandType.StoredProcedure
@@ -452,7 +452,7 @@ Public Class DLFormulario
     Public Function ExisteApelido(ByVal pstrApelido As String, ByVal UserID As Integer) As Boolean
 
         Dim objCommand As New DACommand("frm_ExisteApelido")
-        Dim objDataAccess As New DataAccess
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(Constantes.GetConnectionAlias)
 
         objCommand.CommandType = CommandType.StoredProcedure
@@ -482,8 +482,8 @@ Public Class DLFormulario
 
     Public Function ExisteCampo(ByVal pstrTabela As String, ByVal pstrCampo As String, ByVal UserID As Integer) As Integer
 
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand("frm_ExisteCampo")
-        Dim objDataAccess As New DataAccess
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand("frm_ExisteCampo")
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(Constantes.GetConnectionAlias)
 
         objCommand.CommandType = CommandType.StoredProcedure
@@ -514,8 +514,8 @@ Public Class DLFormulario
 
     Public Function ExcluirTabela(ByVal pstrApelido As String, ByVal UserID As Integer) As Boolean
 
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand("frm_DropTable")
-        Dim objDataAccess As New DataAccess
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand("frm_DropTable")
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(Constantes.GetConnectionAlias)
 
         objCommand.CommandType = CommandType.StoredProcedure
@@ -551,9 +551,9 @@ Public Class DLFormulario
     ''' </summary>
     Public Function ExecutaScript(ByVal strScript As String, ByVal UserID As Integer) As String
 
-        Dim objCommand As New DrataVia.Providers.DAControls.DACommand(strScript)
+        Dim objCommand As New DrataVia.DataAccess.Controls.DACommand(strScript)
         Dim TMsg As String = ""
-        Dim objDataAccess As New DataAccess
+        Dim objDataAccess As New Data.DataAccess
         Dim strSession As String = objDataAccess.StartSession(Constantes.GetConnectionAlias)
 
         objCommand.CommandType = CommandType.Text

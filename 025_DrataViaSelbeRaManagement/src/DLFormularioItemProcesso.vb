@@ -1,6 +1,6 @@
 Imports System.Web
 Imports DrataVia.Providers
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports DrataVia.Data
 Imports DrataVia.SelbeRa.Structs
 Imports DrataVia.Monitoring
@@ -19,7 +19,7 @@ Public Class DLFormularioItemProcesso
     Public Function Add(ByVal intItemWorkflowId As Integer, ByVal intCodigoAutomatico As Integer, ByVal strApelidoForm As String, ByVal strGUID As String, Optional ByVal intUserID As Integer = -1, Optional subProcessId As Integer = 0) As Boolean
 
         Dim dacAdd As New DACommand("frm_AddFormItemProcesso")
-        Dim da As New DataAccess
+        Dim da As New Data.DataAccess
         Dim strSessionId As String = da.StartSession(Constantes.GetConnectionAlias())
 
         dacAdd.CommandType = CommandType.StoredProcedure
@@ -67,7 +67,7 @@ Public Class DLFormularioItemProcesso
     ''' </summary>
     Public Function List(Optional ByVal intItemWorkflowId As Integer = 0, Optional ByVal intCodigoAutomatico As Integer = 0, Optional ByVal strApelidoForm As String = "", Optional ByVal strGUID As String = "", Optional subProcessId As Integer = 0) As DataTable
         Dim dacList As New DACommand("frm_ListFormItemProcesso")
-        Dim da As New DataAccess
+        Dim da As New Data.DataAccess
         Dim strSessionId As String = da.StartSession(Constantes.GetConnectionAlias())
 
         dacList.CommandType = CommandType.StoredProcedure
@@ -120,7 +120,7 @@ Public Class DLFormularioItemProcesso
     ''' </summary>
     Public Function GetItemGuid(itemWorkflowId As Integer, codigoAutomatico As Integer, apelidoForm As String, Optional subProcessId As Integer = 0) As String
         Dim dacList As New DACommand("frm_ListFormItemProcesso")
-        Dim da As New DataAccess
+        Dim da As New Data.DataAccess
         Dim strSessionId As String = da.StartSession(Constantes.GetConnectionAlias())
 
 
@@ -172,7 +172,7 @@ Public Class DLFormularioItemProcesso
     ''' </summary>
     Public Function GetCodigoAutomaticoByGUID(itemWorkflowId As Integer, strGUID As String) As Integer
         Dim dacList As New DACommand("frm_ListFormItemProcesso")
-        Dim da As New DataAccess
+        Dim da As New Data.DataAccess
         Dim strSessionId As String = da.StartSession(Constantes.GetConnectionAlias())
 
         dacList.CommandType = CommandType.StoredProcedure

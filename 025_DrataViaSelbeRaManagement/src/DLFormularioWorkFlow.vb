@@ -1,5 +1,5 @@
 Imports DrataVia.Providers
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports DrataVia.Data
 Imports DrataVia.SelbeRa.Structs
 Imports DrataVia.Monitoring
@@ -17,7 +17,7 @@ Public Class DLFormularioWorkFlow
     ''' </summary>
     Public Function Add(ByVal confFormularioWorkFlow As confFormularioWorkFlow, ByVal UserID As Integer) As Boolean
         Dim dacAdd As New DACommand("wfm_AddWFFormulario")
-        Dim da As New DataAccess
+        Dim da As New Data.DataAccess
         Dim strSessionId As String = da.StartSession(Constantes.GetConnectionAlias())
 
         dacAdd.CommandType = CommandType.StoredProcedure
@@ -76,7 +76,7 @@ Public Class DLFormularioWorkFlow
         End If
 
         Dim dacInfo As New DACommand("wfm_GetWFFormulario")
-        Dim da As New DataAccess
+        Dim da As New Data.DataAccess
         Dim strSessionId As String = da.StartSession(Constantes.GetConnectionAlias())
 
         dacInfo.CommandType = CommandType.StoredProcedure
@@ -154,7 +154,7 @@ Public Class DLFormularioWorkFlow
     Public Function Del(ByVal pintAtividadeId As Integer, ByVal UserID As Integer) As Boolean
 
         Dim dacDel As New DACommand("wfm_DelWFFormulario")
-        Dim da As New DataAccess
+        Dim da As New Data.DataAccess
         Dim strSessionId As String = da.StartSession(Constantes.GetConnectionAlias())
 
         dacDel.CommandType = CommandType.StoredProcedure

@@ -9,19 +9,19 @@ Public Class DLModulo
 
     Public Function Add(ByVal parModulo As DrataVia.SelbeRa.Structs.confModulo, ByVal UserID As Integer) As Integer
 
-        Dim objDB As New Providers.DAControls.DACommand("frm_AddModulo")
+        Dim objDB As New DataAccess.Controls.DACommand("frm_AddModulo")
         objDB.CommandType = System.Data.CommandType.StoredProcedure
         ' The sizes 40, 15, 100, 150 and 150 match the output parameters in GetInfo and the inputs
         ' in Update. Change them together.
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_TITULO", Providers.DAControls.DATypes.DBVarChar, 40))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_TITULO", DataAccess.Controls.DATypes.DBVarChar, 40))
         objDB.Parameters("@IN_MOD_C_TITULO").Value = parModulo.Titulo
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_NOME_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 15))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_NOME_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 15))
         objDB.Parameters("@IN_MOD_C_NOME_CONTROLE").Value = parModulo.NomeControle
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_TIPO_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 100))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_TIPO_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 100))
         objDB.Parameters("@IN_MOD_C_TIPO_CONTROLE").Value = parModulo.TipoControle
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_ICONE", Providers.DAControls.DATypes.DBVarChar, 150))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_ICONE", DataAccess.Controls.DATypes.DBVarChar, 150))
         objDB.Parameters("@IN_MOD_C_ICONE").Value = parModulo.Icone
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_IMAGEM_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 150))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_IMAGEM_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 150))
         objDB.Parameters("@IN_MOD_C_IMAGEM_CONTROLE").Value = parModulo.ImagemControle
 
         Dim objDA As Data.DataAccess = New Data.DataAccess
@@ -53,9 +53,9 @@ Public Class DLModulo
 
     Public Function Del(ByVal parId As Integer, ByVal UserID As Integer) As Boolean
 
-        Dim objDB As New Providers.DAControls.DACommand("frm_DelModulo")
+        Dim objDB As New DataAccess.Controls.DACommand("frm_DelModulo")
         objDB.CommandType = System.Data.CommandType.StoredProcedure
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_N_CODIGO", Providers.DAControls.DATypes.DBInt))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_N_CODIGO", DataAccess.Controls.DATypes.DBInt))
         objDB.Parameters("@IN_MOD_N_CODIGO").Value = parId
 
         Dim retorno As Boolean = False
@@ -89,26 +89,26 @@ Public Class DLModulo
     ''' </summary>
     Public Function GetInfo(ByVal parId As Integer, ByVal UserID As Integer) As DrataVia.SelbeRa.Structs.confModulo
 
-        Dim objDB As New Providers.DAControls.DACommand("frm_GetModulo")
+        Dim objDB As New DataAccess.Controls.DACommand("frm_GetModulo")
         objDB.CommandType = System.Data.CommandType.StoredProcedure
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_N_CODIGO", Providers.DAControls.DATypes.DBInt))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_N_CODIGO", DataAccess.Controls.DATypes.DBInt))
         objDB.Parameters("@IN_MOD_N_CODIGO").Value = parId
         ' The owner and item ids come back as 36-character fixed-width values.
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_OWNERID", Providers.DAControls.DATypes.DBChar, 36))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_OWNERID", DataAccess.Controls.DATypes.DBChar, 36))
         objDB.Parameters("@OUT_MOD_C_OWNERID").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_ITEMID", Providers.DAControls.DATypes.DBChar, 36))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_ITEMID", DataAccess.Controls.DATypes.DBChar, 36))
         objDB.Parameters("@OUT_MOD_C_ITEMID").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_TITULO", Providers.DAControls.DATypes.DBVarChar, 40))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_TITULO", DataAccess.Controls.DATypes.DBVarChar, 40))
         objDB.Parameters("@OUT_MOD_C_TITULO").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_NOME_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 15))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_NOME_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 15))
         objDB.Parameters("@OUT_MOD_C_NOME_CONTROLE").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_TIPO_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 100))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_TIPO_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 100))
         objDB.Parameters("@OUT_MOD_C_TIPO_CONTROLE").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_ICONE", Providers.DAControls.DATypes.DBVarChar, 150))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_ICONE", DataAccess.Controls.DATypes.DBVarChar, 150))
         objDB.Parameters("@OUT_MOD_C_ICONE").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_IMAGEM_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 150))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_IMAGEM_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 150))
         objDB.Parameters("@OUT_MOD_C_IMAGEM_CONTROLE").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_CATEGORIA", Providers.DAControls.DATypes.DBVarChar, 40))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_CATEGORIA", DataAccess.Controls.DATypes.DBVarChar, 40))
         objDB.Parameters("@OUT_MOD_C_CATEGORIA").Direction = System.Data.ParameterDirection.Output
 
         Dim retorno As New DrataVia.SelbeRa.Structs.confModulo
@@ -174,7 +174,7 @@ Public Class DLModulo
     ''' </summary>
     Public Function List(ByVal UserID As Integer, Optional ByVal pstrCategoria As String = "", Optional ByVal pblnTodos As Boolean = False) As System.Data.DataTable
 
-        Dim objDB As New Providers.DAControls.DACommand("frm_ListModulo")
+        Dim objDB As New DataAccess.Controls.DACommand("frm_ListModulo")
         objDB.CommandType = System.Data.CommandType.StoredProcedure
         Dim objDA As New Data.DataAccess
         Dim NewConnectedID As String
@@ -184,12 +184,12 @@ Public Class DLModulo
 
         Try
             ' An omitted category is sent as an empty string, not as NULL.
-            objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_CATEGORIA", Providers.DAControls.DATypes.DBVarChar, 40))
+            objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_CATEGORIA", DataAccess.Controls.DATypes.DBVarChar, 40))
             objDB.Parameters("@IN_CATEGORIA").Value = pstrCategoria
             ' @IN_TODOS is added only when pblnTodos is True. Otherwise the parameter is left out
             ' entirely and the procedure's own default applies.
             If pblnTodos Then
-                objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_TODOS", Providers.DAControls.DATypes.DBSmallInt))
+                objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_TODOS", DataAccess.Controls.DATypes.DBSmallInt))
                 objDB.Parameters("@IN_TODOS").Value = 1
             End If
             ' On success, the table returned by ExecuteDataTable replaces the empty one created
@@ -215,21 +215,21 @@ Public Class DLModulo
     ''' </summary>
     Public Function Update(ByVal parModulo As DrataVia.SelbeRa.Structs.confModulo, ByVal UserID As Integer) As Boolean
 
-        Dim objDB As New Providers.DAControls.DACommand("frm_UpdModulo")
+        Dim objDB As New DataAccess.Controls.DACommand("frm_UpdModulo")
         objDB.CommandType = System.Data.CommandType.StoredProcedure
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_N_CODIGO", Providers.DAControls.DATypes.DBInt))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_N_CODIGO", DataAccess.Controls.DATypes.DBInt))
         objDB.Parameters("@IN_MOD_N_CODIGO").Value = parModulo.ID
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_TITULO", Providers.DAControls.DATypes.DBVarChar, 40))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_TITULO", DataAccess.Controls.DATypes.DBVarChar, 40))
         objDB.Parameters("@IN_MOD_C_TITULO").Value = parModulo.Titulo
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_NOME_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 15))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_NOME_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 15))
         objDB.Parameters("@IN_MOD_C_NOME_CONTROLE").Value = parModulo.NomeControle
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_TIPO_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 100))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_TIPO_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 100))
         objDB.Parameters("@IN_MOD_C_TIPO_CONTROLE").Value = parModulo.TipoControle
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_ICONE", Providers.DAControls.DATypes.DBVarChar, 150))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_ICONE", DataAccess.Controls.DATypes.DBVarChar, 150))
         objDB.Parameters("@IN_MOD_C_ICONE").Value = parModulo.Icone
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_IMAGEM_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 150))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_IMAGEM_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 150))
         objDB.Parameters("@IN_MOD_C_IMAGEM_CONTROLE").Value = parModulo.ImagemControle
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_MOD_C_CATEGORIA", Providers.DAControls.DATypes.DBVarChar, 40))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_MOD_C_CATEGORIA", DataAccess.Controls.DATypes.DBVarChar, 40))
         objDB.Parameters("@IN_MOD_C_CATEGORIA").Value = parModulo.Categoria
 
         Dim retorno As Boolean
@@ -263,28 +263,28 @@ Public Class DLModulo
     ''' </summary>
     Public Function GetInfoItemID(ByVal pstrItemID As String, ByVal UserID As Integer) As DrataVia.SelbeRa.Structs.confModulo
 
-        Dim objDB As New Providers.DAControls.DACommand("frm_GetModuloItemID")
+        Dim objDB As New DataAccess.Controls.DACommand("frm_GetModuloItemID")
         objDB.CommandType = System.Data.CommandType.StoredProcedure
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@IN_ITEMID", Providers.DAControls.DATypes.DBChar, 36))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_ITEMID", DataAccess.Controls.DATypes.DBChar, 36))
         objDB.Parameters("@IN_ITEMID").Value = pstrItemID
         ' The number comes back as a BigInt output, while GetInfo sends it in as an Int.
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_N_CODIGO", Providers.DAControls.DATypes.DBBigInt))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_N_CODIGO", DataAccess.Controls.DATypes.DBBigInt))
         objDB.Parameters("@OUT_MOD_N_CODIGO").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_OWNERID", Providers.DAControls.DATypes.DBChar, 36))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_OWNERID", DataAccess.Controls.DATypes.DBChar, 36))
         objDB.Parameters("@OUT_MOD_C_OWNERID").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_ITEMID", Providers.DAControls.DATypes.DBChar, 36))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_ITEMID", DataAccess.Controls.DATypes.DBChar, 36))
         objDB.Parameters("@OUT_MOD_C_ITEMID").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_TITULO", Providers.DAControls.DATypes.DBVarChar, 40))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_TITULO", DataAccess.Controls.DATypes.DBVarChar, 40))
         objDB.Parameters("@OUT_MOD_C_TITULO").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_NOME_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 15))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_NOME_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 15))
         objDB.Parameters("@OUT_MOD_C_NOME_CONTROLE").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_TIPO_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 100))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_TIPO_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 100))
         objDB.Parameters("@OUT_MOD_C_TIPO_CONTROLE").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_ICONE", Providers.DAControls.DATypes.DBVarChar, 150))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_ICONE", DataAccess.Controls.DATypes.DBVarChar, 150))
         objDB.Parameters("@OUT_MOD_C_ICONE").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_IMAGEM_CONTROLE", Providers.DAControls.DATypes.DBVarChar, 150))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_IMAGEM_CONTROLE", DataAccess.Controls.DATypes.DBVarChar, 150))
         objDB.Parameters("@OUT_MOD_C_IMAGEM_CONTROLE").Direction = System.Data.ParameterDirection.Output
-        objDB.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_MOD_C_CATEGORIA", Providers.DAControls.DATypes.DBVarChar, 40))
+        objDB.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_MOD_C_CATEGORIA", DataAccess.Controls.DATypes.DBVarChar, 40))
         objDB.Parameters("@OUT_MOD_C_CATEGORIA").Direction = System.Data.ParameterDirection.Output
 
         Dim retorno As New DrataVia.SelbeRa.Structs.confModulo

@@ -9,7 +9,7 @@ Imports System.Collections
 Imports DrataVia.Data
 Imports System.Data
 Imports DrataVia.Providers
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports DrataVia.Monitoring
 Imports DrataVia.DataAccess
 Imports DrataVia.Library
@@ -450,7 +450,7 @@ Public Class DataTools
 
         Try
 
-            Dim command As New DrataVia.Providers.DAControls.DACommand
+            Dim command As New DrataVia.DataAccess.Controls.DACommand
             command.CommandText = ProcedureName
             command.CommandType = CommandType.StoredProcedure
 

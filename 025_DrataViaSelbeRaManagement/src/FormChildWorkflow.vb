@@ -85,23 +85,23 @@ Public Class FormChildWorkflow
     End Function
 
     Public Shared Function ListChildItems(childFormAlias As String, parentFormGuid As String) As System.Data.DataTable
-        Dim __da As DataAccess
+        Dim __da As Data.DataAccess
         Dim __sst As String
-        Dim __cmd As Providers.DAControls.DACommand
+        Dim __cmd As DataAccess.Controls.DACommand
         Dim __dts As System.Data.DataTable
 
         ' Either argument blank returns Nothing without touching the database.
         If (String.IsNullOrWhiteSpace(childFormAlias)) OrElse (String.IsNullOrWhiteSpace(parentFormGuid)) Then Return Nothing
 
-        __cmd = New Providers.DAControls.DACommand("FRM_LISTCHILDITEMS")
+        __cmd = New DataAccess.Controls.DACommand("FRM_LISTCHILDITEMS")
         __cmd.CommandType = System.Data.CommandType.StoredProcedure
 
-        __cmd.Parameters.Add(New Providers.DAControls.DAParameter("@FORMALIAS", Providers.DAControls.DATypes.dbString, 50))
+        __cmd.Parameters.Add(New DataAccess.Controls.DAParameter("@FORMALIAS", DataAccess.Controls.DATypes.dbString, 50))
         __cmd.Parameters("@FORMALIAS").Value = childFormAlias
-        __cmd.Parameters.Add(New Providers.DAControls.DAParameter("@PARENTGUID", Providers.DAControls.DATypes.dbString, 40))
+        __cmd.Parameters.Add(New DataAccess.Controls.DAParameter("@PARENTGUID", DataAccess.Controls.DATypes.dbString, 40))
         __cmd.Parameters("@PARENTGUID").Value = parentFormGuid
 
-        __da = New DataAccess
+        __da = New Data.DataAccess
         __sst = __da.StartSession(GetConnectionAlias())
         ' If execution fails, this empty table is returned, so a failure looks like no rows.
         __dts = New System.Data.DataTable

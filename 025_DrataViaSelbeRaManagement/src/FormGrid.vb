@@ -391,7 +391,7 @@ Friend Module FormGrid
                     ' in GetFilePath. Reusing that id keeps the record id equal to the folder
                     ' name its files were stored under.
                     If String.IsNullOrWhiteSpace(id) Then
-                        id = Guid.NewGuid.ToString
+                        id = System.Guid.NewGuid.ToString
                         row("GUID") = id
                     End If
 
@@ -756,7 +756,7 @@ Friend Module FormGrid
                         ' Nothing.
                         Dim base64data = xml.Attribute("CREDENTIAL")?.Value
                         Dim rawdata = Convert.FromBase64String(base64data)
-                        Dim stringdata = Text.Encoding.UTF8.GetString(rawdata)
+                        Dim stringdata = System.Text.Encoding.UTF8.GetString(rawdata)
                         Dim parts = stringdata.Split(":"c)
 
                         _Username = parts(0)
@@ -2186,7 +2186,7 @@ Friend Module FormGrid
                 ' folder, the final folder and the record share one id.
                 Dim id = TryCast(row("GUID"), String)
                 If String.IsNullOrWhiteSpace(id) Then
-                    id = Guid.NewGuid.ToString
+                    id = System.Guid.NewGuid.ToString
                     row("GUID") = id
                 End If
 
@@ -2375,7 +2375,7 @@ Friend Module FormGrid
             End Set
             Get
                 If Fields?.Any Then
-                    Return Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(Newtonsoft.Json.JsonConvert.SerializeObject(Fields)))
+                    Return Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(Newtonsoft.Json.JsonConvert.SerializeObject(Fields)))
                 End If
 
                 Return String.Empty

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports DrataVia.Data
 Imports DrataVia.Library
 Imports DrataVia.SelbeRa.Management
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports DrataVia.Monitoring
 Imports System.Linq
 Imports System.Web
@@ -101,7 +101,7 @@ Public Class Adapter
   ''' <param name="Command">DACommand com CommandText e Parameters preenchidos</param>
   ''' <remarks></remarks>
   Public Sub Execute(ByVal Command As DACommand) Implements IAdapter.Execute
-    Dim objDA As New DataAccess
+    Dim objDA As New Data.DataAccess
     Dim Alias_Renamed As String = ""
     Try
       Alias_Renamed = objDA.StartSession(ConnectionAlias)
@@ -123,7 +123,7 @@ Public Class Adapter
   Public Function DeleteByPK(ByVal Item As IValueObject) As Boolean Implements IAdapter.DeleteByPK
     Dim objCommand As DACommand
     Dim RetCode As Boolean = True
-    Dim objDA As New DataAccess
+    Dim objDA As New Data.DataAccess
     Dim Alias_Renamed As String = ""
     Try
       objCommand = GetCommand(Item, True)
@@ -151,7 +151,7 @@ Public Class Adapter
   Public Function GetByPK(ByVal Item As IValueObject) As IValueObject Implements IAdapter.GetByPK
     Dim objCommand As DACommand = Nothing
     Dim objRet As System.Data.DataTable
-    Dim objDA As New DataAccess
+    Dim objDA As New Data.DataAccess
     Dim Alias_Renamed As String = ""
     Try
       objCommand = GetCommand(Item, True)
@@ -310,7 +310,7 @@ Public Class Adapter
     Dim i As Integer
     Dim objCommand As New DACommand
     Dim objRet As System.Data.DataTable
-    Dim objDA As New DataAccess
+    Dim objDA As New Data.DataAccess
     Dim Alias_Renamed As String = ""
     Dim objLista As New ValueObjectList
     Try
@@ -348,7 +348,7 @@ Public Class Adapter
   ''' <remarks></remarks>
   Public Function GetItemByCommand(ByVal command As DACommand) As IValueObject Implements IAdapter.GetItemByCommand
     Dim objRet As System.Data.DataTable
-    Dim objDA As New DataAccess
+    Dim objDA As New Data.DataAccess
     Dim Alias_Renamed As String = ""
     ' With no row returned, this empty new instance is the result, never Nothing.
     Dim objReturn As IValueObject = Me.CloneValueObject()
@@ -377,7 +377,7 @@ Public Class Adapter
   Public Function GetListByCommand(ByVal command As DACommand) As ValueObjectList Implements IAdapter.GetListByCommand
     Dim i As Integer
     Dim objRet As System.Data.DataTable
-    Dim objDA As New DataAccess
+    Dim objDA As New Data.DataAccess
     Dim Alias_Renamed As String = ""
     Dim objReturn As New ValueObjectList
     Try
@@ -404,7 +404,7 @@ Public Class Adapter
   Public Function Save(ByVal Item As IValueObject) As IValueObject Implements IAdapter.Save
     Dim objCommand As DACommand
     Dim objRet As System.Data.DataTable
-    Dim objDA As New DataAccess
+    Dim objDA As New Data.DataAccess
     Dim Alias_Renamed As String = ""
     Try
       objCommand = GetCommand(Item)
@@ -534,15 +534,15 @@ Public Class Adapter
         Dim objParameterSize As Object
         objParameterSize = GetCustomAttribute(GetType(Attribute.Size), PropertyName)
         If Not IsNothing(objParameterSize) Then
-          objReturn.Size = CType(objParameterSize, Attribute.Size).w
+          objReturn.Size = CType(objParameterSize, Attribute.Size).Size
         End If
         objParameterSize = GetCustomAttribute(GetType(Attribute.Scale), PropertyName)
         If Not IsNothing(objParameterSize) Then
-          objReturn.Scale = CType(objParameterSize, Attribute.Scale).y
+          objReturn.Scale = CType(objParameterSize, Attribute.Scale).Scale
         End If
         objParameterSize = GetCustomAttribute(GetType(Attribute.Precision), PropertyName)
         If Not IsNothing(objParameterSize) Then
-          objReturn.Precision = CType(objParameterSize, Attribute.Precision).z
+          objReturn.Precision = CType(objParameterSize, Attribute.Precision).Precision
         End If
       End If
       objReturn.Value = MakeValue(objParameterValue)
@@ -586,7 +586,7 @@ Public Class Adapter
     Dim strRet As String
     strRet = PropertyName
     ' With no FieldName attribute, the column name is the property name.
-    If Not IsNothing(ObjRet) Then strRet = CType(ObjRet, Attribute.FieldName).t
+    If Not IsNothing(ObjRet) Then strRet = CType(ObjRet, Attribute.FieldName).FieldName
     Return strRet
   End Function
 
@@ -653,7 +653,7 @@ Public Class Adapter
       End Select
     Else
       ' A DbType attribute overrides the mapping inferred from the property's type code.
-      Return objDBType.v
+      Return objDBType.DbType
     End If
   End Function
   ''' <summary>

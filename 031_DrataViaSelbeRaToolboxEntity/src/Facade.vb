@@ -2,7 +2,7 @@ Imports DrataVia.Library.Validator
 Imports System.Web
 Imports System.Linq
 Imports DrataVia.Monitoring
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports DrataVia.WFWorkflow.Objects
 Imports DrataVia.SelbeRa.Toolbox.Entity.Extentions
 Imports DrataVia.SelbeRa.Toolbox.Entity.Attribute

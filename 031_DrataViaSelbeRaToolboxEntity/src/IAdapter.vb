@@ -1,4 +1,4 @@
-Imports DrataVia.Providers.DAControls.DACommand
+Imports DrataVia.DataAccess.Controls.DACommand
 
 ''' <summary>
 ''' Data-access contract: runs DACommand objects or SQL text and returns single records as
@@ -12,9 +12,9 @@ Public Interface IAdapter
 
 #Region "Methods"
     Sub SetValueObjectType(objType As Type)
-    Sub Execute(Command As DrataVia.Providers.DAControls.DACommand)
-    Function GetItemByCommand(ByVal Command As DrataVia.Providers.DAControls.DACommand) As IValueObject
-    Function GetListByCommand(ByVal Command As DrataVia.Providers.DAControls.DACommand) As ValueObjectList
+    Sub Execute(Command As DrataVia.DataAccess.Controls.DACommand)
+    Function GetItemByCommand(ByVal Command As DrataVia.DataAccess.Controls.DACommand) As IValueObject
+    Function GetListByCommand(ByVal Command As DrataVia.DataAccess.Controls.DACommand) As ValueObjectList
     Function ListByFormParentID(ByVal ParentGUID As String) As ValueObjectList
     Function GetListBySQL(ByVal CommandText As String) As ValueObjectList
     ''' <summary>

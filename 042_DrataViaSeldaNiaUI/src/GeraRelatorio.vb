@@ -685,8 +685,8 @@ Public Class GeraRelatorio
         objFormInfo = objForm.GetInfo_FormID(Me.ddlForm.SelectedValue, ValdaRex.Management.Settings.CurrentUser.Id)
 
         Dim strObjetosPath As String = SelbeRa.Management.Ferramentas.Diretorios.GetPathName(objFormInfo.PortalID, objFormInfo.AreaID, Me.ddlForm.SelectedValue, ValdaRex.Management.Settings.CurrentUser.Id, SelbeRa.Management.Ferramentas.Diretorios.TipoArquivo.Objetos)
-        Dim xmlDadosObjetos As New Xml.XmlDocument
-        Dim xmlCampos As Xml.XmlNodeList
+        Dim xmlDadosObjetos As New System.Xml.XmlDocument
+        Dim xmlCampos As System.Xml.XmlNodeList
         Dim intOrdem As Integer
         'seta no grid os campos que catão no relatório
         For i As Integer = 0 To Me.dtgCampos.Items.Count - 1

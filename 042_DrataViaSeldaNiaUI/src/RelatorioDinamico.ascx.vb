@@ -10,6 +10,8 @@ Imports DrataVia.ValdaRex.Controls
 Imports DrataVia.ValdaRex.ValueObjects.Modules
 Imports DrataVia.SeldaNia.Management
 Imports DrataVia.SeldaNia.Structs
+Imports MngGlossary = DrataVia.SeldaNia.Management.MngGlossary
+Imports confCampos = DrataVia.SeldaNia.Structs.confCampos
 
 
 Public Class RelatorioDinamico
@@ -1918,7 +1920,7 @@ Public Class RelatorioDinamico
 
 
     Public Sub btnGerartxt_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnGerartxt.Click
-        Export(ExportType.Text)
+        Export(ExportType.Txt)
     End Sub
 
     Private Sub NotifyChildren(Controls As ControlCollection, Args As DrataVia.SeldaNia.Management.ExportArgs)

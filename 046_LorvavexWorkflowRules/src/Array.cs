@@ -85,9 +85,9 @@ namespace Lorvavex.Workflow.Rules
             }
             else
             {
-                // A parsable date becomes "#yyyy-MM-dd HH:mm:ss#", for example 3 March 2021 gives
-                // "#2021-03-03 00:00:00#"; anything unparsable is passed through as is.
-                return DateTime.TryParse(value.ToString(), out DateTime date) && !value.ToString().StartsWith("#") ? $"#{DateTime.Parse(value.ToString()).ToString("yyyy-MM-dd HH:mm:ss")}#" : value.ToString();
+                // A parsable date becomes "#yyyy/MM/dd HH:mm:ss#" (the form NCalc reads), for example 3 March 2021 gives
+                // "#2021/03/03 00:00:00#"; anything unparsable is passed through as is.
+                return DateTime.TryParse(value.ToString(), out DateTime date) && !value.ToString().StartsWith("#") ? $"#{DateTime.Parse(value.ToString()).ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture)}#" : value.ToString();
             }
         }
 

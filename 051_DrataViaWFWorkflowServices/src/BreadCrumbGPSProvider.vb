@@ -64,7 +64,7 @@ Class BreadCrumbGPSProvider
         End Get
     End Property
 
-    Public Overrides Function Generate(info As GPSInfo, view As ProcessGPSView) As System.IO.Stream
+    Public Overrides Function Generate(info As GPSInfo, view As Objects.ProcessGPSView) As System.IO.Stream
         Dim svg As XElement = GenerateSVG(info, view)
         If (info.RenderMode = ViewRenderMode.SVG) Then
             ' These rules go only into SVG output: the grey fill for the stage after the last
@@ -86,7 +86,7 @@ Class BreadCrumbGPSProvider
         End If
     End Function
 
-    Private Function GenerateSVG(info As GPSInfo, view As ProcessGPSView) As XElement
+    Private Function GenerateSVG(info As GPSInfo, view As Objects.ProcessGPSView) As XElement
         Dim ns As XNamespace = XNamespace.Get("http://www.w3.org/2000/svg")
 
         Dim width As Integer = 600

@@ -78,13 +78,13 @@ Friend Class DefaultGPSProvider : Inherits GPSViewProvider
     ''' <param name="info">GPS info</param>
     ''' <param name="view">Process GPS view information</param>
     ''' <returns>Binary stream</returns>
-    Public Overrides Function Generate(info As GPSInfo, view As ProcessGPSView) As IO.Stream
+    Public Overrides Function Generate(info As GPSInfo, view As Objects.ProcessGPSView) As IO.Stream
         Domain.Processo.GetInfo(view.ProcessId)
         ' A zero item id becomes the negated process id, so ProcessId 42 gives -42. It is
         ' written back into the caller's info, so both the PNG and the SVG path use it.
         info.ItemProcessId = If(info.ItemProcessId = 0, -view.ProcessId, info.ItemProcessId)
         ' PNG output comes straight from the engine and skips the SVG built below.
-        If info.RenderMode = GPS.GPSRenderMode.PNG Then
+        If info.RenderMode = GPS.ViewRenderMode.PNG Then
             Dim gpsStream = Domain.Engine.GPS.Generate(info.ItemProcessId, 100, Nothing)
             Return gpsStream
         End If
@@ -97,7 +97,7 @@ Friend Class DefaultGPSProvider : Inherits GPSViewProvider
     ''' <param name="info">GPS Information</param>
     ''' <param name="view">Process GPS view information</param>
     ''' <returns>Document as XDocument</returns>
-    Private Function GenerateSVG(info As GPSInfo, view As ProcessGPSView) As XElement
+    Private Function GenerateSVG(info As GPSInfo, view As Objects.ProcessGPSView) As XElement
         ' The class names in this style sheet are the ones the Draw methods write, so renaming
         ' one means changing both sides. GetUserImage clips user pictures to the user-clip
         ' circle.

@@ -691,14 +691,14 @@ Public Class DocumentationGen
         ' throws. A number outside the listed cases leaves slaTypeStr empty, so the result is
         ' empty and the caller shows "docundef".
         Select Case CType(CShort(slaType), TipoPrazo)
-            Case TipoPrazo.Ate_Data
+            Case TipoPrazo.Data
                 If useDynData Then
                     slaTypeStr = MngGlossary.GetText("docddate")
                 Else
                     slaTypeStr = MngGlossary.GetText("docdate")
                 End If
-            Case TipoPrazo.Ate_Hora
-                ' For Ate_Hora, the glossary text depends on whether the value contains ":".
+            Case TipoPrazo.DataHoraCorte
+                ' For DataHoraCorte, the glossary text depends on whether the value contains ":".
                 If slaListing.Contains(":") Then
                     If useDynData Then
                         slaTypeStr = MngGlossary.GetText("docddue")
@@ -710,25 +710,25 @@ Public Class DocumentationGen
                 Else
                     slaTypeStr = MngGlossary.GetText("docdued")
                 End If
-            Case TipoPrazo.Dias
+            Case TipoPrazo.DiasCorridos
                 If useDynData Then
                     slaTypeStr = MngGlossary.GetText("docddays")
                 Else
                     slaTypeStr = MngGlossary.GetText("docdays")
                 End If
-            Case TipoPrazo.Dias_Uteis
+            Case TipoPrazo.DiasUteis
                 If useDynData Then
                     slaTypeStr = MngGlossary.GetText("docdwdays")
                 Else
                     slaTypeStr = MngGlossary.GetText("docwdays")
                 End If
-            Case TipoPrazo.Horas
+            Case TipoPrazo.HorasCorridas
                 If useDynData Then
                     slaTypeStr = MngGlossary.GetText("docdhours")
                 Else
                     slaTypeStr = MngGlossary.GetText("dochours")
                 End If
-            Case TipoPrazo.Horas_Uteis
+            Case TipoPrazo.HorasUteis
                 If useDynData Then
                     slaTypeStr = MngGlossary.GetText("docdwhours")
                 Else

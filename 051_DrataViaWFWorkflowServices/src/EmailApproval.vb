@@ -248,14 +248,14 @@ Public Class EmailApproval
         Return template
     End Function
 
-    Private Sub AddMessageToItem(sender As IUserInfo, etapaItemInfo As EtapaItem, mail As DecisionEmail)
+    Private Sub AddMessageToItem(sender As IUserInfo, etapaItemInfo As Objects.EtapaItem, mail As DecisionEmail)
         Try
             Dim stepName As String = String.Empty
             Dim stepInfo = Processo.Configuration.Etapa.GetInfo(etapaItemInfo.EtapaId)
             If stepInfo IsNot Nothing Then stepName = stepInfo.Nome
             Listagens.Mensagens.Save(New Objects.Mensagens() With {
                 .ItemProcessId = etapaItemInfo.ItemProcessoId,
-                .DateCreated = DateTime.Now,
+                .DateCreated = Date.Now,
                 .SenderId = sender.Id,
                 .CarbonCopy = String.Empty,
                 .Message = mail.Message,
@@ -508,7 +508,7 @@ Public Class EmailApproval
         Public Property EtapaId As Integer
         Public Property ProcessoId As Integer
         Public Property DecisaoId As Integer
-        Public Property DateSent As DateTime
+        Public Property DateSent As Date
 
         Public Overrides Function ToString() As String
             Dim logText As New StringBuilder()

@@ -26,7 +26,7 @@ Public Module GPS
     If itemProcessoId < 0 Then
       Processo = Domain.Processo.GetInfo(-itemProcessoId)
     Else
-      Processo = Domain.Processo.GetInfo(ItemProcess.GetInfo(itemProcessoId, Nothing).ProcessoId)
+      Processo = Domain.Processo.GetInfo(ItemProcess.GetInfo(itemProcessoId).ProcessoId)
     End If
     If Processo IsNot Nothing Then
       If itemProcessoId < 0 Then
@@ -52,7 +52,7 @@ Public Module GPS
     userid = GetUserId(userid)
 
     Dim result As New List(Of GPSView)()
-    Dim itemProcess As IWItemProcesso = Domain.ItemProcess.GetInfo(itemProcessId, Nothing)
+    Dim itemProcess As IWItemProcesso = Domain.ItemProcess.GetInfo(itemProcessId)
     ' An unknown item returns Nothing rather than an empty list, so callers must handle both.
     If itemProcess Is Nothing Then Return Nothing
 
@@ -155,6 +155,9 @@ Public Module GPS
   Public Enum ViewRenderMode
     Image
     SVG
+    ' Names the callers use for the image (PNG) output.
+    PNG = Image
+    Jpg = Image
   End Enum
 
 

@@ -19,7 +19,7 @@ Friend MustInherit Class GPSViewProvider
 
 	Public MustOverride ReadOnly Property Name() As String
 	Public MustOverride ReadOnly Property Identifier() As String
-	Public MustOverride Function Generate(info As GPS.GPSInfo, view As ProcessGPSView) As Stream
+	Public MustOverride Function Generate(info As GPS.GPSInfo, view As Objects.ProcessGPSView) As Stream
 
 	Public Shared ReadOnly Property Providers() As IEnumerable(Of GPSViewProvider)
 		Get
@@ -44,7 +44,7 @@ Friend MustInherit Class GPSViewProvider
 			' A ViewId of 0 falls back to the negated process id, e.g. process 12 reads view -12;
 			' if the process is not found, it stays 0.
 			If info.ViewId = 0 Then
-				Dim process = DrataVia.WFWorkflow.Domain.ItemProcess.GetInfo(info.ItemProcessId, Nothing)
+				Dim process = DrataVia.WFWorkflow.Domain.ItemProcess.GetInfo(info.ItemProcessId)
 				If process IsNot Nothing Then
 					info.ViewId = -process.ProcessoId
 				End If
@@ -62,7 +62,7 @@ Friend MustInherit Class GPSViewProvider
 	End Function
 
 	Friend Shared Function PreviewGPS(processid As Integer, providerIdentifier As String, config As String, Optional mode As GPS.ViewRenderMode = GPS.ViewRenderMode.SVG) As GPS.GPSPreview
-		Dim view As New ProcessGPSView() With {.Configuration = config, .ProviderIdentifier = providerIdentifier, .ProcessId = processid}
+		Dim view As New Objects.ProcessGPSView() With {.Configuration = config, .ProviderIdentifier = providerIdentifier, .ProcessId = processid}
 		Dim provider = GetProvider(view.ProviderIdentifier)
 		If provider IsNot Nothing Then
 			' A preview has no item, so the info carries only the render mode.

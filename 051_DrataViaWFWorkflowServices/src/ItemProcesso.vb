@@ -47,7 +47,7 @@ Public Class ItemProcesso
         Return Domain.ItemProcess.List(itemWorkflowId, processoId)
     End Function
 
-    Public Shared Function GetItemRelacionado(itemWorkflowInfo As ItemWorkflow, processoId As Integer, somenteAtivo As Boolean) As Interfaces.IWItemProcesso
+    Public Shared Function GetItemRelacionado(itemWorkflowInfo As Objects.ItemWorkflow, processoId As Integer, somenteAtivo As Boolean) As Interfaces.IWItemProcesso
 
         Return ControleItem.PegaItemRelacionado(itemWorkflowInfo, processoId, somenteAtivo)
 
@@ -74,7 +74,7 @@ Public Class ItemProcesso
 
     End Function
 
-    Public Shared Function AdicionaItemProcesso(itemInfo As ItemWorkflow, processoId As Integer, localidadeId As Integer, userId As Integer, prioridade As Integer, Optional compartilharAnexos As String = "") As Objects.Execucao.RetornoGeracao
+    Public Shared Function AdicionaItemProcesso(itemInfo As Objects.ItemWorkflow, processoId As Integer, localidadeId As Integer, userId As Integer, prioridade As Integer, Optional compartilharAnexos As String = "") As Objects.Execucao.RetornoGeracao
 
         Return ControleItem.AdicionaItemProcesso(itemInfo, processoId, localidadeId, userId, prioridade, compartilharAnexos)
 
@@ -515,13 +515,15 @@ Public Class ItemProcesso
         End Function
 
         ''' <summary>
-        ''' As in List, a non-empty preloadProperties just means include users.
+        ''' As in List, a non-empty preloadProperties (a list of names) just means include users.
+        ''' Typed Object so that GetInfo(id, Nothing) is not ambiguous with the Boolean form; it
+        ''' goes there, with the same result (no users).
         ''' </summary>
-        Public Shared Function GetInfo(etapaItemId As Integer, Optional preloadProperties As Generic.List(Of String) = Nothing) As Objects.EtapaItem
+        Public Shared Function GetInfo(etapaItemId As Integer, Optional preloadProperties As Object = Nothing) As Objects.EtapaItem
 
             Dim withUsers As Boolean = False
 
-            If preloadProperties IsNot Nothing AndAlso preloadProperties.Any() Then withUsers = True
+            If preloadProperties IsNot Nothing AndAlso CType(preloadProperties, Generic.IEnumerable(Of String)).Any() Then withUsers = True
 
             Return Domain.EtapaItem.GetInfo(etapaItemId, withUsers)
 

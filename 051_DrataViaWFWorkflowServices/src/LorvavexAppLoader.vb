@@ -53,6 +53,8 @@ Public Class LorvavexAppLoader
             '  Register routes the first time only
             If (initCount = 1) Then
                 RegisterRoutes()
+                ' The background tasks start with the application.
+                LorvavexPeriodicTaskBase.Start()
             End If
         End SyncLock
     End Sub

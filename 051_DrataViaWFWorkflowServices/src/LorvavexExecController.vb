@@ -96,7 +96,7 @@ Public Class LorvavexExecController
                 Return Request.CreateResponse(HttpStatusCode.NotFound, $"StepItemId {stepItemId} not found!")
             End If
 
-            Engine.DesvinculaItem(_item.Id, Settings.CurrentUser.Id)
+            Engine.DesvinculaItem(_item.Id, ValdaRex.Management.Settings.CurrentUser.Id)
 
             DetachStepItemExt.RunExtensions(_item)
 
@@ -109,7 +109,7 @@ Public Class LorvavexExecController
     Private Function GetProcessId(identifier As String) As Integer
         If Not String.IsNullOrWhiteSpace(identifier) Then
 
-            Dim process As Processo = Nothing
+            Dim process As Objects.Processo = Nothing
 
             If IsNumeric(identifier) Then
                 process = Processo.GetInfo(CInt(identifier))

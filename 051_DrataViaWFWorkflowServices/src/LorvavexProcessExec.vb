@@ -189,7 +189,7 @@ Public Class LorvavexProcessExec
         'COMPLEMENTO: VERIFICAR SE A EXECUÇÃO VAI RESULTAR EM UM NOVO ITEM (que sempre é o caso, exceto para o restart)
         If execParams.ItemWorkflowId <> 0 Then
 
-            Dim itensProcesso = ItemProcesso.List(execParams.ItemWorkflowId, processId)
+            Dim itensProcesso = Services.ItemProcesso.List(execParams.ItemWorkflowId, processId)
 
             If itensProcesso IsNot Nothing AndAlso itensProcesso.Any Then
 
@@ -211,7 +211,7 @@ Public Class LorvavexProcessExec
         'CHECK IF A NEW ITEM OR AN EXISTING ITEM MUST BE EXECUTED
         If execParams.ItemWorkflowId <> 0 Then
 
-            Dim itensProcesso = ItemProcesso.List(execParams.ItemWorkflowId, processId)
+            Dim itensProcesso = Services.ItemProcesso.List(execParams.ItemWorkflowId, processId)
 
             If itensProcesso IsNot Nothing AndAlso itensProcesso.Any Then
 
@@ -530,7 +530,7 @@ Public Class LorvavexProcessExec
 
             If itemWorkflowId = 0 Then
 
-                Dim resultado = Engine.ControleItem.GeraItemProcesso(userId, processId, locationId, 1, 0, "", 0, "", "", "", "")
+                Dim resultado = Domain.Engine.ControleItem.GeraItemProcesso(userId, processId, locationId, 1, 0, "", 0, "", "", "", "")
 
                 If resultado.Resultado <> 0 Then
                     Throw New Exception("The new item cannot be created")

@@ -97,7 +97,7 @@ Public Class Manager
             Throw New Exception(String.Format("ItemProcess nor found form ItemWorkflow {0} and Process {1}", ItemWorkflowId, ProcessoId))
         End If
 
-        Dim processInfo As Processo = Domain.Processo.GetInfo(process.ProcessoId)
+        Dim processInfo As Objects.Processo = Domain.Processo.GetInfo(process.ProcessoId)
 
         Dim parametros As New ItemParametro(process, itemInfo, processInfo, Domain.EtapaProcesso.GetInfo(itemInfo.EtapaId))
         Dim execParams As New ExecParametros(parametros, ComponenteProcesso.Decisao, 0, processInfo.SkipDuplicate)
@@ -125,8 +125,8 @@ Public Class Manager
     Public Sub AddItem(EtapaItemId As Integer, Optional ByVal DecisaoId As Integer = 0)
         Dim itemInfo As EtapaItem = Domain.EtapaItem.GetInfo(EtapaItemId, False)
         Dim stepInfo As EtapaProcesso = Domain.EtapaProcesso.GetInfo(itemInfo.EtapaId)
-        Dim process As ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(itemInfo.ItemProcessoId)
-        Dim processInfo As Processo = Domain.Processo.GetInfo(process.ProcessoId)
+        Dim process As Objects.ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(itemInfo.ItemProcessoId)
+        Dim processInfo As Objects.Processo = Domain.Processo.GetInfo(process.ProcessoId)
 
         Dim parametros As New ItemParametro(process, itemInfo, processInfo, Domain.EtapaProcesso.GetInfo(itemInfo.EtapaId))
         Dim execParams As ExecParametros
@@ -175,8 +175,8 @@ Public Class Manager
     ''' </summary>
     Public Sub AddActivityItem(EtapaItemId As Integer, AtividadeId As Integer, Saidas As List(Of Integer))
         Dim itemInfo As EtapaItem = Domain.EtapaItem.GetInfo(EtapaItemId, False)
-        Dim process As ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(itemInfo.ItemProcessoId)
-        Dim processInfo As Processo = Domain.Processo.GetInfo(process.ProcessoId)
+        Dim process As Objects.ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(itemInfo.ItemProcessoId)
+        Dim processInfo As Objects.Processo = Domain.Processo.GetInfo(process.ProcessoId)
 
         Dim parametros As New ItemParametro(process, itemInfo, processInfo,
                                             Domain.EtapaProcesso.GetInfo(itemInfo.EtapaId))
@@ -210,7 +210,7 @@ Public Class Manager
         End If
     End Sub
 
-    Public Sub AddExecActivity(ByRef ItemProcesso As ItemProcesso, ByRef EtapaItem As EtapaItem, AtividadeId As Integer)
+    Public Sub AddExecActivity(ByRef ItemProcesso As Objects.ItemProcesso, ByRef EtapaItem As EtapaItem, AtividadeId As Integer)
         Dim processo = Domain.Processo.GetInfo(ItemProcesso.ProcessoId)
         Dim Parametros As New ItemParametro(ItemProcesso, EtapaItem, processo, Domain.EtapaProcesso.GetInfo(EtapaItem.EtapaId))
         ' Skip-duplicate is always off for direct activity execution, whatever the process
@@ -233,12 +233,12 @@ Public Class Manager
         End If
     End Sub
 
-    Public Sub AddItem(ByRef ItemProcesso As ItemProcesso, PontoEntradaId As Integer)
+    Public Sub AddItem(ByRef ItemProcesso As Objects.ItemProcesso, PontoEntradaId As Integer)
         AddItem(ItemProcesso, PontoEntradaId, Nothing, New EtapaItem())
     End Sub
 
-    Public Sub AddItem(ByRef ItemProcesso As ItemProcesso, PontoEntradaId As Integer, EtapaId As Integer, ByRef EtapaItemInfo As EtapaItem)
-        Dim processo As Processo = Domain.Processo.GetInfo(ItemProcesso.ProcessoId)
+    Public Sub AddItem(ByRef ItemProcesso As Objects.ItemProcesso, PontoEntradaId As Integer, EtapaId As Integer, ByRef EtapaItemInfo As EtapaItem)
+        Dim processo As Objects.Processo = Domain.Processo.GetInfo(ItemProcesso.ProcessoId)
 
         Dim parametros As ItemParametro
 
@@ -309,9 +309,9 @@ Public Class Manager
                 Throw New Exception("INVALIDUSER")
         End Select
 
-        Dim processo As Processo = Domain.Processo.GetInfo(ProcessoId)
+        Dim processo As Objects.Processo = Domain.Processo.GetInfo(ProcessoId)
 
-        Dim process As ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(retorno.ItemProcessoId)
+        Dim process As Objects.ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(retorno.ItemProcessoId)
 
         Dim parametros As New _
             ItemParametro(process, New EtapaItem, processo, Domain.EtapaProcesso.GetInfo(processo.EtaInicial))
@@ -352,9 +352,9 @@ Public Class Manager
                     Throw New Exception("INVALIDUSER")
             End Select
 
-            Dim processo As Processo = Domain.Processo.GetInfo(processoId)
+            Dim processo As Objects.Processo = Domain.Processo.GetInfo(processoId)
 
-            Dim process As ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(retorno.ItemProcessoId)
+            Dim process As Objects.ItemProcesso = Domain.ItemProcessoAtivo.GetInfo(retorno.ItemProcessoId)
 
             Dim execParams As ExecParametros
             Dim itemP As ItemProcessamento
@@ -994,7 +994,7 @@ Public Class Manager
                   Management.Settings.CurrentUser.Id <= 0, 0, Management.Settings.CurrentUser.Id)
     End Function
 
-    Public Shared Sub RestartExec(ByRef Item As ItemProcesso)
+    Public Shared Sub RestartExec(ByRef Item As Objects.ItemProcesso)
         ' A finished item is logged and reopened before its steps are removed, so the restart
         ' is recorded even if the item has no steps.
         If Item.Finalizado Then
@@ -1070,7 +1070,7 @@ Public Class Manager
     Public Shared Sub ExecutaAcoesAgendadas()
         ' The cache is cleared first so the scheduled actions read current data.
         lc.ClearAllCache()
-        Domain.Engine.Acao.ExecutaAcoesAgendadas()
+        Domain.Engine.Acao.ExecutaAcoesAgendadas(False)
     End Sub
 
     Public Shared Sub ReExecutaAcoesAgendadas()

@@ -70,7 +70,7 @@ Public Class MarkerGPSConfig
         Dim markersList As IEnumerable(Of String) = ListMarkers(vid, CurrentProcessId, provideridentifier)
 
         ' Empty value marks "nothing chosen" for IsValid and ReadConfig.
-        ddlMarkers.Items.Add(New ListItem(LocalGlossary.chooseanitem, ""))
+        ddlMarkers.Items.Add(New ListItem(MngGlossary.GetText("chooseanitem"), ""))
 
         For Each markerName As String In markersList
             Dim item = New ListItem(markerName)

@@ -14,7 +14,7 @@ Friend MustInherit Class MarkerGPSProviderBase
         Return Newtonsoft.Json.JsonConvert.SerializeObject(obj)
     End Function
 
-    Protected Function GetPoints(itemProcessoId As Integer, subprocessId As Integer, view As ProcessGPSView) As StepInfo()
+    Protected Function GetPoints(itemProcessoId As Integer, subprocessId As Integer, view As Objects.ProcessGPSView) As StepInfo()
         Dim item As Interfaces.IWItemProcesso = DrataVia.WFWorkflow.Services.ItemProcesso.GetInfo(itemProcessoId)
         Dim resultList As List(Of StepInfo) = Nothing
 

@@ -16,7 +16,7 @@ Public Class MarkersProxy
     ''' Nothing.
     ''' </summary>
     Public Function ListPossibleValues(processIds As List(Of Integer), markerName As String) As List(Of String)
-        Dim result = Markers.List.ListPossibleValues(processIds, markerName)
+        Dim result = Domain.Markers.List.ListPossibleValues(processIds, markerName)
         If result IsNot Nothing AndAlso result.Any Then
             Return result.ToList
         End If
@@ -26,7 +26,7 @@ Public Class MarkersProxy
     ''' An empty page comes back as Nothing, not as an empty list.
     ''' </summary>
     Public Function List(markerConfig As Configuracao, filtros As List(Of FiltroListagem), maximumRows As Integer, startRowIndex As Integer) As List(of MarkerItem)
-        Dim result = Markers.List.List(markerConfig, filtros, maximumRows, startRowIndex)
+        Dim result = Domain.Markers.List.ListItems(markerConfig, filtros, maximumRows, startRowIndex)
         ' A WaitingResults is returned as it is, because ToList would copy it into a plain
         ' list and the caller could no longer tell from its type that it is a WaitingResults.
         If TypeOf (result) Is WaitingResults(of MarkerItem) Then
@@ -41,42 +41,42 @@ Public Class MarkersProxy
     ''' rather than becoming Nothing.
     ''' </summary>
     Public Function ListDetailed(markerConfig As Configuracao, filtros As List(Of FiltroListagem), maximumRows As Integer, startRowIndex As Integer) As IEnumerable(of MarkerItem)
-        Return Markers.ListSteps.ListDetailed(markerConfig, filtros, maximumRows, startRowIndex)
+        Return Domain.Markers.ListSteps.ListDetailed(markerConfig, filtros, maximumRows, startRowIndex)
     End Function
     Public Function Count(markerConfig As Configuracao, filtros As List(Of FiltroListagem)) As Integer
-        Return Markers.ListSteps.CountDetailed(markerConfig, filtros)
+        Return Domain.Markers.ListSteps.CountDetailed(markerConfig, filtros)
     End Function
     Public Function GetGroupedDetailedList(markerConfig As Configuracao, filtros As List(Of FiltroListagem)) As IEnumerable(Of GroupedMarkers)
-        Return Markers.ListSteps.GetGroupedDetailedList(markerConfig, filtros)
+        Return Domain.Markers.ListSteps.GetGroupedDetailedList(markerConfig, filtros)
     End Function
     Public Function RemoveUngroupableFields(campos As IEnumerable(Of CampoListagem)) As IEnumerable(Of CampoListagem)
-        Return Markers.ListSteps.RemoveUngroupableFields(campos)
+        Return Domain.Markers.ListSteps.RemoveUngroupableFields(campos)
     End Function
     Public Function GetSortExpression(fieldName As String, markerConfig As Configuracao) As String
-        Return Markers.ListSteps.GetSortExpression(fieldName, markerConfig)
+        Return Domain.Markers.ListSteps.GetSortExpression(fieldName, markerConfig)
     End Function
     Public Function GetElapsedTimeText(minutes As Double) As string
-        Return Markers.ListSteps.GetElapsedTimeText(minutes)
+        Return Domain.Markers.ListSteps.GetElapsedTimeText(minutes)
     End Function
     Public Function GetStepFinishedText(finished As Boolean) As String
-        Return Markers.ListSteps.GetStepFinishedText(finished)
+        Return Domain.Markers.ListSteps.GetStepFinishedText(finished)
     End Function
     Public Function GetSlaName(id As Integer) As String
-        Return Markers.ListSteps.GetSlaName(id)
+        Return Domain.Markers.ListSteps.GetSlaName(id)
     End Function
     Public Function FormatDateTime(dt As DateTime?) As String
         ' Passing Nothing as the format leaves the choice of format to
         ' ListSteps.FormatDateTime.
-        Return Markers.ListSteps.FormatDateTime(dt, Nothing)
+        Return Domain.Markers.ListSteps.FormatDateTime(dt, Nothing)
     End Function
     Public Function FormatDateTime(dt As DateTime?, format As String) As String
-        Return Markers.ListSteps.FormatDateTime(dt, format)
+        Return Domain.Markers.ListSteps.FormatDateTime(dt, format)
     End Function
 ''' <summary>
 ''' Handles WaitingResults and empty results the same way as List.
 ''' </summary>
 Public Function ListGrouped(markerConfig As Configuracao, filtros As List(Of FiltroListagem)) As List(Of GroupedMarkers)
-        Dim result = Markers.List.ListGrouped(markerConfig, filtros)
+        Dim result = Domain.Markers.List.ListGrouped(markerConfig, filtros)
         If TypeOf (result) Is WaitingResults(Of GroupedMarkers) Then
             Return CType(result, WaitingResults(Of GroupedMarkers))
         ElseIf result IsNot Nothing AndAlso result.Any Then
@@ -89,17 +89,17 @@ Public Function ListGrouped(markerConfig As Configuracao, filtros As List(Of Fil
     ''' when the list returned is Nothing.
     ''' </summary>
     Public Function GetDistinctListValues(markerConfig As Configuracao, identificador As String, ByRef hasMultipleValues As Boolean) As List(Of String)
-        Dim result = Markers.List.GetDistinctListValues(markerConfig, identificador, hasMultipleValues)
+        Dim result = Domain.Markers.List.GetDistinctListValues(markerConfig, identificador, hasMultipleValues)
         If result IsNot Nothing AndAlso result.Any Then
             Return result.ToList
         End If
         Return Nothing
     End Function
 Public Function GetDistinctItemValues(markerConfig As Configuracao, identificador As String) As Dictionary(Of String, String)
-        Return Markers.List.GetDistinctItemValues(markerConfig, identificador)
+        Return Domain.Markers.List.GetDistinctItemValues(markerConfig, identificador)
     End Function
     Public Function GetDistinctCollectionValues(markerConfig As Configuracao, identificador As String) As Dictionary(Of String, String)
-        Return Markers.ListSteps.GetDistinctCollectionValues(markerConfig, identificador)
+        Return Domain.Markers.ListSteps.GetDistinctCollectionValues(markerConfig, identificador)
     End Function
 ''' <summary>
 ''' Each call builds a new UpdateCheck for the given configuration, so no state is kept
@@ -114,12 +114,12 @@ End Sub
         check.ClearCacheValues()
     End Sub
 Public Function UpdateMarkersData() As Boolean
-        Return Markers.Values.UpdateMarkersData
+        Return Domain.Markers.Values.UpdateMarkersData
     End Function
     Public Function UpdateMarkerValues(markerName As String) As Boolean
-        Return Markers.Values.ForceUpdate(markerName)
+        Return Domain.Markers.Values.ForceUpdate(markerName)
     End Function
     Public Function GetFieldName(fieldIdentifier As String, markerConfig As Configuracao) As String
-        Return Markers.MarkerListTools.GetFieldName(fieldIdentifier, markerConfig)
+        Return Domain.Markers.MarkerListTools.GetFieldName(fieldIdentifier, markerConfig)
     End Function
 End Class

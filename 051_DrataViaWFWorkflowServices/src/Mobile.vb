@@ -118,17 +118,17 @@ Public Class Mobile
     End Function
 
     Public Shared Function ListInbox(userId As Integer, Optional processoId As Integer = 0) As IEnumerable(Of MobileInboxItem)
-        Return ListItems(listTypes.Inbox, userId, processoId, False)
+        Return ListItems(ListType.Inbox, userId, processoId, False)
     End Function
 
 
     Friend Shared Function ListMyItems(userId As Integer, Optional processoId As Integer = 0, Optional finished As Boolean = False) As IEnumerable(Of MobileInboxItem)
-        Return ListItems(listTypes.MyItems, userId, processoId, False)
+        Return ListItems(ListType.MyItems, userId, processoId, False)
     End Function
 
 
     Friend Shared Function ListFollowingItems(userId As Integer, Optional processoId As Integer = 0) As IEnumerable(Of MobileInboxItem)
-        Return ListItems(listTypes.Following, userId, processoId, False)
+        Return ListItems(ListType.Observers, userId, processoId, False)
     End Function
 
     Private Shared Function TrataParametros(texto As String, etapaItemId As Integer, itemProcessoId As Integer, Optional checkdate As Boolean = False) As String

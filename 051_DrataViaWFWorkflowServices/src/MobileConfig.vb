@@ -3,7 +3,7 @@ Imports DrataVia.WFWorkflow.Domain.Extentions
 Imports wfd = DrataVia.WFWorkflow.Domain
 Public Class MobileConfig
     Public Shared Function ListProviders() As IEnumerable(Of KeyValuePair(Of String, String))
-        Return MobileMapProvider.ListProviders
+        Return wfd.Extentions.MobileMapProvider.ListProviders
     End Function
     Public Shared Function GetConfig() As Objects.MobileConfig
         Return wfd.MobileConfig.GetConfig

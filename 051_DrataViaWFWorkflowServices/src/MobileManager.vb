@@ -98,7 +98,7 @@ Public Class MobileManager
             ' Still Error here means no handler changed the status or one reported an error; the
             ' stored item status then picks the message.
             If Me.ReturnStatus = ViewModels.MobileItemExecDetail.ExecuteStatus.Error Then
-                Dim exec As ItemExecucao = Mgr.GetExecItem(processamentoid)
+                Dim exec As Objects.Processamento.ItemProcessamento = Mgr.GetExecItem(processamentoid)
                 Select Case exec.ItemStatus
                     Case StatusProcessamento.Cancelado
                         Me.ReturnStatus = ViewModels.MobileItemExecDetail.ExecuteStatus.Cancel
@@ -118,12 +118,12 @@ Public Class MobileManager
                 ' 0 means the start step has no event leading to a step, so the created item is
                 ' returned as it is.
                 If cStepInfo = 0 Then Return ItemExec
-                Dim cDecision As IEnumerable(Of Decisao) = Processo.Configuration.Decisao.List(cStepInfo)
-                Dim cItem As EtapaItem = ItemProcesso.EtapaItem.List(ItemExec.ItemProcesso.Id, cStepInfo, False, 0, Nothing).FirstOrDefault
+                Dim cDecision As IEnumerable(Of Objects.Decisao) = Processo.Configuration.Decisao.List(cStepInfo)
+                Dim cItem As Objects.EtapaItem = ItemProcesso.EtapaItem.List(ItemExec.ItemProcesso.Id, cStepInfo, False, 0, Nothing).FirstOrDefault
                 ' With more than one decision the user must choose, so the item is returned with a
                 ' fixed ExecIdentifier and Ok instead of being executed.
                 If cDecision.Count > 1 Then
-                    Dim cStep As EtapaProcesso = Processo.Configuration.Etapa.GetInfo(cStepInfo)
+                    Dim cStep As Objects.EtapaProcesso = Processo.Configuration.Etapa.GetInfo(cStepInfo)
                     Dim exec As ItemParametro = New ItemParametro(ItemExec.ItemProcesso, cItem, ItemExec.Processo, cStep)
                     Me.ExecIdentifier = "b4aa1704-c8b5-46ae-8e70-ce00253ee023"
                     Me.ReturnStatus = ViewModels.MobileItemExecDetail.ExecuteStatus.Ok
@@ -159,8 +159,8 @@ Public Class MobileManager
             Return CInt(CacheManagement.GetFromCache(cacheKey))
         End If
         Try
-            Dim cProc As Processo = Processo.GetInfo(processId)
-            Dim cEvent As IEnumerable(Of Evento) = Processo.Configuration.Evento.List(processId, cProc.EtaInicial, ComponenteProcesso.Etapa, 0, ComponenteProcesso.Nenhum)
+            Dim cProc As Objects.Processo = Processo.GetInfo(processId)
+            Dim cEvent As IEnumerable(Of Objects.Evento) = Processo.Configuration.Evento.List(processId, cProc.EtaInicial, ComponenteProcesso.Etapa, 0, ComponenteProcesso.Nenhum)
             If cEvent Is Nothing Then Return 0
             If Not cEvent.Any Then Return 0
             If Not cEvent.Where(Function(e) e.SucessorTipo = ComponenteProcesso.Etapa).Select(Function(e) e).Any Then Return 0
@@ -196,7 +196,7 @@ Public Class MobileManager
             Dim processamentoid As String = mgr.CurrentItem.ProcessingId
             mgr.ExecWorkflow()
             If Me.ReturnStatus = ViewModels.MobileItemExecDetail.ExecuteStatus.Error Then
-                Dim exec As ItemExecucao = mgr.GetExecItem(processamentoid)
+                Dim exec As Objects.Processamento.ItemProcessamento = mgr.GetExecItem(processamentoid)
                 Select Case exec.ItemStatus
                     Case StatusProcessamento.Cancelado
                         Me.ReturnStatus = ViewModels.MobileItemExecDetail.ExecuteStatus.Cancel

@@ -1,7 +1,7 @@
 Imports pe = DrataVia.WFWorkflow.Domain.Pendencies
 Imports peo = DrataVia.WFWorkflow.Objects.Pendencies
 
-Module Pendencies
+Public Module Pendencies
 
     Public Function ListBySLA(ByVal user As Integer) As IEnumerable(Of peo.SLAPendencyCounters)
         Return pe.ListBySLA(user)

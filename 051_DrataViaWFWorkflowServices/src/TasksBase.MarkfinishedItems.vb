@@ -51,7 +51,7 @@ Public Class MoveFinishedItems
     Protected Overrides Function ProcessItem() As Boolean
         Dim ListItensParaFinalizar = Domain.ItemProcessoAtivo.ListClosed(Library.Settings.GetSetting(Of Integer)("Lorvavex.Workflow.CloseItemBatchSize", 10))
         If (ListItensParaFinalizar IsNot Nothing) AndAlso ListItensParaFinalizar.Any Then
-            For Each ItemParaFinalizar As ItemProcesso In ListItensParaFinalizar
+            For Each ItemParaFinalizar As Objects.ItemProcesso In ListItensParaFinalizar
                 Monitoring.Events.Raise(EventTypes.Debug, "MoveFinishedItems", $"Item Close [{ItemParaFinalizar.Item.Id}/{ItemParaFinalizar.Id}] - START -", EventCodes.EVT_111000)
                 Domain.Engine.ControleItem.FinalizaItemProcesso(ItemParaFinalizar, False)
                 Monitoring.Events.Raise(EventTypes.Debug, "MoveFinishedItems", $"Item Close [{ItemParaFinalizar.Item.Id}/{ItemParaFinalizar.Id}] - END -", EventCodes.EVT_111000)

@@ -14,15 +14,15 @@ Namespace DataLayer
         ''' </summary>
         Public Function Add(ByVal parAppendForms As AppendForms, Optional ByVal execId As Integer = -1) As Integer
 
-            Dim mDac As Providers.DAControls.DACommand = New Providers.DAControls.DACommand("wfc_AddAppendForms")
+            Dim mDac As DataAccess.Controls.DACommand = New DataAccess.Controls.DACommand("wfc_AddAppendForms")
             mDac.CommandType = CommandType.StoredProcedure
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_APF_N_ATV_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_APF_N_ATV_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_APF_N_ATV_N_CODIGO").Value = parAppendForms.AtvNCodigo
 
             ' The forms value goes in a 50-character string parameter, the same size GetInfo and
             ' Update use.
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_APF_C_FORMS", Providers.DAControls.DATypes.Db_String, 50))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_APF_C_FORMS", DataAccess.Controls.DATypes.Db_String, 50))
             mDac.Parameters("@IN_APF_C_FORMS").Value = parAppendForms.Forms
 
 
@@ -54,9 +54,9 @@ Namespace DataLayer
         ''' </summary>
         Public Function Del(ByVal parAtvNCodigo As Integer, Optional ByVal execId As Integer = -1) As Boolean
 
-            Dim mDac As Providers.DAControls.DACommand = New Providers.DAControls.DACommand("wfc_DelAppendForms")
+            Dim mDac As DataAccess.Controls.DACommand = New DataAccess.Controls.DACommand("wfc_DelAppendForms")
             mDac.CommandType = CommandType.StoredProcedure
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_APF_N_ATV_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_APF_N_ATV_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_APF_N_ATV_N_CODIGO").Value = parAtvNCodigo
 
             Dim mRes As Boolean = False
@@ -85,12 +85,12 @@ Namespace DataLayer
         ''' </summary>
         Public Function GetInfo(ByVal parAtvNCodigo As Integer) As AppendForms
 
-            Dim mDac As Providers.DAControls.DACommand = New Providers.DAControls.DACommand("wfc_GetAppendForms")
+            Dim mDac As DataAccess.Controls.DACommand = New DataAccess.Controls.DACommand("wfc_GetAppendForms")
             mDac.CommandType = CommandType.StoredProcedure
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_APF_N_ATV_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_APF_N_ATV_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_APF_N_ATV_N_CODIGO").Value = parAtvNCodigo
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_APF_C_FORMS", Providers.DAControls.DATypes.Db_String, 50))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_APF_C_FORMS", DataAccess.Controls.DATypes.Db_String, 50))
             mDac.Parameters("@OUT_APF_C_FORMS").Direction = ParameterDirection.Output
 
 
@@ -126,7 +126,7 @@ Namespace DataLayer
         ''' </summary>
         Public Function List() As DataTable
 
-            Dim mDac As Providers.DAControls.DACommand = New Providers.DAControls.DACommand("wfc_ListAppendForms")
+            Dim mDac As DataAccess.Controls.DACommand = New DataAccess.Controls.DACommand("wfc_ListAppendForms")
             mDac.CommandType = CommandType.StoredProcedure
 
             Dim mDA As New Data.DataAccess
@@ -148,12 +148,12 @@ Namespace DataLayer
         ''' </summary>
         Public Function Update(ByVal parAppendForms As AppendForms, Optional ByVal execId As Integer = -1) As Boolean
 
-            Dim mDac As Providers.DAControls.DACommand = New Providers.DAControls.DACommand("wfc_UpdAppendForms")
+            Dim mDac As DataAccess.Controls.DACommand = New DataAccess.Controls.DACommand("wfc_UpdAppendForms")
             mDac.CommandType = CommandType.StoredProcedure
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_APF_N_ATV_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_APF_N_ATV_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_APF_N_ATV_N_CODIGO").Value = parAppendForms.AtvNCodigo
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_APF_C_FORMS", Providers.DAControls.DATypes.Db_String, 50))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_APF_C_FORMS", DataAccess.Controls.DATypes.Db_String, 50))
             mDac.Parameters("@IN_APF_C_FORMS").Value = parAppendForms.Forms
 
             Dim mRes As Boolean

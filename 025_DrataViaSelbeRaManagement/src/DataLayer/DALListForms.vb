@@ -13,23 +13,23 @@ Namespace DataLayer
         ''' </summary>
         Public Function Add(ByVal parListForms As ListFormsStruct, Optional ByVal execId As Integer = -1) As Integer
 
-            Dim mDac As Providers.DAControls.DACommand = New Providers.DAControls.DACommand("wfc_AddListForms")
+            Dim mDac As DataAccess.Controls.DACommand = New DataAccess.Controls.DACommand("wfc_AddListForms")
             mDac.CommandType = CommandType.StoredProcedure
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_LIF_N_CODIGO").Value = parListForms.Id
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_N_PRO_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_N_PRO_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_LIF_N_PRO_N_CODIGO").Value = parListForms.ProcessoId
 
             ' The access and exclusion lists are each sent as 100-character strings, here and in
             ' Update and GetInfo.
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_C_LISTAACESSO", Providers.DAControls.DATypes.Db_String, 100))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_C_LISTAACESSO", DataAccess.Controls.DATypes.Db_String, 100))
             mDac.Parameters("@IN_LIF_C_LISTAACESSO").Value = parListForms.ListaAcesso
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_C_LISTAACESSOEXCLUSAO", Providers.DAControls.DATypes.Db_String, 100))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_C_LISTAACESSOEXCLUSAO", DataAccess.Controls.DATypes.Db_String, 100))
             mDac.Parameters("@IN_LIF_C_LISTAACESSOEXCLUSAO").Value = parListForms.ListaAcessoExclusao
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_N_PART_ID", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_N_PART_ID", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_LIF_N_PART_ID").Value = parListForms.PartId
 
             Dim mDA As New Data.DataAccess
@@ -55,9 +55,9 @@ Namespace DataLayer
         ''' </summary>
         Public Function Del(ByVal parId As Integer, Optional ByVal execId As Integer = -1) As Boolean
 
-            Dim mDac As Providers.DAControls.DACommand = New Providers.DAControls.DACommand("wfc_DelListForms")
+            Dim mDac As DataAccess.Controls.DACommand = New DataAccess.Controls.DACommand("wfc_DelListForms")
             mDac.CommandType = CommandType.StoredProcedure
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_LIF_N_CODIGO").Value = parId
 
             Dim mRes As Boolean = False
@@ -84,20 +84,20 @@ Namespace DataLayer
         ''' </summary>
         Public Function GetInfo(ByVal parId As Integer) As ListFormsStruct
 
-            Dim mDac As Providers.DAControls.DACommand = New Providers.DAControls.DACommand("wfc_GetListForms")
+            Dim mDac As DataAccess.Controls.DACommand = New DataAccess.Controls.DACommand("wfc_GetListForms")
             mDac.CommandType = CommandType.StoredProcedure
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_LIF_N_CODIGO").Value = parId
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_LIF_N_PRO_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_LIF_N_PRO_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@OUT_LIF_N_PRO_N_CODIGO").Direction = ParameterDirection.Output
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_LIF_C_LISTAACESSO", Providers.DAControls.DATypes.Db_String, 100))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_LIF_C_LISTAACESSO", DataAccess.Controls.DATypes.Db_String, 100))
             mDac.Parameters("@OUT_LIF_C_LISTAACESSO").Direction = ParameterDirection.Output
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_LIF_C_LISTAACESSOEXCLUSAO", Providers.DAControls.DATypes.Db_String, 100))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_LIF_C_LISTAACESSOEXCLUSAO", DataAccess.Controls.DATypes.Db_String, 100))
             mDac.Parameters("@OUT_LIF_C_LISTAACESSOEXCLUSAO").Direction = ParameterDirection.Output
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@OUT_LIF_N_PART_ID", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@OUT_LIF_N_PART_ID", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@OUT_LIF_N_PART_ID").Direction = ParameterDirection.Output
 
             Dim mRes As New ListFormsStruct
@@ -141,7 +141,7 @@ Namespace DataLayer
         ''' </summary>
         Public Function List() As DataTable
 
-            Dim mDac As Providers.DAControls.DACommand = New Providers.DAControls.DACommand("frm_ListFormularios")
+            Dim mDac As DataAccess.Controls.DACommand = New DataAccess.Controls.DACommand("frm_ListFormularios")
             mDac.CommandType = CommandType.StoredProcedure
 
             Dim mDA As New Data.DataAccess
@@ -164,20 +164,20 @@ Namespace DataLayer
         ''' </summary>
         Public Function Update(ByVal parListForms As ListFormsStruct, Optional ByVal execId As Integer = -1) As Boolean
 
-            Dim mDac As Providers.DAControls.DACommand = New Providers.DAControls.DACommand("wfc_UpdListForms")
+            Dim mDac As DataAccess.Controls.DACommand = New DataAccess.Controls.DACommand("wfc_UpdListForms")
             mDac.CommandType = CommandType.StoredProcedure
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_LIF_N_CODIGO").Value = parListForms.Id
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_N_PRO_N_CODIGO", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_N_PRO_N_CODIGO", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_LIF_N_PRO_N_CODIGO").Value = parListForms.ProcessoId
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_C_LISTAACESSO", Providers.DAControls.DATypes.Db_String, 100))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_C_LISTAACESSO", DataAccess.Controls.DATypes.Db_String, 100))
             mDac.Parameters("@IN_LIF_C_LISTAACESSO").Value = parListForms.ListaAcesso
 
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_C_LISTAACESSOEXCLUSAO", Providers.DAControls.DATypes.Db_String, 100))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_C_LISTAACESSOEXCLUSAO", DataAccess.Controls.DATypes.Db_String, 100))
             mDac.Parameters("@IN_LIF_C_LISTAACESSOEXCLUSAO").Value = parListForms.ListaAcessoExclusao
-            mDac.Parameters.Add(New Providers.DAControls.DAParameter("@IN_LIF_N_PART_ID", Providers.DAControls.DATypes.Db_Numeric))
+            mDac.Parameters.Add(New DataAccess.Controls.DAParameter("@IN_LIF_N_PART_ID", DataAccess.Controls.DATypes.Db_Numeric))
             mDac.Parameters("@IN_LIF_N_PART_ID").Value = parListForms.PartId
 
             Dim mRes As Boolean
@@ -210,7 +210,7 @@ Namespace DataLayer
                 Dim mDA As New Data.DataAccess
                 Dim mSession As String = mDA.StartSession(Constantes.GetConnectionAlias)
 
-                Dim mDac As New Providers.DAControls.DACommand(strQUery)
+                Dim mDac As New DataAccess.Controls.DACommand(strQUery)
                 mDac.CommandType = CommandType.Text
                 mDT = mDA.ExecuteDataTable(mDac, mSession)
                 ' Close and Dispose sit inside the Try, after the query, so they run only when

@@ -15,6 +15,31 @@ Public Class Diretorios
         XMLLayout = 2
         XMLConfig = 3
         XMLDataSources = 4
+
+        ' The names the callers use for the same files: the form's HTML pages, its structure and
+        ' control configuration (Objetos), and its data sources (DATASOURCE).
+        ModelHTML = HTML
+        ASCXVB = XMLConfig
+        Config = XMLConfig
+        Configs = XMLConfig
+        Configuracao = XMLConfig
+        ConfFormUI = XMLConfig
+        Estrutura = XMLConfig
+        xmlEstrutura = XMLConfig
+        Form = XMLConfig
+        FormData = XMLConfig
+        Objetos = XMLConfig
+        Parameter = XMLConfig
+        WFReport = XMLConfig
+        XML = XMLConfig
+        XMLFORM = XMLConfig
+        XmlFca = XMLConfig
+        xml_formularios = XMLConfig
+        ControleConnect = XMLDataSources
+        DatasourceXML = XMLDataSources
+        FormuDS = XMLDataSources
+        SCT = XMLDataSources
+        tpDatasources = XMLDataSources
     End Enum
 
 

@@ -92,8 +92,8 @@ Public Module FormConfiguration
             Dim xmlContent As String
             Dim divNames As New List(Of String)
 
-            objFormulario = formularioDl.GetInfo_Apelido(aliasForm, DrataVia.SelbeRa.Management.Tools.DataTools.CurrentUserId)
-            pathXML = DrataVia.SelbeRa.Management.Ferramentas.Diretorios.GetPathName(objFormulario.PortalID, objFormulario.AreaID, objFormulario.Id, DrataVia.SelbeRa.Management.Tools.DataTools.CurrentUserId, DrataVia.SelbeRa.Management.Ferramentas.Diretorios.TipoArquivo.XMLConfig)
+            objFormulario = formularioDl.GetInfo_Apelido(aliasForm, DrataVia.SelbeRa.Management.DataTools.CurrentUserId)
+            pathXML = DrataVia.SelbeRa.Management.Ferramentas.Diretorios.GetPathName(objFormulario.PortalID, objFormulario.AreaID, objFormulario.Id, DrataVia.SelbeRa.Management.DataTools.CurrentUserId, DrataVia.SelbeRa.Management.Ferramentas.Diretorios.TipoArquivo.XMLConfig)
             If File.Exists(pathXML) Then
                 ' The text is read first and then parsed with LoadXml, so a file that is present
                 ' but empty fails to parse and ends in the Catch.

@@ -4,7 +4,7 @@ using System.Net.Http;
 using System.Net;
 using Lorvavex.APIs.Models;
 using DrataVia.AccessManagement.AdvancedManagement;
-using DrataVia.AccessManagement.RoleManager;
+using static DrataVia.AccessManagement.RoleManager;
 using DrataVia.Objects;
 using Lorvavex.Workflow.Rules.Domain;
 using DrataVia.AccessManagement;

@@ -304,13 +304,13 @@ Namespace Attribute
         ''' <summary>
         ''' Holds a provider DATypes value, not System.Data.DbType, despite the attribute's name.
         ''' </summary>
-        Private objType As DrataVia.Providers.DAControls.DATypes
+        Private objType As DrataVia.DataAccess.Controls.DATypes
 
-        Public Sub New(ByVal DbType As DrataVia.Providers.DAControls.DATypes)
+        Public Sub New(ByVal DbType As DrataVia.DataAccess.Controls.DATypes)
             objType = DbType
         End Sub
 
-        Public ReadOnly Property DbType() As DrataVia.Providers.DAControls.DATypes
+        Public ReadOnly Property DbType() As DrataVia.DataAccess.Controls.DATypes
             Get
                 Return objType
             End Get

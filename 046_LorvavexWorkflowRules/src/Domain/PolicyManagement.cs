@@ -19,8 +19,8 @@ namespace Lorvavex.Workflow.Rules.Domain
 {
     public class PolicyManagement : IPolicyManagement
     {
-        static PolicyRepository policies = new PolicyRepository();
-        static RuleRepository rules = new RuleRepository();
+        static Managers.PolicyRepository policies = new Managers.PolicyRepository();
+        static Managers.RuleRepository rules = new Managers.RuleRepository();
         static RuleManagement rulemanager = new RuleManagement();
 
         /// <summary>
@@ -32,7 +32,7 @@ namespace Lorvavex.Workflow.Rules.Domain
             return new List<PolicyTypeDef> {
                 new PolicyTypeDef { Type=PolicyType.Analysis, 
                                     Name= MngGlossary.GetText("analisys"), 
-                                    MaxScenarios = Settings.GetSetting<int>("Lorvavex.Rules.MaxAnalysisScenarios", 200) 
+                                    MaxScenarios = DrataVia.Library.Settings.GetSetting<int>("Lorvavex.Rules.MaxAnalysisScenarios", 200) 
                                   },
                 new PolicyTypeDef { Type=PolicyType.Scoring, 
                                     Name= MngGlossary.GetText("scoring"),
@@ -115,7 +115,7 @@ namespace Lorvavex.Workflow.Rules.Domain
 
             Validate(ToPolicyRepositoryInfo(repInfo), true);
 
-            repInfo.PublishDate = DateTime.Now;
+            repInfo.PublishDate = System.DateTime.Now;
             if (UserInfoManager.CurrentUser != null)
                 repInfo.Publisher = UserInfoManager.CurrentUser.Id;
             else
@@ -213,7 +213,7 @@ namespace Lorvavex.Workflow.Rules.Domain
         /// </summary>
         private PolicyRepositoryInfo AddProcesses(PolicyRepositoryInfo repInfo)
         {
-            var actList = DrataVia.WFWorkflow.Domain.Atividade.List(0, string.Empty, PolicyModule.ModuleIdentifier);
+            var actList = DrataVia.WFWorkflow.Domain.Atividade.List(0, string.Empty, Engine.PolicyModule.ModuleIdentifier);
             if (actList != null && actList.Any())
             {
                 // Distinct keeps the Dictionary.Add below from getting duplicate keys when a
@@ -454,7 +454,7 @@ namespace Lorvavex.Workflow.Rules.Domain
         /// </summary>
         static void CheckLicense()
         {
-            if (!Manager.IsFeatureLicensed(PolicyModule.ModuleIdentifier))
+            if (!Manager.IsFeatureLicensed(Engine.PolicyModule.ModuleIdentifier))
                 throw new Exception("The license for the Rules Engine Module was not found!");
         }
 

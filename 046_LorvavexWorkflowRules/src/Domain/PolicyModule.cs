@@ -5,7 +5,7 @@ using System.Linq;
 using DrataVia.Library;
 using DrataVia.WFWorkflow.Objects;
 using DrataVia.WFWorkflow.Objects.Abstractions;
-using DrataVia.WFWorkflow.Objects.Constantes;
+using static DrataVia.WFWorkflow.Objects.Constantes;
 using DrataVia.WFWorkflow.Objects.Schema;
 using Lorvavex.Workflow.Exceptions;
 using Lorvavex.Workflow.Rules.Engine;

@@ -7,7 +7,7 @@ using DrataVia.DataMapper.DMPAttributes.Interfaces;
 using Lorvavex.Workflow.Rules.Objects;
 using DMObjects = Lorvavex.Workflow.Rules.Objects.PolicyRepository;
 
-namespace Lorvavex.Workflow.Rules.Domain
+namespace Lorvavex.Workflow.Rules.Managers
 {
     /// <summary>
     /// Data access for versioned policy repositories; versions of one repository share

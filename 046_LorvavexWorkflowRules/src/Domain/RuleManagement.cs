@@ -22,8 +22,8 @@ namespace Lorvavex.Workflow.Rules.Domain
         /// <summary>
         /// Shared by every instance, so both repository helpers must tolerate concurrent callers.
         /// </summary>
-        private static RuleRepository rules = new RuleRepository();
-        private static PolicyRepository policies = new PolicyRepository();
+        private static Managers.RuleRepository rules = new Managers.RuleRepository();
+        private static Managers.PolicyRepository policies = new Managers.PolicyRepository();
 
         public IEnumerable<Operator> ListOperators()
         {
@@ -40,13 +40,13 @@ namespace Lorvavex.Workflow.Rules.Domain
         public IEnumerable<ParamTypeDef> ListParamTypes()
         {
             return new List<ParamTypeDef>() {
-                new ParamTypeDef() { Name = MngGlossary.GetText("tptext"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.text},
-                new ParamTypeDef() { Name = MngGlossary.GetText("tpint"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.integer},
-                new ParamTypeDef() { Name = MngGlossary.GetText("tpdec"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.number},
-                new ParamTypeDef() { Name = MngGlossary.GetText("tpbool"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.boolean},
-                new ParamTypeDef() { Name = MngGlossary.GetText("tpdttm"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.datetime},
-                new ParamTypeDef() { Name = MngGlossary.GetText("tpdt"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.date},
-                new ParamTypeDef() { Name = MngGlossary.GetText("tptm"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.time}
+                new ParamTypeDef() { Name = MngGlossary.GetText("tptext"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.String},
+                new ParamTypeDef() { Name = MngGlossary.GetText("tpint"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.Integer},
+                new ParamTypeDef() { Name = MngGlossary.GetText("tpdec"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.Decimal},
+                new ParamTypeDef() { Name = MngGlossary.GetText("tpbool"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.Boolean},
+                new ParamTypeDef() { Name = MngGlossary.GetText("tpdttm"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.DateTime},
+                new ParamTypeDef() { Name = MngGlossary.GetText("tpdt"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.Date},
+                new ParamTypeDef() { Name = MngGlossary.GetText("tptm"), Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.Time}
             };
         }
 
@@ -334,7 +334,7 @@ namespace Lorvavex.Workflow.Rules.Domain
 
         private void CheckLicense()
         {
-            if (!SELVILOR.License.Manager.IsFeatureLicensed(PolicyModule.ModuleIdentifier))
+            if (!SELVILOR.License.Manager.IsFeatureLicensed(Engine.PolicyModule.ModuleIdentifier))
                 throw new Exception("The license for the Rules Engine Module was not found!");
         }
 

@@ -4,7 +4,7 @@ using System.Linq;
 using Lorvavex.Workflow;
 using DrataVia.DataMapper;
 
-namespace Lorvavex.Workflow.Rules.Domain
+namespace Lorvavex.Workflow.Rules.Managers
 {
     internal class RuleRepository
     {

@@ -3,12 +3,10 @@ using System.Collections.Generic;
 using System.Linq;
 using DrataVia.DataMapper;
 using DrataVia.WFWorkflow.Domain;
-using DrataVia.WFWorkflow.Managers;
 using Lorvavex.Workflow.Rules.Objects;
 using DrataVia.WFWorkflow.Objects.Schema;
 using Lorvavex.Workflow.Rules.Managers;
-using DMPAttributes;
-using DrataVia.Framework;
+using DrataVia.DataMapper.DMPAttributes;
 using Lorvavex.Workflow.Rules.Objects.Expressions;
 using System.Text.RegularExpressions;
 using Lorvavex.Workflow.Rules.Interfaces;
@@ -96,7 +94,7 @@ namespace Lorvavex.Workflow.Rules.Domain
                         content.ParamsType = GetType(content.Variable, content.Param1, content.Param2);
                         // String is the fallback when no operand resolves to a known parameter
                         // type, so ParamsType never stays NotDefined.
-                        if (content.ParamsType == SchemaPropertyType.NotDefined)
+                        if (content.ParamsType == SchemaPropertyType.NotSet)
                             content.ParamsType = SchemaPropertyType.String;
                     }
                 }
@@ -162,23 +160,23 @@ namespace Lorvavex.Workflow.Rules.Domain
             // type. For example Integer, NotDefined, Integer gives Integer.
             if (variableType == par1Type && par1Type == par2Type)
                 return variableType;
-            if(variableType == SchemaPropertyType.NotDefined && par1Type == par2Type)
+            if(variableType == SchemaPropertyType.NotSet && par1Type == par2Type)
                 return par1Type;
-            if (par1Type == SchemaPropertyType.NotDefined && variableType == par2Type)
+            if (par1Type == SchemaPropertyType.NotSet && variableType == par2Type)
                 return variableType;
-            if (par2Type == SchemaPropertyType.NotDefined && variableType == par1Type)
+            if (par2Type == SchemaPropertyType.NotSet && variableType == par1Type)
                 return variableType;
-            if (par1Type == SchemaPropertyType.NotDefined && par2Type == SchemaPropertyType.NotDefined)
+            if (par1Type == SchemaPropertyType.NotSet && par2Type == SchemaPropertyType.NotSet)
                 return variableType;
-            if (variableType == SchemaPropertyType.NotDefined && par1Type == SchemaPropertyType.NotDefined)
+            if (variableType == SchemaPropertyType.NotSet && par1Type == SchemaPropertyType.NotSet)
                 return par2Type;
-            if (variableType == SchemaPropertyType.NotDefined && par2Type == SchemaPropertyType.NotDefined)
+            if (variableType == SchemaPropertyType.NotSet && par2Type == SchemaPropertyType.NotSet)
                 return par1Type;
 
             // Mixed kinds are widened. Integer and Real give Real, and Date and Time give
             // DateTime; anything else falls back to String.
             if (IsDecimalValue(variableType, par1Type, par2Type))
-                return SchemaPropertyType.Real;
+                return SchemaPropertyType.Decimal;
             if (IsDateTime(variableType, par1Type, par2Type))
                 return SchemaPropertyType.DateTime;
             return SchemaPropertyType.String;
@@ -190,13 +188,13 @@ namespace Lorvavex.Workflow.Rules.Domain
         {
             // When all three operands are NotDefined the result is false, so an untyped line is
             // never treated as numeric.
-            if (!(vtype == SchemaPropertyType.NotDefined &&
-                p1type == SchemaPropertyType.NotDefined &&
-                p2type == SchemaPropertyType.NotDefined))
+            if (!(vtype == SchemaPropertyType.NotSet &&
+                p1type == SchemaPropertyType.NotSet &&
+                p2type == SchemaPropertyType.NotSet))
             {
-                var variableIsNumber = vtype == SchemaPropertyType.Integer || vtype == SchemaPropertyType.Real || vtype == SchemaPropertyType.NotDefined;
-                var p1IsNumber = p1type == SchemaPropertyType.Integer || p1type == SchemaPropertyType.Real || p1type == SchemaPropertyType.NotDefined;
-                var p2IsNumber = p2type == SchemaPropertyType.Integer || p2type == SchemaPropertyType.Real || p2type == SchemaPropertyType.NotDefined;
+                var variableIsNumber = vtype == SchemaPropertyType.Integer || vtype == SchemaPropertyType.Decimal || vtype == SchemaPropertyType.NotSet;
+                var p1IsNumber = p1type == SchemaPropertyType.Integer || p1type == SchemaPropertyType.Decimal || p1type == SchemaPropertyType.NotSet;
+                var p2IsNumber = p2type == SchemaPropertyType.Integer || p2type == SchemaPropertyType.Decimal || p2type == SchemaPropertyType.NotSet;
                 return variableIsNumber && p1IsNumber && p2IsNumber;
             }
             return false;
@@ -209,13 +207,13 @@ namespace Lorvavex.Workflow.Rules.Domain
         {
             // When all three operands are NotDefined the result is false, so an untyped line is
             // never treated as a date.
-            if (!(vtype == SchemaPropertyType.NotDefined &&
-                p1type == SchemaPropertyType.NotDefined &&
-                p2type == SchemaPropertyType.NotDefined))
+            if (!(vtype == SchemaPropertyType.NotSet &&
+                p1type == SchemaPropertyType.NotSet &&
+                p2type == SchemaPropertyType.NotSet))
             {
-                var variableIsDate = vtype == SchemaPropertyType.DateTime || vtype == SchemaPropertyType.Date || vtype == SchemaPropertyType.Time || vtype == SchemaPropertyType.NotDefined;
-                var p1IsDate = p1type == SchemaPropertyType.DateTime || p1type == SchemaPropertyType.Date || p1type == SchemaPropertyType.Time || p1type == SchemaPropertyType.NotDefined;
-                var p2IsDate = p2type == SchemaPropertyType.DateTime || p2type == SchemaPropertyType.Date || p2type == SchemaPropertyType.Time || p2type == SchemaPropertyType.NotDefined;
+                var variableIsDate = vtype == SchemaPropertyType.DateTime || vtype == SchemaPropertyType.Date || vtype == SchemaPropertyType.Time || vtype == SchemaPropertyType.NotSet;
+                var p1IsDate = p1type == SchemaPropertyType.DateTime || p1type == SchemaPropertyType.Date || p1type == SchemaPropertyType.Time || p1type == SchemaPropertyType.NotSet;
+                var p2IsDate = p2type == SchemaPropertyType.DateTime || p2type == SchemaPropertyType.Date || p2type == SchemaPropertyType.Time || p2type == SchemaPropertyType.NotSet;
                 return variableIsDate && p1IsDate && p2IsDate;
             }
             return false;
@@ -233,7 +231,7 @@ namespace Lorvavex.Workflow.Rules.Domain
                 if (result != null && result.Type != SchemaPropertyType.Object)
                     return result.Type;
             }
-            return SchemaPropertyType.NotDefined;
+            return SchemaPropertyType.NotSet;
         }
         /// <summary>
         /// Save a rule with the content.

@@ -2,10 +2,8 @@ using System;
 using System.Linq;
 using System.Collections.Generic;
 using DrataVia.Library;
-using DrataVia.WFWorkflow.Objects.Gestao;
 using Lorvavex.Workflow.Rules.Objects;
 using DrataVia.WFWorkflow.Domain.Tools;
-using Lorvavex.Workflow.Rules.Manager;
 using DrataVia.Objects;
 using Lorvavex.Workflow.Rules.Domain;
 using DrataVia.WFWorkflow.Objects.Execucao;
@@ -56,7 +54,7 @@ namespace Lorvavex.Workflow.Rules.Engine
 		{
 			policyAlias = Dados.TrataCamposDinamicos(policyAlias, itemParams);
 			var polInfo = polRep.Policies.Where(p => p.Alias.ToLower().Trim().Equals(policyAlias.ToLower().Trim())).FirstOrDefault();
-			if (polInfo == null)	{Events.Raise(EventTypes.ERROR, "Rules Engine Execution", string.Format("The policy '{0}' was not found on the repository {1} [{2}]!", policyAlias, polRep.Name, polRep.Id), EventCodes.WF_RULES_ENGINE, null); }
+			if (polInfo == null)	{Events.Raise(EventTypes.Error, "Rules Engine Execution", string.Format("The policy '{0}' was not found on the repository {1} [{2}]!", policyAlias, polRep.Name, polRep.Id), EventCodes.WF_RULES_ENGINE, null); }
 			return polInfo;
 		}
 
@@ -115,7 +113,7 @@ namespace Lorvavex.Workflow.Rules.Engine
 								// List parameters and parameters with a non-blank default keep
 								// that default. Others fall back to the schema default for their
 								// type.
-								if(p.Type == SchemaPropertyType.List || !string.IsNullOrWhiteSpace(p.DefaultValue?.ToString()))
+								if(p.Type == SchemaPropertyType.Enumerable || !string.IsNullOrWhiteSpace(p.DefaultValue?.ToString()))
 									ruleTestValues.Add(p.Name, p.DefaultValue);
 								else
 									ruleTestValues.Add(p.Name, SchemaTools.GetDefaultValue(p.Type));
@@ -150,7 +148,7 @@ namespace Lorvavex.Workflow.Rules.Engine
 				}
 				catch (Exception ex)
 				{
-					Events.Raise(DrataVia.Monitoring.EventTypes.ERROR, "Lorvavex.RulesEngine.ExecutePolicy", ex.ToString(), EventCodes.WF_RULES_ENGINE);
+					Events.Raise(DrataVia.Monitoring.EventTypes.Error, "Lorvavex.RulesEngine.ExecutePolicy", ex.ToString(), EventCodes.WF_RULES_ENGINE);
 				}
 				i++;
 			};

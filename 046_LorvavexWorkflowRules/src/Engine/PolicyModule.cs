@@ -7,19 +7,22 @@ using DrataVia.Library;
 using DrataVia.Monitoring;
 using DrataVia.Objects;
 using DrataVia.WFWorkflow.Objects;
-using DrataVia.WFWorkflow.Objects.Constantes;
+using static DrataVia.WFWorkflow.Objects.Constantes;
 using DrataVia.WFWorkflow.Objects.Execucao;
 using DrataVia.WFWorkflow.Domain;
-using DrataVia.WFWorkflow.Objects.Gestao;
 using DrataVia.WFWorkflow.Objects.Abstractions;
 using DrataVia.WFWorkflow.Objects.Abstractions.Enums;
 using DrataVia.WFWorkflow.Domain.Tools;
 using Newtonsoft.Json;
 using Lorvavex.Workflow.Rules.Domain;
-using Lorvavex.Workflow.Rules.Manager;
 using Lorvavex.Workflow.Rules.Objects;
 using Lorvavex.Workflow.Rules.Engine;
 using Lorvavex.Workflow.Objects;
+using Atividade = DrataVia.WFWorkflow.Objects.Atividade;
+using EtapaItem = DrataVia.WFWorkflow.Objects.EtapaItem;
+using ItemWorkflow = DrataVia.WFWorkflow.Objects.ItemWorkflow;
+using Modulo = DrataVia.WFWorkflow.Objects.Modulo;
+using HistoricoItem = DrataVia.WFWorkflow.Domain.HistoricoItem;
 
 namespace Lorvavex.Workflow.Rules.Engine
 {
@@ -97,7 +100,7 @@ namespace Lorvavex.Workflow.Rules.Engine
                             Ativo = true,
 							Content = GetAttachmentContent(attDef.Alias, pDefinition.Type == PolicyType.Scoring, passed, result1.TestedScenarios),
                             Descricao = GetAttachmentDescription(attDef.Alias, pDefinition.Type == PolicyType.Scoring),
-                            Inclusao = DateTime.Now,
+                            Inclusao = System.DateTime.Now,
                             Item = (ItemWorkflow)context.Request,
                             Modulo = MngGlossary.GetText("policy"),
                             Nome = GetAttachmentName(attDef.Alias, pDefinition.Type == PolicyType.Scoring),
@@ -122,7 +125,7 @@ namespace Lorvavex.Workflow.Rules.Engine
 				}
 				// The history text formats the glossary entry "execpol" with the policy name and
 				// the repository version.
-				HistoricoItem.Create(itemparams.EtapaItem, itemparams.ItemProcesso, string.Format(MngGlossary.GetText("execpol"), result1.ExecutedPolicyName, pDefinition.Version), HistoryLogLevel.INFORMATION, ComponenteProcesso.SECAO, itemparams.AtividadeId, 0, context.User.Id);
+				HistoricoItem.Create(itemparams.EtapaItem, itemparams.ItemProcesso, string.Format(MngGlossary.GetText("execpol"), result1.ExecutedPolicyName, pDefinition.Version), HistoryLogLevel.Information, ComponenteProcesso.SECAO, itemparams.AtividadeId, 0, context.User.Id);
 				return result;
 			}
 			catch (Exception ex)
@@ -250,7 +253,7 @@ namespace Lorvavex.Workflow.Rules.Engine
 			string rulescnt = Files.ReadFile(fName, ref error);
 			if (string.IsNullOrWhiteSpace(rulescnt))
 			{
-				Events.Raise(EventTypes.WARNING, "RUles Engine Import", "Configuration not found for Rules Engine on activity " + activity.Title, EventCodes.WF_RULES_ENGINE);
+				Events.Raise(EventTypes.Warning, "RUles Engine Import", "Configuration not found for Rules Engine on activity " + activity.Title, EventCodes.WF_RULES_ENGINE);
 				return;
 			}
 			var proc = DrataVia.WFWorkflow.Domain.Processo.GetInfo(activity.FlowId);

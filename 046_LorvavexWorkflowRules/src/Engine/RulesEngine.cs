@@ -1,4 +1,5 @@
 using NCalc;
+using NCalc.Handlers;
 using DrataVia.Monitoring;
 using DrataVia.WFWorkflow.Domain.Tools;
 using DrataVia.WFWorkflow.Objects.Execucao;
@@ -27,7 +28,7 @@ namespace Lorvavex.Workflow.Rules.Engine
                 var ruleparam = ReplaceContextStrings(rule, ruleparams, paramDefaults, itemParams);
 
                 //Engine
-                var ex = new Expression(ruleparam.Expression.ToLower(), EvaluateOptions.IgnoreCase);
+                var ex = new Expression(ruleparam.Expression.ToLower(), ExpressionOptions.IgnoreCaseAtBuiltInFunctions);
                 ex.EvaluateFunction += NCalcExtensions;
 
                 // A non-boolean result such as a number or text makes bool.Parse throw, and the
@@ -140,12 +141,12 @@ namespace Lorvavex.Workflow.Rules.Engine
         /// </summary>
         /// <param name="name">Functions</param>
         /// <param name="functionArgs">NCalc arguments object</param>
-        private static void NCalcExtensions(string name, FunctionArgs functionArgs)
+        private static void NCalcExtensions(string name, FunctionEventArgs functionArgs)
         {
             if (name.ToLower() == "in")
             {
-                var value = functionArgs.Parameters[0].Evaluate();
-                var list = functionArgs.Parameters[1].Evaluate();
+                var value = functionArgs.Parameters.Evaluate(0);
+                var list = functionArgs.Parameters.Evaluate(1);
                 if (value == null || list == null || string.IsNullOrWhiteSpace(value.ToString()) || string.IsNullOrWhiteSpace(list.ToString()))
                 {
                     functionArgs.Result = false;
@@ -158,8 +159,8 @@ namespace Lorvavex.Workflow.Rules.Engine
             }
             else if (name.ToLower() == "notin")
             {
-                var value = functionArgs.Parameters[0].Evaluate();
-                var list = functionArgs.Parameters[1].Evaluate();
+                var value = functionArgs.Parameters.Evaluate(0);
+                var list = functionArgs.Parameters.Evaluate(1);
                 if (value == null || list == null || string.IsNullOrWhiteSpace(value.ToString()) || string.IsNullOrWhiteSpace(list.ToString()))
                 {
                     // An empty value or list gives false here too, so notin is not the negation of
@@ -173,8 +174,8 @@ namespace Lorvavex.Workflow.Rules.Engine
             else if (name.ToLower() == "contains")
             {
                 // Arguments are the reverse of in: the list comes first and the value second.
-                var list = functionArgs.Parameters[0].Evaluate();
-                var value = functionArgs.Parameters[1].Evaluate();
+                var list = functionArgs.Parameters.Evaluate(0);
+                var value = functionArgs.Parameters.Evaluate(1);
                 if (list == null || value == null || string.IsNullOrWhiteSpace(list.ToString()) || string.IsNullOrWhiteSpace(value.ToString()))
                 {
                     functionArgs.Result = false;
@@ -185,11 +186,11 @@ namespace Lorvavex.Workflow.Rules.Engine
             }
             else if (name.ToLower() == "notnull")
             {
-                functionArgs.Result = !IsDefaultValue(functionArgs.Parameters[0].Evaluate());
+                functionArgs.Result = !IsDefaultValue(functionArgs.Parameters.Evaluate(0));
             }
             else if (name.ToLower() == "null")
             {
-                functionArgs.Result = IsDefaultValue(functionArgs.Parameters[0].Evaluate());
+                functionArgs.Result = IsDefaultValue(functionArgs.Parameters.Evaluate(0));
             }
         }
 
@@ -202,10 +203,10 @@ namespace Lorvavex.Workflow.Rules.Engine
             if (value == null) { return true; }
             if (string.IsNullOrWhiteSpace(value.ToString())) { return true; }
             var valueString = value.ToString().Trim();
-            if (valueString == SchemaTools.GetDefaultValue(SchemaPropertyType.Text).ToString()) { return true; }
-            if (valueString == SchemaTools.GetDefaultValue(SchemaPropertyType.Object).ToString()) { return true; }
-            if (valueString == SchemaTools.GetDefaultValue(SchemaPropertyType.Integer).ToString()) { return true; }
-            if (valueString == SchemaTools.GetDefaultValue(SchemaPropertyType.Decimal).ToString()) { return true; }
+            if (valueString == SchemaTools.GetDefaultValue(SchemaPropertyType.String)?.ToString()) { return true; }
+            if (valueString == SchemaTools.GetDefaultValue(SchemaPropertyType.Object)?.ToString()) { return true; }
+            if (valueString == SchemaTools.GetDefaultValue(SchemaPropertyType.Integer)?.ToString()) { return true; }
+            if (valueString == SchemaTools.GetDefaultValue(SchemaPropertyType.Decimal)?.ToString()) { return true; }
             return false;
         }
     }

@@ -11,41 +11,41 @@ namespace Lorvavex.Workflow.Rules.Objects
     /// Policy Repository
     /// </summary>
     [Serializable]
-    [DMPTableClass("WFWorkflow", "ZWPRP_POLICY_REPOSITORY")]
+    [DMPTableClassAttribute("WFWorkflow", "ZWPRP_POLICY_REPOSITORY")]
     public class PolicyRepository : IPolicyRepository
     {
         #region Common 
-        [DMPIdProperty("PRP_N_ID", 0, false)]
+        [DMPIdPropertyAttribute("PRP_N_ID", 0, false)]
         public int Id { get; set; }
 
-        [DMPProperty("PRP_C_IDENTIFIER", 0)]
+        [DMPPropertyAttribute("PRP_C_IDENTIFIER", 0)]
         public string Identifier { get; set; }
 
-        [DMPProperty("PRP_C_FAMILYIDENTIFIER", 0)]
+        [DMPPropertyAttribute("PRP_C_FAMILYIDENTIFIER", 0)]
         public string FamilyIdentifier { get; set; }
 
-        [DMPProperty("PRP_C_NAME", 0)]
+        [DMPPropertyAttribute("PRP_C_NAME", 0)]
         public string Name { get; set; }
 
-        [DMPProperty("PRP_RRP_N_ID", 0)]
+        [DMPPropertyAttribute("PRP_RRP_N_ID", 0)]
         public int RulesRepositoryId { get; set; }
 
-        [DMPProperty("PRP_N_TYPE", 0)]
+        [DMPPropertyAttribute("PRP_N_TYPE", 0)]
         public PolicyType Type { get; set; }
 
-        [DMPProperty("PRP_B_SHOWINFRESULT", 0)]
+        [DMPPropertyAttribute("PRP_B_SHOWINFRESULT", 0)]
         public bool ShowInferenceResult { get; set; }
 
-        [DMPProperty("PRP_D_PUBLISHDATE", 0)]
+        [DMPPropertyAttribute("PRP_D_PUBLISHDATE", 0)]
         public DateTimeOffset? PublishDate { get; set; }
 
-        [DMPProperty("PRP_N_PUBLISHER", 0)]
+        [DMPPropertyAttribute("PRP_N_PUBLISHER", 0)]
         public int Publisher { get; set; }
 
-        [DMPProperty("PRP_N_VERSION", 0)]
+        [DMPPropertyAttribute("PRP_N_VERSION", 0)]
         public int Version { get; set; }
 
-        [DMPProperty("PRP_N_AREAID", 0)]
+        [DMPPropertyAttribute("PRP_N_AREAID", 0)]
         public int AreaId { get; set; }
 
         public Policy[] Policies { get; set; }
@@ -55,7 +55,7 @@ namespace Lorvavex.Workflow.Rules.Objects
         /// cannot be told apart after a round trip.
         /// </summary>
         [JsonIgnore]
-        [DMPProperty("PRP_C_POLICIES", 0)]
+        [DMPPropertyAttribute("PRP_C_POLICIES", 0)]
         private string PolicySet
         {
             get

@@ -1,7 +1,5 @@
 using NCalc;
 
-using DrataVia.Exceptions;
-using DrataVia.WFObjects;
 
 namespace Lorvavex.Workflow.Rules.Objects
 {

@@ -1,4 +1,3 @@
-using DrataVia.Objects.BusinessEntity;
 using DrataVia.WFWorkflow.Objects.Schema;
 using Newtonsoft.Json;
 using System;

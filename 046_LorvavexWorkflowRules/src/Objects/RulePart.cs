@@ -45,20 +45,20 @@ namespace Lorvavex.Workflow.Rules.Objects
 
             switch (ParamsType)
             {
-                case SchemaPropertyType.FIELD_TYPE_CHARACTER:
+                case SchemaPropertyType.String:
                     Variable = Tools.FormatString(Variable);
                     Param1 = Tools.FormatString(Param1);
                     Param2 = Tools.FormatString(Param2);
                     break;
-                case SchemaPropertyType.FIELD_TYPE_DECIMAL:
-                case SchemaPropertyType.FIELD_TYPE_INTEGER:
+                case SchemaPropertyType.Decimal:
+                case SchemaPropertyType.Integer:
                     Variable = Tools.FormatNumber(Variable);
                     Param1 = Tools.FormatNumber(Param1);
                     Param2 = Tools.FormatNumber(Param2);
                     break;
-                case SchemaPropertyType.FIELD_TYPE_DATE:
-                case SchemaPropertyType.FIELD_TYPE_TIME:
-                case SchemaPropertyType.FIELD_TYPE_TIMESTAMP:
+                case SchemaPropertyType.Date:
+                case SchemaPropertyType.Time:
+                case SchemaPropertyType.DateTime:
                     Variable = Tools.FormatDate(Variable);
                     Param1 = Tools.FormatDate(Param1);
                     Param2 = Tools.FormatDate(Param2);

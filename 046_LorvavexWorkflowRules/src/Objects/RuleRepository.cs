@@ -15,40 +15,40 @@ namespace Lorvavex.Workflow.Rules.Objects
     /// <summary>
     /// Rules Repository
     /// </summary>
-    [DMPTableClass("WFWorkflow", "ZWRRP_RULE_REPOSITORY")]
+    [DMPTableClassAttribute("WFWorkflow", "ZWRRP_RULE_REPOSITORY")]
     public class RuleRepository : IRuleRepository
     {
         #region Common Variables
 
-        [DMPIdProperty("RRP_N_ID", 0, false)]
+        [DMPIdPropertyAttribute("RRP_N_ID", 0, false)]
         public int Id { get; set; }
 
-        [DMPProperty("RRP_C_IDENTIFIER", 0)]
+        [DMPPropertyAttribute("RRP_C_IDENTIFIER", 0)]
         public string Identifier { get; set; }
 
-        [DMPProperty("RRP_C_FAMILYIDENTIFIER", 0)]
+        [DMPPropertyAttribute("RRP_C_FAMILYIDENTIFIER", 0)]
         public string FamilyIdentifier { get; set; }
 
-        [DMPProperty("RRP_C_NAME", 0)]
+        [DMPPropertyAttribute("RRP_C_NAME", 0)]
         public string Name { get; set; }
 
-        [DMPProperty("RRP_D_PUBLISHDATE", 0)]
+        [DMPPropertyAttribute("RRP_D_PUBLISHDATE", 0)]
         public DateTimeOffset? PublishDate { get; set; }
 
-        [DMPProperty("RRP_N_PUBLISHER", 0)]
+        [DMPPropertyAttribute("RRP_N_PUBLISHER", 0)]
         public int Publisher { get; set; }
 
-        [DMPProperty("RRP_N_VERSION", 0)]
+        [DMPPropertyAttribute("RRP_N_VERSION", 0)]
         public int Version { get; set; }
 
-        [DMPProperty("RRP_N_AREAID", 0)]
+        [DMPPropertyAttribute("RRP_N_AREAID", 0)]
         public int AreaId { get; set; } // ZWMNG_AREA
 
         /// <summary>
         /// Reads and writes Parameters as JSON; an empty array is stored as null.
         /// </summary>
         [JsonIgnore]
-        [DMPProperty("RRP_C_PARAMETERS", 0)]
+        [DMPPropertyAttribute("RRP_C_PARAMETERS", 0)]
         private string ParamSet
         {
             get
@@ -70,7 +70,7 @@ namespace Lorvavex.Workflow.Rules.Objects
         /// The same null-for-empty rule applies to the rule set.
         /// </summary>
         [JsonIgnore]
-        [DMPProperty("RRP_C_RULES", 0)]
+        [DMPPropertyAttribute("RRP_C_RULES", 0)]
         private string RuleSet
         {
             get

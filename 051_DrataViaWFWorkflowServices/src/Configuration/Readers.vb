@@ -10,19 +10,19 @@ Namespace Configuration
         ''' ItemReassignResult.
         ''' </summary>
         Public Sub Reassign(processId As Integer, accessList As String, includeFinished As Boolean, startDate As Date, endDate As Date)
-            ItemReaders.Reassign(processId, accessList, includeFinished, startDate, endDate)
+            Domain.ItemReaders.Reassign(processId, accessList, includeFinished, startDate, endDate)
         End Sub
 
 
         Public Function ReassignObservers(processId As Integer, accessList As String, includeFinished As Boolean, startDate As Date, endDate As Date) As ItemReassignResult
-            Return ItemReaders.Reassign(processId, accessList, includeFinished, startDate, endDate)
+            Return Domain.ItemReaders.Reassign(processId, accessList, includeFinished, startDate, endDate)
         End Function
 
         ''' <summary>
         ''' The identifier is passed through unchanged to ItemReaders.GetReassignResult.
         ''' </summary>
         Public Function GetReassignResult(execIdentifier As String) As ItemReassignResult
-            Return ItemReaders.GetReassignResult(execIdentifier)
+            Return Domain.ItemReaders.GetReassignResult(execIdentifier)
         End Function
 
     End Module

@@ -23,7 +23,8 @@ Namespace Listagens
                         If (_manager Is Nothing) Then
                             ' The client configuration runs before the proxy is constructed. If it
                             ' throws, _manager stays Nothing and the next call tries again.
-                            RemotingMarkers.ConfigRemotingClient(Of MarkersProxy)()
+                            Dim RemotingMarkers As New DrataVia.Remoting.Config("DrataVia/Remoting")
+                            RemotingMarkers.ConfigRemotingClient(GetType(MarkersProxy))
                             _manager = New MarkersProxy()
                         End If
                     End SyncLock

@@ -84,12 +84,12 @@ Namespace Listagens
         ''' <summary>
         ''' An areaId of 0 is passed on unchanged as the default.
         ''' </summary>
-        Public Function ListProcessos(userId As Int32, Optional ByVal areaId As Int32 = 0) As IEnumerable(Of Processo)
+        Public Function ListProcessos(userId As Int32, Optional ByVal areaId As Int32 = 0) As IEnumerable(Of Objects.Processo)
             Return WFWorkflow.Domain.MeusProcessos.ListProcessos(userId, areaId)
         End Function
 
 
-        Public Function ListEtapas(userId As Int32, processoId As Int32) As IEnumerable(Of EtapaProcesso)
+        Public Function ListEtapas(userId As Int32, processoId As Int32) As IEnumerable(Of Objects.EtapaProcesso)
             Return WFWorkflow.Domain.MeusProcessos.ListEtapas(userId, processoId)
         End Function
 #End Region

@@ -83,12 +83,12 @@ Namespace Listagens
         End Function
 
 
-        Public Function ListProcessos(userId As Int32, Optional ByVal areaId As Int32 = 0) As IEnumerable(Of Processo)
+        Public Function ListProcessos(userId As Int32, Optional ByVal areaId As Int32 = 0) As IEnumerable(Of Objects.Processo)
             Return WFWorkflow.Domain.Observadores.ListProcessos(userId, areaId)
         End Function
 
 
-        Public Function ListEtapas(userId As Int32, processoId As Int32) As IEnumerable(Of EtapaProcesso)
+        Public Function ListEtapas(userId As Int32, processoId As Int32) As IEnumerable(Of Objects.EtapaProcesso)
             Return WFWorkflow.Domain.Observadores.ListEtapas(userId, processoId)
         End Function
 

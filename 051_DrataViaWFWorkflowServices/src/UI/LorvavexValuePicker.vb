@@ -356,5 +356,14 @@ Namespace UI
     End Class
 End Namespace
 
+''' <summary>
+''' A context value offered in the pickers; the domain's ContextInformationObject under the name
+''' the services use.
+''' </summary>
 Public Class ContextDropDownItem
+    Inherits DrataVia.WFWorkflow.Domain.ContextInformationObject
+
+    Public Sub New(itValue As String, itType As String, identifier As String, itModule As String, itImage As String)
+        MyBase.New(itValue, itType, identifier, itModule, itImage)
+    End Sub
 End Class

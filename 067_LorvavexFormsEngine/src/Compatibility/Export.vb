@@ -23,7 +23,7 @@ Namespace Compatibility
         ''' aproveitar a chamada das funções anteriores a harmonização da V750
         ''' </summary>
         ''' <param name="publishForm">Objeto <see cref="PublishedForm"/> a ter o cadastro de exportação avaliado</param>
-        Public Sub CheckExportCompatibleElements(ByVal publishForm As PublishedForm)
+        Public Sub CheckExportCompatibleElements(ByVal publishForm As Objects.PublishedForm)
 
             Try
 
@@ -49,7 +49,7 @@ Namespace Compatibility
         ''' Cria os procedimentos necessários para execução de operações alinhadas com o processamento padrão realizado a partir da V750
         ''' </summary>
         ''' <param name="publishForm">Objeto <see cref="PublishedForm"/> a ter o cadastro de exportação avaliado</param>
-        Private Sub CreateCompatibleProcedures(ByVal publishForm As PublishedForm)
+        Private Sub CreateCompatibleProcedures(ByVal publishForm As Objects.PublishedForm)
 
             ' These defaults are used when no field of the form is flagged as that key column. A
             ' flagged field's Apelido replaces the default.

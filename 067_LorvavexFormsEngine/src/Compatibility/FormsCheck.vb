@@ -68,7 +68,7 @@ Namespace Compatibility
         ''' </summary>
         Friend Shared Function IsFormsEnabled() As Boolean
             ' An absent setting means disabled.
-            Return Settings.GetSetting(Of Boolean)("Lorvavex.Forms.UseLorvavexForms", False)
+            Return DrataVia.Library.Settings.GetSetting(Of Boolean)("Lorvavex.Forms.UseLorvavexForms", False)
         End Function
 
         ''' <summary>
@@ -148,7 +148,7 @@ Namespace Compatibility
                 retList.Add(New ExecResult() With {.ExecMessage = $"<b>{allForms.Count()}</b> formulários encontrados."})
                 ' This is the name that fields called Id would be renamed to, defaulting to
                 ' "ID_FIELD". It is read only when at least one form is pending.
-                ID_FIELD = Settings.GetSetting(Of String)("Lorvavex.Forms.MigrationIdField", "ID_FIELD")
+                ID_FIELD = DrataVia.Library.Settings.GetSetting(Of String)("Lorvavex.Forms.MigrationIdField", "ID_FIELD")
                 For Each aform In allForms
                     Try
 
@@ -244,8 +244,8 @@ Namespace Compatibility
             Dim FORMULARIOS_ADM = "351A6EC9-1362-456B-B827-7406D72D0CE8"
             Dim contents As New List(Of DrataVia.ValdaRex.ValueObjects.Content)
 
-            Dim mod_formularios = Modules.GetByGuid(FORMULARIOS_GUID)
-            Dim mod_adm = Modules.GetByGuid(FORMULARIOS_ADM)
+            Dim mod_formularios = DrataVia.ValdaRex.Management.Modules.GetByGuid(FORMULARIOS_GUID)
+            Dim mod_adm = DrataVia.ValdaRex.Management.Modules.GetByGuid(FORMULARIOS_ADM)
 
             If mod_formularios IsNot Nothing Then
 
@@ -274,7 +274,7 @@ Namespace Compatibility
                             Continue For
                         End If
 
-                        formPage = PortalPage.GetURL(curcontent.PageId)
+                        formPage = DrataVia.ValdaRex.Management.PortalPage.GetURL(curcontent.PageId)
                         If String.IsNullOrWhiteSpace(formPage) Then
                             retList.Add(New ExecResult() With {.ExecMessage = $"Página não encontrada para {fconfig.Title}[{curcontent.Id}].", .IsError = True})
                             problems += 1
@@ -339,8 +339,8 @@ Namespace Compatibility
             Dim REPORTS_ADM = "6573ED14-FBF3-4270-AE4F-61FC7212ACF5"
             Dim contents As New List(Of DrataVia.ValdaRex.ValueObjects.Content)
 
-            Dim mod_formularios = Modules.GetByGuid(REPORTS_GUID)
-            Dim mod_adm = Modules.GetByGuid(REPORTS_ADM)
+            Dim mod_formularios = DrataVia.ValdaRex.Management.Modules.GetByGuid(REPORTS_GUID)
+            Dim mod_adm = DrataVia.ValdaRex.Management.Modules.GetByGuid(REPORTS_ADM)
 
             If mod_formularios IsNot Nothing Then
                 contents = DrataVia.ValdaRex.Management.Content.ListModules(mod_formularios.Guid, False)
@@ -364,7 +364,7 @@ Namespace Compatibility
                             Continue For
                         End If
 
-                        formPage = PortalPage.GetURL(curcontent.PageId)
+                        formPage = DrataVia.ValdaRex.Management.PortalPage.GetURL(curcontent.PageId)
                         If String.IsNullOrWhiteSpace(formPage) Then
                             retList.Add(New ExecResult() With {.ExecMessage = $"Página não encontrada para {fconfig.Title}[{curcontent.Id}].", .IsError = True})
                             problems += 1
@@ -430,7 +430,7 @@ Namespace Compatibility
             Dim processos = FormsWorkflowMigration.GetProcessList()
             If processos IsNot Nothing AndAlso processos.Any Then
                 Dim pListaIgnoreFormid As List(Of Integer) = New List(Of Integer)
-                Dim pSkipProcessIds As String = Settings.GetSetting(Of String)("Lorvavex.Forms.Migration.SkipProcessIds", "")
+                Dim pSkipProcessIds As String = DrataVia.Library.Settings.GetSetting(Of String)("Lorvavex.Forms.Migration.SkipProcessIds", "")
                 'Tenta converter a lista de processos a serem ignorados pelo migrador (ID de processos, separados por ";")
                 If Not String.IsNullOrWhiteSpace(pSkipProcessIds) Then
                     ' Non-numeric entries are dropped and duplicates removed, so "12;abc;12;30"

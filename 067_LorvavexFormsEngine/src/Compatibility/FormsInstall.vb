@@ -41,13 +41,13 @@ Public Class FormsInstall
     End Property
 
     Friend Shared Function IsFormsEnabled() As Boolean
-        Return Settings.GetSetting(Of Boolean)("Lorvavex.Forms.UseLorvavexForms", False)
+        Return DrataVia.Library.Settings.GetSetting(Of Boolean)("Lorvavex.Forms.UseLorvavexForms", False)
     End Function
 
     Friend Shared Function IsFormsInstalled() As Boolean
         ' Both the form module and the workflow module must exist with an Id of at least 1. If
         ' either is missing, the add-on counts as not installed.
-        Dim xMod = Modules.GetByGuid("351A6EC9-1362-456B-B827-7406D72D0CE8")
+        Dim xMod = DrataVia.ValdaRex.Management.Modules.GetByGuid("351A6EC9-1362-456B-B827-7406D72D0CE8")
         If xMod Is Nothing OrElse xMod.Id < 1 Then Return False
 
         Dim scr = DrataVia.WFWorkflow.Services.Configuration.Modulo.GetInfo("08C0F195-D685-49D3-94BA-0FFAB06E2C1A")
@@ -112,10 +112,10 @@ Public Class FormsInstall
 
         ' Each module is imported only when missing, so a rerun skips modules that already exist.
         ' A failed form import does not stop the report import.
-        Dim xModule = Modules.GetByGuid("351A6EC9-1362-456B-B827-7406D72D0CE8")
+        Dim xModule = DrataVia.ValdaRex.Management.Modules.GetByGuid("351A6EC9-1362-456B-B827-7406D72D0CE8")
         If xModule Is Nothing OrElse xModule.Id = 0 Then
             'se o módulo não existe, instala   
-            Modules.ImportModule("LorvavexForms/LorvavexForm.ascx", res)
+            DrataVia.ValdaRex.Management.Modules.ImportModule("LorvavexForms/LorvavexForm.ascx", res)
             If res = DrataVia.ValdaRex.ValueObjects.Constants.ModuleImportResult.Success Then
                 retList.Add(New ExecResult With {.ExecMessage = "Instalação do módulo de formulário na página executado com sucesso!"})
             Else
@@ -123,10 +123,10 @@ Public Class FormsInstall
             End If
         End If
 
-        xModule = Modules.GetByGuid("6573ED14-FBF3-4270-AE4F-61FC7212ACF5")
+        xModule = DrataVia.ValdaRex.Management.Modules.GetByGuid("6573ED14-FBF3-4270-AE4F-61FC7212ACF5")
         If xModule Is Nothing OrElse xModule.Id = 0 Then
             'se o módulo não existe, instala   
-            Modules.ImportModule("LorvavexForms/LorvavexReport.ascx", res)
+            DrataVia.ValdaRex.Management.Modules.ImportModule("LorvavexForms/LorvavexReport.ascx", res)
             If res = DrataVia.ValdaRex.ValueObjects.Constants.ModuleImportResult.Success Then
                 retList.Add(New ExecResult With {.ExecMessage = "Instalação do módulo de relatórios na página executado com sucesso!"})
             Else

@@ -65,11 +65,11 @@ Namespace Compatibility
             If Not migrationResult.Where(Function(r) r.IsError).[Select](Function(r) r).Any Then
                 ' The TaskResult must be cached before the task starts, because MigrateForms reads
                 ' it by this key.
-                CacheManagement.SaveToCache(migrationCacheKey, New TaskResult With {.ReturnList = migrationResult}, 6000)
+                DrataVia.Library.CacheManagement.SaveToCache(migrationCacheKey, New TaskResult With {.ReturnList = migrationResult}, 6000)
                 ' The request context travels in TaskConfig because MigrateForms runs on another
                 ' thread and sets HttpContext.Current from it.
                 Dim migrationTask = Task.Factory.StartNew(AddressOf Me.MigrateForms, New TaskConfig With {.Context = HttpContext.Current, .Key = migrationCacheKey}, Threading.CancellationToken.None, TaskCreationOptions.LongRunning, TaskScheduler.Default)
-                CacheManagement.SaveToCache($"{migrationCacheKey}.TASK", migrationTask)
+                DrataVia.Library.CacheManagement.SaveToCache($"{migrationCacheKey}.TASK", migrationTask)
                 Return GetThreadReturn(migrationCacheKey, "MIGRATION")
             Else
                 Return migrationResult
@@ -100,11 +100,11 @@ Namespace Compatibility
             ' The context and cultures are set before the loop, which calls code that may read
             ' them.
             HttpContext.Current = config.Context
-            Globalization.CultureInfo.CurrentCulture = GetCulture()
-            Globalization.CultureInfo.CurrentUICulture = GetCulture()
+            System.Globalization.CultureInfo.CurrentCulture = GetCulture()
+            System.Globalization.CultureInfo.CurrentUICulture = GetCulture()
             ' The progress counters below are written to the TaskResult that ExecuteSetup saved
             ' under config.Key.
-            Dim results = CType(CacheManagement.GetFromCache(config.Key), TaskResult)
+            Dim results = CType(DrataVia.Library.CacheManagement.GetFromCache(config.Key), TaskResult)
             If formList IsNot Nothing AndAlso formList.Any Then
                 results.TotalItems = formList.Count
                 For Each formInfo In formList

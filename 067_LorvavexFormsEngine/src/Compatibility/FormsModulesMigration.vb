@@ -85,8 +85,8 @@ Namespace Compatibility
 			' A background thread has no request context, so the caller's HttpContext is attached
 			' before any portal call.
 			System.Web.HttpContext.Current = tcfg.Context
-			Globalization.CultureInfo.CurrentCulture = MigrationTools.GetCulture()
-			Globalization.CultureInfo.CurrentUICulture = MigrationTools.GetCulture()
+			System.Globalization.CultureInfo.CurrentCulture = MigrationTools.GetCulture()
+			System.Globalization.CultureInfo.CurrentUICulture = MigrationTools.GetCulture()
 
 			Dim taskcache As MigrationTools.TaskResult = CType(DrataVia.Library.CacheManagement.GetFromCache(tcfg.Key), MigrationTools.TaskResult)
 
@@ -107,7 +107,7 @@ Namespace Compatibility
 		End Sub
 
 		Private Function CountContent(moduleGUID As String) As Integer
-			Dim formmod As PortalModule = Modules.GetByGuid(moduleGUID)
+			Dim formmod As PortalModule = DrataVia.ValdaRex.Management.Modules.GetByGuid(moduleGUID)
 			If formmod IsNot Nothing Then
 				Dim contents As List(Of DrataVia.ValdaRex.ValueObjects.Content) = DrataVia.ValdaRex.Management.Content.ListModules(formmod.Guid, False)
 				If contents IsNot Nothing Then Return contents.Count
@@ -122,8 +122,8 @@ Namespace Compatibility
 								.IsHeader = True
 							})
 
-			Dim formmod As PortalModule = Modules.GetByGuid("31A9282E-0F44-4c94-AD38-3AC5280BC275")
-			Dim emlmod As PortalModule = Modules.GetByGuid("351A6EC9-1362-456B-B827-7406D72D0CE8")
+			Dim formmod As PortalModule = DrataVia.ValdaRex.Management.Modules.GetByGuid("31A9282E-0F44-4c94-AD38-3AC5280BC275")
+			Dim emlmod As PortalModule = DrataVia.ValdaRex.Management.Modules.GetByGuid("351A6EC9-1362-456B-B827-7406D72D0CE8")
 
 			Dim contents As List(Of DrataVia.ValdaRex.ValueObjects.Content) = New List(Of DrataVia.ValdaRex.ValueObjects.Content)
 
@@ -148,7 +148,7 @@ Namespace Compatibility
 						Continue For
 					End If
 
-					Dim pgurl As String = PortalPage.GetURL(cont.PageId)
+					Dim pgurl As String = DrataVia.ValdaRex.Management.PortalPage.GetURL(cont.PageId)
 					If String.IsNullOrWhiteSpace(pgurl) Then
 						result.ErrorItems += 1
 						result.ExecItems += 1
@@ -167,7 +167,7 @@ Namespace Compatibility
 
 						' Legacy settings are a binary-serialized Hashtable in MetaValues. The new
 						' value replaces it entirely, so the old keys survive only in the backup.
-						Dim cttdata As Hashtable = DrataVia.Library.Objects.GetObjectFromString(GetType(Hashtable), Configuration.SettingsSerializeAs.Binary, cttcfg.MetaValues)
+						Dim cttdata As Hashtable = DrataVia.Library.Objects.GetObjectFromString(GetType(Hashtable), System.Configuration.SettingsSerializeAs.Binary, cttcfg.MetaValues)
 						Dim frm As Objects.Formulario = Lorvavex.Forms.Management.FormManagement.GetInfo(cttdata.Item("formid"))
 						Dim cfg As New ContentModuleConfig() With {.ContentId = cont.Id, .FormAlias = frm.Apelido}
 
@@ -219,7 +219,7 @@ Namespace Compatibility
 
 						Dim cfgstr As String = JsonConvert.SerializeObject(cfg)
 						Dim data As New Hashtable() From {{"zuriformconfig", cfgstr}}
-						cttcfg.MetaValues = DrataVia.Library.Objects.ConvertObjectToString(data, Configuration.SettingsSerializeAs.Binary)
+						cttcfg.MetaValues = DrataVia.Library.Objects.ConvertObjectToString(data, System.Configuration.SettingsSerializeAs.Binary)
 						' The config is saved before the content is moved. If the content update
 						' throws, the content stays on the old module with its config already
 						' rewritten.
@@ -252,7 +252,7 @@ Namespace Compatibility
 			' Only exceptions inside the Try set hasErrors. Items skipped for a missing config or
 			' URL add to ErrorItems but do not stop the delete.
 			If formmod IsNot Nothing AndAlso Not hasErrors Then
-				Modules.Delete(formmod.Id)
+				DrataVia.ValdaRex.Management.Modules.Delete(formmod.Id)
 			End If
 		End Sub
 
@@ -263,8 +263,8 @@ Namespace Compatibility
 								.IsHeader = True
 							})
 
-			Dim formmod As PortalModule = Modules.GetByGuid("6D680019-DBDE-44c3-8807-F908F8929FD2")
-			Dim rptmod As PortalModule = Modules.GetByGuid("6573ED14-FBF3-4270-AE4F-61FC7212ACF5")
+			Dim formmod As PortalModule = DrataVia.ValdaRex.Management.Modules.GetByGuid("6D680019-DBDE-44c3-8807-F908F8929FD2")
+			Dim rptmod As PortalModule = DrataVia.ValdaRex.Management.Modules.GetByGuid("6573ED14-FBF3-4270-AE4F-61FC7212ACF5")
 
 			Dim contents As List(Of DrataVia.ValdaRex.ValueObjects.Content) = New List(Of DrataVia.ValdaRex.ValueObjects.Content)
 
@@ -292,7 +292,7 @@ Namespace Compatibility
 						Continue For
 					End If
 
-					Dim pgurl As String = PortalPage.GetURL(cont.PageId)
+					Dim pgurl As String = DrataVia.ValdaRex.Management.PortalPage.GetURL(cont.PageId)
 					If String.IsNullOrWhiteSpace(pgurl) Then
 						result.ErrorItems += 1
 						result.ExecItems += 1
@@ -307,7 +307,7 @@ Namespace Compatibility
 
 					Try
 
-						Dim cttdata As Hashtable = DrataVia.Library.Objects.GetObjectFromString(GetType(Hashtable), Configuration.SettingsSerializeAs.Binary, cttcfg.MetaValues)
+						Dim cttdata As Hashtable = DrataVia.Library.Objects.GetObjectFromString(GetType(Hashtable), System.Configuration.SettingsSerializeAs.Binary, cttcfg.MetaValues)
 						Dim report As Lorvavex.Forms.Compatibility.Reports = Lorvavex.Forms.Management.Compatibility.ReportManager.GetInfo(cont.Id)
 						' A missing report, an empty type, or type "P" counts as a procedure
 						' report and stays on the legacy module.
@@ -451,7 +451,7 @@ Namespace Compatibility
 
 						Dim reportConfig As String = JsonConvert.SerializeObject(cfg)
 						Dim data As New Hashtable() From {{"zurireportconfig", reportConfig}}
-						cttcfg.MetaValues = DrataVia.Library.Objects.ConvertObjectToString(data, Configuration.SettingsSerializeAs.Binary)
+						cttcfg.MetaValues = DrataVia.Library.Objects.ConvertObjectToString(data, System.Configuration.SettingsSerializeAs.Binary)
 						DrataVia.ValdaRex.Management.Content.Config.Update(cttcfg)
 
 						cont.ModuleId = rptmod.Id
@@ -491,7 +491,7 @@ Namespace Compatibility
 			' it.
 			If formmod IsNot Nothing AndAlso Not errorSavingData Then
 				formmod.Name = "Formulários | Relatório Procedure"
-				Modules.Update(formmod)
+				DrataVia.ValdaRex.Management.Modules.Update(formmod)
 			End If
 		End Sub
 
@@ -503,7 +503,7 @@ Namespace Compatibility
 			' snapshot.
 			DrataVia.Library.Files.DeleteFile(bkpfile, resmsg)
 
-			Dim bkpstr As String = DrataVia.Library.Objects.ConvertObjectToString(cttcfg, Configuration.SettingsSerializeAs.Binary)
+			Dim bkpstr As String = DrataVia.Library.Objects.ConvertObjectToString(cttcfg, System.Configuration.SettingsSerializeAs.Binary)
 			DrataVia.Library.Files.WriteFile(bkpfile, bkpstr, Nothing, Nothing)
 
 		End Sub
@@ -545,7 +545,7 @@ Namespace Compatibility
 			End If
 
 			' Convert
-			Return CType(Convert.ChangeType(metaData.Item(key), targetType, Globalization.CultureInfo.InvariantCulture), T)
+			Return CType(Convert.ChangeType(metaData.Item(key), targetType, System.Globalization.CultureInfo.InvariantCulture), T)
 		End Function
 
 	End Class

@@ -55,7 +55,7 @@ Public Class FormsRollBack
         Get
             ' The step is offered only when forms are enabled and installed and
             ' Lorvavex.Forms.AllowRollback is explicitly true. That setting defaults to false.
-            Return FormsInstall.IsFormsEnabled AndAlso FormsInstall.IsFormsInstalled AndAlso Settings.GetSetting(Of Boolean)("Lorvavex.Forms.AllowRollback", False)
+            Return FormsInstall.IsFormsEnabled AndAlso FormsInstall.IsFormsInstalled AndAlso DrataVia.Library.Settings.GetSetting(Of Boolean)("Lorvavex.Forms.AllowRollback", False)
         End Get
     End Property
 
@@ -202,11 +202,11 @@ Public Class FormsRollBack
 
         Dim modl = Modules.GetByGuid("31A9282E-0F44-4c94-AD38-3AC5280BC275")
         Dim configModule = Modules.GetByGuid("351A6EC9-1362-456B-B827-7406D72D0CE8")
-        Dim pagesConfig = Content.ListModules(configModule.Guid, False)
+        Dim pagesConfig = DrataVia.ValdaRex.Management.Content.ListModules(configModule.Guid, False)
         If pagesConfig IsNot Nothing AndAlso pagesConfig.Any Then
             result.TotalItems += pagesConfig.Count
             For Each c In pagesConfig
-                Dim cfg = Content.Config.GetInfo(c.Id)
+                Dim cfg = DrataVia.ValdaRex.Management.Content.Config.GetInfo(c.Id)
                 ' A skipped entry is already in TotalItems but never increments ExecItems, so
                 ' ExecItems can finish below TotalItems.
                 If cfg Is Nothing Then
@@ -223,11 +223,11 @@ Public Class FormsRollBack
                         ' The backup is deserialized as binary into the runtime type of the
                         ' current config and replaces it entirely.
                         cfg = CType(DrataVia.Library.Objects.GetObjectFromString(cfg.GetType, SettingsSerializeAs.Binary, configStr), DrataVia.ValdaRex.ValueObjects.ContentConfig)
-                        Content.Config.Update(cfg)
+                        DrataVia.ValdaRex.Management.Content.Config.Update(cfg)
                         ' After the config is restored, the content is moved from configModule
                         ' back to modl.
                         c.ModuleId = modl.Id
-                        Content.Update(c)
+                        DrataVia.ValdaRex.Management.Content.Update(c)
                         prss = New PortalConfigProvider.ExecResult With {.ExecMessage = String.Format("Formulário {0}[{1}] recuperado com sucesso!", cfg.Title, c.Id)}
                         result.ReturnList.Add(prss)
                     End If
@@ -253,11 +253,11 @@ Public Class FormsRollBack
 
         Dim modl = Modules.GetByGuid("6D680019-DBDE-44c3-8807-F908F8929FD2")
         Dim configModule = Modules.GetByGuid("6573ED14-FBF3-4270-AE4F-61FC7212ACF5")
-        Dim pagesConfig = Content.ListModules(configModule.Guid, False)
+        Dim pagesConfig = DrataVia.ValdaRex.Management.Content.ListModules(configModule.Guid, False)
         If pagesConfig IsNot Nothing AndAlso pagesConfig.Any Then
             result.TotalItems += pagesConfig.Count
             For Each c In pagesConfig
-                Dim cfg = Content.Config.GetInfo(c.Id)
+                Dim cfg = DrataVia.ValdaRex.Management.Content.Config.GetInfo(c.Id)
                 ' A skipped entry is already in TotalItems but never increments ExecItems.
                 If cfg Is Nothing Then
                     Continue For
@@ -273,11 +273,11 @@ Public Class FormsRollBack
                         ' The backup is deserialized as binary into the runtime type of the
                         ' current config and replaces it entirely.
                         cfg = CType(DrataVia.Library.Objects.GetObjectFromString(cfg.GetType, SettingsSerializeAs.Binary, configStr), DrataVia.ValdaRex.ValueObjects.ContentConfig)
-                        Content.Config.Update(cfg)
+                        DrataVia.ValdaRex.Management.Content.Config.Update(cfg)
                         ' After the config is restored, the content is moved from configModule
                         ' back to modl.
                         c.ModuleId = modl.Id
-                        Content.Update(c)
+                        DrataVia.ValdaRex.Management.Content.Update(c)
                         prss = New PortalConfigProvider.ExecResult With {.ExecMessage = String.Format("Relatório {0}[{1}] recuperado com sucesso!", cfg.Title, c.Id)}
                         result.ReturnList.Add(prss)
                     End If
@@ -313,7 +313,7 @@ Public Class FormsRollBack
             AppendModuleProcesses(processIds, "08C0F195-D685-49D3-94BA-0FFAB06E2C1A")
 
             'Caso o rollback de não migrados esteja ativado recupera outros modulos
-            If Settings.GetSetting(Of Boolean)("Lorvavex.Forms.RollbackNotMigrated", False) Then
+            If DrataVia.Library.Settings.GetSetting(Of Boolean)("Lorvavex.Forms.RollbackNotMigrated", False) Then
                 AppendModuleProcesses(processIds, "A3A3FE21-4268-4814-B2B1-AFEB23FC4B61")
                 AppendModuleProcesses(processIds, "3AAA48DC-9426-4270-9B3B-407C8C094769")
                 AppendModuleProcesses(processIds, "CCD110AE-A4B9-4974-B4EC-F446A296BE28")
@@ -341,7 +341,7 @@ Public Class FormsRollBack
                         Dim importRes = DrataVia.WFWorkflow.Services.Processo.Import.RestoreProcess(bkpContent, pid)
                         ' Only an Error result counts as a failure. Any other import result is
                         ' reported as success.
-                        If importRes.Result = ImportResult.ImportResult.Error Then
+                        If importRes.Result = DrataVia.WFWorkflow.Objects.ImportResult.ResultType.Errors Then
                             prss = New PortalConfigProvider.ExecResult With {.ExecMessage = String.Format("Erro ao recuperar o processo [{0}]", pid), .IsError = True}
                             result.ReturnList.Add(prss)
                             result.ErrorItems += 1

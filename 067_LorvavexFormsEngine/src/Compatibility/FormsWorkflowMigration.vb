@@ -82,7 +82,7 @@ Namespace Compatibility
       ' The key is fixed per ControlIdentifier, so every call for this step shares one cached
       ' result and one task.
       Dim threadKey = $"Lorvavex.FormsMigration.{ControlIdentifier}"
-      Dim threadResult = MigrationTools.GetThreadReturn(threadKey)
+      Dim threadResult = MigrationTools.GetThreadReturn(threadKey, "WORKFLOW")
       ' When a cached result already exists, it is returned and no second task is started.
       ' Repeated calls poll progress instead of running the migration again.
       If threadResult IsNot Nothing Then
@@ -100,7 +100,7 @@ Namespace Compatibility
       }
       ' The result must be cached before the task starts, because the worker reads it back from
       ' the cache under the same key as its first step.
-      Dim taskCache = CacheManagement.SaveToCache(threadKey, taskResult, cacheHours:=100)
+      CacheManagement.SaveToCache(threadKey, taskResult, 100 * 3600)
 
       'creating a new thread to run the task
       Dim taskConfig = New MigrationTools.TaskConfig With {.Context = HttpContext.Current, .Key = threadKey}
@@ -110,7 +110,7 @@ Namespace Compatibility
       Dim workerTask = Task.Factory.StartNew(AddressOf MigrateWorkflowModules, taskConfig, Threading.CancellationToken.None, TaskCreationOptions.LongRunning, TaskScheduler.Default)
       CacheManagement.SaveToCache($"{threadKey}.TASK", workerTask)
 
-      Return MigrationTools.GetThreadReturn(threadKey)
+      Return MigrationTools.GetThreadReturn(threadKey, "WORKFLOW")
     End Function
 
     Private Sub MigrateWorkflowModules(cfg As Object)
@@ -167,7 +167,7 @@ Namespace Compatibility
       If processosList?.Any Then
         'check for skip list
         Dim skipIds As New List(Of Integer)
-        Dim skipList = Settings.GetSetting(Of String)("Lorvavex.Forms.Migration.SkipProcessIds", "")
+        Dim skipList = DrataVia.Library.Settings.GetSetting(Of String)("Lorvavex.Forms.Migration.SkipProcessIds", "")
         If Not String.IsNullOrWhiteSpace(skipList) Then
           ' The setting is a semicolon-separated list of ids. Non-numeric entries are dropped and
           ' duplicates removed, e.g. "12;abc;12;40" gives [12, 40].
@@ -206,7 +206,7 @@ Namespace Compatibility
 
           ' Backup is on unless the setting is False. When the backup fails, the whole process is
           ' skipped, so no activity is changed without a rollback file.
-          If Settings.GetSetting(Of Boolean)("Lorvavex.Forms.Migration.ProcessBackup", True) Then
+          If DrataVia.Library.Settings.GetSetting(Of Boolean)("Lorvavex.Forms.Migration.ProcessBackup", True) Then
             If BackupProcesses(processInfo.Id) Then
               result.ReturnList.Add(New ExecResult With {.ExecMessage = "Backup executado com sucesso!"})
             Else
@@ -254,12 +254,12 @@ Namespace Compatibility
     Friend Shared Function GetProcessList() As List(Of Integer)
       Dim processList As New List(Of Integer)
 
-      Management.FormsRollBack.AppendModuleProcesses(processList, FORMSELECTMODULE)
-      Management.FormsRollBack.AppendModuleProcesses(processList, FORMEXECMODULE)
-      Management.FormsRollBack.AppendModuleProcesses(processList, FORMFILLMODULE)
-      Management.FormsRollBack.AppendModuleProcesses(processList, FORMEXPORTMODULE)
-      Management.FormsRollBack.AppendModuleProcesses(processList, FORMATTACHMODULE)
-      Management.FormsRollBack.AppendModuleProcesses(processList, FORMDETAILSMODULE)
+      FormsRollBack.AppendModuleProcesses(processList, FORMSELECTMODULE)
+      FormsRollBack.AppendModuleProcesses(processList, FORMEXECMODULE)
+      FormsRollBack.AppendModuleProcesses(processList, FORMFILLMODULE)
+      FormsRollBack.AppendModuleProcesses(processList, FORMEXPORTMODULE)
+      FormsRollBack.AppendModuleProcesses(processList, FORMATTACHMODULE)
+      FormsRollBack.AppendModuleProcesses(processList, FORMDETAILSMODULE)
 
       Return processList
     End Function
@@ -274,7 +274,7 @@ Namespace Compatibility
         'create restore point
         Dim restoreFile = Processo.Import.CreateRestorePoint(pId)
         'local workflow folder
-        Dim rollBackFile = Management.FormsRollBack.GetRollbackFilename("PROCESS", pId)
+        Dim rollBackFile = FormsRollBack.GetRollbackFilename("PROCESS", pId)
         'delete backup file if it already exists
         Files.DeleteFile(rollBackFile)
         File.Copy(restoreFile, rollBackFile)
@@ -390,7 +390,7 @@ Namespace Compatibility
               'check configuration for message modal
               Dim modalMessage = execActivity.LeConfiguracao(Of String)("FORMMESSAGE", String.Empty)
               If Not String.IsNullOrWhiteSpace(modalMessage) Then
-                Dim oldModalMessage = New FormMessage
+                Dim oldModalMessage = New DrataVia.SelbeRa.Structs.FormMessage
                 oldModalMessage.DesserializeMessage(modalMessage)
                 If oldModalMessage.MustShowMessage Then
                   newConfig.MessageTabContent = oldModalMessage.Message

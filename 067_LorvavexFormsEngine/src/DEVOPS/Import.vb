@@ -171,7 +171,7 @@ Namespace DEVOPS
         ''' </summary>
         Private Function AddNewForm(configs As ImportConfigs) As ImportResult
             Try
-                If FormItems.ExisteApelido(configs.FormAlias) Then Return New ImportResult With {.IsSuccessImport = False, .Message = String.Format(MngGlossary.GetText("erraliasinuse"), configs.FormAlias)}
+                If FormItems.ExisteApelido(configs.FormAlias) Then Return New ImportResult With {.IsSuccessImport = False, .Message = String.Format(Management.MngGlossary.GetText("erraliasinuse"), configs.FormAlias)}
 
                 Dim config As New Lorvavex.Forms.Objects.FormularioConfig
                 Dim areaInfo = Area.GetInfo(configs.AreaId)
@@ -213,7 +213,7 @@ Namespace DEVOPS
                 Return New ImportResult With {.FormId = config.Id, .IsSuccessImport = True}
             Catch ex As Exception
                 Events.Raise(EventTypes.Error, "Forms Import", ex.ToString, EventCodes.Exceptions)
-                Return New ImportResult With {.IsSuccessImport = False, .Message = MngGlossary.GetText("E33")}
+                Return New ImportResult With {.IsSuccessImport = False, .Message = Management.MngGlossary.GetText("E33")}
             End Try
         End Function
 
@@ -244,7 +244,7 @@ Namespace DEVOPS
                 Return New ImportResult With {.FormId = config.Id, .IsSuccessImport = True}
             Catch ex As Exception
                 Events.Raise(EventTypes.Error, "Forms Import", ex.ToString, EventCodes.Exceptions)
-                Return New ImportResult With {.IsSuccessImport = False, .Message = MngGlossary.GetText("E33")}
+                Return New ImportResult With {.IsSuccessImport = False, .Message = Management.MngGlossary.GetText("E33")}
             End Try
         End Function
 

@@ -1,5 +1,6 @@
 Imports System.Xml.Linq
 Imports Lorvavex.Forms.Structs
+Imports Lorvavex.Forms.Objects
 
 Namespace DataSources
     ''' <summary>

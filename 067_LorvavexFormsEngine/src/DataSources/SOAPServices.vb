@@ -111,8 +111,8 @@ Namespace DataSources
                 ' CShort throws on a non-numeric value. ExportFileConfig writes the numeric form
                 ' so the value reads back.
                 ssconfig.SOAPConfig.AuthenticationType = CShort(configNode.Attributes("AUTHENTICATIONMODE").Value)
-                If ssconfig.SOAPConfig.AuthenticationType = ServiceAuthenticationType.BasicCredentials OrElse
-                   ssconfig.SOAPConfig.AuthenticationType = ServiceAuthenticationType.CredentialsPlusFarmId Then
+                If ssconfig.SOAPConfig.AuthenticationType = ServiceAuthenticationType.Basic OrElse
+                   ssconfig.SOAPConfig.AuthenticationType = ServiceAuthenticationType.WSSE Then
                     ' Credentials are kept only for the two credential-based modes and only when
                     ' not blank. Otherwise the SOAPConfiguration default stays.
                     If configNode.Attributes("CREDENTIAL") IsNot Nothing AndAlso

@@ -1,4 +1,5 @@
 Imports Lorvavex.Forms.Structs
+Imports Lorvavex.Forms.Objects
 Imports System.Xml.Linq
 
 Namespace DataSources

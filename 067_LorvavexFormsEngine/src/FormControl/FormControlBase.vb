@@ -59,7 +59,7 @@ Namespace FormControl
 
 #Region "Internal Attributes"
 
-        Public ReadOnly Property FormId As Integer
+        Public ReadOnly Property FormId As Integer Implements IFormModule.FormId
             Get
                 If String.IsNullOrWhiteSpace(hidFormId.Value) Then
                     Return 0
@@ -98,7 +98,7 @@ Namespace FormControl
             End Set
         End Property
 
-        Public ReadOnly Property CurrentGUID As String
+        Public ReadOnly Property CurrentGUID As String Implements IFormModule.CurrentGUID
             Get
                 If NewItemGUID Is Nothing Then
                     If LoadedValues Is Nothing Then
@@ -149,7 +149,7 @@ Namespace FormControl
 
         Property FormAlias As String
 
-        Property ExecConfig As FormExecConfig
+        Property ExecConfig As FormExecConfig Implements IFormModule.ExecConfig
 
         Public Property ValidationFailedControls As List(Of String) = New List(Of String)
 
@@ -208,7 +208,7 @@ Namespace FormControl
 
         Private Property FieldsMapping As Dictionary(Of String, String)
 
-        Public ReadOnly Property ControlsConfig As ControlConfig()
+        Public ReadOnly Property ControlsConfig As ControlConfig() Implements IFormModule.ControlsConfig
             Get
                 If ControlsConfigInfo Is Nothing Then
                     ControlsConfigInfo = GetCFGArray(Nothing)
@@ -308,9 +308,9 @@ Namespace FormControl
 
             formValidatorSummary.HeaderText = MngGlossary.GetText("errfieldvalidate")
 
-            btnCancel.SetupControl()
-            btnOK.SetupControl()
-            btnSave.SetupControl()
+            btnCancel.SetupControl(IsPostBack)
+            btnOK.SetupControl(IsPostBack)
+            btnSave.SetupControl(IsPostBack)
 
             If HideButtons Then
                 btnOK.Visible = False
@@ -961,7 +961,7 @@ Namespace FormControl
             End If
         End Sub
 
-        Public Function SaveForm(validate As Boolean) As IFormModule.SaveResult
+        Public Function SaveForm(validate As Boolean) As IFormModule.SaveResult Implements IFormModule.SaveForm
             Try
                 If validate Then
                     WriteTraceInfo("Forms.Engine", "Validation Started")

@@ -35,6 +35,12 @@ Namespace FormsCompiler
                 Confirm = 2
                 Success = 3
                 [Error] = 4
+
+                ' Names used by the test page for the same types.
+                ErrorMsg = [Error]
+                WarnMsg = Warning
+                ConfirmMsg = Confirm
+                SuccessMsg = Success
             End Enum
         End Class
 

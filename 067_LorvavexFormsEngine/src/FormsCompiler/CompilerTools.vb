@@ -65,7 +65,7 @@ Namespace FormsCompiler
                 ' The grid file has its own "_GRID" path, so it is checked separately from the
                 ' form control.
                 If Not Files.FileExists(GetControlPath(publishedFormInfo.FormId, publishedFormInfo.Apelido, publishedFormInfo.Version, False, True)) Then
-                    WriteControlFile(publishedFormInfo.FormId, publishedFormInfo.Apelido, publishedFormInfo.Version, publishedFormInfo.ControlUI, True)
+                    WriteControlFile(publishedFormInfo.FormId, publishedFormInfo.Apelido, publishedFormInfo.Version, publishedFormInfo.GRIDControlUI, True)
                 End If
             End If
         End Sub

@@ -1,4 +1,4 @@
-Imports Constantes
+Imports Lorvavex.Forms.Constantes
 Imports Lorvavex.Forms.Management
 Imports Lorvavex.Forms.Providers
 Imports Lorvavex.Forms.Structs

@@ -30,7 +30,7 @@ namespace Lorvavex.APIs.Controllers.ToolBox
                 var currentUser = UserManager.GetUser(HttpContext.Current.User.Identity.Name);
 
                 var listAttachmentFound = listAttachments.Where(a => a.NomeArquivo.Equals(uploadRequest.Attachment, StringComparison.InvariantCultureIgnoreCase))
-                    .Where(a => Security.IsUserInRoles(currentUser.Id.ToString(), a.ListaAcesso)).ToList()
+                    .Where(a => DrataVia.AccessManagement.Security.IsUserInRoles(currentUser.Id.ToString(), a.ListaAcesso)).ToList()
                     .ToList();
                    
 

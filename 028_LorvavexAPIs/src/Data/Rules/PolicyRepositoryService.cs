@@ -98,7 +98,7 @@ namespace Lorvavex.APIs.Data.Rules {
             if (info != null) {
                 // The rule repository is looked up through a new RuleManagement, not the injected
                 // one. A null lookup result throws NullReferenceException on the next line.
-                RuleRepositoryInfo ruleRepository = new RuleRepositoryService(new RuleManagement()).GetbyId(info.RulesRepositoryId);
+                RuleRepository ruleRepository = new RuleRepositoryService(new RuleManagement()).GetbyId(info.RulesRepositoryId);
                 // Publishing is refused while the linked rule repository has no publish date, so
                 // rule repositories must always be published first.
                 if (string.IsNullOrEmpty(ruleRepository.PublishDate)) {

@@ -344,7 +344,7 @@ namespace Lorvavex.APIs.Data.Rules
                 InputOptions = list?.ToArray()
             };
 
-            if (model.Type == SchemaPropertyType.Double)
+            if (model.Type == SchemaPropertyType.Decimal)
             {
                 // Decimal inputs get a step of 0.01 so the number field accepts two decimal
                 // places.
@@ -363,7 +363,7 @@ namespace Lorvavex.APIs.Data.Rules
         {
             switch (type)
             {
-                case SchemaPropertyType.YesNo:
+                case SchemaPropertyType.Boolean:
                     inputOptions.Add(new InputOptions
                     {
                         Text = "Sim",
@@ -375,13 +375,13 @@ namespace Lorvavex.APIs.Data.Rules
                         Value = "false"
                     });
                     return "radio";
-                case SchemaPropertyType.Text:
+                case SchemaPropertyType.String:
                     return "text";
-                case SchemaPropertyType.Double:
+                case SchemaPropertyType.Decimal:
                     return "number";
                 case SchemaPropertyType.DateTime:
                     return "datetime-local";
-                case SchemaPropertyType.Number:
+                case SchemaPropertyType.Integer:
                     return "number";
                 case SchemaPropertyType.Time:
                     return "time";
@@ -402,15 +402,15 @@ namespace Lorvavex.APIs.Data.Rules
             {
                 switch (param.Type)
                 {
-                    case SchemaPropertyType.Text:
+                    case SchemaPropertyType.String:
                         defVal = param.DefaultValue.ToString();
                         break;
-                    case SchemaPropertyType.Number:
+                    case SchemaPropertyType.Integer:
                         // These conversions are not guarded. A stored default that does not parse
                         // as the declared type throws here.
                         defVal = Convert.ToInt32(param.DefaultValue);
                         break;
-                    case SchemaPropertyType.Double:
+                    case SchemaPropertyType.Decimal:
                         defVal = Convert.ToDecimal(param.DefaultValue);
                         break;
                     case SchemaPropertyType.Date:
@@ -422,7 +422,7 @@ namespace Lorvavex.APIs.Data.Rules
                     case SchemaPropertyType.DateTime:
                         defVal = StringExtensions.ToShortDateTime(Convert.ToDateTime(param.DefaultValue));
                         break;
-                    case SchemaPropertyType.YesNo:
+                    case SchemaPropertyType.Boolean:
                         defVal = Convert.ToBoolean(param.DefaultValue);
                         break;
                     default:
@@ -597,13 +597,13 @@ namespace Lorvavex.APIs.Data.Rules
                 {
                     switch (type)
                     {
-                        case SchemaPropertyType.Text:
+                        case SchemaPropertyType.String:
                             result = defaultValue.ToString();
                             break;
-                        case SchemaPropertyType.Number:
+                        case SchemaPropertyType.Integer:
                             result = Convert.ToInt32(defaultValue);
                             break;
-                        case SchemaPropertyType.Double:
+                        case SchemaPropertyType.Decimal:
                             result = Convert.ToDecimal(defaultValue);
                             break;
                         case SchemaPropertyType.Date:
@@ -617,7 +617,7 @@ namespace Lorvavex.APIs.Data.Rules
                         case SchemaPropertyType.DateTime:
                             result = Convert.ToDateTime(defaultValue);
                             break;
-                        case SchemaPropertyType.YesNo:
+                        case SchemaPropertyType.Boolean:
                             result = Convert.ToBoolean(defaultValue);
                             break;
                         default:

@@ -1,5 +1,4 @@
 using System;
-using DrataVia.WFWorkflow.Objects.Gestao;
 using Lorvavex.Workflow.Rules.Objects;
 using DrataVia.WFWorkflow.Objects.Execucao;
 

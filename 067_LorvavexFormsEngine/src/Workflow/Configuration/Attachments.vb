@@ -34,24 +34,24 @@ Namespace Workflow.Configuration
 
 			' Create main attachment file with base form contents
 			Dim refAttId = SaveMainAttachment(config.FormAlias, formData, GetBaseAttInfo(config.ActivityId,
-																						 GetAttAlias(config),
+																						 LorvavexFormFill.GetAttAlias(config),
 																						 config.AttachmentAccess,
 																						 itInfo, subProcessId, processId, stepId))
 
 			' Create child form attachments (if any child field is present)
 			If Not isPartial Then
-				SaveSubFormAttachments(config.FormAlias, formData, GetBaseAttInfo(config.ActivityId, GetAttAlias(config),
+				SaveSubFormAttachments(config.FormAlias, formData, GetBaseAttInfo(config.ActivityId, LorvavexFormFill.GetAttAlias(config),
 																				  config.AttachmentAccess, itInfo, subProcessId,
 																				  processId, stepId))
 
 
 				' Create an attachment with all form related contents (HTML)
-				SaveFormFileAttachment(config.FormAlias, GetAttAlias(config), config.SavePDFFile, config.ShowDivs, formVersion, formData, itInfo,
-															 refAttId, GetBaseAttInfo(config.ActivityId, GetAttAlias(config),
+				SaveFormFileAttachment(config.FormAlias, LorvavexFormFill.GetAttAlias(config), config.SavePDFFile, config.ShowDivs, formVersion, formData, itInfo,
+															 refAttId, GetBaseAttInfo(config.ActivityId, LorvavexFormFill.GetAttAlias(config),
 																					config.AttachmentAccess, itInfo, subProcessId, processId, stepId))
 
 				' Create an attachment for each file uploaded through a file field
-				SaveFileAttachments(config.FormAlias, config.ActivityId, GetAttAlias(config),
+				SaveFileAttachments(config.FormAlias, config.ActivityId, LorvavexFormFill.GetAttAlias(config),
 															 config.AttachmentAccess, formData, itInfo, subProcessId, processId, stepId)
 
 			End If

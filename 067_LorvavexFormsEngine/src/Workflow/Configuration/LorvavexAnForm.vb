@@ -47,7 +47,7 @@ Namespace Workflow.Configuration
 
         Public Sub SaveAnAttachments(config As FormWorkflowAnConfig, formVersion As Integer,
                                      formData As IFormsDataObject, isPartial As Boolean,
-                                     itemWorkflow As ItemWorkflow, subProcessId As Integer, processId As Integer, stepId As Integer)
+                                     itemWorkflow As DrataVia.WFWorkflow.Objects.ItemWorkflow, subProcessId As Integer, processId As Integer, stepId As Integer)
             ' Save main attachment
             Dim mainAttId = Attachments.SaveMainAttachment(config.FormAlias, formData,
                                                    Attachments.GetBaseAttInfo(config.ActivityId, config.FormAlias, String.Empty, itemWorkflow, subProcessId, processId, stepId))

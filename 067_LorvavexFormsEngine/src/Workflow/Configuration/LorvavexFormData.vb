@@ -97,17 +97,17 @@ Namespace Workflow.Configuration
                 attInfo.Atividade = atvInfo
                 attInfo.FormatoAnexo = GetJSONAttachmentFormat(atvInfo.AliasAnexo)
                 attInfo.Nome = atvInfo.Nome
-                attInfo.TipoAnexo = Constantes.TipoAnexo.XML
+                attInfo.TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.XML
             Else
                 attInfo.AliasAnexo = atvInfo.AliasAnexo
                 attInfo.Atividade = atvInfo
                 attInfo.FormatoAnexo = Tools.GetDataAttachmentFormat(pubForm, atvInfo.AliasAnexo, config.IsSingleItem)
                 attInfo.Nome = atvInfo.Nome
-                attInfo.TipoAnexo = Constantes.TipoAnexo.XML
+                attInfo.TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.XML
             End If
 
             atvInfo.Anexos = New List(Of AtividadeAnexo) From {attInfo}
-            Processo.Configuration.Atividade.Update(atvInfo)
+            DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.Update(atvInfo)
         End Sub
 
         ''' <summary>
@@ -129,7 +129,7 @@ Namespace Workflow.Configuration
         ''' JSONValue or one element per field.
         ''' </summary>
         Public Sub SaveDataAttachments(config As FormWorkflowDataConfig, formVersion As Integer,
-                                       resultSet As IEnumerable(Of IFormsDataObject), itInfo As ItemWorkflow,
+                                       resultSet As IEnumerable(Of IFormsDataObject), itInfo As DrataVia.WFWorkflow.Objects.ItemWorkflow,
                                        subProcessId As Integer, processId As Integer, stepId As Integer)
             ' The version written is that of the latest published form.
             Dim pubForm = Management.PublishedForm.GetLastPublished(config.FormAlias)
@@ -191,7 +191,7 @@ Namespace Workflow.Configuration
             doc.AppendChild(frmXml)
 
             With attInfo
-                .TipoAnexo = Constantes.TipoAnexo.XML
+                .TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.XML
                 ' OuterXml carries no declaration here, so one is prefixed as text.
                 .Content = $"<?xml version=""1.0"" encoding=""ISO-8859-1""?>{vbCrLf}{doc.OuterXml}"
             End With
@@ -228,11 +228,11 @@ Namespace Workflow.Configuration
         End Sub
 
         Private Function GetBaseAttInfo(config As FormWorkflowDataConfig,
-                                        itInfo As ItemWorkflow,
+                                        itInfo As DrataVia.WFWorkflow.Objects.ItemWorkflow,
                                         subProcessId As Integer,
                                         fInfo As PublishedForm,
                                         processId As Integer, stepId As Integer) As AnexoItem
-            Dim atvInfo = Processo.Configuration.Atividade.GetInfo(config.ActivityId)
+            Dim atvInfo = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(config.ActivityId)
             Dim modEntry = DrataVia.WFWorkflow.Services.Configuration.Modulo.GetInfo(atvInfo.ModuloId.ToString)
 
             Dim attInfo As New AnexoItem With {

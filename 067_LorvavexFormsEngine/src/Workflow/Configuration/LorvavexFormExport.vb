@@ -76,7 +76,7 @@ Public Module LorvavexFormExport
         actAtt.Atividade = atvInfo
         actAtt.FormatoAnexo = $"<{atvInfo.AliasAnexo}><EXPORTEDVALUE type=""A"" pkey=""0"" sourcepath=""{atvInfo.AliasAnexo}/Item/@EXPORTEDVALUE"" /></{atvInfo.AliasAnexo}>"
         actAtt.Nome = atvInfo.Nome
-        actAtt.TipoAnexo = Constantes.TipoAnexo.TXT
+        actAtt.TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.TXT
 
         atvInfo.Anexos = New List(Of AtividadeAnexo) From {actAtt}
 
@@ -119,7 +119,7 @@ Public Module LorvavexFormExport
                 .ProcessoId = processId,
                 .SubProcessId = subProcessId,
                 .ListaAcesso = String.Empty,
-                .TipoAnexo = Constantes.TipoAnexo.TXT,
+                .TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.TXT,
                 .UserId = 0
             }
 

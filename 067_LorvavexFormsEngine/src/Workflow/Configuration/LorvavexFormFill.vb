@@ -79,7 +79,7 @@ Namespace Workflow.Configuration
                 End If
             End If
 
-            Dim actualOutputs = Processo.Configuration.Atividade.ListSaidas(atvInfo.Id)
+            Dim actualOutputs = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.ListSaidas(atvInfo.Id)
             If actualOutputs Is Nothing Then actualOutputs = New List(Of AtividadeSaida)
 
             Dim keyOk As String = String.Empty
@@ -99,7 +99,7 @@ Namespace Workflow.Configuration
                 End If
                 If out IsNot Nothing Then
                     out.Titulo = o.Value
-                    Processo.Configuration.Atividade.UpdateSaida(out)
+                    DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.UpdateSaida(out)
                 Else
                     Dim saida As New AtividadeSaida With {
                         .Atividade = atvInfo,
@@ -107,13 +107,13 @@ Namespace Workflow.Configuration
                         .Titulo = o.Value,
                         .Valor = o.Key
                     }
-                    Processo.Configuration.Atividade.CreateSaida(saida)
+                    DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.CreateSaida(saida)
                 End If
             Next
             ' Any exit whose Valor is neither "OK" nor, when allowed, "SAVE" is deleted, so custom
             ' exits do not survive a save.
             For Each oa In actualOutputs.Where(Function(m) Not m.Identifier.Equals(keyOk) AndAlso Not outputs.ContainsKey(m.Valor))
-                Processo.Configuration.Atividade.DeleteSaida(oa.Id)
+                DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.DeleteSaida(oa.Id)
             Next
 
             ' Exits are synchronized before the config is stored, so the stored flags and the
@@ -125,7 +125,7 @@ Namespace Workflow.Configuration
         End Sub
 
         Public Function GetExternalDependencies(activityId As Integer) As IEnumerable(Of String)
-            Dim formFillConfig = GetFormFillConfig(Processo.Configuration.Atividade.GetInfo(activityId))
+            Dim formFillConfig = GetFormFillConfig(DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(activityId))
             Dim retValue As New List(Of String)
             UpdateFormDependencies(formFillConfig.FormAlias, retValue, 1)
 
@@ -172,7 +172,7 @@ Namespace Workflow.Configuration
         End Sub
 
         Public Function GetInternalDependencies(activityId As Integer) As IEnumerable(Of String)
-            Dim srcs = Engine.Configuration.ConfigurationManager.GetDataSourcesConfig(Management.PublishedForm.GetLastPublished(GetFormFillConfig(Processo.Configuration.Atividade.GetInfo(activityId)).FormAlias))
+            Dim srcs = Engine.Configuration.ConfigurationManager.GetDataSourcesConfig(Management.PublishedForm.GetLastPublished(GetFormFillConfig(DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(activityId)).FormAlias))
             Dim retValue As New List(Of String)
             For Each s In srcs
                 Dim provider As DataSourceProvider = Management.FormsDataSources.GetProvider(s.Provider)

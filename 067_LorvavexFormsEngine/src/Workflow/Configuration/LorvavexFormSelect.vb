@@ -21,7 +21,7 @@ Namespace Workflow.Configuration
             Tools.UpdateWorkflowActivity(atvInfo, formAlias, Nothing, False)
             Dim targetForm = Management.FormManagement.GetByAlias(formAlias)
 
-            FormWorkflow.Save(atvInfo.Id, targetForm.Id, targetForm.Apelido, "0FA6FCD3-77F2-4F92-BF7C-D4748D429C24")
+            Management.FormWorkflow.Save(atvInfo.Id, targetForm.Id, targetForm.Apelido, "0FA6FCD3-77F2-4F92-BF7C-D4748D429C24")
         End Sub
     End Module
 End Namespace

@@ -223,7 +223,7 @@ Namespace Workflow.Providers
                             ' value becomes a file name, and without Base64 content the field is
                             ' left unset.
                             If (field.ModuleIdentifier.Equals("DE8A3AAA-D888-4117-860A-7CDE4DF3F3E3", StringComparison.OrdinalIgnoreCase)) Then
-                                detail.FieldValue = Tools.GetFileName(CStr(detail.FieldValue), field.GetPropertyValue(Of String)("FileName", String.Empty))
+                                detail.FieldValue = Toolbox.Tools.GetFileName(CStr(detail.FieldValue), field.GetPropertyValue(Of String)("FileName", String.Empty))
                                 If (String.IsNullOrWhiteSpace(detail.Base64)) Then
                                     Continue For
                                 End If
