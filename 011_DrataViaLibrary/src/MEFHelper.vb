@@ -32,31 +32,39 @@ Public NotInheritable Class MEFHelper
 
     ''' <summary>
     ''' The exports of every assembly in the folder. An assembly with types that its runtime can't
-    ''' load (Mono's System.Web has no health-monitoring events) gives the exports of the others.
+    ''' load (Mono's System.Web has no health-monitoring events), or whose attributes it can't read,
+    ''' gives the exports of its other types.
     ''' </summary>
     Public Shared Function BinCatalog(dir As String) As ComposablePartCatalog
         Dim catalog As New AggregateCatalog()
         For Each file As String In System.IO.Directory.GetFiles(dir, "*.dll")
             Try
                 Dim asm As Reflection.Assembly = Reflection.Assembly.LoadFrom(file)
+                Dim types As IEnumerable(Of Type)
                 Try
-                    asm.GetTypes()
-                    catalog.Catalogs.Add(New AssemblyCatalog(asm))
+                    types = asm.GetTypes()
                 Catch ex As Reflection.ReflectionTypeLoadException
-                    catalog.Catalogs.Add(New TypeCatalog(ex.Types.Where(AddressOf Loads)))
+                    types = ex.Types
                 End Try
+                catalog.Catalogs.Add(New TypeCatalog(types.Where(AddressOf Loads)))
             Catch ex As BadImageFormatException
             End Try
         Next
         Return catalog
     End Function
 
+    ''' <summary>
+    ''' A type whose members and attributes the runtime can read.
+    ''' </summary>
     Private Shared Function Loads(t As Type) As Boolean
         If t Is Nothing Then Return False
         Try
-            t.GetMembers(Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static)
+            t.GetCustomAttributes(False)
+            For Each member As Reflection.MemberInfo In t.GetMembers(Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static)
+                member.GetCustomAttributes(False)
+            Next
             Return True
-        Catch ex As TypeLoadException
+        Catch ex As Exception
             Return False
         End Try
     End Function
