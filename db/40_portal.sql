@@ -405,3 +405,11 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- Web-page thumbnails that ThumbHandler.ashx keeps (Thumbnails): the file under ThumbnailPath and its expiry.
+CREATE TABLE IF NOT EXISTS WFTHB_THUMBNAILS (
+    THB_N_ID           INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    THB_C_URL          VARCHAR(400) NULL,
+    THB_C_FILENAME     VARCHAR(100) NULL,
+    THB_D_EXPIRATION   DATETIME NULL
+) ENGINE=InnoDB;

@@ -81,7 +81,20 @@ Public Class ZallavanAppLoader
 
         ' Registered globally, so it runs after every API action.
         config.Filters.Add(New UserTracker())
+
+        ' Mono can't load the types whose parents are ASP.NET health-monitoring events: the controller
+        ' search passes over them.
+        config.Services.Replace(GetType(Dispatcher.IHttpControllerTypeResolver), New Dispatcher.DefaultHttpControllerTypeResolver(AddressOf IsLoadableController))
     End Sub
+
+    Private Shared Function IsLoadableController(t As Type) As Boolean
+        Try
+            Return t IsNot Nothing AndAlso t.IsClass AndAlso t.IsVisible AndAlso Not t.IsAbstract AndAlso
+                GetType(Controllers.IHttpController).IsAssignableFrom(t) AndAlso t.Name.EndsWith("Controller", StringComparison.OrdinalIgnoreCase)
+        Catch ex As TypeLoadException
+            Return False
+        End Try
+    End Function
 
     Private Sub RegisterRoutes()
         ' Only GET requests to api/auth reach the Token action of nammaauth.
