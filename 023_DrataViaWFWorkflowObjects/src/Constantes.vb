@@ -20,6 +20,7 @@ Public Module Constantes
         Executor = VinculadaExecutor
         Dono = VinculadaGerador
         Historico = OriginadorAcao
+        PontoEntrada = Normal
     End Enum
 
     Public Enum TipoInclusao As Short '(short (int16)
@@ -51,6 +52,10 @@ Public Module Constantes
         SemEntrada = 0
         EntradaUnica = 1
         EntradasIlimitadas = 2
+
+        ' Nomes usados na instalação dos módulos (Lorvavex.Workflow ModuleInstall).
+        nenhum = SemEntrada
+        ouComQuantidadeMinimaParaProxima = EntradasIlimitadas
     End Enum
 
 
@@ -64,6 +69,18 @@ Public Module Constantes
         FinalizadoErro = 5
         ErroInterface = 6
         IniciarEncadeamento = 7
+
+        ' Nomes usados pelo gerenciador de execução (Services.Manager, MobileManager) para os mesmos estados.
+        Ocioso = AguardandoProcessamento
+        Pendente = AguardandoProcessamento
+        EmLote = AguardandoLote
+        Finalizado = FinalizadoOK
+        Concluido = FinalizadoOK
+        Sucesso = FinalizadoOK
+        Erro = FinalizadoErro
+        [Interface] = ErroInterface
+        RedirectChain = IniciarEncadeamento
+        Chained = IniciarEncadeamento
     End Enum
 
     'STATUS DE EXECUÇÃO DE UMA AÇÃO:
@@ -124,6 +141,8 @@ Public Module Constantes
         Observer = Observers
         GESTOR = ControlPanel
         SUPERVISOR = Observers
+        PendingProcess = MyItems
+        ItensObservando = Observers
     End Enum
 
     Public Enum InterfaceType As Integer
@@ -134,6 +153,14 @@ Public Module Constantes
         Browser = 1
         Mobile
         Service
+
+        ' Sem interface (serviços de console), e execuções pedidas por outros sistemas, que não carregam controles.
+        [Nothing] = 0
+        API = 4
+        ConnectedService = API
+        Workflow = API
+        EmailApproval = API
+        Externo = Mobile
     End Enum
 
     'Tipos de Analytics
@@ -231,6 +258,20 @@ Public Module Constantes
         SubprocessoLibrary = SubProcesso
         ' Ação agendada que move o item para uma etapa (Engine.Acao.DesviaItem): executada como etapa.
         Acao = MacroAtividade
+
+        ' Nomes usados pelos serviços (Manager, DocumentationGen, marcadores).
+        View = Etapa
+        Execucao = Atividade
+        Liberacao = Decisao
+        EtapaProc = Etapa
+        Processo = Process
+        InicioProcesso = Inicio
+        ProcessoInicio = PontoEntrada
+        Ligacao = SaidaEtapa
+        Retorno = PontoSemVolta
+        ZeraExecCancel = 23
+        FimSubprocesso = 24
+        SECAO = Atividade
     End Enum
 
     'TIPOS DE ACAO
@@ -313,6 +354,10 @@ Public Module Constantes
         UserSimple = Information
         Operational = Information
         EventosEtapas = Important
+        Visivel = Information
+        Full = All
+        RunAndEndLogs = All
+        AlwaysLogged = Essential
     End Enum
 
     Public Enum SpecialRoles As Integer
@@ -336,6 +381,17 @@ Public Module Constantes
         Dado = Dados
         Conteudo = Dados
         FormularioHTML = Formulario
+        DadosEtapa = Dados
+        ' Conteúdos gravados como texto no anexo (formato em FormatoAnexo): dados de formulários,
+        ' exportações, retornos de serviços e de regras.
+        XML = Dados
+        XMLEstruturado = Dados
+        JSON = Dados
+        TXT = Dados
+        ParametroArvore = Dados
+        DocAtividade = Dados
+        Gerado = Dados
+        ExecTag = Dados
     End Enum
 
     Public Enum DirecaoLink As Short
@@ -367,6 +423,17 @@ Public Module Constantes
         OK_NoAction = PausarProcessamento
         Chained = EncadearAtividade
         OK_NoAutomation = FinalizarProcessamento
+
+        ' Retornos do processamento em lote (Services.Manager.RetornaProcessamentoLote).
+        TareGeral = OK
+        Cancelado = Cancelada
+        ReprovGlobal = Cancelada
+        ErroProcesamento = Erro
+
+        ' Retornos dos módulos de formulários.
+        Concluido = OK
+        Aguardando = PausarProcessamento
+        LockError = Erro
     End Enum
 
     Public Enum RetornoGeracao As Short
@@ -381,6 +448,7 @@ Public Module Constantes
         ProcessoNaoEncontrado = ProcessoInvalido
         AcessoNegado = UsuarioInvalido
         UnknowError = ErroGeracao
+        Erro = ErroGeracao
     End Enum
 
     Public NotInheritable Class ClassIds
@@ -593,6 +661,15 @@ Public Module Constantes
                 Return "%%TODOSITEM%%"
             End Get
         End Property
+    End Class
+
+    ''' <summary>
+    ''' Códigos de evento dos registros de log de cada área.
+    ''' </summary>
+    Public NotInheritable Class Logs
+        Public NotInheritable Class LorvavexAPI
+            Public Const EventCode As DrataVia.Monitoring.EventCodes = DrataVia.Monitoring.EventCodes.Workflow
+        End Class
     End Class
 
     Public Class Importacao

@@ -496,7 +496,7 @@ Public Class Manager
                     _CurrentItem.ItemStatus = StatusProcessamento.Erro
 
                     executionRecord = "Process execution returned error!"
-                Case RetornoExecucao.TpRetorno.Ok
+                Case RetornoExecucao.TpRetorno.Interact
 
                     ' Dentro das ações retornadas, descobrir se existem ações do tipo Controle
                     ' Controles devem ser processados seguindo uma ordem
@@ -550,7 +550,7 @@ Public Class Manager
                 _CurrentItem.ItemStatus = StatusProcessamento.Erro
                 UpdateItemList()
                 _CurrentItem = Nothing
-            Case RetornoExecucao.TpRetorno.Ok
+            Case RetornoExecucao.TpRetorno.Interact
 
                 ' Dentro das ações retornadas, descobrir se existem ações do tipo Controle
                 ' Controles devem ser processados seguindo uma ordem

@@ -267,14 +267,14 @@ Public Class MobileManager
         End If
 
         Select Case ReturnList.Items(0).StatusRetorno
-            Case StatusProcessamento.Concluido
+            Case StatusProcessamento.Concluido, StatusProcessamento.RedirectChain
 
                 Me.ReturnStatus = ViewModels.MobileItemExecDetail.ExecuteStatus.Ok
 
                 ' ReturnParams is split on "|", and the first non-blank part becomes
                 ' ChainedStepItemId. For example, "|57|60" gives 57 and "" gives 0. A non-numeric
                 ' part makes CInt throw.
-                Dim ids As String() = ReturnList.Items(0).ReturnParams.Split("|"c)
+                Dim ids As String() = If(ReturnList.Items(0).ReturnParams, "").Split("|"c)
                 Me.ChainedStepItemId = ids.Where(Function(id) Not String.IsNullOrWhiteSpace(id)).Select(Function(id) CInt(id)).FirstOrDefault
                 Return
             Case StatusProcessamento.Pendente

@@ -45,6 +45,12 @@ Public Class RetornoExecucao
         Retomar = PausarProcessamento
         Falha = Erro
         NaoExecutado = Erro
+
+        ' Nomes lidos pelo gerenciador de execução (Services.Manager): o motor devolve OK ao terminar o
+        ' processamento do item, Interact com as ações a carregar, Ocupado quando o cancela e Erro numa falha.
+        ObjetoFinalizado = ExecucaoOK
+        ObjetoCancelado = CancelarProcessamento
+        ObjetoComErro = Erro
     End Enum
 
     ''' <summary>

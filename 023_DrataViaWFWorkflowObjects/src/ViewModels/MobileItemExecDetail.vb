@@ -15,6 +15,12 @@ Public Class MobileItemExecDetail
         Finished = 1
         [Error] = 2
         Cancelled = 3
+
+        ' Nomes usados pela execução móvel (Services.Mobile, MobileManager).
+        OK = Finished
+        Cancel = Cancelled
+        Fail = [Error]
+        ScheduledWait = Pending
     End Enum
 
     ''' <summary>

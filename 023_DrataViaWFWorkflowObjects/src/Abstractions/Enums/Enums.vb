@@ -11,6 +11,9 @@ Namespace Abstractions.Enums
         ''' </summary>
         Configured = 3
         Multiple = 4
+
+        ' Módulos que escolhem uma das saídas configuradas (regras).
+        SECTION = Configured
     End Enum
 
     ''' <summary>
@@ -37,6 +40,9 @@ Namespace Abstractions.Enums
         Detailed = 3
         Trace = 4
         Hidden = 5
+
+        ' Nível dos módulos de regras.
+        RULE = Common
     End Enum
 
 End Namespace
