@@ -64,7 +64,7 @@ Public Class Birthdates
             ' caller, outside this Try.
             Return returnValue.Select(Function(f) f).OrderBy(Function(f) f.SortField)
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "Aniversariantes.Management.List", ex.ToString(), EventCodes.ExceptionError)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "Aniversariantes.Management.List", ex.ToString(), EventCodes.ExceptionError)
             Return New List(Of ValueObjects.Birthdates)
         End Try
     End Function

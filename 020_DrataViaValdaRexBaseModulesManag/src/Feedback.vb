@@ -18,7 +18,7 @@ Public Class Feedback
         Try
             Return DBContext.GetItem(Of ValueObjects.Feedback)(Id, Nothing, Nothing, CacheType.Site)
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.Feedback.GetInfo", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.Feedback.GetInfo", ex.ToString, EventCodes.ManagementError, ex)
             Return Nothing
         End Try
 
@@ -35,7 +35,7 @@ Public Class Feedback
             Next
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.Contacts.DeleteAll", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.Contacts.DeleteAll", ex.ToString, EventCodes.ManagementError, ex)
             Return False
         End Try
     End Function
@@ -50,7 +50,7 @@ Public Class Feedback
             End If
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.Feedback.Delete", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.Feedback.Delete", ex.ToString, EventCodes.ManagementError, ex)
             Return False
         End Try
     End Function
@@ -64,7 +64,7 @@ Public Class Feedback
             If ItemInfo.ContentId = 0 Then Throw New Exception("Error on saving feedback info")
             Return ItemInfo.Id
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.Feedback.Add", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.Feedback.Add", ex.ToString, EventCodes.ManagementError, ex)
             Return 0
         End Try
     End Function
@@ -76,7 +76,7 @@ Public Class Feedback
             DBContext.UpdateItem(Of ValueObjects.Feedback)(ItemInfo, Nothing)
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.Feedback.Update", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.Feedback.Update", ex.ToString, EventCodes.ManagementError, ex)
             Return False
         End Try
     End Function
@@ -97,7 +97,7 @@ Public Class Feedback
             If _List Is Nothing Then _List = New List(Of ValueObjects.Feedback)
             Return _List
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.Feedback.List", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.Feedback.List", ex.ToString, EventCodes.ManagementError, ex)
             Return New List(Of ValueObjects.Feedback)
         End Try
     End Function
@@ -113,7 +113,7 @@ Public Class FeedBackInfo
             DBContext.AddItem(Of ValueObjects.FeedBackInfo)(feedBackInfo, Nothing)
             Return feedBackInfo.Id
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.FeedBackInfo.Create", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.FeedBackInfo.Create", ex.ToString, EventCodes.ManagementError, ex)
             Return 0
         End Try
     End Function

@@ -43,7 +43,7 @@ Public Class Files
             ShowCategory = ReadValue(values, "showcategory", False)
             UseDirectLink = ReadValue(values, "directlink", False)
             SyncDelete = ReadValue(values, "syncdelete", False)
-            FolderName = ReadValue(Of String)(values, "folder", Nothing)
+            FolderName = ReadValue(values, "folder")
 
 
             UseGallery = ReadValue(values, "usegallery", False)

@@ -21,7 +21,7 @@ Public Class Gallery
         ' Collapses the doubled slash left when the area path already ends in "/" or GalleryPath
         ' is empty. For example, area "/a/" and gallery "g" give "/a//g/", which becomes "/a/g/".
         ' The result always ends in "/".
-        Return (Area.GetPath(AreaId) & "/" & GalleryPath & "/").Replace("//", "/")
+        Return (ValdaRex.Management.Area.GetPath(AreaId) & "/" & GalleryPath & "/").Replace("//", "/")
 
     End Function
 
@@ -41,7 +41,7 @@ Public Class Gallery
             Return DBContext.GetItem(Of ValueObjects.Gallery)(Id, Nothing, additionalPropsGallery, CacheType.StaticServer)
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "Gallery.Management.GetInfo", ex.ToString(), EventCodes.ExceptionError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "Gallery.Management.GetInfo", ex.ToString(), EventCodes.ExceptionError, ex)
             Return Nothing
         End Try
     End Function
@@ -87,7 +87,7 @@ Public Class Gallery
             Return DBContext.ListItems(Of ValueObjects.Gallery)(sortItems, itemFilter, Nothing, 0, 0, Nothing, True, CacheType.StaticServer)
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "Gallery.Management.List", ex.ToString(), EventCodes.ExceptionError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "Gallery.Management.List", ex.ToString(), EventCodes.ExceptionError, ex)
             Return New List(Of ValueObjects.Gallery)
         End Try
     End Function
@@ -122,7 +122,7 @@ Public Class Gallery
             Return DBContext.ListItems(Of ValueObjects.Gallery)(sortItems, itemFilter, Nothing, 0, 0, Nothing, True, CacheType.StaticServer)
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "Gallery.Management.List", ex.ToString(), EventCodes.ExceptionError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "Gallery.Management.List", ex.ToString(), EventCodes.ExceptionError, ex)
             Return New List(Of ValueObjects.Gallery)
         End Try
     End Function

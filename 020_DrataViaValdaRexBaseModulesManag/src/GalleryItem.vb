@@ -32,7 +32,7 @@ Public Class GalleryItem
             Dim strPath As String = Gallery.GetPath(itemInfo.Gallery) & itemInfo.FileName
             ' The file is removed before the record. If the file delete throws, the record stays
             ' in place.
-            Files.DeleteFile(strPath)
+            Library.Files.DeleteFile(strPath)
             DBContext.DeleteItem(Of ValueObjects.GalleryItem)(CStr(Id), String.Empty)
         End If
     End Sub
@@ -85,7 +85,7 @@ Public Class GalleryItem
 
             Return filteredItens
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "Gallery.Management.List", ex.ToString(), EventCodes.ExceptionError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "Gallery.Management.List", ex.ToString(), EventCodes.ExceptionError, ex)
             Return New List(Of ValueObjects.GalleryItem)
         End Try
     End Function

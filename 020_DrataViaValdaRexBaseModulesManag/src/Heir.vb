@@ -13,7 +13,7 @@ Public Class Heir
         Try
             Return DBContext.GetItem(Of ValueObjects.Heir)(Id, Nothing, Nothing, Library.CacheManagement.CacheType.Site)
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.Heir.GetInfo", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.Heir.GetInfo", ex.ToString, EventCodes.ManagementError, ex)
             Return Nothing
         End Try
     End Function
@@ -30,7 +30,7 @@ Public Class Heir
             End If
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.Heir.Delete", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.Heir.Delete", ex.ToString, EventCodes.ManagementError, ex)
             Return False
         End Try
     End Function
@@ -44,7 +44,7 @@ Public Class Heir
             If HeirInfo.ContentId = 0 Then Throw New Exception("Error on saving Heir info")
             Return HeirInfo.ContentId
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.Heir.Add", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.Heir.Add", ex.ToString, EventCodes.ManagementError, ex)
             Return 0
         End Try
     End Function
@@ -56,7 +56,7 @@ Public Class Heir
             DBContext.UpdateItem(Of ValueObjects.Heir)(HeirInfo, Nothing)
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.ErrorException, "Management.Heir.Update", ex.ToString, EventCodes.ManagementError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.ErrorException, "Management.Heir.Update", ex.ToString, EventCodes.ManagementError, ex)
             Return False
         End Try
     End Function

@@ -10,7 +10,7 @@ Public Class HTMLView
             Dim Info As ValueObjects.HtmlView = DataMapper.DBContext.GetItem(Of ValueObjects.HtmlView)(Id)
             Return Info
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.HTMLView.GetInfo", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.HTMLView.GetInfo", ex.ToString, EventCodes.ValdaRexError, ex)
             Return Nothing
         End Try
     End Function
@@ -23,7 +23,7 @@ Public Class HTMLView
             End If
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.HTMLView.Delete", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.HTMLView.Delete", ex.ToString, EventCodes.ValdaRexError, ex)
             Return False
         End Try
     End Function
@@ -37,7 +37,7 @@ Public Class HTMLView
 
             Return HTMLInfo.ContentId
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.HTMLVIEW.Add", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.HTMLVIEW.Add", ex.ToString, EventCodes.ValdaRexError, ex)
             Return Nothing
         End Try
     End Function
@@ -47,7 +47,7 @@ Public Class HTMLView
             DataMapper.DBContext.UpdateItem(Of ValueObjects.HtmlView)(HTMLInfo)
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.HTMLVIEW.Update", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.HTMLVIEW.Update", ex.ToString, EventCodes.ValdaRexError, ex)
             Return False
         End Try
     End Function

@@ -3,7 +3,6 @@ Imports System.Linq
 Imports System.Text
 Imports DrataVia.DataMapper
 Imports DrataVia.DataMapper.DMPAttributes
-Imports DrataVia.Library.CacheManagement
 Imports DrataVia.Monitoring
 Imports DrataVia.Library
 Imports DrataVia.ValdaRex.BaseModules.Management.CentralNoticias.Tools
@@ -114,7 +113,7 @@ Public Class Noticia
 				Return resultSet
 
 			Catch ex As Exception
-				Events.Raise(EventTypes.Unexpected, "CentralNoticias.Management.GetNonPagedFromDB", ex.ToString, EventCodes.WFP_Management_Unexpected, ex)
+				DrataVia.Monitoring.Events.Raise(EventTypes.Unexpected, "CentralNoticias.Management.GetNonPagedFromDB", ex.ToString, EventCodes.WFP_Management_Unexpected, ex)
 				resultSet = New NoticiaViewModel() {}
 				Return resultSet
 			Finally
@@ -240,11 +239,13 @@ Public Class Noticia
 				If resultSet Is Nothing Then
 					resultSet = DirectCast(GetFromCache(cacheKey), NoticiaViewModel())
 					If resultSet Is Nothing Then
+						' Read past the DataMapper's own list cache, which saving a Noticia does not clear:
+						' this list keeps its own cache under cacheKey, which ClearCache removes.
 						Dim list As IEnumerable(Of NoticiaViewModel) = DBContext.ListItems(Of NoticiaViewModel)(Sort.CreateSortList("Criacao", False),
 																												  Nothing,
 																												  Nothing,
 																												  Nothing,
-																												  Nothing)
+																												  Nothing, Cache:=Library.CacheManagement.CacheType.NoCache)
 						If Not list Is Nothing Then
 							resultSet = list.ToArray
 						Else
@@ -394,7 +395,7 @@ Public Class Noticia
 		Try
 			Return DBContext.GetItem(Of ValueObjects.Noticia)(Id)
 		Catch ex As Exception
-			Events.Raise(EventTypes.Unexpected, "CentralNoticias.Management.Noticia.Load", ex.ToString, EventCodes.WFP_Management_Unexpected, ex)
+			DrataVia.Monitoring.Events.Raise(EventTypes.Unexpected, "CentralNoticias.Management.Noticia.Load", ex.ToString, EventCodes.WFP_Management_Unexpected, ex)
 			' On failure an empty Noticia is returned, not Nothing, so callers cannot test for
 			' null to detect errors.
 			Return New ValueObjects.Noticia
@@ -420,7 +421,7 @@ Public Class Noticia
 			ClearCache()
 			Return True
 		Catch ex As Exception
-			Events.Raise(EventTypes.Unexpected, "CentralNoticias.Management.Noticia.Delete", ex.ToString, EventCodes.WFP_Management_Unexpected, ex)
+			DrataVia.Monitoring.Events.Raise(EventTypes.Unexpected, "CentralNoticias.Management.Noticia.Delete", ex.ToString, EventCodes.WFP_Management_Unexpected, ex)
 			Return False
 		End Try
 	End Function
@@ -456,7 +457,7 @@ Public Class Noticia
 
 			Return ItemInfo.Id
 		Catch ex As Exception
-			Events.Raise(EventTypes.Unexpected, "CentralNoticias.Management.Noticia." & methodName, ex.ToString, EventCodes.WFP_Management_Unexpected, ex)
+			DrataVia.Monitoring.Events.Raise(EventTypes.Unexpected, "CentralNoticias.Management.Noticia." & methodName, ex.ToString, EventCodes.WFP_Management_Unexpected, ex)
 			' 0 signals failure to the caller.
 			Return 0
 		End Try
@@ -477,7 +478,7 @@ Public Class Noticia
 		If TotalCount < 1 And PageId < 2 Then
 			'pega todos.. e calcula/ define o count
 			'It Seems to be the first call to this method.. count everything
-			Dim resultSet As IEnumerable(Of NoticiaList) = DBContext.ListItems(Of NoticiaList)(idx, filtro)
+			Dim resultSet As IEnumerable(Of NoticiaList) = DBContext.ListItems(Of NoticiaList)(idx, filtro, Cache:=Library.CacheManagement.CacheType.NoCache)
 			If Not resultSet Is Nothing Then
 				TotalCount = resultSet.Count
 
@@ -490,7 +491,7 @@ Public Class Noticia
 		Else
 			'vamos pegar apenas os itens da página do page size (assumindo que o page Id também foi atualizado)
 			Dim StartInd As Integer = (PageId - 1) * PageSize
-			Return DBContext.ListItems(Of NoticiaList)(idx, filtro, , PageSize, StartInd)
+			Return DBContext.ListItems(Of NoticiaList)(idx, filtro, , PageSize, StartInd, Cache:=Library.CacheManagement.CacheType.NoCache)
 		End If
 	End Function
 
@@ -545,7 +546,7 @@ Public Class Noticia
 		End If
 
 
-		Dim resultSet As IEnumerable(Of NoticiaList) = DBContext.ListItems(Of NoticiaList)(idx, filtro)
+		Dim resultSet As IEnumerable(Of NoticiaList) = DBContext.ListItems(Of NoticiaList)(idx, filtro, Cache:=Library.CacheManagement.CacheType.NoCache)
 
 		' Reset first, so a null result reports 0 and not the caller's old count.
 		TotalCount = 0

@@ -8,7 +8,7 @@ Public Class Poll
             Dim itemInfo As ValueObjects.Poll = DataMapper.DBContext.GetItem(Of ValueObjects.Poll)(Id)
             Return itemInfo
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Poll.GetInfo", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.GetInfo", ex.ToString, EventCodes.ValdaRexError, ex)
             Return Nothing
         End Try
     End Function
@@ -19,7 +19,7 @@ Public Class Poll
             If Info Is Nothing Then Return Nothing
             Return Info.Poll
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Poll.GetInfobyContentId", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.GetInfobyContentId", ex.ToString, EventCodes.ValdaRexError, ex)
             Return Nothing
         End Try
     End Function
@@ -29,7 +29,7 @@ Public Class Poll
             DataMapper.DBContext.DeleteItem(Of ValueObjects.Poll)(DataMapper.DBContext.GetItem(Of ValueObjects.Poll)(Id))
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Poll.Delete", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.Delete", ex.ToString, EventCodes.ValdaRexError, ex)
             Return False
         End Try
     End Function
@@ -39,7 +39,7 @@ Public Class Poll
             DataMapper.DBContext.DeleteItem(Of ValueObjects.PollAnswer)(DataMapper.DBContext.GetItem(Of ValueObjects.PollAnswer)(Id))
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Poll.DeleteAnswer", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.DeleteAnswer", ex.ToString, EventCodes.ValdaRexError, ex)
             Return False
         End Try
     End Function
@@ -50,7 +50,7 @@ Public Class Poll
             If ItemInfo.Id = 0 Then Throw New Exception("Error on saving poll info")
             Return ItemInfo.Id
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Poll.Add", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.Add", ex.ToString, EventCodes.ValdaRexError, ex)
             Return Nothing
         End Try
     End Function
@@ -60,7 +60,7 @@ Public Class Poll
             DataMapper.DBContext.UpdateItem(Of ValueObjects.Poll)(ItemInfo)
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Poll.Update", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.Update", ex.ToString, EventCodes.ValdaRexError, ex)
             Return False
         End Try
     End Function
@@ -76,7 +76,7 @@ Public Class Poll
             End If
             Return ItemList
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Poll.List", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.List", ex.ToString, EventCodes.ValdaRexError, ex)
             Return New List(Of ValueObjects.Poll)
         End Try
     End Function
@@ -86,7 +86,7 @@ Public Class Poll
                 Dim Info As PollContent = DataMapper.DBContext.GetItem(Of PollContent)(Id)
                 Return Info
             Catch ex As Exception
-                Events.Raise(EventTypes.Warning, "Management.Poll.Reference.GetInfo", ex.ToString, EventCodes.ValdaRexError, ex)
+                DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.Reference.GetInfo", ex.ToString, EventCodes.ValdaRexError, ex)
                 Return Nothing
             End Try
         End Function
@@ -99,7 +99,7 @@ Public Class Poll
                 End If
                 Return True
             Catch ex As Exception
-                Events.Raise(EventTypes.Warning, "Management.Poll.Reference.Delete", ex.ToString, EventCodes.ValdaRexError, ex)
+                DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.Reference.Delete", ex.ToString, EventCodes.ValdaRexError, ex)
                 Return False
             End Try
         End Function
@@ -110,7 +110,7 @@ Public Class Poll
                 If ItemInfo.ContentId = 0 Then Throw New Exception("Error on saving poll reference info")
                 Return ItemInfo.ContentId
             Catch ex As Exception
-                Events.Raise(EventTypes.Warning, "Management.Poll.Reference.Create", ex.ToString, EventCodes.ValdaRexError, ex)
+                DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.Reference.Create", ex.ToString, EventCodes.ValdaRexError, ex)
                 Return Nothing
             End Try
         End Function
@@ -120,7 +120,7 @@ Public Class Poll
                 DataMapper.DBContext.UpdateItem(Of PollContent)(ItemInfo)
                 Return True
             Catch ex As Exception
-                Events.Raise(EventTypes.Warning, "Management.Poll.Reference.Update", ex.ToString, EventCodes.ValdaRexError, ex)
+                DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Poll.Reference.Update", ex.ToString, EventCodes.ValdaRexError, ex)
                 Return False
             End Try
         End Function

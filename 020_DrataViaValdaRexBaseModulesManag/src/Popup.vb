@@ -10,7 +10,7 @@ Public Class Popup
             Dim itemInfo As ValueObjects.Popup = DataMapper.DBContext.GetItem(Of ValueObjects.Popup)(Id)
             Return itemInfo
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Popup.GetInfo", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Popup.GetInfo", ex.ToString, EventCodes.ValdaRexError, ex)
             Return Nothing
         End Try
     End Function
@@ -23,7 +23,7 @@ Public Class Popup
             End If
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Popup.Delete", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Popup.Delete", ex.ToString, EventCodes.ValdaRexError, ex)
             Return False
         End Try
     End Function
@@ -34,7 +34,7 @@ Public Class Popup
             If ItemInfo.ContentId = 0 Then Throw New Exception("Error on saving Popup info")
             Return ItemInfo.ContentId
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Popup.Add", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Popup.Add", ex.ToString, EventCodes.ValdaRexError, ex)
             Return Nothing
         End Try
     End Function
@@ -44,7 +44,7 @@ Public Class Popup
             DataMapper.DBContext.UpdateItem(Of ValueObjects.Popup)(ItemInfo)
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "Management.Popup.Update", ex.ToString, EventCodes.ValdaRexError, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Management.Popup.Update", ex.ToString, EventCodes.ValdaRexError, ex)
             Return False
         End Try
     End Function

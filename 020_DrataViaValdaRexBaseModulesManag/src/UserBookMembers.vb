@@ -41,7 +41,7 @@ Friend Class UserBookMembers
             groupSearchFilter = AddFilter(groupSearchFilter, Expressions.CreateFilter("SystemUser", IListFilter.CompareType.Equals, False))
         End If
 
-        Dim baseBookItems As IEnumerable(Of UserComplete) = DBContext.ListItems(Of UserComplete)(orderBy, groupSearchFilter, UseCache:=CacheType.Collection)
+        Dim baseBookItems As IEnumerable(Of UserComplete) = DBContext.ListItems(Of UserComplete)(orderBy, groupSearchFilter, Cache:=CacheType.Collection)
 
         ' Inactive users are filtered in memory after the query, with one UserManager lookup
         ' per listed user. ToArray runs those lookups only once.

@@ -18,7 +18,7 @@ Public Class Windows
         Try
             Return DBContext.GetItem(Of Window)(Id, Nothing, Nothing, CacheType.Collection)
         Catch ex As Exception
-            Events.Raise(EventTypes.Exception, "Management.Windows.GetInfo", ex.ToString, EventCodes.KUIWorkspaces, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Exception, "Management.Windows.GetInfo", ex.ToString, EventCodes.KUIWorkspaces, ex)
             Return Nothing
         End Try
     End Function
@@ -35,7 +35,7 @@ Public Class Windows
             End If
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.Exception, "Management.Windows.Delete", ex.ToString, EventCodes.KUIWorkspaces, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Exception, "Management.Windows.Delete", ex.ToString, EventCodes.KUIWorkspaces, ex)
             Return False
         End Try
     End Function
@@ -54,7 +54,7 @@ Public Class Windows
             End If
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Exception, "Management.Windows.Create", ex.ToString, EventCodes.KUIWorkspaces, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Exception, "Management.Windows.Create", ex.ToString, EventCodes.KUIWorkspaces, ex)
             Return 0
         End Try
 
@@ -67,7 +67,7 @@ Public Class Windows
             Return True
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Exception, "Management.Windows.Update", ex.ToString, EventCodes.KUIWorkspaces, ex)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Exception, "Management.Windows.Update", ex.ToString, EventCodes.KUIWorkspaces, ex)
             Return False
         End Try
 

@@ -100,6 +100,42 @@ Public Class Modules
             URLPicker
             FilePicker
             SelectList
+            ' A value that the module's own configuration control holds (not shown in the metadata editor).
+            BindControl
+            ' Other names the modules use for the same inputs.
+            TextBox = Text
+            CheckBox = YesNo
+            ListBox = DropDownList
+            ' ... and the names the base modules (062) use.
+            [Boolean] = YesNo
+            BooleanType = YesNo
+            TrueFalse = YesNo
+            YesNoInput = YesNo
+            WFPCheckBox = YesNo
+            [Integer] = Numeric
+            Int32 = Numeric
+            Number = Numeric
+            NumericTextField = Numeric
+            TextNumber = Numeric
+            StringType = Text
+            Simplestring = Text
+            List = DropDownList
+            DropDown = DropDownList
+            ComboBoxList = DropDownList
+            WFPPagingCombo = DropDownList
+            MultiList = CheckboxList
+            Page = PagePicker
+            PageID = PagePicker
+            PageListInput = PagePicker
+            URL = URLPicker
+            Link = URLPicker
+            ' ... and the names the workflow modules (064) use.
+            Check = YesNo
+            ddl = DropDownList
+            Options = RadioButtonList
+            Lista = CheckboxList
+            ListOfValue = DropDownList
+            InputText = Text
         End Enum
 
     End Structure

@@ -6,7 +6,7 @@ Imports DrataVia.ValdaRex.ValueObjects
 #End Region
 
 Partial Public Class Birthdates
-    Inherits Modules.BaseModulesFactory
+    Inherits BaseModulesFactory
 
     ''' <summary>
     ''' WithEvents is needed for the Handles clauses on the ItemCreated handlers below.

@@ -26,19 +26,19 @@ Public MustInherit Class BaseModulesFactory
             Return "Basic Modules"
         End Get
     End Property
-    Public MustOverride ReadOnly Property ModuleName As String Implements IAutoInstall.ModuleName, DrataVia.ValdaRex.ValueObjects.Modules.IPortalModule.ModuleName
+    Public MustOverride ReadOnly Property ModuleName As String Implements IAutoInstall.ModuleName
     Public MustOverride ReadOnly Property ModuleGUID As String Implements IAutoInstall.ModuleGUID
-    Public Overridable ReadOnly Property Interactive As Boolean Implements IPortalModule.Interactive
+    Public Overridable ReadOnly Property Interactive As Boolean Implements IAutoInstall.Interactive
         Get
             Return False
         End Get
     End Property
-    Public Overridable ReadOnly Property LocalOnly As Boolean Implements IPortalModule.LocalOnly
+    Public Overridable ReadOnly Property LocalOnly As Boolean Implements IAutoInstall.LocalOnly
         Get
             Return False
         End Get
     End Property
-    Public Overridable ReadOnly Property ModuleOwner As String Implements IPortalModule.ModuleOwner
+    Public Overridable ReadOnly Property ModuleOwner As String Implements IAutoInstall.ModuleOwner
         Get
             ' Fixed owner id shared by all modules unless a subclass overrides it.
             Return "8ECC73F0-6953-4eba-88C2-C58672900DC8"
@@ -105,7 +105,7 @@ Public MustInherit Class BaseModulesFactory
     ''' Current values for metadata.
     ''' </summary>
     ''' <remarks>To show the current values it must be overrided</remarks>
-    Public Property MetaValues As Hashtable
+    Public Property MetaValues As Hashtable Implements IPortalModule.MetaValues
         Get
             ' Kept in ViewState, so the table survives postbacks and must hold serializable
             ' values. It is Nothing until a value is assigned.
@@ -116,7 +116,7 @@ Public MustInherit Class BaseModulesFactory
         End Set
     End Property
 
-    Public Function GetMetaValue(ByVal PropertyID As String) As Object Implements IPortalModule.GetMetaValue
+    Public Function GetMetaValue(ByVal PropertyID As String) As Object
         ' A missing table, a missing key or a stored Nothing all fall back to the metadata
         ' default.
         If MetaValues Is Nothing Then Return GetDefaultValue(PropertyID)
@@ -202,7 +202,7 @@ Public MustInherit Class BaseModulesFactory
     ''' </summary>
     ''' <param name="ContentId">ID of content to be deleted</param>
     ''' <returns>False if something goes wrong</returns>
-    Public Overridable Function DeleteContent(ContentId As Integer) As Boolean Implements IExportable.DeleteContent
+    Public Overridable Function DeleteContent(ContentId As Integer) As Boolean Implements IPortalModule.DeleteContent
         ' By default the export hooks report success and do nothing. Modules with their own data
         ' override them.
         Return True
@@ -213,7 +213,7 @@ Public MustInherit Class BaseModulesFactory
     ''' <param name="BaseContentId">Base Content ID</param>
     ''' <param name="NewContentId">New Content Id</param>
     ''' <returns>False if something goes wrong</returns>
-    Public Overridable Function DuplicateContent(BaseContentId As Integer, NewContentId As Integer) As Boolean Implements IExportable.DuplicateContent
+    Public Overridable Function DuplicateContent(BaseContentId As Integer, NewContentId As Integer) As Boolean Implements IPortalModule.DuplicateContent
         Return True
     End Function
     ''' <summary>
@@ -228,7 +228,7 @@ Public MustInherit Class BaseModulesFactory
     ''' </summary>
     ''' <param name="ContentId">Content ID</param>
     ''' <returns>Arraylist with dependencies</returns>
-    Public Overridable Function GetDependencies(ContentId As Integer) As ArrayList
+    Public Overridable Function GetDependencies(ContentId As Integer) As ArrayList Implements IExportable.GetDependencies
         ' Nothing means no files or directories depend on the content.
         Return Nothing
     End Function

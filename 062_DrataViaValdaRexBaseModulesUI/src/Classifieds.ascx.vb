@@ -7,6 +7,7 @@ Imports DrataVia.ValdaRex.Management
 Imports DrataVia.ValdaRex.BaseModules.ValueObjects
 Imports DrataVia.ValdaRex.PortalCore
 Imports DrataVia.BaseProviders
+Imports Settings = DrataVia.ValdaRex.Management.Settings
 
 Partial Public Class Classifieds
     Inherits BaseModulesFactory
@@ -185,7 +186,7 @@ Partial Public Class Classifieds
         script.AppendLine("function ShowPopUpClassifiedDetail(MySelectedItem){")
         script.AppendFormat("    window.radopen(""{0}ClassifiedsDetail.aspx?ITEMID="" + MySelectedItem + ""&PAGEID={1}", EditPath, Encryption.EncNumber(Settings.Request.CurrentPage.Id))
         ' ACTION is only added when the request has an action.
-        If Settings.Request.Action <> ActionType.None Then
+        If Settings.Request.Action <> RequestSettings.RequestAction.None Then
             script.AppendFormat("&ACTION={0}", Encryption.EncNumber(CInt(Settings.Request.Action)))
         End If
         script.AppendLine(""" , ""rwClassifiedsDetail"");")
@@ -242,7 +243,7 @@ Partial Public Class Classifieds
                 Dim Item As ValueObjects.Classifieds = CType(e.Item.DataItem, ValueObjects.Classifieds)
 
                 ' Acciones del authoring
-                If Settings.Request.IsEditMode And Security.User.IsContentEditor(CInt(Me.ID)) Then
+                If Settings.Request.IsEditMode And PortalCore.Security.User.IsContentEditor(CInt(Me.ID)) Then
                     Dim editlnk As HyperLink = CType(e.Item.FindControl("editlink"), HyperLink)
                     If Not editlnk Is Nothing Then
                         ' EditPath ends in "ITEMID=", so the encrypted id completes the edit URL.

@@ -8,6 +8,8 @@ Imports System.Net.Mail
 Imports System.Web.Security
 Imports DrataVia.ValdaRex.ValueObjects.Modules
 Imports DrataVia.ValdaRex.ValueObjects
+Imports Settings = DrataVia.Library.Settings
+Imports DateTime = System.DateTime
 
 Public Class CustomLogin
     Inherits BaseModulesFactory
@@ -61,11 +63,11 @@ Public Class CustomLogin
         lbllogin.Text = Globalization.Glossary.GetText("login", Nothing)
         chkremember.Text = Globalization.Glossary.GetText("rememberpwd", Nothing)
         btnok.Text = Globalization.Glossary.GetText("ok", Nothing)
-        lblpwdchg.Text = Management.MngGlossary.GetText("newpassword")
+        lblpwdchg.Text = ValdaRex.Management.MngGlossary.GetText("newpassword")
         lblpwdconf.Text = Globalization.Glossary.GetText("newpwdconf", Nothing)
         vlpwdconf.ErrorMessage = Globalization.Glossary.GetText("errpwdconf", Nothing)
         vlpwdconf2.ErrorMessage = Globalization.Glossary.GetText("errpwdconf", Nothing)
-        lnkRetrieve.Text = Management.MngGlossary.GetText("retrievepwd")
+        lnkRetrieve.Text = ValdaRex.Management.MngGlossary.GetText("retrievepwd")
         If Not pnReset Is Nothing Then
             pnReset.Visible = PortalCore.Security.Authentication.CanResetPasswordEmail
         End If
@@ -78,8 +80,8 @@ Public Class CustomLogin
     End Sub
 
     Private Sub MontaTela()
-        If Management.Settings.Request.IsEditMode Then btnok.Enabled = False
-        If Not Management.Settings.CurrentUser Is Nothing AndAlso Management.Settings.CurrentUser.Id > 0 AndAlso Not Management.Settings.Request.IsEditMode Then
+        If ValdaRex.Management.Settings.Request.IsEditMode Then btnok.Enabled = False
+        If Not ValdaRex.Management.Settings.CurrentUser Is Nothing AndAlso ValdaRex.Management.Settings.CurrentUser.Id > 0 AndAlso Not ValdaRex.Management.Settings.Request.IsEditMode Then
             'logado
             If Not Boolean.Parse(GetMetaValue("pwdchange")) Then
                 HideMe()
@@ -106,7 +108,7 @@ Public Class CustomLogin
     End Property
 
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
-        If Management.Settings.Request.IsEditMode Then Exit Sub
+        If ValdaRex.Management.Settings.Request.IsEditMode Then Exit Sub
         If pnlChange.Visible AndAlso Not String.IsNullOrWhiteSpace(txtpwdchg.Text) Then
             ChangeUserPassword()
         Else
@@ -117,7 +119,7 @@ Public Class CustomLogin
 
     Protected Sub lnkRetrieve_Click(sender As Object, e As EventArgs) Handles lnkRetrieve.Click
         If String.IsNullOrWhiteSpace(txtlogin.Text) Then
-            Page.ClientScript.RegisterStartupScript(Page.GetType, "LoginNOK", "alert('" & Management.MngGlossary.GetText("loginmissing") & "');", True)
+            Page.ClientScript.RegisterStartupScript(Page.GetType, "LoginNOK", "alert('" & ValdaRex.Management.MngGlossary.GetText("loginmissing") & "');", True)
             Exit Sub
         End If
         Dim login As String = txtlogin.Text
@@ -138,7 +140,7 @@ Public Class CustomLogin
                     sMessage = sMessage.Replace("%%FULLNAME%%", user.FullName)
                     sMessage = sMessage.Replace("%%USERNAME%%", txtlogin.Text)
                     If user.PwdType = "HSH" Then
-                        sMessage = sMessage.Replace("%%PASSWORD%%", Management.MngGlossary.GetText("retrievenpossible"))
+                        sMessage = sMessage.Replace("%%PASSWORD%%", ValdaRex.Management.MngGlossary.GetText("retrievenpossible"))
                     Else
                         sMessage = sMessage.Replace("%%PASSWORD%%", Encryption.Decrypt(user.Password))
                     End If
@@ -150,46 +152,46 @@ Public Class CustomLogin
                 Try
                     Library.Email.SendEmail(New MailMessage(_smtp.From, user.Email, subject, sMessage) With {.IsBodyHtml = True})
                 Catch ex As Exception
-                    Page.ClientScript.RegisterStartupScript(Page.GetType, "smtpNOk", "alert('" & Management.MngGlossary.GetText("emailfail") & "');", True)
+                    Page.ClientScript.RegisterStartupScript(Page.GetType, "smtpNOk", "alert('" & ValdaRex.Management.MngGlossary.GetText("emailfail") & "');", True)
                     Exit Sub
                 End Try
             Else
-                Page.ClientScript.RegisterStartupScript(Page.GetType, "smtpNOk", "alert('" & Management.MngGlossary.GetText("smtpnok") & "');", True)
+                Page.ClientScript.RegisterStartupScript(Page.GetType, "smtpNOk", "alert('" & ValdaRex.Management.MngGlossary.GetText("smtpnok") & "');", True)
                 Exit Sub
             End If
         End If
-        Page.ClientScript.RegisterStartupScript(Page.GetType, "RetrievePwdOk", "alert('" & Management.MngGlossary.GetText("retrievepwdok") & "');", True)
+        Page.ClientScript.RegisterStartupScript(Page.GetType, "RetrievePwdOk", "alert('" & ValdaRex.Management.MngGlossary.GetText("retrievepwdok") & "');", True)
     End Sub
 
     Private Sub LoginUser(login As String, pwd As String)
         Try
             If Not PortalCore.Security.Authentication.AuthenticateUser(login, pwd, Nothing, chkremember.Checked, Not Boolean.Parse(GetMetaValue("redirecttohome"))) Then
-                Page.ClientScript.RegisterStartupScript(Page.GetType, "LoginNOK", "alert('" & Management.MngGlossary.LoginFailedMsg & "');", True)
+                Page.ClientScript.RegisterStartupScript(Page.GetType, "LoginNOK", "alert('" & ValdaRex.Management.MngGlossary.LoginFailedMsg & "');", True)
             End If
         Catch ex As WFMembershipProvider.PasswordExpiredException
             litChangeMessage.Text = String.Format("<div><h4>{0}</h4></div>", ex.Message)
             pnlChange.Visible = True
         Catch ex As Exception
-            Page.ClientScript.RegisterStartupScript(Page.GetType, "LoginNOK", "alert('" & Management.MngGlossary.LoginFailedMsg & "');", True)
+            Page.ClientScript.RegisterStartupScript(Page.GetType, "LoginNOK", "alert('" & ValdaRex.Management.MngGlossary.LoginFailedMsg & "');", True)
         End Try
     End Sub
 
     Private Sub ChangeUserPassword()
         Dim login As String = txtlogin.Text
         Dim pwd As String = Nothing
-        If CBool(GetMetaValue("reqoldpwd")) OrElse Management.Settings.CurrentUser Is Nothing Then
+        If CBool(GetMetaValue("reqoldpwd")) OrElse ValdaRex.Management.Settings.CurrentUser Is Nothing Then
             Try
-                If Management.Settings.CurrentUser IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(Management.Settings.CurrentUser.Login) Then
-                    login = Management.Settings.CurrentUser.Login
+                If ValdaRex.Management.Settings.CurrentUser IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(ValdaRex.Management.Settings.CurrentUser.Login) Then
+                    login = ValdaRex.Management.Settings.CurrentUser.Login
                 End If
                 login = If(login, String.Empty)
                 pwd = txtpwd.Text
                 If String.IsNullOrWhiteSpace(txtpwd.Text) Then
-                    Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & Management.MngGlossary.GetText("erroldpwd") & "');", True)
+                    Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & ValdaRex.Management.MngGlossary.GetText("erroldpwd") & "');", True)
                     Exit Sub
                 End If
                 If Not Membership.ValidateUser(login, txtpwd.Text) Then
-                    Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & Management.MngGlossary.LoginFailedMsg & "');", True)
+                    Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & ValdaRex.Management.MngGlossary.LoginFailedMsg & "');", True)
                     Exit Sub
                 End If
 
@@ -199,7 +201,7 @@ Public Class CustomLogin
         End If
         If Not String.IsNullOrWhiteSpace(txtpwdchg.Text) Then
             If Not PortalCore.Security.Authentication.IsPasswordValid(txtpwdchg.Text) Then
-                Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & Management.MngGlossary.PWDSecError & "');", True)
+                Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & ValdaRex.Management.MngGlossary.PWDSecError & "');", True)
                 Exit Sub
             End If
             Dim user = Membership.GetUser(login)
@@ -212,28 +214,28 @@ Public Class CustomLogin
             End If
             Try
                 If Not user.ChangePassword(pwd, txtpwdchg.Text) Then
-                    Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & Management.MngGlossary.GetText("errpwd") & "');", True)
+                    Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & ValdaRex.Management.MngGlossary.GetText("errpwd") & "');", True)
                     Exit Sub
                 End If
             Catch ex As Configuration.Provider.ProviderException
                 If String.IsNullOrWhiteSpace(ex.Message) Then
-                    Page.ClientScript.RegisterStartupScript(Page.GetType, "ErrChangePWD", "alert('" & Management.MngGlossary.PWDSecError & "');", True)
+                    Page.ClientScript.RegisterStartupScript(Page.GetType, "ErrChangePWD", "alert('" & ValdaRex.Management.MngGlossary.PWDSecError & "');", True)
                 Else
                     Page.ClientScript.RegisterStartupScript(Page.GetType, "ErrChangePWD", "alert('" & ex.Message & "');", True)
                 End If
                 Exit Sub
             Catch ex As Exception
-                Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & Management.MngGlossary.GetText("errpwd") & "');", True)
+                Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & ValdaRex.Management.MngGlossary.GetText("errpwd") & "');", True)
                 Exit Sub
             End Try
-            If Management.Settings.CurrentUser Is Nothing Then
+            If ValdaRex.Management.Settings.CurrentUser Is Nothing Then
                 LoginUser(login, txtpwdchg.Text)
             Else
                 If Boolean.Parse(GetMetaValue("redirecttohome")) Then Response.Redirect("/default.ashx")
             End If
-            Page.ClientScript.RegisterStartupScript(Page.GetType, "ChangePWDOK", "alert('" & Management.MngGlossary.GetText("pwdchgok") & " !');", True)
+            Page.ClientScript.RegisterStartupScript(Page.GetType, "ChangePWDOK", "alert('" & ValdaRex.Management.MngGlossary.GetText("pwdchgok") & " !');", True)
         Else
-            Page.ClientScript.RegisterStartupScript(Page.GetType, "ErrChangePWD", "alert('" & Management.MngGlossary.PWDSecError & "');", True)
+            Page.ClientScript.RegisterStartupScript(Page.GetType, "ErrChangePWD", "alert('" & ValdaRex.Management.MngGlossary.PWDSecError & "');", True)
         End If
     End Sub
 

@@ -2,6 +2,7 @@ Imports System.Web.UI
 Imports DrataVia.ValdaRex.PortalCore
 Imports DrataVia.ValdaRex.ValueObjects
 Imports DrataVia.ValdaRex.Management
+Imports Settings = DrataVia.ValdaRex.Management.Settings
 
 ''' <summary>
 ''' Muy sencillo el modulo que muestra cuando el modulo ha sido descontinuado

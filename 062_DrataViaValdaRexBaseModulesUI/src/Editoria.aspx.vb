@@ -5,6 +5,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
 Imports Telerik.Web.UI
 Imports DrataVia.ValdaRex.Management
 Imports SELVILOR.License
+Imports MngGlossary = DrataVia.ValdaRex.BaseModules.Management.MngGlossary
 
 ''' <summary>
 ''' Admin page that lists news categories and runs add, edit, delete, refresh and export through

@@ -365,7 +365,7 @@ Public Class Feedback
             Try
                 Dim objConfig As ValueObjects.Feedback = Management.Feedback.GetInfo(lstsubject.SelectedValue)
                 Dim objContent As ValdaRex.ValueObjects.Content = ValdaRex.Management.Content.GetInfo(Me.ID)
-                Dim objModule As ValdaRex.ValueObjects.Modules.ModuleInfo = ValdaRex.Management.Modules.GetInfo(objContent.ModuleId)
+                Dim objModule As ValdaRex.ValueObjects.PortalModule = ValdaRex.Management.Modules.GetInfo(objContent.ModuleId)
 
                 Dim strTemplatesUrl As String = Settings.AppSettings.Paths.Root & "WFResources/Templates/email/"
                 Dim strEmailContent As String = ""
@@ -492,7 +492,7 @@ Public Class Feedback
             ' Edit and delete controls are wired only in edit mode for a content editor. Otherwise
             ' they are hidden, so a visitor never sees them.
             If Settings.Request.IsEditMode And PortalCore.Security.User.IsContentEditor(Me.ID) Then
-                Dim LnkEdit As WebControls.HyperLink = DirectCast(e.Item.FindControl("editlink"), WebControls.HyperLink)
+                Dim LnkEdit As HyperLink = DirectCast(e.Item.FindControl("editlink"), HyperLink)
                 If Not LnkEdit Is Nothing Then
                     LnkEdit.NavigateUrl = "javascript:ShowNewForm('" & ViewState("EditPath") & Library.Encryption.EncNumber(objItem.Id) & "');"
                     LnkEdit.ImageUrl = Settings.AppSettings.Paths.Root & "WFResources/Common/Images/Icons/edit.png"
@@ -509,7 +509,7 @@ Public Class Feedback
                     btnDel.ImageUrl = Settings.AppSettings.Paths.Root & "WFResources/Common/Images/Icons/delete.png"
                 End If
             Else
-                Dim LnkEdit As WebControls.HyperLink = DirectCast(e.Item.FindControl("editlink"), WebControls.HyperLink)
+                Dim LnkEdit As HyperLink = DirectCast(e.Item.FindControl("editlink"), HyperLink)
                 If Not LnkEdit Is Nothing Then
                     LnkEdit.Visible = False
                 End If

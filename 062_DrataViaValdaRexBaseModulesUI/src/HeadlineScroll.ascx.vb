@@ -8,6 +8,9 @@ Partial Public Class HeadlineScroll
     End Sub
 
 #Region "Declarações Públicas"
+    ' Detail page address (ends in "&CTRNOTID=") and scroll delay in seconds, set by BindList.
+    Private _ViewURL As String
+    Protected playSpeed As Integer
     Public Overrides ReadOnly Property Interactive() As Boolean
         Get
             Return True

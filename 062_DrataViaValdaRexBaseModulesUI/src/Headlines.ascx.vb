@@ -85,7 +85,7 @@ Partial Public Class Headlines
                             .PropertyTitle = "categories"
                             .Validation = ""
                             .ListItems = New List(Of ListItem)
-                            Dim Editorials = Editoria.List()
+                            Dim Editorials = Management.Editoria.List()
                             For i As Integer = 0 To Editorials.Count - 1
                                 .ListItems.Add(New ListItem(Editorials(i).Nome, Editorials(i).Id))
                             Next
@@ -178,7 +178,7 @@ Partial Public Class Headlines
         Dim iItemCount As Integer = GetMetaValue("itemcount")
         ' An item count of 0 is treated as 10.
         If iItemCount = 0 Then iItemCount = 10
-        dlNews.DataSource = Noticia.ListNonPaged(GetMetaValue("searchenabled"), iItemCount, 1, 0, Catlist, "", Date.MinValue, Date.MinValue, "", GetMetaValue("headlineimg"))
+        dlNews.DataSource = Management.Noticia.ListNonPaged(GetMetaValue("searchenabled"), iItemCount, 1, 0, Catlist, "", Date.MinValue, Date.MinValue, "", GetMetaValue("headlineimg"))
         dlNews.DataBind()
 
     End Sub

@@ -1,5 +1,6 @@
 Imports DrataVia.ValdaRex.Management
 Imports DrataVia.ValdaRex.PortalCore
+Imports DrataVia.BaseProviders
 
 ''' <summary>
 ''' Login box that checks the entered credentials against a directory domain and, when enabled, also
@@ -81,7 +82,7 @@ Public Class LoginAD
             Return
         End If
         ddlDominios.Items.Clear()
-        Dim doms As System.Collections.Generic.List(Of String) = ADLogin.GetDomains()
+        Dim doms As System.Collections.Generic.List(Of String) = ADLogin.ListDomains()?.ToList()
         ' With no domains the whole box is hidden, so local login is unreachable here even when
         ' fallback is enabled.
         If doms Is Nothing OrElse doms.Count = 0 Then
@@ -91,7 +92,7 @@ Public Class LoginAD
         For i As Integer = 0 To doms.Count - 1
             ' The text is the domain name used to build the portal login, and the value is the
             ' path used to validate the password.
-            ddlDominios.Items.Add(New System.Web.UI.WebControls.ListItem(doms(i), ADLogin.ADPaths(doms(i))))
+            ddlDominios.Items.Add(New System.Web.UI.WebControls.ListItem(doms(i), ADLogin.LDAPPaths(doms(i))))
         Next
         ' With a single domain the picker is hidden, and LoginToAD then reads item 0.
         If ddlDominios.Items.Count = 1 Then

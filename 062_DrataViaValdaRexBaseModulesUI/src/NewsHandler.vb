@@ -40,7 +40,7 @@ Public Class NewsHandler
 
         ' Ids are keyed as received, before zero is replaced by the home page. A request with no
         ' parameters and no user gives "WFCENTRAL.META.NEWSHANDLER.0.0.5..ANONYMOUS".
-        Dim cacheKey As New Text.StringBuilder("WFCENTRAL.META.NEWSHANDLER")
+        Dim cacheKey As New System.Text.StringBuilder("WFCENTRAL.META.NEWSHANDLER")
 
         cacheKey.AppendFormat(".{0}", retPageId)
         cacheKey.AppendFormat(".{0}", viewPageId)
@@ -95,7 +95,7 @@ Public Class NewsHandler
 
         Dim valEditorias As New ArrayList
         Dim ResultSet As IEnumerable(Of NoticiaViewModel)
-        Dim Editorias_List As IEnumerable(Of Editoria)
+        Dim Editorias_List As IEnumerable(Of ValueObjects.Editoria)
 
         If (Not String.IsNullOrEmpty(Editorias)) Then
             ' A value holding a comma that is not itself numeric is decrypted once more. A single
@@ -141,7 +141,7 @@ Public Class NewsHandler
             EditoriasCacheList.Add(Editorias_List(i).Id, Editorias_List(i).Nome)
         Next
 
-        Dim outputContent As New Text.StringBuilder("<?xml version=""1.0""?>")
+        Dim outputContent As New System.Text.StringBuilder("<?xml version=""1.0""?>")
 
         Dim hasDefault As Boolean
 

@@ -16,6 +16,8 @@ Imports DrataVia.BaseProviders.GenericDataAccess
 Imports DrataVia.Objects
 Imports DrataVia.Objects.Interfaces
 Imports DrataVia.Library.ContextManagement
+Imports Settings = DrataVia.ValdaRex.Management.Settings
+Imports PortalPage = DrataVia.ValdaRex.Management.PortalPage
 
 Public Class NewsList
     Inherits DrataVia.ValdaRex.BaseModules.UI.BaseModulesFactory
@@ -109,7 +111,7 @@ Public Class NewsList
                         oMeta.PropertyTitle = "categories"
                         oMeta.Validation = ""
                         oMeta.ListItems = New List(Of System.Web.UI.WebControls.ListItem)
-                        Dim col As IEnumerable(Of Editoria)
+                        Dim col As IEnumerable(Of ValueObjects.Editoria)
                         col = Management.Editoria.List()
                         For myCount As Integer = 0 To col.Count - 1
                             oMeta.ListItems.Add(New System.Web.UI.WebControls.ListItem(col(myCount).Nome, col(myCount).Id))

@@ -10,6 +10,8 @@ Imports DrataVia.Monitoring
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
+Imports Settings = DrataVia.ValdaRex.Management.Settings
+Imports PortalPage = DrataVia.ValdaRex.Management.PortalPage
 
 Partial Public Class NewsReader1
     Inherits BaseModulesFactory
@@ -66,6 +68,9 @@ Partial Public Class NewsReader1
 #End Region
 
 #Region "Properties"
+
+    ' Tag list page address (ends in "?CTRTAGS="), set before the tags are bound.
+    Private ListURL As String
 
     Public Property NoticiaId() As Integer
         Get
@@ -331,7 +336,7 @@ Partial Public Class NewsReader1
         If Not e.Item.ItemType = ListItemType.AlternatingItem And Not e.Item.ItemType = ListItemType.Item Then Exit Sub
         'carrega o controle (LINK BUTTON)
         Dim myTags As ValdaRex.ValueObjects.Tags = CType(e.Item.DataItem, ValdaRex.ValueObjects.Tags)
-        Dim wlinkbutton As WebControls.HyperLink = CType(e.Item.FindControl("lnktags"), WebControls.HyperLink)
+        Dim wlinkbutton As HyperLink = CType(e.Item.FindControl("lnktags"), HyperLink)
 
         wlinkbutton.Text = myTags.Name
         wlinkbutton.NavigateUrl = Me.ListURL & Encryption.EncQueryStr(myTags.Name)

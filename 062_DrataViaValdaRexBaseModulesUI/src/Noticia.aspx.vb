@@ -12,6 +12,8 @@ Imports DrataVia.Objects.Interfaces
 Imports DrataVia.AccessManagement
 Imports DrataVia.AccessManagement.AdvancedManagement
 Imports DrataVia.Globalization
+Imports Settings = DrataVia.ValdaRex.Management.Settings
+Imports MngGlossary = DrataVia.ValdaRex.BaseModules.Management.MngGlossary
 
 Partial Class Noticia
     Inherits System.Web.UI.Page

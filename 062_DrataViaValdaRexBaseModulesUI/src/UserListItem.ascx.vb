@@ -152,7 +152,7 @@ Partial Public Class UserListItem
 
     Private Function GetUrl(fieldDefinition As UserBookSettings.UserBookFieldSettings, fieldData As UserBookItem) As String
         Dim url As String = String.Empty
-        If fieldDefinition.Link = UserBookSettings.UserBookFieldSettings.LinkOptions.UserBookDetailsPage Then
+        If fieldDefinition.Link = UserBookSettings.UserBookFieldSettings.LinkOptions.Details Then
             url = $"/WFContent/Modules/UserBook/UserBookDetails.aspx?UBID={Encryption.EncNumber(CType(BookSettings, ModuleSettingsBase(Of UserBookSettings)).Id)}&ID={Encryption.EncNumber(fieldData.Id)}"
         Else
             url = $"mailto:{fieldData.Email}"

@@ -222,7 +222,7 @@ Public Class Window
                     End If
 
 
-                    Dim Comp As DrataVia.ValdaRex.Management.User = CurrentUserComplement
+                    Dim Comp As DrataVia.ValdaRex.ValueObjects.UserComplement = CurrentUserComplement
 
 
                     ' Runs after the user fields are appended, so it sees the whole address,

@@ -10,6 +10,9 @@ Imports DrataVia.Library
 Imports DrataVia.Globalization
 Imports DrataVia.ValdaRex.BaseModules.ValueObjects
 Imports DrataVia.Globalization.Glossary
+Imports Settings = DrataVia.ValdaRex.Management.Settings
+Imports MngGlossary = DrataVia.ValdaRex.BaseModules.Management.MngGlossary
+Imports DateTime = System.DateTime
 
 Partial Public Class _Event
     Inherits BaseModulesFactory
@@ -316,7 +319,7 @@ Partial Public Class _Event
 
         ' "And" evaluates both sides, so IsContentEditor runs for every row even outside edit
         ' mode.
-        If Settings.Request.IsEditMode And Security.User.IsContentEditor(CInt(ID)) Then
+        If Settings.Request.IsEditMode And PortalCore.Security.User.IsContentEditor(CInt(ID)) Then
             Dim editlink As HyperLink
             editlink = CType(e.Item.FindControl("editlink"), HyperLink)
             If Not editlink Is Nothing Then

@@ -104,7 +104,7 @@ Public Module Tools
         If HttpContext.Current.Cache(cacheKey) Is Nothing Then
             ' NotRemovable keeps memory pressure from evicting the marker and flushing output
             ' cache unasked. The stored value itself is never read.
-            HttpContext.Current.Cache.Insert(cacheKey, Now.ToString(DateTime.Now.ToString("yyyyMMddHHmm")), Nothing, Date.MaxValue, TimeSpan.Zero, CacheItemPriority.NotRemovable, Nothing)
+            HttpContext.Current.Cache.Insert(cacheKey, Now.ToString(System.DateTime.Now.ToString("yyyyMMddHHmm")), Nothing, Date.MaxValue, TimeSpan.Zero, CacheItemPriority.NotRemovable, Nothing)
         End If
 
         HttpContext.Current.Response.AddCacheItemDependency(cacheKey)
@@ -114,7 +114,9 @@ Public Module Tools
     Public Sub ExpirePublicCache()
         Dim cacheKey = "WFCENTRAL.NEWS.OUTPUTCACHE"
         ' Insert overwrites the marker even if it exists, which invalidates all dependent output.
-        HttpContext.Current.Cache.Insert(cacheKey, Now.ToString(DateTime.Now.ToString("yyyyMMddHHmm")), Nothing, Date.MaxValue, TimeSpan.Zero, CacheItemPriority.NotRemovable, Nothing)
+        ' Mono's cache cannot replace a NotRemovable entry in place, so the old marker is removed first.
+        HttpContext.Current.Cache.Remove(cacheKey)
+        HttpContext.Current.Cache.Insert(cacheKey, Now.ToString(System.DateTime.Now.ToString("yyyyMMddHHmm")), Nothing, Date.MaxValue, TimeSpan.Zero, CacheItemPriority.NotRemovable, Nothing)
     End Sub
 
     Public Function NewsPath(newsInfoId As Integer) As String
