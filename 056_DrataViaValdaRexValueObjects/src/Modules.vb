@@ -104,6 +104,8 @@ Public Class Modules
             BindControl
             ' Other names the modules use for the same inputs.
             TextBox = Text
+            ShortText = Text
+            SmallNumber = Numeric
             CheckBox = YesNo
             ListBox = DropDownList
             ' ... and the names the base modules (062) use.

@@ -34,7 +34,7 @@ Public Class ControlDataSources
         lblError.Visible = False
         ' The expiry is set in the past and no-store is set, so the browser fetches the popup
         ' again with the current config.
-        Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+        Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1))
         Response.Cache.SetCacheability(System.Web.HttpCacheability.Private)
         Response.Cache.SetValidUntilExpires(False)
         Response.Cache.SetNoStore()

@@ -22,7 +22,7 @@ Partial Public Class DataFrame1
 
         ' A past expiry plus no-store keeps the browser from showing a stale list after sources
         ' change.
-        Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+        Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1))
         Response.Cache.SetCacheability(HttpCacheability.Private)
         Response.Cache.SetValidUntilExpires(False)
         Response.Cache.SetNoStore()

@@ -10,6 +10,7 @@ Imports DrataVia.AccessManagement.RoleManager
 Imports DrataVia.ValdaRex.Management
 Imports System.Text
 Imports System.Web.UI.WebControls
+Imports MngGlossary = Lorvavex.Forms.Management.MngGlossary
 
 
 Public Class FormImport

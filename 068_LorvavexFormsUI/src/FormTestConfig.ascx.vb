@@ -138,7 +138,7 @@ Public Class FormTestConfig
             version = Management.PublishedForm.GetInfo(CInt(ddlVersions.SelectedValue)).Version
         End If
         Dim jsonFile As String = DEVOPS.Export.ExportConfiguration(CInt(ddlForms.SelectedValue), version)
-        Page.ClientScript.RegisterStartupScript(GetType(String), "EXPORTFORM", $"downloadForm('{Handlers.DownloadHandler.GetLink(jsonFile, DateTime.MinValue, "")}');", True)
+        Page.ClientScript.RegisterStartupScript(GetType(String), "EXPORTFORM", $"downloadForm('{Handlers.DownloadHandler.GetLink(jsonFile, System.DateTime.MinValue, "")}');", True)
     End Sub
 
     Private Function SelectDIVNames(ByVal chkControl As System.Web.UI.WebControls.CheckBoxList) As Collections.Generic.List(Of String)

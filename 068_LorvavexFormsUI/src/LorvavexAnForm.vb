@@ -59,7 +59,7 @@ Public Class LorvavexAnForm
         Return True
     End Function
 
-    Public Sub Initialize(Item As ItemParametro, ParamId As Integer) Implements IWFLBlindExec.Initialize
+    Public Sub Initialize(Item As ItemParametro, ParamId As Integer) Implements IWFLModule.Initialize
         'INICIALIZAÇÃO NAO APLICÁVEL AO MODULO
     End Sub
 

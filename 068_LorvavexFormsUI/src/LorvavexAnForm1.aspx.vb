@@ -9,6 +9,7 @@ Imports DrataVia.WFWorkflow.Objects
 Imports DrataVia.WFWorkflow.Services.UI
 Imports Lorvavex.Forms.Engine.Workflow
 Imports Lorvavex.Forms.Interfaces
+Imports MngGlossary = Lorvavex.Forms.Management.MngGlossary
 
 ''' <summary>
 ''' Settings page for a workflow step that e-mails a form link. Controls are filled once on first

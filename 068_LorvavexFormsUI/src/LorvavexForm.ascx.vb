@@ -19,6 +19,7 @@ Imports DrataVia.Library
 Imports System.Collections.Generic
 Imports System.Web.UI
 Imports Lorvavex.Forms.Engine.ServerControls
+Imports MngGlossary = Lorvavex.Forms.Management.MngGlossary
 
 Public Class LorvavexForm
     Inherits ModulesFactory
@@ -67,10 +68,10 @@ Public Class LorvavexForm
             Return True
         End Get
     End Property
-    Public Overrides ReadOnly Property MetadataCollection As System.Collections.Generic.List(Of Modules.Metadata)
+    Public Overrides ReadOnly Property MetadataCollection As System.Collections.Generic.List(Of Metadata)
         Get
-            Dim _ListMeta = New List(Of Modules.Metadata)
-            Me.AddMetaData(_ListMeta, Modules.Metadata.InputTypes.BindControl, "zuriformconfig", "zuriformconfig", "")
+            Dim _ListMeta = New List(Of Metadata)
+            Me.AddMetaData(_ListMeta, Metadata.InputTypes.BindControl, "zuriformconfig", "zuriformconfig", "")
             Return _ListMeta
         End Get
     End Property
@@ -217,7 +218,7 @@ Public Class LorvavexForm
         LorvavexFormContainer.FormAlias = Nothing
         LorvavexFormContainer.Enabled = False
         LorvavexFormContainer.Visible = False
-        FormURL = PortalPage.GetURL(DrataVia.ValdaRex.Management.Settings.Request.CurrentPage.Id)
+        FormURL = DrataVia.ValdaRex.Management.PortalPage.GetURL(DrataVia.ValdaRex.Management.Settings.Request.CurrentPage.Id)
         If ModuleConfig?.Actions?.Any Then
 
             'Pending actions mode

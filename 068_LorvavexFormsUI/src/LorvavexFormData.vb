@@ -98,7 +98,7 @@ Public Class LorvavexFormData
         Return True
     End Function
 
-    Public Sub Initialize(Item As ItemParametro, ParamId As Integer) Implements IWFLBlindExec.Initialize
+    Public Sub Initialize(Item As ItemParametro, ParamId As Integer) Implements IWFLModule.Initialize
         'INICIALIZAÇÃO NAO APLICÁVEL AO MODULO
     End Sub
 

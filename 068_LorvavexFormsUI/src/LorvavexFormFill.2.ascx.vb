@@ -11,6 +11,8 @@ Imports DrataVia.Library
 Imports DrataVia.WFWorkflow.Objects.Interfaces
 Imports Lorvavex.Forms.Engine.Workflow.Configuration.Attachments
 Imports System.Linq.Dynamic
+Imports Processo = DrataVia.WFWorkflow.Services.Processo
+Imports MngGlossary = Lorvavex.Forms.Management.MngGlossary
 
 Partial Public Class LorvavexFormFill
     Inherits System.Web.UI.UserControl
@@ -273,7 +275,7 @@ Partial Public Class LorvavexFormFill
     ''' This is the unattended path. Fields are always filled and attachments saved as a full save.
     ''' Any exception is logged and returned as Erro rather than thrown.
     ''' </summary>
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
         Try
             Dim Atividade = Processo.Configuration.Atividade.GetInfo(ExecParams.ItemInfo.AtividadeId)
             CurrentConfig = Engine.Workflow.Configuration.LorvavexFormFill.GetFormFillConfig(Atividade)
@@ -502,15 +504,15 @@ Partial Public Class LorvavexFormFill
             ' reported through the "OK" exits. If no exit has the matching value, the list is
             ' empty.
             If CurrentConfig.AllowPartialSave AndAlso isPartial Then
-                RaiseEvent ReturnItem(Constantes.RetornoAtividade.OK, saídasAtividade.Where(Function(s) s.Valor = "SAVE").Select(Function(s) s.Id).ToList())
+                RaiseEvent ReturnItem(RetornoAtividade.OK, saídasAtividade.Where(Function(s) s.Valor = "SAVE").Select(Function(s) s.Id).ToList())
             Else
-                RaiseEvent ReturnItem(Constantes.RetornoAtividade.OK, saídasAtividade.Where(Function(s) s.Valor = "OK").Select(Function(s) s.Id).ToList())
+                RaiseEvent ReturnItem(RetornoAtividade.OK, saídasAtividade.Where(Function(s) s.Valor = "OK").Select(Function(s) s.Id).ToList())
             End If
 
         Catch ex As Exception
             Monitoring.Events.Raise(Monitoring.EventTypes.Error, "LorvavexFormFill.ControlSaved", ex.ToString(), Monitoring.EventCodes.LorvavexEmbedded, Nothing)
             ' On any failure the engine gets Erro with no exits, and the exception is only logged.
-            RaiseEvent ReturnItem(Constantes.RetornoAtividade.Erro, New List(Of Integer))
+            RaiseEvent ReturnItem(RetornoAtividade.Erro, New List(Of Integer))
         End Try
     End Sub
 

@@ -13,6 +13,7 @@ Imports Lorvavex.Forms.Interfaces
 Imports Lorvavex.Forms.Objects
 Imports DrataVia.Library.ContextManagement
 Imports DrataVia.Library
+Imports MngGlossary = Lorvavex.Forms.Management.MngGlossary
 
 ''' <summary>
 ''' Editor for a form-fill workflow activity. It turns the state of its controls into a
@@ -118,7 +119,7 @@ Public Class LorvavexFormFill1
     Private ReadOnly Property ContextValues As IEnumerable(Of ContextVariable)
         Get
             If _ContextValues Is Nothing Then
-                _ContextValues = Tools.ListProcessContextData(CurrentProcess.Id)
+                _ContextValues = DrataVia.WFWorkflow.Services.Tools.ListProcessContextData(CurrentProcess.Id)
             End If
             Return _ContextValues
         End Get
@@ -501,7 +502,7 @@ Public Class LorvavexFormFill1
     ''' Uses the CurrentConfig setter to push the saved settings into the controls.
     ''' </summary>
     Private Sub LoadConfig()
-        CurrentConfig = LorvavexFormFill.GetFormFillConfig(ActivityInfo)
+        CurrentConfig = Engine.Workflow.Configuration.LorvavexFormFill.GetFormFillConfig(ActivityInfo)
     End Sub
 
     ''' <summary>
@@ -655,7 +656,7 @@ Public Class LorvavexFormFill1
                 Exit Sub
             End If
 
-            LorvavexFormFill.SaveActivityConfig(ActivityInfo, CurrentConfig)
+            Engine.Workflow.Configuration.LorvavexFormFill.SaveActivityConfig(ActivityInfo, CurrentConfig)
             CloseAndRefresh()
         Catch ex As Exception
             DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Erro, "WorkflowFormFill", ex.ToString, DrataVia.Monitoring.EventCodes.WorkflowData)

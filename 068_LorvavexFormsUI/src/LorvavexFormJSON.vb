@@ -99,7 +99,7 @@ Public Class LorvavexFormJSON
         Return
     End Sub
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
         Try
             Dim atividade As DrataVia.WFWorkflow.Objects.Atividade = GetInfo(ExecParams.ItemInfo.AtividadeId)
 

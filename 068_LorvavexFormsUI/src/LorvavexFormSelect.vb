@@ -77,7 +77,7 @@ Public Class LorvavexFormSelect
         Return
     End Sub
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
         Try
             ' Nothing here can throw, so the catch only guards against future work in this method.
             Return RetornoAtividade.Concluido

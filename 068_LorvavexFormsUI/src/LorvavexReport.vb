@@ -191,7 +191,7 @@ Public Class LorvavexReport
             End If
 
             If pnlAdd.Visible AndAlso Not String.IsNullOrWhiteSpace(ModuleConfig.CanInsert) Then
-                pnlAdd.Visible = Security.IsInRoles(ModuleConfig.CanInsert)
+                pnlAdd.Visible = DrataVia.AccessManagement.Security.IsInRoles(ModuleConfig.CanInsert)
             End If
 
             btnExportCSV.Visible = ModuleConfig.AllowExportCSV
@@ -316,13 +316,13 @@ Public Class LorvavexReport
                     Return value
                 Case "datetime", "datetimefull"
                     If String.IsNullOrWhiteSpace(value) Then
-                        Return New DateTime(1900, 1, 1)
+                        Return New System.DateTime(1900, 1, 1)
                     Else
-                        Dim dt As DateTime
-                        If DateTime.TryParse(value, dt) Then
+                        Dim dt As System.DateTime
+                        If System.DateTime.TryParse(value, dt) Then
                             Return dt
                         Else
-                            Return New DateTime(1900, 1, 1)
+                            Return New System.DateTime(1900, 1, 1)
                         End If
                     End If
                 Case "int"
@@ -459,10 +459,10 @@ Public Class LorvavexReport
                 grdItems.Columns.FindByUniqueName("DELCTRL").Visible = False
             Else
                 If Not String.IsNullOrWhiteSpace(ModuleConfig.CanEdit) Then
-                    grdItems.Columns.FindByUniqueName("EDTCTRL").Visible = Security.IsInRoles(ModuleConfig.CanEdit)
+                    grdItems.Columns.FindByUniqueName("EDTCTRL").Visible = DrataVia.AccessManagement.Security.IsInRoles(ModuleConfig.CanEdit)
                 End If
                 If Not String.IsNullOrWhiteSpace(ModuleConfig.CanDelete) Then
-                    grdItems.Columns.FindByUniqueName("DELCTRL").Visible = Security.IsInRoles(ModuleConfig.CanDelete)
+                    grdItems.Columns.FindByUniqueName("DELCTRL").Visible = DrataVia.AccessManagement.Security.IsInRoles(ModuleConfig.CanDelete)
                 End If
             End If
         End If

@@ -217,7 +217,7 @@ Public Class LorvavexReportChart
             ' Any failure while building or running the query is logged. The result is then
             ' replaced by the same single placeholder item with value 1 that edit mode uses,
             ' so the control still renders.
-            Events.Raise(EventTypes.Error, "LorvavexReportChart.GetChartValues", ex.ToString, EventCodes.ChartDataError, Nothing)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "LorvavexReportChart.GetChartValues", ex.ToString, EventCodes.ChartDataError, Nothing)
             Return New List(Of ChartData) From {
                 New ChartData With {.GroupName = ChartConfig.GroupByField, .TotalValue = 1}
             }

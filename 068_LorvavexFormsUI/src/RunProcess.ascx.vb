@@ -242,7 +242,7 @@ Public Class RunProcess
             Throw New Exception("Cannot find user for process execution!")
         End If
 
-        MyManager = New Services.Manager(currentUserId, DrataVia.WFWorkflow.Objects.Constantes.InterfaceType.Web)
+        MyManager = New Services.Manager(currentUserId, DrataVia.WFWorkflow.Objects.Constantes.InterfaceType.Browser)
 
         Dim processItemInstance As DrataVia.WFWorkflow.Objects.ItemProcesso
 
@@ -307,7 +307,7 @@ Public Class RunProcess
         ' ExecWorkflowSync then runs on it instead of the one used by CreateItem.
         If entryPoint <> 0 Then
             'Add a new Item
-            MyManager = New Services.Manager(currentUserId, DrataVia.WFWorkflow.Objects.Constantes.InterfaceType.Web)
+            MyManager = New Services.Manager(currentUserId, DrataVia.WFWorkflow.Objects.Constantes.InterfaceType.Browser)
             MyManager.AddItem(processItemInstance, entryPoint)
         End If
 

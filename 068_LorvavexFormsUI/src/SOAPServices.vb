@@ -281,7 +281,7 @@ Public Class SOAPServices
                 items.Add(New System.Web.UI.WebControls.ListItem(meth, meth))
             Next
         Catch ex As Exception
-            Events.Raise(EventTypes.Errors, "DataSources.SOAP", ex.ToString, EventCodes.errtreat1, Nothing)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Errors, "DataSources.SOAP", ex.ToString, EventCodes.errtreat1, Nothing)
         End Try
         ddlMethods.Items.Add(New ListItem(MngGlossary.GetText("T140"), String.Empty))
         ' Methods follow the placeholder in alphabetical order of their names.
@@ -399,7 +399,7 @@ Public Class SOAPServices
 
         Catch ex As Exception
             ShowError($"{MngGlossary.GetText("E4")}!")
-            Events.Raise(EventTypes.Errors, "SelbeRa.SOAPServices.SaveConfiguration", ex.ToString, EventCodes.errtreat1, Nothing)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Errors, "SelbeRa.SOAPServices.SaveConfiguration", ex.ToString, EventCodes.errtreat1, Nothing)
         End Try
 
         Return False
@@ -456,8 +456,8 @@ Public Class SOAPServices
         If result.IsSuccessStatusCode Then
             ' An object result becomes one return field per property path. Any other result
             ' becomes a single field with AccessPath "." named by the "result" text.
-            If Objects.IsObjectType(result.ReturnContent.GetType) Then
-                Dim props As Dictionary(Of String, Type) = Objects.GetPropertyList(result.ReturnContent)
+            If DrataVia.Library.Objects.IsObjectType(result.ReturnContent.GetType) Then
+                Dim props As Dictionary(Of String, Type) = DrataVia.Library.Objects.GetPropertyList(result.ReturnContent)
                 For Each item As String In props.Keys
                     Dim dRet As New DataSourceReturn With {.AccessPath = item,
                                                            .ValueType = GetPropertyTypeText(props(item)),

@@ -11,6 +11,7 @@ Imports Newtonsoft.Json
 Imports DrataVia.ValdaRex.ValueObjects
 Imports DrataVia.ValdaRex.Management
 Imports DrataVia.ValdaRex.PortalCore
+Imports MngGlossary = Lorvavex.Forms.Management.MngGlossary
 
 Public Class FormTest
     Inherits DrataVia.ValdaRex.PortalCore.Page
@@ -42,7 +43,7 @@ Public Class FormTest
             Select Case DrataVia.ValdaRex.Management.Settings.AppSettings.ViewstateType
                 Case DrataVia.ValdaRex.ValueObjects.Settings.ViewStateTypes.Compressed
                     Return New DrataVia.ValdaRex.PortalCore.CompressedStatePersister(Me)
-                Case DrataVia.ValdaRex.ValueObjects.Settings.ViewStateTypes.Sessions
+                Case DrataVia.ValdaRex.ValueObjects.Settings.ViewStateTypes.Session
                     Return New System.Web.UI.SessionPageStatePersister(Me)
                 Case Else
                     Return MyBase.PageStatePersister

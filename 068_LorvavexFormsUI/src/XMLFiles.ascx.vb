@@ -123,7 +123,7 @@ Partial Public Class XMLFiles : Inherits DataSourceControl
             End If
         Catch Ex As Exception
             ShowError($"{MngGlossary.GetText("E4")}!")
-            Events.Raise(EventTypes.Error, "SelbeRa.XMLFiles.SaveConfiguration", Ex.ToString, EventCodes.FormsError, Nothing)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "SelbeRa.XMLFiles.SaveConfiguration", Ex.ToString, EventCodes.FormsError, Nothing)
         End Try
 
         Return False
@@ -197,12 +197,12 @@ Partial Public Class XMLFiles : Inherits DataSourceControl
             xDoc.XmlResolver = Nothing ' WE DO NOT WANT "External Entity References"
             xDoc.LoadXml(fileContent)
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "Forms.Datasources.XMLFile", ex.ToString, EventCodes.FormsError, Nothing)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "Forms.Datasources.XMLFile", ex.ToString, EventCodes.FormsError, Nothing)
             Page.ClientScript.RegisterStartupScript(GetType(String), "ERROR", $"alert('{MngGlossary.GetText("errfilecont")}');", True)
             Return False
         End Try
 
-        NodePaths = XMLTools.GetXPath(xDoc)
+        NodePaths = Management.XMLTools.GetXPath(xDoc)
         returnValues = New List(Of DataSourceReturn)
         ' One return field is added for each path that XMLTools.GetXPath finds in the document.
         For i = 0 To NodePaths.Count - 1

@@ -145,7 +145,7 @@ Public Class ZFConnectedList
     ''' </summary>
     ''' <param name="isFormPostback"></param>
     ''' <remarks></remarks>
-    Sub SetupControl(isFormPostback As Boolean) Implements IFormControl.InitializeControl
+    Sub SetupControl(isFormPostback As Boolean) Implements IFormControl.SetupControl
         pnlControl.SetTooltip(ControlConfig.ToolTip)
 
         pnlControl.CheckDefaultVisibility(ControlConfig.DefaultVisibility)

@@ -148,7 +148,7 @@ Partial Public Class ZFFormChild
             btnInsert.Enabled = isEnabled
             grdChildren.Columns.FindByUniqueName("EDITITEM").Visible = isEnabled
             ' An empty DeleteAccessList lets every user delete.
-            If String.IsNullOrWhiteSpace(ControlConfig.DeleteAccessList) OrElse Security.IsInRoles(ControlConfig.DeleteAccessList) Then
+            If String.IsNullOrWhiteSpace(ControlConfig.DeleteAccessList) OrElse DrataVia.AccessManagement.Security.IsInRoles(ControlConfig.DeleteAccessList) Then
                 grdChildren.Columns.FindByUniqueName("DELITEM").Visible = isEnabled
             Else
                 grdChildren.Columns.FindByUniqueName("DELITEM").Visible = False
@@ -443,7 +443,7 @@ Partial Public Class ZFFormChild
         Dim acView = fieldconfig.GetPropertyValue("AC_VIEW", String.Empty)
         If String.IsNullOrWhiteSpace(acView) Then Return True
 
-        Return Security.IsInRoles(acView)
+        Return DrataVia.AccessManagement.Security.IsInRoles(acView)
     End Function
 
     Private Sub BindList(forcebind As Boolean)
@@ -553,7 +553,7 @@ Partial Public Class ZFFormChild
             ' The enabled and delete-role checks are repeated here because hiding the DELITEM
             ' column does not by itself stop a DELETEITEM command from arriving.
             If Not ControlConfig.Enabled Then Exit Sub
-            If Not String.IsNullOrWhiteSpace(ControlConfig.DeleteAccessList) AndAlso Not Security.IsInRoles(ControlConfig.DeleteAccessList) Then Exit Sub
+            If Not String.IsNullOrWhiteSpace(ControlConfig.DeleteAccessList) AndAlso Not DrataVia.AccessManagement.Security.IsInRoles(ControlConfig.DeleteAccessList) Then Exit Sub
             fdlCRUD.FormId = Me.ChildFormId
             fdlCRUD.CRUDController.Delete(CInt(e.CommandArgument))
             BindList(True)

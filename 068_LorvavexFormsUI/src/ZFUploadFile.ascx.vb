@@ -12,7 +12,7 @@ Partial Class ZFUploadFile
     Inherits System.Web.UI.UserControl
     Implements Interfaces.IFormControl
 
-    Public Event ControlChanged() Implements Interfaces.IFormControl.ControlChanged
+    Public Event ControlChanged As Interfaces.IFormControl.ControlChangedEventHandler Implements Interfaces.IFormControl.ControlChanged
 
     Private _FormControl As Interfaces.IFormModule = Nothing
     Private ReadOnly Property FormControl() As Interfaces.IFormModule
@@ -102,7 +102,7 @@ Partial Class ZFUploadFile
         Toolbox.ServerControls.WebControlExtensions.CheckDefaultVisibility(pnlcontrol, ControlConfig.DefaultVisibility)
 
         If Not String.IsNullOrWhiteSpace(ControlConfig.DeleteAccessList) Then
-            CanDelete = Security.IsInRoles(ControlConfig.DeleteAccessList)
+            CanDelete = DrataVia.AccessManagement.Security.IsInRoles(ControlConfig.DeleteAccessList)
         Else
             CanDelete = True
         End If
@@ -267,7 +267,7 @@ Partial Class ZFUploadFile
 
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "ZFUploadFile.LoadFileInfo", ex.ToString, Monitoring.EventCodes.Unhandled, Nothing)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "ZFUploadFile.LoadFileInfo", ex.ToString, Monitoring.EventCodes.Unhandled, Nothing)
             pnlFile.Visible = False
             pnlUpload.Visible = True
         End Try

@@ -14,6 +14,7 @@ Imports DrataVia.Library
 Imports Lorvavex.Forms.Management
 Imports Lorvavex.Forms.Engine
 Imports Lorvavex.Forms.Objects
+Imports MngGlossary = Lorvavex.Forms.Management.MngGlossary
 
 Partial Public Class Formularios
     Inherits System.Web.UI.Page
@@ -33,7 +34,7 @@ Partial Public Class Formularios
         ' ************************************************************************************
         If Not IsPostBack Then
             ' Admin access is checked only on the first request, not on postbacks.
-            Security.User.CheckAdminItemAccess("/WFAdmin/LorvavexForms/Formularios.aspx")
+            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/LorvavexForms/Formularios.aspx")
 
             TrataRegionalization()
         End If
@@ -163,9 +164,9 @@ Partial Public Class Formularios
     Private Sub Pages_LoadComplete(sender As Object, e As System.EventArgs) Handles Me.LoadComplete
         If Me.portalpicker.CurrentArea = 0 Then
             If Not Me.portalpicker.CurrentPortal = 0 Then
-                Dim areas As ArrayList = DrataVia.ValdaRex.Management.Area.List(Me.portalpicker.CurrentPortal)
+                Dim areas As ArrayList = DrataVia.ValdaRex.Management.Area.List(Nothing, Nothing, Me.portalpicker.CurrentPortal)
                 For Each a As DrataVia.ValdaRex.ValueObjects.Area In areas
-                    If Security.User.IsInRoles(a.Readers, True) Then
+                    If PortalCore.Security.User.IsInRoles(a.Readers, True) Then
                         Me.SelectedAreaId.Value = Encryption.EncNumber(a.Id)
                         Me.portalpicker.InitializeValues(portalpicker.CurrentPortal, a.Id, 0)
                         Me.BindList()
@@ -265,7 +266,7 @@ Partial Public Class Formularios
         ElseIf Me.PostBackHidden.Value.StartsWith("EXPORT-") Then
             Try
                 Dim filepath As String = Lorvavex.Forms.Engine.DEVOPS.Export.ExportConfiguration(Encryption.DecNumber(Me.PostBackHidden.Value.Replace("EXPORT-", "")), 0)
-                ScriptManager.RegisterStartupScript(Me.updateform, Me.updateform.GetType(), "Download", String.Format("downloadForm('{0}');", DrataVia.ValdaRex.PortalCore.Handlers.DownloadHandler.GetLink(filepath, DateTime.MinValue, "")), True)
+                ScriptManager.RegisterStartupScript(Me.updateform, Me.updateform.GetType(), "Download", String.Format("downloadForm('{0}');", DrataVia.ValdaRex.PortalCore.Handlers.DownloadHandler.GetLink(filepath, System.DateTime.MinValue, "")), True)
             Catch ex As Exception
                 DrataVia.Monitoring.Events.Raise(EventTypes.Error, "Forms.Export", ex.ToString, EventCodes.Error, Nothing)
                 ScriptManager.RegisterStartupScript(Me.updateform, Me.updateform.GetType(), "ErrorMsg", String.Format("alert('{0}')", MngGlossary.GetText("errexport")), True)

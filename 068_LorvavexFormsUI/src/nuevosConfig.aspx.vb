@@ -108,9 +108,9 @@ Public Class nuevosConfig
         If imagelogo Is Nothing Then Return
         If imagelogo2 Is Nothing Then Return
 
-        If Not String.IsNullOrWhiteSpace(Settings.AppSettings.Logo) Then
-            imagelogo.Src = String.Format("{0}Theme/{1}", Settings.AppSettings.Paths.AppData, Settings.AppSettings.Logo)
-            imagelogo2.Src = String.Format("{0}Theme/{1}", Settings.AppSettings.Paths.AppData, Settings.AppSettings.Logo)
+        If Not String.IsNullOrWhiteSpace(DrataVia.ValdaRex.Management.Settings.AppSettings.Logo) Then
+            imagelogo.Src = String.Format("{0}Theme/{1}", DrataVia.ValdaRex.Management.Settings.AppSettings.Paths.AppData, DrataVia.ValdaRex.Management.Settings.AppSettings.Logo)
+            imagelogo2.Src = String.Format("{0}Theme/{1}", DrataVia.ValdaRex.Management.Settings.AppSettings.Paths.AppData, DrataVia.ValdaRex.Management.Settings.AppSettings.Logo)
         Else
             imagelogo.Src = "/WFResources/Themes/images/lorvavex.png"
             imagelogo2.Src = "/WFResources/Themes/images/lorvavex.png"
@@ -134,7 +134,7 @@ Public Class nuevosConfig
                 Throw New Exception(String.Format("The activity {0} was not found!", ActivityId))
             End If
 
-            CurrentConfig = LorvavexAnForm.GetAnFormConfig(atv)
+            CurrentConfig = Engine.Workflow.Configuration.LorvavexAnForm.GetAnFormConfig(atv)
             If CurrentConfig Is Nothing Then
                 Throw New Exception(String.Format("The configuration was not found for {0}", ActivityId))
             End If
@@ -218,7 +218,7 @@ Public Class nuevosConfig
                 Return 0
 
             Case FormWorkflowSelectionType.Attached_Form
-                Dim value As Object = DrataVia.WFWorkflow.Services.ItemWorkflow.ReadAttachmentValue(itemWorkflowId, subprocessId, CurrentConfig.FormAlias, LorvavexAnForm.GetPKAttachmentPath(CurrentConfig))
+                Dim value As Object = DrataVia.WFWorkflow.Services.ItemWorkflow.ReadAttachmentValue(itemWorkflowId, subprocessId, CurrentConfig.FormAlias, Engine.Workflow.Configuration.LorvavexAnForm.GetPKAttachmentPath(CurrentConfig))
                 If value Is Nothing Then Return Nothing
                 Return CInt(value)
 
@@ -229,7 +229,7 @@ Public Class nuevosConfig
                 Dim parentId As Integer = ContextManagement.ContextManager.GetContextValue(Of Integer)(CurrentConfig.SelectionArgument, 0)
                 If parentId = 0 Then Return Nothing
                 ' Reads the parent item with subprocess 0.
-                Dim value As Object = DrataVia.WFWorkflow.Services.ItemWorkflow.ReadAttachmentValue(parentId, 0, CurrentConfig.FormAlias, LorvavexAnForm.GetPKAttachmentPath(CurrentConfig))
+                Dim value As Object = DrataVia.WFWorkflow.Services.ItemWorkflow.ReadAttachmentValue(parentId, 0, CurrentConfig.FormAlias, Engine.Workflow.Configuration.LorvavexAnForm.GetPKAttachmentPath(CurrentConfig))
                 If value Is Nothing Then Return Nothing
                 Return CInt(value)
         End Select
@@ -254,11 +254,11 @@ Public Class nuevosConfig
             Management.FormItemWorkflow.Save(CurrentConfig.FormAlias, formData.Id, pform.Version, processItem.Item.Id, stepItem.SubProcessId)
 
             'Save Attachments
-            LorvavexAnForm.SaveAnAttachments(CurrentConfig, pform.Version, formData, isPartial, processItem.Item, stepItem.SubProcessId, processItem.ProcessoId, stepItem.EtapaId)
+            Engine.Workflow.Configuration.LorvavexAnForm.SaveAnAttachments(CurrentConfig, pform.Version, formData, isPartial, processItem.Item, stepItem.SubProcessId, processItem.ProcessoId, stepItem.EtapaId)
 
             ' The workflow runs under the step's linked user. The completion message is shown only
             ' after the form link and the attachments are saved and the workflow reports success.
-            Dim man As New DrataVia.WFWorkflow.Services.Manager(stepItem.UsuVinculado, Constantes.InterfaceType.Web)
+            Dim man As New DrataVia.WFWorkflow.Services.Manager(stepItem.UsuVinculado, DrataVia.WFWorkflow.Objects.Constantes.InterfaceType.Browser)
             man.AddActivityItem(StepItemId, ActivityId, Nothing)
             If Not man.ExecWorkflowSync() Then
                 Throw New Exception("The workflow execution returned an error!")

@@ -23,7 +23,7 @@ namespace Telerik.Web.UI
 
     public class RadComboBoxItemCollection : ControlItemCollection<RadComboBoxItem>
     {
-        internal RadComboBoxItemCollection(object owner) : base(owner) { }
+        public RadComboBoxItemCollection(object owner) : base(owner) { }
         public void Add(string text) => Add(new RadComboBoxItem(text));
     }
 
@@ -89,6 +89,8 @@ namespace Telerik.Web.UI
         public int ItemRequestTimeout { get => (int?)ViewState["IRT"] ?? 300; set => ViewState["IRT"] = value; }
         public int MaxLength { get => (int?)ViewState["MaxLength"] ?? 0; set => ViewState["MaxLength"] = value; }
         public string OnClientDropDownOpened { get => (string)ViewState["OCDDO"] ?? ""; set => ViewState["OCDDO"] = value; }
+        public string OnClientTextChange { get => (string)ViewState["OCTC"] ?? ""; set => ViewState["OCTC"] = value; }
+        public string OnClientSelectedIndexChanged { get => (string)ViewState["OCSIC"] ?? ""; set => ViewState["OCSIC"] = value; }
         public RenderMode RenderMode { get => (RenderMode?)ViewState["RM"] ?? RenderMode.Classic; set => ViewState["RM"] = value; }
         public WebServiceSettings WebServiceSettings { get; } = new WebServiceSettings();
 
@@ -180,12 +182,15 @@ namespace Telerik.Web.UI
                 writer.AddAttribute(HtmlTextWriterAttribute.Value, Text);
                 if (EmptyMessage.Length > 0) writer.AddAttribute("placeholder", EmptyMessage);
                 if (MaxLength > 0) writer.AddAttribute(HtmlTextWriterAttribute.Maxlength, MaxLength.ToString());
+                if (OnClientTextChange.Length > 0) writer.AddAttribute(HtmlTextWriterAttribute.Onchange, $"if(window['{OnClientTextChange}'])window['{OnClientTextChange}'](this,{{}});");
                 writer.RenderBeginTag(HtmlTextWriterTag.Input);
                 writer.RenderEndTag();
             }
             writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID);
             if (!Enabled) writer.AddAttribute(HtmlTextWriterAttribute.Disabled, "disabled");
-            if (AutoPostBack && Page != null) writer.AddAttribute(HtmlTextWriterAttribute.Onchange, Page.ClientScript.GetPostBackEventReference(this, ""));
+            string change = OnClientSelectedIndexChanged.Length > 0 ? $"if(window['{OnClientSelectedIndexChanged}'])window['{OnClientSelectedIndexChanged}'](this,{{}});" : "";
+            if (AutoPostBack && Page != null) change += Page.ClientScript.GetPostBackEventReference(this, "");
+            if (change.Length > 0) writer.AddAttribute(HtmlTextWriterAttribute.Onchange, change);
             writer.RenderBeginTag(HtmlTextWriterTag.Select);
             if (SelectedIndex < 0) writer.Write($"<option value=\"\" selected=\"selected\">{HttpUtility.HtmlEncode(EmptyMessage)}</option>");
             foreach (var item in Items)

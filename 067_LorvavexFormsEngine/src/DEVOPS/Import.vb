@@ -74,7 +74,7 @@ Namespace DEVOPS
             End Using
 
             Dim tempFiles = Directory.GetFiles(tempPath, "*.*", SearchOption.TopDirectoryOnly)
-            If tempFiles.Where(Function(i) i.ToLower.Contains("\exportform_")).Any Then
+            If tempFiles.Where(Function(i) IO.Path.GetFileName(i).ToLower.StartsWith("exportform_")).Any Then
                 Return ReadBasicFormInfo(areaId, tempPath)
             Else
                 Return Lorvavex.Forms.Engine.Compatibility.ImportCompatible.ReadCompatibleFormInfo(areaId, tempPath)
@@ -99,7 +99,7 @@ Namespace DEVOPS
             ' The roles file also starts with EXPORTFORM_ and ends in .txt, so it is excluded
             ' explicitly.
             Dim filename As String = (From i In tempFiles
-                                      Where i.ToLower.Contains("\exportform_") AndAlso i.ToLower.EndsWith(".txt") AndAlso Not i.ToLower.EndsWith("_roles.txt")
+                                      Where IO.Path.GetFileName(i).ToLower.StartsWith("exportform_") AndAlso i.ToLower.EndsWith(".txt") AndAlso Not i.ToLower.EndsWith("_roles.txt")
                                       Select i).FirstOrDefault
             If filename Is Nothing Then Throw New Exception(String.Format("Cannot find for configuration file on {0}!", tempPath))
             Dim configJson = Files.ReadFile(filename)
@@ -128,7 +128,7 @@ Namespace DEVOPS
 
             Dim roleMaps As New List(Of RoleMappingInfo)
             Dim roleFileName As String = (From i In tempFiles
-                                          Where i.ToLower.Contains("\exportform_") AndAlso i.ToLower.EndsWith("_roles.txt")
+                                          Where IO.Path.GetFileName(i).ToLower.StartsWith("exportform_") AndAlso i.ToLower.EndsWith("_roles.txt")
                                           Select i).FirstOrDefault
             If roleFileName IsNot Nothing Then
                 Dim roleData = JsonConvert.DeserializeObject(Of Dictionary(Of String, String))(Files.ReadFile(roleFileName))

@@ -533,7 +533,7 @@ Namespace FormControl
                 End If
             End If
 
-            Return AccessManagement.Security.IsInRoles(userRoles)
+            Return DrataVia.AccessManagement.Security.IsInRoles(userRoles)
         End Function
 
         Private Function GetDisabledSections() As List(Of String)
@@ -1443,7 +1443,7 @@ Namespace FormControl
                 If dsValue.GetType Is GetType(Boolean) Then
                     canEdit = dsValue
                 Else
-                    canEdit = AccessManagement.Security.IsInRoles(userRoles)
+                    canEdit = DrataVia.AccessManagement.Security.IsInRoles(userRoles)
                 End If
 
                 myControl.ToggleEnabled(canEdit)
@@ -1462,7 +1462,7 @@ Namespace FormControl
                 If dsValue.GetType Is GetType(Boolean) Then
                     canView = dsValue
                 Else
-                    canView = AccessManagement.Security.IsInRoles(userRoles)
+                    canView = DrataVia.AccessManagement.Security.IsInRoles(userRoles)
                 End If
 
                 DirectCast(myControl, System.Web.UI.Control).Visible = canView

@@ -1,0 +1,188 @@
+Imports System.Globalization
+Imports System.Net
+Imports System.Net.Http
+Imports System.Web.Http
+Imports Lorvavex.Forms.Engine.DataSources
+Imports Lorvavex.Forms.Engine.DEVOPS
+Imports Lorvavex.Forms.Engine.FormControl
+Imports Lorvavex.Forms.Interfaces
+Imports Lorvavex.Forms.Management
+Imports Lorvavex.Forms.Objects
+Imports Lorvavex.Forms.Structs
+Imports Newtonsoft.Json
+Imports Xunit
+
+Namespace Forms
+
+    ''' <summary>
+    ''' The forms engine (067) and the editor's Web API (068): formulas, data sources run by the engine's
+    ''' DataSourceManager, the editor's config updates and the .fex export/import of a form.
+    ''' </summary>
+    Public Class FormsEngineTests
+
+        Public Class Order
+            Implements IFormsDataObject
+            Public Property Id As Integer Implements IFormsDataObject.Id
+            Public Property GUID As String Implements IFormsDataObject.GUID
+            Public Property ParentGUID As String Implements IFormsDataObject.ParentGUID
+            Public Property ZUserId As Integer Implements IFormsDataObject.ZUserId
+            Public Property Price As Decimal
+            Public Property Qty As Integer
+            Public Property Status As String
+        End Class
+
+        Private Shared Function Run(config As DataSourceConfig, record As Order) As DataTable
+            Dim result As DataSet = New DataSourceManager().ExecuteDataSource(config, 1, 1, record, Nothing, Nothing)
+            Return result?.Tables(config.Identifier)
+        End Function
+
+        Private Shared Function RunFormula(formula As String, parameters As String) As Object
+            Dim params = parameters.Split(";"c).Select(Function(p) New DataSourceParameter With {.ParameterName = p.Split("="c)(0), .ParameterValue = p.Split("="c)(1)})
+            Dim config As New Formulas.FormulaConfig With {.Identifier = "F", .Provider = "FORMULAS", .FormulaIdentifier = formula, .Parameters = params.ToList()}
+            Return Run(config, New Order).Rows(0)("RETURNVALUE")
+        End Function
+
+        <Theory>
+        <InlineData("SUM", "VALUE1=1;VALUE2=2.5;VALUE3=x", "3.5")>
+        <InlineData("SUBTRACT", "VALUE1=10;VALUE2=3;VALUE3=2", "5")>
+        <InlineData("MULTIPLY", "VALUE1=2;VALUE2=0;VALUE3=4", "8")>
+        <InlineData("DIVIDE", "DIVIDEND=9;DIVIDER=4", "2.25")>
+        <InlineData("DIVIDE", "DIVIDEND=9;DIVIDER=0", "0")>
+        <InlineData("AVERAGE", "VALUE1=4;VALUE2=0;VALUE3=2", "3")>
+        <InlineData("MAXVALUE", "VALUE1=-3;VALUE2=7;VALUE3=2", "7")>
+        <InlineData("MINVALUE", "VALUE1=0;VALUE2=3", "0")>
+        <InlineData("PERCENTAGE", "TOTALVALUE=200;PARTIALVALUE=50", "25")>
+        <InlineData("GETPERCENTAGE", "TOTALVALUE=200;PERCENTAGE=15", "30")>
+        <InlineData("CONCAT", "VALUE1=a-;VALUE2= ;VALUE3=b-c;SEARCH=-;REPLACE=+", "a+b+c")>
+        <InlineData("REPLACETEXT", "BASETEXT=a.b.c;SEARCH=.;REPLACE=/", "a/b/c")>
+        <InlineData("COPYVALUE", "FORMFIELD=abc", "abc")>
+        <InlineData("ADDDAYS", "STARTDATE=2026-01-30;NUMDAYS=3", "2026-02-02 00:00")>
+        <InlineData("ADDHOURS", "STARTDATE=2026-01-30 22:00;NUMHOURS=5", "2026-01-31 03:00")>
+        <InlineData("TOTALDAYS", "STARTDATE=2026-01-01 10:00;ENDDATE=2026-01-03 09:00", "1")>
+        Public Sub FormulaProviderComputesItsValue(formula As String, parameters As String, expected As String)
+            Dim value As Object = RunFormula(formula, parameters)
+            Assert.Equal(expected, If(TypeOf value Is Date, CDate(value).ToString("yyyy-MM-dd HH:mm"), Convert.ToString(value, CultureInfo.InvariantCulture)))
+        End Sub
+
+        <Fact>
+        Public Sub FormulaReadsTheRecordsFields()
+            Dim config As New Formulas.FormulaConfig With {.Identifier = "TOTAL", .Provider = "FORMULAS", .FormulaIdentifier = "MULTIPLY",
+                .Parameters = {New DataSourceParameter With {.ParameterName = "VALUE1", .ParameterValue = "$$Price"},
+                               New DataSourceParameter With {.ParameterName = "VALUE2", .ParameterValue = "$$Qty"}}}
+            Assert.Equal(10.0, CDbl(Run(config, New Order With {.Price = 2.5D, .Qty = 4}).Rows(0)("RETURNVALUE")))
+        End Sub
+
+        <Fact>
+        Public Sub ExpressionComputesFromFieldValues()
+            Dim config As New Expressions.ExpressionConfig With {.Identifier = "CALC", .Provider = "EXPRESSIONS", .ExpressionFormula = "Price * Qty", .FieldParams = {"Price", "Qty"}}
+            Assert.Equal(10.0, CDbl(Run(config, New Order With {.Price = 2.5D, .Qty = 4}).Rows(0)("RETURNVALUE")))
+        End Sub
+
+        <Fact>
+        Public Sub ExpressionWithoutARequiredFieldDoesNotRun()
+            Dim config As New Expressions.ExpressionConfig With {.Identifier = "CHK", .Provider = "EXPRESSIONS", .ExpressionFormula = "Status == [approved]", .FieldParams = {"Status"}}
+            Assert.Null(Run(config, New Order))
+            ' bracketed text matches the field ignoring case and spaces
+            Assert.True(CBool(Run(config, New Order With {.Status = "Approved "}).Rows(0)("RETURNVALUE")))
+        End Sub
+
+        <Fact>
+        Public Sub XmlFileIsReadAsTables()
+            Dim xml As String = "<cities><city><name>Porto</name><code>P</code></city><city><name>Lisboa</name><code>L</code></city></cities>"
+            Dim config As New XMLFiles.XMLConfig With {.Identifier = "city", .Provider = "XML", .Filename = "cities.xml", .Content = Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(xml))}
+            Dim table As DataTable = Run(config, New Order)
+            Assert.Equal({"Porto", "Lisboa"}, table.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))).ToArray())
+        End Sub
+
+        ' --- the editor's API and the .fex package of a form ---
+
+        Private Shared Function NewArea() As Integer
+            Dim key As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+            Dim portal As New DrataVia.ValdaRex.ValueObjects.Portal With {.Name = "Forms " & key, .Alias = "f" & key, .Folder = "f" & key & "/"}
+            DrataVia.DataMapper.DBContext.AddItem(portal)
+            Dim area As New DrataVia.ValdaRex.ValueObjects.Area With {.Name = "Forms", .Alias = "forms", .Folder = "forms/", .Portal = portal}
+            DrataVia.DataMapper.DBContext.AddItem(area)
+            Return area.Id
+        End Function
+
+        Private Shared Function NewForm(areaId As Integer) As FormularioConfig
+            Dim field As New ControlConfig With {.Identifier = "TextBox1", .Apelido = "Nome", .Titulo = "Nome", .DBType = "nVarChar",
+                                                 .ModuleIdentifier = "67076D67-CE44-49F4-ADFA-8D36C5C0B779"}
+            Dim other As New ControlConfig With {.Identifier = "TextBox2", .Apelido = "Email", .Titulo = "Email", .DBType = "nVarChar",
+                                                 .ModuleIdentifier = "67076D67-CE44-49F4-ADFA-8D36C5C0B779"}
+            Dim form As New FormularioConfig With {.Apelido = "F" & Guid.NewGuid().ToString("N").Substring(0, 12), .Titulo = "Contato",
+                                                   .AreaId = areaId, .PortalId = 1, .FormLayout = "<div id=""TextBox1""></div>",
+                                                   .Configuration = JsonConvert.SerializeObject({field, other})}
+            FormConfigManager.Save(form)
+            Return form
+        End Function
+
+        Private Shared Function Update(formId As Integer, action As String, control As String, name As String, value As String) As String
+            Dim controller As New Lorvavex.Forms.UI.FormsEditorController With {.Request = New HttpRequestMessage(), .Configuration = New HttpConfiguration()}
+            Dim response As HttpResponseMessage = controller.UpdateConfig(New Lorvavex.Forms.UI.FormsEditorController.Params With {
+                .action = action, .formId = DrataVia.Library.Encryption.EncNumber(formId), .controlName = control, .paramName = name, .paramValue = value})
+            Assert.Equal(HttpStatusCode.OK, response.StatusCode)
+            Return response.Content.ReadAsAsync(Of String)().Result
+        End Function
+
+        Private Shared Function Field(formId As Integer, identifier As String) As ControlConfig
+            Return JsonConvert.DeserializeObject(Of List(Of ControlConfig))(FormConfigManager.GetInfo(formId).Configuration).Single(Function(c) c.Identifier = identifier)
+        End Function
+
+        <Fact>
+        Public Sub EditorSavesLayoutAndFieldSettings()
+            Dim form As FormularioConfig = NewForm(1)
+            Assert.Equal("OK", Update(form.Id, "layoutUpdate", Nothing, "layout", "<div id=""TextBox1""></div><div id=""TextBox2""></div>"))
+            Assert.Equal("OK", Update(form.Id, "fieldUpdate", "TextBox1", "ToolTip", "Nome completo"))
+
+            Assert.Contains("TextBox2", FormConfigManager.GetInfo(form.Id).FormLayout)
+            Assert.Equal("Nome completo", Field(form.Id, "TextBox1").GetPropertyValue(Of String)("ToolTip", String.Empty))
+        End Sub
+
+        <Fact>
+        Public Sub EditorRefusesAnAliasInUseOrReserved()
+            Dim form As FormularioConfig = NewForm(1)
+            Assert.NotEqual("OK", Update(form.Id, "fieldUpdate", "TextBox2", "Apelido", "nome"))
+            Assert.NotEqual("OK", Update(form.Id, "checkAlias", "TextBox2", "Apelido", "Id"))
+            Assert.Equal("Email", Field(form.Id, "TextBox2").Apelido)
+            Assert.Equal("OK", Update(form.Id, "checkAlias", "TextBox2", "Apelido", "Correio"))
+            Assert.Equal("Correio", Field(form.Id, "TextBox2").Apelido)
+        End Sub
+
+        <Fact>
+        Public Sub FormIsExportedAndImportedBack()
+            Dim areaId As Integer = NewArea()
+            Dim form As FormularioConfig = NewForm(areaId)
+
+            Dim publicPath As String = Export.ExportConfiguration(form.Id, 0)
+            Assert.EndsWith(".fex", publicPath)
+            Dim package As String = IO.Path.Combine(FormManagement.GetFormPath(form.Id, False) & "Export\", IO.Path.GetFileName(publicPath))
+            Assert.True(IO.File.Exists(package))
+
+            ' the import page saves the upload into the area's import folder
+            Dim target As String = IO.Path.Combine(Import.GetTempPath(areaId), IO.Path.GetFileName(publicPath))
+            IO.File.Copy(package, target)
+            Dim configs As ImportConfigs = Import.CheckImportConfigs(areaId, target)
+            Assert.Equal(form.Apelido, configs.FormAlias)
+            Assert.Equal(form.Id, configs.ExistingId)
+
+            configs.IsFormCopy = True
+            configs.FormAlias = form.Apelido & "C"
+            Assert.True(Import.ImportConfiguration(configs).IsSuccessImport)
+            Dim copy As FormularioConfig = FormConfigManager.GetByAlias(form.Apelido & "C")
+            Assert.NotEqual(form.Id, copy.Id)
+            Assert.Equal("Contato", copy.Titulo)
+            Assert.Equal({"Nome", "Email"}, JsonConvert.DeserializeObject(Of List(Of ControlConfig))(copy.Configuration).Select(Function(c) c.Apelido).Take(2).ToArray())
+        End Sub
+
+        <Fact>
+        Public Sub FormWithoutConfigurationIsNotExported()
+            Dim form As FormularioConfig = NewForm(1)
+            form.Configuration = Nothing
+            FormConfigManager.Save(form)
+            Assert.ThrowsAny(Of Exception)(Function() Export.ExportConfiguration(form.Id, 0))
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,14 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="Lorvavex.Forms.UI.Formulas" %>
+<%@ Register TagPrefix="lfe" Namespace="Lorvavex.Forms.Engine.ServerControls" Assembly="Lorvavex.Forms.Engine" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<asp:Literal ID="lblTitle" runat="server" />
+<asp:Label ID="lblDSName" runat="server" />
+<asp:TextBox ID="txtDSName" runat="server" />
+<asp:RegularExpressionValidator ID="vlAlias" runat="server" ControlToValidate="txtDSName" ValidationExpression=".*" />
+<asp:DropDownList ID="ddlMethods" runat="server" />
+<asp:PlaceHolder ID="phSingleField" runat="server" />
+<asp:HiddenField ID="hidParamName" runat="server" />
+<lfe:FormsFieldsPicker ID="fpkFields" runat="server" />
+<asp:PlaceHolder ID="phParams" runat="server" />
+<asp:Label ID="lblParams" runat="server" />
+<telerik:RadGrid ID="grdParams" runat="server"><MasterTableView><Columns><telerik:GridBoundColumn UniqueName="ParamName" DataField="ParamName" /><telerik:GridBoundColumn UniqueName="ParamType" DataField="ParamType" /><telerik:GridBoundColumn UniqueName="ExecValue" DataField="ExecValue" /><telerik:GridBoundColumn UniqueName="TestValue" DataField="TestValue" /><telerik:GridBoundColumn UniqueName="ISREQUIRED" DataField="ISREQUIRED" /><telerik:GridTemplateColumn UniqueName="TPL"><ItemTemplate><asp:Label ID="lblParamName" runat="server" /><asp:Label ID="lblParamType" runat="server" /><telerik:FormsFieldsPicker ID="fpkExecValue" runat="server" /><asp:HiddenField ID="hidIsRequired" runat="server" /></ItemTemplate></telerik:GridTemplateColumn></Columns></MasterTableView></telerik:RadGrid>

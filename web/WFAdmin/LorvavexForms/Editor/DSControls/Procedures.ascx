@@ -1,0 +1,16 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="Lorvavex.Forms.UI.Procedures" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<asp:Literal ID="lblTitle" runat="server" />
+<asp:Label ID="lblDSName" runat="server" />
+<asp:TextBox ID="txtDSName" runat="server" />
+<asp:RegularExpressionValidator ID="vlAlias" runat="server" ControlToValidate="txtDSName" ValidationExpression=".*" />
+<asp:CheckBox ID="chkRunAfterSave" runat="server" />
+<asp:Label ID="lblconnection" runat="server" />
+<asp:DropDownList ID="lstconnection" runat="server" />
+<asp:Label ID="lblprocname" runat="server" />
+<asp:TextBox ID="txtprocname" runat="server" />
+<asp:Button ID="btnconfig" runat="server" />
+<asp:RequiredFieldValidator ID="obrprocname" runat="server" ControlToValidate="txtprocname" />
+<asp:PlaceHolder ID="phParams" runat="server" />
+<asp:Label ID="lblParams" runat="server" />
+<telerik:RadGrid ID="grdParams" runat="server"><MasterTableView><Columns><telerik:GridBoundColumn UniqueName="ParamName" DataField="ParamName" /><telerik:GridBoundColumn UniqueName="ParamType" DataField="ParamType" /><telerik:GridBoundColumn UniqueName="ExecValue" DataField="ExecValue" /><telerik:GridBoundColumn UniqueName="TestValue" DataField="TestValue" /><telerik:GridBoundColumn UniqueName="ISREQUIRED" DataField="ISREQUIRED" /><telerik:GridTemplateColumn UniqueName="TPL"><ItemTemplate><asp:Label ID="lblParamName" runat="server" /><asp:Label ID="lblParamType" runat="server" /><telerik:FormsFieldsPicker ID="fpkExecValue" runat="server" /><asp:TextBox ID="txtTestValue" runat="server" /><asp:CheckBox ID="chkRequired" runat="server" /></ItemTemplate></telerik:GridTemplateColumn></Columns></MasterTableView></telerik:RadGrid>

@@ -1,0 +1,47 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="Lorvavex.Forms.UI.RESTServices" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<asp:Literal ID="lblTitle" runat="server" />
+<asp:Label ID="lblDSName" runat="server" />
+<asp:TextBox ID="txtDSName" runat="server" />
+<asp:RegularExpressionValidator ID="vlAlias" runat="server" ControlToValidate="txtDSName" ValidationExpression=".*" />
+<asp:CheckBox ID="chkRunAfterSave" runat="server" />
+<asp:Literal ID="litMain" runat="server" />
+<asp:Label ID="lblURL" runat="server" />
+<asp:RequiredFieldValidator ID="reqURL" runat="server" ControlToValidate="txtURL" />
+<asp:TextBox ID="txtURL" runat="server" />
+<asp:RadioButtonList ID="rdlTipoAutenticacao" runat="server"><asp:ListItem Value="0" /><asp:ListItem Value="1" /><asp:ListItem Value="2" /></asp:RadioButtonList>
+<asp:Panel ID="pnlAuthentication" runat="server" />
+<asp:Label ID="lblAutenticacaoUsuario" runat="server" />
+<asp:RequiredFieldValidator ID="rfvUsuario" runat="server" ControlToValidate="txtDSName" />
+<asp:TextBox ID="txtSOAPUSR" runat="server" />
+<asp:Label ID="lblAutenticacaoSenha" runat="server" />
+<asp:RequiredFieldValidator ID="rfvSenha" runat="server" ControlToValidate="txtDSName" />
+<asp:TextBox ID="txtSOAPPWD" runat="server" />
+<asp:Panel ID="pnlCertificate" runat="server" />
+<asp:Label ID="lblCertificate" runat="server" />
+<asp:DropDownList ID="ddlCertificates" runat="server" />
+<asp:RequiredFieldValidator ID="rfvCertificate" runat="server" ControlToValidate="pnlCertificate" />
+<asp:Label ID="lblMethod" runat="server" />
+<asp:DropDownList ID="ddlMethod" runat="server" />
+<asp:TextBox ID="txtMethod" runat="server" />
+<asp:Label ID="lblContentType" runat="server" />
+<asp:DropDownList ID="ddlContentType" runat="server" />
+<asp:TextBox ID="txtContentType" runat="server" />
+<asp:PlaceHolder ID="phBody" runat="server" />
+<asp:Label ID="lblcontent" runat="server" />
+<asp:RequiredFieldValidator ID="reqContent" runat="server" ControlToValidate="txtContent" />
+<asp:TextBox ID="txtContent" runat="server" />
+<asp:Literal ID="litParams" runat="server" />
+<asp:Label ID="lblParams" runat="server" />
+<asp:Button ID="btnAddParam" runat="server" />
+<telerik:RadGrid ID="grdParams" runat="server"><MasterTableView><Columns><telerik:GridBoundColumn UniqueName="ParamName" DataField="ParamName" /><telerik:GridBoundColumn UniqueName="ExecValue" DataField="ExecValue" /><telerik:GridBoundColumn UniqueName="TestValue" DataField="TestValue" /><telerik:GridBoundColumn UniqueName="ISREQUIRED" DataField="ISREQUIRED" /><telerik:GridTemplateColumn UniqueName="TPL"><ItemTemplate><asp:TextBox ID="txtParamName" runat="server" /><telerik:FormsFieldsPicker ID="fpkExecValue" runat="server" /><asp:TextBox ID="txtTestValue" runat="server" /><asp:CheckBox ID="chkRequired" runat="server" /><asp:ImageButton ID="btnDel" runat="server" /></ItemTemplate></telerik:GridTemplateColumn></Columns></MasterTableView></telerik:RadGrid>
+<asp:Literal ID="litHeaders" runat="server" />
+<asp:DropDownList ID="ddlHeaders" runat="server" />
+<asp:Button ID="btnAddHeader" runat="server" />
+<telerik:RadGrid ID="grdHeaders" runat="server"><MasterTableView><Columns><telerik:GridBoundColumn UniqueName="ParamName" DataField="ParamName" /><telerik:GridBoundColumn UniqueName="ExecValue" DataField="ExecValue" /><telerik:GridBoundColumn UniqueName="TestValue" DataField="TestValue" /><telerik:GridBoundColumn UniqueName="ISREQUIRED" DataField="ISREQUIRED" /><telerik:GridTemplateColumn UniqueName="TPL"><ItemTemplate><asp:TextBox ID="txtParamName" runat="server" /><telerik:FormsFieldsPicker ID="fpkExecValue" runat="server" /><asp:TextBox ID="txtTestValue" runat="server" /><asp:CheckBox ID="chkRequired" runat="server" /><asp:ImageButton ID="btnDel" runat="server" /></ItemTemplate></telerik:GridTemplateColumn></Columns></MasterTableView></telerik:RadGrid>
+<asp:PlaceHolder ID="phResultConfig" runat="server" />
+<asp:Literal ID="litReturn" runat="server" />
+<asp:CheckBox ID="chkResult" runat="server" />
+<asp:PlaceHolder ID="phResult" runat="server" />
+<asp:Label ID="lblResult" runat="server" />
+<asp:TextBox ID="txtResult" runat="server" />

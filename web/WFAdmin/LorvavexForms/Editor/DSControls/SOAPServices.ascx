@@ -1,0 +1,44 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="Lorvavex.Forms.UI.SOAPServices" %>
+<%@ Register TagPrefix="lfe" Namespace="Lorvavex.Forms.Engine.ServerControls" Assembly="Lorvavex.Forms.Engine" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<asp:Literal ID="lblTitle" runat="server" />
+<asp:Label ID="lblDSName" runat="server" />
+<asp:TextBox ID="txtDSName" runat="server" />
+<asp:RegularExpressionValidator ID="vlAlias" runat="server" ControlToValidate="txtDSName" ValidationExpression=".*" />
+<asp:CheckBox ID="chkRunAfterSave" runat="server" />
+<asp:Label ID="lblAuth" runat="server" />
+<asp:RadioButtonList ID="rdlTipoAutenticacao" runat="server"><asp:ListItem Value="0" /><asp:ListItem Value="1" /><asp:ListItem Value="2" /><asp:ListItem Value="3" /></asp:RadioButtonList>
+<asp:Panel ID="pnlAuthentication" runat="server" />
+<asp:Label ID="lblAutenticacaoUsuario" runat="server" />
+<asp:RequiredFieldValidator ID="rfvUsuario" runat="server" ControlToValidate="txtDSName" />
+<asp:TextBox ID="txtSOAPUSR" runat="server" />
+<asp:Label ID="lblAutenticacaoSenha" runat="server" />
+<asp:RequiredFieldValidator ID="rfvSenha" runat="server" ControlToValidate="txtDSName" />
+<asp:TextBox ID="txtSOAPPWD" runat="server" />
+<asp:CheckBox ID="chkUserAgent" runat="server" />
+<asp:Label ID="lblConfigurarUserAgent" runat="server" />
+<asp:Panel ID="pnlUserAgent" runat="server" />
+<asp:Label ID="lblUserAgent" runat="server" />
+<asp:TextBox ID="txtUserAgent" runat="server" />
+<asp:Panel ID="pnlToggleNivelXml" runat="server" />
+<asp:CheckBox ID="chkNivelXml" runat="server" />
+<asp:Label ID="lblAlterarNivelXml" runat="server" />
+<asp:Panel ID="pnlNivelXml" runat="server" />
+<asp:Label ID="lblNivelXml" runat="server" />
+<asp:TextBox ID="txtNivelXml" runat="server" />
+<asp:Label ID="lblUrlWeb" runat="server" />
+<asp:TextBox ID="txtServiceURL" runat="server" />
+<asp:Button ID="btnLoadService" runat="server" />
+<asp:Panel ID="pnlUpload" runat="server" />
+<asp:Label ID="lblWSDL" runat="server" />
+<asp:ImageButton ID="btnExcluir" runat="server" />
+<telerik:RadAsyncUpload ID="wsdlUpload" runat="server" />
+<asp:Label ID="lblMethodsWeb" runat="server" />
+<asp:DropDownList ID="ddlMethods" runat="server" />
+<asp:PlaceHolder ID="phParams" runat="server" />
+<asp:Label ID="lblParams" runat="server" />
+<telerik:RadGrid ID="grdParams" runat="server"><MasterTableView><Columns><telerik:GridBoundColumn UniqueName="ParamName" DataField="ParamName" /><telerik:GridBoundColumn UniqueName="ParamType" DataField="ParamType" /><telerik:GridBoundColumn UniqueName="ExecValue" DataField="ExecValue" /><telerik:GridBoundColumn UniqueName="TestValue" DataField="TestValue" /><telerik:GridBoundColumn UniqueName="ISREQUIRED" DataField="ISREQUIRED" /><telerik:GridTemplateColumn UniqueName="TPL"><ItemTemplate><asp:Label ID="lblParamName" runat="server" /><asp:Label ID="lblParamType" runat="server" /><lfe:FormsFieldsPicker ID="fpkExecValue" runat="server" /><asp:CheckBox ID="chkRequired" runat="server" /><asp:TextBox ID="txtTestValue" runat="server" /></ItemTemplate></telerik:GridTemplateColumn></Columns></MasterTableView></telerik:RadGrid>
+<asp:PlaceHolder ID="phResultConfig" runat="server" />
+<asp:Literal ID="litReturn" runat="server" />
+<asp:Label ID="lblResult" runat="server" />
+<asp:TextBox ID="txtResult" runat="server" />
