@@ -53,6 +53,10 @@ Public Class WebServices
         Basic
         WindowsAuthentication
         WSSE
+        ' The names the SelbeRa designer (014) offers: WSE 3.0 is WS-Security; Digest has no
+        ' handling here, so such calls go without credentials.
+        Digest
+        WSE3 = WSSE
     End Enum
 
     ''' <summary>

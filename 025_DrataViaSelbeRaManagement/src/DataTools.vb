@@ -202,7 +202,7 @@ Public Class DataTools
     ''' </summary>
     ''' <param name="source"></param>
     ''' <returns></returns>
-    Public Shared Function ConvertToDataSet(source As [Object], methodName As String) As DataSet
+    Public Shared Function ConvertToDataSet(source As Object, methodName As String) As DataSet
         Dim ds As New DataSet
         If source Is Nothing Then
             Return ds
@@ -346,7 +346,7 @@ Public Class DataTools
     ''' </summary>
     ''' <param name="source"></param>
     ''' <returns></returns>
-    Private Shared Function GetPrimitiveType(source As [Object]) As DataTable
+    Private Shared Function GetPrimitiveType(source As Object) As DataTable
         If source Is Nothing Then
             Return Nothing
         End If

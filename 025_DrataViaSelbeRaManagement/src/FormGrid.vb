@@ -1067,7 +1067,7 @@ Friend Module FormGrid
         End Property
 
         Public Property Name As String Implements IFormField.Name
-        Public Property Mandatory As Boolean
+        Public Property Mandatory As Boolean Implements IFormField.Mandatory
         Public Property Kind As String
 
         Protected Property Hidden As Boolean Implements IFormField.Hidden
@@ -1080,7 +1080,7 @@ Friend Module FormGrid
 
         Protected Friend Overridable Property DefaultValue As String
 
-        Protected Property RequiresFullPostback As Boolean
+        Protected Property RequiresFullPostback As Boolean Implements IFormField.RequiresFullPostback
 
         Private dbtype As DataAccess.Controls.DATypes?
 
@@ -2347,6 +2347,8 @@ Friend Module FormGrid
         ReadOnly Property Hidden As Boolean
         ReadOnly Property IsKey As Boolean
         ReadOnly Property IsInDatabase As Boolean
+        ReadOnly Property RequiresFullPostback As Boolean
+        ReadOnly Property Mandatory As Boolean
         Sub CreateControl(container As Control, isReadOnly As Boolean, parent As IFormGrid)
         Sub UpdateData(row As DataRow, item As DataGridItem)
         Function Validate(row As DataRow, item As DataGridItem) As Boolean

@@ -129,7 +129,7 @@ Public Class Exportation
 
             Dim strExtract As String
             ' Time of day without padding, for example 14:05:03.042 gives "145342".
-            strExtract = $"{DateTime.Now.Hour}{DateTime.Now.Minute}{DateTime.Now.Second}{DateTime.Now.Millisecond}"
+            strExtract = $"{System.DateTime.Now.Hour}{System.DateTime.Now.Minute}{System.DateTime.Now.Second}{System.DateTime.Now.Millisecond}"
 
             Dim strPathFilesTemp As String
             ' The temp folder sits inside strPathFiles. Directory.GetFiles reads only the top

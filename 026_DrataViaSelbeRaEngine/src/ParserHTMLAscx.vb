@@ -142,7 +142,7 @@ Public Class ParserHTMLAscx
                 strXHTMLContent = System.Xml.XmlConvert.DecodeName(strXHTMLContent)
                 ' Filled last so the placeholders are replaced wherever the templates, header
                 ' or footer put them.
-                strXHTMLContent = strXHTMLContent.Replace("%%FormID%%", structFormulario.Id.ToString).Replace("%%PORTAL%%", Settings.AppSettings.Paths.Root)
+                strXHTMLContent = strXHTMLContent.Replace("%%FormID%%", structFormulario.Id.ToString).Replace("%%PORTAL%%", DrataVia.ValdaRex.Management.Settings.AppSettings.Paths.Root)
 
                 ' adiciona uma marcação de debug.
                 If (System.Web.HttpContext.Current IsNot Nothing) AndAlso (System.Web.HttpContext.Current.Request IsNot Nothing) Then
@@ -158,7 +158,7 @@ Public Class ParserHTMLAscx
             ' Any exception ends here, including a malformed template fragment or a page
             ' number that does not parse.
             Events.Raise(EventTypes.DebugError, "SelbeRa.Engine.ParserHTMLAscx.ParserHTMLAscx", Exp.ToString, EventCodes.SelbeRaEngine, Nothing)
-            strErro = MngGlossary.GetText("E24")
+            strErro = SelbeRa.Management.MngGlossary.GetText("E24")
         End Try
         Return strErro
     End Function

@@ -2,6 +2,7 @@ Imports DrataVia.ConnectionString
 Imports DrataVia.Monitoring
 Imports DrataVia.Providers
 Imports DrataVia.SelbeRa.Management
+Imports DrataVia.SelbeRa.Management.Constants
 Imports DrataVia.SelbeRa.Structs
 Imports System.Text
 Imports System.Xml
@@ -598,7 +599,7 @@ Public Class Scripts
     ''' an empty string, as does a missing section.
     ''' </summary>
     Private Function GetXMLScript(ByVal pstrXML As String, Optional ByVal blnScriptTable As Boolean = False, Optional ByVal blnScriptFields As Boolean = False, Optional ByVal blnScriptDropTempTable As Boolean = False) As String
-        Dim sbScript As New Text.StringBuilder
+        Dim sbScript As New System.Text.StringBuilder
         Try
             Dim xmlDoc As XmlDocument = New XmlDocument
             xmlDoc.Load(GetXMLTemplateScriptPath() & pstrXML)

@@ -16,7 +16,7 @@ Public Class Template
 
             xmlTemplateFormulario.Load(strPath)
         Catch ex As Exception
-            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateASCX", ex.ToString, Monitoring.EventCodes.SelbeRa.Runtime.Exception, Nothing)
+            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateASCX", ex.ToString, Monitoring.EventCodes.SelbeRaEngine, Nothing)
         End Try
 
         Return xmlTemplateFormulario
@@ -30,7 +30,7 @@ Public Class Template
 
             xmlTemplateFormulario.Load(strPath)
         Catch ex As Exception
-            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateASCXInclude", ex.ToString, Monitoring.EventCodes.SelbeRa.Runtime.Exception, Nothing)
+            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateASCXInclude", ex.ToString, Monitoring.EventCodes.SelbeRaEngine, Nothing)
         End Try
 
         Return xmlTemplateFormulario
@@ -44,7 +44,7 @@ Public Class Template
 
             xmlTemplateFormulario.Load(strPath)
         Catch ex As Exception
-            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateASCXVB", ex.ToString, Monitoring.EventCodes.SelbeRa.Runtime.Exception, Nothing)
+            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateASCXVB", ex.ToString, Monitoring.EventCodes.SelbeRaEngine, Nothing)
         End Try
 
         Return xmlTemplateFormulario
@@ -62,7 +62,7 @@ Public Class Template
 
             xmlTemplateFormulario.Load(strPath)
         Catch ex As Exception
-            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateControl", ex.ToString, Monitoring.EventCodes.SelbeRa.Runtime.Exception, Nothing)
+            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateControl", ex.ToString, Monitoring.EventCodes.SelbeRaEngine, Nothing)
         End Try
 
         Return xmlTemplateFormulario
@@ -77,7 +77,7 @@ Public Class Template
         Try
             xmlTemplateFormulario.Load(pstrCaminhoCompleto)
         Catch ex As Exception
-            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLEstrutura", ex.ToString, Monitoring.EventCodes.SelbeRa.Runtime.Exception, Nothing)
+            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLEstrutura", ex.ToString, Monitoring.EventCodes.SelbeRaEngine, Nothing)
         End Try
 
         Return xmlTemplateFormulario
@@ -93,7 +93,7 @@ Public Class Template
                 xmlTemplateFormulario.Load(pstrCaminhoCompleto)
             End If
         Catch ex As Exception
-            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLProcedure", ex.ToString, Monitoring.EventCodes.SelbeRa.Runtime.Exception, Nothing)
+            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLProcedure", ex.ToString, Monitoring.EventCodes.SelbeRaEngine, Nothing)
         End Try
 
         Return xmlTemplateFormulario
@@ -107,7 +107,7 @@ Public Class Template
 
             xmlTemplateFormulario.Load(strPath)
         Catch ex As Exception
-            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateValueObject", ex.ToString, Monitoring.EventCodes.SelbeRa.Runtime.Exception, Nothing)
+            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateValueObject", ex.ToString, Monitoring.EventCodes.SelbeRaEngine, Nothing)
         End Try
 
         Return xmlTemplateFormulario
@@ -121,14 +121,14 @@ Public Class Template
 
             xmlTemplateFormulario.Load(strPath)
         Catch ex As Exception
-            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateFacade", ex.ToString, Monitoring.EventCodes.SelbeRa.Runtime.Exception, Nothing)
+            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.Template.GetXMLTemplateFacade", ex.ToString, Monitoring.EventCodes.SelbeRaEngine, Nothing)
         End Try
 
         Return xmlTemplateFormulario
     End Function
 
     ''' <summary>
-    ''' The trailing backslash matters because callers append file names with &amp;, not
+    ''' The trailing separator matters because callers append file names with &amp;, not
     ''' Path.Combine.
     ''' </summary>
     Public Shared Function GetPathBaseTemplate() As String
@@ -143,7 +143,7 @@ Public Class Template
             strPathBase = ValdaRex.Management.Settings.AppSettings.Paths.RootContentPhysical
         End If
 
-        Return Path.Combine(strPathBase, "SelbeRa\Template\")
+        Return Path.Combine(strPathBase, "SelbeRa", "Template") & Path.DirectorySeparatorChar
     End Function
 
 End Class
@@ -163,7 +163,7 @@ Public Class xhtml
             xml.LoadXml(strXML)
 
         Catch ex As Exception
-            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.xhtml.CarregarXML", ex.ToString, Monitoring.EventCodes.SelbeRa.Runtime.Exception, Nothing)
+            DrataVia.Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.xhtml.CarregarXML", ex.ToString, Monitoring.EventCodes.SelbeRaEngine, Nothing)
         End Try
 
         Return xml

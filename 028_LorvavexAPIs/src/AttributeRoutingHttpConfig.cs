@@ -1,4 +1,5 @@
 using System.Web.Http;
+using System.Web.Http.Dispatcher;
 using AttributeRouting.Web.Http;
 
 namespace Lorvavex.APIs
@@ -12,6 +13,9 @@ namespace Lorvavex.APIs
     {
         public static void Start()
         {
+            // The controllers are searched for here already; on Mono the search must pass over the
+            // types it can't load (ZallavanAppLoader sets the same search, later).
+            GlobalConfiguration.Configuration.Services.Replace(typeof(IHttpControllerTypeResolver), new DefaultHttpControllerTypeResolver(DrataVia.Api.ZallavanAppLoader.IsLoadableController));
             GlobalConfiguration.Configuration.MapHttpAttributeRoutes("api");
         }
     }

@@ -16,7 +16,8 @@ namespace Lorvavex.APIs
         }
 
         /// <summary>
-        /// Characters a file name cannot hold become "_", e.g. "Rules: A/B" gives "Rules_ A_B".
+        /// Characters a file name cannot hold (on this system) become "_", e.g. "Rules A/B" gives
+        /// "Rules A_B".
         /// </summary>
         public static string CoerceValidFileName(this string fileName)
         {

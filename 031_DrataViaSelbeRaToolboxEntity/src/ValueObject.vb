@@ -14,7 +14,7 @@ Public Class ValueObject
   ''' Read once from a non-public instance property named SensibleProperties, then cached. Blank
   ''' entries are dropped, and a type without that property gets an empty list.
   ''' </summary>
-  Friend ReadOnly Property SensibleFields As IEnumerable(Of String)
+  Public ReadOnly Property SensibleFields As IEnumerable(Of String)
     Get
       If _sensibleFields Is Nothing Then
         _sensibleFields = New List(Of String)

@@ -7,4 +7,8 @@ Public Enum ApiAuthenticationType As Integer
     Basic = 1
     Token = 2
     Web = 4
+    ''' <summary>
+    ''' The calls of a running form or process (the mobile runtime): any of the three ways.
+    ''' </summary>
+    Runtime = Basic Or Token Or Web
 End Enum

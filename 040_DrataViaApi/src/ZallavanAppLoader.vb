@@ -87,7 +87,7 @@ Public Class ZallavanAppLoader
         config.Services.Replace(GetType(Dispatcher.IHttpControllerTypeResolver), New Dispatcher.DefaultHttpControllerTypeResolver(AddressOf IsLoadableController))
     End Sub
 
-    Private Shared Function IsLoadableController(t As Type) As Boolean
+    Public Shared Function IsLoadableController(t As Type) As Boolean
         Try
             Return t IsNot Nothing AndAlso t.IsClass AndAlso t.IsVisible AndAlso Not t.IsAbstract AndAlso
                 GetType(Controllers.IHttpController).IsAssignableFrom(t) AndAlso t.Name.EndsWith("Controller", StringComparison.OrdinalIgnoreCase)

@@ -10,7 +10,7 @@ Public Class CheckBoxList : Inherits System.Web.UI.WebControls.CheckBoxList : Im
     Private _xmlConfig As XmlDocument
     Private _selItems As New List(Of String)
     Private newValue As Object
-    Public Property IsLinkableRefresh As Boolean Implements IDivObserver.IsLinkableRefresh
+    Public Property IsLinkableRefresh As Boolean Implements IDivObserver.IsLinkableRefresh, IObserver.IsLinkableRefresh
 
     <System.ComponentModel.Category("Validation")> _
     Public Property Validator As String
@@ -18,9 +18,9 @@ Public Class CheckBoxList : Inherits System.Web.UI.WebControls.CheckBoxList : Im
     <System.ComponentModel.Category("Permission"), System.ComponentModel.NotifyParentProperty(True), System.ComponentModel.Bindable(True)> _
     Public Property Permission As String
 
-    Public Property DataSourceProperty As String
+    Public Property DataSourceProperty As String Implements IObserver.DataSourceProperty
 
-    Private Property ItemAlreadyChanged As Boolean
+    Private Property ItemAlreadyChanged As Boolean Implements IDivObserver.ItemAlreadyChanged
         Get
             Return _ItemAlreadyChanged
         End Get
@@ -38,7 +38,7 @@ Public Class CheckBoxList : Inherits System.Web.UI.WebControls.CheckBoxList : Im
         End Set
     End Property
 
-    Public Sub Update(Value As Object) Implements IObserver.Update
+    Public Sub Update(Value As Object) Implements IObserver.Update, IDivObserver.Update
         ' Only the first non-null value is kept in newValue. It is applied at once only if items
         ' exist; otherwise Refresh applies it later.
         If Value IsNot Nothing Then
@@ -52,7 +52,7 @@ Public Class CheckBoxList : Inherits System.Web.UI.WebControls.CheckBoxList : Im
         End If
     End Sub
 
-    Public Sub Update(Value As Object, isValueFromDB As Boolean) Implements IObserver.Update
+    Public Sub Update(Value As Object, isValueFromDB As Boolean) Implements IObserver.Update, IDivObserver.Update
         Me.Update(Value)
     End Sub
 
@@ -196,7 +196,7 @@ Public Class CheckBoxList : Inherits System.Web.UI.WebControls.CheckBoxList : Im
     End Function
 
 
-    Public Sub Refresh(Optional dependenciesOnly As Boolean = False) Implements IObserver.Refresh
+    Public Sub Refresh(Optional dependenciesOnly As Boolean = False) Implements IObserver.Refresh, IDivObserver.Refresh
         ' DepInitialized lives in ViewState, so dependencies are set up once and not again on
         ' postbacks until SelectedIndexChanged clears the flag.
         If (Not Me.DepInitialized) Then

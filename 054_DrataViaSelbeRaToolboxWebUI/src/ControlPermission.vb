@@ -63,21 +63,21 @@ Public Class ControlPermission
             Return True
         End If
 
-        Return Security.User.IsInRoles(Encryption.DecQueryStr(accessDefinition))
+        Return DrataVia.ValdaRex.PortalCore.Security.User.IsInRoles(Encryption.DecQueryStr(accessDefinition))
     End Function
 
     ''' <summary>
     ''' Get the form control instance that contains the requested control instance
     ''' </summary>
-    Private Shared Function GetFormsControl(control As Object) As DrataVia.SelbeRa.UI.FormsControl
+    Private Shared Function GetFormsControl(control As Object) As FormsControl
         ' Returns the first direct child of the nearest FormsBase ancestor whose exact type is
         ' FormsControl. A subclass does not match. Returns Nothing if either is not found.
         Dim formBase As Object = GetParentControl(control, "DrataVia.SelbeRa.UI.FormsBase")
 
         If formBase IsNot Nothing Then
             For Each item In CType(formBase, System.Web.UI.UserControl).Controls
-                If item.GetType Is GetType(DrataVia.SelbeRa.UI.FormsControl) Then
-                    Return CType(item, DrataVia.SelbeRa.UI.FormsControl)
+                If item.GetType Is GetType(FormsControl) Then
+                    Return CType(item, FormsControl)
                 End If
             Next
         End If

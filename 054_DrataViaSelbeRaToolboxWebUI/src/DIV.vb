@@ -38,7 +38,7 @@ Public Class DIV
         End Set
     End Property
 
-    Public Property DataSourceProperty() As String
+    Public Property DataSourceProperty() As String Implements IObserver.DataSourceProperty
         Get
             Return Me.strDataSourceProperty
         End Get
@@ -81,7 +81,7 @@ Public Class DIV
 
     End Function
 
-    Public Property IsLinkableRefresh As Boolean
+    Public Property IsLinkableRefresh As Boolean Implements IObserver.IsLinkableRefresh
 
     Public Sub Refresh(Optional ByVal dependenciesOnly As Boolean = False) Implements IObserver.Refresh
 
@@ -148,14 +148,14 @@ Public Class DIV
             If Me.Enabled Then
                 ' This can only turn the panel off, never back on. Assigning through the
                 ' overridden Enabled also disables the child observers.
-                Dim boHabilita As Boolean = DrataVia.SelbeRa.Management.ControlPermission.EnableVerify(Me)
+                Dim boHabilita As Boolean = ControlPermission.EnableVerify(Me)
                 If Not boHabilita Then
                     Me.Enabled = boHabilita
                 End If
             End If
 
             If Me.Visible Then
-                Me.Visible = DrataVia.SelbeRa.Management.ControlPermission.AccessVerify(Me)
+                Me.Visible = ControlPermission.AccessVerify(Me)
             End If
 
         End If

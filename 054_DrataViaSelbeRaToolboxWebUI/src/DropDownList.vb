@@ -54,7 +54,7 @@ Public Class DropDownList
         End Set
     End Property
 
-    Public Property DataSourceProperty() As String
+    Public Property DataSourceProperty() As String Implements IObserver.DataSourceProperty
         Get
             Return Me.strDataSourceProperty
         End Get
@@ -176,7 +176,7 @@ Public Class DropDownList
                 End If
                 If Enabled Then
                     ' This can only disable the control, never re-enable it.
-                    Enabled = Not SelbeRa.Management.ControlPermission.DisableAfterEdit(Me)
+                    Enabled = Not ControlPermission.DisableAfterEdit(Me)
                 End If
             End If
 
@@ -303,7 +303,8 @@ Public Class DropDownList
 #End Region
 
 #Region "-- Private Methods --"
-    Public Property IsLinkableRefresh As Boolean Implements IDivObserver.IsLinkableRefresh
+    Public Property IsLinkableRefresh As Boolean Implements IDivObserver.IsLinkableRefresh, IObserver.IsLinkableRefresh
+    Private Property ItemAlreadyChanged As Boolean Implements IDivObserver.ItemAlreadyChanged
 
     Public Sub Refresh(Optional ByVal dependenciesOnly As Boolean = False) Implements IObserver.Refresh, IDivObserver.Refresh
         ' An empty list is not refreshed.
@@ -334,11 +335,11 @@ Public Class DropDownList
         End If
 
         If Me.Enabled Then
-            Enabled = SelbeRa.Management.ControlPermission.EnableVerify(Me)
+            Enabled = ControlPermission.EnableVerify(Me)
         End If
 
         ' Visible is reassigned on every load, not only when it is currently True.
-        Visible = SelbeRa.Management.ControlPermission.AccessVerify(Me)
+        Visible = ControlPermission.AccessVerify(Me)
 
         Dim parentControl As Object = Me.Parent
         ' Only a direct parent of exactly type DIV is checked. A disabled DIV disables this

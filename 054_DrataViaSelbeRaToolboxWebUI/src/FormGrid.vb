@@ -116,7 +116,7 @@ Public Class FormGrid
     Public Overridable Property CanUpdate As Boolean
     Public Overridable Property CanDelete As Boolean
     Private Property CanView As Boolean = True
-    Public Overridable Property FormId As Integer
+    Public Overridable Property FormId As Integer Implements DrataVia.SelbeRa.Management.FormGrid.IFormGrid.FormId
     Public Overridable Property DisplayFields As String
 
     Private ReadOnly Property Fields As Dictionary(Of String, String)
@@ -130,8 +130,8 @@ Public Class FormGrid
     Private Property IsReadOnly As Boolean
     Private Property DataUpdated As Boolean
     Private Property ControlLoaded As Boolean
-    Public Property DataSourceProperty As String
-    Public Property IsLinkableRefresh As Boolean
+    Public Property DataSourceProperty As String Implements IObserver.DataSourceProperty
+    Public Property IsLinkableRefresh As Boolean Implements IObserver.IsLinkableRefresh
     Public Overrides Property Enabled() As Boolean Implements IObserver.Enabled
         Get
             Return MyBase.Enabled

@@ -741,9 +741,9 @@ Partial Public Class FormsControl
                            ' The T103 placeholder goes at index 0 only when it is missing, so
                            ' repeated binds do not stack it. Selecting index 0 is overridden
                            ' below when an earlier selection exists.
-                           If listControl.Items.Count = 0 OrElse Not listControl.Items(0).Text = MngGlossary.GetText("T103") Then
+                           If listControl.Items.Count = 0 OrElse Not listControl.Items(0).Text = SelbeRa.Management.MngGlossary.GetText("T103") Then
 
-                               baseControl.Items.Insert(0, New ListItem(MngGlossary.GetText("T103"), String.Empty))
+                               baseControl.Items.Insert(0, New ListItem(SelbeRa.Management.MngGlossary.GetText("T103"), String.Empty))
 
                            End If
 

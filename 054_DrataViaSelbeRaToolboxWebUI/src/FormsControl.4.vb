@@ -10,7 +10,7 @@ Imports DrataVia.Data
 Imports DrataVia.DataAccess
 Imports DrataVia.Library
 Imports DrataVia.Objects
-Imports DrataVia.Providers.DAControls
+Imports DrataVia.DataAccess.Controls
 Imports DrataVia.SelbeRa.Management
 Imports DrataVia.SelbeRa.Structs
 Imports DrataVia.SelbeRa.Toolbox.Entity

@@ -70,10 +70,10 @@ Partial Public Class FormsControl
         Get
             ' This is a late-bound call on Parent. The parent must expose XmlDataSources at
             ' run time or the call throws.
-            Return Parent.XmlDataSources
+            Return CObj(Parent).XmlDataSources
         End Get
         Set
-            Parent.XmlDataSources = Value
+            CObj(Parent).XmlDataSources = Value
         End Set
     End Property
 
@@ -116,9 +116,9 @@ Partial Public Class FormsControl
                     ' This matches only DATASOURCE elements that are direct children of the
                     ' root element. Each NAME is a file path relative to the parent's XML
                     ' directory.
-                    For Each xmlNode As Xml.XmlNode In objXmlDataSources.SelectNodes("*/DATASOURCE[@TYPE='XML']")
-                        Dim xmlDS As New Xml.XmlDocument
-                        xmlDS.Load(Parent.GetXmlDirectory & xmlNode.Attributes("NAME").Value)
+                    For Each xmlNode As System.Xml.XmlNode In objXmlDataSources.SelectNodes("*/DATASOURCE[@TYPE='XML']")
+                        Dim xmlDS As New System.Xml.XmlDocument
+                        xmlDS.Load(CObj(Parent).GetXmlDirectory & xmlNode.Attributes("NAME").Value)
                         ' The file is read even when its NAME is already in the table. The
                         ' document loaded first is the one kept.
                         If Not XmlDataSources.ContainsKey(xmlNode.Attributes("NAME").Value) Then
@@ -291,7 +291,7 @@ Partial Public Class FormsControl
             Dim boolValidationCustomized As Boolean
             Dim strToolTip As String
             Dim boolIsObrigatory As Boolean
-            For Each objNode As Xml.XmlNode In objXmlConfig.SelectNodes("*/Objetos/*")
+            For Each objNode As System.Xml.XmlNode In objXmlConfig.SelectNodes("*/Objetos/*")
                 ' Precision defaults to 2 for every node. The integer conversion normalises
                 ' the text, so "03" becomes "3". A fractional value such as "2.6" is rounded
                 ' by CType before it reaches the client mask.
@@ -394,7 +394,7 @@ Partial Public Class FormsControl
                         ElseIf Not objNode("ToolTip") Is Nothing AndAlso Not ctrl.GetType.GetProperty("ToolTip") Is Nothing Then
                             strRequiredMsg = objNode("ToolTip").InnerText
                         ElseIf Not objNode("Obrigatorio") Is Nothing AndAlso objNode("Obrigatorio").InnerText.ToUpper = "TRUE" Then
-                            strRequiredMsg = MngGlossary.GetText("T98") & " " & objNode("Apelido").InnerText
+                            strRequiredMsg = SelbeRa.Management.MngGlossary.GetText("T98") & " " & objNode("Apelido").InnerText
                         End If
 
                         boolValidationCustomized = False
@@ -402,13 +402,13 @@ Partial Public Class FormsControl
                             strRegExMsg = objNode("ValidacaoMsg").InnerText
                             boolValidationCustomized = True
                         ElseIf Not objNode("ToolTip") Is Nothing AndAlso Not ctrl.GetType.GetProperty("ToolTip") Is Nothing Then
-                            strRegExMsg = objNode("ToolTip").InnerText & " " & MngGlossary.GetText("E19")
+                            strRegExMsg = objNode("ToolTip").InnerText & " " & SelbeRa.Management.MngGlossary.GetText("E19")
                         Else
                             If Not objNode("ExpressaoRegular") Is Nothing AndAlso objNode("ExpressaoRegular").InnerText <> "" Then
-                                strRegExMsg = objNode("Apelido").InnerText & " " & MngGlossary.GetText("E19")
+                                strRegExMsg = objNode("Apelido").InnerText & " " & SelbeRa.Management.MngGlossary.GetText("E19")
                             End If
                             If Not objNode("ValidacaoCustomizada") Is Nothing AndAlso objNode("ValidacaoCustomizada").InnerText <> "" Then
-                                strRegExMsg = objNode("Apelido").InnerText & " " & MngGlossary.GetText("E19")
+                                strRegExMsg = objNode("Apelido").InnerText & " " & SelbeRa.Management.MngGlossary.GetText("E19")
                             End If
                         End If
 
@@ -456,7 +456,7 @@ Partial Public Class FormsControl
                         ' the config says.
                         If ctrl.GetType.FullName.ToUpper = "ASP.WFCONTROLS_SELBERA_FORMSFILEUPLOAD_ASCX" Then
                             objValidation.CustomValidator = "UPLOAD"
-                            objValidation.CustomValidatorMessage = MngGlossary.GetText("errfileformat")
+                            objValidation.CustomValidatorMessage = SelbeRa.Management.MngGlossary.GetText("errfileformat")
                             If Not objNode("FileName") Is Nothing AndAlso Not String.IsNullOrWhiteSpace(objNode("FileName").InnerText) Then
                                 CObj(ctrl).FileName = objNode("FileName").InnerText
                             End If
@@ -486,13 +486,13 @@ Partial Public Class FormsControl
                         Select Case LCase(objNode("TipoCampo").InnerText)
                             Case "int"
                                 'Esta mensagem deve ser tratada no cerne do validator
-                                objValidation.RangeMessage = IIf(boolValidationCustomized, strRegExMsg, strToolTip & ": " & MngGlossary.GetText("E17"))
+                                objValidation.RangeMessage = IIf(boolValidationCustomized, strRegExMsg, strToolTip & ": " & SelbeRa.Management.MngGlossary.GetText("E17"))
                                 objValidation.Type = ValidationDataType.Integer
                                 If objValidation.RangeMinimum = "" Then objValidation.RangeMinimum = Integer.MinValue
                                 If objValidation.RangeMaximum = "" Then objValidation.RangeMaximum = Integer.MaxValue
                             Case "datetime"
                                 'Esta mensagem deve ser tratada no cerne do validator
-                                objValidation.RangeMessage = IIf(boolValidationCustomized, strRegExMsg, strToolTip & ": " & MngGlossary.GetText("E18"))
+                                objValidation.RangeMessage = IIf(boolValidationCustomized, strRegExMsg, strToolTip & ": " & SelbeRa.Management.MngGlossary.GetText("E18"))
                                 ' These are the fallback bounds used when Range gives none.
                                 ' Dates use 1500/1/1 00:00 to Date.MaxValue, and int uses the
                                 ' full Integer range.
@@ -500,7 +500,7 @@ Partial Public Class FormsControl
                                 If (objValidation.RangeMaximum = "") Then objValidation.RangeMaximum = Date.MaxValue
                                 objValidation.Type = ValidationDataType.Date
                             Case "decimal"
-                                objValidation.RangeMessage = IIf(boolValidationCustomized, strRegExMsg, strToolTip & ": " & MngGlossary.GetText("E19"))
+                                objValidation.RangeMessage = IIf(boolValidationCustomized, strRegExMsg, strToolTip & ": " & SelbeRa.Management.MngGlossary.GetText("E19"))
                                 If (objValidation.RangeMinimum = "") Then objValidation.RangeMinimum = -179769313486540
                                 If (objValidation.RangeMaximum = "") Then objValidation.RangeMaximum = 179769313486540
                                 ' Example: Precisao 2 gives Currency, Precisao 4 gives Double.

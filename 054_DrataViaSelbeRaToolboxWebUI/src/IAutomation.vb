@@ -13,6 +13,12 @@ Public Interface IAutomation
     ''' <returns>Boolean</returns>
     Property AutoPostback() As Boolean
 
+    Property Enabled As Boolean
+
+    Property Items As ListItemCollection
+
+    Property SelectedValues As IEnumerable(Of String)
+
     ''' <summary>
     ''' A event to indentify the changes on a control that has dependencies
     ''' </summary>

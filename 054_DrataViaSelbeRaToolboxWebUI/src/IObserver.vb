@@ -5,16 +5,17 @@ Imports System.Web.UI
 
 ''' <summary>
 ''' Inheriting INamingContainer gives an implementing control its own ID namespace for child
-''' controls.
+''' controls. Refresh comes from ILinkable.
 ''' </summary>
 Public Interface IObserver
-    Inherits INamingContainer
+    Inherits INamingContainer, ILinkable
 
     Property Enabled As Boolean
+    Property DataSourceProperty As String
+    Property IsLinkableRefresh As Boolean
 
     Overloads Sub Update(ByVal Value As Object)
     Overloads Sub Update(ByVal Value As Object, ByVal isValueFromDB As Boolean)
-    Overloads Sub Refresh(Optional ByVal dependenciesOnly As Boolean = False)
 
     Function GetControlValue() As Object
 

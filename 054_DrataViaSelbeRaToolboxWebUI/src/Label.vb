@@ -28,7 +28,7 @@ Public Class Label
         End Set
     End Property
 
-    Public Property DataSourceProperty() As String
+    Public Property DataSourceProperty() As String Implements IObserver.DataSourceProperty
         Get
             Return strDataSourceProperty
         End Get
@@ -54,7 +54,7 @@ Public Class Label
         Dim wfLParams As ItemParametro = TryCast(HttpContext.Current.Items("WFLParams"), ItemParametro)
 
         If Not wfLParams Is Nothing Then
-            Me.Text = Tools.TrataCamposDinamicos(Me.Text, wfLParams)
+            Me.Text = DrataVia.WFWorkflow.Services.Tools.TrataCamposDinamicos(Me.Text, wfLParams)
         Else
             Me.Text = ValdaRex.PortalCore.Render.ReplaceEnvironment(Me.Text)
             Me.Text = Library.Context.ReplaceContextStrs(Me.Text)
@@ -81,7 +81,7 @@ Public Class Label
         Return Me.Text
     End Function
 
-    Public Property IsLinkableRefresh As Boolean
+    Public Property IsLinkableRefresh As Boolean Implements IObserver.IsLinkableRefresh
 
     ''' <summary>
     ''' This passes the current, already replaced text back through Update, so the replacement
@@ -108,7 +108,7 @@ Public Class Label
         Dim wfLParams As ItemParametro = TryCast(HttpContext.Current.Items("WFLParams"), ItemParametro)
 
         If Not wfLParams Is Nothing Then
-            Me.Text = Tools.TrataCamposDinamicos(Me.Text, wfLParams)
+            Me.Text = DrataVia.WFWorkflow.Services.Tools.TrataCamposDinamicos(Me.Text, wfLParams)
         Else
             Me.Text = ValdaRex.PortalCore.Render.ReplaceEnvironment(Me.Text)
             Me.Text = Library.Context.ReplaceContextStrs(Me.Text)

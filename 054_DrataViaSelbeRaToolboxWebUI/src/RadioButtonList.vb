@@ -42,7 +42,7 @@ Public Class RadioButtonList
         End Set
     End Property
 
-    Public Property DataSourceProperty() As String
+    Public Property DataSourceProperty() As String Implements IObserver.DataSourceProperty
         Get
             Return strDataSourceProperty
         End Get
@@ -96,7 +96,7 @@ Public Class RadioButtonList
         ' that control is absent, the document stays empty and every node lookup returns
         ' Nothing.
         If objXmlConfig Is Nothing Then
-            objXmlConfig = New Xml.XmlDocument
+            objXmlConfig = New System.Xml.XmlDocument
 
             Dim frmCtrl As FormsControl = Library.Objects.FindChildObject(Of FormsControl)(Library.Objects.FindParentObject(Of HtmlForm)(Me, ""), "FormsControl1")
 
@@ -144,7 +144,7 @@ Public Class RadioButtonList
 
     End Sub
 
-    Private objXmlConfig As Xml.XmlDocument
+    Private objXmlConfig As System.Xml.XmlDocument
     Private ValueDB As String
 
     Dim _SelectedText As String
@@ -160,11 +160,11 @@ Public Class RadioButtonList
         SelectedText = selValue
     End Sub
 
-    Public Sub Update(ByVal Value As Object) Implements IObserver.Update
+    Public Sub Update(ByVal Value As Object) Implements IObserver.Update, IDivObserver.Update
         Update(Value, False, False)
     End Sub
 
-    Public Sub Update(ByVal Value As Object, ByVal isValueFromDB As Boolean) Implements IObserver.Update
+    Public Sub Update(ByVal Value As Object, ByVal isValueFromDB As Boolean) Implements IObserver.Update, IDivObserver.Update
         Update(Value, isValueFromDB, False)
     End Sub
 
@@ -205,7 +205,7 @@ Public Class RadioButtonList
 
         Else
             If objXmlConfig Is Nothing Then
-                objXmlConfig = New Xml.XmlDocument
+                objXmlConfig = New System.Xml.XmlDocument
 
                 Dim frmCtrl As FormsControl = Library.Objects.FindChildObject(Of FormsControl)(Library.Objects.FindParentObject(Of HtmlForm)(Me, ""), "FormsControl1")
 
@@ -215,7 +215,7 @@ Public Class RadioButtonList
 
             End If
 
-            Dim XmlNode As Xml.XmlNode, XmlNodeListdependents As Xml.XmlNodeList, XmlNodeAux As Xml.XmlNode
+            Dim XmlNode As System.Xml.XmlNode, XmlNodeListdependents As System.Xml.XmlNodeList, XmlNodeAux As System.Xml.XmlNode
 
             XmlNode = objXmlConfig.SelectSingleNode("//Objetos/" & Me.ID & "/Sorted")
             XmlNodeListdependents = objXmlConfig.SelectNodes("//Objetos/" & Me.ID & "/Items/Item")
@@ -363,7 +363,7 @@ Public Class RadioButtonList
         Return Me.SelectedValue
     End Function
 
-    Public Property IsLinkableRefresh As Boolean
+    Public Property IsLinkableRefresh As Boolean Implements IDivObserver.IsLinkableRefresh, IObserver.IsLinkableRefresh
     Private Property ItemAlreadyChanged As Boolean Implements IDivObserver.ItemAlreadyChanged
         Get
             Return _ItemAlreadyChanged
@@ -372,7 +372,7 @@ Public Class RadioButtonList
             _ItemAlreadyChanged = value
         End Set
     End Property
-    Public Overloads Sub Refresh(Optional ByVal dependenciesOnly As Boolean = False) Implements IObserver.Refresh
+    Public Overloads Sub Refresh(Optional ByVal dependenciesOnly As Boolean = False) Implements IObserver.Refresh, IDivObserver.Refresh
         ' The flag is set first so the Update below does not raise SelectedIndexChanged again.
         ItemAlreadyChanged = True
         If Me.Items Is Nothing OrElse Me.Items.Count = 0 Then

@@ -94,7 +94,7 @@ Public Class Subject
                 ' The first read with a facade set clones the adapter's value object. Without
                 ' a facade, the stored value, possibly Nothing, is returned unchanged.
                 If objValueObject Is Nothing Then
-                    objValueObject = objFacade.Adapter.CloneValueObject()
+                    objValueObject = objFacade.CloneValueObject()
                 End If
             End If
             Return objValueObject
@@ -393,7 +393,7 @@ Public Class Subject
             ' With a facade set, the getter already creates the value object on first access,
             ' so this guarantees one exists from Load onwards.
             If ValueObject Is Nothing Then
-                ValueObject = objFacade.Adapter.CloneValueObject()
+                ValueObject = objFacade.CloneValueObject()
             End If
         End If
 

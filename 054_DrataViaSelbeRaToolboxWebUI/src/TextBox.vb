@@ -38,7 +38,7 @@ Public Class TextBox
         End Set
     End Property
 
-    Public Property DataSourceProperty() As String
+    Public Property DataSourceProperty() As String Implements IObserver.DataSourceProperty
         Get
             Return strDataSourceProperty
         End Get
@@ -131,7 +131,7 @@ Public Class TextBox
         Return True
     End Function
 
-    Public Property IsLinkableRefresh As Boolean
+    Public Property IsLinkableRefresh As Boolean Implements IObserver.IsLinkableRefresh
 
     Public Sub Refresh(Optional dependenciesOnly As Boolean = False) Implements IObserver.Refresh
         Update(GetControlValue)

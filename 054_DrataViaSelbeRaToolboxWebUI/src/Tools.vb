@@ -23,7 +23,7 @@ Public Module Tools
         Return objPanel
     End Function
 
-    Public Sub RegisterStartupScript(currentPage As Page,
+    Public Sub RegisterStartupScript(currentPage As System.Web.UI.Page,
                                      baseControl As Control,
                                      strMessage As String)
         Dim myPanel As UpdatePanel
@@ -45,7 +45,7 @@ Public Module Tools
         End If
     End Sub
 
-    Public Sub RegisterStartupScript(currentPage As Page, fomsInfo As UserControl,
+    Public Sub RegisterStartupScript(currentPage As System.Web.UI.Page, fomsInfo As UserControl,
                                      execScript As String)
         Dim myPanel As UpdatePanel = Nothing
 

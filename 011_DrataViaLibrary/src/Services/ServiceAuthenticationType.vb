@@ -8,5 +8,9 @@ Namespace Services
         WindowsAuthentication = 2
         WSSE = 3
         Certificate = 4
+
+        ' Names the service modules also use: user name and password (sent as Basic), certificate.
+        Credentials = Basic
+        CERT = Certificate
     End Enum
 End Namespace

@@ -37,7 +37,7 @@ Namespace Adapter
 
             Public Sub New(ByVal parClassName As String, ByVal parDataSourceName As String, ByVal parSequenceName As String, ByVal parParams As String, ByVal parType As DMPAttributes.DMPMappingType)
                 ClassName = parClassName
-                DataSourceName = parDataSourceName
+                DataSourceName = Text.RegularExpressions.Regex.Replace(parDataSourceName, "^\[(.*)\]$", "`$1`")
                 SequenceName = parSequenceName
                 Params = parParams
                 Type = parType
@@ -59,7 +59,9 @@ Namespace Adapter
 
             Public Sub New(ByVal parName As String, ByVal parType As Type, ByVal parPropertyInfo As DMPAttributes.IProperty)
 
-                MyBase.New(parPropertyInfo.Column, parPropertyInfo.Size, parPropertyInfo.JoinAlias, parPropertyInfo.IdField, parPropertyInfo.AssignedId, parPropertyInfo.Unique, parPropertyInfo.Required)
+                ' A column named in SQL Server's brackets ([NAME]) is quoted the NHibernate way (`NAME`), which
+                ' each dialect turns into its own quotes.
+                MyBase.New(Text.RegularExpressions.Regex.Replace(parPropertyInfo.Column, "^\[(.*)\]$", "`$1`"), parPropertyInfo.Size, parPropertyInfo.JoinAlias, parPropertyInfo.IdField, parPropertyInfo.AssignedId, parPropertyInfo.Unique, parPropertyInfo.Required)
                 Name = parName
                 DataType = parType
             End Sub
@@ -636,6 +638,8 @@ Namespace Adapter
                 ' length="50".
                 If dataType.FullName = GetType(String).FullName Then
                     Return "<property name=""%%NAME%%"" column=""%%COLUMN%%"" type=""StringClob"" />"
+                ElseIf dataType Is GetType(DateTimeOffset) OrElse dataType Is GetType(DateTimeOffset?) Then
+                    Return "<property name=""%%NAME%%"" column=""%%COLUMN%%"" type=""DrataVia.DataMapper.Adapter.DateTimeOffsetType, DrataVia.DataMapper"" />"
                 Else
                     Return "<property name=""%%NAME%%"" column=""%%COLUMN%%"" />"
                 End If

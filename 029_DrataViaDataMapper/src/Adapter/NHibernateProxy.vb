@@ -1277,6 +1277,8 @@ Namespace Adapter
                 Case DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.IsNull
                     Return Restrictions.IsNull(FilterItem.PropertyName)
                 Case DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Like
+                    ' A Boolean has no text form that a bit column matches with LIKE, so it is compared as it is.
+                    If TypeOf FilterItem.Value Is Boolean Then Return Restrictions.Eq(FilterItem.PropertyName, FilterItem.Value)
                     Return New LikeExpression(FilterItem.PropertyName, FilterItem.Value.ToString(), Nothing, FilterItem.IgnoreCase)
                 ' NotEqual is built as NOT LIKE, so it negates the string Equal above, wildcards
                 ' included.

@@ -119,7 +119,7 @@ namespace Lorvavex.APIs.Data.Rules
             // Sets the context to this process before listing, since the variable listing below
             // takes no process id.
             Tools.SetContextParams(processId, -1, -1, -1);
-            foreach (var variable in ContextManager.ListContextVariablesbyProvider(provider, null))
+            foreach (var variable in DrataVia.Library.ContextManagement.ContextManager.ListContextVariablesbyProvider(provider, null))
             {
                 variables.Add(new ContextInformationObject(variable));
             }

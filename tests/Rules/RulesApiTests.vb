@@ -1,0 +1,109 @@
+Imports System.Net
+Imports System.Net.Http
+Imports System.Net.Http.Headers
+Imports System.Text
+Imports System.Web
+Imports System.Web.Http
+Imports System.Web.Http.Controllers
+Imports System.Web.Http.Dispatcher
+Imports System.Web.Http.Routing
+Imports Lorvavex.APIs
+Imports Lorvavex.APIs.Controllers
+Imports Lorvavex.APIs.Models
+Imports Xunit
+
+Namespace Rules
+
+    ''' <summary>
+    ''' The API (028): api/login answers a user who passes the Basic filter with a JWT, and the
+    ''' Token filter then lets that token in (ApiAuthenticationFilter, 040), refusing anything else;
+    ''' AttributeRoutingHttpConfig.Start maps the controllers' routes.
+    ''' </summary>
+    Public Class RulesApiTests
+        Inherits UsersTest
+
+        Private Shared Function ActionContext(scheme As String, parameter As String) As HttpActionContext
+            Dim request As New HttpRequestMessage(HttpMethod.Post, "http://localhost/api/login")
+            request.SetConfiguration(New HttpConfiguration())
+            If scheme IsNot Nothing Then request.Headers.Authorization = New AuthenticationHeaderValue(scheme, parameter)
+            Return New HttpActionContext With {.ControllerContext = New HttpControllerContext With {.Request = request}}
+        End Function
+
+        Private Shared Function Basic(login As String, password As String) As HttpActionContext
+            Return ActionContext("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(login & ":" & password)))
+        End Function
+
+        <Fact>
+        Public Sub Login_WithBasicCredentialsGivesATokenThatTheFilterLetsIn()
+            Dim login As String = NewLogin("api")
+            CreateUser(login, "Secret#123")
+
+            NewRequest()
+            Dim context = Basic(login, "Secret#123")
+            Call New ApiAuthenticationFilterAttribute(ApiAuthenticationType.Basic Or ApiAuthenticationType.Web).OnAuthorization(context)
+            Assert.Null(context.Response)
+            Dim response = New LoginController With {.Request = context.Request}.Login()
+            Assert.Equal(HttpStatusCode.OK, response.StatusCode)
+            Dim token As String = DirectCast(DirectCast(response.Content, ObjectContent).Value, TokenResponse).Token
+            Assert.Equal(3, token.Split("."c).Length)
+
+            ' The token alone, in a later request, stands for the user.
+            NewRequest()
+            Dim tokenFilter As New ApiAuthenticationFilterAttribute(ApiAuthenticationType.Token)
+            context = ActionContext("Bearer", token)
+            tokenFilter.OnAuthorization(context)
+            Assert.Null(context.Response)
+            Assert.Equal(login, HttpContext.Current.User.Identity.Name)
+
+            NewRequest()
+            context = ActionContext("Bearer", token.Substring(0, token.Length - 4) & "AAAA")
+            tokenFilter.OnAuthorization(context)
+            Assert.Equal(HttpStatusCode.Unauthorized, context.Response.StatusCode)
+            Assert.False(HttpContext.Current.User IsNot Nothing AndAlso HttpContext.Current.User.Identity.IsAuthenticated)
+        End Sub
+
+        <Fact>
+        Public Sub Login_RefusesWrongOrMissingCredentials()
+            Dim login As String = NewLogin("apx")
+            CreateUser(login, "Secret#123")
+            Dim loginFilter As New ApiAuthenticationFilterAttribute(ApiAuthenticationType.Basic Or ApiAuthenticationType.Web)
+
+            NewRequest()
+            Dim context = Basic(login, "wrong")
+            loginFilter.OnAuthorization(context)
+            Assert.Equal(HttpStatusCode.Unauthorized, context.Response.StatusCode)
+            Assert.Equal("Basic", context.Response.Headers.WwwAuthenticate.Single().Scheme)
+
+            ' Basic credentials are no token, and no credentials at all let nobody in.
+            NewRequest()
+            context = Basic(login, "Secret#123")
+            Call New ApiAuthenticationFilterAttribute(ApiAuthenticationType.Token).OnAuthorization(context)
+            Assert.Equal(HttpStatusCode.Unauthorized, context.Response.StatusCode)
+            NewRequest()
+            context = ActionContext(Nothing, Nothing)
+            loginFilter.OnAuthorization(context)
+            Assert.Equal(HttpStatusCode.Unauthorized, context.Response.StatusCode)
+
+            ' Reached without a user, the login action itself answers 401.
+            Assert.Equal(HttpStatusCode.Unauthorized, New LoginController With {.Request = context.Request}.Login().StatusCode)
+        End Sub
+
+        <Fact>
+        Public Sub Start_MapsTheControllersRoutesUnderApi()
+            ' In the site the host lists the bin assemblies; here those of the test's domain, with
+            ' SELVILOR.License among them, whose health-monitoring events Mono can't load.
+            GlobalConfiguration.Configuration.Services.Replace(GetType(IAssembliesResolver), New DefaultAssembliesResolver())
+            Assert.NotNull(GetType(SELVILOR.License.Manager))
+            AttributeRoutingHttpConfig.Start()
+
+            Dim templates = GlobalConfiguration.Configuration.Routes.Where(Function(r) TypeOf r Is IEnumerable(Of IHttpRoute)).SelectMany(Function(r) DirectCast(r, IEnumerable(Of IHttpRoute))).Select(Function(r) r.RouteTemplate).ToList()
+            Assert.Contains("api/login", templates)
+            Assert.Contains("api/rulerepository/{repositoryid}/publish", templates)
+            Assert.Contains("api/policyrepository/{id}/export", templates)
+            Dim request As New HttpContextWrapper(New HttpContext(New HttpRequest("", "http://localhost/api/login", ""), New HttpResponse(New IO.StringWriter())))
+            Assert.NotNull(Routing.RouteTable.Routes.GetRouteData(request))
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,111 @@
+Imports System.Data
+Imports System.Xml
+Imports DrataVia.SelbeRa.Engine
+Imports DrataVia.SelbeRa.Management
+Imports DrataVia.SelbeRa.Structs
+Imports Xunit
+
+Namespace SelbeRa
+
+    ''' <summary>
+    ''' Old-generation forms (SelbeRa): forms kept by 025's management (DLFormulario) through the
+    ''' frm_* procedures of db/65_selbera.sql, and the classes 026's generator writes for them
+    ''' from the templates in web/WFContent/SelbeRa/Template.
+    ''' </summary>
+    Public Class SelbeRaTests
+
+        Private Shared Function NewForm() As confFormulario
+            Dim form As New confFormulario With {.PortalID = 1, .AreaID = 1, .Titulo = "Pedido",
+                                                 .Apelido = "S" & Guid.NewGuid().ToString("N").Substring(0, 12)}
+            form.Id = New DLFormulario().Add(form, 0)
+            Return form
+        End Function
+
+        Private Shared Function FormStructure() As XmlDocument
+            Dim doc As New XmlDocument()
+            doc.LoadXml("<Entity><Class>" &
+                        "<Property Name=""Codigo"" DBType=""INT"" IsPK=""True"" IsNull=""False"" />" &
+                        "<Property Name=""Nome"" DBType=""nVarChar"" Size=""50"" SensibleData=""True"" />" &
+                        "<Property Name=""Valor"" DBType=""Decimal"" Size=""10"" />" &
+                        "</Class><Procedure>" &
+                        "<CommandText Type=""ProcSave"">fd_Save_Pedido</CommandText>" &
+                        "<CommandText Type=""Aprovar"">fd_Aprovar_Pedido</CommandText>" &
+                        "</Procedure></Entity>")
+            Return doc
+        End Function
+
+        <Fact>
+        Public Sub FormIsCreatedListedAndReadBack()
+            Dim form As confFormulario = NewForm()
+            Assert.True(form.Id > 0)
+
+            Dim dl As New DLFormulario()
+            Dim read As confFormulario = dl.GetInfo_FormID(form.Id, 0)
+            Assert.Equal(form.Apelido, read.Apelido)
+            Assert.Equal("fd_Save_" & form.Apelido, read.ProcSave)
+            Assert.Equal(form.Id, dl.GetInfo_Apelido(form.Apelido, 0).Id)
+
+            Dim list As DataTable = dl.List(0, -1, False, False, True)
+            Assert.Contains(list.Rows.Cast(Of DataRow)(), Function(r) CInt(r("FOR_N_CODIGO")) = form.Id)
+        End Sub
+
+        <Fact>
+        Public Sub ValueObjectClassIsGeneratedFromTheFormStructure()
+            Dim code As String = New ParserClass().ParseValueObject("PedidoValueObject", FormStructure())
+            Assert.Contains("Public Class PedidoValueObject", code)
+            Assert.Contains("ProcSave(""fd_Save_Pedido""),ProcGeneric(""Aprovar"",""fd_Aprovar_Pedido"")", code)
+            Assert.Contains("FieldName(""Codigo""),DBType(DrataVia.DataAccess.Controls.DATypes.Int32),IsPK(),IsNotNull()", code)
+            Assert.Contains("Public Property Valor As System.Decimal", code)
+            Assert.Contains("Return New String() {""Nome""}", code)
+            Assert.Contains("Public Class PedidoFacade", New ParserClass().ParseFacade("PedidoFacade", "PedidoValueObject"))
+        End Sub
+
+        <Fact>
+        Public Sub XPathsOfTheDesignedItems()
+            Dim doc As New XmlDocument()
+            doc.LoadXml("<Objetos><TextBox1 Tipo=""textbox""/><Combo1><Items><Item Value=""1""/></Items></Combo1></Objetos>")
+            Dim paths = XPathBuilder.GetXPath(doc)
+            Assert.Contains("Objetos/TextBox1/@Tipo", paths.Cast(Of String)())
+            Assert.Contains("Objetos/Combo1/Items/Item/@Value", paths.Cast(Of String)())
+        End Sub
+
+        <Fact>
+        Public Sub AliasAndTitleChecks()
+            Dim form As confFormulario = NewForm()
+            Dim dl As New DLFormulario()
+            Assert.True(dl.ExisteApelido(form.Apelido, 0))
+            Assert.False(dl.ExisteApelido(form.Apelido & "x", 0))
+            ' the form's own title does not count against it
+            form.Titulo = "T" & form.Apelido
+            dl.Update(form, 0)
+            Assert.False(dl.ExisteTitulo(form.Id, form.Titulo, 0))
+            Assert.True(dl.ExisteTitulo(-1, form.Titulo, 0))
+        End Sub
+
+        <Fact>
+        Public Sub DeletedFormIsGone()
+            Dim form As confFormulario = NewForm()
+            Dim dl As New DLFormulario()
+            Assert.True(dl.Del(form.Id, 0))
+            DLFormulario.ClearCache(form.Id, form.Apelido)
+            Assert.True(String.IsNullOrEmpty(dl.GetInfo_FormID(form.Id, 0).Apelido))
+        End Sub
+
+        <Fact>
+        Public Sub SensitiveFieldsAreStoredAsLongerStrings()
+            Dim code As String = New ParserClass().ParseValueObject("PedidoValueObject", FormStructure())
+            ' a sensitive field is a String, whatever its type, and half again as long (at least 100)
+            Assert.Contains("FieldName(""Nome""),DBType(DrataVia.DataAccess.Controls.DATypes.NVarchar),Size(100)", code)
+            Assert.Contains("Public Property Nome As System.String", code)
+            Assert.Contains("Size(10)", code)
+        End Sub
+
+        <Fact>
+        Public Sub ListValuesSplitOnTheFirstSeparatorFound()
+            Assert.Equal(New String() {"a", "b|c"}, DrataVia.SelbeRa.Toolbox.Web.UI.Tools.GetArrayElements("a; b|c ;a"))
+            Assert.Equal(New String() {"x", "y"}, DrataVia.SelbeRa.Toolbox.Web.UI.Tools.GetArrayElements("xþyþ"))
+        End Sub
+
+    End Class
+
+End Namespace
