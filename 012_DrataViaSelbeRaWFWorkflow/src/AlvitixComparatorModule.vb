@@ -241,7 +241,7 @@ Public Class AlvitixComparatorModule
     ''' <summary>
     ''' Always reports OK to the engine. The outcome of ExecItem shows only in the event log.
     ''' </summary>
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
         Me.ExecItem(ExecParams)
 
         Return RetornoAtividade.OK

@@ -44,12 +44,12 @@ Public Class AlvitixHistory
             Exit Sub
         End If
 
-        Dim atividades = Processo.Configuration.Atividade.List(MyBase.ProcessId, ddlSelect.SelectedValue, "3AAA48DC-9426-4270-9B3B-407C8C094769", Nothing)
+        Dim atividades = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.List(MyBase.ProcessId, ddlSelect.SelectedValue, "3AAA48DC-9426-4270-9B3B-407C8C094769", Nothing)
         If atividades IsNot Nothing Then
             atividades.Any()
         End If
 
-        Dim atividade = Processo.Configuration.Atividade.GetInfo(MyBase.ItemId)
+        Dim atividade = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(MyBase.ItemId)
         atividade.Nome = Me.txtName.Text
         atividade.GravaConfiguracao("AlvitixAlias", ddlSelect.SelectedValue)
         atividade.GravaConfiguracao("RecordModification", rblLastExec.SelectedValue)
@@ -57,7 +57,7 @@ Public Class AlvitixHistory
 
         atividade.AliasAnexo = txtName.Text.ClearString().ToUpperInvariant
         Dim listaCampos As String = String.Empty
-        Dim myXmlDoc As New Xml.XmlDocument
+        Dim myXmlDoc As New System.Xml.XmlDocument
         ' Reads the attachment layout of the first activity for the selected form; the child
         ' element names of its root become the field list.
         myXmlDoc.LoadXml(atividades(0).FormatoAnexo)
@@ -78,7 +78,7 @@ Public Class AlvitixHistory
         atividade.FormatoAnexo = String.Format("<{0}><{0}_html type=""A"" pkey=""0"" sourcepath=""{0}/@historyHtml"" fields=""{1}"" /></{0}>", atividade.AliasAnexo, listaCampos)
 
 
-        Processo.Configuration.Atividade.Update(atividade)
+        DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.Update(atividade)
 
         CloseAndRefresh()
 
@@ -103,7 +103,7 @@ Public Class AlvitixHistory
     Private Sub LoadCombo()
         ' Lista de formularios Workflow
         ddlSelect.Items.Add(New System.Web.UI.WebControls.ListItem(MngGlossary.GetText("selectform"), "0"))
-        Dim atividades = Processo.Configuration.Atividade.List(MyBase.ProcessId, "", "3AAA48DC-9426-4270-9B3B-407C8C094769", Nothing)
+        Dim atividades = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.List(MyBase.ProcessId, "", "3AAA48DC-9426-4270-9B3B-407C8C094769", Nothing)
         ' The XSL list is filled only when at least one form exists.
         If atividades IsNot Nothing AndAlso atividades.Any() Then
             ' Mostra apenas se não for formulário múltiplo
@@ -147,7 +147,7 @@ Public Class AlvitixHistory
     End Function
 
     Private Sub LoadItem()
-        Dim atividade = Processo.Configuration.Atividade.GetInfo(MyBase.ItemId)
+        Dim atividade = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(MyBase.ItemId)
 
         ' An unknown or unsaved item leaves every field blank.
         If atividade Is Nothing OrElse atividade.Id = 0 Then Exit Sub

@@ -47,6 +47,14 @@ Partial Public Class AlvitixHistoryModule
 
     End Function
 
+    Public Function GetComments(ByVal itemId As Integer) As String Implements IWFLDocumentation.GetComments
+        Return String.Empty
+    End Function
+
+    Public Function GetInternalDependencies(ByVal itemId As Integer) As List(Of String) Implements IWFLDocumentation.GetInternalDependencies
+        Return Nothing
+    End Function
+
     Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
         Return True
 
@@ -99,7 +107,7 @@ Partial Public Class AlvitixHistoryModule
     ''' The step always reports Redirect, even when ExecItem fails, so a failure shows up only
     ''' in the event log written by GravaLog.
     ''' </summary>
-    Public Function ExecMethod(ByRef ExecParams As Execucao.ExecParametros) As Constantes.RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As Execucao.ExecParametros) As Constantes.RetornoAtividade Implements IWFLBlindExec.ExecMethod
         ExecItem(ExecParams)
         Return Constantes.RetornoAtividade.Redirect
     End Function
@@ -450,7 +458,7 @@ Partial Public Class AlvitixHistoryModule
     ''' </summary>
     Private Sub GravaLog(ByVal msg As String)
         Dim modName As String = "AlvitixComparator.ExecItem()"
-        Events.Raise(EventTypes.Error, modName, msg, CType(111000, EventCodes), Nothing)
+        Monitoring.Events.Raise(EventTypes.Error, modName, msg, CType(111000, EventCodes), Nothing)
     End Sub
 #End Region
 

@@ -1,5 +1,5 @@
 Imports DrataVia.WFWorkflow.Objects
-Imports DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule
+Imports IWFLModule = DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule
 Imports DrataVia.WFWorkflow.Objects.Interfaces
 Imports DrataVia.WFWorkflow.Objects.Execucao
 Imports DrataVia.WFWorkflow.Objects.Constantes
@@ -101,7 +101,7 @@ Public Class AttachForm
         RaiseEvent ReturnItem(RetornoAtividade.Sucesso, New List(Of Integer))
     End Sub
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
         Try
             Dim attExecParams As FormExecParams = Tools.GetExecParams(Me, ExecParams.ItemInfo, False)
             Tools.AttachFormFields(attExecParams, MngGlossary.GetText("attform"), ModuleGuid, False, False)
@@ -114,7 +114,7 @@ Public Class AttachForm
         End Try
     End Function
 
-    Public Sub ExecMethod(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, executeParams As String) Implements IWFLModule.ExecMethod
+    Public Sub ExecMethod(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, executeParams As String) Implements IWFLDueExec.ExecMethod
         ' There is no error handling here, so invalid JSON or a failed attach throws to the
         ' caller.
         Dim cParams As FormExecParams = JsonConvert.DeserializeObject(Of FormExecParams)(executeParams)

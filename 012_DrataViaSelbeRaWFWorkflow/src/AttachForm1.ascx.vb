@@ -33,7 +33,7 @@ Inherits ComponentEditorFactory
             Return "3CB57AE4-1FF2-458C-BE50-D53F720FB9D3"
         End Get
     End Property
-    Private _MyActivityInfo As Atividade = Nothing
+    Private _MyActivityInfo As DrataVia.WFWorkflow.Objects.Atividade = Nothing
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
@@ -60,7 +60,7 @@ Inherits ComponentEditorFactory
         Dim odt As DataTable
         Dim cform As New confFormulario
 
-        Dim proc = Services.Processo.GetInfo(ProcessId)
+        Dim proc = DrataVia.WFWorkflow.Services.Processo.GetInfo(ProcessId)
         odt = ofm.List(DataTools.CurrentUserId, -1, False, True, True)
 
         Dim portalArea = ValdaRex.Management.Area.GetInfo(proc.AreaId)
@@ -85,10 +85,10 @@ Inherits ComponentEditorFactory
         ddlForm.Items.Insert(0, New ListItem(MngGlossary.GetText("T58"), "-9999"))
     End Sub
 
-    Private ReadOnly Property MyActivityInfo As Atividade
+    Private ReadOnly Property MyActivityInfo As DrataVia.WFWorkflow.Objects.Atividade
         Get
             If _MyActivityInfo Is Nothing Then
-                _MyActivityInfo = GetInfo(ItemId)
+                _MyActivityInfo = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(ItemId)
             End If
             Return _MyActivityInfo
         End Get
@@ -114,7 +114,7 @@ Inherits ComponentEditorFactory
             MyActivityInfo.AliasAnexo = cform.Apelido
             MyActivityInfo.FormatoAnexo = Tools.GetFormatoAnexo(Page, cform)
 
-            Update(MyActivityInfo)
+            DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.Update(MyActivityInfo)
 
             CloseAndRefresh()
         End If
@@ -122,7 +122,7 @@ Inherits ComponentEditorFactory
 
 
     Private Sub RecuperaItem()
-        Dim item = Services.Processo.Configuration.Atividade.GetInfo(ItemId)
+        Dim item = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(ItemId)
         If ddlForm.Items.FindByValue(item.LeConfiguracao(Of String)("formid", "0")) IsNot Nothing Then
             ddlForm.ClearSelection()
             ddlForm.Items.FindByValue(item.LeConfiguracao(Of String)("formid", "0")).Selected = True

@@ -34,7 +34,7 @@ Public Class AttachmentProvider
     End Function
 
     Public Function GetActivityConfig(ByVal processId As Integer, ByVal attAlias As String) As Tools.ConfigInfo
-        Dim activities = Processo.Configuration.Atividade.List(processId, attAlias, String.Empty, Nothing)
+        Dim activities = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.List(processId, attAlias, String.Empty, Nothing)
 
         If activities Is Nothing OrElse activities.Count = 0 Then
             Return Nothing
@@ -43,7 +43,7 @@ Public Class AttachmentProvider
         ' An activity on the module with this fixed id is preferred. Otherwise the first
         ' activity that is also a form activity of the process is used.
         Dim currentActivity = (From a In activities
-                               Where a.ModuloId = DrataVia.WFWorkflow.Services.Configuration.Modulo.GetInfo("A3A3FE21-4268-4814-B2B1-AFEB23FC4B61").Id).Select(Of Atividade, Atividade)(Function(a)
+                               Where a.ModuloId = DrataVia.WFWorkflow.Services.Configuration.Modulo.GetInfo("A3A3FE21-4268-4814-B2B1-AFEB23FC4B61").Id).Select(Function(a)
                                                                                                                                                                                                    Return a
                                                                                                                                                                                                End Function).FirstOrDefault()
 
@@ -53,12 +53,12 @@ Public Class AttachmentProvider
 
             If formActivities Is Nothing OrElse formActivities.Count = 0 Then Return Nothing
 
-            Dim formIds = formActivities.Select(Of Atividade, Integer)(Function(a)
+            Dim formIds = formActivities.Select(Function(a)
                                                                            Return a.Id
                                                                        End Function)
 
             currentActivity = (From a In activities
-                               Where formIds.Contains(a.Id)).Select(Of Atividade, Atividade)(Function(a)
+                               Where formIds.Contains(a.Id)).Select(Function(a)
                                                                                                  Return a
                                                                                              End Function).FirstOrDefault
         End If
@@ -94,7 +94,7 @@ Public Class AttachmentProvider
             Dim itemGUID As String = Guid.NewGuid().ToString()
             Dim itemId As Integer = 0
 
-            iCommand.CommandType = Data.CommandType.StoredProcedure
+            iCommand.CommandType = System.Data.CommandType.StoredProcedure
 
             For Each param In params
 
@@ -211,7 +211,7 @@ Public Class AttachmentProvider
     Public Function GetItemIdByGUID(ByVal formAlias As String, ByVal itemGUID As String) As Integer
         Try
             Dim iCommand As New DataAccess.Controls.DACommand("frm_GetItemIdbyGUID")
-            iCommand.CommandType = Data.CommandType.StoredProcedure
+            iCommand.CommandType = System.Data.CommandType.StoredProcedure
 
             iCommand.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@FORMALIAS", formAlias, DrataVia.DataAccess.Controls.DATypes.DAChar))
             iCommand.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@ITEMGUID", itemGUID, DrataVia.DataAccess.Controls.DATypes.DAChar))

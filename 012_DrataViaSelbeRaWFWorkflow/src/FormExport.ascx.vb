@@ -40,7 +40,7 @@ Public Class FormExport
 
 #Region " Eventos "
 
-    Public Event ReturnItem(ByVal lRet As RetornoAtividade) Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.ReturnItem
+    Public Event ReturnItem As DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.ReturnItemEventHandler Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.ReturnItem
 #End Region
 
     Public Sub GravaConfig(ByVal importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean) Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.GravaConfig
@@ -60,17 +60,17 @@ Public Class FormExport
         Return True
     End Function
 
-    Public Function BlindExecute(AtividadeId As Integer) As Boolean Implements Objects.Interfaces.IWFLBlindExec.BlindExecute
+    Public Function BlindExecute(AtividadeId As Integer) As Boolean Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLBlindExec.BlindExecute
         Return True
     End Function
 
-    Public Sub Initialize(ByVal Item As Objects.Execucao.ItemParametro, ByVal ParamId As Integer) Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.Initialize
+    Public Sub Initialize(ByVal Item As DrataVia.WFWorkflow.Objects.Execucao.ItemParametro, ByVal ParamId As Integer) Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.Initialize
 
 
 
     End Sub
 
-    Public Function ExecMethod(ByRef ExecParams As Objects.Execucao.ExecParametros) As Objects.Constantes.RetornoAtividade Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As DrataVia.WFWorkflow.Objects.Execucao.ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLBlindExec.ExecMethod
         Try
 
 
@@ -119,7 +119,7 @@ Public Class FormExport
 
                     .NomeArquivo = String.Empty
                     .ProcessoId = ExecParams.ItemInfo.ItemProcesso.ProcessoId()
-                    .TipoAnexo = Constantes.TipoAnexo.Interno
+                    .TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Interno
                     .UserId = ExecParams.UserId()
                     .SubProcessId = ExecParams.ItemInfo.SubProcessId
                 End With
@@ -131,12 +131,12 @@ Public Class FormExport
                 End If
             End If
 
-            Return Constantes.RetornoAtividade.Sucesso
+            Return DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade.Sucesso
         Catch ex As Exception
             ' Every error in this step is logged to monitoring and reported as Falha instead of
             ' propagating to the workflow engine.
             Monitoring.Events.Raise(Monitoring.EventTypes.Erro_do_Sistema, String.Format("{0} Exec", NameOf(FormExport)), ex.ToString, Monitoring.EventCodes.Excecao_no_modulo_do_DrataVia, Nothing)
-            Return Constantes.RetornoAtividade.Falha
+            Return DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade.Falha
         End Try
 
     End Function
@@ -197,7 +197,7 @@ Public Class FormExport
         cmd.CommandType = CommandType.StoredProcedure
         cmd.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@CodigoAutomatico", recordId, DrataVia.DataAccess.Controls.DATypes.Int))
 
-        Dim table = DrataVia.DataAccess.DAContext.ExecuteDataTable(Constantes.GetConnectionAlias, cmd, "")
+        Dim table = DrataVia.DataAccess.DAContext.ExecuteDataTable(SelbeRa.Structs.Constantes.GetConnectionAlias, cmd, "")
 
         Dim separator = String.Empty
         Dim listfileFields = New List(Of String)
@@ -315,7 +315,7 @@ Public Class FormExport
         cmd.CommandType = CommandType.StoredProcedure
         cmd.Parameters.Add(New DrataVia.DataAccess.Controls.DAParameter("@ParentGUID", parentGUID, DrataVia.DataAccess.Controls.DATypes.Guid))
 
-        Dim table = DrataVia.DataAccess.DAContext.ExecuteDataTable(Constantes.GetConnectionAlias, cmd, "")
+        Dim table = DrataVia.DataAccess.DAContext.ExecuteDataTable(SelbeRa.Structs.Constantes.GetConnectionAlias, cmd, "")
 
         Dim listfileFields = New List(Of String)
         Dim listChildrenControls = New Dictionary(Of String, String)
@@ -368,7 +368,7 @@ Public Class FormExport
                         fullfilename = HttpContext.Current.Server.MapPath(filePath)
                     Catch ex As Exception
                         Monitoring.Events.Raise(Monitoring.EventTypes.Erro_do_Sistema, String.Format("{0} Exec", NameOf(FormExport)), ex.ToString, Monitoring.EventCodes.Excecao_no_modulo_do_DrataVia, Nothing)
-                        Return Constantes.RetornoAtividade.Falha
+                        Return DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade.Falha
                     End Try
 
                     messagecontent.AppendLine(String.Format("{0}""fieldValue"": ""{1}"",", blankOpen, filename))

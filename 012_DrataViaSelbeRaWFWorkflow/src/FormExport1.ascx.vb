@@ -23,7 +23,7 @@ Inherits ComponentEditorFactory
             Return "35E01B6F-B88C-4499-A320-A8FA2D72992F"
         End Get
     End Property
-    Private _MyActivityInfo As Atividade = Nothing
+    Private _MyActivityInfo As DrataVia.WFWorkflow.Objects.Atividade = Nothing
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
@@ -50,7 +50,7 @@ Inherits ComponentEditorFactory
         Dim odt As DataTable
 
         Dim cform As New confFormulario
-        Dim proc = Services.Processo.GetInfo(ProcessId)
+        Dim proc = DrataVia.WFWorkflow.Services.Processo.GetInfo(ProcessId)
         odt = ofm.List(DataTools.CurrentUserId, -1, False, True, True)
 
         Dim portalArea = ValdaRex.Management.Area.GetInfo(proc.AreaId)
@@ -76,11 +76,11 @@ Inherits ComponentEditorFactory
         ddlForm.Items.Insert(0, New ListItem(MngGlossary.GetText("T58"), "-9999"))
     End Sub
 
-    Private ReadOnly Property MyActivityInfo As Atividade
+    Private ReadOnly Property MyActivityInfo As DrataVia.WFWorkflow.Objects.Atividade
         Get
             ' The activity is fetched once per instance and then reused.
             If _MyActivityInfo Is Nothing Then
-                _MyActivityInfo = GetInfo(ItemId)
+                _MyActivityInfo = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(ItemId)
             End If
             Return _MyActivityInfo
         End Get
@@ -104,7 +104,7 @@ Inherits ComponentEditorFactory
             MyActivityInfo.AliasAnexo = aliasAnexo
             MyActivityInfo.FormatoAnexo = $"<{aliasAnexo}><EXPORTEDVALUE type=""A"" pkey=""0"" sourcepath=""{aliasAnexo}/Item/@EXPORTEDVALUE"" /></{aliasAnexo}>"
 
-            Update(MyActivityInfo)
+            DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.Update(MyActivityInfo)
 
             CloseAndRefresh()
         End If
@@ -112,7 +112,7 @@ Inherits ComponentEditorFactory
 
 
     Private Sub RecuperaItem()
-        Dim item = Services.Processo.Configuration.Atividade.GetInfo(ItemId)
+        Dim item = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(ItemId)
         ' The default "0" matches no item, so the placeholder stays selected when no form was
         ' saved or the form is no longer listed.
         If ddlForm.Items.FindByValue(item.LeConfiguracao(Of String)("formid", "0")) IsNot Nothing Then

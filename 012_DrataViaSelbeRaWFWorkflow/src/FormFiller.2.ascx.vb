@@ -51,7 +51,7 @@ Public Class FormFiller1
 
     Public Event ReturnItem(ByVal ReturnStatus As RetornoAtividade, ByVal EtapaItemIds As List(Of Integer)) Implements IWFLModule.ReturnItem
 
-    Public Sub GravaConfig(importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean) Implements IWFLModule.GravaConfiguracao
+    Public Sub GravaConfig(importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean) Implements IWFLModule.GravaConfig
         If (Not configuracao Is Nothing AndAlso Not String.IsNullOrEmpty(configuracao)) Then
             Dim _confFormWorkFlow As confFormularioWorkFlow = CType(DrataVia.Library.Objects.GetObjectFromString(GetType(confFormularioWorkFlow), configuracao), confFormularioWorkFlow)
             If (Not _confFormWorkFlow Is Nothing) Then
@@ -79,7 +79,7 @@ Public Class FormFiller1
         End If
     End Sub
 
-    Public Function RecuperaConfig(atividadeId As Integer) As String Implements IWFLModule.RecuperaConfiguracao
+    Public Function RecuperaConfig(atividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
         Dim atividade = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
         Dim _confFormWorkFlow = New SelbeRa.Structs.confFormularioWorkFlow()
         _confFormWorkFlow.Apelido = atividade.AliasAnexo
@@ -91,7 +91,7 @@ Public Class FormFiller1
         Return Nothing
     End Function
 
-    Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements IWFLDueExec.DeleteItem
+    Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
         Return True
     End Function
 
@@ -131,7 +131,7 @@ Public Class FormFiller1
 
     End Sub
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
 
         Try
             UpdateFormFields(Tools.GetExecParams(Me, ExecParams.ItemInfo, True), ExecParams.ItemInfo)

@@ -53,7 +53,7 @@ Public Class FormFillerService
 
         Dim frmConfig As confFormulario = Tools.GetFormConfig(exParams.FormId)
         Dim localPath As String = Diretorios.GetPathName(frmConfig.PortalID, frmConfig.AreaID, frmConfig.Id, DataTools.CurrentUserId(), False)
-        Dim lt = origin.LoadControl(String.Format("{0}{1}ProtoType.ascx", localPath, frmConfig.Apelido))
+        Dim lt As Object = origin.LoadControl(String.Format("{0}{1}ProtoType.ascx", localPath, frmConfig.Apelido))
 
         Dim vFacade As Facade = lt.CloneFacade
         Dim vItem As ValueObject = lt.CloneValueObject
@@ -98,7 +98,7 @@ Public Class FormFillerService
 
                 currFileValue = UpdateFileValues(fName, localPath, newGuid, exParams.ItemWorkflowId)
 
-                File.Delete(fName)
+                System.IO.File.Delete(fName)
                 fileField = kp.Key.Replace("-BASE64", "")
             End If
 
@@ -139,7 +139,7 @@ Public Class FormFillerService
         End If
 
         Try
-            Return File.Exists(HttpContext.Current.Server.MapPath(fileValue))
+            Return System.IO.File.Exists(HttpContext.Current.Server.MapPath(fileValue))
         Catch
             Return False
         End Try
@@ -151,7 +151,7 @@ Public Class FormFillerService
 
         Dim filePath As String = Path.Combine(directoryPath, fileName)
 
-        File.WriteAllBytes(filePath, Convert.FromBase64String(fileContent))
+        System.IO.File.WriteAllBytes(filePath, System.Convert.FromBase64String(fileContent))
 
         Return filePath
     End Function
@@ -199,7 +199,7 @@ Public Class FormFillerService
                 originPath = Path.Combine(DrataVia.WFWorkflow.Services.ItemWorkflow.GetItemPath(itemWorkflowId, True), baseValue)
             End If
 
-            If (Not File.Exists(originPath)) Then
+            If (Not System.IO.File.Exists(originPath)) Then
                 Return baseValue
             End If
 
@@ -208,7 +208,7 @@ Public Class FormFillerService
             Folders.Create(HttpContext.Current.Server.MapPath(targetPath), Nothing)
             targetPath = String.Format("{0}{1}", targetPath, originPath.Substring(originPath.LastIndexOf("\")))
 
-            File.Copy(originPath, HttpContext.Current.Server.MapPath(targetPath))
+            System.IO.File.Copy(originPath, HttpContext.Current.Server.MapPath(targetPath))
 
             Return targetPath.Replace("\", "/")
         Catch ex As Exception
@@ -246,7 +246,7 @@ Public Class FormFillerService
             .NomeArquivo = persistName,
             .ProcessoId = exParams.ProcessId,
             .SubProcessId = 0,
-            .TipoAnexo = Constantes.TipoAnexo.AnexoPrincipal,
+            .TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.AnexoPrincipal,
             .UserId = DataTools.CurrentUserId(),
             .EtapaId = EtapaId
         }
@@ -254,7 +254,7 @@ Public Class FormFillerService
         novoAnexo.Id = DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.Create(novoAnexo, Settings.GetSetting(Of Boolean)("Lorvavex.AppendFormAttachments", False))
         novoAnexo.NomeArquivo = novoAnexo.NomeArquivo.Replace("_[ID]_", $"_{novoAnexo.Id}_")
         DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.Update(novoAnexo)
-        File.Copy(HttpContext.Current.Server.MapPath(fileValue), Path.Combine(ItemPath, novoAnexo.NomeArquivo))
+        System.IO.File.Copy(HttpContext.Current.Server.MapPath(fileValue), Path.Combine(ItemPath, novoAnexo.NomeArquivo))
     End Sub
 #End Region
 

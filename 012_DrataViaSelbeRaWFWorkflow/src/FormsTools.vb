@@ -31,7 +31,7 @@ Public Class FormsTools
     ''' <remarks></remarks>
     Private Property CodigoAutomatico As Integer
     Private Property ItemGUID As String
-    Private ReadOnly Property CreationDate As DateTime
+    Private ReadOnly Property CreationDate As System.DateTime
     Private ReadOnly Property ExecUserId As Integer
     Private ReadOnly Property ExecUserName As String
 
@@ -117,7 +117,7 @@ Public Class FormsTools
     Private ReadOnly Property MainAttachmentConfig As AtividadeAnexo
         Get
             If _MainAttachmentConfig Is Nothing Then
-                _MainAttachmentConfig = Atividade.Anexos.Where(Function(f) f.TipoAnexo = Constantes.TipoAnexo.FormularioWF AndAlso (String.IsNullOrWhiteSpace(f.AliasAnexo) OrElse f.AliasAnexo.Equals(MainAttachmentAlias, StringComparison.InvariantCultureIgnoreCase))).Select(Function(f) f).FirstOrDefault
+                _MainAttachmentConfig = Atividade.Anexos.Where(Function(f) f.TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.FormularioWF AndAlso (String.IsNullOrWhiteSpace(f.AliasAnexo) OrElse f.AliasAnexo.Equals(MainAttachmentAlias, StringComparison.InvariantCultureIgnoreCase))).Select(Function(f) f).FirstOrDefault
                 If _MainAttachmentConfig Is Nothing Then Throw New Exception(String.Format("Configuration not found for HTML attachment in form {0}", ApelidoForm))
             End If
             Return _MainAttachmentConfig
@@ -140,7 +140,7 @@ Public Class FormsTools
         AtividadeId = idAtividade
         ItemProcesso = itemProcessoInfo
         SubprocessId = idSubprocesso
-        _CreationDate = DateTime.Now
+        _CreationDate = System.DateTime.Now
     End Sub
 
     Public Function GravaAnexosForm(Container As Object, e As SelbeRa.Toolbox.Web.UI.SubjectVOEventArgs) As Boolean
@@ -204,8 +204,8 @@ Public Class FormsTools
 
     Private Sub GravaDadosForm(xmlValues As String)
 
-        For Each attachConfig In Atividade.Anexos.Where(Function(f) f.TipoAnexo = Constantes.TipoAnexo.FormularioWF).Select(Function(f) f)
-            If attachConfig.TipoAnexo = Constantes.TipoAnexo.FormularioWF Then
+        For Each attachConfig In Atividade.Anexos.Where(Function(f) f.TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.FormularioWF).Select(Function(f) f)
+            If attachConfig.TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.FormularioWF Then
 
                 Dim xmlFormData As String
                 If String.IsNullOrWhiteSpace(attachConfig.AliasAnexo) OrElse attachConfig.AliasAnexo.Equals(ApelidoForm, StringComparison.InvariantCultureIgnoreCase) Then
@@ -230,7 +230,7 @@ Public Class FormsTools
                     .Modulo = ModuloInfo.Titulo
                     .NomeArquivo = String.Empty
                     .ProcessoId = ItemProcesso.ProcessoId
-                    .TipoAnexo = Constantes.TipoAnexo.FormularioWF
+                    .TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.FormularioWF
                     .UserId = ExecUserId
                     .SubProcessId = SubprocessId
 
@@ -284,7 +284,7 @@ Public Class FormsTools
                 .Nome = MainAttachmentConfig.Nome
                 .NomeArquivo = filenameToCreate
                 .ProcessoId = ItemProcesso.ProcessoId
-                .TipoAnexo = Constantes.TipoAnexo.Formulario
+                .TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Formulario
                 .UserId = ExecUserId
                 .SubProcessId = SubprocessId
 
@@ -326,7 +326,7 @@ Public Class FormsTools
                 .Nome = MainAttachmentConfig.Nome
                 .NomeArquivo = String.Format("{0}_{1}_[ID].htm", ApelidoForm, CodigoAutomatico)
                 .ProcessoId = ItemProcesso.ProcessoId
-                .TipoAnexo = Constantes.TipoAnexo.Formulario
+                .TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Formulario
                 .UserId = ExecUserId
                 .SubProcessId = SubprocessId
 
@@ -414,15 +414,15 @@ Public Class FormsTools
                 .Ativo = True
                 .Content = String.Empty
                 .Descricao = String.Format(MngGlossary.GetText("fileloaded"), fieldname, activityName, formRowId)
-                .Inclusao = DateTime.Now
+                .Inclusao = System.DateTime.Now
                 .Item = itemWorkflow
                 .ListaAcesso = String.Empty
                 .Modulo = SubFormModuloInfo.Titulo
                 .Nome = originalName
                 .NomeArquivo = fileName
                 .ProcessoId = ProcessId
-                .TipoAnexo = Constantes.TipoAnexo.Anexado
-                .TipoAnexoInt = CInt(Constantes.TipoAnexo.Anexado)
+                .TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Anexado
+                .TipoAnexoInt = CInt(DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Anexado)
                 .UserId = ExecUserId
 
                 Dim attId As Integer = DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.Create(attach, Library.Settings.GetSetting(Of Boolean)("Lorvavex.AppendFormAttachments", False))

@@ -88,7 +88,7 @@ Public Partial Class FormsViewer
     Private ReadOnly Property CurrentItemProcess As IWItemProcesso
         Get
             If _CurrentItemProcess Is Nothing Then
-                _CurrentItemProcess = ItemProcesso.GetInfo(ItemProcessId)
+                _CurrentItemProcess = DrataVia.WFWorkflow.Services.ItemProcesso.GetInfo(ItemProcessId)
             End If
             Return _CurrentItemProcess
         End Get
@@ -141,7 +141,7 @@ Public Partial Class FormsViewer
     Private ReadOnly Property ItemAttachment As IWAnexo
         Get
             If _ItemAttachment Is Nothing OrElse _ItemAttachment.AtividadeId = 0 Then
-                _ItemAttachment = ItemWorkflow.Anexo.GetInfo(AttachmentId, CurrentItemProcess.Finalizado)
+                _ItemAttachment = DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.GetInfo(AttachmentId, CurrentItemProcess.Finalizado)
             End If
             Return _ItemAttachment
         End Get
@@ -300,7 +300,7 @@ Public Partial Class FormsViewer
             objWProcesso = Global.DrataVia.WFWorkflow.Services.Processo.GetInfo(processId)
             ' Only the first step returned is used. If the list is empty, an empty EtapaItem and
             ' an empty EtapaProcesso still go into ItemParametro.
-            etapaItemAtual = ItemProcesso.EtapaItem.List(CurrentItemProcess.Id, -1, False, 0, Nothing).OfType(Of EtapaItem)()
+            etapaItemAtual = DrataVia.WFWorkflow.Services.ItemProcesso.EtapaItem.List(CurrentItemProcess.Id, -1, False, 0, Nothing).OfType(Of EtapaItem)()
             If etapaItemAtual.Count > 0 Then
                 etapaAtual = etapaItemAtual(0)
                 etapaProcessoAtual = Global.DrataVia.WFWorkflow.Services.Processo.Configuration.Etapa.GetInfo(etapaAtual.EtapaId)
@@ -332,7 +332,7 @@ Public Partial Class FormsViewer
                     For Each Ds As Object In CType(objFormControl.XmlDataSources.Clone(), Hashtable)
                         If Ds.Key = System.IO.Path.GetFileName(node.InnerText) Then
                             Dim AnexoValue As String = node.NextSibling.InnerText
-                            Dim objAnexo As IWAnexo = ItemWorkflow.Anexo.GetInfo(CurrentItemProcess.Id, AnexoValue, ItemProcesso.SubProcess.GetSubProcessId(ItemParam), True)
+                            Dim objAnexo As IWAnexo = DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.GetInfo(CurrentItemProcess.Id, AnexoValue, DrataVia.WFWorkflow.Services.ItemProcesso.SubProcess.GetSubProcessId(ItemParam), True)
                             ' If no key matches or no attachment is found, the flags stay False
                             ' and the form is not filled.
                             If objAnexo IsNot Nothing Then
@@ -358,10 +358,10 @@ Public Partial Class FormsViewer
                     If frm IsNot Nothing Then
                         If CarregouHasWFCheck Then
                             ' These flags are set on the parent before LoadDataSources runs.
-                            frm.Parent.HasWorkflowCheckedXmlSource = True
+                            CObj(frm.Parent).HasWorkflowCheckedXmlSource = True
                         End If
                         If CarregouDatasource Then
-                            frm.Parent.IsWorkFlowForm = True
+                            CObj(frm.Parent).IsWorkFlowForm = True
                         End If
                         frm.LoadDataSources(True)
                         frm.LoadDefaultValues()
@@ -410,7 +410,7 @@ Public Partial Class FormsViewer
                 If Not String.IsNullOrWhiteSpace(FormWorkflowConfig.DIV) Then
                     ' Other activities' attachments with the same alias add their DIVs too, so
                     ' sections filled in earlier steps stay visible.
-                    Dim anexos As IEnumerable(Of IWAnexo) = ItemWorkflow.Anexo.List(ItemWorkflowId, ItemAttachment.ProcessoId, False, True)
+                    Dim anexos As IEnumerable(Of IWAnexo) = DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.List(ItemWorkflowId, ItemAttachment.ProcessoId, False, True)
                     'For each anexo, show the div filled, or the first div of origin
                     AddDIVsToCollection(visibleDIVs, FormWorkflowConfig.DIV)
 
@@ -464,7 +464,7 @@ Public Partial Class FormsViewer
     ''' </summary>
     Private Function GetFormDivs() As Dictionary(Of String, String)
         Dim divDictionary As New Dictionary(Of String, String)
-        Dim dependentDivs As List(Of String) = Tools.FormConfiguration.GetDependentDivs(FormConfig.Id)
+        Dim dependentDivs As List(Of String) = Management.Tools.FormConfiguration.GetDependentDivs(FormConfig.Id)
         Dim divs As XmlNodeList
         Dim nodeDiv As XmlNode
         Dim xmldoc As New XmlDocument
@@ -490,10 +490,10 @@ Public Partial Class FormsViewer
         Dim i As Integer
         For i = 0 To ControlList.Count - 1 Step 1
             Try
-                If IsTyped(ControlList(i), GetType(TextBox)) OrElse _
-                    IsTyped(ControlList(i), GetType(DropDownList)) OrElse _
-                    IsTyped(ControlList(i), GetType(RadioButtonList)) OrElse _
-                    IsTyped(ControlList(i), GetType(Label)) OrElse _
+                If IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.TextBox)) OrElse _
+                    IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.DropDownList)) OrElse _
+                    IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.RadioButtonList)) OrElse _
+                    IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.Label)) OrElse _
                     IsTyped(ControlList(i), GetType(FormsFileUpload)) OrElse _
                     IsTyped(ControlList(i), GetType(FormsChild)) OrElse _
                     IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.CheckBoxList)) Then
@@ -508,8 +508,8 @@ Public Partial Class FormsViewer
                     htmlc.Visible = True
                     ' The text labels around the HTML control stay enabled, while the control
                     ' itself is disabled.
-                    CType(htmlc.FindControl("lblTextBefore"), Label).Enabled = True
-                    CType(htmlc.FindControl("lblTextAfter"), Label).Enabled = True
+                    CType(htmlc.FindControl("lblTextBefore"), System.Web.UI.WebControls.Label).Enabled = True
+                    CType(htmlc.FindControl("lblTextAfter"), System.Web.UI.WebControls.Label).Enabled = True
                     ' This leaves the loop for the current level, so later siblings and this
                     ' control's own children are not visited.
                     Exit For

@@ -96,10 +96,10 @@ Partial Public Class LorvavexFormContainer
         Get
             Dim myList As New List(Of Metadata)
 
-            AddMetaData(myList, Metadata.InputTypes.HiddenField, "activityid", "activityid", 0)
-            AddMetaData(myList, Metadata.InputTypes.HiddenField, "processid", "processid", 0)
-            AddMetaData(myList, Metadata.InputTypes.HiddenField, "entrypointid", "entrypointid", 0)
-            AddMetaData(myList, Metadata.InputTypes.HiddenField, "processuserid", "processuserid", 0)
+            AddMetaData(myList, Metadata.InputTypes.BindControl, "activityid", "activityid", 0)
+            AddMetaData(myList, Metadata.InputTypes.BindControl, "processid", "processid", 0)
+            AddMetaData(myList, Metadata.InputTypes.BindControl, "entrypointid", "entrypointid", 0)
+            AddMetaData(myList, Metadata.InputTypes.BindControl, "processuserid", "processuserid", 0)
 
             AddMetaData(myList, Metadata.InputTypes.Textbox, "urlredirectfield", "urlredirectfield", "")
             AddMetaData(myList, Metadata.InputTypes.Textbox, "endingtextfield", "endingtextfield", "")
@@ -299,7 +299,7 @@ Partial Public Class LorvavexFormContainer
     ''' </summary>
     Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not SELVILOR.License.Manager.IsFeatureLicensed("502B4428-8C02-4fcf-AC19-A0CC2505BD96") Then
-            Raise(EventTypes.Attention, "SelbeRa Container", "Client license not found for SelbeRa module")
+            Monitoring.Events.Raise(EventTypes.Attention, "SelbeRa Container", "Client license not found for SelbeRa module")
             Exit Sub
         End If
 
@@ -349,7 +349,7 @@ Partial Public Class LorvavexFormContainer
                 Catch ex As Exception
                     ' A failed lookup is logged and the form still loads, without an automatic
                     ' code.
-                    Raise(EventTypes.MustBeCorrected, "SelbeRa.UI.FormContainer.Inicializar", ex.ToString, EventCodes.ControlSubTypeInitializationError)
+                    Monitoring.Events.Raise(EventTypes.MustBeCorrected, "SelbeRa.UI.FormContainer.Inicializar", ex.ToString, EventCodes.ControlSubTypeInitializationError)
                 End Try
 
 
@@ -416,7 +416,7 @@ Partial Public Class LorvavexFormContainer
             End If
 
         Catch ex As Exception
-            Raise(EventTypes.MustBeCorrected, "SelbeRa.UI.FormContainer.LoadAscx", ex.ToString, EventCodes.ControlSubTypeInitializationError)
+            Monitoring.Events.Raise(EventTypes.MustBeCorrected, "SelbeRa.UI.FormContainer.LoadAscx", ex.ToString, EventCodes.ControlSubTypeInitializationError)
         End Try
     End Sub
 
@@ -458,7 +458,7 @@ Partial Public Class LorvavexFormContainer
             ExecEntryPoint(SolItem)
 
         Catch ex As Exception
-            Raise(EventTypes.MustBeCorrected, "SelbeRa.UI.FormContainer.SendEmailAfterSave", ex.ToString, EventCodes.ControlSubTypeInitializationError)
+            Monitoring.Events.Raise(EventTypes.MustBeCorrected, "SelbeRa.UI.FormContainer.SendEmailAfterSave", ex.ToString, EventCodes.ControlSubTypeInitializationError)
 
         End Try
     End Sub
@@ -477,7 +477,7 @@ Partial Public Class LorvavexFormContainer
             Return pSOL
         Else
             ' novo item
-            MyManager = New Manager(ExecUserId, 3) ' client_tech = workflow online
+            MyManager = New Manager(ExecUserId, CType(3, DrataVia.WFWorkflow.Objects.Constantes.InterfaceType)) ' client_tech = workflow online
             MyManager.CreateItem(ExecUserId, processId, 1, 1, "")
 
             'verificando o retorno da criação
@@ -497,7 +497,7 @@ Partial Public Class LorvavexFormContainer
 
         ' A new Manager replaces the one used by CreateLorvavexItem. This one only adds the item at
         ' the configured entry point.
-        MyManager = New Manager(ExecUserId, 3)    ' client_tech = workflow online
+        MyManager = New Manager(ExecUserId, CType(3, DrataVia.WFWorkflow.Objects.Constantes.InterfaceType))    ' client_tech = workflow online
         MyManager.AddItem(itemProcessInfo, entryPointId)
 
         'verificando o retorno da criação
@@ -621,28 +621,28 @@ Partial Public Class LorvavexFormContainer
             formControl = CType(Me.wucFormulario, UserControl)
 
             Dim obj As Control = FindControlByName(strApelido, formControl)
-            If (TypeOf obj Is TextBox) Then
-                Return CType(obj, TextBox).Text
-            ElseIf (TypeOf obj Is RadioButtonList) Then
-                Return CType(obj, RadioButtonList).SelectedValue
-            ElseIf (TypeOf obj Is DropDownList) Then
-                Return CType(obj, DropDownList).SelectedValue
-            ElseIf (TypeOf obj Is CheckBoxList) Then
+            If (TypeOf obj Is System.Web.UI.WebControls.TextBox) Then
+                Return CType(obj, System.Web.UI.WebControls.TextBox).Text
+            ElseIf (TypeOf obj Is System.Web.UI.WebControls.RadioButtonList) Then
+                Return CType(obj, System.Web.UI.WebControls.RadioButtonList).SelectedValue
+            ElseIf (TypeOf obj Is System.Web.UI.WebControls.DropDownList) Then
+                Return CType(obj, System.Web.UI.WebControls.DropDownList).SelectedValue
+            ElseIf (TypeOf obj Is System.Web.UI.WebControls.CheckBoxList) Then
                 Dim valorCheckList As String = String.Empty
                 Dim x As Integer
-                For x = 0 To CType(obj, CheckBoxList).Items.Count - 1
-                    If CType(obj, CheckBoxList).Items(x).Selected Then
+                For x = 0 To CType(obj, System.Web.UI.WebControls.CheckBoxList).Items.Count - 1
+                    If CType(obj, System.Web.UI.WebControls.CheckBoxList).Items(x).Selected Then
                         If (Not String.IsNullOrEmpty(valorCheckList)) Then
                             valorCheckList = valorCheckList & ";"
                         End If
-                        valorCheckList &= CType(obj, CheckBoxList).Items(x).Value
+                        valorCheckList &= CType(obj, System.Web.UI.WebControls.CheckBoxList).Items(x).Value
                     End If
                 Next
 
                 Return valorCheckList
             End If
         Catch ex As Exception
-            Raise(EventTypes.Attention, "SelbeRa.UI.FormContainer.RetornaConteudoApelido", String.Format("RetornaConteudoApelido(""{0}"") : {1}", If(strApelido, "{NOTHING}"), ex.ToString))
+            Monitoring.Events.Raise(EventTypes.Attention, "SelbeRa.UI.FormContainer.RetornaConteudoApelido", String.Format("RetornaConteudoApelido(""{0}"") : {1}", If(strApelido, "{NOTHING}"), ex.ToString))
         End Try
 
         Return String.Format("%%{0}%%", strApelido)

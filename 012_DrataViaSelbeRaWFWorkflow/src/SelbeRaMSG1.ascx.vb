@@ -215,13 +215,13 @@ Public Class SelbeRaMSG1
             Try
 
                 ' Web Controls
-                If IsTyped(ControlList(x), GetType(TextBox)) OrElse
-                    IsTyped(ControlList(x), GetType(DropDownList)) OrElse
-                    IsTyped(ControlList(x), GetType(RadioButtonList)) OrElse
-                    IsTyped(ControlList(x), GetType(Label)) OrElse
+                If IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.TextBox)) OrElse
+                    IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.DropDownList)) OrElse
+                    IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.RadioButtonList)) OrElse
+                    IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.Label)) OrElse
                     IsTyped(ControlList(x), GetType(FormsFileUpload)) OrElse
                     IsTyped(ControlList(x), GetType(FormsChild)) OrElse
-                    IsTyped(ControlList(x), GetType(CheckBoxList)) Then
+                    IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.CheckBoxList)) Then
                     CObj(ControlList(x)).Enabled = False
                     CObj(ControlList(x)).Visible = True
 
@@ -232,15 +232,15 @@ Public Class SelbeRaMSG1
 
                     ' If either label is missing, the cast yields Nothing and the resulting
                     ' exception is swallowed by the Catch below.
-                    DirectCast(DirectCast(ControlList(x), Control).FindControl("lblTextBefore"), Label).Enabled = True
-                    DirectCast(DirectCast(ControlList(x), Control).FindControl("lblTextAfter"), Label).Enabled = True
+                    DirectCast(DirectCast(ControlList(x), Control).FindControl("lblTextBefore"), System.Web.UI.WebControls.Label).Enabled = True
+                    DirectCast(DirectCast(ControlList(x), Control).FindControl("lblTextAfter"), System.Web.UI.WebControls.Label).Enabled = True
 
                 ElseIf ControlList(x).GetType.FullName.ToUpper.Equals("ASP.WFCONTROLS_SELBERA_FORMSACCESSLIST_ASCX") Then
                     DirectCast(ControlList(x), FormsAccessList).Enabled = False
                     DirectCast(ControlList(x), Control).Visible = True
 
-                ElseIf IsTyped(ControlList(x), GetType(Button)) Then
-                    DirectCast(ControlList(x), Button).CommandName = "NAVIGATE"
+                ElseIf IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.Button)) Then
+                    DirectCast(ControlList(x), System.Web.UI.WebControls.Button).CommandName = "NAVIGATE"
 
                 End If
 
@@ -266,7 +266,7 @@ Public Class SelbeRaMSG1
     Private Sub InicializaDados()
 
         'Inicializada as Objetos (DIVS)
-        Dim dependentDIVs As List(Of String) = Tools.FormConfiguration.GetDependentDivs(objConfFormulario.Id)
+        Dim dependentDIVs As List(Of String) = Management.Tools.FormConfiguration.GetDependentDivs(objConfFormulario.Id)
 
         Dim pathName As String = Diretorios.GetPathName(objConfFormulario.PortalID, objConfFormulario.AreaID, objConfFormulario.Id, DataTools.CurrentUserId(), Diretorios.TipoArquivo.Config)
         Dim nodeList As XmlNodeList
@@ -362,7 +362,7 @@ Public Class SelbeRaMSG1
         divs_Visiveis.AddRange(formsVisibleDivs.Split(CType(";", Char)))
 
         'Inicializada as Objetos (DIVS)
-        Dim dependentDIVs As List(Of String) = Tools.FormConfiguration.GetDependentDivs(objConfFormulario.Id)
+        Dim dependentDIVs As List(Of String) = Management.Tools.FormConfiguration.GetDependentDivs(objConfFormulario.Id)
 
         Dim pathName As String = Diretorios.GetPathName(objConfFormulario.PortalID, objConfFormulario.AreaID, objConfFormulario.Id, DataTools.CurrentUserId(), Diretorios.TipoArquivo.Config)
         Dim nodeList As XmlNodeList

@@ -39,13 +39,13 @@ Public Class SelectForm
     ''' <summary>
     ''' Configuration and presentation both use the same message control.
     ''' </summary>
-    Public ReadOnly Property MessageConfigurationControl() As String Implements IWFLModule.MessageConfigurationControl
+    Public ReadOnly Property MessageConfigurationControl() As String Implements IWMessage.MessageConfigurationControl
         Get
             Return "SelbeRaMSG.ascx"
         End Get
     End Property
 
-    Public ReadOnly Property MessagePresentationControl() As String Implements IWFLModule.MessagePresentationControl
+    Public ReadOnly Property MessagePresentationControl() As String Implements IWMessage.MessagePresentationControl
         Get
             Return "SelbeRaMSG.ascx"
         End Get
@@ -87,7 +87,7 @@ Public Class SelectForm
     ''' <summary>
     ''' Always True. There is no per-activity data here to remove, and nothing runs blind.
     ''' </summary>
-    Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements IWFLBlindExec.DeleteItem
+    Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
 
         Return True
 
@@ -110,11 +110,11 @@ Public Class SelectForm
     ''' Always reports the activity as completed successfully. NaoConcluido is returned only if
     ''' an exception is raised and logged.
     ''' </summary>
-    Public Function ExecMethod(ByRef ExecParams As Execucao.ExecParametros) As Constantes.RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As Execucao.ExecParametros) As Constantes.RetornoAtividade Implements IWFLBlindExec.ExecMethod
         Try
             Return Constantes.RetornoAtividade.ConcluidoSucesso
         Catch ex As Exception
-            Raise(EventTypes.MustBeCorrected, "FormExport Exec", ex.ToString)
+            Monitoring.Events.Raise(EventTypes.MustBeCorrected, "FormExport Exec", ex.ToString)
             Return Constantes.RetornoAtividade.NaoConcluido
         End Try
     End Function

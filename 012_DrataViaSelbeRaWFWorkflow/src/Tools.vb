@@ -10,6 +10,7 @@ Imports DrataVia.Monitoring
 Imports DrataVia.Providers
 Imports DrataVia.Objects
 Imports DrataVia.SelbeRa.Management
+Imports DrataVia.SelbeRa.Management.DataTools
 Imports DrataVia.SelbeRa.Structs
 Imports DrataVia.SelbeRa.Toolbox
 Imports DrataVia.SelbeRa.Toolbox.Entity
@@ -326,7 +327,7 @@ Public Module Tools
 
     Private Function GetFormatoAnexo(formid As Integer, portalId As Integer, areaId As Integer, formAlias As String, Optional rootXmlElement As String = Nothing, Optional baseControl As UserControl = Nothing, Optional basePage As Page = Nothing) As String
         Dim objForm As Object
-        Dim objXmldocument As New Xml.XmlDocument
+        Dim objXmldocument As New System.Xml.XmlDocument
         Dim escalarType As String = String.Empty
 
         ' The prototype control is "<alias>ProtoType.ascx" in the form's directory, for
@@ -338,12 +339,12 @@ Public Module Tools
             nameOfTheElement = formAlias
         End If
 
-        Dim objXMLRow As Xml.XmlElement = objXmldocument.CreateElement(nameOfTheElement)
+        Dim objXMLRow As System.Xml.XmlElement = objXmldocument.CreateElement(nameOfTheElement)
         objXMLRow.Attributes.Append(objXmldocument.CreateAttribute("release"))
         objXMLRow.Attributes("release").Value = "201801"
         objXmldocument.AppendChild(objXMLRow)
 
-        Dim objXmlConfig As New Xml.XmlDocument
+        Dim objXmlConfig As New System.Xml.XmlDocument
         objXmlConfig.Load(Ferramentas.Diretorios.GetPathName(portalId, areaId, formid, CurrentUserId(), True) & "XmlConfig.xml")
 
         If baseControl IsNot Nothing Then
@@ -358,8 +359,8 @@ Public Module Tools
             Dim escalarControl As String = String.Empty
             ' A config object matches a property by Apelido, case-insensitively. Only element
             ' names starting with UPLOAD mark the property as FILEUPLOAD.
-            Dim controlType As Xml.XmlNodeList = objXmlConfig.SelectSingleNode("//Objetos").ChildNodes
-            Dim control As Xml.XmlNode = Nothing
+            Dim controlType As System.Xml.XmlNodeList = objXmlConfig.SelectSingleNode("//Objetos").ChildNodes
+            Dim control As System.Xml.XmlNode = Nothing
             control = (From n As Object In controlType
                        Where CStr(n.Item("Apelido").InnerText).Equals(pi.Name, StringComparison.InvariantCultureIgnoreCase)
                        Select n).FirstOrDefault
@@ -673,8 +674,8 @@ Public Module Tools
 
         'gerar o snapshot do form como anexo, seja PDF ou HTML
         If xmlStr IsNot Nothing Then
-            Dim elementoIds As Xml.XmlNodeList = xmlStr.GetElementsByTagName("CodigoAutomatico")
-            Dim elementoGuid As Xml.XmlNodeList = xmlStr.GetElementsByTagName("GUID")
+            Dim elementoIds As System.Xml.XmlNodeList = xmlStr.GetElementsByTagName("CodigoAutomatico")
+            Dim elementoGuid As System.Xml.XmlNodeList = xmlStr.GetElementsByTagName("GUID")
             ' A snapshot is taken only when exactly one CodigoAutomatico element exists. With
             ' zero or several, the attachment keeps the file name it was given above and no
             ' PDF or HTML file is written.
@@ -683,7 +684,7 @@ Public Module Tools
                 Dim formsviewerUrl$ = $"/WFContent/Modules/WFWorkflow/Modules/FormsViewer.aspx?ATIVIDADEID={Library.Encryption.EncNumber(exParams.ActivityId)}&ITEMID={Library.Encryption.EncNumber(exParams.ItemId)}&CODIGOID={Library.Encryption.EncNumber(CInt(elementoIds.Item(0).InnerText))}&ANEXOID={Library.Encryption.EncNumber(anexoInfo.Id)}&ITEMPROCESSID={Library.Encryption.EncNumber(exParams.ItemProcessoId)}&DIVMODE=LAST"
                 ' All ids in the query are encrypted. The host comes from SERVER_NAME and the
                 ' scheme from the portal response-scheme setting.
-                formsviewerUrl = Web.HttpContext.Current.Request.ServerVariables("SERVER_NAME") + formsviewerUrl
+                formsviewerUrl = System.Web.HttpContext.Current.Request.ServerVariables("SERVER_NAME") + formsviewerUrl
                 formsviewerUrl = DrataVia.ValdaRex.Management.Settings.GetResponseScheme() + $"://{formsviewerUrl}"
 
                 Try
@@ -779,7 +780,7 @@ Public Module Tools
     'builds the xml content of a form item
     Private Function GetFormAttachment(formId As Integer, itemId As Integer) As String
         Dim formConfig = GetFormConfig(formId)
-        Dim objXmldocument As New Xml.XmlDocument
+        Dim objXmldocument As New System.Xml.XmlDocument
         Dim xmlAncestorName As String = formConfig.Apelido.ToUpper
 
         ' A single Item under a root named after the upper-cased alias, for example
@@ -1073,7 +1074,7 @@ Public Module Tools
     End Function
 
     Private Function GetChildAttachment(formAlias As String, children As DataTable) As String
-        Dim objXmldocument As New Xml.XmlDocument
+        Dim objXmldocument As New System.Xml.XmlDocument
         Dim xmlAncestorName As String = formAlias.ToUpper
 
         objXmldocument.LoadXml($"<?xml version=""1.0"" encoding=""ISO-8859-1"" ?><{xmlAncestorName}></{xmlAncestorName}>")
@@ -1085,7 +1086,7 @@ Public Module Tools
 
             ' Each child row gets its own Item element. The tag lookups below are scoped to
             ' that Item, so columns with the same name in different rows do not collide.
-            Dim Root As Xml.XmlElement = objXmldocument(xmlAncestorName).AppendChild(objXmldocument.CreateElement("Item"))
+            Dim Root As System.Xml.XmlElement = objXmldocument(xmlAncestorName).AppendChild(objXmldocument.CreateElement("Item"))
 
             For nColumnIndex As Integer = 0 To children.Columns.Count - 1
 
@@ -1191,7 +1192,7 @@ Public Module Tools
             Dim xmlDoc As New System.Xml.XmlDocument
             xmlDoc.Load(cfgFile)
 
-            Dim xmlRoot As Xml.XmlElement = xmlDoc.DocumentElement
+            Dim xmlRoot As System.Xml.XmlElement = xmlDoc.DocumentElement
 
             For Each xmlElem In xmlRoot.ChildNodes
                 If xmlElem.Name = "DATASOURCE" Then
@@ -1234,10 +1235,10 @@ Public Module Tools
                         Dim restInstanceDef = xmlElem.SelectSingleNode("CONFIG")?.InnerXml
                         Dim restData As DrataVia.Objects.RestApi
 
-                        Dim restDoc As New Xml.XmlDocument
+                        Dim restDoc As New System.Xml.XmlDocument
                         restDoc.LoadXml(restInstanceDef)
 
-                        Dim serializer As New Xml.Serialization.XmlSerializer(GetType(DrataVia.Objects.RestApi))
+                        Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(DrataVia.Objects.RestApi))
                         Using reader As IO.TextReader = New IO.StringReader(restInstanceDef)
                             restData = DirectCast(serializer.Deserialize(reader), DrataVia.Objects.RestApi)
                         End Using

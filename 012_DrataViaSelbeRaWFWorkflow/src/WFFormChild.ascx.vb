@@ -547,7 +547,7 @@ Partial Public Class WFFormChild
             Dim DocConfig As XmlDocument = New XmlDocument()
             DocConfig.Load(Ferramentas.Diretorios.GetPathName(FormInfo.PortalId, FormInfo.AreaId, FormInfo.Id, DataTools.CurrentUserId(), True) & "XmlConfig.xml")
             'Carrega controle.... Seria interessante se tivéssemos o RawValueObject aqui... logo.... estou carregando o valueobject para poder pegar a classe por reflection.
-            Dim pInfos As PropertyInfo() = MyBase.LoadControl(formPath).CloneValueObject.GetType.GetProperties
+            Dim pInfos As PropertyInfo() = CObj(MyBase.LoadControl(formPath)).CloneValueObject.GetType.GetProperties
 
             For Each pInfo As PropertyInfo In pInfos
                 ControlSrcType = String.Empty

@@ -50,6 +50,14 @@ Public Class WFFormChildModule
         Return New List(Of String)(New String() {String.Format(MngGlossary.GetText("docsbform"), formChild.ParentFormAlias, formChild.ChildFormAlias)})
     End Function
 
+    Public Function GetComments(ByVal itemId As Integer) As String Implements Interfaces.IWFLDocumentation.GetComments
+        Return String.Empty
+    End Function
+
+    Public Function GetInternalDependencies(ByVal itemId As Integer) As List(Of String) Implements Interfaces.IWFLDocumentation.GetInternalDependencies
+        Return Nothing
+    End Function
+
 #End Region
 
 #Region "Methods"
@@ -78,7 +86,7 @@ Public Class WFFormChildModule
 
         If configuration.IsParentMultiple Then
             Dim currentActivityId As Integer = configuration.ParentFormActivity
-            configuration.ParentFormActivity = DrataVia.WFWorkflow.Services.Processo.Import.GetMappedValue(importIdentifier, Constantes.Importacao.TipoMapeamento.Atividade, configuration.ParentFormActivity)
+            configuration.ParentFormActivity = DrataVia.WFWorkflow.Services.Processo.Import.GetMappedValue(importIdentifier, DrataVia.WFWorkflow.Objects.Constantes.Importacao.TipoMapeamento.Atividade, configuration.ParentFormActivity)
             ' The attachment format's element names embed the parent activity id as "_id_" (see
             ' the root name built in CreateDataAttach). That id is remapped here so the names
             ' match the imported activity.
@@ -104,7 +112,7 @@ Public Class WFFormChildModule
     End Function
 
 
-    Public Sub Initialize(Item As Execucao.ItemParametro, ParamId As Integer) Implements Interfaces.IWFLBlindExec.Initialize
+    Public Sub Initialize(Item As Execucao.ItemParametro, ParamId As Integer) Implements Interfaces.IWFLModule.Initialize
 
     End Sub
 
@@ -137,9 +145,9 @@ Public Class WFFormChildModule
     End Function
 #End Region
 
-    Public Event ReturnItem(ExecParams As DrataVia.WFWorkflow.Objects.Execucao.ExecParametros) Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.ReturnItem
+    Public Event ReturnItem As DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.ReturnItemEventHandler Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.ReturnItem
 
-    Public Function ExecMethod(ByRef ExecParams As DrataVia.WFWorkflow.Objects.Execucao.ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As DrataVia.WFWorkflow.Objects.Execucao.ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLBlindExec.ExecMethod
         ' The boolean outcome of ExecItem is mapped to the workflow's success or error result.
         If ExecItem(ExecParams) Then
             Return DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade.Sucesso
@@ -160,11 +168,11 @@ Public Class WFFormChildModule
 
             ' A non-empty automatic code selects the parent by database query; otherwise the
             ' parent is found through the item's existing data attachments.
-            Dim codigoAutomatico As String = Tools.TrataCamposDinamicos(activity.LeConfiguracao("CodigoAutomatico", String.Empty), execParams.ItemInfo)
+            Dim codigoAutomatico As String = DrataVia.WFWorkflow.Services.Tools.TrataCamposDinamicos(activity.LeConfiguracao("CodigoAutomatico", String.Empty), execParams.ItemInfo)
 
             ' Anexando dados gerados da atividade WFFormChildModule, foi necessário gerar deste modo porque o formulário
             ' pai pode utilizar registros sem feixo do workflow, ex.: Multimídia.
-            Dim xmlFormatoAnexo As New Xml.XmlDocument()
+            Dim xmlFormatoAnexo As New System.Xml.XmlDocument()
             ' FormatoAnexo must be well-formed XML; otherwise LoadXml throws and the step ends in
             ' error.
             xmlFormatoAnexo.LoadXml(activity.FormatoAnexo)
@@ -196,14 +204,14 @@ Public Class WFFormChildModule
                 ' (highest Id) wins.
                 If frmChildConfig.IsParentMultiple = False Then
                     parentAttachment = (From x As DrataVia.WFWorkflow.Objects.Interfaces.IWAnexo In parentAttachments
-                                        Where x.TipoAnexo = Constantes.TipoAnexo.Dados AndAlso
+                                        Where x.TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Dados AndAlso
                                                 String.IsNullOrWhiteSpace(x.AliasAtiv) = False AndAlso
                                                 x.AliasAtiv.Equals(frmChildConfig.ParentFormAlias) AndAlso
                                                 x.ItemWorkflowId = execParams.ItemInfo.ItemProcesso.Item.Id
                                         Order By x.Id Descending).FirstOrDefault
                 Else
                     parentAttachment = (From x As DrataVia.WFWorkflow.Objects.Interfaces.IWAnexo In parentAttachments
-                                        Where x.TipoAnexo = Constantes.TipoAnexo.Dados AndAlso
+                                        Where x.TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Dados AndAlso
                                                 x.AtividadeId = frmChildConfig.ParentFormActivity AndAlso
                                                 String.IsNullOrWhiteSpace(x.AliasAtiv) AndAlso
                                                 x.ItemWorkflowId = execParams.ItemInfo.ItemProcesso.Item.Id
@@ -214,13 +222,13 @@ Public Class WFFormChildModule
                 If parentAttachment Is Nothing OrElse parentAttachment.Id <= 0 OrElse
                         String.IsNullOrWhiteSpace(parentAttachment.Content) Then Return True
 
-                Dim parentAttachmentXml As New Xml.XmlDocument
+                Dim parentAttachmentXml As New System.Xml.XmlDocument
                 parentAttachmentXml.LoadXml(parentAttachment.Content)
                 Dim parentGuid As String = String.Empty
                 ' All top-level nodes are scanned because the document may start with a
                 ' declaration or other non-element node. The first Item/GUID found is used, and if
                 ' none is found parentGuid stays empty and nothing is attached.
-                For Each xmlNode As Xml.XmlNode In parentAttachmentXml.ChildNodes
+                For Each xmlNode As System.Xml.XmlNode In parentAttachmentXml.ChildNodes
                     If xmlNode.SelectSingleNode("Item/GUID") IsNot Nothing Then
                         parentGuid = xmlNode.SelectSingleNode("Item/GUID").InnerText
                         Exit For
@@ -242,7 +250,7 @@ Public Class WFFormChildModule
 #End Region
 
 #Region "Create Data Attach"
-    Private Sub CreateDataAttach(parentGuid As String, fChildConfig As FORMCHILD, xmlFormatoAnexo As Xml.XmlDocument, itemInfo As DrataVia.WFWorkflow.Objects.Execucao.ItemParametro, activity As DrataVia.WFWorkflow.Objects.Atividade)
+    Private Sub CreateDataAttach(parentGuid As String, fChildConfig As FORMCHILD, xmlFormatoAnexo As System.Xml.XmlDocument, itemInfo As DrataVia.WFWorkflow.Objects.Execucao.ItemParametro, activity As DrataVia.WFWorkflow.Objects.Atividade)
         Dim dataChildItems As DataTable = Nothing
         If Not String.IsNullOrWhiteSpace(parentGuid) Then
             dataChildItems = FormChildWorkflow.ListChildItems(fChildConfig.ChildFormAlias, parentGuid)
@@ -266,7 +274,7 @@ Public Class WFFormChildModule
                 xmlImput &= "<Item>"
                 ' Each child element of the format's first node names a column that must exist in
                 ' the row. A missing column throws, which makes ExecItem return False.
-                For Each xmlNode As Xml.XmlNode In xmlFormatoAnexo.FirstChild.ChildNodes
+                For Each xmlNode As System.Xml.XmlNode In xmlFormatoAnexo.FirstChild.ChildNodes
                     Dim itemValue As String = rowItem(xmlNode.Name).ToString()
 
                     If xmlNode.Attributes("controltype") IsNot Nothing AndAlso xmlNode.Attributes("controltype").Value = "FILEUPLOAD" Then

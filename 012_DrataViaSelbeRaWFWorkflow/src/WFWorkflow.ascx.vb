@@ -47,7 +47,7 @@ Public Class SelbeRaModule
         Return New DLFormularioWorkFlow().Del(AtividadeId, DataTools.CurrentUserId)
     End Function
 
-    Public Function RecuperaConfig(ByVal AtividadeId As Integer) As String Implements IWFLModule.GetConfig
+    Public Function RecuperaConfig(ByVal AtividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
         Dim objDLConfigForm As DLFormularioWorkFlow = New DLFormularioWorkFlow
         Dim objConf As New confFormularioWorkFlow
 
@@ -82,7 +82,7 @@ Public Class SelbeRaModule
         Return lstRel
     End Function
 
-    Public Sub GravaConfig(importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, updateValue As Boolean) Implements IWFLModule.SetConfig
+    Public Sub GravaConfig(importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, updateValue As Boolean) Implements IWFLModule.GravaConfig
         Dim objDLConfigForm As DLFormularioWorkFlow = New DLFormularioWorkFlow
         Dim objConf As confFormularioWorkFlow = DrataVia.Library.Objects.GetObjectFromString(GetType(confFormularioWorkFlow), configuracao)
         With objConf
@@ -372,8 +372,8 @@ Public Class SelbeRaModule
                     ' InicializaForm does not duplicate the tabs.
                     If divTabs.FindControl("btnFormMessagePanel") Is Nothing Then
 
-                        Dim formmainpanel As New Button
-                        Dim formmessagepanel As New Button
+                        Dim formmainpanel As New System.Web.UI.WebControls.Button
+                        Dim formmessagepanel As New System.Web.UI.WebControls.Button
                         formmainpanel.ID = "btnFormMainPanel"
                         formmainpanel.Attributes.Add("OnClick", "return ShowMessage(false);")
                         formmessagepanel.ID = "btnFormMessagePanel"
@@ -513,19 +513,19 @@ Public Class SelbeRaModule
         For i As Integer = 0 To ControlList.Count - 1
             Try
 
-                If IsTyped(ControlList(i), GetType(TextBox)) OrElse IsTyped(ControlList(i), GetType(DropDownList)) OrElse IsTyped(ControlList(i), GetType(RadioButtonList)) OrElse IsTyped(ControlList(i), GetType(Label)) OrElse IsTyped(ControlList(i), GetType(FormsFileUpload)) OrElse IsTyped(ControlList(i), GetType(FormsChild)) OrElse IsTyped(ControlList(i), GetType(FormGrid)) OrElse IsTyped(ControlList(i), GetType(CheckBoxList)) Then
+                If IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.TextBox)) OrElse IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.DropDownList)) OrElse IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.RadioButtonList)) OrElse IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.Label)) OrElse IsTyped(ControlList(i), GetType(FormsFileUpload)) OrElse IsTyped(ControlList(i), GetType(FormsChild)) OrElse IsTyped(ControlList(i), GetType(FormGrid)) OrElse IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.CheckBoxList)) Then
                     CObj(ControlList(i)).Enabled = False
                     CObj(ControlList(i)).Visible = True
                 ElseIf ControlList(i).GetType.FullName.ToUpper.Equals("ASP.WFCONTROLS_SELBERA_HTMLCONTROL_ASCX") Then
                     CType(ControlList(i), HTMLControl).Enabled = False
                     CType(ControlList(i), HTMLControl).Visible = True
-                    CType(CType(ControlList(i), HTMLControl).FindControl("lblTextBefore"), Label).Enabled = True
-                    CType(CType(ControlList(i), HTMLControl).FindControl("lblTextAfter"), Label).Enabled = True
+                    CType(CType(ControlList(i), HTMLControl).FindControl("lblTextBefore"), System.Web.UI.WebControls.Label).Enabled = True
+                    CType(CType(ControlList(i), HTMLControl).FindControl("lblTextAfter"), System.Web.UI.WebControls.Label).Enabled = True
                 ElseIf ControlList(i).GetType.FullName.ToUpper.Equals("ASP.WFCONTROLS_SELBERA_FORMSACCESSLIST_ASCX") Then
                     CType(ControlList(i), FormsAccessList).Enabled = False
                     CType(ControlList(i), FormsAccessList).Visible = True
-                ElseIf IsTyped(ControlList(i), GetType(Button)) Then
-                    CType(ControlList(i), Button).CommandName = "NAVIGATE"
+                ElseIf IsTyped(ControlList(i), GetType(System.Web.UI.WebControls.Button)) Then
+                    CType(ControlList(i), System.Web.UI.WebControls.Button).CommandName = "NAVIGATE"
                 End If
 
 

@@ -466,7 +466,7 @@ Public Class SelbeRaWorkflow
 
         listaAnexos.ElementAt(0).Atividade = activity
         listaAnexos.ElementAt(0).FormatoAnexo = activity.FormatoAnexo
-        listaAnexos.ElementAt(0).TipoAnexo = Constantes.TipoAnexo.Formulario
+        listaAnexos.ElementAt(0).TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Formulario
         listaAnexos.ElementAt(0).TipoAnexoNum = 3
 
         Dim aliasAlternativo As String = Nothing
@@ -539,7 +539,7 @@ Public Class SelbeRaWorkflow
                                     newAnexo.AliasAnexo = anexoInternoForms
                                     newAnexo.Atividade = activity
                                     newAnexo.Nome = $"{formWorkflowConfig.Apelido}-{objeto("Apelido").InnerText}"
-                                    newAnexo.TipoAnexo = Constantes.TipoAnexo.Formulario
+                                    newAnexo.TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Formulario
                                     newAnexo.TipoAnexoNum = 3
                                     objForm = ORMForm.GetInfobyAlias(objeto("Facade").InnerText)
                                     ' A child attachment is added only when its Facade resolves to
@@ -616,7 +616,7 @@ Public Class SelbeRaWorkflow
         Dim dllFormulario As New DLFormulario
         Dim dstrFormulario As New confFormulario
         dstrFormulario = dllFormulario.GetInfo_FormID(ddlForm.SelectedValue, DataTools.CurrentUserId)
-        Dim strPathName As String = Ferramentas.Diretorios.GetPathName(dstrFormulario.PortalID, dstrFormulario.AreaID, ddlForm.SelectedValue, DataTools.CurrentUserId, True)
+        Dim strPathName As String = Ferramentas.Diretorios.GetPathName(dstrFormulario.PortalID, dstrFormulario.AreaID, CInt(ddlForm.SelectedValue), DataTools.CurrentUserId, True)
         vblXML.Append("<DADOS>")
         For i As Integer = 0 To Me.rptContent.Items.Count - 1
             Dim lblXml As Label = CType(rptContent.Items(i).FindControl("lblXml"), Label)

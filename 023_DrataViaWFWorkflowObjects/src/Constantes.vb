@@ -21,6 +21,11 @@ Public Module Constantes
         Dono = VinculadaGerador
         Historico = OriginadorAcao
         PontoEntrada = Normal
+
+        ' Nomes usados pela interface (064).
+        Vinculada = VinculadaExecutor
+        Vinculada_Usuario = VinculadaExecutor
+        AutomaticExecution = Normal
     End Enum
 
     Public Enum TipoInclusao As Short '(short (int16)
@@ -121,6 +126,33 @@ Public Module Constantes
         Owned
         Pending
         Late
+
+        ' Nomes usados pela interface (064); Closed (itens encerrados) não tem correspondente acima.
+        Closed = 9
+        Historic = Closed
+        AllCases = NotDefined
+        NoShow = NotDefined
+        None = NotDefined
+        Unknow = NotDefined
+        DueToday = Today
+        ENestaData = Today
+        Hoje = Today
+        DueThisWeek = Week
+        EstaSemana = Week
+        LastWeek = Week
+        WeekToComplete = Week
+        DueThisMonth = Month
+        MonthToComplete = Month
+        LateStart = Late
+        Overdue = Late
+        Vencidas = Late
+        MinhasMyRequests = Owned
+        MyItens = Owned
+        MyFiles = Attached
+        MyFilesToday = Attached
+        Pendentes = Pending
+        STAFF = NotAttached
+        TEAM = NotAttached
     End Enum
 
     'TIPOS DE LISTAS:
@@ -143,6 +175,25 @@ Public Module Constantes
         SUPERVISOR = Observers
         PendingProcess = MyItems
         ItensObservando = Observers
+
+        ' Nomes usados pela interface (064).
+        PROCESS = Inbox
+        Tasks = Inbox
+        OUTLOOK = Inbox
+        Batch = Inbox
+        Mine = MyItems
+        MyProcess = MyItems
+        Requests = MyItems
+        Processos_Abertos = MyItems
+        Manager = ControlPanel
+        Panel = ControlPanel
+        CreateOnly = Creation
+        Todas = NotDefined
+        All = NotDefined
+        Both = NotDefined
+        ListAll = NotDefined
+        Lista_Vazia = NotDefined
+        None = NotDefined
     End Enum
 
     Public Enum InterfaceType As Integer
@@ -161,6 +212,15 @@ Public Module Constantes
         Workflow = API
         EmailApproval = API
         Externo = Mobile
+
+        ' Outros nomes dados pelos módulos e pela interface.
+        Alvitix = Mobile
+        Desktop = Browser
+        Web_Mobile = Mobile
+        Item = Browser
+        PORTALWF = Browser
+        Scheduler = Service
+        WEBSERVICE = API
     End Enum
 
     'Tipos de Analytics
@@ -172,6 +232,15 @@ Public Module Constantes
         Processes
         Groups
         Users
+
+        ' Nomes usados pela interface (064).
+        None = NotDefined
+        Process = Processes
+        Item = Processes
+        Product = Processes
+        SLA = Processes
+        Role = Groups
+        User = Users
     End Enum
 
     'TIPO DE COMPONENTE DA MODELAGEM
@@ -272,6 +341,37 @@ Public Module Constantes
         ZeraExecCancel = 23
         FimSubprocesso = 24
         SECAO = Atividade
+
+        ' Nomes usados pela interface (064) e pelos módulos (043): origens de execução, tipos de histórico e elementos dos marcadores (ConfigMarker).
+        NaoIdentificado = Qualquer
+        NONE = Qualquer
+        Subprocess = SubProcesso
+        DesvioCaminho = Etapa
+        FinalizaItem = Fim
+        PainelControle = Fim
+        WEBSERVICE = Fim
+        ModuloExterno = Atividade
+        ExceptionEvent = 25
+        Arquivar = 26
+        Atribuicao = 27
+        ItemEtapa = 28
+        ItemDetails = 29
+        elBlocoProcesso = Etapa
+        elCaixaSaida = Decisao
+        elAtividadeProcesso = Observador
+        elConector = Filtro
+        elEtapaProcesso = PontoSemVolta
+        elNota = PontoEntrada
+        elNotificacao = Fim
+        elOLAP = Atalho
+        elRegraNegocio = Condensador
+        elTarefa = Distribuidor
+        elWebService = CancelaItem
+        elWorkflow = PontodeParada
+        elArea = Atividade
+
+        ' O anexo como origem de uma entrada de histórico (012).
+        Anexo = 30
     End Enum
 
     'TIPOS DE ACAO
@@ -305,6 +405,11 @@ Public Module Constantes
         DeleteObjectoOficio = Atividade
         ExecuteSLA = SLA
         ProcessActionExec = SLA
+
+        ' Nomes usados pelos módulos (043) e pela interface (064).
+        ModuloAsync = Atividade
+        SubProcess = Atividade
+        DecoratorPrazo = SLA
     End Enum
 
     'TIPOS DE PRAZO
@@ -326,6 +431,14 @@ Public Module Constantes
         Horas = HorasUteis
         Segundos = HorasCorridas
         Form_Submission = ItensAreaTrabalho
+
+        ' Nomes usados pela configuração de prazos (064 PrazoConfig).
+        DataHora = Data
+        DiaUtil = DiasUteis
+        Dias = DiasCorridos
+        HoraUtil = HorasUteis
+        Intervalo = ItensAreaTrabalho
+        Expression = DataHoraCorte
     End Enum
 
     Public Enum HistoryLogLevel As Short
@@ -358,6 +471,44 @@ Public Module Constantes
         Full = All
         RunAndEndLogs = All
         AlwaysLogged = Essential
+
+        ' Nomes usados pelos módulos (043) e pela interface (064).
+        Detail = Information
+        UserActivity = Information
+        Debug = Basic
+        System = Information
+        FileLevel = Information
+        Information_Label = Information
+        Actions = Information
+        Activity = Information
+        Any = All
+        Debugger = Basic
+        Definitions = Detailed
+        [Error] = Warning
+        FULL_INFORMATION = All
+        Process = Important
+        ProcessMilestone = Important
+        [Step] = Information
+        StepsTracking = Information
+        Success = Information
+        TextOperator = Detailed
+
+        ' Linha de mensagem do histórico (012).
+        message = Information
+    End Enum
+
+    ''' <summary>
+    ''' Grupo ao qual a etapa pode ser delegada (EtapaProcesso.GrpDelegavel): 0 é nenhum.
+    ''' </summary>
+    Public Enum AcessoEtapa As Integer
+        NoOne = 0
+    End Enum
+
+    ''' <summary>
+    ''' Processo filtrado na área de trabalho (AreadeTrabalho.Configuracao.FiltrarProcesso): 0 mostra todos.
+    ''' </summary>
+    Public Enum RadioProcesso As Integer
+        TODOS = 0
     End Enum
 
     Public Enum SpecialRoles As Integer
@@ -392,6 +543,30 @@ Public Module Constantes
         DocAtividade = Dados
         Gerado = Dados
         ExecTag = Dados
+
+        ' Nomes usados pelos módulos (043, 012, 004) e pela interface (064).
+        File = Arquivo
+        ARQUIVO_DISCO = Arquivo
+        Anexado = Arquivo
+        AnexoPrincipal = Arquivo
+        AnexoCadastro = Arquivo
+        PDF = Arquivo
+        Interno = Arquivo
+        Modelo = Arquivo
+        Novo = Arquivo
+        eTipoAnexoArquivo = Arquivo
+        Form = Formulario
+        FormularioWF = Formulario
+        MensagemFormulario = Formulario
+        CampoDeFormulario = Formulario
+        FORMDATA = Dados
+        MensagemDados = Dados
+        ArquivoXML = Dados
+        XMLPlanoTrabalho = Dados
+        XmlPlusHtmlDocument = Dados
+        Modulo = Dados
+        eTipoAnexoFormXml = Dados
+        InformacoesEntrada = Dados
     End Enum
 
     Public Enum DirecaoLink As Short
@@ -434,6 +609,41 @@ Public Module Constantes
         Concluido = OK
         Aguardando = PausarProcessamento
         LockError = Erro
+
+        ' Nomes usados pelos módulos de etapa (043, 012, 004) e pela interface (064).
+        Sucesso = OK
+        ConcluidoSucesso = OK
+        Concluida = OK
+        Concluir = OK
+        Done = OK
+        Prosseguir = OK
+        Finalizar = OK
+        FluxoPadrao = OK
+        Executada = OK
+        Continua = OK
+        Proxima = OK
+        ExecutadoAvancaEn = OK
+        Aguardar = PausarProcessamento
+        EmAndamento = PausarProcessamento
+        Pendencia = PausarProcessamento
+        Paralisar = PausarProcessamento
+        NaoConcluido = PausarProcessamento
+        Redirect = PausarProcessamento
+        Aguarde_Encerramento = PausarProcessamento
+        Programada = PausarProcessamento
+        Parar = PausarProcessamento
+        ErroExecucao = Erro
+        Falha = Erro
+        ErroFatal = Erro
+        ExceptionHandler = Erro
+        AbortRoute = Erro
+        RetornoNegativo = Erro
+        Cancelar = Cancelada
+        Retornar = Cancelada
+        FluxoParalelo = EncadearAtividade
+        Encerra = FinalizarProcessamento
+        ExecutadoDeleteEn = FinalizarProcessamento
+        DeleteItemList = FinalizarProcessamento
     End Enum
 
     Public Enum RetornoGeracao As Short

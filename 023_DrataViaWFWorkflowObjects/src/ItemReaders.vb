@@ -38,6 +38,10 @@ Public Class ItemReassignResult
         ''' Status Error. 
         ''' </summary>
         [Error]
+
+        ' Nomes lidos pela reatribuição de observadores (064 ControlItem).
+        CompleteSuccess = Completed
+        ReassignError = [Error]
     End Enum
 End Class
 

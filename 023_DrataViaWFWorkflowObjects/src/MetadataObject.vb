@@ -21,7 +21,7 @@ Imports System.Xml
         End Set
     End Property
 
-    Protected Friend Overridable Function GetMetaValue(MetaName As String, DefaultValue As Object) As Object
+    Public Overridable Function GetMetaValue(MetaName As String, DefaultValue As Object) As Object
         If String.IsNullOrEmpty(Metadados) Then
             Return DefaultValue
         End If

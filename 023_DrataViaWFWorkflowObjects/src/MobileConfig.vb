@@ -23,6 +23,12 @@
         StartItem = 6
         Subtitle = 7
         Link = 8
+
+        ' Nomes usados pelo menu do aplicativo (064 PWA.Master).
+        Inbox = Items
+        Library = Processes
+        Links = Link
+        Objects = OfflineForms
     End Enum
 
 

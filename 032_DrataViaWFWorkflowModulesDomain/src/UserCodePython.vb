@@ -59,12 +59,12 @@ Public Module UserCodePython
         ' Returns Nothing only when the step does not exist. Otherwise a config is always
         ' returned, empty when nothing has been stored.
         Dim result As UserCodePythonConfig = Nothing
-        Dim atividade As Atividade = Processo.Configuration.Atividade.GetInfo(atividadeId)
+        Dim atividade As Atividade = Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
         If atividade IsNot Nothing Then
             Dim jsonData As String = atividade.LeConfiguracao(Of String)(USERCODEKEY, String.Empty)
             If Not String.IsNullOrWhiteSpace(jsonData) Then
                 result = JsonConvert.DeserializeObject(Of UserCodePythonConfig)(jsonData)
-                Dim node As Node = Processo.Configuration.Node.GetInfo(atividade.PartId)
+                Dim node As Node = Services.Processo.Configuration.Node.GetInfo(atividade.PartId)
                 ' The node description applies only when the node found by PartId points back
                 ' to this step.
                 If node IsNot Nothing AndAlso atividade.Id = node.ActivityId Then
@@ -95,7 +95,7 @@ Public Module UserCodePython
     Friend Sub SaveConfig(ByVal config As UserCodePythonConfig)
         ' A null config or an Id of zero or less is ignored without error.
         If config IsNot Nothing AndAlso config.Id > 0 Then
-            Dim atividade As Atividade = Processo.Configuration.Atividade.GetInfo(config.Id)
+            Dim atividade As Atividade = Services.Processo.Configuration.Atividade.GetInfo(config.Id)
             If atividade IsNot Nothing Then
                 atividade.Nome = config.Name
                 Dim attachs As List(Of AtividadeAnexo) = Nothing
@@ -116,17 +116,17 @@ Public Module UserCodePython
                 ' step's configuration key.
                 Dim jsonData As String = JsonConvert.SerializeObject(config)
                 atividade.GravaConfiguracao(USERCODEKEY, jsonData)
-                Processo.Configuration.Atividade.Update(atividade)
+                Services.Processo.Configuration.Atividade.Update(atividade)
 
                 ' Verifica existencia do NODE associado para ser atualizado
-                Dim node As Node = Processo.Configuration.Node.GetInfo(atividade.PartId)
+                Dim node As Node = Services.Processo.Configuration.Node.GetInfo(atividade.PartId)
                 If node IsNot Nothing AndAlso atividade.Id = node.ActivityId Then
                     node.Title = If(String.IsNullOrWhiteSpace(atividade.Nome), "CodePython", atividade.Nome)
                     ' A null Description leaves the node description unchanged.
                     node.Description = If(config.Description, node.Description)
                     ' The node counts as configured only once the config is marked as tested.
                     node.IsConfigured = config.IsTested
-                    Processo.Configuration.Node.Update(node)
+                    Services.Processo.Configuration.Node.Update(node)
                 End If
             End If
         End If

@@ -24,7 +24,7 @@ Public Module ItemExecucao
     Public Function GetInfo(etapaItemId As Integer, tipoAcao As ComponenteProcesso, acaoId As Integer, Optional retorno As String = "") As Objects.ItemExecucao
         Dim itemFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("AcaoId", 0, acaoId, True))
         itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("EtapaItemId", 0, etapaItemId, True)))
-        itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, tipoAcao, True)))
+        itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, CInt(tipoAcao), True)))
 
         ' A blank retorno adds no filter. Otherwise the row must contain the text, not equal
         ' it.
@@ -122,7 +122,7 @@ Public Module ItemExecucao
 
     Private Function CheckHistory(itemWorkflowId As Integer, subProcessId As Integer, tipoAcao As ComponenteProcesso, acaoId As Integer) As Boolean
         Dim itemFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemWorkflowId", 0, itemWorkflowId, True))
-        itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, tipoAcao, True)))
+        itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, CInt(tipoAcao), True)))
         itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("AcaoId", 0, acaoId, True)))
 
         Dim histList = DBContext.ListItems(Of Objects.HistoricoExec)(Nothing, itemFilter, Nothing, 0, 0, Nothing, True, CacheType.Undefined)
@@ -140,7 +140,7 @@ Public Module ItemExecucao
 
     Private Function CheckExec(itemProcessoId As Integer, subProcessId As Integer, tipoAcao As ComponenteProcesso, acaoId As Integer) As Boolean
         Dim itemFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessoId", 0, itemProcessoId, True))
-        itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, tipoAcao, True)))
+        itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, CInt(tipoAcao), True)))
         itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("AcaoId", 0, acaoId, True)))
 
         Dim execList = DBContext.ListItems(Of Objects.ItemExecucao)(Nothing, itemFilter, Nothing, 0, 0, Nothing, True, CacheType.Undefined)
@@ -172,7 +172,7 @@ Public Module ItemExecucao
 
     Public Function ContaExecucoesAtividade(itemProcessoId As Integer, atividadeId As Integer) As Integer
         Dim itemFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessoId", 0, itemProcessoId, True))
-        itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, ComponenteProcesso.Atividade, True)))
+        itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, CInt(ComponenteProcesso.Atividade), True)))
         itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("AcaoId", 0, atividadeId, True)))
 
         Dim execList = DBContext.ListItems(Of Objects.ItemExecucao)(
@@ -182,7 +182,7 @@ Public Module ItemExecucao
         ' direct activity run exists. The two kinds are never added together.
         If execList Is Nothing OrElse execList.Count = 0 Then
             itemFilter = Filter.CreateFilter(Expressions.CreateFilter("ItemProcessoId", 0, itemProcessoId, True))
-            itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, ComponenteProcesso.CampoUpdate, True)))
+            itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, CInt(ComponenteProcesso.CampoUpdate), True)))
             Dim saidas As IEnumerable(Of Objects.AtividadeSaida) = AtividadeSaida.List(atividadeId)
             Dim orFilter As FilterItem = Nothing
             If saidas IsNot Nothing AndAlso saidas.Count > 0 Then
@@ -243,7 +243,7 @@ Public Module ItemExecucao
 
     Public Function AcoesExecutadas(etapaItemId As Integer, tipoAcao As ComponenteProcesso, acaoId As Integer, subprocessID As Integer, Optional retorno As String = "") As IEnumerable(Of Objects.ItemExecucao)
         Dim itemFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("EtapaItemId", 0, etapaItemId, True))
-        itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, tipoAcao, True)))
+        itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("TipoAcao", 0, CInt(tipoAcao), True)))
         itemFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("AcaoId", 0, acaoId, True)))
 
         If Not String.IsNullOrWhiteSpace(retorno) Then

@@ -100,7 +100,7 @@ Public Module GPS
     End If
   End Function
 
-  Friend Function GetURL(itemProcessId As Integer, Optional userId As Integer = 0, Optional viewId As Integer = 0, Optional mode As ViewRenderMode = ViewRenderMode.Image, Optional subprocessId As Integer = 0) As String
+  Public Function GetURL(itemProcessId As Integer, Optional userId As Integer = 0, Optional viewId As Integer = 0, Optional mode As ViewRenderMode = ViewRenderMode.Image, Optional subprocessId As Integer = 0) As String
     userId = GetUserId(userId)
 
     ' The field order must match GPSInfoConverter.ConvertFrom. For example, item 42, user 7, view
@@ -117,11 +117,11 @@ Public Module GPS
     End If
     Return Nothing
   End Function
-  Friend Function PreviewGPS(processid As Integer, provider As String, config As String, Optional mode As ViewRenderMode = ViewRenderMode.SVG) As GPSPreview
+  Public Function PreviewGPS(processid As Integer, provider As String, config As String, Optional mode As ViewRenderMode = ViewRenderMode.SVG) As GPSPreview
     Return GPSViewProvider.PreviewGPS(processid, provider, config, mode)
   End Function
 
-  Friend Structure GPSPreview
+  Public Structure GPSPreview
     Public Property info As GPSInfo
     Public Property GPS As Stream
     Private _base64 As String
@@ -158,6 +158,9 @@ Public Module GPS
     ' Names the callers use for the image (PNG) output.
     PNG = Image
     Jpg = Image
+    ' Names the GPS settings preview uses: the picture drawn on the server, or the SVG the page draws.
+    Sync = Image
+    Async = SVG
   End Enum
 
 

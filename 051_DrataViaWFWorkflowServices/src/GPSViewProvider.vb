@@ -14,7 +14,7 @@ Imports DrataVia.WFWorkflow.Objects
 ''' its own.
 ''' </summary>
 <InheritedExport()>
-Friend MustInherit Class GPSViewProvider
+Public MustInherit Class GPSViewProvider
 	Private Shared _Providers As IEnumerable(Of GPSViewProvider)
 
 	Public MustOverride ReadOnly Property Name() As String
@@ -27,7 +27,7 @@ Friend MustInherit Class GPSViewProvider
 		End Get
 	End Property
 
-	Friend Shared Function List(processid As Integer) As IEnumerable(Of GPSViewProvider)
+	Public Shared Function List(processid As Integer) As IEnumerable(Of GPSViewProvider)
 		' Lazy: CheckAvailability runs again each time the result is enumerated.
 		Return Providers.Where(Function(p) p.CheckAvailability(processid))
 	End Function
@@ -72,7 +72,7 @@ Friend MustInherit Class GPSViewProvider
 		Return Nothing
 	End Function
 
-	Friend Shared Function GetProvider(identifier As String) As GPSViewProvider
+	Public Shared Function GetProvider(identifier As String) As GPSViewProvider
 		' Matching ignores case, and with duplicate identifiers the first provider in list order
 		' wins.
 		Dim provider = Providers.Where(Function(p) identifier.Equals(p.Identifier, StringComparison.OrdinalIgnoreCase))

@@ -2,7 +2,7 @@
 ''' Each member forwards its argument unchanged to Domain.ProcessGPSView and adds no checks, so
 ''' callers get that layer's behaviour directly.
 ''' </summary>
-Module ProcessGPSView
+Public Module ProcessGPSView
   Public Function List(processId As Integer) As IEnumerable(Of DrataVia.WFWorkflow.Objects.ProcessGPSView)
     Return DrataVia.WFWorkflow.Domain.ProcessGPSView.List(processId)
   End Function

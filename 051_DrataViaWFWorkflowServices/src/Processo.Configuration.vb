@@ -255,6 +255,14 @@ Partial Public Class Processo
                 Domain.SubProcess.Delete(atividadeId)
             End Sub
 
+            ''' <summary>
+            ''' Fills the activity of the item subprocesses that have antecessors but no activity yet
+            ''' (migration); -1 takes every execution level. Returns how many were saved.
+            ''' </summary>
+            Public Shared Function UpdateAntecessors(Optional itemLevel As Integer = -1) As Integer
+                Return Domain.ItemSubProcess.UpdateAllAntecessors(itemLevel)
+            End Function
+
         End Class
 
         Public Class Decisao
@@ -269,6 +277,45 @@ Partial Public Class Processo
 
             Public Shared Sub Update(ByRef decisaoInfo As Objects.Decisao)
                 Domain.Decisao.Update(decisaoInfo)
+            End Sub
+
+        End Class
+
+        Public Class Filtro
+
+            Public Shared Function GetInfo(filtroId As Integer, Optional preloadProperties As List(Of String) = Nothing) As Objects.Filtro
+                Return Domain.Filtro.GetInfo(filtroId, preloadProperties)
+            End Function
+
+            Public Shared Sub Update(filtroInfo As Objects.Filtro)
+                Domain.Filtro.Update(filtroInfo)
+            End Sub
+
+            ''' <summary>
+            ''' The rules (portal, area, access list) of a filter.
+            ''' </summary>
+            Public Class Item
+
+                Public Shared Function Create(ByRef itemInfo As Objects.FiltroItem) As Integer
+                    Return Domain.FiltroItem.Create(itemInfo)
+                End Function
+
+                Public Shared Sub Delete(itemId As Integer)
+                    Domain.FiltroItem.Delete(itemId)
+                End Sub
+
+            End Class
+
+        End Class
+
+        Public Class Observador
+
+            Public Shared Function GetInfo(observadorId As Integer) As Objects.Observador
+                Return Domain.Observador.GetInfo(observadorId)
+            End Function
+
+            Public Shared Sub Update(observadorInfo As Objects.Observador)
+                Domain.Observador.Update(observadorInfo)
             End Sub
 
         End Class

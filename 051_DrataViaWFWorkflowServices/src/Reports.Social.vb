@@ -3,7 +3,7 @@ Imports SocialObjects = DrataVia.WFWorkflow.Objects.Social
 Imports wfo = DrataVia.WFWorkflow.Objects
 
 
-Module Social
+Public Module Social
     Public Function List(ByVal user As Integer, ByVal start As DateTime, ByVal unreadOnly As Boolean, ByVal unreadComments As Boolean, ByVal flaggedOnly As Boolean, ByVal process As Integer?, ByVal page As Integer, Optional ByVal parent As Integer? = Nothing) As IEnumerable(Of SocialObjects.Message)
         Return WFSocial.List(user, start, unreadOnly, unreadComments, flaggedOnly, process, page, parent)
     End Function

@@ -23,6 +23,14 @@ Public Class Tools
         Return Domain.Tools.Dados.TrataCamposDinamicos(texto, itemParams)
     End Function
 
+    ''' <summary>
+    ''' True when the portal runs its new page template: the "Lorvavex.Content.UseNewTemplate" setting,
+    ''' or "ztemplate2022.aspx" as the default template (the rule of the portal's module settings page).
+    ''' </summary>
+    Public Shared Function IsNewTemplate() As Boolean
+        Return Library.Settings.GetSetting(Of Boolean)("Lorvavex.Content.UseNewTemplate", False) OrElse ValdaRex.Management.Settings.AppSettings.DefaultTemplate = "ztemplate2022.aspx"
+    End Function
+
     Public Shared Function GetDataValue(itemParams As ItemParametro, valuePath As String) As Object
         Return Domain.Tools.Dados.GetItemValue(itemParams, valuePath)
     End Function

@@ -12,4 +12,17 @@ Public Class Arquivo
     <DMPProperty("ARQ_C_EXTENSAO", Nothing, Nothing, False, False)> Public Property Extensao As String
     <DMPProperty("ARQ_C_LISTAACESSO", Nothing, Nothing, False, False)> Public Property ListaAcesso As String
     <DMPProperty("ARQ_C_ALIASANEXO", Nothing, Nothing, False, False)> Public Property AliasAnexo As String
+
+    ''' <summary>
+    ''' Equality uses the key only: the DataMapper takes an item it reads back with the same key for
+    ''' the one being saved.
+    ''' </summary>
+    Public Overrides Function Equals(obj As Object) As Boolean
+        Dim other As Arquivo = TryCast(obj, Arquivo)
+        Return other IsNot Nothing AndAlso other.AtividadeId = AtividadeId
+    End Function
+
+    Public Overrides Function GetHashCode() As Integer
+        Return AtividadeId
+    End Function
 End Class

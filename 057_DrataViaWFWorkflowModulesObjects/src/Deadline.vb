@@ -17,4 +17,17 @@ Public Class Deadline
     ''' Nome do prazo, preenchido pela tela para exibição; não é gravado.
     ''' </summary>
     Public Property NomePrazo As String
+
+    ''' <summary>
+    ''' Equality uses the key only: the DataMapper takes an item it reads back with the same key for
+    ''' the one being saved.
+    ''' </summary>
+    Public Overrides Function Equals(obj As Object) As Boolean
+        Dim other As Deadline = TryCast(obj, Deadline)
+        Return other IsNot Nothing AndAlso other.Id = Id
+    End Function
+
+    Public Overrides Function GetHashCode() As Integer
+        Return Id
+    End Function
 End Class

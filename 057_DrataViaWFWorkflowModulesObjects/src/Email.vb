@@ -18,4 +18,17 @@ Public Class Email
     <DMPProperty("EMA_C_ANEXOS", Nothing, Nothing, False, False)> Public Property Anexos As String
     <DMPProperty("EMA_N_EDITARCONTEUDO", Nothing, Nothing, False, False)> Public Property EditarConteudo As Boolean
     <DMPProperty("EMA_N_EDITARDESTINATARIOS", Nothing, Nothing, False, False)> Public Property EditarDestinatarios As Boolean
+
+    ''' <summary>
+    ''' Equality uses the key only: the DataMapper takes an item it reads back with the same key for
+    ''' the one being saved.
+    ''' </summary>
+    Public Overrides Function Equals(obj As Object) As Boolean
+        Dim other As Email = TryCast(obj, Email)
+        Return other IsNot Nothing AndAlso other.AtividadeId = AtividadeId
+    End Function
+
+    Public Overrides Function GetHashCode() As Integer
+        Return AtividadeId
+    End Function
 End Class

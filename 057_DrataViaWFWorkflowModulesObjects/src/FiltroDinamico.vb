@@ -12,4 +12,17 @@ Public Class FiltroDinamico
     <DMPProperty("FDI_C_FILTRO", Nothing, Nothing, False, False)> Public Property Filtro As String
     <DMPProperty("FDI_N_SUBSTITUIFILTRO", Nothing, Nothing, False, False)> Public Property SubstituiFiltro As Boolean
     <DMPProperty("FDI_C_TIPO", Nothing, Nothing, False, False)> Public Property Tipo As String
+
+    ''' <summary>
+    ''' Equality uses the key only: the DataMapper takes an item it reads back with the same key for
+    ''' the one being saved.
+    ''' </summary>
+    Public Overrides Function Equals(obj As Object) As Boolean
+        Dim other As FiltroDinamico = TryCast(obj, FiltroDinamico)
+        Return other IsNot Nothing AndAlso other.AtividadeId = AtividadeId
+    End Function
+
+    Public Overrides Function GetHashCode() As Integer
+        Return AtividadeId
+    End Function
 End Class

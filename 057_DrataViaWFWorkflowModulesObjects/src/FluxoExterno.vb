@@ -107,4 +107,31 @@ Public Class FluxoExterno
 
 #End Region
 
+#Region " Choices "
+
+    ''' <summary>Which item the called flow runs on (NovoItem).</summary>
+    Public Enum TipoItem As Short
+        Nenhum = 0
+        Novo = 1
+        Copia = 2
+        Existente = 3
+    End Enum
+
+    ''' <summary>How the execution of the called flow goes on for that item.</summary>
+    Public Enum TipoExecucao As Short
+        Nenhum = 0
+        Permanece = 1
+        Reset = 2
+        Adiciona = 3
+    End Enum
+
+    ''' <summary>Which attachments the called flow receives (PropagaAnexos).</summary>
+    Public Enum TipoPropagacao As Short
+        Limpa = 0
+        Configura = 1
+        Herda = 2
+    End Enum
+
+#End Region
+
 End Class

@@ -88,6 +88,14 @@ Public Class UserCodePythonConfig
         XmlArray = 4
         Json = 5
         JsonArray = 6
+
+        ' Names the domain's result handling reads the modes by.
+        SingleValue = Text
+        MultiValues = TextArray
+        SingleXML = Xml
+        MultiXML = XmlArray
+        SingleJSON = Json
+        MultiJSON = JsonArray
     End Enum
 
 End Class

@@ -102,6 +102,26 @@ Namespace Analytics
         MontarProcessos = 1
         MontarGrupos = 2
         MontarUsuarios = 3
+
+        ' Nomes usados pela área de trabalho e pelo Analytics (064); as listas de itens não montam nada aqui.
+        ExibirProcessos = MontarProcessos
+        Processo = MontarProcessos
+        Produto = MontarProcessos
+        ProcessSelectMyProcess = MontarProcessos
+        ExibirGrupos = MontarGrupos
+        ProcessSelectMyGroup = MontarGrupos
+        ExibirUsuarios = MontarUsuarios
+        ProcessSelectMyTeam = MontarUsuarios
+        Ambos = Nenhuma
+        Consultar = Nenhuma
+        Historico = Nenhuma
+        Itens = Nenhuma
+        ListaCaixaEntrada = Nenhuma
+        Tarefas = Nenhuma
+        ListaItensUsuario = Nenhuma
+        MeusItens = Nenhuma
+        ListaObservadores = Nenhuma
+        Observando = Nenhuma
     End Enum
 
     Public Enum RelationshipType
@@ -122,6 +142,27 @@ Namespace AreadeTrabalho
         MontarCaixaEntrada = 1
         MontarMeusItens = 2
         MontarObservadores = 3
+
+        ' Nomes usados pela área de trabalho e pelo Analytics (064); as escolhas de processos, grupos e
+        ' usuários não montam nenhuma lista aqui.
+        ListaCaixaEntrada = MontarCaixaEntrada
+        Tarefas = MontarCaixaEntrada
+        ListaItensUsuario = MontarMeusItens
+        MeusItens = MontarMeusItens
+        Itens = MontarMeusItens
+        ListaObservadores = MontarObservadores
+        Observando = MontarObservadores
+        Ambos = Nenhuma
+        Consultar = Nenhuma
+        Historico = Nenhuma
+        ExibirProcessos = Nenhuma
+        Processo = Nenhuma
+        Produto = Nenhuma
+        ProcessSelectMyProcess = Nenhuma
+        ExibirGrupos = Nenhuma
+        ProcessSelectMyGroup = Nenhuma
+        ExibirUsuarios = Nenhuma
+        ProcessSelectMyTeam = Nenhuma
     End Enum
 
 End Namespace

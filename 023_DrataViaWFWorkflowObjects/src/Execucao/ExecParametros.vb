@@ -36,6 +36,9 @@ Public Class ExecParametros
     ''' </remarks>
     Public Property DeviceInterface As Constantes.InterfaceType
     Public Property ChainedStepItemIds As List(Of Integer)
+    Public Sub New(item As ItemParametro, tipoOrigem As Constantes.ComponenteProcesso)
+        Me.New(item, tipoOrigem, 0, False)
+    End Sub
     Public Sub New(item As ItemParametro, tipoOrigem As Constantes.ComponenteProcesso, idOrigem As Integer, skipDuplicate As Boolean)
         ' The shorter constructors default to the Browser interface and user id 0.
         Me.New(item, tipoOrigem, idOrigem, skipDuplicate, Constantes.InterfaceType.Browser, 0)

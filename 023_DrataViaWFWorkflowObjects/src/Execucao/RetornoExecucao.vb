@@ -51,6 +51,10 @@ Public Class RetornoExecucao
         ObjetoFinalizado = ExecucaoOK
         ObjetoCancelado = CancelarProcessamento
         ObjetoComErro = Erro
+
+        ' Nomes lidos pela decisão executada como serviço (064 Decision).
+        PendenciaExecAtividade = AcoesPendentes
+        ChainedError = EncadearAtividade
     End Enum
 
     ''' <summary>

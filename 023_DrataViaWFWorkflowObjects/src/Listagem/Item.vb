@@ -81,6 +81,38 @@ Namespace Listagem
 
         Public Property DeadlineEtapa As DateTime?
 
+        ' Outros nomes lidos pelos painéis (Analytics, área de trabalho) para o SLA do processo e da etapa.
+        Public ReadOnly Property ProcessoSLAId As Integer
+            Get
+                Return SLAProcesso
+            End Get
+        End Property
+        Public ReadOnly Property SLAProcess As Integer
+            Get
+                Return SLAProcesso
+            End Get
+        End Property
+        Public ReadOnly Property BaseSLAProcess As Integer
+            Get
+                Return SLAProcesso
+            End Get
+        End Property
+        Public ReadOnly Property EtapaSLAId As Integer
+            Get
+                Return SLAEtapa
+            End Get
+        End Property
+        Public ReadOnly Property SLAStep As Integer
+            Get
+                Return SLAEtapa
+            End Get
+        End Property
+        Public ReadOnly Property BaseSLAStep As Integer
+            Get
+                Return SLAEtapa
+            End Get
+        End Property
+
         Public Property MarkerValue As String
 
     End Class

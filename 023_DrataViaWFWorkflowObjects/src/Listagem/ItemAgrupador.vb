@@ -7,6 +7,17 @@ Public Class ItemAgrupador
 	Public Property Id As String
 	Public Property Total As Integer
 	Public Property Color As String
+	' Outros nomes lidos pelos painéis (Analytics, área de trabalho) para a categoria.
+	Public ReadOnly Property Categoria As String
+		Get
+			Return Category
+		End Get
+	End Property
+	Public ReadOnly Property Field As String
+		Get
+			Return Category
+		End Get
+	End Property
 	''' <summary>
 	''' Stores the arguments exactly as given, with no checks, so a Nothing argument stays Nothing.
 	''' </summary>

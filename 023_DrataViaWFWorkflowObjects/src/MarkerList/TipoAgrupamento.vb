@@ -15,5 +15,11 @@ Namespace MarkerList
         AgrupamentoItens = Nenhum
         SEM_AGRUPAMENTO = Nenhum
         Conta = Contador
+
+        ' Nomes usados pela interface dos marcadores (064).
+        None = Nenhum
+        Count = Contador
+        Sum = Soma
+        Avg = Media
     End Enum
 End Namespace

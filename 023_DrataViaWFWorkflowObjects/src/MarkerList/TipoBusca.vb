@@ -18,5 +18,14 @@ Namespace MarkerList
         ' Buscas por seleção, obrigatória ou não (Markers.UpdateCheck.GetReportFilters).
         SelectOptional = Selecao
         SelectMandatory = Selecao
+
+        ' Nomes usados pela interface dos marcadores (064).
+        None = Nenhuma
+        [Select] = Selecao
+        Text = Texto
+        Value = Valor
+        NumRange = RangeNumero
+        DateRange = RangeData
+        [Boolean] = SimNao
     End Enum
 End Namespace

@@ -30,5 +30,15 @@ Namespace MarkerList
         Number = Numero
         Numerico = Numero
         Porcentual = Numero
+
+        ' Nomes usados pela interface dos marcadores (064).
+        None = Nenhum
+        Texto = Nenhum
+        Int32 = Inteiro
+        [Date] = Data
+        DateTime = DataHora
+        LinkItem = Link
+        Moeda = Financeiro
+        ReplaceCharacters = Replaceþ
     End Enum
 End Namespace

@@ -10,5 +10,11 @@ Namespace MarkerList
         Pizza = 1
         Coluna = 2
         Barra = 3
+
+        ' Nomes usados pela interface dos marcadores (064).
+        None = Nenhum
+        Pieset = Pizza
+        Column = Coluna
+        Bar = Barra
     End Enum
 End Namespace

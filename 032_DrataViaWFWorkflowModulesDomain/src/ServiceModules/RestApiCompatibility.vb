@@ -480,6 +480,25 @@ Namespace ServiceModules
             Return response
         End Function
 
+        ''' <summary>
+        ''' The response body as XML whose root is rootName: a JSON body is converted (each array
+        ''' wrapped in one element of "item" children, and the arrays found besides the last kept as
+        ''' extra attachments by SanitizeAnexoArrays); an XML body is taken as it is.
+        ''' </summary>
+        Private Function ParseApiResult(content As String, contentType As String, rootName As String) As String
+            If contentType.IndexOf("json", StringComparison.OrdinalIgnoreCase) < 0 Then
+                SanitizeAnexoArrays(Nothing, rootName, True)
+                Return SetRootName(content, rootName)
+            End If
+
+            Dim converter As New SingleArrayNodeXmlConverter() With {.DeserializeRootElementName = "result"}
+            ' The converter reads an object, so a body that is an array is put under "item".
+            Dim json As String = If(content.TrimStart().StartsWith("["), "{""item"":" & content & "}", content)
+            Dim doc As Xml.XmlDocument = JsonConvert.DeserializeObject(Of Xml.XmlDocument)(json, converter)
+            SanitizeAnexoArrays(converter._arrays, rootName, True)
+            Return SetRootName(doc.OuterXml, rootName)
+        End Function
+
         Private Function SanitizeElementName(name As String) As String
             ' Accents are removed and each run of characters other than ASCII letters and digits
             ' becomes one "_"; Nothing gives an empty string. Example: "Dados do Cliente!" gives
@@ -646,7 +665,7 @@ Namespace ServiceModules
         End Function
 
         Private Function ReadValue(value As String, context As ItemParametro) As String
-            Dim read As String = Tools.TrataCamposDinamicos(value, context)
+            Dim read As String = Services.Tools.TrataCamposDinamicos(value, context)
             Return read
 
         End Function

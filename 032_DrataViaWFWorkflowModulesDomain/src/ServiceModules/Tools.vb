@@ -36,7 +36,7 @@ Namespace ServiceModules
         Private Const SOAPConfigTAG As String = "SOAPServiceConfig"
         Private Const RESTConfigTAG As String = "RESTServiceConfig"
 
-        Public Function GetSOAPServiceConfig(activityId As Integer, dbValue As WebService) As SOAPServiceConfig
+        Public Function GetSOAPServiceConfig(activityId As Integer, dbValue As Objects.WebService) As SOAPServiceConfig
             Dim ServiceCfg As New SOAPServiceConfig() With {
                 .ActivityId = activityId,
                 .AttAlias = dbValue.AliasAnexo,
@@ -100,7 +100,7 @@ Namespace ServiceModules
         End Function
 
         Public Function GetOldParamValues(pValues As String) As Dictionary(Of String, String)
-            Dim oldWs As New WebService() With {
+            Dim oldWs As New Objects.WebService() With {
                 .Parameters = pValues
                 }
             Dim results As New Dictionary(Of String, String)
@@ -148,7 +148,7 @@ Namespace ServiceModules
         End Function
 
         Private Function GetSOAPServiceConfig(activityId As Integer) As SOAPServiceConfig
-            Dim dbValue As WebService = WebServiceCompatibility.GetInfo(activityId)
+            Dim dbValue As Objects.WebService = WebServiceCompatibility.GetInfo(activityId)
             If dbValue Is Nothing Then
                 Return Nothing
             End If
@@ -202,7 +202,7 @@ Namespace ServiceModules
                 Next
 
                 If currentExits?.Any = True Then
-                    For Each remove In currentExits
+                    For Each remove As AtividadeSaida In currentExits
                         AtividadeConfig.DeleteSaida(remove.Id)
                     Next
                 End If
@@ -408,7 +408,7 @@ Namespace ServiceModules
                         .ProcessoId = itemParams.ItemProcesso.ProcessoId,
                         .TipoAnexo = Constantes.TipoAnexo.Gerado,
                         .UserId = currentUser,
-                        .SubProcessId = GetSubProcessId(itemParams),
+                        .SubProcessId = Services.ItemProcesso.SubProcess.GetSubProcessId(itemParams),
                         .EtapaId = itemParams.StepId
                         }
                     Anexo.Create(attachment)
@@ -432,7 +432,7 @@ Namespace ServiceModules
                     .ProcessoId = itemParams.ItemProcesso.ProcessoId,
                     .TipoAnexo = Constantes.TipoAnexo.Gerado,
                     .UserId = currentUser,
-                    .SubProcessId = GetSubProcessId(itemParams),
+                    .SubProcessId = Services.ItemProcesso.SubProcess.GetSubProcessId(itemParams),
                     .EtapaId = itemParams.StepId
                     }
                 Anexo.Create(attachment)

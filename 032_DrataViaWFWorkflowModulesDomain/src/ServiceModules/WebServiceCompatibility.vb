@@ -10,30 +10,30 @@ Imports DrataVia.Objects
 Namespace ServiceModules
 	Public Module WebServiceCompatibility
 
-		Public Sub Create(ByRef item As WebService)
+		Public Sub Create(ByRef item As Objects.WebService)
 			' Object Layer
 
-			DBContext.AddItem(Of WebService)(item)
+			DBContext.AddItem(Of Objects.WebService)(item)
 		End Sub
 
-		Public Sub Update(ByVal item As WebService)
+		Public Sub Update(ByVal item As Objects.WebService)
 			' Object Layer
 
-			DBContext.UpdateItem(Of WebService)(item)
+			DBContext.UpdateItem(Of Objects.WebService)(item)
 		End Sub
 
-		Public Sub Delete(ByVal item As WebService)
+		Public Sub Delete(ByVal item As Objects.WebService)
 			' Object Layer 
 
 			Delete(item.Id)
 		End Sub
 
 		Public Sub Delete(ByVal itemId As Integer)
-			DBContext.DeleteItem(Of WebService)(itemId.ToString(), String.Empty, False)
+			DBContext.DeleteItem(Of Objects.WebService)(itemId.ToString(), String.Empty, False)
 		End Sub
 
-		Public Function GetInfo(ByVal itemId As Integer) As WebService
-			Return DBContext.GetItem(Of WebService)(itemId,,, CacheType.Undefined)
+		Public Function GetInfo(ByVal itemId As Integer) As Objects.WebService
+			Return DBContext.GetItem(Of Objects.WebService)(itemId,,, CacheType.Undefined)
 		End Function
 
 #Region " Serialization Methods "
@@ -122,10 +122,10 @@ Namespace ServiceModules
 				End If
 
 				If paramType.ToUpper.Contains("DATE") Then
-					Dim result As DateTime
-					If DateTime.TryParse(paramValue, result) = False Then
+					Dim result As System.DateTime
+					If System.DateTime.TryParse(paramValue, result) = False Then
 						' An unparsable date becomes the current time, not a fixed default.
-						Return DateTime.Now
+						Return System.DateTime.Now
 					Else
 						Return CDate(paramValue)
 					End If

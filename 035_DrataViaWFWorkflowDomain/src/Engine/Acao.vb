@@ -585,7 +585,7 @@ Public Module Acao
     ''' never escape: they are logged and the result is five years ahead, which keeps the action
     ''' stored but not run.
     ''' </summary>
-    Friend Function GetDateTimeExec(
+    Public Function GetDateTimeExec(
         ByVal itemParams As ItemParametro,
         ByVal etapaId As Integer,
         ByVal prazoId As Integer,

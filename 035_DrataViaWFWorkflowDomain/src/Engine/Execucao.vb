@@ -1206,9 +1206,6 @@ Public Module Execucao
                         GravaHistoricoFinal(execParams, execParams.ItemInfo.Etapa.Nome)
 
                         Return New WFExec.RetornoExecucao(WFExec.RetornoExecucao.TpRetorno.OK)
-                    Else
-
-                        Return New WFExec.RetornoExecucao(WFExec.RetornoExecucao.TpRetorno.OK)
                     End If
 
                 End If

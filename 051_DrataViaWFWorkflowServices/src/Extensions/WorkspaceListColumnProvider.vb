@@ -25,7 +25,7 @@ Namespace Extensions
         ''' </summary>
         ''' <param name="info">The workspace list item information.</param>
         ''' <returns>A Control object instance.</returns>
-        Protected Friend Overridable Function GetCellControl(info As WorkspaceListItemInfo) As Control
+        Public Overridable Function GetCellControl(info As WorkspaceListItemInfo) As Control
             ' A Nothing from GetCellContent becomes an empty literal, so an override of
             ' GetCellContent alone always yields a control.
             Return New LiteralControl() With {.Text = If(GetCellContent(info), String.Empty)}
@@ -57,17 +57,26 @@ Namespace Extensions
             ''' Any is Inbox Or MyItems Or Observed, 1 + 2 + 4 = 7; extend it when a mode is added.
             ''' </summary>
             Any = &H7
+            ' Nome usado pela área de trabalho (064) para a lista dos itens observados.
+            Observers = Observed
         End Enum
+
+        ''' <summary>
+        ''' Whether this column is processed by the given list mode (Mode holds it).
+        ''' </summary>
+        Public Function [Implements](listMode As WorkspaceListMode) As Boolean
+            Return (Mode And listMode) <> WorkspaceListMode.None
+        End Function
 
         ''' <summary>
         ''' Workspace List Column Title, this will be displayed on the column header.
         ''' </summary>
-        Protected Friend MustOverride ReadOnly Property ColumnTitle As String
+        Public MustOverride ReadOnly Property ColumnTitle As String
 
         ''' <summary>
         ''' Workspace List Column Key, this should be unique, it will identify each.
         ''' </summary>
-        Friend ReadOnly Property ColumnKey As String = String.Format("_PROVIDER_{0}", Guid.NewGuid.ToString())
+        Public ReadOnly Property ColumnKey As String = String.Format("_PROVIDER_{0}", Guid.NewGuid.ToString())
         Private _Mode As WorkspaceListMode = WorkspaceListMode.Any
 
         ''' <summary>
@@ -85,7 +94,7 @@ Namespace Extensions
                 End Get
             End Property
 
-            Friend Sub New(mode As WorkspaceListColumnProvider.WorkspaceListMode, item As Listagem.Item)
+            Public Sub New(mode As WorkspaceListColumnProvider.WorkspaceListMode, item As Listagem.Item)
                 _Mode = mode
                 _ItemWorkflowId = item.ItemWorkflowId
                 ' CInt converts EtapaItemId here, so a value that cannot become an Integer throws
@@ -142,7 +151,7 @@ Namespace Extensions
         ''' <summary>
         ''' Discovery runs through MEFHelper on each call; no list is cached in this class.
         ''' </summary>
-        Friend Shared Function ListProviders() As IEnumerable(Of WorkspaceListColumnProvider)
+        Public Shared Function ListProviders() As IEnumerable(Of WorkspaceListColumnProvider)
             Return DrataVia.Library.MEFHelper.List(Of WorkspaceListColumnProvider)(True)
         End Function
 

@@ -53,6 +53,24 @@ Namespace Listagens
 
 
         ''' <summary>
+        ''' Whether the current user may remove the message (its author, or a manager of the page).
+        ''' </summary>
+        Public Function UserCanDelete(messageId As Integer, Optional pageId As Integer = 0) As Boolean
+            Return Domain.Mensagens.UserCanDelete(messageId, pageId)
+        End Function
+
+        Public Sub Delete(messageId As Integer, Optional pageId As Integer = 0)
+            Domain.Mensagens.Delete(messageId, pageId)
+        End Sub
+
+        ''' <summary>
+        ''' Saves a reader's marks on a message (read, liked, flagged).
+        ''' </summary>
+        Public Sub UpdateReaders(ParamArray readers() As Objects.MensagemLeitores)
+            Domain.MensagemLeitores.Update(readers)
+        End Sub
+
+        ''' <summary>
         ''' Classe interna que gerencia a lista de destinadários de uma mensagem
         ''' </summary>
         ''' <remarks></remarks>

@@ -284,6 +284,19 @@ Namespace UI
                 End If
             End If
         End Sub
+
+        ''' <summary>
+        ''' Whether a due value typed in an editor fits its type (the engine's own check of due values);
+        ''' a due on workspace items also needs a numeric interval.
+        ''' </summary>
+        Protected Function ValidaPrazo(prazoTipo As Constantes.TipoPrazo, valorPrazo As String, intervalo As String) As Boolean
+            Try
+                Domain.Engine.Acao.ValidaPrazo(valorPrazo, prazoTipo)
+            Catch ex As Exception
+                Return False
+            End Try
+            Return prazoTipo <> Constantes.TipoPrazo.ItensAreaTrabalho OrElse IsNumeric(intervalo)
+        End Function
     End Class
 
 End Namespace

@@ -2,8 +2,7 @@ Imports DrataVia.WFWorkflow.Modules.Objects.ServiceModules
 
 Namespace ServiceModules
 ''' <summary>
-''' Holds a fixed title and value. Only Title is reachable through the interface, and Value stays
-''' private.
+''' Holds a fixed title and value, both read through the interface.
 ''' </summary>
 Friend Class BasicOutputActivityConfiguration
     Implements IOutputActivityConfiguration
@@ -14,7 +13,7 @@ Friend Class BasicOutputActivityConfiguration
     End Sub
 
     Private Property Title As String Implements IOutputActivityConfiguration.Title
-    Private Property Value As String
+    Private Property Value As String Implements IOutputActivityConfiguration.Value
 
 
 End Class

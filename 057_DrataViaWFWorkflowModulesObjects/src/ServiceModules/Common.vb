@@ -17,6 +17,7 @@ Namespace ServiceModules
 
     Interface IOutputActivityConfiguration
         Property Title As String
+        Property Value As String
     End Interface
 
     ''' <summary>

@@ -4,7 +4,7 @@ Friend Class ServiceExeptionOutputConfiguration
     Implements IOutputActivityConfiguration
 
     Public Property Title() As String Implements IOutputActivityConfiguration.Title
-    Friend Property Value() As String
+    Friend Property Value() As String Implements IOutputActivityConfiguration.Value
         Get
             ' A bound outside 100–599 makes this the catch-all output. For example, 400 and 499
             ' give "http-status: 400~499", while 0 and 500 give "exception".

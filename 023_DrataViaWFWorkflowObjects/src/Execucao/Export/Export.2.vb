@@ -20,6 +20,10 @@ Namespace Execucao.Export
         [Error] = 0
         WrongRelease = 1
         OK = 2
+
+        ' Nomes lidos pela importação de processos (064 ProcessoImport).
+        InvalidImportFile = [Error]
+        InvalidImportRelease = WrongRelease
     End Enum
 
 End Namespace

@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 Imports DrataVia.SelbeRa.WFWorkflow
-Namespace Global.DrataVia.SelbeRa.ElvaNo
+Namespace Global.DrataVia.SelbeRa.WFWorkflow
 Partial Public Class Migracao
 
     '''<summary>

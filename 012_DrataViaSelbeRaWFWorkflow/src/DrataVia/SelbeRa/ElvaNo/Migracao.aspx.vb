@@ -1,7 +1,7 @@
 Imports DrataVia.SelbeRa.WFWorkflow
 Imports System.Web.UI
 
-Namespace Global.DrataVia.SelbeRa.ElvaNo
+Namespace Global.DrataVia.SelbeRa.WFWorkflow
 Public Class Migracao
     Inherits System.Web.UI.Page
 
@@ -12,8 +12,8 @@ Public Class Migracao
     End Sub
 
     Private Sub PrepareMigration()
-        For Each p As DrataVia.ElvaNo.Objects.Processo In DrataVia.ElvaNo.Services.Processo.List(0, False)
-            If p.Id <> 1 AndAlso Not DrataVia.ElvaNo.Services.GPS.HasProcessGPS(p.Id) Then
+        For Each p As DrataVia.WFWorkflow.Objects.Processo In DrataVia.WFWorkflow.Services.Processo.List(0, False)
+            If p.Id <> 1 AndAlso Not DrataVia.WFWorkflow.Services.GPS.HasProcessGPS(p.Id) Then
                 Me.phProcessos.Controls.Add(New LiteralControl(String.Format("{0} / {1} <br />", p.Nome, p.Alias)))
             End If
         Next
@@ -55,28 +55,28 @@ Public Class Migracao
 
     Private Sub ExecutarMigracao(ByVal forcarExecucao As Boolean)
         'Prazos
-        Dim processList As IEnumerable(Of DrataVia.ElvaNo.Objects.Processo) = DrataVia.ElvaNo.Services.Processo.List(0, False)
-        Dim stagesSla As IEnumerable(Of DrataVia.ElvaNo.Objects.EtapaSla) = DrataVia.ElvaNo.Services.Processo.Configuration.SLA.List()
-        Dim ordemEtapaPrazoAdicao As DrataVia.ElvaNo.Objects.EtapaSla = stagesSla.Where(Function(s) s.GeraAtraso).Select(Function(s) s).FirstOrDefault
-        Dim ordemEtapaPrazoConclusao As DrataVia.ElvaNo.Objects.EtapaSla = Nothing
+        Dim processList As IEnumerable(Of DrataVia.WFWorkflow.Objects.Processo) = DrataVia.WFWorkflow.Services.Processo.List(0, False)
+        Dim stagesSla As IEnumerable(Of DrataVia.WFWorkflow.Objects.EtapaSla) = DrataVia.WFWorkflow.Services.Processo.Configuration.SLA.List()
+        Dim ordemEtapaPrazoAdicao As DrataVia.WFWorkflow.Objects.EtapaSla = stagesSla.Where(Function(s) s.GeraAtraso).Select(Function(s) s).FirstOrDefault
+        Dim ordemEtapaPrazoConclusao As DrataVia.WFWorkflow.Objects.EtapaSla = Nothing
         If ordemEtapaPrazoAdicao IsNot Nothing Then
             ordemEtapaPrazoConclusao = stagesSla.Where(Function(s) s.Ordem < ordemEtapaPrazoAdicao.Ordem).Select(Function(s) s).OrderByDescending(Function(s) s.Ordem).FirstOrDefault
         End If
         Me.lblProcesses.Text = "Resultado da migração dos processos:"
         Me.lblForms.Text = "Resultado da migração dos formulários:"
         'Verifica se o módulo de prazos está instalado!
-        Dim modPrazos As DrataVia.ElvaNo.Objects.Modulo = DrataVia.ElvaNo.Services.Configuration.Modulo.GetInfo("C54FD91E-6D86-488E-B448-F2BEED66537D")
+        Dim modPrazos As DrataVia.WFWorkflow.Objects.Modulo = DrataVia.WFWorkflow.Services.Configuration.Modulo.GetInfo("C54FD91E-6D86-488E-B448-F2BEED66537D")
         'Verifica se já existe o campo novo na tabela.
         Dim sqlcmd As String = "SELECT COUNT(*) FROM SYSCOLUMNS WHERE ID = OBJECT_ID('WPRO_PROCESSO') AND NAME = 'PRO_N_PRAZO'"
         Dim sqlkmd As New DrataVia.DataAccess.Controls.DACommand() With {.CommandText = sqlcmd, .CommandType = CommandType.Text}
         If DrataVia.DataAccess.DAContext.ExecuteScalar("ElvaNo", sqlkmd, "") <> 0 Then
-            For Each p As DrataVia.ElvaNo.Objects.Processo In processList.Where(Function(process) process.Id > 1).Select(Function(process) process)
+            For Each p As DrataVia.WFWorkflow.Objects.Processo In processList.Where(Function(process) process.Id > 1).Select(Function(process) process)
                 Try
                     If String.IsNullOrWhiteSpace(p.Alias) Then
                         p.Alias = DrataVia.Library.Text.ClearString(p.Nome)
-                        DrataVia.ElvaNo.Services.Processo.Update(p)
+                        DrataVia.WFWorkflow.Services.Processo.Update(p)
                     End If
-                    If Not forcarExecucao AndAlso DrataVia.ElvaNo.Services.GPS.HasProcessGPS(p.Id) Then
+                    If Not forcarExecucao AndAlso DrataVia.WFWorkflow.Services.GPS.HasProcessGPS(p.Id) Then
                         Continue For
                     End If
                     'Migração de Prazos
@@ -118,7 +118,7 @@ Public Class Migracao
                                 Else
                                     deadlineText = dynamicDeadline
                                 End If
-                                Dim initialStage As DrataVia.ElvaNo.Objects.EtapaProcesso = DrataVia.ElvaNo.Services.Processo.Configuration.Etapa.GetInfo(p.EtaInicial)
+                                Dim initialStage As DrataVia.WFWorkflow.Objects.EtapaProcesso = DrataVia.WFWorkflow.Services.Processo.Configuration.Etapa.GetInfo(p.EtaInicial)
                                 If initialStage IsNot Nothing AndAlso initialStage.Id Then
                                     initialStage.AddConfig(String.Format("SLA_{0}", ordemEtapaPrazoAdicao.Id), deadlineText)
                                     initialStage.AddConfig(String.Format("SLA_{0}_TYPE", ordemEtapaPrazoAdicao.Id), slaType)
@@ -127,26 +127,26 @@ Public Class Migracao
                                     initialStage.AddConfig(String.Format("SLA_{0}", ordemEtapaPrazoConclusao.Id), deadlineTextRevisao)
                                     initialStage.AddConfig(String.Format("SLA_{0}_TYPE", ordemEtapaPrazoConclusao.Id), slaType)
                                 End If
-                                DrataVia.ElvaNo.Services.Processo.Configuration.Etapa.Update(initialStage)
+                                DrataVia.WFWorkflow.Services.Processo.Configuration.Etapa.Update(initialStage)
                             End If
                         End If
                         'Migração de prazos composto
                         If modPrazos IsNot Nothing Then
-                            Dim stageList As IEnumerable(Of DrataVia.ElvaNo.Objects.EtapaProcesso) = DrataVia.ElvaNo.Services.Processo.Configuration.Etapa.List(p.Id)
+                            Dim stageList As IEnumerable(Of DrataVia.WFWorkflow.Objects.EtapaProcesso) = DrataVia.WFWorkflow.Services.Processo.Configuration.Etapa.List(p.Id)
                             If stageList IsNot Nothing Then
-                                For Each stage As DrataVia.ElvaNo.Objects.EtapaProcesso In stageList
-                                    Dim prazoList As IEnumerable(Of DrataVia.ElvaNo.Objects.Prazo) = DrataVia.ElvaNo.Services.Processo.Configuration.Prazo.List(stage.Id)
+                                For Each stage As DrataVia.WFWorkflow.Objects.EtapaProcesso In stageList
+                                    Dim prazoList As IEnumerable(Of DrataVia.WFWorkflow.Objects.Prazo) = DrataVia.WFWorkflow.Services.Processo.Configuration.Prazo.List(stage.Id)
                                     If prazoList IsNot Nothing Then
-                                        For Each p1 As DrataVia.ElvaNo.Objects.Prazo In prazoList.Where(Function(prz) prz.ModuloId = modPrazos.Id).Select(Function(prz) prz)
-                                            Dim atividade As DrataVia.ElvaNo.Objects.Atividade = DrataVia.ElvaNo.Services.Processo.Configuration.Atividade.GetInfo(p1.ParamAcao)
+                                        For Each p1 As DrataVia.WFWorkflow.Objects.Prazo In prazoList.Where(Function(prz) prz.ModuloId = modPrazos.Id).Select(Function(prz) prz)
+                                            Dim atividade As DrataVia.WFWorkflow.Objects.Atividade = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(p1.ParamAcao)
                                             If atividade IsNot Nothing Then
                                                 Dim slaitem As String = atividade.LeConfiguracao(Of String)("slaitem", String.Empty)
                                                 If Not String.IsNullOrWhiteSpace(slaitem) Then
                                                     atividade.GravaConfiguracao("slaitem", String.Empty)
-                                                    DrataVia.ElvaNo.Services.Processo.Configuration.Atividade.Update(atividade)
+                                                    DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.Update(atividade)
                                                     stage.AddConfig(String.Format("SLA_{0}", slaitem), p1.Valor)
                                                     stage.AddConfig(String.Format("SLA_{0}_TYPE", slaitem), p1.Tipo)
-                                                    DrataVia.ElvaNo.Services.Processo.Configuration.Etapa.Update(stage)
+                                                    DrataVia.WFWorkflow.Services.Processo.Configuration.Etapa.Update(stage)
                                                 End If
                                             End If
                                         Next
@@ -155,9 +155,9 @@ Public Class Migracao
                             End If
                         End If
                         'List obsoletas
-                        Dim listActivity As IEnumerable(Of DrataVia.ElvaNo.Objects.Atividade) = DrataVia.ElvaNo.Services.Processo.Configuration.Atividade.List(p.Id, "", "C54FD91E-6D86-488E-B448-F2BEED66537D", Nothing)
+                        Dim listActivity As IEnumerable(Of DrataVia.WFWorkflow.Objects.Atividade) = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.List(p.Id, "", "C54FD91E-6D86-488E-B448-F2BEED66537D", Nothing)
                         If listActivity IsNot Nothing Then
-                            For Each atv As DrataVia.ElvaNo.Objects.Atividade In listActivity
+                            For Each atv As DrataVia.WFWorkflow.Objects.Atividade In listActivity
                                 Dim slaItemText As String = atv.LeConfiguracao(Of String)("slaitem", String.Empty)
                                 If Not String.IsNullOrWhiteSpace(slaItemText) AndAlso CInt(slaItemText) > 0 Then
                                     Me.phResult.Controls.Add(New LiteralControl(String.Format("<span style=""color:red"">A atividade {0}[{1}] no processo {2}[{3}] tem uma configuração de SLA que deve ser revista!<br />", atv.Nome, atv.Id, p.Nome, p.Id)))
@@ -169,8 +169,8 @@ Public Class Migracao
                             Next
                         End If
                     End If
-                    If Not DrataVia.ElvaNo.Services.GPS.HasProcessGPS(p.Id) Then
-                        DrataVia.ElvaNo.Services.GPS.AddProcessGPS(New DrataVia.ElvaNo.Objects.ProcessGPSView() With {.Identifier = Guid.NewGuid.ToString, .ProcessId = p.Id, .ProviderIdentifier = "BE4FC432-8B7D-444B-BD41-6B2DEC60F119", .AccessList = String.Empty, .Configuration = String.Empty, .Name = "GPS", .Priority = -1})
+                    If Not DrataVia.WFWorkflow.Services.GPS.HasProcessGPS(p.Id) Then
+                        DrataVia.WFWorkflow.Services.GPS.AddProcessGPS(New DrataVia.WFWorkflow.Objects.ProcessGPSView() With {.Identifier = Guid.NewGuid.ToString, .ProcessId = p.Id, .ProviderIdentifier = "BE4FC432-8B7D-444B-BD41-6B2DEC60F119", .AccessList = String.Empty, .Configuration = String.Empty, .Name = "GPS", .Priority = -1})
                     End If
                     Me.phProcessos.Controls.Add(New LiteralControl(String.Format("{0} / {1} migrado com sucesso! <br />", p.Nome, p.Alias)))
                 Catch ex As Exception
@@ -180,7 +180,7 @@ Public Class Migracao
             Next
         End If
         'SubProcesso
-        If DrataVia.ElvaNo.Services.Processo.Configuration.SubProcess.UpdateAntecessors() > 0 Then
+        If DrataVia.WFWorkflow.Services.Processo.Configuration.SubProcess.UpdateAntecessors() > 0 Then
             Me.phProcessos.Controls.Add(New LiteralControl("Antecessores de subprocesso atualizados com sucesso! <br />"))
         End If
         'POG-8044 - Todos os Forms novos estão no UserForms!!!!!

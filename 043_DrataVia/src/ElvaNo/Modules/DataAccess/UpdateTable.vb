@@ -1,8 +1,8 @@
 Imports System.Data.SqlClient
 Imports DrataVia.DataAccess
-Imports DrataVia.ElvaNo.Modules.Objects.UserCodeConfig
+Imports DrataVia.WFWorkflow.Modules.Objects.UserCodeConfig
 
-Namespace ElvaNo.Modules.DataAccess
+Namespace WFWorkflow.Modules.DataAccess
     Partial Public Class UpdateTable
 
     End Class

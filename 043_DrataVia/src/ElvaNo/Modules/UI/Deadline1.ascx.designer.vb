@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Namespace ElvaNo.Modules.UI
+Namespace WFWorkflow.Modules.UI
 Partial Public Class Deadline1
 
     '''<summary>

@@ -1,18 +1,18 @@
 Imports DrataVia.ValdaRex.Management
-Imports DrataVia.ElvaNo.Modules.Domain
+Imports DrataVia.WFWorkflow.Modules.Domain
 Imports System.Web.UI.WebControls
-Imports DrataVia.ElvaNo.Objects.Execucao
-Imports DrataVia.ElvaNo.Objects
-Imports DrataVia.ElvaNo.Objects.Constantes
-Imports DrataVia.ElvaNo.Objects.Interfaces
+Imports DrataVia.WFWorkflow.Objects.Execucao
+Imports DrataVia.WFWorkflow.Objects
+Imports DrataVia.WFWorkflow.Objects.Constantes
+Imports DrataVia.WFWorkflow.Objects.Interfaces
 Imports System.Text
-Imports DrataVia.ElvaNo.Objects.Constantes.Importacao
-Imports DrataVia.ElvaNo.Services
-Imports DrataVia.ElvaNo.Services.Processo
-Imports DrataVia.ElvaNo.Modules.Objects
-Imports DrataVia.ElvaNo.Services.UI
+Imports DrataVia.WFWorkflow.Objects.Constantes.Importacao
+Imports DrataVia.WFWorkflow.Services
+Imports DrataVia.WFWorkflow.Services.Processo
+Imports DrataVia.WFWorkflow.Modules.Objects
+Imports DrataVia.WFWorkflow.Services.UI
 
-Namespace ElvaNo.Modules.UI
+Namespace WFWorkflow.Modules.UI
 Partial Public Class Deadline1
     Inherits LorvavexComponentFactory
     Implements IWFLModule
@@ -146,7 +146,7 @@ Partial Public Class Deadline1
                 Dim valueParam As Object = Nothing
 
                 If itemInfo IsNot Nothing Then
-                    valueParam = Tools.GetDataValue(itemInfo, idList(i))
+                    valueParam = Services.Tools.GetDataValue(itemInfo, idList(i))
                 Else
                     valueParam = idList(i)
                 End If
@@ -163,7 +163,7 @@ Partial Public Class Deadline1
     End Function
 
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
         Try
             Dim deadlines As IEnumerable(Of Modules.Objects.Deadline) = Domain.Deadline.List(ExecParams.ItemInfo.AtividadeId)
 
@@ -178,7 +178,7 @@ Partial Public Class Deadline1
                     Throw New Exception(String.Format("Interface needed for activity {0}", ExecParams.ItemInfo.AtividadeId))
                 End If
 
-                Dim valueParam As Object = Tools.GetDataValue(ExecParams.ItemInfo, deadlineItem.ValorDinamico)
+                Dim valueParam As Object = Services.Tools.GetDataValue(ExecParams.ItemInfo, deadlineItem.ValorDinamico)
                 If valueParam Is Nothing OrElse Not IsDate(valueParam) Then
                     Throw New Exception(String.Format("Interface needed for activity {0} the date received is not valid {1} [{2}]", ExecParams.ItemInfo.AtividadeId, deadlineItem.ValorDinamico, valueParam))
                 End If
@@ -230,7 +230,7 @@ Partial Public Class Deadline1
             prazoINfo = Configuration.Prazo.GetInfo(deadlineItem.PrazoId)
 
             If Not String.IsNullOrWhiteSpace(deadlineItem.ValorDinamico) Then
-                Dim valueParam As Object = Tools.GetDataValue(ItemParams, deadlineItem.ValorDinamico)
+                Dim valueParam As Object = Services.Tools.GetDataValue(ItemParams, deadlineItem.ValorDinamico)
                 If valueParam IsNot Nothing AndAlso IsDate(valueParam) Then
                     CriaAcaoItem(prazoINfo, CDate(valueParam), ItemParams)
                     _presetUsed = True

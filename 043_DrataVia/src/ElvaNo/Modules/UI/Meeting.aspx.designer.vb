@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 
-Namespace ElvaNo.Modules.UI
+Namespace WFWorkflow.Modules.UI
 Partial Public Class Meeting
 
     '''<summary>
@@ -93,7 +93,7 @@ Partial Public Class Meeting
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ddlStartDate As Global.DrataVia.ElvaNo.Services.UI.LorvavexContextList
+    Protected WithEvents ddlStartDate As Global.DrataVia.WFWorkflow.Services.UI.LorvavexContextList
 
     '''<summary>
     '''lblEndDate control.
@@ -111,7 +111,7 @@ Partial Public Class Meeting
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ddlEndDate As Global.DrataVia.ElvaNo.Services.UI.LorvavexContextList
+    Protected WithEvents ddlEndDate As Global.DrataVia.WFWorkflow.Services.UI.LorvavexContextList
 
     '''<summary>
     '''lblLocation control.
@@ -129,7 +129,7 @@ Partial Public Class Meeting
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ddlLocation As Global.DrataVia.ElvaNo.Services.UI.LorvavexContextList
+    Protected WithEvents ddlLocation As Global.DrataVia.WFWorkflow.Services.UI.LorvavexContextList
 
     '''<summary>
     '''EmailInfo control.
@@ -138,7 +138,7 @@ Partial Public Class Meeting
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents EmailInfo As Global.DrataVia.ElvaNo.UI.EmailEdit
+    Protected WithEvents EmailInfo As Global.DrataVia.WFWorkflow.UI.EmailEdit
 
     '''<summary>
     '''btnok control.

@@ -1,14 +1,14 @@
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
-Imports DrataVia.ElvaNo.Objects
-Imports DrataVia.ElvaNo.Services.EmailNotifications
-Imports DrataVia.ElvaNo.Services.UI
+Imports DrataVia.WFWorkflow.Objects
+Imports DrataVia.WFWorkflow.Services.EmailNotifications
+Imports DrataVia.WFWorkflow.Services.UI
 Imports Glossary = DrataVia.Globalization.Glossary
-Imports DM = DrataVia.ElvaNo.Modules.Domain
-Imports DataObjects = DrataVia.ElvaNo.Modules.Objects
+Imports DM = DrataVia.WFWorkflow.Modules.Domain
+Imports DataObjects = DrataVia.WFWorkflow.Modules.Objects
 
-Namespace ElvaNo.Modules.UI
+Namespace WFWorkflow.Modules.UI
 ''' <summary>
 ''' Editor page for a meeting-invitation email step: it edits the step name and stores the sender,
 ''' dates, location and message in the step's email record.
@@ -48,13 +48,13 @@ Public Class Meeting
         Me.chkdestinatarios.Text = Me.GetText("allowappend")
         Me.lblsender.Text = Me.GetText("sender")
         Me.lblStartDate.Text = Me.GetTextMain("startdate")
-        Me.ddlStartDate.EmptyMessage = DrataVia.ElvaNo.Services.MngGlossary.GetText("dateformat") & " hh:mm"
+        Me.ddlStartDate.EmptyMessage = DrataVia.WFWorkflow.Services.MngGlossary.GetText("dateformat") & " hh:mm"
         Me.lblEndDate.Text = Me.GetTextMain("enddate")
         Me.ddlEndDate.EmptyMessage = Me.ddlStartDate.EmptyMessage
         Me.lblLocation.Text = Me.GetText("location")
     End Sub
     Private Function GetTextMain(itemKey As String) As String
-        Return DrataVia.ElvaNo.Services.MngGlossary.GetText(itemKey)
+        Return DrataVia.WFWorkflow.Services.MngGlossary.GetText(itemKey)
     End Function
     Private Function GetText(itemKey As String) As String
         Return DM.MngGlossary.GetText(itemKey)
@@ -98,7 +98,7 @@ Public Class Meeting
 
 
     Private Sub RecuperaItem()
-        Dim item = DrataVia.ElvaNo.Services.Processo.Configuration.Atividade.GetInfo(Me.ItemId)
+        Dim item = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(Me.ItemId)
         If (item Is Nothing OrElse item.Id < 1) Then Me.CancelWindow()
 
         Me.txtnome.text = item.Nome
@@ -113,7 +113,7 @@ Public Class Meeting
 
         Me.txtsender.Text = infoEmail.Sender
 
-        Dim emailData As New Email
+        Dim emailData As New WFWorkflow.Objects.Email
         emailData.Destinatarios = infoEmail.Destinatarios
         emailData.DestinatariosCopia = infoEmail.DestinatariosCopia
         emailData.DestinatariosCopiaOculta = infoEmail.DestinatariosCopiaOculta
@@ -166,7 +166,7 @@ Public Class Meeting
             Exit Sub
         End If
 
-        Dim item = DrataVia.ElvaNo.Services.Processo.Configuration.Atividade.GetInfo(Me.ItemId)
+        Dim item = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(Me.ItemId)
         If (item Is Nothing OrElse item.Id < 1) Then Me.CancelWindow()
 
         item.Nome = txtnome.Text
@@ -174,7 +174,7 @@ Public Class Meeting
         Try
             ' The step name is saved before the invitation is checked, so a rejected date or
             ' location still leaves the rename stored.
-            DrataVia.ElvaNo.Services.Processo.Configuration.Atividade.Update(item)
+            DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.Update(item)
         Catch ex As Exception
             Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & String.Format(Glossary.GetText("errupdatem"), Glossary.GetText("email")) & "');", True)
             Exit Sub
@@ -202,14 +202,14 @@ Public Class Meeting
             End If
 
             Dim cria = False
-            Dim infoEmail = DrataVia.ElvaNo.Modules.Domain.Email.GetInfo(Me.ItemId)
+            Dim infoEmail = DrataVia.WFWorkflow.Modules.Domain.Email.GetInfo(Me.ItemId)
             ' A record whose AtividadeId is below 1 is treated as absent and created rather than
             ' updated.
             If (infoEmail Is Nothing OrElse infoEmail.AtividadeId < 1) Then
-                infoEmail = New DrataVia.ElvaNo.Modules.Objects.Email
+                infoEmail = New DrataVia.WFWorkflow.Modules.Objects.Email
                 cria = True
             End If
-            Dim emailObj As Email = Me.EmailInfo.GetEmailObject(Me.chkdestinatarios.Checked)
+            Dim emailObj As WFWorkflow.Objects.Email = Me.EmailInfo.GetEmailObject(Me.chkdestinatarios.Checked)
             ' Nothing is saved when the email editor returns no object.
             If (emailObj Is Nothing) Then Exit Sub
 
@@ -233,8 +233,8 @@ Public Class Meeting
             infoEmail.Texto = config.ToString
 
             If (Not cria) Then
-                DrataVia.ElvaNo.Modules.Domain.Email.Update(infoEmail)
-            ElseIf (DrataVia.ElvaNo.Modules.Domain.Email.Create(infoEmail) < 1) Then
+                DrataVia.WFWorkflow.Modules.Domain.Email.Update(infoEmail)
+            ElseIf (DrataVia.WFWorkflow.Modules.Domain.Email.Create(infoEmail) < 1) Then
                 ' Thrown so that the Catch logs it and shows the update error.
                 Throw New Exception("Error creating email record!")
             End If

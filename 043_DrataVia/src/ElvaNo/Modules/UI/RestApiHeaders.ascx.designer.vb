@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 
-Namespace ElvaNo.Modules.UI
+Namespace WFWorkflow.Modules.UI
 '''<summary>
 '''Clase RestApiHeaders.
 '''</summary>

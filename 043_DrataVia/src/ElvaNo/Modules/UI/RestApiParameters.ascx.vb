@@ -1,9 +1,9 @@
 Imports System.Web.UI
 Imports DrataVia.Library
 Imports System.Web.UI.WebControls
-Imports DrataVia.ElvaNo.Modules.Domain.MngGlossary
+Imports DrataVia.WFWorkflow.Modules.Domain.MngGlossary
 
-Namespace ElvaNo.Modules.UI
+Namespace WFWorkflow.Modules.UI
 ''' <summary>
 ''' Edits REST parameters as repeater rows. The list is never stored: it is rebuilt from the row
 ''' controls, so the rows are the only state that survives postbacks.

@@ -1,9 +1,9 @@
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports DrataVia.ElvaNo.Modules.Domain.MngGlossary
-Imports DrataVia.ElvaNo.Modules.Objects.UserCodeConfig
+Imports DrataVia.WFWorkflow.Modules.Domain.MngGlossary
+Imports DrataVia.WFWorkflow.Modules.Objects.UserCodeConfig
 
-Namespace ElvaNo.Modules.UI
+Namespace WFWorkflow.Modules.UI
 ''' <summary>
 ''' Shows custom-code action parameters with their generated signatures. Row data lives in hidden
 ''' fields, and the signatures are carried in ViewState.

@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 
-Namespace ElvaNo.Modules.UI
+Namespace WFWorkflow.Modules.UI
 Partial Public Class FileManagement
 
     '''<summary>
@@ -57,7 +57,7 @@ Partial Public Class FileManagement
     '''Campo gerado automaticamente.
     '''Modificar a declaração do campo, movendo-a do arquivo de designer ao arquivo code-behind.
     '''</remarks>
-    Protected WithEvents HTMLContent As Global.DrataVia.ElvaNo.Services.UI.LorvavexHTMLEditor
+    Protected WithEvents HTMLContent As Global.DrataVia.WFWorkflow.Services.UI.LorvavexHTMLEditor
 
     '''<summary>
     '''Controle btnok.

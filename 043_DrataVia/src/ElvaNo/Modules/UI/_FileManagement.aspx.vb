@@ -1,14 +1,14 @@
-Imports DrataVia.ElvaNo.Objects
-Imports DrataVia.ElvaNo.Services
-Imports DrataVia.ElvaNo.Services.Processo
-Imports DrataVia.ElvaNo.Services.UI
-Imports DrataVia.ElvaNo.Modules.Objects
-Imports DrataVia.ElvaNo.Modules.Domain
+Imports DrataVia.WFWorkflow.Objects
+Imports DrataVia.WFWorkflow.Services
+Imports DrataVia.WFWorkflow.Services.Processo
+Imports DrataVia.WFWorkflow.Services.UI
+Imports DrataVia.WFWorkflow.Modules.Objects
+Imports DrataVia.WFWorkflow.Modules.Domain
 Imports DrataVia.Globalization
-Imports DrataVia.ElvaNo.Modules.Objects.Extensions
-Imports DrataVia.ElvaNo.Modules.UI
+Imports DrataVia.WFWorkflow.Modules.Objects.Extensions
+Imports DrataVia.WFWorkflow.Modules.UI
 
-Namespace ElvaNo.Modules.UI
+Namespace WFWorkflow.Modules.UI
 Partial Class FileManagement
     Inherits ComponentEditorFactory
 
@@ -53,7 +53,7 @@ Partial Class FileManagement
     Private Sub RecuperaItem()
 
         ' Recupera o registro
-        Dim atv As Atividade = DrataVia.ElvaNo.Services.Processo.Configuration.Atividade.GetInfo(ItemId)
+        Dim atv As Atividade = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(ItemId)
 
         ' Verifica a existência da atividade
         If atv Is Nothing OrElse atv.Id < 1 Then
@@ -64,7 +64,7 @@ Partial Class FileManagement
         txtnome.Text = atv.Nome
 
         ' Recupera o conteúdo complementar
-        Dim vo As DrataVia.ElvaNo.Modules.Objects.Texto = DrataVia.ElvaNo.Modules.Domain.Texto.GetInfo(ItemId)
+        Dim vo As DrataVia.WFWorkflow.Modules.Objects.Texto = DrataVia.WFWorkflow.Modules.Domain.Texto.GetInfo(ItemId)
 
         ' Verifica se o Valor Complementar existe
         If Not vo Is Nothing AndAlso vo.AtividadeId >= 1 Then
@@ -80,7 +80,7 @@ Partial Class FileManagement
 
         ' The step is read again from the store, so only Nome changes and its other fields keep
         ' their stored values.
-        Dim vo As Atividade = DrataVia.ElvaNo.Services.Processo.Configuration.Atividade.GetInfo(ItemId)
+        Dim vo As Atividade = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(ItemId)
 
 
         ' Verifica a existência da atividade
@@ -93,7 +93,7 @@ Partial Class FileManagement
 
         ' Atualiza a atividade
         Try
-            DrataVia.ElvaNo.Services.Processo.Configuration.Atividade.Update(vo)
+            DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.Update(vo)
         Catch ex As Exception
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & String.Format(Glossary.GetText("errupdatem"), MngGlossary.GetText("message")) & "');", True)
             ' Leaving here means the text is never saved when the step update fails.
@@ -101,7 +101,7 @@ Partial Class FileManagement
         End Try
 
         ' Recupera o Valor complementar
-        Dim pc As DrataVia.ElvaNo.Modules.Objects.Texto = DrataVia.ElvaNo.Modules.Domain.Texto.GetInfo(ItemId)
+        Dim pc As DrataVia.WFWorkflow.Modules.Objects.Texto = DrataVia.WFWorkflow.Modules.Domain.Texto.GetInfo(ItemId)
         Dim created As Boolean = False
 
         ' Cria o Valor complementar caso não tenha
@@ -109,7 +109,7 @@ Partial Class FileManagement
             ' A text record with AtividadeId below 1 counts as absent and is replaced by a new
             ' object that gets created.
             created = True
-            pc = New DrataVia.ElvaNo.Modules.Objects.Texto
+            pc = New DrataVia.WFWorkflow.Modules.Objects.Texto
         End If
 
         ' atribui os valores
@@ -121,7 +121,7 @@ Partial Class FileManagement
         ' Grava
         If created Then
             ' Create
-            If DrataVia.ElvaNo.Modules.Domain.Texto.Create(pc) > 0 Then
+            If DrataVia.WFWorkflow.Modules.Domain.Texto.Create(pc) > 0 Then
                 ' Create returning 0 or less falls through to the shared error alert below.
                 CloseAndRefresh()
                 Exit Sub
@@ -130,7 +130,7 @@ Partial Class FileManagement
             ' Update
             Try
                 ' An exception here also falls through to the shared error alert below.
-                DrataVia.ElvaNo.Modules.Domain.Texto.Update(pc)
+                DrataVia.WFWorkflow.Modules.Domain.Texto.Update(pc)
                 CloseAndRefresh()
                 Exit Sub
             Catch ex As Exception

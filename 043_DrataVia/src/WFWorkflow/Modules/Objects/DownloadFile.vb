@@ -1,4 +1,4 @@
-Namespace WFWorkflow.Modules.Objects
+Namespace Global.DrataVia.WFWorkflow.Modules.Objects
 Public Class DownloadFile
     Inherits DrataVia.Library.Objects.BasicObject
 

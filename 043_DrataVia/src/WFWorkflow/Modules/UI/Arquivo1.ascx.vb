@@ -51,7 +51,7 @@ Partial Public Class Arquivo1
     ''' </summary>
     Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
         Try
-            Delete(AtividadeId)
+            Domain.Arquivo.Delete(AtividadeId)
             Return True
         Catch ex As Exception
             Return False
@@ -59,7 +59,7 @@ Partial Public Class Arquivo1
     End Function
 
     Public Function RecuperaConfig(ByVal AtividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
-        Return Library.ConvertObjectToString(GetInfo(AtividadeId))
+        Return Library.Objects.ConvertObjectToString(Domain.Arquivo.GetInfo(AtividadeId))
     End Function
     ''' <summary>
     ''' Retorna uma lista de relacionamentos dos itens com este módulo.
@@ -67,7 +67,7 @@ Partial Public Class Arquivo1
     ''' <param name="atividadeId">Identificador da atividade ao qual o módulo deve ser consultado.</param>
     ''' <remarks>Usado para exportação dos itens</remarks>
     Public Function RelatedItems(atividadeId As Integer) As System.Collections.Generic.IEnumerable(Of DrataVia.WFWorkflow.Objects.RelatedItemsInfo) Implements IWFLModule.RelatedItems
-        Dim bva As Arquivo = GetInfo(atividadeId)
+        Dim bva As Objects.Arquivo = Domain.Arquivo.GetInfo(atividadeId)
 
         If bva Is Nothing Then
             Return Nothing
@@ -96,7 +96,7 @@ Partial Public Class Arquivo1
     End Function
 
     Public Sub GravaConfig(ByVal importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean) Implements IWFLModule.GravaConfig
-        Dim Bva As Arquivo = Library.GetObjectFromString(GetType(Arquivo), configuracao)
+        Dim Bva As Objects.Arquivo = Library.Objects.GetObjectFromString(GetType(Objects.Arquivo), configuracao)
         ' The stored config is always bound to the target activity, whatever id the serialized
         ' text holds.
         Bva.AtividadeId = atividadeId
@@ -111,15 +111,15 @@ Partial Public Class Arquivo1
         ' Only an existing config with a positive AtividadeId is updated. Every other case,
         ' including updateValue False, creates a new one.
         If updateValue Then
-            Dim dva As Arquivo = GetInfo(atividadeId)
+            Dim dva As Objects.Arquivo = Domain.Arquivo.GetInfo(atividadeId)
             If Not (dva Is Nothing) Then
                 If dva.AtividadeId > 0 Then
-                    Update(Bva)
+                    Domain.Arquivo.Update(Bva)
                     Exit Sub
                 End If
             End If
         End If
-        Create(Bva)
+        Domain.Arquivo.Create(Bva)
     End Sub
 #End Region
 
@@ -136,7 +136,7 @@ Partial Public Class Arquivo1
         End If
         TrataRegionalization()
 
-        Dim bvaItem As Arquivo = GetInfo(Item.AtividadeId)
+        Dim bvaItem As Objects.Arquivo = Domain.Arquivo.GetInfo(Item.AtividadeId)
 
         ' A missing module config is logged as a warning and ends the step with ErroExecucao.
         If bvaItem Is Nothing OrElse bvaItem.AtividadeId < 1 Then
@@ -186,7 +186,7 @@ Partial Public Class Arquivo1
             End Try
         Else
             'se não tem extensão cadastrada na atividade, tenta verificar config de leitores para pegar a ext gerenciada por eles
-            Dim dicreaders = Settings.Readers.GetReaders
+            Dim dicreaders = ValdaRex.Management.Settings.Readers.GetReaders
             Dim listext As New List(Of String)
             If Not dicreaders Is Nothing AndAlso dicreaders.Any Then
                 For i As Integer = 0 To (dicreaders.Count - 1)
@@ -210,7 +210,7 @@ Partial Public Class Arquivo1
         fuarquivo.TargetFolder = GetTempFilePath()
 
         ' The size limit applies unless the setting explicitly removes it.
-        If Not Library.GetSetting(Of Boolean)("Lorvavex.RemoveAttachmentSizeLimit", False) Then
+        If Not Library.Settings.GetSetting(Of Boolean)("Lorvavex.RemoveAttachmentSizeLimit", False) Then
             ' Ajusta o tamanho especificado em útil de usuários para setar o limite do RadAd
             fuarquivo.MaxFileSize = Tools.GetRadUploadFileMaxSize()
         End If
@@ -288,7 +288,7 @@ Partial Public Class Arquivo1
                 ' With no file name configured, the name falls back to the alias plus the module
                 ' extension, or "txt". For example alias "invoice" with no extension gives
                 ' "invoice.txt".
-                Dim ext As String = GetInfo(itemExecParams.AtividadeId).Extensao
+                Dim ext As String = Domain.Arquivo.GetInfo(itemExecParams.AtividadeId).Extensao
                 If String.IsNullOrWhiteSpace(ext) Then
                     ext = "txt"
                 End If
@@ -323,7 +323,7 @@ Partial Public Class Arquivo1
 
     Public Function AttachFile(ByVal filename As String, ByVal filepath As String, ByVal deletesource As Boolean) As Boolean
         Try
-            Dim uba As Arquivo = GetInfo(ItemParams.AtividadeId)
+            Dim uba As Objects.Arquivo = Domain.Arquivo.GetInfo(ItemParams.AtividadeId)
             Dim da As Atividade = Services.Processo.Configuration.Atividade.GetInfo(ItemParams.AtividadeId)
 
             'Cria registro de anexo para o aquivo
@@ -345,7 +345,7 @@ Partial Public Class Arquivo1
                 .NomeArquivo = filename
                 .ProcessoId = ItemParams.ItemProcesso.ProcessoId
                 .TipoAnexo = Constantes.TipoAnexo.Interno
-                .UserId = Settings.CurrentUser.Id
+                .UserId = ValdaRex.Management.Settings.CurrentUser.Id
                 .SubProcessId = GetSubProcessId(ItemParams)
                 .EtapaId = ItemParams.StepId
                 If Services.ItemWorkflow.Anexo.Create(Anexo) < 1 Then
@@ -375,7 +375,7 @@ Partial Public Class Arquivo1
             Services.ItemWorkflow.Anexo.Update(Anexo)
 
             'Adiciona histórico do item
-            Services.ItemWorkflow.Historico.Create(ItemParams, String.Format(MngGlossary.GetText("fileuploaded"), da.Nome), HistoryLogLevel.FileLevel, 0, Settings.CurrentUser.Id)
+            Services.ItemWorkflow.Historico.Create(ItemParams, String.Format(MngGlossary.GetText("fileuploaded"), da.Nome), HistoryLogLevel.FileLevel, 0, ValdaRex.Management.Settings.CurrentUser.Id)
 
             Return True
         Catch ex As Exception

@@ -66,7 +66,7 @@ Public Class CancelaEtapa
     End Sub
 
     Private Sub RecuperaItem()
-        Dim atv As Atividade = Processo.Configuration.Atividade.GetInfo(Me.ItemId)
+        Dim atv As Atividade = Services.Processo.Configuration.Atividade.GetInfo(Me.ItemId)
         If atv Is Nothing OrElse atv.Id < 1 Then
             Me.CancelWindow()
         End If
@@ -100,7 +100,7 @@ Public Class CancelaEtapa
 
     Private Sub CarregaEtapas(ByVal stepIds As String)
 
-        Dim lstEtapas As IEnumerable(Of DrataVia.WFWorkflow.Objects.EtapaProcesso) = Processo.Configuration.Etapa.List(Me.ProcessId)
+        Dim lstEtapas As IEnumerable(Of DrataVia.WFWorkflow.Objects.EtapaProcesso) = Services.Processo.Configuration.Etapa.List(Me.ProcessId)
         If Not String.IsNullOrWhiteSpace(stepIds) Then
             Dim dtb As Dictionary(Of Integer, String) = New Dictionary(Of Integer, String)
             Dim steplist() As String = stepIds.Split(CType(";", Char))
@@ -176,7 +176,7 @@ Public Class CancelaEtapa
 
     Protected Sub btnok_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnok.Click
         Try
-            Dim atv As Atividade = Processo.Configuration.Atividade.GetInfo(Me.ItemId)
+            Dim atv As Atividade = Services.Processo.Configuration.Atividade.GetInfo(Me.ItemId)
             If atv Is Nothing OrElse atv.Id < 1 Then
                 Me.CancelWindow()
             End If
@@ -194,7 +194,7 @@ Public Class CancelaEtapa
                     Throw New Exception("Steps not selected")
                 End If
             End If
-            Processo.Configuration.Atividade.Update(atv)
+            Services.Processo.Configuration.Atividade.Update(atv)
             Me.CloseAndRefresh()
         Catch ex As Exception
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" + String.Format(Glossary.GetText("errupdatem"), DrataVia.WFWorkflow.Modules.Domain.MngGlossary.GetText("cancelstep")) + "');", True)

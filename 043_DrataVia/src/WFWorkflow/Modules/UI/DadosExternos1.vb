@@ -40,7 +40,7 @@ Public Class DadosExternos1
     ''' <summary>
     ''' Any exception from the delete is reported as False.
     ''' </summary>
-    Public Function DeleteItem(AtividadeId As Integer) As Boolean
+    Public Function DeleteItem(AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
         Try
             Domain.DadosExternos.Delete(AtividadeId)
             Return True
@@ -51,7 +51,7 @@ Public Class DadosExternos1
         End Try
     End Function
 
-    Public Function RecuperaConfig(AtividadeId As Integer) As String
+    Public Function RecuperaConfig(AtividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
         Dim info As Objects.DadosExternos = Domain.DadosExternos.GetInfo(AtividadeId)
 
         If info Is Nothing Then
@@ -101,7 +101,7 @@ Public Class DadosExternos1
     ''' Reads the XML produced by RecuperaConfig. The ProcessoId attribute is ignored and the
     ''' process is resolved from the PROCESSO GUID. Without a PROCESSO element nothing is saved.
     ''' </summary>
-    Public Sub GravaConfig(importIdentifier As String, processoId As Integer, atividadeId As Integer, configuracao As String, updateValue As Boolean)
+    Public Sub GravaConfig(importIdentifier As String, processoId As Integer, atividadeId As Integer, configuracao As String, updateValue As Boolean) Implements IWFLModule.GravaConfig
         'identificando a configuracao
 
         Dim xConfig As XElement = XElement.Parse(configuracao)
@@ -154,7 +154,7 @@ Public Class DadosExternos1
     ''' missing or non-numeric mapping parses to 0 and falls back to a lookup by both GUIDs, which
     ''' throws when that also fails.
     ''' </summary>
-    Private Function GetPontoEntrada(importIdentifier As String, processGuid As String, entradaGuid As String, atividadeId As Integer) As PontoEntrada
+    Private Function GetPontoEntrada(importIdentifier As String, processGuid As String, entradaGuid As String, atividadeId As Integer) As WFWorkflow.Objects.PontoEntrada
 
         Dim pontoEntradaId As Integer = 0
         Int32.TryParse(Services.Processo.Import.GetMappedValue(importIdentifier, Constantes.Importacao.TipoMapeamento.FluxoSubprocessoEntrada, String.Format("{0};{1}", processGuid, entradaGuid)), pontoEntradaId)
@@ -162,7 +162,7 @@ Public Class DadosExternos1
         If pontoEntradaId > 0 Then
             Return Services.Processo.Configuration.PontoEntrada.GetInfo(pontoEntradaId)
         Else
-            Dim pontoEntrada As PontoEntrada = Services.Processo.Configuration.PontoEntrada.GetInfobyGuid(entradaGuid, processGuid)
+            Dim pontoEntrada As WFWorkflow.Objects.PontoEntrada = Services.Processo.Configuration.PontoEntrada.GetInfobyGuid(entradaGuid, processGuid)
             If (pontoEntrada Is Nothing) Then
                 Throw New Exception(String.Format("[{0}] Cannot retrieve entry point info {1}", atividadeId, entradaGuid))
             End If
@@ -184,7 +184,7 @@ Public Class DadosExternos1
     Public Function GetDescription(ByVal itemId As Int32) As String Implements IWFLDocumentation.GetDescription
         Dim ext As Objects.DadosExternos = Domain.DadosExternos.GetInfo(itemId)
         Dim module_link As WFWorkflow.Objects.Processo = Services.Processo.GetInfo(ext.ProcessoId)
-        Dim atv_link As Atividade = Services.Processo.Configuration.Atividade.GetInfo(ext.AtividadeId)
+        Dim atv_link As WFWorkflow.Objects.Atividade = Services.Processo.Configuration.Atividade.GetInfo(ext.AtividadeId)
         Return String.Format(Domain.MngGlossary.GetText("execextdata"), atv_link.Nome, module_link.Nome)
     End Function
 
@@ -194,8 +194,8 @@ Public Class DadosExternos1
     Public Function GetExternalDependencies(itemId As Integer) As List(Of String) Implements IWFLDocumentation.GetExternalDependencies
         Dim ext As Objects.DadosExternos
         Dim module_link As WFWorkflow.Objects.Processo
-        Dim atv_link As Atividade
-        Dim atvMod As Modulo
+        Dim atv_link As WFWorkflow.Objects.Atividade
+        Dim atvMod As WFWorkflow.Objects.Modulo
 
         ext = Domain.DadosExternos.GetInfo(itemId)
         module_link = Services.Processo.GetInfo(ext.ProcessoId)
@@ -204,6 +204,10 @@ Public Class DadosExternos1
         Dim dep_LIST As New List(Of String)
         dep_LIST.Add(String.Format(Domain.MngGlossary.GetText("depextdata"), atv_link.Nome, atvMod.Titulo, module_link.Nome))
         Return dep_LIST
+    End Function
+
+    Public Function GetComments(itemId As Integer) As String Implements IWFLDocumentation.GetComments
+        Return String.Empty
     End Function
 
     Public Function GetInternalDependencies(itemId As Integer) As List(Of String) Implements IWFLDocumentation.GetInternalDependencies
@@ -215,7 +219,7 @@ Public Class DadosExternos1
     ''' Every exception inside the Try is logged as a module error and turned into Falha, so nothing
     ''' propagates to the caller.
     ''' </summary>
-    Public Function ExecMethod(ByRef ExecParams As Execucao.ExecParametros) As Constantes.RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As Execucao.ExecParametros) As Constantes.RetornoAtividade Implements IWFLBlindExec.ExecMethod
 
         Try
 
@@ -225,7 +229,7 @@ Public Class DadosExternos1
                 Throw New Exception("Import data information not found!")
             End If
 
-            Dim ativ As Atividade = Services.Processo.Configuration.Atividade.GetInfo(ExecParams.ItemInfo.AtividadeId)
+            Dim ativ As WFWorkflow.Objects.Atividade = Services.Processo.Configuration.Atividade.GetInfo(ExecParams.ItemInfo.AtividadeId)
 
             'pegano anexo vindo do externos
             Dim anexoExterno As IWAnexo = Me.GetAnexo(externo, ExecParams)
@@ -235,7 +239,7 @@ Public Class DadosExternos1
             End If
 
             'inserindo anexo no item
-            Dim anexo As New AnexoItem With {
+            Dim anexo As New WFWorkflow.Objects.AnexoItem With {
                 .AliasAtiv = anexoExterno.AliasAtiv,
                 .AtividadeId = ExecParams.ItemInfo.AtividadeId,
                 .Ativo = True,
@@ -348,7 +352,7 @@ Public Class DadosExternos1
 
     End Function
 
-    Public Event ReturnItem(ByVal obj As IWFLModule) Implements IWFLModule.ReturnItem
+    Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem
 
 End Class
 End Namespace

@@ -82,7 +82,7 @@ Public Class DownloadFile1
             Exit Sub
         End If
 
-        Dim attachments = ItemWorkflow.Anexo.List(Item.ItemProcesso.Item.Id, Item.ItemProcesso.ProcessoId, True, False)
+        Dim attachments = Services.ItemWorkflow.Anexo.List(Item.ItemProcesso.Item.Id, Item.ItemProcesso.ProcessoId, True, False)
         Dim attachment As Interfaces.IWAnexo
         ' A numeric identifier matches the attachment's activity id, and the first Modelo or Novo
         ' attachment wins.
@@ -117,9 +117,9 @@ Public Class DownloadFile1
         If attachment.TipoAnexo = Constantes.TipoAnexo.Novo Then
             ' Novo attachments are linked by item id, with NULLFILE in place of a file name that
             ' is Nothing.
-            downloadPath = ValdaRex.PortalCore.Handlers.DownloadHandler.GetLink(ItemWorkflow.GetItemPath(Item.ItemProcesso.Item.Id, False) & If(attachment.NomeArquivo, "NULLFILE"), New Guid(ModuleGuid), fileContext, ItemWorkflow.Anexo.GetDownloadExpireDate(), attachment.ListaAcesso)
+            downloadPath = ValdaRex.PortalCore.Handlers.DownloadHandler.GetLink(Services.ItemWorkflow.GetItemPath(Item.ItemProcesso.Item.Id, False) & If(attachment.NomeArquivo, "NULLFILE"), New Guid(ModuleGuid), fileContext, Services.ItemWorkflow.Anexo.GetDownloadExpireDate(), attachment.ListaAcesso)
         Else
-            downloadPath = ItemWorkflow.GetItemPath(Item.ItemProcesso.Item, False)
+            downloadPath = Services.ItemWorkflow.GetItemPath(Item.ItemProcesso.Item, False)
             downloadPath &= attachment.NomeArquivo
         End If
         downloadPath = ValdaRex.PortalCore.Handlers.DownloadHandler.GetLink(downloadPath, New Guid(ModuleGuid), fileContext, Date.MinValue, "")

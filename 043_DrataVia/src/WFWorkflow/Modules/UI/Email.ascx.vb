@@ -20,7 +20,7 @@ Imports DrataVia.WFWorkflow.UI
 
 Namespace WFWorkflow.Modules.UI
 	Partial Public Class Email
-		Inherits ComponentEditorFactory
+		Inherits Services.UI.ComponentEditorFactory
 		Public Overrides ReadOnly Property ModuloGuid() As String
 			Get
 				Return "5DA76359-A239-467B-8B94-EDBF05A542B5"
@@ -338,7 +338,7 @@ Namespace WFWorkflow.Modules.UI
 
 						Exit Sub
 					Catch ex As Exception
-						Events.Raise(EventTypes.Error, "Email.btnOk_Click()", ex.ToString, 111000)
+						Monitoring.Events.Raise(EventTypes.Error, "Email.btnOk_Click()", ex.ToString, 111000)
 					End Try
 				End If
 				Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" + String.Format(Glossary.GetText("errupdatem"), Glossary.GetText("email")) + "');", True)

@@ -48,7 +48,7 @@ Partial Public Class Email1
 
     Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements Interfaces.IWFLModule.DeleteItem
         Try
-            Email.Delete(AtividadeId)
+            Domain.Email.Delete(AtividadeId)
             Return True
         Catch ex As Exception
             Return False
@@ -56,7 +56,7 @@ Partial Public Class Email1
     End Function
 
     Public Function RecuperaConfig(ByVal AtividadeId As Integer) As String Implements Interfaces.IWFLModule.RecuperaConfig
-        Return DrataVia.Library.Objects.ConvertObjectToString(Email.GetInfo(AtividadeId))
+        Return DrataVia.Library.Objects.ConvertObjectToString(Domain.Email.GetInfo(AtividadeId))
     End Function
 
     ''' <summary>
@@ -70,28 +70,28 @@ Partial Public Class Email1
 
 
     Public Sub GravaConfig(ByVal importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean) Implements Interfaces.IWFLModule.GravaConfig
-        Dim sElm As Email = CreateEmailItem(importIdentifier, atividadeId, configuracao)
+        Dim sElm As Objects.Email = CreateEmailItem(importIdentifier, atividadeId, configuracao)
         If updateValue Then
-            Dim sI As Email = Email.GetInfo(atividadeId)
+            Dim sI As Objects.Email = Domain.Email.GetInfo(atividadeId)
             If sI IsNot Nothing AndAlso sI.AtividadeId > 0 Then
-                Email.Update(sElm)
+                Domain.Email.Update(sElm)
                 Exit Sub
             End If
         End If
-        Email.Create(sElm)
+        Domain.Email.Create(sElm)
     End Sub
 
-    Private Function CreateEmailItem(ByVal importIdentifier As String, ByVal AtividadeId As Integer, ByVal Configuracao As String) As Email
-        Dim rItem As Email = Nothing
+    Private Function CreateEmailItem(ByVal importIdentifier As String, ByVal AtividadeId As Integer, ByVal Configuracao As String) As Objects.Email
+        Dim rItem As Objects.Email = Nothing
 
         Try
-            rItem = CType(DrataVia.Library.Objects.GetObjectFromString(GetType(Email), Configuracao), Email)
+            rItem = CType(DrataVia.Library.Objects.GetObjectFromString(GetType(Objects.Email), Configuracao), Objects.Email)
 
         Catch ex As Exception
-            Dim xmlDoc As New Xml.XmlDocument
+            Dim xmlDoc As New System.Xml.XmlDocument
             xmlDoc.LoadXml(Configuracao)
-            rItem = New Email
-            For Each oNode As Xml.XmlNode In xmlDoc.ChildNodes(0).ChildNodes
+            rItem = New Objects.Email
+            For Each oNode As System.Xml.XmlNode In xmlDoc.ChildNodes(0).ChildNodes
                 Dim pInf As System.Reflection.PropertyInfo = rItem.GetType.GetProperty(oNode.Name.Substring(1))
                 If pInf IsNot Nothing Then
                     pInf.SetValue(rItem, Convert.ChangeType(oNode.InnerText, pInf.PropertyType), Nothing)
@@ -115,7 +115,7 @@ Partial Public Class Email1
 
         If Not String.IsNullOrWhiteSpace(rItem.Anexos) Then
             Dim a As New List(Of String)
-            a = CType(DrataVia.Library.Objects.GetObjectFromString(a.GetType, Configuration.SettingsSerializeAs.Binary, rItem.Anexos), List(Of String))
+            a = CType(DrataVia.Library.Objects.GetObjectFromString(a.GetType, System.Configuration.SettingsSerializeAs.Binary, rItem.Anexos), List(Of String))
             Dim b As New List(Of String)
             For i As Integer = 0 To a.Count - 1
                 If Not a(i) = String.Empty Then
@@ -126,7 +126,7 @@ Partial Public Class Email1
                     End If
                 End If
             Next
-            rItem.Anexos = DrataVia.Library.Objects.ConvertObjectToString(b, Configuration.SettingsSerializeAs.Binary)
+            rItem.Anexos = DrataVia.Library.Objects.ConvertObjectToString(b, System.Configuration.SettingsSerializeAs.Binary)
         End If
 
         Return rItem
@@ -135,7 +135,7 @@ Partial Public Class Email1
     Public Event ReturnItem(ByVal result As RetornoAtividade, ByVal dependentProcesses As List(Of Integer)) Implements Interfaces.IWFLModule.ReturnItem
 
     Public Function BlindExecute(ByVal AtividadeId As Integer) As Boolean Implements IWFLBlindExec.BlindExecute
-        Dim itProp As Email = Email.GetInfo(AtividadeId)
+        Dim itProp As Objects.Email = Domain.Email.GetInfo(AtividadeId)
         If (itProp Is Nothing) OrElse (itProp.AtividadeId < 1) Then
             Return False
         End If
@@ -168,7 +168,7 @@ Partial Public Class Email1
         End If
     End Function
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLDueExec.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
 
         Dim result As Boolean = ExecItem(ExecParams.ItemInfo.AtividadeId,
                                     ExecParams.ItemInfo.EtapaItem.Id,
@@ -187,7 +187,7 @@ Partial Public Class Email1
     Public Sub Initialize(ByVal Item As ItemParametro, ByVal ParamId As Integer) Implements IWFLModule.Initialize
         ItemParametros = Item
         'Loads activity information
-        Dim itProp As Email = Email.GetInfo(Item.AtividadeId)
+        Dim itProp As Objects.Email = Domain.Email.GetInfo(Item.AtividadeId)
         If (itProp Is Nothing) OrElse (itProp.AtividadeId < 1) Then
             Dim atv As Atividade = Configuration.Atividade.GetInfo(Item.AtividadeId)
             Monitoring.Events.Raise(Monitoring.EventTypes.Information, "WFWorkflow Execution",
@@ -195,7 +195,7 @@ Partial Public Class Email1
             RaiseEvent ReturnItem(RetornoAtividade.EmAndamento, New List(Of Integer))
             Return
         End If
-        Dim noneditPropEmail As New Email With {
+        Dim noneditPropEmail As New Objects.Email With {
             .Anexos = itProp.Anexos,
             .AtividadeId = itProp.AtividadeId,
             .Destinatarios = itProp.Destinatarios,
@@ -221,14 +221,14 @@ Partial Public Class Email1
 
         TrataRegionalization()
         'recover destination names from informed access list and fills related labels
-        Dim sList As String = Tools.GetDestinatariosEmail(Item, itProp.Destinatarios)
+        Dim sList As String = Services.Tools.GetDestinatariosEmail(Item, itProp.Destinatarios)
         If Not String.IsNullOrWhiteSpace(sList) Then
             sList = sList.Replace(";", "; ")
         End If
         lbldest.Text = sList
 
         If Not String.IsNullOrWhiteSpace(itProp.DestinatariosCopia) Then
-            sList = Tools.GetDestinatariosEmail(Item, itProp.DestinatariosCopia)
+            sList = Services.Tools.GetDestinatariosEmail(Item, itProp.DestinatariosCopia)
             If Not String.IsNullOrWhiteSpace(sList) Then
                 sList = sList.Replace(";", "; ")
             End If
@@ -236,7 +236,7 @@ Partial Public Class Email1
         End If
 
         If Not String.IsNullOrWhiteSpace(itProp.DestinatariosCopiaOculta) Then
-            sList = Tools.GetDestinatariosEmail(Item, itProp.DestinatariosCopiaOculta)
+            sList = Services.Tools.GetDestinatariosEmail(Item, itProp.DestinatariosCopiaOculta)
             If Not String.IsNullOrWhiteSpace(sList) Then
                 sList = sList.Replace(";", "; ")
             End If
@@ -244,7 +244,7 @@ Partial Public Class Email1
         End If
 
         'recovers content with dynamic fields replaced and shows it on editor
-        HTMLContent.Content = Tools.TrataCamposDinamicos(itProp.Texto, Item)
+        HTMLContent.Content = Services.Tools.TrataCamposDinamicos(itProp.Texto, Item)
         HTMLContent.ClearInterfaceSnippets()
         HTMLContent.DisableFilter(Telerik.Web.UI.EditorFilters.ConvertToXhtml)
 
@@ -267,8 +267,8 @@ Partial Public Class Email1
 
     Private Sub btnok_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnok.Click
         Try
-            Dim itProp As Email = Email.GetInfo(ItemParametros.AtividadeId)
-            Dim noneditPropEmail As New Email With {
+            Dim itProp As Objects.Email = Domain.Email.GetInfo(ItemParametros.AtividadeId)
+            Dim noneditPropEmail As New Objects.Email With {
                 .Anexos = itProp.Anexos,
                 .AtividadeId = itProp.AtividadeId,
                 .Destinatarios = itProp.Destinatarios,
@@ -348,26 +348,26 @@ Partial Public Class Email1
         Return sStyle
     End Function
 
-    Private Shadows Function MontaeEnvia(ByVal email As Email, ByVal UserId As Integer, ByVal itemProcessoId As Integer, ByVal etapaItemId As Integer, ByVal etapaId As Integer, ByVal atividadeId As Integer, ByVal itemParams As ItemParametro) As Boolean
+    Private Shadows Function MontaeEnvia(ByVal email As Objects.Email, ByVal UserId As Integer, ByVal itemProcessoId As Integer, ByVal etapaItemId As Integer, ByVal etapaId As Integer, ByVal atividadeId As Integer, ByVal itemParams As ItemParametro) As Boolean
 
 
-        Dim iPr As IWItemProcesso = ItemProcesso.GetInfo(itemProcessoId)
+        Dim iPr As IWItemProcesso = Services.ItemProcesso.GetInfo(itemProcessoId)
         Try
             'Prepare parameters before create and send MailMessage
             'Replaces dynamic tokens with real recipient information
             If itemParams IsNot Nothing Then
-                email.Texto = Tools.TrataCamposDinamicos(email.Texto, itemParams)
-                email.Titulo = Tools.TrataCamposDinamicos(email.Titulo, itemParams)
-                email.Sender = Tools.TrataCamposDinamicos(email.Sender, itemParams)
+                email.Texto = Services.Tools.TrataCamposDinamicos(email.Texto, itemParams)
+                email.Titulo = Services.Tools.TrataCamposDinamicos(email.Titulo, itemParams)
+                email.Sender = Services.Tools.TrataCamposDinamicos(email.Sender, itemParams)
 
-                email.Destinatarios = Tools.GetDestinatariosEmail(itemParams, email.Destinatarios)
+                email.Destinatarios = Services.Tools.GetDestinatariosEmail(itemParams, email.Destinatarios)
 
                 If Not String.IsNullOrWhiteSpace(email.DestinatariosCopia) Then
-                    email.DestinatariosCopia = Tools.GetDestinatariosEmail(itemParams, email.DestinatariosCopia)
+                    email.DestinatariosCopia = Services.Tools.GetDestinatariosEmail(itemParams, email.DestinatariosCopia)
                 End If
 
                 If Not String.IsNullOrWhiteSpace(email.DestinatariosCopiaOculta) Then
-                    email.DestinatariosCopiaOculta = Tools.GetDestinatariosEmail(itemParams, email.DestinatariosCopiaOculta)
+                    email.DestinatariosCopiaOculta = Services.Tools.GetDestinatariosEmail(itemParams, email.DestinatariosCopiaOculta)
                 End If
             End If
 
@@ -432,8 +432,8 @@ Partial Public Class Email1
 
             If Not email.Anexos = "" Then
                 Dim anexos As New List(Of String)
-                anexos = CType(DrataVia.Library.Objects.GetObjectFromString(anexos.GetType, Configuration.SettingsSerializeAs.Binary, email.Anexos), List(Of String))
-                Dim lstAnexos As IEnumerable(Of IWAnexo) = ItemWorkflow.Anexo.List(iPr.Item.Id, iPr.ProcessoId, itemParams.SubProcessId, True, True)
+                anexos = CType(DrataVia.Library.Objects.GetObjectFromString(anexos.GetType, System.Configuration.SettingsSerializeAs.Binary, email.Anexos), List(Of String))
+                Dim lstAnexos As IEnumerable(Of IWAnexo) = Services.ItemWorkflow.Anexo.List(iPr.Item.Id, iPr.ProcessoId, itemParams.SubProcessId, True, True)
                 If lstAnexos IsNot Nothing Then
                     Dim oAnx As AnexoItem
                     Dim LstAttachments As New ArrayList
@@ -455,7 +455,7 @@ Partial Public Class Email1
                             If anexos.Contains(oAnx.AliasAtiv) Then
                                 Dim aName As String
                                 If String.IsNullOrWhiteSpace(oAnx.NomeArquivo) Then
-                                    aName = ItemWorkflow.GetItemPath(iPr.Item, True) & "DataAttachment" & oAnx.Id & ".xml"
+                                    aName = Services.ItemWorkflow.GetItemPath(iPr.Item, True) & "DataAttachment" & oAnx.Id & ".xml"
                                     Library.Files.WriteFile(aName, oAnx.Content)
                                     oAnx.NomeArquivo = "DataAttachment" & oAnx.Id & ".xml"
                                 End If
@@ -468,7 +468,7 @@ Partial Public Class Email1
                     ' Attachments are added to email
                     Dim ap As EmailAttachmentProviderBase = EmailAttachmentProviderBase.GetProvider
                     For Each oAnx In LstAttachments
-                        Dim sAttachment As String = ItemWorkflow.GetItemPath(iPr.Item, True) & oAnx.NomeArquivo
+                        Dim sAttachment As String = Services.ItemWorkflow.GetItemPath(iPr.Item, True) & oAnx.NomeArquivo
                         If ap IsNot Nothing AndAlso ap.ProcessAttachment(sAttachment, ModuleGuid, atividadeId) IsNot Nothing Then
                             Message.Attachments.Add(ap.ProcessAttachment(sAttachment, ModuleGuid, atividadeId))
                         Else
@@ -512,7 +512,7 @@ Partial Public Class Email1
             ' context is not provided if scheduled item processed on event queue
             If itemParams IsNot Nothing Then
                 PrepareExec(itemParams)
-                ItemProcesso.AcaoItem.Create(New AcaoItem With
+                Services.ItemProcesso.AcaoItem.Create(New AcaoItem With
                 {
                              .EtapaItemId = -1 * etapaItemId,
                              .Execucao = Now,
@@ -536,15 +536,15 @@ Partial Public Class Email1
     ''' <param name="itemProcessoId"></param>
     ''' <param name="userId"></param>
     ''' <param name="executeParams">Parametros de execucao</param>
-    Public Sub ExecMethod(atividadeId As Integer, ByVal etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, ByVal executeParams As String) Implements IWFLModule.ExecMethod
+    Public Sub ExecMethod(atividadeId As Integer, ByVal etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, ByVal executeParams As String) Implements IWFLDueExec.ExecMethod
         ExecItem(atividadeId, etapaItemId, itemProcessoId, userId, executeParams, Nothing)
     End Sub
 
-    Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLModule.PrepareExec
+    Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLDueExec.PrepareExec
         'Loads activity information
-        Dim itProp As Email = Email.GetInfo(itemParams.AtividadeId)
+        Dim itProp As Objects.Email = Domain.Email.GetInfo(itemParams.AtividadeId)
 
-        Dim noneditPropEmail As New Email With {
+        Dim noneditPropEmail As New Objects.Email With {
             .Anexos = itProp.Anexos,
             .AtividadeId = itProp.AtividadeId,
             .Destinatarios = itProp.Destinatarios,
@@ -558,17 +558,17 @@ Partial Public Class Email1
             .Titulo = itProp.Titulo
         }
 
-        noneditPropEmail.Texto = Tools.TrataCamposDinamicos(noneditPropEmail.Texto, itemParams)
-        noneditPropEmail.Titulo = Tools.TrataCamposDinamicos(noneditPropEmail.Titulo, itemParams)
-        noneditPropEmail.Sender = Tools.TrataCamposDinamicos(noneditPropEmail.Sender, itemParams)
-        noneditPropEmail.Destinatarios = Tools.GetDestinatariosEmail(itemParams, noneditPropEmail.Destinatarios, False)
+        noneditPropEmail.Texto = Services.Tools.TrataCamposDinamicos(noneditPropEmail.Texto, itemParams)
+        noneditPropEmail.Titulo = Services.Tools.TrataCamposDinamicos(noneditPropEmail.Titulo, itemParams)
+        noneditPropEmail.Sender = Services.Tools.TrataCamposDinamicos(noneditPropEmail.Sender, itemParams)
+        noneditPropEmail.Destinatarios = Services.Tools.GetDestinatariosEmail(itemParams, noneditPropEmail.Destinatarios, False)
 
         If Not String.IsNullOrWhiteSpace(noneditPropEmail.DestinatariosCopia) Then
-            noneditPropEmail.DestinatariosCopia = Tools.GetDestinatariosEmail(itemParams, noneditPropEmail.DestinatariosCopia, False)
+            noneditPropEmail.DestinatariosCopia = Services.Tools.GetDestinatariosEmail(itemParams, noneditPropEmail.DestinatariosCopia, False)
         End If
 
         If Not String.IsNullOrWhiteSpace(noneditPropEmail.DestinatariosCopiaOculta) Then
-            noneditPropEmail.DestinatariosCopiaOculta = Tools.GetDestinatariosEmail(itemParams, noneditPropEmail.DestinatariosCopiaOculta, False)
+            noneditPropEmail.DestinatariosCopiaOculta = Services.Tools.GetDestinatariosEmail(itemParams, noneditPropEmail.DestinatariosCopiaOculta, False)
         End If
 
         ' prepare params
@@ -577,14 +577,14 @@ Partial Public Class Email1
     End Function
 
     Private Function ExecItem(atividadeId As Integer, ByVal etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, ByVal executeParams As String, ByVal itemParams As ItemParametro) As Boolean
-        Dim iPr As IWItemProcesso = ItemProcesso.GetInfo(itemProcessoId)
+        Dim iPr As IWItemProcesso = Services.ItemProcesso.GetInfo(itemProcessoId)
 
         Try
             If etapaItemId < 0 Then etapaItemId = etapaItemId * -1
 
-            Dim etIt As EtapaItem = ItemProcesso.EtapaItem.GetInfo(etapaItemId, Nothing)
+            Dim etIt As EtapaItem = Services.ItemProcesso.EtapaItem.GetInfo(etapaItemId, Nothing)
 
-            Dim itProp As Email = Email.GetInfo(atividadeId)
+            Dim itProp As Objects.Email = Domain.Email.GetInfo(atividadeId)
             If (itProp Is Nothing) OrElse (itProp.AtividadeId < 1) Then
                 Dim atv As Atividade = Configuration.Atividade.GetInfo(atividadeId)
                 Monitoring.Events.Raise(Monitoring.EventTypes.Information, "WFWorkflow Execution",
@@ -599,21 +599,21 @@ Partial Public Class Email1
             If Not String.IsNullOrWhiteSpace(executeParams) Then
                 'params exists, loads it into the object
                 If executeParams.StartsWith("{") Then
-                    itProp = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Email)(executeParams)
+                    itProp = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Objects.Email)(executeParams)
                 Else
-                    itProp = CType(DrataVia.Library.Objects.GetObjectFromString(itProp.GetType, Configuration.SettingsSerializeAs.Binary, executeParams), Email)
+                    itProp = CType(DrataVia.Library.Objects.GetObjectFromString(itProp.GetType, System.Configuration.SettingsSerializeAs.Binary, executeParams), Objects.Email)
                 End If
 
-                Dim ip As New ItemParametro(ItemProcesso.GetInfo(itemProcessoId), etIt, Nothing, Nothing)
+                Dim ip As New ItemParametro(Services.ItemProcesso.GetInfo(itemProcessoId), etIt, Nothing, Nothing)
 
-                itProp.Destinatarios = Tools.GetDestinatariosEmail(ip, itProp.Destinatarios, True)
+                itProp.Destinatarios = Services.Tools.GetDestinatariosEmail(ip, itProp.Destinatarios, True)
 
                 If Not String.IsNullOrWhiteSpace(itProp.DestinatariosCopia) Then
-                    itProp.DestinatariosCopia = Tools.GetDestinatariosEmail(ip, itProp.DestinatariosCopia, True)
+                    itProp.DestinatariosCopia = Services.Tools.GetDestinatariosEmail(ip, itProp.DestinatariosCopia, True)
                 End If
 
                 If Not String.IsNullOrWhiteSpace(itProp.DestinatariosCopiaOculta) Then
-                    itProp.DestinatariosCopiaOculta = Tools.GetDestinatariosEmail(ip, itProp.DestinatariosCopiaOculta, True)
+                    itProp.DestinatariosCopiaOculta = Services.Tools.GetDestinatariosEmail(ip, itProp.DestinatariosCopiaOculta, True)
                 End If
 
                 Return MontaeEnvia(itProp,

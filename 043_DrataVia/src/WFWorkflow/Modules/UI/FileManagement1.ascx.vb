@@ -332,7 +332,7 @@ Namespace WFWorkflow.Modules.UI
                 ' Entries must be plain numbers once dynamic fields are replaced. Anything else,
                 ' including the empty piece left by a trailing ";", only raises a warning. For
                 ' example, "12;;abc" creates one exclusion for user 12 and two warnings.
-                For Each str In filter.Split(";"c)
+                For Each str As String In filter.Split(";"c)
                     If Not IsNumeric(str) Then
                         DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Warning, "Dynamic User Filter",
                                                                $"Could not get UserId from filter {objFiltroInfo.Filtro} for activity {ExecParams.ItemInfo.AtividadeId}.",

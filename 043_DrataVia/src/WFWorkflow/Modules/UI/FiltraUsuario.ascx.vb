@@ -86,13 +86,13 @@ Partial Public Class FiltraUsuario1
         lstetapa.Items.Clear()
         lstetapa.DataTextField = "Nome"
         lstetapa.DataValueField = "Id"
-        lstetapa.DataSource = Processo.Configuration.Etapa.List(ProcessId)
+        lstetapa.DataSource = Services.Processo.Configuration.Etapa.List(ProcessId)
         lstetapa.DataBind()
         ddlFiltro.ProcessId = ProcessId
     End Sub
 
     Private Sub RecuperaItem()
-        Dim obj = Processo.Configuration.Atividade.GetInfo(ItemId)
+        Dim obj = Services.Processo.Configuration.Atividade.GetInfo(ItemId)
         If obj Is Nothing OrElse obj.Id < 1 Then CancelWindow()
 
         txtnome.Text = obj.Nome
@@ -119,14 +119,14 @@ Partial Public Class FiltraUsuario1
 #Region "Save"
 
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
-        Dim obj = Processo.Configuration.Atividade.GetInfo(ItemId)
+        Dim obj = Services.Processo.Configuration.Atividade.GetInfo(ItemId)
         If obj Is Nothing OrElse obj.Id < 1 Then CancelWindow()
         obj.Nome = txtnome.Text
 
         Try
             ' The activity name is saved before the filter is checked, so a refused empty filter
             ' still leaves the new name stored.
-            Processo.Configuration.Atividade.Update(obj)
+            Services.Processo.Configuration.Atividade.Update(obj)
         Catch ex As Exception
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & String.Format(Glossary.GetText("errupdatem", Nothing), Domain.MngGlossary.GetText("userfilter")) & "');", True)
             Exit Sub

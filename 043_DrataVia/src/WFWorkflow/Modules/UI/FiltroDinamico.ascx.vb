@@ -109,7 +109,7 @@ Namespace WFWorkflow.Modules.UI
 
         Private Sub RecuperaItem()
             'é uma edição
-            Dim item As Atividade = Configuration.Atividade.GetInfo(ItemId)
+            Dim item As WFWorkflow.Objects.Atividade = Configuration.Atividade.GetInfo(ItemId)
             If item Is Nothing OrElse item.Id < 1 Then
                 CancelWindow()
             End If
@@ -161,7 +161,7 @@ Namespace WFWorkflow.Modules.UI
 
         Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
             'atualiza a parte comum da atividade
-            Dim item As Atividade = Configuration.Atividade.GetInfo(ItemId)
+            Dim item As WFWorkflow.Objects.Atividade = Configuration.Atividade.GetInfo(ItemId)
             If item Is Nothing OrElse item.Id < 1 Then
                 CancelWindow()
             End If
@@ -300,7 +300,7 @@ Namespace WFWorkflow.Modules.UI
                     ' Non-numeric role entries, and ids with no matching role, are shown as the
                     ' raw stored string.
                     If IsNumeric(slct) Then
-                        Dim rle As Interfaces.IRole = RoleManager.RoleManagement.GetRole(CInt(slct))
+                        Dim rle As DrataVia.Objects.Interfaces.IRole = RoleManager.RoleManagement.GetRole(CInt(slct))
                         If rle IsNot Nothing Then lbltext = rle.Name
                     End If
                 End If

@@ -50,7 +50,7 @@ Namespace WFWorkflow.Modules.UI
         End Function
 
         Public Function RecuperaConfig(AtividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
-            Return ConvertObjectToString(Domain.FiltroDinamico.GetInfo(AtividadeId))
+            Return Library.Objects.ConvertObjectToString(Domain.FiltroDinamico.GetInfo(AtividadeId))
         End Function
 
         Public Function RelatedItems(atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements IWFLModule.RelatedItems
@@ -77,7 +77,7 @@ Namespace WFWorkflow.Modules.UI
         End Function
 
         Public Sub GravaConfig(importIdentifier As String, processoId As Integer, atividadeId As Integer, configuracao As String, updateValue As Boolean) Implements IWFLModule.GravaConfig
-            Dim info As FiltroDinamico = GetObjectFromString(GetType(FiltroDinamico), configuracao)
+            Dim info As Objects.FiltroDinamico = Library.Objects.GetObjectFromString(GetType(Objects.FiltroDinamico), configuracao)
             info.AtividadeId = atividadeId
             ' On import, the step id and the ids inside Filtro are remapped to the target's values
             ' before saving.
@@ -101,7 +101,7 @@ Namespace WFWorkflow.Modules.UI
 
         End Sub
 
-        Public Function ExecMethod(ByRef ExecParams As Execucao.ExecParametros) As Constantes.RetornoAtividade Implements IWFLModule.ExecMethod
+        Public Function ExecMethod(ByRef ExecParams As Execucao.ExecParametros) As Constantes.RetornoAtividade Implements IWFLBlindExec.ExecMethod
             Try
                 Dim info = Domain.FiltroDinamico.GetInfo(ExecParams.ItemInfo.AtividadeId)
                 ' A missing configuration throws, and the Catch below turns that into a logged
@@ -118,7 +118,7 @@ Namespace WFWorkflow.Modules.UI
                     ' When the filter resolves to nothing, a warning is logged and the step still
                     ' returns Finalizar, so the item moves on with no access record.
                     If String.IsNullOrWhiteSpace(acesso.Acesso) Then
-                        Events.Raise(EventTypes.Warning, "Workflow.Filter", $"Cannot find valid access list for {info.Filtro}: ItemId={ExecParams.ItemInfo.ItemProcesso.Item.Id} / SubprocessId={ExecParams.ItemInfo.EtapaItem.SubProcessId}", EventCodes.WFRedirect_RedirecionarItensEmpty)
+                        Monitoring.Events.Raise(EventTypes.Warning, "Workflow.Filter", $"Cannot find valid access list for {info.Filtro}: ItemId={ExecParams.ItemInfo.ItemProcesso.Item.Id} / SubprocessId={ExecParams.ItemInfo.EtapaItem.SubProcessId}", EventCodes.WFRedirect_RedirecionarItensEmpty)
                         Return Constantes.RetornoAtividade.Finalizar
                     End If
                     ' Only a Tipo of exactly "EXEC" keeps the resolved list as it is; any other
@@ -138,7 +138,7 @@ Namespace WFWorkflow.Modules.UI
                     ' As in the access branch, an empty restriction list is only a warning and the
                     ' step still finishes.
                     If String.IsNullOrWhiteSpace(restricao.Restricao) Then
-                        Events.Raise(EventTypes.Warning, "Workflow.Filter", $"Cannot find valid restriction list for {info.Filtro}: ItemId={ExecParams.ItemInfo.ItemProcesso.Item.Id} / SubprocessId={ExecParams.ItemInfo.EtapaItem.SubProcessId}", EventCodes.WFRedirect_RedirecionarItensEmpty)
+                        Monitoring.Events.Raise(EventTypes.Warning, "Workflow.Filter", $"Cannot find valid restriction list for {info.Filtro}: ItemId={ExecParams.ItemInfo.ItemProcesso.Item.Id} / SubprocessId={ExecParams.ItemInfo.EtapaItem.SubProcessId}", EventCodes.WFRedirect_RedirecionarItensEmpty)
                         Return Constantes.RetornoAtividade.Finalizar
                     End If
 
@@ -156,7 +156,7 @@ Namespace WFWorkflow.Modules.UI
                 _sb.AppendFormat("CounterID : {0} ", ExecParams.ItemInfo.ItemProcesso.CounterId)
                 _sb.AppendLine("")
                 _sb.AppendLine(ex.ToString)
-                Events.Raise(EventTypes.Error, "WFWorkflow Dynamic Filter Module", _sb.ToString, EventCodes.WFWorkflow_ModuleFileError)
+                Monitoring.Events.Raise(EventTypes.Error, "WFWorkflow Dynamic Filter Module", _sb.ToString, EventCodes.WFWorkflow_ModuleFileError)
                 Return Constantes.RetornoAtividade.Erro
             End Try
         End Function

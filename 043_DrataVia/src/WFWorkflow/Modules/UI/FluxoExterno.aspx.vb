@@ -1,7 +1,7 @@
 Imports System.Web.UI.WebControls
 Imports DrataVia.WFWorkflow.Objects
 Imports DrataVia.WFWorkflow.Modules.Domain
-Imports DrataVia.WFWorkflow.Modules.Objects.Constantes
+Imports DrataVia.WFWorkflow.Modules.Objects.FluxoExterno
 
 Namespace WFWorkflow.Modules.UI
 Public Class FluxoExterno

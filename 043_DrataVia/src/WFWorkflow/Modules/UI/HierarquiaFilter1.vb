@@ -15,14 +15,14 @@ Public Class HierarquiaFilter1
     Implements IWFLModule,IWFLBlindExec
 
 
-    Public ReadOnly Property IsInteractive As Boolean Implements Interfaces.IWFLModule.IsInteractive, Interfaces.IWFLBlindExec.IsInteractive
+    Public ReadOnly Property IsInteractive As Boolean Implements Interfaces.IWFLModule.IsInteractive
         Get
             Return False
         End Get
     End Property
 
 
-    Public ReadOnly Property ModuleGuid As String Implements Interfaces.IWFLModule.ModuleGuid, Interfaces.IWFLBlindExec.ModuleGuid
+    Public ReadOnly Property ModuleGuid As String Implements Interfaces.IWFLModule.ModuleGuid
         Get
             Return "79CA6394-5884-42FF-9946-87CD68763CA2"
         End Get
@@ -33,7 +33,7 @@ Public Class HierarquiaFilter1
         Return True
     End Function
 
-    Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean
+    Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
         Dim _Atividade = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         If (_Atividade Is Nothing) OrElse (_Atividade.Id = 0) Then Return True
 
@@ -129,13 +129,13 @@ Public Class HierarquiaFilter1
         Library.Context.SetContextValue("PRO" & processoId & "_HIERCHILDS", _ChildList)
     End Sub
 
-    Public Event ReturnItem(ByVal obj As Object) Implements Interfaces.IWFLModule.ReturnItem
+    Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem
 
     Public Sub Initialize(Item As ItemParametro, ParamId As Integer) Implements Interfaces.IWFLModule.Initialize
     End Sub
 
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements Interfaces.IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements Interfaces.IWFLBlindExec.ExecMethod
         Dim _Atividade As DrataVia.WFWorkflow.Objects.Atividade
         Dim _Restricao As ItemRestricao
 

@@ -9,19 +9,19 @@ Imports DrataVia.WFWorkflow.Services
 Namespace WFWorkflow.Modules.UI
 Partial Public Class HierarquiaSet1
     Inherits Services.UI.LorvavexComponentFactory
-    Implements Objects.Interfaces.IWFLModule
+    Implements WFWorkflow.Objects.Interfaces.IWFLModule
 
 #Region "Property"
 
 #Region "Identity Module"
 
-    Public ReadOnly Property IsInteractive As Boolean Implements Objects.Interfaces.IWFLModule.IsInteractive
+    Public ReadOnly Property IsInteractive As Boolean Implements WFWorkflow.Objects.Interfaces.IWFLModule.IsInteractive
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property ModuleGuid As String Implements Objects.Interfaces.IWFLModule.ModuleGuid
+    Public ReadOnly Property ModuleGuid As String Implements WFWorkflow.Objects.Interfaces.IWFLModule.ModuleGuid
         Get
             Return "49E8621B-E087-45B7-856B-F00A632B37A4"
         End Get
@@ -45,7 +45,7 @@ Partial Public Class HierarquiaSet1
 
 #Region "Common Actions"
 
-    Public Function DeleteItem(AtividadeId As Integer) As Boolean Implements Objects.Interfaces.IWFLModule.DeleteItem
+    Public Function DeleteItem(AtividadeId As Integer) As Boolean Implements WFWorkflow.Objects.Interfaces.IWFLModule.DeleteItem
         Dim _Atividade = Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         ' A missing activity has nothing to delete and counts as success.
         If _Atividade Is Nothing OrElse _Atividade.Id = 0 Then Return True
@@ -58,7 +58,7 @@ Partial Public Class HierarquiaSet1
         Return True
     End Function
 
-    Public Function RecuperaConfig(AtividadeId As Integer) As String
+    Public Function RecuperaConfig(AtividadeId As Integer) As String Implements WFWorkflow.Objects.Interfaces.IWFLModule.RecuperaConfig
         Dim _Atividade = Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         If _Atividade Is Nothing OrElse _Atividade.Id = 0 Then Return ""
 
@@ -73,7 +73,7 @@ Partial Public Class HierarquiaSet1
         Return Library.Objects.ConvertObjectToString(_retHier)
     End Function
 
-    Function RelatedItems(atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements Objects.Interfaces.IWFLModule.RelatedItems
+    Function RelatedItems(atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements WFWorkflow.Objects.Interfaces.IWFLModule.RelatedItems
         Dim _Atividade = Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
         ' Returns Nothing, not an empty list, when the activity does not exist.
         If _Atividade Is Nothing OrElse _Atividade.Id = 0 Then Return Nothing
@@ -89,7 +89,7 @@ Partial Public Class HierarquiaSet1
         Return _ret
     End Function
 
-    Public Sub GravaConfig(importIdentifier As String, processoId As Integer, atividadeId As Integer, configuracao As String, updateValue As Boolean) Implements Objects.Interfaces.IWFLModule.GravaConfig
+    Public Sub GravaConfig(importIdentifier As String, processoId As Integer, atividadeId As Integer, configuracao As String, updateValue As Boolean) Implements WFWorkflow.Objects.Interfaces.IWFLModule.GravaConfig
         ' When updating, existing rows are removed first so the import replaces rather than adds.
         If updateValue Then
             DeleteItem(atividadeId)
@@ -137,13 +137,13 @@ Partial Public Class HierarquiaSet1
         Library.Context.SetContextValue("PRO" & processoId & "_HIERPARENTS", hierParents)
     End Sub
 
-    Public Event ReturnItem(Returns As Constantes.RetornoAtividade, EmailsToNotify As List(Of Integer)) Implements Objects.Interfaces.IWFLModule.ReturnItem
+    Public Event ReturnItem(Returns As Constantes.RetornoAtividade, EmailsToNotify As List(Of Integer)) Implements WFWorkflow.Objects.Interfaces.IWFLModule.ReturnItem
 
 #End Region
 
 #Region "Initialize Methods"
 
-    Public Sub Initialize(Item As ItemParametro, ParamId As Integer) Implements Objects.Interfaces.IWFLModule.Initialize
+    Public Sub Initialize(Item As ItemParametro, ParamId As Integer) Implements WFWorkflow.Objects.Interfaces.IWFLModule.Initialize
 
         If Initialized Then Return
 
@@ -208,7 +208,7 @@ Partial Public Class HierarquiaSet1
 
     Public Sub CriaXML(HierarquiaName As String, HierarquiaId As Integer)
         'CriaPath
-        Dim _Path As String = ItemWorkflow.GetItemPath(ItemParams.ItemProcesso.Item, True)
+        Dim _Path As String = Services.ItemWorkflow.GetItemPath(ItemParams.ItemProcesso.Item, True)
         ' The folder is created first so that the file write has a directory to go into.
         Folders.Create(_Path, Nothing)
 

@@ -181,7 +181,7 @@ Public Class LorvavexContextAccessList
         ' Without a process id the list holds only the placeholder.
         If Me.ProcessId < 1 Then Exit Sub
 
-        Dim dic As Dictionary(Of String, String) = Tools.ListContext
+        Dim dic As Dictionary(Of String, String) = Services.Tools.ListContext
 
         For Each chave As String In dic.Keys
             Me.ddlContext.Items.Add(New ListItem("Lorvavex - " & chave, dic(chave)))
@@ -193,7 +193,7 @@ Public Class LorvavexContextAccessList
             Me.ddlContext.Items.Add(New ListItem("Kingu - " & chave, dic(chave)))
         Next
 
-        dic = Tools.ListDataValues(Me.ProcessId)
+        dic = Services.Tools.ListDataValues(Me.ProcessId)
 
         If dic Is Nothing Then Exit Sub
 

@@ -151,7 +151,7 @@ Namespace WFWorkflow.Modules.UI
         ''' Sends at once when no editing is allowed. Otherwise it fills the review form, and the
         ''' send happens in btnok_Click.
         ''' </summary>
-        Public Sub Initialize(Item As Execucao.ItemParametro, ParamId As Integer) Implements Interfaces.IWFLDueExec.Initialize
+        Public Sub Initialize(Item As Execucao.ItemParametro, ParamId As Integer) Implements Interfaces.IWFLModule.Initialize
             ItemParametros = Item
 
             Dim tmpItemProcessoId As Integer = Item.Processo.Id
@@ -196,7 +196,7 @@ Namespace WFWorkflow.Modules.UI
                     Me.lblDestHiddenCopy.Text = Services.Tools.GetDestinatariosEmail(Item, myItem.DestinatariosCopiaOculta)
                 End If
 
-                Dim myDoc As Xml.Linq.XElement = Nothing
+                Dim myDoc As System.Xml.Linq.XElement = Nothing
                 ' An empty Texto gets a template with empty elements, so the Element(...).Value
                 ' reads below find every element.
                 If String.IsNullOrWhiteSpace(nItem.Texto) Then
@@ -207,7 +207,7 @@ Namespace WFWorkflow.Modules.UI
                                 <TEXT></TEXT>
                             </CONFIG>
                 Else
-                    myDoc = Xml.Linq.XElement.Parse(nItem.Texto)
+                    myDoc = System.Xml.Linq.XElement.Parse(nItem.Texto)
                 End If
 
                 Dim dataini As String = myDoc.Element("DTSTART").Value
@@ -420,7 +420,7 @@ Namespace WFWorkflow.Modules.UI
 
                 loci = Me.txtLocations.Text
 
-                Dim xmlTxt As Xml.Linq.XElement = New XElement("CONFIG")
+                Dim xmlTxt As System.Xml.Linq.XElement = New XElement("CONFIG")
                 xmlTxt.Add(New XElement("DTSTART", sext))
                 xmlTxt.Add(New XElement("DTEND", fntxt))
                 xmlTxt.Add(New XElement("TEXT", Me.HTMLContent.Content))
@@ -489,7 +489,7 @@ Namespace WFWorkflow.Modules.UI
                 ' body.
                 inviteText = inviteText.Replace("<TEXT>", "<TEXT><![CDATA[").Replace("</TEXT>", "]]></TEXT>")
 
-                Dim xmlTxt As Xml.Linq.XElement = Xml.Linq.XElement.Parse(inviteText)
+                Dim xmlTxt As System.Xml.Linq.XElement = System.Xml.Linq.XElement.Parse(inviteText)
                 Dim mItem As String = xmlTxt.Element("TEXT").Value.Replace("<![CDATA[", "").Replace("]]>", "")
                 Dim dtstt As String = xmlTxt.Element("DTSTART").Value
                 Dim dtnd As String = xmlTxt.Element("DTEND").Value

@@ -69,16 +69,16 @@ Namespace WFWorkflow.Modules.UI
             Domain.MoveAnexo.Create(atividadeInfo)
         End Sub
 
-        Public Event ReturnItem(ByVal obj As WFLObjetoReturn) Implements IWFLModule.ReturnItem
+        Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem
 
         Public Sub Initialize(ByVal Item As Execucao.ItemParametro, ByVal ParamId As Integer) Implements IWFLModule.Initialize
         End Sub
 
-        Public Function ExecMethod(ByRef ExecParams As ExecParametros) As Constantes.RetornoAtividade Implements IWFLModule.ExecMethod
+        Public Function ExecMethod(ByRef ExecParams As ExecParametros) As Constantes.RetornoAtividade Implements IWFLBlindExec.ExecMethod
 
             Try
 
-                Dim atividade As Modules.Objects.MoveAnexo = MoveAnexo.GetInfo(ExecParams.ItemInfo.AtividadeId)
+                Dim atividade As Modules.Objects.MoveAnexo = Domain.MoveAnexo.GetInfo(ExecParams.ItemInfo.AtividadeId)
                 ' An AtividadeId of 0 means GetInfo found no configuration.
                 If atividade Is Nothing OrElse atividade.AtividadeId = 0 Then
                     Throw New Exception($"Module configuration not found for {ExecParams.ItemInfo.AtividadeId}!")
@@ -104,7 +104,7 @@ Namespace WFWorkflow.Modules.UI
                 ' expected to end with one.
                 Dim sourceFile As String = $"{itemPath}{anexo.NomeArquivo}"
                 ' Destino may hold dynamic fields, which are resolved per item before use.
-                Dim destinationFile As String = Tools.TrataCamposDinamicos(atividade.Destino, ExecParams.ItemInfo)
+                Dim destinationFile As String = Services.Tools.TrataCamposDinamicos(atividade.Destino, ExecParams.ItemInfo)
                 'create destination folder
                 Library.Folders.Create(destinationFile, Nothing)
                 'copy file

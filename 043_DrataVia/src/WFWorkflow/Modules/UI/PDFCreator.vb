@@ -77,7 +77,7 @@ Public Class PDFCreator
     Public ReadOnly Property CurrentActivity As Atividade
         Get
             If ViewState("CurrentActivity") Is Nothing Then
-                ViewState.Add("CurrentActivity", Processo.Configuration.Atividade.GetInfo(ItemId))
+                ViewState.Add("CurrentActivity", Services.Processo.Configuration.Atividade.GetInfo(ItemId))
             End If
 
             Return CType(ViewState("CurrentActivity"), Atividade)
@@ -91,7 +91,7 @@ Public Class PDFCreator
     Private ReadOnly Property Fields As IEnumerable(Of Library.ContextManagement.ContextVariable)
         Get
             If _Fields Is Nothing Then
-                _Fields = Tools.ListProcessContextData(CurrentActivity.ProcessoId)
+                _Fields = Services.Tools.ListProcessContextData(CurrentActivity.ProcessoId)
             End If
 
             Return _Fields
@@ -155,7 +155,7 @@ Public Class PDFCreator
 
     Private Sub btnLoad_Click(sender As Object, e As System.EventArgs) Handles btnLoad.Click
         If String.IsNullOrWhiteSpace(pdfFile.FileName) = False Then
-            Dim destinationFolder = Processo.GetAdminPath(Processo.GetInfo(ProcessId), True)
+            Dim destinationFolder = Services.Processo.GetAdminPath(Services.Processo.GetInfo(ProcessId), True)
             ' The admin folder is created before the upload is saved into it.
             Folders.Create(destinationFolder, Nothing)
 
@@ -183,7 +183,7 @@ Public Class PDFCreator
         Try
             Dim PDFConfig = PDFConfiguration
             lblFileName.Text = String.Format(MngGlossary.GetText("cfgpdffile"), PDFConfiguration.FileName)
-            Dim destinationFolder = Processo.GetAdminPath(Processo.GetInfo(ProcessId), True)
+            Dim destinationFolder = Services.Processo.GetAdminPath(Services.Processo.GetInfo(ProcessId), True)
             destinationFolder = IO.Path.Combine(destinationFolder, PDFConfiguration.FileName)
 
             reader = New PdfReader(destinationFolder)
@@ -366,14 +366,14 @@ Public Class PDFCreator
                 Exit Sub
             End If
 
-            Dim activity As Atividade = Processo.Configuration.Atividade.GetInfo(ItemId)
+            Dim activity As Atividade = Services.Processo.Configuration.Atividade.GetInfo(ItemId)
 
             If activity Is Nothing OrElse activity.Id < 1 Then CancelWindow()
 
             activity.Nome = txtnome.Text
             activity.FormatoAnexo = "<FILE/>"
 
-            Processo.Configuration.Atividade.Update(activity)
+            Services.Processo.Configuration.Atividade.Update(activity)
 
             PDFConfiguration.ListaAcesso = listaacesso.SelectedValues
             PDFConfiguration.AtividadeId = ItemId

@@ -33,7 +33,7 @@ Namespace WFWorkflow.Modules.UI
             Try
 
                 'get modules info
-                Dim pdfCreatorInfo As Objects.PDFCreator = PDFCreator.GetInfo(activityId)
+                Dim pdfCreatorInfo As Objects.PDFCreator = Domain.PDFCreator.GetInfo(activityId)
                 If pdfCreatorInfo IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(pdfCreatorInfo.FileName) Then
 
                     'check if file exists
@@ -53,7 +53,7 @@ Namespace WFWorkflow.Modules.UI
                 Return True
 
             Catch ex As Exception
-                Events.Raise(EventTypes.Critical, "PDFCreator1.ExportFiles()", ex.ToString, EventCodes.WFLoad_ExceptionRaisedByAnotherComponent, Nothing)
+                Monitoring.Events.Raise(EventTypes.Critical, "PDFCreator1.ExportFiles()", ex.ToString, EventCodes.WFLoad_ExceptionRaisedByAnotherComponent, Nothing)
                 Return False
 
             End Try
@@ -70,7 +70,7 @@ Namespace WFWorkflow.Modules.UI
             Try
 
                 'get modules info
-                Dim pdfCreatorInfo As Objects.PDFCreator = PDFCreator.GetInfo(newActivityId)
+                Dim pdfCreatorInfo As Objects.PDFCreator = Domain.PDFCreator.GetInfo(newActivityId)
                 If pdfCreatorInfo IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(pdfCreatorInfo.FileName) Then
 
                     'check if file exists
@@ -91,7 +91,7 @@ Namespace WFWorkflow.Modules.UI
                 Return True
 
             Catch ex As Exception
-                Events.Raise(EventTypes.Critical, "PDFCreator1.ImportFiles()", ex.ToString, EventCodes.WFLoad_ExceptionRaisedByAnotherComponent, Nothing)
+                Monitoring.Events.Raise(EventTypes.Critical, "PDFCreator1.ImportFiles()", ex.ToString, EventCodes.WFLoad_ExceptionRaisedByAnotherComponent, Nothing)
                 Return False
 
             End Try
@@ -136,7 +136,7 @@ Namespace WFWorkflow.Modules.UI
         End Function
 
         Public Function RelatedItems(ByVal atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements IWFLModule.RelatedItems
-            Dim pdfCreatorInfo As Objects.PDFCreator = PDFCreator.GetInfo(atividadeId)
+            Dim pdfCreatorInfo As Objects.PDFCreator = Domain.PDFCreator.GetInfo(atividadeId)
             If pdfCreatorInfo Is Nothing Then Return Nothing
             ' ListaAcesso is a ';'-separated list of groups, and blank entries are skipped, e.g.
             ' "12;;34;" yields the groups "12" and "34". Returns Nothing, not an empty list, when
@@ -165,7 +165,7 @@ Namespace WFWorkflow.Modules.UI
             Domain.PDFCreator.Save(atividadeInfo)
         End Sub
 
-        Public Event ReturnItem(ByVal obj As WFLObjetoReturn) Implements IWFLModule.ReturnItem
+        Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem
 
 #End Region
 
@@ -174,7 +174,7 @@ Namespace WFWorkflow.Modules.UI
 
 #Region "Implements IWFLBlindExec"
 
-        Public Function ExecMethod(ByRef ExecParams As ExecParametros) As Constantes.RetornoAtividade Implements IWFLModule.ExecMethod
+        Public Function ExecMethod(ByRef ExecParams As ExecParametros) As Constantes.RetornoAtividade Implements IWFLBlindExec.ExecMethod
             ' A failure in ExecItem has already been logged there. It sends the item to the
             ' exception handler instead of completing the activity.
             Return If(ExecItem(ExecParams.ItemInfo, ExecParams.UserId), Constantes.RetornoAtividade.Concluida, Constantes.RetornoAtividade.ExceptionHandler)
@@ -221,10 +221,10 @@ Namespace WFWorkflow.Modules.UI
                             ' A<br /><b>Lisboa</b>" becomes "Rua A / Lisboa". The order matters,
                             ' because stripping tags first would drop the line breaks with no
                             ' separator.
-                            Dim fieldValue As String = Tools.TrataCamposDinamicos(fieldInfo.FieldValue, itemParams)
+                            Dim fieldValue As String = Services.Tools.TrataCamposDinamicos(fieldInfo.FieldValue, itemParams)
                             'change <br /> to "/" char
-                            fieldValue = Text.RegularExpressions.Regex.Replace(fieldValue, "<br />", " / ", Text.RegularExpressions.RegexOptions.IgnoreCase)
-                            fieldValue = Text.RegularExpressions.Regex.Replace(fieldValue, "<(.|\n)*?>", String.Empty, Text.RegularExpressions.RegexOptions.IgnoreCase)
+                            fieldValue = System.Text.RegularExpressions.Regex.Replace(fieldValue, "<br />", " / ", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                            fieldValue = System.Text.RegularExpressions.Regex.Replace(fieldValue, "<(.|\n)*?>", String.Empty, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
                             'set value
                             stamper.AcroFields.SetField(fieldInfo.FieldName, fieldValue)
@@ -267,10 +267,10 @@ Namespace WFWorkflow.Modules.UI
                     .ProcessoId = itemParams.ItemProcesso.ProcessoId
                     .TipoAnexo = TipoAnexo.Modulo
                     ' With no signed-in user, the attachment is recorded as user id 1.
-                    If Settings.CurrentUser Is Nothing Then
+                    If ValdaRex.Management.Settings.CurrentUser Is Nothing Then
                         .UserId = 1
                     Else
-                        .UserId = Settings.CurrentUser.Id
+                        .UserId = ValdaRex.Management.Settings.CurrentUser.Id
                     End If
                     .SubProcessId = Me.GetSubProcessId(itemParams)
                     .EtapaId = itemParams.StepId
@@ -308,7 +308,7 @@ Namespace WFWorkflow.Modules.UI
                 log.AppendFormat("CounterID : {0} ", itemParams.ItemProcesso.CounterId)
                 log.AppendLine("")
                 log.AppendLine(ex.ToString)
-                Events.Raise(EventTypes.Error, "WFWorkflow PDFCreator Module", log.ToString, EventCodes.Unknow_Error, Nothing)
+                Monitoring.Events.Raise(EventTypes.Error, "WFWorkflow PDFCreator Module", log.ToString, EventCodes.Unknow_Error, Nothing)
 
                 Return False
 
@@ -327,18 +327,26 @@ Namespace WFWorkflow.Modules.UI
 
         Public Function GetDescription(ByVal itemId As Integer) As String Implements IWFLDocumentation.GetDescription
 
-            Dim moduleInfo As Objects.PDFCreator = PDFCreator.GetInfo(itemId)
+            Dim moduleInfo As Objects.PDFCreator = Domain.PDFCreator.GetInfo(itemId)
             Return String.Format(Modules.Domain.MngGlossary.GetText("execpdfgen"), moduleInfo.FileName)
 
         End Function
 
         Public Function GetExternalDependencies(ByVal itemId As Integer) As List(Of String) Implements IWFLDocumentation.GetExternalDependencies
 
-            Dim moduleInfo As Objects.PDFCreator = PDFCreator.GetInfo(itemId)
+            Dim moduleInfo As Objects.PDFCreator = Domain.PDFCreator.GetInfo(itemId)
             Dim result As New List(Of String)
             result.Add(String.Format(Modules.Domain.MngGlossary.GetText("deppdfgen"), moduleInfo.FileName))
             Return result
 
+        End Function
+
+        Public Function GetComments(itemId As Integer) As String Implements IWFLDocumentation.GetComments
+            Return String.Empty
+        End Function
+
+        Public Function GetInternalDependencies(itemId As Integer) As List(Of String) Implements IWFLDocumentation.GetInternalDependencies
+            Return Nothing
         End Function
 
 #End Region

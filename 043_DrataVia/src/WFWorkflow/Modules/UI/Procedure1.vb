@@ -38,7 +38,7 @@ Namespace WFWorkflow.Modules.UI
             End Try
         End Function
 
-        Public Function RecuperaConfig(ByVal AtividadeId As Integer) As String Implements IWFLModule.GetConfig
+        Public Function RecuperaConfig(ByVal AtividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
             Return DrataVia.Library.Objects.ConvertObjectToString(Domain.Procedure.GetInfo(AtividadeId))
         End Function
 
@@ -48,7 +48,7 @@ Namespace WFWorkflow.Modules.UI
         ''' <param name="atividadeId">Identificador da atividade</param>
         ''' <returns>Lista de itens relacionados, ou nulo quando não há lista de acesso</returns>
         Public Function RelatedItems(atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements IWFLModule.RelatedItems
-            Dim procObj As Procedure = Domain.Procedure.GetInfo(atividadeId)
+            Dim procObj As Objects.Procedure = Domain.Procedure.GetInfo(atividadeId)
             ' Nothing, not an empty list, is returned when there is no record or no access list.
             If procObj Is Nothing Then Return Nothing
 
@@ -69,18 +69,18 @@ Namespace WFWorkflow.Modules.UI
             Return retList
         End Function
 
-        Public Sub GravaConfig(ByVal importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean) Implements IWFLModule.SetConfig
-            Dim ativObj As Procedure = CType(DrataVia.Library.Objects.GetObjectFromString(GetType(Procedure), configuracao), Procedure)
+        Public Sub GravaConfig(ByVal importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean) Implements IWFLModule.GravaConfig
+            Dim ativObj As Objects.Procedure = CType(DrataVia.Library.Objects.GetObjectFromString(GetType(Objects.Procedure), configuracao), Objects.Procedure)
             ' The imported configuration is bound to the target activity. Its access list and
             ' activity references are remapped through the import identifier.
             ativObj.AtividadeId = atividadeId
-            ativObj.ListaAcesso = Processo.Import.ReplaceAccessList(importIdentifier, ativObj.ListaAcesso)
-            ativObj.Parametros = Processo.Import.ReplaceActivityIds(importIdentifier, ativObj.Parametros)
+            ativObj.ListaAcesso = Services.Processo.Import.ReplaceAccessList(importIdentifier, ativObj.ListaAcesso)
+            ativObj.Parametros = Services.Processo.Import.ReplaceActivityIds(importIdentifier, ativObj.Parametros)
 
             ' An update happens only when a stored record with a positive AtividadeId exists.
             ' Otherwise a new record is created, even when updateValue is True.
             If updateValue Then
-                Dim paramObj As Procedure = Domain.Procedure.GetInfo(atividadeId)
+                Dim paramObj As Objects.Procedure = Domain.Procedure.GetInfo(atividadeId)
                 If paramObj IsNot Nothing AndAlso paramObj.AtividadeId > 0 Then
                     Domain.Procedure.Update(ativObj)
                     Return
@@ -98,13 +98,13 @@ Namespace WFWorkflow.Modules.UI
 
 
         Public Function GetDescription(itemId As Integer) As String Implements IWFLDocumentation.GetDescription
-            Dim execObj As Procedure = Domain.Procedure.GetInfo(itemId)
+            Dim execObj As Objects.Procedure = Domain.Procedure.GetInfo(itemId)
             ' The "execproc" glossary text receives the procedure name as {0}.
             Return String.Format(Domain.MngGlossary.GetText("execproc"), execObj.NomeProcedure)
         End Function
 
         Public Function GetExternalDependencies(itemId As Integer) As List(Of String) Implements IWFLDocumentation.GetExternalDependencies
-            Dim execObj As Procedure = Domain.Procedure.GetInfo(itemId)
+            Dim execObj As Objects.Procedure = Domain.Procedure.GetInfo(itemId)
             Dim retList As New List(Of String)
             ' The "depproc" glossary text receives the procedure name as {0} and the connection
             ' alias as {1}.
@@ -112,7 +112,15 @@ Namespace WFWorkflow.Modules.UI
             Return retList
         End Function
 
-        Public Function ExecMethod(ByRef ExecParams As ExecParametros) As Constantes.RetornoAtividade Implements IWFLDueExec.ExecMethod
+        Public Function GetComments(itemId As Integer) As String Implements IWFLDocumentation.GetComments
+            Return String.Empty
+        End Function
+
+        Public Function GetInternalDependencies(itemId As Integer) As List(Of String) Implements IWFLDocumentation.GetInternalDependencies
+            Return Nothing
+        End Function
+
+        Public Function ExecMethod(ByRef ExecParams As ExecParametros) As Constantes.RetornoAtividade Implements IWFLBlindExec.ExecMethod
             ' A failed execution leaves the item pending instead of concluding it. The cause is
             ' only in the monitoring event.
             If ExecItem(ExecParams.ItemInfo.AtividadeId, ExecParams.ItemInfo.ItemProcesso.Id, ExecParams.UserId, String.Empty, ExecParams.ItemInfo) Then
@@ -143,9 +151,9 @@ Namespace WFWorkflow.Modules.UI
         ''' </summary>
         ''' <param name="itemParams">Informações de item de execução</param>
         ''' <returns>Lista de parâmetros do procedimento, no caso do SQL Server no formato PARAM1='XOXO', PARAM2='XAXA'</returns>
-        Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLModule.PrepareExec
+        Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLDueExec.PrepareExec
             'carrega as informaçoes da atividade
-            Dim execInfo As Procedure = Domain.Procedure.GetInfo(itemParams.AtividadeId)
+            Dim execInfo As Objects.Procedure = Domain.Procedure.GetInfo(itemParams.AtividadeId)
             ' Each configured value has its dynamic fields resolved against the item before the
             ' parameter string is built.
             If execInfo Is Nothing OrElse execInfo.AtividadeId < 1 Then Throw New Exception("Procedure information not found!")
@@ -172,11 +180,11 @@ Namespace WFWorkflow.Modules.UI
                                   ByVal itemParams As ItemParametro) As Boolean
             ' The process item is loaded outside the Try so the Catch block can include its
             ' identifiers in the error event.
-            Dim itemInfo As WFWorkflow.Objects.Interfaces.IWItemProcesso = ItemProcesso.GetInfo(itemProcessoId)
+            Dim itemInfo As WFWorkflow.Objects.Interfaces.IWItemProcesso = Services.ItemProcesso.GetInfo(itemProcessoId)
             Try
-                Dim execInfo As Procedure = Domain.Procedure.GetInfo(atividadeId)
+                Dim execInfo As Objects.Procedure = Domain.Procedure.GetInfo(atividadeId)
                 If execInfo Is Nothing OrElse execInfo.AtividadeId < 1 Then Throw New Exception("Procedure information not found!")
-                Dim activityInfo As WFWorkflow.Objects.Atividade = Processo.Configuration.Atividade.GetInfo(atividadeId)
+                Dim activityInfo As WFWorkflow.Objects.Atividade = Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
                 Dim customParams As IEnumerable(Of ProcedureConfig)
                 ' Without item parameters, the parameter list comes from the executeParams string.
                 ' Otherwise it comes from the stored activity configuration, and itemParams is

@@ -42,12 +42,12 @@ Public Class RestApi
             For Each parameter In ServiceConfig.RESTCfg.Headers
                 ' References to activities in the imported process are remapped through
                 ' importIdentifier. Parameters below get the same treatment.
-                parameter.ParameterValue = Processo.Import.ReplaceActivityIds(importIdentifier, parameter.ParameterValue)
+                parameter.ParameterValue = Services.Processo.Import.ReplaceActivityIds(importIdentifier, parameter.ParameterValue)
             Next
         End If
         If ServiceConfig.RESTCfg?.Parameters?.Any() Then
             For Each parameter In ServiceConfig.RESTCfg.Parameters
-                parameter.ParameterValue = Processo.Import.ReplaceActivityIds(importIdentifier, parameter.ParameterValue)
+                parameter.ParameterValue = Services.Processo.Import.ReplaceActivityIds(importIdentifier, parameter.ParameterValue)
             Next
         End If
         ServiceModules.Tools.UpdateRESTConfig(ServiceConfig)
@@ -69,7 +69,7 @@ Public Class RestApi
         Return Nothing
     End Function
 
-    Public Event ReturnItem(ByVal Item As ItemParametro, ByVal RetId As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade, ByVal BufferRetorno As IWFLModule.BufferRetorno) Implements IWFLModule.ReturnItem
+    Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem
     Public Function BlindExecute(ByVal AtividadeId As Integer) As Boolean Implements IWFLBlindExec.BlindExecute
         Return True
     End Function
@@ -112,7 +112,7 @@ Public Class RestApi
         Return $"REST|{JsonConvert.SerializeObject(GetExecConfig(config, itemParams))}"
     End Function
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements IWFLBlindExec.ExecMethod
         Dim config As RESTServiceConfig = Nothing
         Dim outputs As IEnumerable(Of AtividadeSaida) = Nothing
         Try
@@ -228,21 +228,21 @@ Public Class RestApi
         ' Values are filled into the object returned by Tools.Clone and never written into
         ' baseConfig itself.
         Dim config As RESTServiceConfig = ServiceModules.Tools.Clone(baseConfig)
-        config.RESTCfg.Endpoint = Tools.TrataCamposDinamicos(config.RESTCfg.Endpoint, itemParams)
-        config.RESTCfg.Content = Tools.TrataCamposDinamicos(config.RESTCfg.Content, itemParams)
+        config.RESTCfg.Endpoint = Services.Tools.TrataCamposDinamicos(config.RESTCfg.Endpoint, itemParams)
+        config.RESTCfg.Content = Services.Tools.TrataCamposDinamicos(config.RESTCfg.Content, itemParams)
         If config.RESTCfg.Headers?.Any Then
             For Each header In config.RESTCfg.Headers
                 ' Blank header and parameter values are left as they are. Endpoint and Content are
                 ' always passed through substitution.
                 If Not String.IsNullOrWhiteSpace(header.ParameterValue) Then
-                    header.ParameterValue = Tools.TrataCamposDinamicos(header.ParameterValue, itemParams)
+                    header.ParameterValue = Services.Tools.TrataCamposDinamicos(header.ParameterValue, itemParams)
                 End If
             Next
         End If
         If config.RESTCfg.Parameters?.Any Then
             For Each param In config.RESTCfg.Parameters
                 If Not String.IsNullOrWhiteSpace(param.ParameterValue) Then
-                    param.ParameterValue = Tools.TrataCamposDinamicos(param.ParameterValue, itemParams)
+                    param.ParameterValue = Services.Tools.TrataCamposDinamicos(param.ParameterValue, itemParams)
                 End If
             Next
         End If

@@ -477,7 +477,7 @@ Partial Public Class Regra
 
         Catch ex As Exception
             ' Failures are logged and reported with an alert, and the editor stays open.
-            Events.Raise(EventTypes.Fatal, "Lorvavex.Rules.Update", ex.ToString(), EventCodes.Undefined, Nothing)
+            Monitoring.Events.Raise(EventTypes.Fatal, "Lorvavex.Rules.Update", ex.ToString(), EventCodes.Undefined, Nothing)
             ScriptManager.RegisterStartupScript(Me.pnlCondition, GetType(String), "Error", String.Format("alert('{0}');", MngGlossary.GetText("conderr")), True)
         End Try
 
@@ -515,7 +515,7 @@ Partial Public Class Regra
             Me.BindRegras()
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Fatal, "Lorvavex.Rules.Create", ex.ToString(), EventCodes.Undefined, Nothing)
+            Monitoring.Events.Raise(EventTypes.Fatal, "Lorvavex.Rules.Create", ex.ToString(), EventCodes.Undefined, Nothing)
             ScriptManager.RegisterStartupScript(Me.pnlCondition, GetType(String), "Error", String.Format("alert('{0}');", MngGlossary.GetText("conderr")), True)
         End Try
 

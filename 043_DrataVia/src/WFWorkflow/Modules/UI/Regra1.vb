@@ -30,7 +30,7 @@ Namespace WFWorkflow.Modules.UI
         Public Function BlindExecute(AtividadeId As Integer) As Boolean Implements IWFLBlindExec.BlindExecute
             Return True
         End Function
-        Public Function DeleteItem(AtividadeId As Integer) As Boolean
+        Public Function DeleteItem(AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
             Dim lista = DrataVia.WFWorkflow.Modules.Domain.Regra.List(AtividadeId)
             For index = 0 To lista.Count - 1
                 ' Rules are deleted by their exit id, one call per rule of the activity.
@@ -38,7 +38,7 @@ Namespace WFWorkflow.Modules.UI
             Next
             Return True
         End Function
-        Public Function RecuperaConfig(ByVal AtividadeId As Integer) As String
+        Public Function RecuperaConfig(ByVal AtividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
             Dim lista = DrataVia.WFWorkflow.Modules.Domain.Regra.List(AtividadeId)
             ' Copies the rules into the same list type that GravaConfig reads back from the
             ' string.
@@ -53,7 +53,7 @@ Namespace WFWorkflow.Modules.UI
             Return Nothing
 
         End Function
-        Public Sub GravaConfig(importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean)
+        Public Sub GravaConfig(importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean) Implements IWFLModule.GravaConfig
             ' Without updateValue the imported rules are added next to the existing ones rather
             ' than replacing them.
             If updateValue Then
@@ -71,10 +71,10 @@ Namespace WFWorkflow.Modules.UI
             Next
         End Sub
 
-        Public Event ReturnItem(ByVal ItemInfo As ItemInfo) Implements IWFLModule.ReturnItem
+        Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem
         Public Sub Initialize(ByVal Item As ItemParametro, ByVal ParamId As Integer) Implements IWFLModule.Initialize
         End Sub
-        Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+        Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
             Try
                 itemParams = ExecParams.ItemInfo
                 ExecuteRules()
@@ -150,16 +150,16 @@ Namespace WFWorkflow.Modules.UI
                     ElseIf condicoes(0 + x) <> "" Then
                         Dim campo1Original = Library.Text.GetEnclosedContent(condicoes(0 + x), "{", "}", 0, False)
                         Dim campo2Original = Library.Text.GetEnclosedContent(condicoes(2 + x), "{", "}", 0, False)
-                        Termo1 = Tools.GetDataValue(itemParams, campo1Original)
+                        Termo1 = Services.Tools.GetDataValue(itemParams, campo1Original)
                         ' If a field has no value, the term is resolved as a dynamic field
                         ' instead, so a term such as a literal still has a value to compare.
                         If String.IsNullOrWhiteSpace(Termo1.ToString) Then
-                            Termo1 = Tools.TrataCamposDinamicos(campo1Original, itemParams)
+                            Termo1 = Services.Tools.TrataCamposDinamicos(campo1Original, itemParams)
                         End If
                         Operador = condicoes(1 + x)
-                        Termo2 = Tools.GetDataValue(itemParams, campo2Original)
+                        Termo2 = Services.Tools.GetDataValue(itemParams, campo2Original)
                         If String.IsNullOrWhiteSpace(Termo2.ToString) Then
-                            Termo2 = Tools.TrataCamposDinamicos(campo2Original, itemParams)
+                            Termo2 = Services.Tools.TrataCamposDinamicos(campo2Original, itemParams)
                         End If
                         ' Semicolon-separated values become þ lists so they can be split and
                         ' compared item by item.

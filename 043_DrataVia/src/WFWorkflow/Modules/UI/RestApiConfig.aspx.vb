@@ -172,7 +172,7 @@ Partial Public Class RestApiConfig
         If Not Page.IsPostBack Then
             phResult.Visible = False
             btnOK.Enabled = False
-            Configuration = Tools.GetRESTConfig(AtividadeId)
+            Configuration = Domain.ServiceModules.Tools.GetRESTConfig(AtividadeId)
         End If
     End Sub
 
@@ -286,7 +286,7 @@ Partial Public Class RestApiConfig
         Page.Validate()
         If Page.IsValid Then
             ' The test result from view state is saved together with the settings.
-            Tools.SaveRESTConfig(Configuration, ExecResult)
+            Domain.ServiceModules.Tools.SaveRESTConfig(Configuration, ExecResult)
             CloseAndRefresh()
         End If
     End Sub
@@ -370,7 +370,7 @@ Partial Public Class RestApiConfig
     Private Sub btnDownload_Click(sender As Object, e As EventArgs) Handles btnDownload.Click
         If Not String.IsNullOrWhiteSpace(ExecResult.ReturnContent) Then
             Dim alias_id As String = Configuration.AttachmentAlias
-            Dim retContent As String = Tools.GetReturnXMLContent(ExecResult, txtAttachmentAlias.Text)
+            Dim retContent As String = Domain.ServiceModules.Tools.GetReturnXMLContent(ExecResult, txtAttachmentAlias.Text)
             If (Session("RESTAPIOUTPUT") IsNot Nothing) Then
                 Session.Remove("RESTAPIOUTPUT")
             End If

@@ -199,7 +199,7 @@ Public Module Rules
         Dim rules As IList(Of RuleCondition) = GetConditions(ruleExpression)
         If rules Is Nothing OrElse rules.Count = 0 Then Return Nothing
 
-        Dim contextData As IEnumerable(Of ContextVariable) = Tools.ListProcessContextData(processId)
+        Dim contextData As IEnumerable(Of ContextVariable) = Services.Tools.ListProcessContextData(processId)
 
         Dim ruleTextBuilder As New StringBuilder
 

@@ -101,7 +101,7 @@ Public Class UserCode : Inherits LorvavexComponentFactory
     'It only supports 'finalizar', 'prosseguir e abortar'
     Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
 
-        Dim config As UserCodeConfig = Nothing
+        Dim config As Objects.UserCodeConfig = Nothing
         Try
 
             config = Domain.UserCode.ReadConfig(ExecParams.ItemInfo.AtividadeId)
@@ -125,7 +125,7 @@ Public Class UserCode : Inherits LorvavexComponentFactory
 #Region "IWFLDueExec"
 
     Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLDueExec.PrepareExec
-        Dim config As UserCodeConfig = Domain.UserCode.ReadConfig(itemParams.AtividadeId)
+        Dim config As Objects.UserCodeConfig = Domain.UserCode.ReadConfig(itemParams.AtividadeId)
         If config Is Nothing Then
             Throw New ApplicationException($"UserCode configuration not found for AtividadeId {itemParams.AtividadeId}")
         End If
@@ -134,7 +134,7 @@ Public Class UserCode : Inherits LorvavexComponentFactory
 
     Public Sub ExecMethod(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, executeParams As String) Implements IWFLDueExec.ExecMethod
 
-        Dim config As UserCodeConfig = Nothing
+        Dim config As Objects.UserCodeConfig = Nothing
         Try
 
             config = Domain.UserCode.ParsePreparedConfig(executeParams)

@@ -64,7 +64,7 @@ Public Class UserCodeConfig
     End Sub
 
     Private Sub LoadConfiguration()
-        LoadConfiguration(UserCode.ReadConfig(Me.AtividadeId))
+        LoadConfiguration(Domain.UserCode.ReadConfig(Me.AtividadeId))
     End Sub
     Private Sub LoadConfiguration(config As Objects.UserCodeConfig)
         Me.txtName.Text = config.Name
@@ -87,7 +87,7 @@ Public Class UserCodeConfig
     End Function
 
     Private Sub LoadUserCodeHeaderFooter(Optional justLoad As Boolean = False)
-        Dim methodDeclaration = UserCode.GetMethodStructure(New Objects.UserCodeConfig With {.Language = Me.CodeLanguage, .ResultMode = Me.CodeResult, .Parameters = Me.codeParameters.Items})
+        Dim methodDeclaration = Domain.UserCode.GetMethodStructure(New Objects.UserCodeConfig With {.Language = Me.CodeLanguage, .ResultMode = Me.CodeResult, .Parameters = Me.codeParameters.Items})
         If Not String.IsNullOrWhiteSpace(methodDeclaration) Then
             ' The template must put the ##USERCODE## marker on its own indented comment line (' or
             ' //); if it does not match, the header and footer stay hidden and no compile runs.
@@ -127,7 +127,7 @@ Public Class UserCodeConfig
     End Sub
     Private Sub CompileCode()
         '' read current config and try to compile it
-        Dim compilationResults = UserCode.Compile(Read(), True)
+        Dim compilationResults = Domain.UserCode.Compile(Read(), True)
         ShowResults(compilationResults, "Compilation")
     End Sub
 
@@ -137,7 +137,7 @@ Public Class UserCodeConfig
     Private Sub TestCode()
         LoadUserCodeHeaderFooter(True)
         Dim cfg = Read()
-        Dim results = UserCode.Test(cfg)
+        Dim results = Domain.UserCode.Test(cfg)
         ShowResults(results, "Test")
         ' A null result makes this test false, so neither the hash nor the attachments are
         ' updated; only a run without errors marks the code as tested.
@@ -147,7 +147,7 @@ Public Class UserCodeConfig
         End If
     End Sub
 
-    Private Sub ShowResults(results As UserCode.CompilationResults, prefix As String)
+    Private Sub ShowResults(results As Domain.UserCode.CompilationResults, prefix As String)
         If results IsNot Nothing Then
             Me.output.Visible = results.Messages.Any
             ' The DataSource is cleared when there are no messages, so the header counts stay
@@ -160,7 +160,7 @@ Public Class UserCodeConfig
     End Sub
     Private Sub output_ItemDataBound(sender As Object, e As RepeaterItemEventArgs) Handles output.ItemDataBound
         If e.Item.ItemType = ListItemType.Item OrElse e.Item.ItemType = ListItemType.AlternatingItem Then
-            Dim msg = DirectCast(e.Item.DataItem, UserCode.CompilationMessage)
+            Dim msg = DirectCast(e.Item.DataItem, Domain.UserCode.CompilationMessage)
             Dim li As New System.Web.UI.HtmlControls.HtmlGenericControl("li")
             li.Attributes.Add("class", msg.Kind)
             ' Messages with no positive line number get no position and no click handler.
@@ -174,7 +174,7 @@ Public Class UserCodeConfig
         ElseIf e.Item.ItemType = ListItemType.Header Then
             ' The counts read the DataSource set in ShowResults; Kind must be exactly "error",
             ' "warning" or "info" to be counted.
-            Dim msgs = TryCast(Me.output.DataSource, IEnumerable(Of UserCode.CompilationMessage))
+            Dim msgs = TryCast(Me.output.DataSource, IEnumerable(Of Domain.UserCode.CompilationMessage))
             Dim errNum As Label = TryCast(e.Item.FindControl("errCount"), Label)
             Dim warnNum As Label = TryCast(e.Item.FindControl("warnCount"), Label)
             Dim infoNum As Label = TryCast(e.Item.FindControl("msgCount"), Label)
@@ -208,7 +208,7 @@ Public Class UserCodeConfig
 
     Protected Sub save_Click(sender As Object, e As EventArgs)
         ' save
-        UserCode.SaveConfig(Read())
+        Domain.UserCode.SaveConfig(Read())
         Me.CloseAndRefreshAfterNodeChange()
     End Sub
 

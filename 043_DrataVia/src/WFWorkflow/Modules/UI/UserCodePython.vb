@@ -55,7 +55,7 @@ Namespace WFWorkflow.Modules.UI
 
 #Region "IWFLBlindExec"
 
-        Public Function DeleteItem(AtividadeId As Integer) As Boolean Implements IWFLBlindExec.DeleteItem
+        Public Function DeleteItem(AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
             Return True
         End Function
 
@@ -87,8 +87,8 @@ Namespace WFWorkflow.Modules.UI
 
 #Region "IWFLDueExec"
 
-        Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLDueExec.ExecMethod
-            Dim config As UserCodePythonConfig = Nothing
+        Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
+            Dim config As Objects.UserCodePythonConfig = Nothing
             Try
                 ' A script that returns false and an exception both make the step wait. Only a
                 ' true result lets the item move on with Sucesso.
@@ -107,7 +107,7 @@ Namespace WFWorkflow.Modules.UI
         ''' Produces the JSON string that the string-based ExecMethod deserializes back into an
         ''' ItemParametro.
         ''' </summary>
-        Public Function PrepareExec(ByRef itemParams As ItemParametro) As String
+        Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLDueExec.PrepareExec
             Return JsonConvert.SerializeObject(itemParams)
         End Function
 
@@ -117,7 +117,7 @@ Namespace WFWorkflow.Modules.UI
         ''' </summary>
         Public Sub ExecMethod(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, executeParams As String) Implements IWFLDueExec.ExecMethod
 
-            Dim config As UserCodePythonConfig = Nothing
+            Dim config As Objects.UserCodePythonConfig = Nothing
             Try
                 Dim itemParams As ItemParametro = JsonConvert.DeserializeObject(Of ItemParametro)(executeParams)
                 ExecItem(itemParams)
@@ -130,7 +130,7 @@ Namespace WFWorkflow.Modules.UI
 
         Private Function ExecItem(itemParametro As ItemParametro) As Boolean
             ' Recuperar dados da atividade
-            Dim config As UserCodePythonConfig = Global.DrataVia.WFWorkflow.Modules.Domain.UserCodePython.ReadConfig(itemParametro.AtividadeId)
+            Dim config As Objects.UserCodePythonConfig = Global.DrataVia.WFWorkflow.Modules.Domain.UserCodePython.ReadConfig(itemParametro.AtividadeId)
 
             ' Inserir campos a serem exportados
             Dim adic As Dictionary(Of String, String) = Global.DrataVia.WFWorkflow.Modules.Domain.UserCodePython.PrepareParams(config, itemParametro)
@@ -141,7 +141,7 @@ Namespace WFWorkflow.Modules.UI
             ' The attachment is written only when the script succeeded and a result mode other
             ' than None is set. Otherwise nothing is saved, but the script's result is still
             ' returned.
-            If resPython.res AndAlso config.ResultMode <> UserCodePythonConfig.UserCodePythonResultMode.None Then
+            If resPython.res AndAlso config.ResultMode <> Objects.UserCodePythonConfig.UserCodePythonResultMode.None Then
                 ' XElement.Parse throws if ProcessResult does not return well-formed XML. The
                 ' exception reaches the caller's Catch, and the step waits.
                 Dim xml As XElement = XElement.Parse(Global.DrataVia.WFWorkflow.Modules.Domain.UserCodePython.ProcessResult(config.ResultAlias, resPython.strRes, config.ResultMode))

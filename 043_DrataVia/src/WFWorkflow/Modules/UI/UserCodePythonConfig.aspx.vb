@@ -17,7 +17,7 @@ Partial Public Class UserCodePythonConfig
     <Serializable()>
     Private Class UserCodePythonConfigState
         Property BaseState As Object
-        Property Attachments As IEnumerable(Of AttachmentDefinition)
+        Property Attachments As IEnumerable(Of Objects.UserCodePythonConfig.AttachmentDefinition)
         Property TestedCodedHash As String
     End Class
 
@@ -92,7 +92,7 @@ Partial Public Class UserCodePythonConfig
     End Sub
 
     Private Sub LoadConfiguration()
-        LoadConfiguration(UserCodePython.ReadConfig(AtividadeId))
+        LoadConfiguration(Domain.UserCodePython.ReadConfig(AtividadeId))
     End Sub
 
     Private Sub LoadConfiguration(config As Global.DrataVia.WFWorkflow.Modules.Objects.UserCodePythonConfig)
@@ -136,18 +136,18 @@ Partial Public Class UserCodePythonConfig
             parameters.Add(param.Name, param.TestValue)
         Next
 
-        Dim results = UserCodePython.Run(ddlSource.SelectedValue, parameters)
+        Dim results = Domain.UserCodePython.Run(ddlSource.SelectedValue, parameters)
         If results.Item1 Then
             'Set the attachment
             Dim activityInfo = Atividade.GetInfo(AtividadeId)
 
-            Dim att = New AttachmentDefinition With {
+            Dim att = New Objects.UserCodePythonConfig.AttachmentDefinition With {
             .Alias = txtAlias.Text,
             .Name = txtName.Text,
         .Format = IIf(CodeResult <> UserCodePythonResultMode.none, ProcessSourcePath(txtAlias.Text, results.Item2, CodeResult), String.Empty).ToString
          }
 
-            Attachments = New List(Of AttachmentDefinition) From {att}
+            Attachments = New List(Of Objects.UserCodePythonConfig.AttachmentDefinition) From {att}
 
             TestedCodedHash = GetHash()
 
@@ -171,7 +171,7 @@ Partial Public Class UserCodePythonConfig
 
 
     Private Property TestedCodedHash As String
-    Private Property Attachments As IEnumerable(Of AttachmentDefinition)
+    Private Property Attachments As IEnumerable(Of Objects.UserCodePythonConfig.AttachmentDefinition)
 
     Protected Sub save_Click(sender As Object, e As EventArgs)
         'Read info

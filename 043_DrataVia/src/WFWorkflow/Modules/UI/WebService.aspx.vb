@@ -199,7 +199,7 @@ Partial Public Class WebService1
         litReturn.Text = MngGlossary.GetText("result")
         lblResult.Text = MngGlossary.GetText("content")
 
-        pnlUpload.Visible = Security.IsInRoles(SOAPServices.GetMockServiceAccessList())
+        pnlUpload.Visible = AccessManagement.Security.IsInRoles(SOAPServices.GetMockServiceAccessList())
         phResultConfig.Visible = Me.pnlUpload.Visible
 
         ToggleWSDL()
@@ -238,7 +238,7 @@ Partial Public Class WebService1
 
         ' The upload folders sit under the process's admin path, which is created before the
         ' uploader can write to it.
-        Dim adminPath = Processo.GetAdminPath(Processo.GetInfo(ProcessId), False)
+        Dim adminPath = Services.Processo.GetAdminPath(Services.Processo.GetInfo(ProcessId), False)
         Folders.Create(Server.MapPath(adminPath), Nothing)
 
         wsdlUpload.TemporaryFolder = String.Format("~{0}/", adminPath)
@@ -314,7 +314,7 @@ Partial Public Class WebService1
 
     Private Sub LoadItem()
 
-        Dim itemCfg As Atividade = Processo.Configuration.Atividade.GetInfo(Me.ItemId)
+        Dim itemCfg As Atividade = Services.Processo.Configuration.Atividade.GetInfo(Me.ItemId)
 
         If itemCfg Is Nothing OrElse itemCfg.Id < 1 Then
             CancelWindow()
@@ -793,7 +793,7 @@ Partial Public Class WebService1
             ' ProcedureOut.aspx, opened in the popup below, reads the result from this session
             ' key.
             Session.Add("WFPROCOUTPUT", Me.ExecResult)
-            Page.ClientScript.RegisterStartupScript(Page.GetType(), "OpenOutput", "window.open('" & Settings.AppSettings.Paths.Admin & "WFWorkflow/Modules/ProcedureOut.aspx', 'WFProcOutput', 'toolbar=1 ,status=0, scrollbars=1, width=640, height=480');", True)
+            Page.ClientScript.RegisterStartupScript(Page.GetType(), "OpenOutput", "window.open('" & ValdaRex.Management.Settings.AppSettings.Paths.Admin & "WFWorkflow/Modules/ProcedureOut.aspx', 'WFProcOutput', 'toolbar=1 ,status=0, scrollbars=1, width=640, height=480');", True)
 
         End If
     End Sub
@@ -814,7 +814,7 @@ Partial Public Class WebService1
                 Exit Sub
             End If
 
-            Dim itemCfg As Atividade = Processo.Configuration.Atividade.GetInfo(Me.ItemId)
+            Dim itemCfg As Atividade = Services.Processo.Configuration.Atividade.GetInfo(Me.ItemId)
 
             If itemCfg Is Nothing OrElse itemCfg.Id < 1 Then
                 CancelWindow()

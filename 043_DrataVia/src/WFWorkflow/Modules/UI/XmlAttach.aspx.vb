@@ -31,7 +31,7 @@ Public Class XmlAttach
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         Try
-            Dim oAct As Objects.Atividade = Configuration.Atividade.GetInfo(ItemId)
+            Dim oAct As WFWorkflow.Objects.Atividade = Configuration.Atividade.GetInfo(ItemId)
             oAct.GravaConfiguracao("SelectedActivity", ddlActivities.SelectedValue)
             oAct.Nome = txtName.Text
             ' This format is what keeps this step out of other steps' source lists.
@@ -53,9 +53,9 @@ Public Class XmlAttach
     End Sub
 
     Private Sub LoadActivities()
-        Dim activities As IEnumerable(Of Objects.Atividade) = Configuration.Atividade.List(ProcessId, "", "", Nothing)
+        Dim activities As IEnumerable(Of WFWorkflow.Objects.Atividade) = Configuration.Atividade.List(ProcessId, "", "", Nothing)
         If (Not IsNothing(activities) AndAlso activities.Any()) Then
-            Dim listActivities As List(Of Objects.Atividade)
+            Dim listActivities As List(Of WFWorkflow.Objects.Atividade)
             ' Steps without an attachment format, and steps whose format contains "<FILE/>" in any
             ' case, are left out. This excludes XML attachment steps, including this one, as
             ' sources.
@@ -86,7 +86,7 @@ Public Class XmlAttach
     End Sub
 
     Private Sub LoadItem()
-        Dim act As Objects.Atividade = Configuration.Atividade.GetInfo(Me.ItemId)
+        Dim act As WFWorkflow.Objects.Atividade = Configuration.Atividade.GetInfo(Me.ItemId)
         If IsNothing(act) OrElse act.Id < 1 Then
             Me.CancelWindow()
             ' Only a missing record stops here, since the lines below read its fields.

@@ -17,46 +17,46 @@ Namespace WFWorkflow.Modules.UI
 #Region "iWFLModule Implementation"
 
 
-        Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements Objects.Interfaces.IWFLModule.DeleteItem
+        Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements WFWorkflow.Objects.Interfaces.IWFLModule.DeleteItem
             Return True
 
         End Function
 
 
-        Public ReadOnly Property IsInteractive As Boolean Implements Objects.Interfaces.IWFLModule.IsInteractive
+        Public ReadOnly Property IsInteractive As Boolean Implements WFWorkflow.Objects.Interfaces.IWFLModule.IsInteractive
             Get
                 ' Runs without user interaction as a blind step.
                 Return False
             End Get
         End Property
 
-        Public ReadOnly Property ModuleGuid As String Implements Objects.Interfaces.IWFLModule.ModuleGuid
+        Public ReadOnly Property ModuleGuid As String Implements WFWorkflow.Objects.Interfaces.IWFLModule.ModuleGuid
             Get
                 Return "3089F45D-6915-4727-903D-84E7F4074D1F"
             End Get
         End Property
 
-        Public Sub GravaConfig(importIdentifier As String, processoId As Integer, atividadeId As Integer, configuracao As String, updateValue As Boolean) Implements Objects.Interfaces.IWFLModule.GravaConfig
+        Public Sub GravaConfig(importIdentifier As String, processoId As Integer, atividadeId As Integer, configuracao As String, updateValue As Boolean) Implements WFWorkflow.Objects.Interfaces.IWFLModule.GravaConfig
 
         End Sub
 
-        Public Function RecuperaConfig(ByVal atividadeId As Integer) As String Implements Objects.Interfaces.IWFLModule.RecuperaConfig
+        Public Function RecuperaConfig(ByVal atividadeId As Integer) As String Implements WFWorkflow.Objects.Interfaces.IWFLModule.RecuperaConfig
             Return String.Empty
         End Function
 
-        Public Function RelatedItems(atividadeId As Integer) As System.Collections.Generic.IEnumerable(Of Objects.RelatedItemsInfo) Implements Objects.Interfaces.IWFLModule.RelatedItems
+        Public Function RelatedItems(atividadeId As Integer) As System.Collections.Generic.IEnumerable(Of WFWorkflow.Objects.RelatedItemsInfo) Implements WFWorkflow.Objects.Interfaces.IWFLModule.RelatedItems
             Return Nothing
         End Function
 
-        Public Event ReturnItem(ByVal obj As Objects.Interfaces.IWFItem) Implements Objects.Interfaces.IWFLModule.ReturnItem
+        Public Event ReturnItem As WFWorkflow.Objects.Interfaces.IWFLModule.ReturnItemEventHandler Implements WFWorkflow.Objects.Interfaces.IWFLModule.ReturnItem
 
 #End Region
 
-        Public Function BlindExecute(ByVal AtividadeId As Integer) As Boolean Implements Objects.Interfaces.IWFLBlindExec.BlindExecute
+        Public Function BlindExecute(ByVal AtividadeId As Integer) As Boolean Implements WFWorkflow.Objects.Interfaces.IWFLBlindExec.BlindExecute
             Return True
         End Function
 
-        Public Sub Initialize(ByVal Item As Objects.Execucao.ItemParametro, ByVal ParamId As Integer) Implements Objects.Interfaces.IWFLBlindExec.Initialize
+        Public Sub Initialize(ByVal Item As WFWorkflow.Objects.Execucao.ItemParametro, ByVal ParamId As Integer) Implements WFWorkflow.Objects.Interfaces.IWFLModule.Initialize
 
         End Sub
 
@@ -64,7 +64,7 @@ Namespace WFWorkflow.Modules.UI
         ''' Writes the chosen activity's attached data to the item folder as XML, then registers
         ''' that file as a new attachment.
         ''' </summary>
-        Public Function ExecMethod(ByRef ExecParams As Objects.Execucao.ExecParametros) As Objects.Constantes.RetornoAtividade Implements Objects.Interfaces.IWFLBlindExec.ExecMethod
+        Public Function ExecMethod(ByRef ExecParams As WFWorkflow.Objects.Execucao.ExecParametros) As WFWorkflow.Objects.Constantes.RetornoAtividade Implements WFWorkflow.Objects.Interfaces.IWFLBlindExec.ExecMethod
             Try
                 Dim ativId = ExecParams.ItemInfo.AtividadeId
                 Dim ativ = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(ativId)
@@ -139,7 +139,7 @@ Namespace WFWorkflow.Modules.UI
 
             ' A null or blank message means success and raises no event.
             If Not String.IsNullOrWhiteSpace(msgError) Then
-                Events.Raise(EventTypes.Error, $"BlindExecModule XmlAttach", msgError, EventCodes.GeneralWorkflowFailure, Nothing)
+                Monitoring.Events.Raise(EventTypes.Error, $"BlindExecModule XmlAttach", msgError, EventCodes.GeneralWorkflowFailure, Nothing)
             End If
 
             ' Every path, including errors, returns Done, so a failure never stops the workflow;

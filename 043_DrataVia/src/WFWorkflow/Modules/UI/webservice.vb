@@ -46,7 +46,7 @@ Public Class WebService
             ' "SOAP|" is followed by Base64 of UTF-8 JSON, the format RecuperaConfig writes.
             ' Anything else is read as the older WebService object and converted.
             If configuracao.StartsWith("SOAP|") Then
-                Dim activity As Atividade = WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
+                Dim activity As WFWorkflow.Objects.Atividade = WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
                 Dim soapConfig As SOAPServiceConfig = Nothing
                 soapConfig = JsonConvert.DeserializeObject(Of SOAPServiceConfig)(Encoding.UTF8.GetString(Convert.FromBase64String(configuracao.Substring(5))))
                 ' The exported JSON carries the source activity's id, so it is replaced with the
@@ -128,6 +128,14 @@ Public Class WebService
         End If
 
         Return output
+    End Function
+
+    Public Function GetComments(itemId As Integer) As String Implements IWFLDocumentation.GetComments
+        Return String.Empty
+    End Function
+
+    Public Function GetInternalDependencies(itemId As Integer) As List(Of String) Implements IWFLDocumentation.GetInternalDependencies
+        Return Nothing
     End Function
 
     ''' <summary>
@@ -232,9 +240,9 @@ Public Class WebService
 
 
     Public Function ExecMethod(ByRef ExecParams As WFWorkflow.Objects.Execucao.ExecParametros) As WFWorkflow.Objects.Constantes.RetornoAtividade _
-        Implements IWFLDueExec.ExecMethod
+        Implements IWFLBlindExec.ExecMethod
 
-        Dim Outputs As IEnumerable(Of AtividadeSaida) = Nothing
+        Dim Outputs As IEnumerable(Of WFWorkflow.Objects.AtividadeSaida) = Nothing
         ' Starts as the default structure, with no ErrorOutputs. If ExecItem throws before
         ' returning, the catch below finds no internal output and takes the parallel flow.
         Dim Response As New SoapApiResponse
@@ -395,7 +403,7 @@ Public Class WebService
 
     Private Function ExecItem(ByVal atividadeId As Integer, ByVal itemProcessoId As Integer, ByVal userId As Integer, ByVal executeParams As String, ByVal itemParams As Execucao.ItemParametro) As SoapApiResponse
         Dim _ItemInfo As IWItemProcesso = WFWorkflow.Services.ItemProcesso.GetInfo(itemProcessoId)
-        Dim _Atividade As Atividade = WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
+        Dim _Atividade As WFWorkflow.Objects.Atividade = WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
         Dim _ExecConfig As SOAPServiceConfig = Domain.ServiceModules.Tools.GetSOAPConfig(_Atividade)
         ' Built from ErrorOutputs alone, with status 0 and no error, so it counts as success.
         Dim response As New SoapApiResponse(_ExecConfig.ErrorOutputs)
@@ -419,7 +427,7 @@ Public Class WebService
                 Throw New NullReferenceException("Web Service didn't return data")
             End If
 
-            Dim Anexo As New AnexoItem With {
+            Dim Anexo As New WFWorkflow.Objects.AnexoItem With {
                 .AliasAtiv = execConfig.AttAlias,
                 .AtividadeId = atividadeId,
                 .Ativo = True,
@@ -574,7 +582,7 @@ Public Class WebService
             Next
         End If
 
-        Dim builder As New Text.StringBuilder
+        Dim builder As New System.Text.StringBuilder
         ' The declaration is plain text in the returned string. It only holds if the bytes are
         ' later written as ISO-8859-1.
         builder.AppendLine("<?xml version=""1.0"" encoding=""ISO-8859-1""?>")
@@ -692,9 +700,9 @@ Public Class WebService
     End Sub
 
     'encontra output que possa ser o indicado para usar e executar com o response recebido, com execessão de erro.
-    Private Function FindOutputsForStatus(ByVal response As SoapApiResponse, ByVal outputs As IEnumerable(Of AtividadeSaida)) As IEnumerable(Of AtividadeSaida)
+    Private Function FindOutputsForStatus(ByVal response As SoapApiResponse, ByVal outputs As IEnumerable(Of WFWorkflow.Objects.AtividadeSaida)) As IEnumerable(Of WFWorkflow.Objects.AtividadeSaida)
 
-        Dim _outputs = New List(Of AtividadeSaida)()
+        Dim _outputs = New List(Of WFWorkflow.Objects.AtividadeSaida)()
 
         ' process success resposes
         If response.IsSuccessStatusCode OrElse response.HttpStatusCode >= 100 AndAlso response.HttpStatusCode <= 599 Then
