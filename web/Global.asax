@@ -1,1 +1,1 @@
-<%@ Application Language="C#" Inherits="DrataVia.ValdaRex.UI.Global_asax" %>
+<%@ Application Language="C#" Inherits="DrataVia.WFWorkflow.UI.Global_asax" %>

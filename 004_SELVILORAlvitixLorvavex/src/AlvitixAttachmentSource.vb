@@ -8,6 +8,7 @@ Imports DrataVia.WFWorkflow.Objects
 Imports DrataVia.WFWorkflow.Objects.Listagem
 Imports System.Web
 Imports DrataVia.WFWorkflow.Services
+Imports ItemProcesso = DrataVia.WFWorkflow.Services.ItemProcesso
 Imports DrataVia.Library
 
 Friend Class AlvitixAttachmentSource

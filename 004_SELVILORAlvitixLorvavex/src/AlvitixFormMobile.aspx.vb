@@ -2,6 +2,7 @@ Imports System.Web.UI.WebControls
 Imports SELVILOR.Alvitix.Objects
 Imports DrataVia.WFWorkflow.Objects
 Imports DrataVia.WFWorkflow.Services
+Imports Processo = DrataVia.WFWorkflow.Services.Processo
 
 Public Class AlvitixFormMobile1
     Inherits DrataVia.WFWorkflow.Services.UI.ComponentEditorFactory

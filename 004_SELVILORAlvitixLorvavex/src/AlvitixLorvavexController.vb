@@ -102,6 +102,40 @@ Public Class AlvitixLorvavexController
     End Function
 
     ''' <summary>
+    ''' The offline forms handed to the current user (api/alvitix/forms/offline/): the execution
+    ''' context each one stored when the workflow created it.
+    ''' </summary>
+    <System.Web.Http.HttpGet>
+    Public Function ListOffline() As System.Net.Http.HttpResponseMessage
+        Dim currentUser = DrataVia.AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser
+        If currentUser Is Nothing Then Return Me.Request.CreateResponse(Net.HttpStatusCode.Unauthorized)
+        Dim items As New List(Of JObject)
+        Dim offlineForms As IEnumerable(Of Objects.OfflineForm) = Lorvavex.Management.OfflineForm.List(currentUser.Id)
+        If offlineForms IsNot Nothing Then
+            For Each offlineForm As Objects.OfflineForm In offlineForms
+                If Not String.IsNullOrWhiteSpace(offlineForm.Configuration) Then items.Add(JObject.Parse(offlineForm.Configuration))
+            Next
+        End If
+        Return Me.Request.CreateResponse(Net.HttpStatusCode.OK, items)
+    End Function
+
+    ''' <summary>
+    ''' Saves the data of an offline form filled on the device and moves its item on in the
+    ''' workflow (api/alvitix/forms/offline/{offlineid}/exec/).
+    ''' </summary>
+    <System.Web.Http.HttpPost, System.Web.Http.HttpPut>
+    Public Function ExecOffline(ByVal offlineid As Integer, <System.Web.Http.FromBody> ByVal execData As JObject) As System.Net.Http.HttpResponseMessage
+        If execData Is Nothing Then Return Me.Request.CreateResponse(Net.HttpStatusCode.BadRequest)
+        Try
+            Lorvavex.Services.LorvavexForm.ExecOfflineSync(offlineid, execData)
+            Return Me.Request.CreateResponse(Net.HttpStatusCode.OK)
+        Catch ex As Exception
+            DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Error, "Alvitix Offline Exec", ex.ToString, DrataVia.Monitoring.EventCodes.AlvitixBase)
+            Return Me.Request.CreateResponse(Of Object)(Net.HttpStatusCode.InternalServerError, ex.Message)
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Only ExitTime is read from each posted location object; other properties are dropped when it
     ''' is deserialized.
     ''' </summary>

@@ -91,7 +91,7 @@ Public Class AlvitixOfflineCancel
 
     End Sub
 
-    Public Event ReturnItem(obj As WFLPostData) Implements IWFLModule.ReturnItem
+    Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem
 
     Public Sub Initialize(ByVal Item As ItemParametro, ByVal ParamId As Integer) Implements IWFLModule.Initialize
     End Sub
@@ -126,7 +126,7 @@ Public Class AlvitixOfflineCancel
         End If
     End Sub
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLBlindExec.ExecMethod
         Try
             Dim ConfigInfo As NUI = WMOFC.GetInfo(ExecParams.ItemInfo.AtividadeId)
             If ConfigInfo Is Nothing Then Throw New Exception("Offline configuration not found!")
@@ -153,7 +153,7 @@ Public Class AlvitixOfflineCancel
             log.AppendFormat("CounterID : {0} ", ExecParams.ItemInfo.ItemProcesso.CounterId)
             log.AppendLine("")
             log.AppendLine(ex.ToString)
-            Events.Raise(EventTypes.UnhandledException, "Alvitix Mobile Offline Cancel", log.ToString, EventCodes.WFLEconomia, Nothing)
+            DrataVia.Monitoring.Events.Raise(EventTypes.UnhandledException, "Alvitix Mobile Offline Cancel", log.ToString, EventCodes.WFLEconomia, Nothing)
             WriteTrace("OFFLINEFORM ERROR " & ex.ToString)
             Return Constantes.RetornoAtividade.RetornoNegativo
 

@@ -87,7 +87,7 @@ Public Class AlvitixOfflineForm
 
     End Sub
 
-    Public Event ReturnItem(obj As WFLPostData) Implements IWFLModule.ReturnItem
+    Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem
 
     Public Sub Initialize(ByVal Item As ItemParametro, ByVal ParamId As Integer) Implements IWFLModule.Initialize
     End Sub
@@ -122,7 +122,7 @@ Public Class AlvitixOfflineForm
         End If
     End Sub
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements DrataVia.WFWorkflow.Objects.Interfaces.IWFLBlindExec.ExecMethod
         Try
             Dim ConfigInfo As NUI = WMOFC.GetInfo(ExecParams.ItemInfo.AtividadeId)
 
@@ -231,7 +231,7 @@ Public Class AlvitixOfflineForm
             log.AppendFormat("CounterID : {0} ", ExecParams.ItemInfo.ItemProcesso.CounterId)
             log.AppendLine("")
             log.AppendLine(ex.ToString)
-            Events.Raise(EventTypes.UnhandledException, "Alvitix Mobile Offline Create", log.ToString, EventCodes.WFLEconomia, Nothing)
+            DrataVia.Monitoring.Events.Raise(EventTypes.UnhandledException, "Alvitix Mobile Offline Create", log.ToString, EventCodes.WFLEconomia, Nothing)
             WriteTrace("OFFLINEFORM ERROR " & ex.ToString)
             Return Constantes.RetornoAtividade.RetornoNegativo
 

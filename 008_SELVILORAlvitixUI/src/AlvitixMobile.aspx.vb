@@ -18,6 +18,7 @@ Imports SELVILOR.Alvitix.Management
 Imports SELVILOR.Alvitix.Objects
 Imports SELVILOR.Alvitix.Engine
 Imports DrataVia.Library
+Imports MngGlossary = SELVILOR.Alvitix.Management.MngGlossary
 
 Partial Public Class AlvitixMobile
     Inherits System.Web.UI.Page

@@ -1,3 +1,5 @@
+Imports MngGlossary = SELVILOR.Alvitix.Management.MngGlossary
+Imports DataSource = SELVILOR.Alvitix.Objects.DataSource
 Imports DrataVia.ValdaRex.Management
 Imports SELVILOR.Alvitix.Management
 Imports SELVILOR.Alvitix.Objects

@@ -684,7 +684,7 @@ Public Class GeraRelatorio
 
         objFormInfo = objForm.GetInfo_FormID(Me.ddlForm.SelectedValue, ValdaRex.Management.Settings.CurrentUser.Id)
 
-        Dim strObjetosPath As String = SelbeRa.Management.Ferramentas.Diretorios.GetPathName(objFormInfo.PortalID, objFormInfo.AreaID, Me.ddlForm.SelectedValue, ValdaRex.Management.Settings.CurrentUser.Id, SelbeRa.Management.Ferramentas.Diretorios.TipoArquivo.Objetos)
+        Dim strObjetosPath As String = SelbeRa.Management.Ferramentas.Diretorios.GetPathName(objFormInfo.PortalID, objFormInfo.AreaID, CInt(Me.ddlForm.SelectedValue), ValdaRex.Management.Settings.CurrentUser.Id, SelbeRa.Management.Ferramentas.Diretorios.TipoArquivo.Objetos)
         Dim xmlDadosObjetos As New System.Xml.XmlDocument
         Dim xmlCampos As System.Xml.XmlNodeList
         Dim intOrdem As Integer

@@ -532,6 +532,15 @@ Public Class DAContext
 
 					' Oracle connections will ckeck first with user info
 					paramRegexPatter = "(?is){name}\s+[^,]*?{type}[^,]*?(default|:=)\s*(?<d>(\w+|('.*?'))).*?(,|\)|AS)"
+				ElseIf dastring.ProviderType = DrataVia.Providers.ConnectionStringProvider.ProviderTypes.MySQL Then
+					paramCmd.Parameters.Add(New DAParameter("@PROCNAME", DATypes.Varchar) With {.Value = ProcedureName})
+					sourceCmd.Parameters.Add(New DAParameter("@PROCNAME", DATypes.Varchar) With {.Value = ProcedureName})
+					existsCmd.Parameters.Add(New DAParameter("@PROCNAME", DATypes.Varchar) With {.Value = ProcedureName})
+					paramCmd.CommandText = "SELECT PARAMETER_NAME param_name, DATA_TYPE param_type FROM information_schema.PARAMETERS WHERE SPECIFIC_SCHEMA = DATABASE() AND SPECIFIC_NAME = @PROCNAME AND PARAMETER_NAME IS NOT NULL ORDER BY ORDINAL_POSITION"
+					sourceCmd.CommandText = "SELECT ROUTINE_DEFINITION proc_source FROM information_schema.ROUTINES WHERE ROUTINE_SCHEMA = DATABASE() AND ROUTINE_NAME = @PROCNAME"
+					existsCmd.CommandText = "SELECT ROUTINE_NAME FROM information_schema.ROUTINES WHERE ROUTINE_SCHEMA = DATABASE() AND ROUTINE_TYPE = 'PROCEDURE' AND ROUTINE_NAME = @PROCNAME"
+					' MariaDB procedure parameters have no default values: the pattern matches nothing.
+					paramRegexPatter = "(?!)"
 				End If
 			End If
 		Catch ex As Exception

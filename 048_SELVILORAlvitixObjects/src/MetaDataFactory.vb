@@ -38,6 +38,13 @@ Public MustInherit Class MetaDataFactory
 #Region " Methods "
 
     ''' <summary>
+    ''' Read configuration, with the type's default value when it is not set
+    ''' </summary>
+    Public Overridable Function ReadConfiguration(Of T)(ByVal propriedade As String) As T
+        Return ReadConfiguration(Of T)(propriedade, Nothing)
+    End Function
+
+    ''' <summary>
     ''' Read configuration
     ''' </summary>
     ''' <returns>Object with configuration</returns>

@@ -337,11 +337,11 @@ Partial Public Class Historico
         ' A null Cell yields Nothing here, so the cell is skipped. Cells starting with "&nbsp"
         ' are empty placeholders and are skipped as well.
         If Not String.IsNullOrEmpty(e.Cell?.Text.Trim) AndAlso Not e.Cell.Text.StartsWith("&nbsp") Then
-            Dim d As DateTime
+            Dim d As System.DateTime
             ' Parsing uses the current culture, so any cell text it accepts as a date is
             ' rewritten. For example, "01/02/2024 13:05" becomes "2024-01-02 13:05:00" under a
             ' day-first culture.
-            If DateTime.TryParse(e.Cell.Text, d) Then
+            If System.DateTime.TryParse(e.Cell.Text, d) Then
                 e.Cell.Style("mso-number-format") = "yyyy-MM-dd hh:mm:ss"
                 e.Cell.Text = d.ToString("yyyy-MM-dd HH:mm:ss")
             End If

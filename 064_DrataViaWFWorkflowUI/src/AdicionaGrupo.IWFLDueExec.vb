@@ -18,7 +18,7 @@ Partial Public Class AdicionaGrupo1
     ''' Returns True for every activity and deletes nothing; editors and history added by
     ''' ExecutaItem stay in place.
     ''' </summary>
-    Public Function DeleteItem(AtividadeId As Integer) As Boolean Implements IWFLDueExec.DeleteItem
+    Public Function DeleteItem(AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
         Return True
     End Function
 End Class

@@ -28,7 +28,7 @@ Partial Public Class AdicionaGrupo1
     ''' </summary>
     Public Function RelatedItems(atividadeId As Integer) As System.Collections.Generic.IEnumerable(Of RelatedItemsInfo) Implements IWFLModule.RelatedItems
         'Recuperação
-        Dim configuracaoArray As String = Processo.Configuration.Atividade.GetInfo(atividadeId).LeConfiguracao("selroles", String.Empty)
+        Dim configuracaoArray As String = Services.Processo.Configuration.Atividade.GetInfo(atividadeId).LeConfiguracao("selroles", String.Empty)
         'Validação se existe configuração
         If String.IsNullOrWhiteSpace(configuracaoArray) Then Return Nothing
         'separar a string em itens
@@ -63,9 +63,9 @@ Partial Public Class AdicionaGrupo1
     ''' Dynamic fields in the setting are resolved against the current item before running.
     ''' Success reports the step as Programada and any failure as Erro.
     ''' </summary>
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
 
-        Dim configuracao As String = TrataCamposDinamicos(Processo.Configuration.Atividade.GetInfo(ExecParams.ItemInfo.AtividadeId).LeConfiguracao("selroles", String.Empty), ExecParams.ItemInfo)
+        Dim configuracao As String = TrataCamposDinamicos(Services.Processo.Configuration.Atividade.GetInfo(ExecParams.ItemInfo.AtividadeId).LeConfiguracao("selroles", String.Empty), ExecParams.ItemInfo)
 
         If ExecutaItem(ExecParams.ItemInfo.AtividadeId, ExecParams.ItemInfo.EtapaItem.Id, ExecParams.ItemInfo.ItemProcesso.Id, ExecParams.UserId, configuracao) Then
             Return RetornoAtividade.Programada
@@ -78,8 +78,8 @@ Partial Public Class AdicionaGrupo1
     ''' Returns the group list with dynamic fields resolved, the same value ExecMethod builds
     ''' before calling ExecutaItem.
     ''' </summary>
-    Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLModule.PrepareExec
-        Dim atividade As Objects.Atividade = Processo.Configuration.Atividade.GetInfo(itemParams.AtividadeId)
+    Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLDueExec.PrepareExec
+        Dim atividade As Objects.Atividade = Services.Processo.Configuration.Atividade.GetInfo(itemParams.AtividadeId)
         Return String.Format("{0}", TrataCamposDinamicos(atividade.LeConfiguracao("selroles", String.Empty), itemParams))
     End Function
 
@@ -100,8 +100,8 @@ Partial Public Class AdicionaGrupo1
     ''' </summary>
     Private Function ExecutaItem(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, executeParams As String) As Boolean
         Dim grupoString As String = executeParams
-        Dim itemProcessoInfo As Interfaces.IWItemProcesso = ItemProcesso.GetInfo(itemProcessoId)
-        Dim etapaItemInfo As Objects.EtapaItem = ItemProcesso.EtapaItem.GetInfo(etapaItemId, True)
+        Dim itemProcessoInfo As Interfaces.IWItemProcesso = Services.ItemProcesso.GetInfo(itemProcessoId)
+        Dim etapaItemInfo As Objects.EtapaItem = Services.ItemProcesso.EtapaItem.GetInfo(etapaItemId, True)
         Try
             Dim GruposArray As List(Of Integer) = GetAllUserIds(grupoString)
             'evitar adição duplicada de uusário
@@ -113,7 +113,7 @@ Partial Public Class AdicionaGrupo1
                 End If
             Next
 
-            ItemProcesso.EtapaItem.AddEditors(etapaItemInfo, GruposArray)
+            Services.ItemProcesso.EtapaItem.AddEditors(etapaItemInfo, GruposArray)
             etapaItemInfo.UsuVinculado = 0
             ' Keeps ListaEdicao semicolon-terminated: "1;2" plus group string "7" becomes
             ' "1;2;7;".
@@ -122,10 +122,10 @@ Partial Public Class AdicionaGrupo1
             End If
             If Not grupoString.EndsWith(";") Then grupoString += ";"
             etapaItemInfo.ListaEdicao += grupoString
-            ItemProcesso.EtapaItem.Update(etapaItemInfo)
+            Services.ItemProcesso.EtapaItem.Update(etapaItemInfo)
             ' The history text is the "roleadded" glossary entry formatted with the group
             ' string, including its trailing semicolon.
-            ItemWorkflow.Historico.Create(etapaItemInfo, itemProcessoInfo, String.Format(MngGlossary.GetText("roleadded"), grupoString), HistoryLogLevel.Detailed, ComponenteProcesso.ModuloExterno, 0, 0, userId)
+            Services.ItemWorkflow.Historico.Create(etapaItemInfo, itemProcessoInfo, String.Format(MngGlossary.GetText("roleadded"), grupoString), HistoryLogLevel.Detailed, ComponenteProcesso.ModuloExterno, 0, 0, userId)
             Return True
         Catch ex As Exception
             Dim Msg As New Text.StringBuilder

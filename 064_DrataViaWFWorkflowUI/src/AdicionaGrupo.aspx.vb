@@ -28,7 +28,7 @@ Partial Public Class AdicionaGrupo
         btncancel.Attributes.Add("onclick", "CancelEdit();")
     End Sub
     Private Sub MontaCombos()
-        Dim dic As Dictionary(Of String, String) = Tools.GetValueList(ProcessId)
+        Dim dic As Dictionary(Of String, String) = Services.Tools.GetValueList(ProcessId)
         ' With no process fields the list is hidden and empty, so its SelectedValue is blank and
         ' only the access list counts.
         If dic.Keys.Count = 0 Then lstcampos.Visible = False : Exit Sub
@@ -40,7 +40,7 @@ Partial Public Class AdicionaGrupo
     End Sub
     Private Sub RecuperaItem()
         Dim atividade As Atividade
-        atividade = Processo.Configuration.Atividade.GetInfo(AtividadeId)
+        atividade = Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         If atividade Is Nothing OrElse atividade.Id < 1 Then Exit Sub
         txtnome.Text = atividade.Nome
         Dim varGroup As String = atividade.LeConfiguracao(Of String)("selroles", String.Empty).ToString
@@ -70,7 +70,7 @@ Partial Public Class AdicionaGrupo
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & MngGlossary.GetText("erraccesslist") & "');", True)
             Exit Sub
         End If
-        Dim atividade As Atividade = Processo.Configuration.Atividade.GetInfo(AtividadeId)
+        Dim atividade As Atividade = Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         If atividade Is Nothing OrElse atividade.Id < 1 Then CancelWindow() : Exit Sub
         atividade.Nome = txtnome.Text
 
@@ -81,7 +81,7 @@ Partial Public Class AdicionaGrupo
             atividade.GravaConfiguracao("selroles", listaAcesso.SelectedValues)
         End If
         Try
-            Processo.Configuration.Atividade.Update(atividade)
+            Services.Processo.Configuration.Atividade.Update(atividade)
             CloseAndRefresh()
         Catch ex As Exception
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & String.Format(Glossary.GetText("errupdatem"), MngGlossary.GetText("addrole")) & "');", True)

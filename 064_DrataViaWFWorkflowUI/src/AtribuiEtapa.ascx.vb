@@ -93,7 +93,7 @@ Partial Class AtribuiEtapa
             RaiseEvent ReturnItem(RetornoAtividade.Erro, New List(Of Integer))
         End If
 
-        Dim dicUsers As Dictionary(Of Integer, String) = Tools.GetAllUsers(Etapa.Acesso)
+        Dim dicUsers As Dictionary(Of Integer, String) = Services.Tools.GetAllUsers(Etapa.Acesso)
         ' When the access group has no users, the user picker takes the place of the drop-down
         ' list.
         If dicUsers.Count = 0 Then

@@ -28,7 +28,7 @@ Partial Public Class AtribuiUsuario
         btncancel.Attributes.Add("onclick", "CancelEdit();")
     End Sub
     Private Sub MontaCombos()
-        Dim dic As Dictionary(Of String, String) = Tools.GetValueList(ProcessId)
+        Dim dic As Dictionary(Of String, String) = Services.Tools.GetValueList(ProcessId)
         If dic.Keys.Count = 0 Then lstcampos.Visible = False : Exit Sub
         lstcampos.Items.Clear()
         For Each Key As String In dic.Keys
@@ -39,7 +39,7 @@ Partial Public Class AtribuiUsuario
     End Sub
     Private Sub RecuperaItem()
         Dim atividade As Atividade
-        atividade = Processo.Configuration.Atividade.GetInfo(AtividadeId)
+        atividade = Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         If atividade Is Nothing OrElse atividade.Id < 1 Then Exit Sub
         txtnome.Text = atividade.Nome
         Dim varUser As String = atividade.LeConfiguracao(Of String)("seluser", String.Empty)
@@ -66,7 +66,7 @@ Partial Public Class AtribuiUsuario
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & MngGlossary.GetText("erraccesslist") & "');", True)
             Exit Sub
         End If
-        Dim atividade As Atividade = Processo.Configuration.Atividade.GetInfo(AtividadeId)
+        Dim atividade As Atividade = Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         ' If the activity no longer exists, the window closes without saving.
         If atividade Is Nothing OrElse atividade.Id < 1 Then CancelWindow() : Exit Sub
         atividade.Nome = txtnome.Text
@@ -77,7 +77,7 @@ Partial Public Class AtribuiUsuario
             atividade.GravaConfiguracao("seluser", userAcesso.SelectedValue)
         End If
         Try
-            Processo.Configuration.Atividade.Update(atividade)
+            Services.Processo.Configuration.Atividade.Update(atividade)
             CloseAndRefresh()
         Catch ex As Exception
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & String.Format(Glossary.GetText("errupdatem"), MngGlossary.GetText("attach")) & "');", True)

@@ -99,7 +99,7 @@ Public Class AtribuiUsuario1
         Return True
     End Function
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLDueExec.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
 
         ' This reads the configured value without TrataCamposDinamicos; dynamic fields are
         ' resolved only in PrepareExec.

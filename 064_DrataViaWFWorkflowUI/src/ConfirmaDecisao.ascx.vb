@@ -35,11 +35,11 @@ Partial Class ConfirmaDecisao
     ''' <summary>
     ''' Kept in ViewState because TrataRegionalization needs its Nome.
     ''' </summary>
-    Private Property Decisao() As Decisao
+    Private Property Decisao() As Objects.Decisao
         Get
-            Return CType(ViewState("Decisao"), Decisao)
+            Return CType(ViewState("Decisao"), Objects.Decisao)
         End Get
-        Set(ByVal value As Decisao)
+        Set(ByVal value As Objects.Decisao)
             ViewState.Add("Decisao", value)
         End Set
     End Property
@@ -56,7 +56,7 @@ Partial Class ConfirmaDecisao
 
     Private Sub TrataRegionalization()
         ' Needs Decisao to be set first, which is why Initialize calls this last.
-        lblpwd.Text = String.Format(MngGlossary.GetText("typepwd"), ValdaRex.Management.Settings.CurrentUser.FullName, Me.Decisao.Nome)
+        lblpwd.Text = String.Format(Services.MngGlossary.GetText("typepwd"), ValdaRex.Management.Settings.CurrentUser.FullName, Me.Decisao.Nome)
         btnok.Text = Glossary.GetText("ok")
     End Sub
 

@@ -26,7 +26,7 @@ Partial Public Class Deadline
 
                     Dim processoAtual = Domain.Processo.GetInfo(processoId)
                     Dim linhaDefault = Domain.EtapaProcesso.GetInfo(processoAtual.EtaInicial, Nothing)
-                    Dim etapaItemVazio As New EtapaItem() With {.Id = 0}
+                    Dim etapaItemVazio As New Objects.EtapaItem() With {.Id = 0}
 
                     Dim itensAtivo = Domain.ItemProcessoAtivo.List(0, processoId, -1, "")
                     Dim itensFinalizado = Domain.ItemProcessoFinalizado.List(0, processoId, -1, "")

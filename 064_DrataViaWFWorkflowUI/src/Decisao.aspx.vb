@@ -40,7 +40,7 @@ Public Partial Class Decisao
     End Sub
 
     Private Sub RestoreItem()
-        Dim objCurrentDecision As Global.DrataVia.WFWorkflow.Objects.Decisao = Processo.Configuration.Decisao.GetInfo(Me.ItemId)
+        Dim objCurrentDecision As Global.DrataVia.WFWorkflow.Objects.Decisao = Services.Processo.Configuration.Decisao.GetInfo(Me.ItemId)
         If objCurrentDecision Is Nothing OrElse objCurrentDecision.Id < 1 Then
             CancelWindow()
         End If
@@ -61,7 +61,7 @@ Public Partial Class Decisao
         End If
         ' The record is read again so the save starts from stored values rather than anything held
         ' by the page.
-        Dim objCurrentDecision As Global.DrataVia.WFWorkflow.Objects.Decisao = Processo.Configuration.Decisao.GetInfo(Me.ItemId)
+        Dim objCurrentDecision As Global.DrataVia.WFWorkflow.Objects.Decisao = Services.Processo.Configuration.Decisao.GetInfo(Me.ItemId)
         If objCurrentDecision Is Nothing OrElse objCurrentDecision.Id < 1 Then
             CancelWindow()
         End If
@@ -75,7 +75,7 @@ Public Partial Class Decisao
         objCurrentDecision.Ordem = CShort(IIf(txtordem.Text.Trim() <> "", txtordem.Text, 1))
         objCurrentDecision.Assinar = chkassinatura.Checked
         Try
-            Processo.Configuration.Decisao.Update(objCurrentDecision)
+            Services.Processo.Configuration.Decisao.Update(objCurrentDecision)
             ' The window closes only after the update returns without an exception.
             Me.CloseAndRefresh()
         Catch ex As Exception

@@ -13,7 +13,7 @@ Implements IWFLModule, IWFLDueExec
 
 #Region "Events"
 
-    Public Event ReturnItem(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, processoId As Integer, context As Web.HttpContext) Implements Interfaces.IWFLModule.ReturnItem
+    Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements Interfaces.IWFLModule.ReturnItem
 
 #End Region
 
@@ -37,7 +37,7 @@ Implements IWFLModule, IWFLDueExec
         Return "<Decision />"
     End Function
 
-    Public Function RelatedItems(atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements IWFLBase.RelatedItems
+    Public Function RelatedItems(atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements IWFLModule.RelatedItems
         Return Nothing
     End Function
 
@@ -55,7 +55,7 @@ Implements IWFLModule, IWFLDueExec
 
     End Sub
 
-    Public Function PrepareExec(ByRef itemParams As Objects.Execucao.ItemParametro) As [String] Implements Interfaces.IWFLModule.PrepareExec
+    Public Function PrepareExec(ByRef itemParams As Objects.Execucao.ItemParametro) As [String] Implements IWFLDueExec.PrepareExec
         Dim atividade = Services.Processo.Configuration.Atividade.GetInfo(itemParams.AtividadeId)
         ' The configured decision id has its dynamic fields resolved against the item. Its text is
         ' what ExecMethod expects to convert to an Integer.
@@ -67,8 +67,8 @@ Implements IWFLModule, IWFLDueExec
         ' number makes this line throw before anything is recorded or run.
         Dim decisionId As Integer = executeParams
 
-        Dim iProc As IWItemProcesso = ItemProcesso.GetInfo(itemProcessoId)
-        Dim eItem = ItemProcesso.EtapaItem.GetInfo(etapaItemId)
+        Dim iProc As IWItemProcesso = Services.ItemProcesso.GetInfo(itemProcessoId)
+        Dim eItem = Services.ItemProcesso.EtapaItem.GetInfo(etapaItemId)
         ' Step and process come from the item's current step, not from the decision.
         Dim [step] = Services.Processo.Configuration.Etapa.GetInfo(eItem.EtapaId)
         Dim proc = Services.Processo.GetInfo([step].ProcessoId)
@@ -79,7 +79,7 @@ Implements IWFLModule, IWFLDueExec
 
         ' The history entry is written before the engine runs, so it stays in the history even
         ' when the run below throws.
-        ItemWorkflow.Historico.Create(eItem, iProc, String.Format(MngGlossary.GetText("decisiontaken"), [step].Id), Constantes.HistoryLogLevel.Process, userId:=userId)
+        Services.ItemWorkflow.Historico.Create(eItem, iProc, String.Format(MngGlossary.GetText("decisiontaken"), [step].Id), Constantes.HistoryLogLevel.Process, userId:=userId)
 
         Dim execDecision = Engine.RunProcess(execParams)
 

@@ -28,19 +28,19 @@ Partial Public Class Decision1
         btncancel.Attributes.Add("onclick", "CancelEdit();")
     End Sub
     Private Sub MontaEtapas()
-        Dim splazo As Prazo = Processo.Configuration.Prazo.GetInfo(PrazoId)
+        Dim splazo As Prazo = Services.Processo.Configuration.Prazo.GetInfo(PrazoId)
         lstDecisao.Items.Clear()
         lstDecisao.DataTextField = "Nome"
         lstDecisao.DataValueField = "Id"
         ' Only decisions of the step behind the current Prazo are offered.
-        lstDecisao.DataSource = Processo.Configuration.Decisao.List(splazo.Etapa.Id)
+        lstDecisao.DataSource = Services.Processo.Configuration.Decisao.List(splazo.Etapa.Id)
         lstDecisao.DataBind()
         lstDecisao.Items.Insert(0, New System.Web.UI.WebControls.ListItem(MngGlossary.GetText("selectdec"), ""))
     End Sub
     Private Function GetDecisionId() As Integer
         Dim rtn As Integer
         Dim atividade As Atividade
-        atividade = Processo.Configuration.Atividade.GetInfo(AtividadeId)
+        atividade = Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         If atividade Is Nothing OrElse atividade.Id < 1 Then
             rtn = 0
         Else
@@ -66,13 +66,13 @@ Partial Public Class Decision1
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & MngGlossary.GetText("errseldec") & "');", True)
             Exit Sub
         End If
-        Dim atividade As Atividade = Processo.Configuration.Atividade.GetInfo(AtividadeId)
+        Dim atividade As Atividade = Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         If atividade Is Nothing OrElse atividade.Id < 1 Then CancelWindow() : Exit Sub
         atividade.Nome = txtnome.Text
         ' Stored as the value text; GetDecisionId reads it back as an Integer.
         atividade.GravaConfiguracao("decisionid", lstDecisao.SelectedValue)
         Try
-            Processo.Configuration.Atividade.Update(atividade)
+            Services.Processo.Configuration.Atividade.Update(atividade)
             CloseAndRefresh()
         Catch ex As Exception
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & String.Format(Glossary.GetText("errupdatem"), MngGlossary.GetText("decision")) & "');", True)

@@ -30,7 +30,7 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
     Private _ParentForm As LorvavexItem
     Private ReadOnly Property IsParentOK As Boolean
         Get
-            If GetParentObjectByType(Me, GetType(LorvavexItem)) IsNot Nothing Then
+            If Library.Objects.GetParentObjectByType(Me, GetType(LorvavexItem)) IsNot Nothing Then
                 Return True
             Else
                 Return False
@@ -41,7 +41,7 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
     Private ReadOnly Property ParentForm As LorvavexItem
         Get
             If _ParentForm Is Nothing Then
-                _ParentForm = GetParentObjectByType(Me, GetType(LorvavexItem))
+                _ParentForm = Library.Objects.GetParentObjectByType(Me, GetType(LorvavexItem))
             End If
 
             Return _ParentForm
@@ -61,7 +61,7 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
 
             ' Without ItemParams on the parent form, a new object is built on every read from
             ' the current item, this step item and an empty EtapaProcesso.
-            Return New ItemParametro(ParentForm.CurrentItem, ItemProcesso.EtapaItem.GetInfo(EtapaItemId), ParentForm.CurrentProcess, New EtapaProcesso)
+            Return New ItemParametro(ParentForm.CurrentItem, Services.ItemProcesso.EtapaItem.GetInfo(EtapaItemId), ParentForm.CurrentProcess, New EtapaProcesso)
         End Get
     End Property
 
@@ -114,8 +114,8 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub TrataRegionalization()
-        lbldelegar.Text = String.Format(MngGlossary.GetText("selectattach"), Me.CurrentStep.Nome)
-        btndelegar.Text = MngGlossary.GetText("attach")
+        lbldelegar.Text = String.Format(Services.MngGlossary.GetText("selectattach"), Me.CurrentStep.Nome)
+        btndelegar.Text = Services.MngGlossary.GetText("attach")
     End Sub
 
     ''' <summary>
@@ -136,7 +136,7 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
                 Exit Sub
             End If
 
-            Dim Users As Dictionary(Of Integer, String) = Tools.GetAllUsers(CStr(Me.CurrentStep.GrpDelegavel))
+            Dim Users As Dictionary(Of Integer, String) = Services.Tools.GetAllUsers(CStr(Me.CurrentStep.GrpDelegavel))
             If Users.Count = 0 Then
                 userPkr.Initialize()
                 userPkr.Visible = True
@@ -165,7 +165,7 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
             Return False
         End If
 
-        Dim etapaItem = ItemProcesso.EtapaItem.GetInfo(etapaItemId)
+        Dim etapaItem = Services.ItemProcesso.EtapaItem.GetInfo(etapaItemId)
 
         ' An item linked to no user always gets the delegation panel. A linked item gets it
         ' only until an Atribuicao entry appears in its history.
@@ -173,7 +173,7 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
             Return True
         End If
 
-        Dim listHist = ItemWorkflow.Historico.List(itemId:=Me.ItemParams.ItemProcesso.Item.Id,
+        Dim listHist = Services.ItemWorkflow.Historico.List(itemId:=Me.ItemParams.ItemProcesso.Item.Id,
                                                    etapaId:=Me.ItemParams.EtapaItem.EtapaId,
                                                    etapaItemId:=Me.ItemParams.EtapaItem.Id,
                                                    instId:=-1,
@@ -211,7 +211,7 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
             If String.IsNullOrWhiteSpace(Me.CurrentStep.ModuloMensagem) Then
                 ' A message with no module is shown as literal text after its dynamic fields
                 ' are filled from ItemParams.
-                Me.phMensagem.Controls.Add(New LiteralControl(Tools.TrataCamposDinamicos(Me.CurrentStep.Mensagem, ItemParams)))
+                Me.phMensagem.Controls.Add(New LiteralControl(Services.Tools.TrataCamposDinamicos(Me.CurrentStep.Mensagem, ItemParams)))
                 Exit Sub
             End If
 
@@ -233,7 +233,7 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
 
         ' With no message on the step, the item details are shown with this step item
         ' selected.
-        Dim details As Detalhes = CType(Page.LoadControl(String.Format("{0}WFWorkflow/ItemProcesso/Detalhes.ascx", Settings.AppSettings.Paths.Modules)), Detalhes)
+        Dim details As Detalhes = CType(Page.LoadControl(String.Format("{0}WFWorkflow/ItemProcesso/Detalhes.ascx", ValdaRex.Management.Settings.AppSettings.Paths.Modules)), Detalhes)
         details.ID = String.Format("DETAILS_{0}", Me.ID)
         details.SelectStep = EtapaItemId
         Me.phMensagem.Controls.Add(details)
@@ -273,14 +273,14 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
     End Sub
 
     Private Function CheckDuplicateAction() As Boolean
-        Dim etapaItem = ItemProcesso.EtapaItem.GetInfo(EtapaItemId)
+        Dim etapaItem = Services.ItemProcesso.EtapaItem.GetInfo(EtapaItemId)
 
         ' Only an unlinked item or one linked to the current user may be acted on. A missing
         ' step item or one taken by someone else is refused with an alert.
         If etapaItem Is Nothing OrElse
             (etapaItem.UsuVinculado <> 0 AndAlso
-            etapaItem.UsuVinculado <> Settings.CurrentUser.Id) Then
-            SetModuleStartupScript("DuplicateAction", "alert('" & MngGlossary.GetText("dupaction") & "');")
+            etapaItem.UsuVinculado <> ValdaRex.Management.Settings.CurrentUser.Id) Then
+            SetModuleStartupScript("DuplicateAction", "alert('" & Services.MngGlossary.GetText("dupaction") & "');")
             Return False
         Else
             Return True
@@ -289,16 +289,16 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
 
     Private Sub btndelegar_Click(sender As Object, e As EventArgs) Handles btndelegar.Click
         If lstdelegar.Visible And lstdelegar.SelectedIndex < 1 Then
-            SetModuleStartupScript("SelectUser", "alert('" & MngGlossary.GetText("selectuser") & "');")
+            SetModuleStartupScript("SelectUser", "alert('" & Services.MngGlossary.GetText("selectuser") & "');")
             Exit Sub
         End If
 
         If Not lstdelegar.Visible And CInt(userPkr.SelectedValue) < 1 Then
-            SetModuleStartupScript("SelectUser", "alert('" & MngGlossary.GetText("selectuser") & "');")
+            SetModuleStartupScript("SelectUser", "alert('" & Services.MngGlossary.GetText("selectuser") & "');")
             Exit Sub
         End If
 
-        Dim etapa = ItemProcesso.EtapaItem.GetInfo(EtapaItemId)
+        Dim etapa = Services.ItemProcesso.EtapaItem.GetInfo(EtapaItemId)
 
         Dim username As String = String.Empty
         Dim userId As Integer
@@ -319,16 +319,16 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
         ' Atribuicao entry must stay, or the delegation panel comes back.
         etapa.UsuVinculado = userId
 
-        ItemProcesso.EtapaItem.Update(etapa)
+        Services.ItemProcesso.EtapaItem.Update(etapa)
 
-        ItemWorkflow.Historico.Create(etapa,
+        Services.ItemWorkflow.Historico.Create(etapa,
                                       ItemParams.ItemProcesso,
-                                      String.Format(MngGlossary.GetText("delegatedto"), username),
+                                      String.Format(Services.MngGlossary.GetText("delegatedto"), username),
                                       HistoryLogLevel.TextOperator,
                                       ComponenteProcesso.Atribuicao,
                                       userId,
                                       0,
-                                      Settings.CurrentUser.Id)
+                                      ValdaRex.Management.Settings.CurrentUser.Id)
 
         RaiseEvent ReturnItem("CANCEL")
     End Sub
@@ -383,7 +383,7 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
         ' Only data rows carry a Decisao and the btndecisao button. Header, footer and
         ' separator rows are skipped.
         If e.Item.ItemType = ListItemType.AlternatingItem Or e.Item.ItemType = ListItemType.Item Then
-            Dim decisao As Decisao = CType(e.Item.DataItem, Decisao)
+            Dim decisao As Objects.Decisao = CType(e.Item.DataItem, Objects.Decisao)
             Dim botao = CType(e.Item.FindControl("btndecisao"), Button)
             botao.Text = decisao.Nome
             botao.CommandArgument = CStr(decisao.Id)

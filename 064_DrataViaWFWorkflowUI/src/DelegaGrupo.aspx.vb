@@ -38,7 +38,7 @@ Public Class DelegaGrupo
     End Sub
 
     Private Sub MontaCombos()
-        Dim campos = Tools.GetValueList(Me.ProcessId)
+        Dim campos = Services.Tools.GetValueList(Me.ProcessId)
         If (campos.Keys.Count = 0) Then
             lstcampos.Visible = False
         Else
@@ -53,7 +53,7 @@ Public Class DelegaGrupo
     End Sub
 
     Private Sub RecuperaItem()
-        Dim atividade = Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
+        Dim atividade = Services.Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
         If atividade IsNot Nothing AndAlso atividade.Id >= 1 Then
             txtnome.Text = atividade.Nome
             Dim selroles As String = atividade.LeConfiguracao(Of String)("selroles", String.Empty).ToString
@@ -82,7 +82,7 @@ Public Class DelegaGrupo
         If String.IsNullOrWhiteSpace(Me.listaAcesso.SelectedValues) AndAlso String.IsNullOrWhiteSpace(Me.lstcampos.SelectedValue) Then
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" + DrataVia.WFWorkflow.Services.MngGlossary.GetText("erraccesslist") + "');", True)
         Else
-            Dim atividade = Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
+            Dim atividade = Services.Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
             ' The step is missing or has no valid id, so the window closes without saving.
             If (atividade Is Nothing OrElse atividade.Id < 1) Then
                 CancelWindow()
@@ -99,7 +99,7 @@ Public Class DelegaGrupo
                 End If
 
                 Try
-                    Processo.Configuration.Atividade.Update(atividade)
+                    Services.Processo.Configuration.Atividade.Update(atividade)
                     Me.CloseAndRefresh()
                 Catch ex As Exception
                     ' On failure the window stays open and only an alert is shown; the

@@ -14,7 +14,7 @@ Implements IWFLModule, IWFLBlindExec, IWFLDueExec
 
 #Region "Events"
 
-    Public Event ReturnItem(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, processoId As Integer, context As Web.HttpContext) Implements Interfaces.IWFLModule.ReturnItem
+    Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements Interfaces.IWFLModule.ReturnItem
 
 #End Region
 
@@ -43,7 +43,7 @@ Implements IWFLModule, IWFLBlindExec, IWFLDueExec
         Return String.Format("DELEGAGRUPO_{0}", AtividadeId)
     End Function
 
-    Public Function RelatedItems(atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements IWFLBase.RelatedItems
+    Public Function RelatedItems(atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements IWFLModule.RelatedItems
         Dim selroles As String = Services.Processo.Configuration.Atividade.GetInfo(atividadeId).LeConfiguracao("selroles", String.Empty)
         If String.IsNullOrWhiteSpace(selroles) Then
             ' With no roles configured this returns Nothing, not an empty list.
@@ -77,7 +77,7 @@ Implements IWFLModule, IWFLBlindExec, IWFLDueExec
         Return If(ExecutaItem(ExecParams.ItemInfo.AtividadeId, ExecParams.ItemInfo.EtapaItem.Id, ExecParams.ItemInfo.ItemProcesso.Id, ExecParams.UserId, roles) = True, RetornoAtividade.Sucesso, RetornoAtividade.Erro)
     End Function
 
-    Public Function PrepareExec(ByRef itemParams As Objects.Execucao.ItemParametro) As [String] Implements Interfaces.IWFLModule.PrepareExec
+    Public Function PrepareExec(ByRef itemParams As Objects.Execucao.ItemParametro) As [String] Implements IWFLDueExec.PrepareExec
         Return Tools.TrataCamposDinamicos(Services.Processo.Configuration.Atividade.GetInfo(itemParams.AtividadeId).LeConfiguracao("selroles", String.Empty), itemParams)
     End Function
 
@@ -92,12 +92,12 @@ Implements IWFLModule, IWFLBlindExec, IWFLDueExec
     Private Function ExecutaItem(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, executeParams As String) As Boolean
         Dim listaEdicao As String = executeParams
 
-        Dim iProc As IWItemProcesso = ItemProcesso.GetInfo(itemProcessoId)
-        Dim eItem = ItemProcesso.EtapaItem.GetInfo(etapaItemId, True)
+        Dim iProc As IWItemProcesso = Services.ItemProcesso.GetInfo(itemProcessoId)
+        Dim eItem = Services.ItemProcesso.EtapaItem.GetInfo(etapaItemId, True)
         Try
             'limpa lista existente
             For i = 0 To eItem.Users.Count - 1
-                ItemProcesso.EtapaItem.DeleteEditor(eItem.Users(i).Id)
+                Services.ItemProcesso.EtapaItem.DeleteEditor(eItem.Users(i).Id)
             Next
 
             ' The in-memory list is emptied to match the deletions above.
@@ -123,14 +123,14 @@ Implements IWFLModule, IWFLBlindExec, IWFLDueExec
             ' ListaEdicao and the actual editors can differ.
             eItem.ListaEdicao = listaEdicao
 
-            ItemProcesso.EtapaItem.AddEditors(eItem, uids)
+            Services.ItemProcesso.EtapaItem.AddEditors(eItem, uids)
 
             'Atualiza o item
-            ItemProcesso.EtapaItem.Update(eItem)
+            Services.ItemProcesso.EtapaItem.Update(eItem)
 
 
             'log da ação para o histórico do item workflow
-            ItemWorkflow.Historico.Create(eItem, iProc, String.Format(MngGlossary.GetText("itemdelegated"), listaEdicao), Constantes.HistoryLogLevel.Activity, userId:=userId)
+            Services.ItemWorkflow.Historico.Create(eItem, iProc, String.Format(MngGlossary.GetText("itemdelegated"), listaEdicao), Constantes.HistoryLogLevel.Activity, userId:=userId)
 
             Return True
         Catch ex As Exception

@@ -12,7 +12,7 @@ Implements IWFLModule, IWFLDueExec
 
 #Region "Events"
 
-    Public Event ReturnItem(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, processoId As Integer, context As Web.HttpContext) Implements Interfaces.IWFLModule.ReturnItem
+    Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements Interfaces.IWFLModule.ReturnItem
 
 #End Region
 
@@ -36,7 +36,7 @@ Implements IWFLModule, IWFLDueExec
         Return "<Desvia />"
     End Function
 
-    Public Function RelatedItems(atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements IWFLBase.RelatedItems
+    Public Function RelatedItems(atividadeId As Integer) As IEnumerable(Of RelatedItemsInfo) Implements IWFLModule.RelatedItems
         Return Nothing
     End Function
 
@@ -53,7 +53,7 @@ Implements IWFLModule, IWFLDueExec
 
     End Sub
 
-    Public Function PrepareExec(ByRef itemParams As Execucao.ItemParametro) As [String] Implements Interfaces.IWFLModule.PrepareExec
+    Public Function PrepareExec(ByRef itemParams As Execucao.ItemParametro) As [String] Implements IWFLDueExec.PrepareExec
         Dim atividade = Services.Processo.Configuration.Atividade.GetInfo(itemParams.AtividadeId)
         ' The configured step id has its dynamic fields resolved against the item. Its text is
         ' what ExecMethod expects to convert to an Integer.
@@ -65,13 +65,13 @@ Implements IWFLModule, IWFLDueExec
         ' number throws here.
         Dim stepId As Integer = executeParams
 
-        Dim iProc As IWItemProcesso = ItemProcesso.GetInfo(itemProcessoId)
-        Dim eItem = ItemProcesso.EtapaItem.GetInfo(etapaItemId)
+        Dim iProc As IWItemProcesso = Services.ItemProcesso.GetInfo(itemProcessoId)
+        Dim eItem = Services.ItemProcesso.EtapaItem.GetInfo(etapaItemId)
         ' The step is the redirect target, not the item's current step, and the process is taken
         ' from that target.
         Dim [step] = Services.Processo.Configuration.Etapa.GetInfo(stepId)
         Dim proc = Services.Processo.GetInfo([step].ProcessoId)
-        Dim itemParam As New Execucao.ItemParametro(ItemProcesso.GetInfo(itemProcessoId), eItem, proc, [step])
+        Dim itemParam As New Execucao.ItemParametro(Services.ItemProcesso.GetInfo(itemProcessoId), eItem, proc, [step])
 
         Dim execParams As New Execucao.ExecParametros(itemParam, Constantes.ComponenteProcesso.DesvioCaminho,
                                                      stepId, False, Constantes.InterfaceType.PORTALWF)
@@ -82,7 +82,7 @@ Implements IWFLModule, IWFLDueExec
         Else
             ' History is written only after the engine run returns without error, unlike Decision,
             ' which records first.
-            ItemWorkflow.Historico.Create(eItem, iProc, String.Format(MngGlossary.GetText("stepchanged"), stepId), Constantes.HistoryLogLevel.Process, userId:=userId)
+            Services.ItemWorkflow.Historico.Create(eItem, iProc, String.Format(MngGlossary.GetText("stepchanged"), stepId), Constantes.HistoryLogLevel.Process, userId:=userId)
         End If
     End Sub
 

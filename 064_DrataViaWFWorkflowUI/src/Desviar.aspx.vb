@@ -42,14 +42,14 @@ Public Class Desviar
     ''' target was stored.
     ''' </summary>
     Private Function GetStepId() As Integer
-        Dim atividade = Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
+        Dim atividade = Services.Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
         If atividade Is Nothing OrElse atividade.Id < 1 Then Return 0
         txtnome.Text = atividade.Nome
         Return atividade.LeConfiguracao(Of Integer)("etapaid", 0)
     End Function
 
     Private Sub MontaEtapas()
-        Dim etapas = Processo.Configuration.Etapa.ListOnScope(Me.AtividadeId)
+        Dim etapas = Services.Processo.Configuration.Etapa.ListOnScope(Me.AtividadeId)
         lstetapa.Items.Clear()
         If etapas IsNot Nothing Then
             For Each etapa In etapas
@@ -76,7 +76,7 @@ Public Class Desviar
         If String.IsNullOrWhiteSpace(Me.lstetapa.SelectedValue) Then
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" + DrataVia.WFWorkflow.Services.MngGlossary.GetText("errselstep") + "');", True)
         Else
-            Dim atividade = Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
+            Dim atividade = Services.Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
             If (atividade Is Nothing OrElse atividade.Id < 1) Then
                 CancelWindow()
                 Return
@@ -86,7 +86,7 @@ Public Class Desviar
                 ' GetStepId.
                 atividade.GravaConfiguracao("etapaid", lstetapa.SelectedValue)
                 Try
-                    Processo.Configuration.Atividade.Update(atividade)
+                    Services.Processo.Configuration.Atividade.Update(atividade)
                     Me.CloseAndRefresh()
                 Catch ex As Exception
                     Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" + String.Format(Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("chgstep")) + "');", True)

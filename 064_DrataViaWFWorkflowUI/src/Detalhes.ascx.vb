@@ -169,7 +169,7 @@ Partial Public Class Detalhes
     Private Sub LoadValues()
 
 
-        Dim thisPriority As Objects.Prioridade = Configuration.Prioridade.GetInfobyValue(CurrentItem.Prioridade, CurrentItem.ProcessoId)
+        Dim thisPriority As Objects.Prioridade = Services.Configuration.Prioridade.GetInfobyValue(CurrentItem.Prioridade, CurrentItem.ProcessoId)
 
         If thisPriority IsNot Nothing Then
             lblprioridade.Text = thisPriority.Titulo
@@ -388,8 +388,8 @@ Partial Public Class Detalhes
 
             deletaBtn.CommandName = "DELETAPAITEM"
             deletaBtn.CommandArgument = item.EtapaItemId
-            deletaBtn.Attributes.Add("onclick", "return confirm('" & String.Format(Glossary.GetText("msgsuref", Nothing), MngGlossary.GetText("wfstep").ToLower) & "')")
-            deletaBtn.ImageUrl = Management.Settings.AppSettings.Paths.Root & "WFResources/Common/Images/Icons/delete.png"
+            deletaBtn.Attributes.Add("onclick", "return confirm('" & String.Format(Globalization.Glossary.GetText("msgsuref", Nothing), MngGlossary.GetText("wfstep").ToLower) & "')")
+            deletaBtn.ImageUrl = ValdaRex.Management.Settings.AppSettings.Paths.Root & "WFResources/Common/Images/Icons/delete.png"
 
         End If
 
@@ -626,7 +626,7 @@ Partial Public Class Detalhes
 
                 Monitoring.Events.Raise(Monitoring.EventTypes.Critical, "Item Steps", ex.ToString, Monitoring.EventCodes.ItemStepsProcessError, Nothing)
 
-                SetModuleStartupScript("Error", "alert('" & String.Format(Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("item")) & "');")
+                SetModuleStartupScript("Error", "alert('" & String.Format(Globalization.Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("item")) & "');")
             End Try
 
         Else
@@ -651,7 +651,7 @@ Partial Public Class Detalhes
                 ItemProcesso.EtapaItem.Delete(myItem.Id)
 
                 ItemWorkflow.Historico.Create(myItem, CurrentItem, String.Format(MngGlossary.GetText("removedstep"), etapaConfig.Nome), HistoryLogLevel.Error,
-                ComponenteProcesso.ItemEtapa, CInt(lstetapas.SelectedValue), 0, Settings.CurrentUser.Id)
+                ComponenteProcesso.ItemEtapa, CInt(lstetapas.SelectedValue), 0, ValdaRex.Management.Settings.CurrentUser.Id)
             End If
 
             LoadSteps(True)
@@ -736,12 +736,12 @@ Partial Public Class Detalhes
 
 
             ItemWorkflow.Historico.Create(myStepItem, CurrentItem, String.Format(MngGlossary.GetText("assignedstep"), CType(attribUser, Telerik.Web.UI.RadComboBox).SelectedItem.Text), HistoryLogLevel.Error,
-                    ComponenteProcesso.ItemDetails, 0, 0, Settings.CurrentUser.Id)
+                    ComponenteProcesso.ItemDetails, 0, 0, ValdaRex.Management.Settings.CurrentUser.Id)
 
             BindGrid()
 
         Catch ex As Exception
-            SetModuleStartupScript("Error", "alert('" & String.Format(Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("item")) & "');")
+            SetModuleStartupScript("Error", "alert('" & String.Format(Globalization.Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("item")) & "');")
 
         End Try
 
@@ -749,7 +749,7 @@ Partial Public Class Detalhes
 
     Private Sub btnDesvincular_Click(sender As Object, e As System.EventArgs) Handles btnDesvincular.Click
 
-        Engine.DesvinculaItem(EtapaItemId, Settings.CurrentUser.Id)
+        Engine.DesvinculaItem(EtapaItemId, ValdaRex.Management.Settings.CurrentUser.Id)
 
         grdEtapaItem.MasterTableView.DataSource = Services.Listagens.EtapaItem.List(CurrentItem.Item.Id, -1)
 
@@ -757,7 +757,7 @@ Partial Public Class Detalhes
 
         ItemWorkflow.Historico.Create(ItemProcesso.EtapaItem.GetInfo(EtapaItemId, Nothing), CurrentItem,
         MngGlossary.GetText("detachedstep"), HistoryLogLevel.Error,
-        ComponenteProcesso.ItemDetails, 0, 0, Settings.CurrentUser.Id)
+        ComponenteProcesso.ItemDetails, 0, 0, ValdaRex.Management.Settings.CurrentUser.Id)
 
         BindGrid()
 
@@ -778,7 +778,7 @@ Partial Public Class Detalhes
 
             If etapaItemInfo IsNot Nothing AndAlso etapaItemInfo.Id <> 0 AndAlso
                         etapaItemInfo.UsuVinculado <> 0 AndAlso
-                        etapaItemInfo.UsuVinculado = Settings.CurrentUser.Id Then
+                        etapaItemInfo.UsuVinculado = ValdaRex.Management.Settings.CurrentUser.Id Then
 
                 pnlUserAttach.Visible = True
 
@@ -790,11 +790,11 @@ Partial Public Class Detalhes
 
     Private Sub btnDesvinculaUser_Click(sender As Object, e As System.EventArgs) Handles btnDesvinculaUser.Click
 
-        Engine.DesvinculaItem(EtapaItemId, Settings.CurrentUser.Id)
+        Engine.DesvinculaItem(EtapaItemId, ValdaRex.Management.Settings.CurrentUser.Id)
 
         ItemWorkflow.Historico.Create(ItemProcesso.EtapaItem.GetInfo(EtapaItemId, Nothing), CurrentItem,
-                        String.Format(MngGlossary.GetText("detacheduser"), Settings.CurrentUser.FullName), HistoryLogLevel.Error,
-                        ComponenteProcesso.ItemDetails, 0, 0, Settings.CurrentUser.Id)
+                        String.Format(MngGlossary.GetText("detacheduser"), ValdaRex.Management.Settings.CurrentUser.FullName), HistoryLogLevel.Error,
+                        ComponenteProcesso.ItemDetails, 0, 0, ValdaRex.Management.Settings.CurrentUser.Id)
 
         BindGrid()
 

@@ -107,7 +107,7 @@ Public Class EmailEdit
             HTMLContent.Content = String.Empty
             txtPlainText.Text = String.Empty
         Else
-            Dim mailOut As Email = Tools.GetEmailInfo(PrazoId)
+            Dim mailOut As Email = Services.Tools.GetEmailInfo(PrazoId)
             ' If nothing is stored for the deadline, or it has PrazoId 0, the form is left as it
             ' was, not cleared.
             If Not mailOut Is Nothing AndAlso mailOut.PrazoId <> 0 Then
@@ -207,17 +207,17 @@ Public Class EmailEdit
     ''' </summary>
     Public Sub UpdateEmail(Optional IgnoreDestination As Boolean = False)
         If Not ValidateEmail(IgnoreDestination) Then
-            Events.Raise(EventTypes.Warning, "WFWorkflow - Email Update", "Update cannot be done because the information on screen is not validated!", EventCodes.NotFoundAfterFound, Nothing)
+            Monitoring.Events.Raise(EventTypes.Warning, "WFWorkflow - Email Update", "Update cannot be done because the information on screen is not validated!", EventCodes.NotFoundAfterFound, Nothing)
             Exit Sub
         End If
         If PrazoId = 0 Then
-            Events.Raise(EventTypes.Warning, "WFWorkflow - Email Update", "Update cannot be done because the due id is not informed!", EventCodes.NotFoundAfterFound, Nothing)
+            Monitoring.Events.Raise(EventTypes.Warning, "WFWorkflow - Email Update", "Update cannot be done because the due id is not informed!", EventCodes.NotFoundAfterFound, Nothing)
             Exit Sub
         End If
         ' criar um objeto Email a partir dos itens existentes no controle
-        Dim mailOut As Email = Tools.GetEmailInfo(PrazoId)
+        Dim mailOut As Email = Services.Tools.GetEmailInfo(PrazoId)
         If mailOut Is Nothing Then
-            Events.Raise(EventTypes.Warning, "WFWorkflow - Email Update", "Update cannot be done because the due id was not found!", EventCodes.NotFoundAfterFound, Nothing)
+            Monitoring.Events.Raise(EventTypes.Warning, "WFWorkflow - Email Update", "Update cannot be done because the due id was not found!", EventCodes.NotFoundAfterFound, Nothing)
             Exit Sub
         End If
         With mailOut
@@ -235,9 +235,9 @@ Public Class EmailEdit
             .Titulo = txttitulo.Text
         End With
         Try
-            Tools.UpdateEmailInfo(mailOut)
+            Services.Tools.UpdateEmailInfo(mailOut)
         Catch ex As Exception
-            Events.Raise(EventTypes.Warning, "WFWorkflow - Email Update", "Error on database update!", EventCodes.NotFoundAfterFound, Nothing)
+            Monitoring.Events.Raise(EventTypes.Warning, "WFWorkflow - Email Update", "Error on database update!", EventCodes.NotFoundAfterFound, Nothing)
             Exit Sub
         End Try
     End Sub
@@ -269,7 +269,7 @@ Public Class EmailEdit
     ''' </summary>
     Public Sub CreateEmail(ByVal PrazoId As Integer)
         If PrazoId = 0 Then
-            Events.Raise(EventTypes.Warning, "WFWorkflow - Email GetEmailObject", "Creation cannot be done because the due id is not informed!", EventCodes.NotFoundAfterFound, Nothing)
+            Monitoring.Events.Raise(EventTypes.Warning, "WFWorkflow - Email GetEmailObject", "Creation cannot be done because the due id is not informed!", EventCodes.NotFoundAfterFound, Nothing)
             Exit Sub
         End If
         Dim mailOut As Email = GetEmailObject()
@@ -278,8 +278,8 @@ Public Class EmailEdit
         End If
         mailOut.PrazoId = PrazoId
         ' A return value below 1 is treated as a failed insert.
-        If Tools.CreateEmailInfo(mailOut) < 1 Then
-            Events.Raise(EventTypes.Warning, "WFWorkflow - Email Create", "Error on database creation method!", EventCodes.NotFoundAfterFound, Nothing)
+        If Services.Tools.CreateEmailInfo(mailOut) < 1 Then
+            Monitoring.Events.Raise(EventTypes.Warning, "WFWorkflow - Email Create", "Error on database creation method!", EventCodes.NotFoundAfterFound, Nothing)
             Exit Sub
         End If
     End Sub

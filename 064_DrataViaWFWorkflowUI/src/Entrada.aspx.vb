@@ -50,7 +50,7 @@ Public Class Entrada
     End Sub
 
     Private Sub RestoreItem()
-        Dim Entrada As PontoEntrada = Processo.Configuration.PontoEntrada.GetInfo(Me.ItemId)
+        Dim Entrada As PontoEntrada = Services.Processo.Configuration.PontoEntrada.GetInfo(Me.ItemId)
         If Entrada Is Nothing OrElse Entrada.Id < 1 Then
             Me.CancelWindow()
         End If
@@ -60,12 +60,12 @@ Public Class Entrada
 
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
         'recupera contexto de edicao
-        Dim Entrada As PontoEntrada = Processo.Configuration.PontoEntrada.GetInfo(Me.ItemId)
+        Dim Entrada As PontoEntrada = Services.Processo.Configuration.PontoEntrada.GetInfo(Me.ItemId)
         If Entrada Is Nothing OrElse Entrada.Id < 1 Then
             Me.CancelWindow()
         End If
 
-        Dim coll = Processo.Configuration.PontoEntrada.List(Me.ProcessId, 0)
+        Dim coll = Services.Processo.Configuration.PontoEntrada.List(Me.ProcessId, 0)
         For i = 0 To coll.Count - 1
             ' Names match ignoring case and surrounding spaces; the entry being edited is
             ' skipped, so keeping its own name passes.
@@ -81,13 +81,13 @@ Public Class Entrada
         Entrada.Status = txtstatus.Text
 
         Try
-            Processo.Configuration.PontoEntrada.Update(Entrada)
+            Services.Processo.Configuration.PontoEntrada.Update(Entrada)
 
             ' The linked step always takes the same name as the entry point, and is saved
             ' after it.
-            Dim etapa As EtapaProcesso = Processo.Configuration.Etapa.GetInfo(Entrada.EtapaID)
+            Dim etapa As EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(Entrada.EtapaID)
             etapa.Nome = txtnome.Text
-            Processo.Configuration.Etapa.Update(etapa)
+            Services.Processo.Configuration.Etapa.Update(etapa)
 
             Me.CloseAndRefresh()
         Catch ex As Exception

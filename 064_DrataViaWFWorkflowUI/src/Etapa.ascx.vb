@@ -67,7 +67,7 @@ Public Class Etapa
 
         LoadScripts()
 
-        Me.Page.Title = String.Format(Glossary.GetText("edition", Nothing), MngGlossary.GetText("wfstep").ToLower) & " [" & txtNome.Text & "]"
+        Me.Page.Title = String.Format(Glossary.GetText("edition", Nothing), Services.MngGlossary.GetText("wfstep").ToLower) & " [" & txtNome.Text & "]"
 
     End Sub
 
@@ -85,7 +85,7 @@ Public Class Etapa
         sc.AppendLine("    var oldValue = $find(controlName).get_emptyMessage();")
         sc.AppendLine("    switch(selValue) {")
         sc.AppendLine("        case '0':")
-        sc.AppendFormat("            $find(controlName).set_emptyMessage('{0}');", MngGlossary.GetText("dateformat"))
+        sc.AppendFormat("            $find(controlName).set_emptyMessage('{0}');", Services.MngGlossary.GetText("dateformat"))
         sc.AppendLine()
         sc.AppendLine("            break;")
         sc.AppendLine("        case '1':")
@@ -98,7 +98,7 @@ Public Class Etapa
         sc.AppendLine("            break;")
         sc.AppendLine("        case '4':")
         sc.AppendLine("        case '5':")
-        sc.AppendFormat("            $find(controlName).set_emptyMessage('{0}');", MngGlossary.GetText("msgdayhour"))
+        sc.AppendFormat("            $find(controlName).set_emptyMessage('{0}');", Services.MngGlossary.GetText("msgdayhour"))
         sc.AppendLine()
         sc.AppendLine("            break;")
         sc.AppendLine("        default:")
@@ -116,18 +116,18 @@ Public Class Etapa
     End Sub
 
     Private Sub TrataRegionalization()
-        lblModuleName.Text = MngGlossary.GetText("wfstep")
-        lblNome.Text = MngGlossary.GetText("name")
+        lblModuleName.Text = Services.MngGlossary.GetText("wfstep")
+        lblNome.Text = Services.MngGlossary.GetText("name")
 
-        lblAccessList.Text = MngGlossary.GetText("stepaccess")
-        chketapas.Text = MngGlossary.GetText("autoattach")
-        lblUsuGestor.Text = MngGlossary.GetText("stepowner")
+        lblAccessList.Text = Services.MngGlossary.GetText("stepaccess")
+        chketapas.Text = Services.MngGlossary.GetText("autoattach")
+        lblUsuGestor.Text = Services.MngGlossary.GetText("stepowner")
 
-        chkVinculada.Text = MngGlossary.GetText("attachexec")
-        chkVinculadaG.Text = MngGlossary.GetText("attachcreator")
-        chkAtribuicao.Text = MngGlossary.GetText("enableattach")
-        chkattribreq.Text = MngGlossary.GetText("requiredattach")
-        chkdelegate.Text = MngGlossary.GetText("enabledelegate")
+        chkVinculada.Text = Services.MngGlossary.GetText("attachexec")
+        chkVinculadaG.Text = Services.MngGlossary.GetText("attachcreator")
+        chkAtribuicao.Text = Services.MngGlossary.GetText("enableattach")
+        chkattribreq.Text = Services.MngGlossary.GetText("requiredattach")
+        chkdelegate.Text = Services.MngGlossary.GetText("enabledelegate")
         lblgrupodelega.Text = Glossary.GetText("group", Nothing)
 
         btnok.Text = Glossary.GetText("ok", Nothing)
@@ -135,49 +135,49 @@ Public Class Etapa
         btncancel.Attributes.Add("onclick", "CancelEdit();")
         obrNome.ErrorMessage = Glossary.GetText("required", Nothing)
 
-        lblsegsex.Text = MngGlossary.GetText("segsex")
-        lblsabado.Text = MngGlossary.GetText("saturn")
-        lbldomingo.Text = MngGlossary.GetText("sunday")
-        lbla1.Text = MngGlossary.GetText("msgto")
-        lbla2.Text = MngGlossary.GetText("msgto")
-        lbla3.Text = MngGlossary.GetText("msgto")
-        vlsegsexini.Text = MngGlossary.GetText("errtime")
-        vlsegsexfim.Text = MngGlossary.GetText("errtime")
-        vlsabadoini.Text = MngGlossary.GetText("errtime")
-        vlsabadofim.Text = MngGlossary.GetText("errtime")
-        vldomingoini.Text = MngGlossary.GetText("errtime")
-        vldomingofim.Text = MngGlossary.GetText("errtime")
+        lblsegsex.Text = Services.MngGlossary.GetText("segsex")
+        lblsabado.Text = Services.MngGlossary.GetText("saturn")
+        lbldomingo.Text = Services.MngGlossary.GetText("sunday")
+        lbla1.Text = Services.MngGlossary.GetText("msgto")
+        lbla2.Text = Services.MngGlossary.GetText("msgto")
+        lbla3.Text = Services.MngGlossary.GetText("msgto")
+        vlsegsexini.Text = Services.MngGlossary.GetText("errtime")
+        vlsegsexfim.Text = Services.MngGlossary.GetText("errtime")
+        vlsabadoini.Text = Services.MngGlossary.GetText("errtime")
+        vlsabadofim.Text = Services.MngGlossary.GetText("errtime")
+        vldomingoini.Text = Services.MngGlossary.GetText("errtime")
+        vldomingofim.Text = Services.MngGlossary.GetText("errtime")
 
-        lblAlias.Text = MngGlossary.GetText("identifier")
-        chkautoexec.Text = MngGlossary.GetText("autoexec")
-        lblTipoMensagem.Text = MngGlossary.GetText("selmessagetype")
+        lblAlias.Text = Services.MngGlossary.GetText("identifier")
+        chkautoexec.Text = Services.MngGlossary.GetText("autoexec")
+        lblTipoMensagem.Text = Services.MngGlossary.GetText("selmessagetype")
 
-        chkContinuous.Text = MngGlossary.GetText("contexec")
-        chkAutoDetach.Text = MngGlossary.GetText("autodetach")
-        chkdelAttachments.Text = MngGlossary.GetText("stepdelattachments")
-        chkDelHistory.Text = MngGlossary.GetText("stepdelhistory")
+        chkContinuous.Text = Services.MngGlossary.GetText("contexec")
+        chkAutoDetach.Text = Services.MngGlossary.GetText("autodetach")
+        chkdelAttachments.Text = Services.MngGlossary.GetText("stepdelattachments")
+        chkDelHistory.Text = Services.MngGlossary.GetText("stepdelhistory")
 
         ' The delete-history panel is shown only when this setting is true. It defaults to
         ' false.
         pnkDelHistory.Visible = DrataVia.Library.Settings.GetSetting(Of Boolean)("Lorvavex.Steps.AllowWipeExecData", False)
 
         ' Tab indexes 0 to 4 must match the tab order in the markup.
-        tbConfig.Tabs(0).Text = MngGlossary.GetText("configurations")
-        tbConfig.Tabs(1).Text = MngGlossary.GetText("wfmessage")
-        tbConfig.Tabs(2).Text = MngGlossary.GetText("msgsla")
-        tbConfig.Tabs(3).Text = MngGlossary.GetText("advconfig")
-        tbConfig.Tabs(4).Text = MngGlossary.GetText("workhours")
+        tbConfig.Tabs(0).Text = Services.MngGlossary.GetText("configurations")
+        tbConfig.Tabs(1).Text = Services.MngGlossary.GetText("wfmessage")
+        tbConfig.Tabs(2).Text = Services.MngGlossary.GetText("msgsla")
+        tbConfig.Tabs(3).Text = Services.MngGlossary.GetText("advconfig")
+        tbConfig.Tabs(4).Text = Services.MngGlossary.GetText("workhours")
     End Sub
 
     Private Sub LoadCombos()
 
         ' Lists the other steps of the same process. The current step is left out, so it
         ' cannot take its access from itself.
-        Dim liEtapa As IEnumerable(Of EtapaProcesso) = Processo.Configuration.Etapa.List(ProcessId)
+        Dim liEtapa As IEnumerable(Of Objects.EtapaProcesso) = Services.Processo.Configuration.Etapa.List(ProcessId)
 
         lstetapa.Items.Clear()
 
-        For Each etapa As EtapaProcesso In liEtapa
+        For Each etapa As Objects.EtapaProcesso In liEtapa
 
             If etapa.Id <> ItemId Then
 
@@ -191,7 +191,7 @@ Public Class Etapa
 
     Private Sub LoadSLAs()
 
-        rptSLA.DataSource = Processo.Configuration.SLA.List()
+        rptSLA.DataSource = Services.Processo.Configuration.SLA.List()
         rptSLA.DataBind()
 
     End Sub
@@ -204,15 +204,15 @@ Public Class Etapa
 
         If e.Item.ItemType = ListItemType.Header Then
 
-            DirectCast(e.Item.FindControl("lblSLA"), Literal).Text = MngGlossary.GetText("msgsla")
-            DirectCast(e.Item.FindControl("lblPrazo"), Literal).Text = MngGlossary.GetText("due")
-            DirectCast(e.Item.FindControl("lblUnidade"), Literal).Text = MngGlossary.GetText("wftype")
+            DirectCast(e.Item.FindControl("lblSLA"), Literal).Text = Services.MngGlossary.GetText("msgsla")
+            DirectCast(e.Item.FindControl("lblPrazo"), Literal).Text = Services.MngGlossary.GetText("due")
+            DirectCast(e.Item.FindControl("lblUnidade"), Literal).Text = Services.MngGlossary.GetText("wftype")
 
         End If
 
         If e.Item.ItemType = ListItemType.Item OrElse e.Item.ItemType = ListItemType.AlternatingItem Then
 
-            Dim sla As EtapaSla = DirectCast(e.Item.DataItem, EtapaSla)
+            Dim sla As Objects.EtapaSla = DirectCast(e.Item.DataItem, Objects.EtapaSla)
 
             DirectCast(e.Item.FindControl("slaID"), HiddenField).Value = sla.Id.ToString
 
@@ -256,17 +256,17 @@ Public Class Etapa
     ''' </summary>
     Private Sub LoadSLATypes(ddlType As DropDownList)
 
-        ddlType.Items.Add(New ListItem(MngGlossary.GetText("frmdate"), "0"))
+        ddlType.Items.Add(New ListItem(Services.MngGlossary.GetText("frmdate"), "0"))
 
-        ddlType.Items.Add(New ListItem(MngGlossary.GetText("workinghours"), "1"))
+        ddlType.Items.Add(New ListItem(Services.MngGlossary.GetText("workinghours"), "1"))
 
-        ddlType.Items.Add(New ListItem(MngGlossary.GetText("hours"), "2"))
+        ddlType.Items.Add(New ListItem(Services.MngGlossary.GetText("hours"), "2"))
 
-        ddlType.Items.Add(New ListItem(MngGlossary.GetText("workingdays"), "3"))
+        ddlType.Items.Add(New ListItem(Services.MngGlossary.GetText("workingdays"), "3"))
 
-        ddlType.Items.Add(New ListItem(MngGlossary.GetText("wfdays"), "6"))
+        ddlType.Items.Add(New ListItem(Services.MngGlossary.GetText("wfdays"), "6"))
 
-        ddlType.Items.Add(New ListItem(MngGlossary.GetText("duedatetime"), "4"))
+        ddlType.Items.Add(New ListItem(Services.MngGlossary.GetText("duedatetime"), "4"))
 
     End Sub
 
@@ -314,7 +314,7 @@ Public Class Etapa
     ''' </summary>
     Private Sub RestoreItem()
 
-        Dim objItem As EtapaProcesso = Processo.Configuration.Etapa.GetInfo(ItemId)
+        Dim objItem As Objects.EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(ItemId)
 
         If objItem Is Nothing OrElse objItem.Id < 1 Then
 
@@ -407,7 +407,7 @@ Public Class Etapa
                     ConfigMensagem = .Mensagem
 
                     If Not String.IsNullOrWhiteSpace(ModuloMensagem) Then
-                        ControleMensagem = Processo.Configuration.Etapa.GetControleConfigMensagem(ModuloMensagem)
+                        ControleMensagem = Services.Processo.Configuration.Etapa.GetControleConfigMensagem(ModuloMensagem)
                     End If
 
                     LoadModuloMensagem(True)
@@ -453,7 +453,7 @@ Public Class Etapa
 
                 LoadJornada()
 
-                Me.Page.Title = String.Format(Glossary.GetText("edition", Nothing), MngGlossary.GetText("wfstep").ToLower) & " [" & txtNome.Text & "]"
+                Me.Page.Title = String.Format(Glossary.GetText("edition", Nothing), Services.MngGlossary.GetText("wfstep").ToLower) & " [" & txtNome.Text & "]"
 
             End If
 
@@ -466,7 +466,7 @@ Public Class Etapa
     ''' </summary>
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
 
-        Dim objItem As EtapaProcesso = Processo.Configuration.Etapa.GetInfo(ItemId)
+        Dim objItem As Objects.EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(ItemId)
 
         ' If no owner is chosen, the current user becomes the owner. User 42 gives "u42;".
         Dim newgestores As String = String.Format("u{0};", DrataVia.ValdaRex.Management.Settings.CurrentUser.Id)
@@ -485,20 +485,20 @@ Public Class Etapa
 
         If chketapas.Checked And lstetapa.SelectedIndex = -1 Then
 
-            Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Error", "alert('" & MngGlossary.GetText("erraccesslist") & "');", True)
+            Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Error", "alert('" & Services.MngGlossary.GetText("erraccesslist") & "');", True)
             Exit Sub
 
         End If
 
         If listaacesso.SelectedValues = "" And Not chketapas.Checked Then
-            Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Error", "alert('" & MngGlossary.GetText("erraccesslist") & "');", True)
+            Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Error", "alert('" & Services.MngGlossary.GetText("erraccesslist") & "');", True)
             Exit Sub
 
         End If
 
         ' Negative picker values are rejected, except -2.
         If CInt(myRolePicker.SelectedValue) < 0 And CInt(myRolePicker.SelectedValue) <> -2 Then
-            Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Error", "alert('" & MngGlossary.GetText("errdelegar") & "');", True)
+            Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Error", "alert('" & Services.MngGlossary.GetText("errdelegar") & "');", True)
             Exit Sub
 
         End If
@@ -632,9 +632,9 @@ Public Class Etapa
 
                 objItem.AddConfig(String.Format("SLA_{0}_TYPE", Hidden.Value), ddlType.SelectedValue)
 
-                If Not Tools.ValidaPrazo(CShort(ddlType.SelectedValue), slaValue.GetSelectedValue, Nothing) Then
+                If Not Services.Tools.ValidaPrazo(CShort(ddlType.SelectedValue), slaValue.GetSelectedValue, Nothing) Then
 
-                    Page.ClientScript.RegisterStartupScript(GetType(String), "ERR", String.Format("alert('{0}');", MngGlossary.GetText("errinvdue")), True)
+                    Page.ClientScript.RegisterStartupScript(GetType(String), "ERR", String.Format("alert('{0}');", Services.MngGlossary.GetText("errinvdue")), True)
                     Exit Sub
 
                 End If
@@ -648,11 +648,11 @@ Public Class Etapa
         ' left unchanged.
         Try
 
-            Processo.Configuration.Etapa.Update(objItem)
+            Services.Processo.Configuration.Etapa.Update(objItem)
 
         Catch ex As Exception
 
-            Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & String.Format(Glossary.GetText("errupdatef", Nothing), MngGlossary.GetText("wfstep")) & "');", True)
+            Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & String.Format(Glossary.GetText("errupdatef", Nothing), Services.MngGlossary.GetText("wfstep")) & "');", True)
             Exit Sub
 
         End Try
@@ -663,20 +663,20 @@ Public Class Etapa
 
             ' Runs only after the step itself is stored. It copies the new owners to every
             ' item currently in this step, one update per item.
-            Dim itemList As IEnumerable(Of EtapaItem) = ItemProcesso.EtapaItem.List(-1, objItem.Id, False, 0, Nothing)
+            Dim itemList As IEnumerable(Of Objects.EtapaItem) = Services.ItemProcesso.EtapaItem.List(-1, objItem.Id, False, 0, Nothing)
 
-            For Each Item As EtapaItem In itemList
+            For Each Item As Objects.EtapaItem In itemList
 
                 Item.Gestores = objItem.Gestores
 
-                ItemProcesso.EtapaItem.Update(Item)
+                Services.ItemProcesso.EtapaItem.Update(Item)
 
             Next
 
         End If
 
         '[Dependencias]
-        Processo.Configuration.Etapa.ProcessaDependencias(objItem.Id)
+        Services.Processo.Configuration.Etapa.ProcessaDependencias(objItem.Id)
 
         'Jornadas
         GravaJornada()
@@ -691,7 +691,7 @@ Public Class Etapa
     ''' </summary>
     Private Sub LoadJornada()
 
-        Dim work As Workdays = DrataVia.WFWorkflow.Services.Configuration.WorkDays.GetInfoByEtapa(ItemId)
+        Dim work As Objects.Workdays = DrataVia.WFWorkflow.Services.Configuration.WorkDays.GetInfoByEtapa(ItemId)
 
         If work IsNot Nothing Then
 
@@ -712,13 +712,13 @@ Public Class Etapa
 
     Private Sub GravaJornada()
 
-        Dim work As Workdays = DrataVia.WFWorkflow.Services.Configuration.WorkDays.GetInfoByEtapa(ItemId)
+        Dim work As Objects.Workdays = DrataVia.WFWorkflow.Services.Configuration.WorkDays.GetInfoByEtapa(ItemId)
 
         ' Id 0 marks a record not yet stored, and it decides Create rather than Update below.
         ' The times are saved as typed.
         If work Is Nothing OrElse work.Id = 0 Then
 
-            work = New Workdays
+            work = New Objects.Workdays
 
             work.EtapaId = ItemId
             work.ProcessoId = ProcessId
@@ -866,7 +866,7 @@ Public Class Etapa
 
             ddlTipoMensagem.Items.Add(New ListItem("Texto", MensagemPadrao))
 
-            Dim modulos As Dictionary(Of String, String) = Processo.Configuration.Etapa.ModulosMensagem(ProcessId)
+            Dim modulos As Dictionary(Of String, String) = Services.Processo.Configuration.Etapa.ModulosMensagem(ProcessId)
 
             For Each keyItem As String In modulos.Keys
 
@@ -911,7 +911,7 @@ Public Class Etapa
             ControleMensagem = String.Empty
             ModuloMensagem = String.Empty
         Else
-            ControleMensagem = Processo.Configuration.Etapa.GetControleConfigMensagem(ddlTipoMensagem.SelectedValue)
+            ControleMensagem = Services.Processo.Configuration.Etapa.GetControleConfigMensagem(ddlTipoMensagem.SelectedValue)
             ModuloMensagem = ddlTipoMensagem.SelectedValue
         End If
 

@@ -56,7 +56,7 @@ Partial Public Class EtapaSla
         If ItemId = 0 Then Exit Sub
         ' Every workflow step is checked, and a stage still referenced by any step is never
         ' deleted.
-        For Each oStep In ItemProcesso.EtapaItem.List(-1, -1, False, 0, Nothing)
+        For Each oStep In Services.ItemProcesso.EtapaItem.List(-1, -1, False, 0, Nothing)
             If oStep.EtapaSla.Id = ItemId Then
                 ScriptManager.RegisterStartupScript(updateform, updateform.GetType(), "Error", "alert('" & MngGlossary.GetText("usedsladelete") & "');", True)
                 Exit Sub
@@ -123,7 +123,7 @@ Partial Public Class EtapaSla
             CType(e.Item, TableRow).Cells(5).BackColor = ColorTranslator.FromHtml(tmp.Cor)
 
 
-            Dim Img As WebControls.Image = CType(CType(e.Item, TableRow).Cells(0).FindControl("imgAtraso"), WebControls.Image)
+            Dim Img As System.Web.UI.WebControls.Image = CType(CType(e.Item, TableRow).Cells(0).FindControl("imgAtraso"), System.Web.UI.WebControls.Image)
             Img.Visible = tmp.GeraAtraso
             Img.ToolTip = MngGlossary.GetText("defdelay")
 

@@ -62,7 +62,7 @@ Public Class Feriados
     ''' <summary>
     ''' Nothing when no date is selected on the calendar; every caller checks HasValue first.
     ''' </summary>
-    Private ReadOnly Property SelectedDate() As DateTime?
+    Private ReadOnly Property SelectedDate() As System.DateTime?
         Get
             If calFeriados.SelectedDates.Count > 0 Then
                 Return calFeriados.SelectedDates(calFeriados.SelectedDates(0)).Date
@@ -149,7 +149,7 @@ Public Class Feriados
         lblFeriadosCadastradosMes.Text = String.Format(MngGlossary.GetText("holidaysInMonth"), BaseDate.ToString("MMMM"))
 
         '' Carrega os feriados
-        listaFeriados = WorkDays.ListHolidays(lstlocal.SelectedValue, -1, CShort(BaseDate.Month), CShort(BaseDate.Year))
+        listaFeriados = Services.Configuration.WorkDays.ListHolidays(lstlocal.SelectedValue, -1, CShort(BaseDate.Month), CShort(BaseDate.Year))
 
         ' Sorting by Ano puts recurring entries (Ano 0) first, and each day key below keeps only
         ' its first entry, so a recurring holiday claims its day ahead of a single-year one.
@@ -274,7 +274,7 @@ Public Class Feriados
 
             If MonthDates.ContainsKey("D" & SelectedDate.Value.Day) Then
 
-                listaFeriados = WorkDays.ListHolidays(lstlocal.SelectedValue, SelectedDate.Value.Day, SelectedDate.Value.Month, SelectedDate.Value.Year)
+                listaFeriados = Services.Configuration.WorkDays.ListHolidays(lstlocal.SelectedValue, SelectedDate.Value.Day, SelectedDate.Value.Month, SelectedDate.Value.Year)
 
                 ' A day key that exists with an empty query result leaves the panel visibility
                 ' unchanged.
@@ -396,11 +396,11 @@ Public Class Feriados
                 ' "RECURRENT42" gives Id 42.
                 If Not MonthDates.ContainsKey("D" & SelectedDate.Value.Day) Then
                     '' Salva
-                    WorkDays.CreateHoliday(holiday)
+                    Services.Configuration.WorkDays.CreateHoliday(holiday)
                 Else
                     '' Atualiza
                     holiday.Id = CInt(MonthDates("D" & SelectedDate.Value.Day).ToString.Replace("RECURRENT", "").Replace("SINGLE", ""))
-                    WorkDays.UpdateHoliday(holiday)
+                    Services.Configuration.WorkDays.UpdateHoliday(holiday)
                 End If
 
                 ' Reloads so MonthDates and the list reflect the saved entry before CheckButtons
@@ -463,7 +463,7 @@ Public Class Feriados
             holidayId = Convert.ToInt32(e.CommandArgument.ToString)
             ' Ids of zero or less are ignored.
             If holidayId > 0 Then
-                WorkDays.DeleteHoliday(holidayId)
+                Services.Configuration.WorkDays.DeleteHoliday(holidayId)
                 If SelectedDate.HasValue Then
                     LoadCalendar(SelectedDate.Value)
                 Else
@@ -480,7 +480,7 @@ Public Class Feriados
             holidayId = Convert.ToInt32(e.CommandArgument.ToString)
             If holidayId > 0 Then
 
-                holiday = WorkDays.GetHoliday(holidayId)
+                holiday = Services.Configuration.WorkDays.GetHoliday(holidayId)
 
                 If Not holiday Is Nothing Then
                     ' A recurring holiday has no year, so the current year is used to place it on

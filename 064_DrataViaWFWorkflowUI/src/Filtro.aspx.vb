@@ -30,7 +30,7 @@ Partial Public Class Filtro
             RecuperaItem()
             MontaLista()
         End If
-        Page.Title = String.Format(Glossary.GetText("edition", Nothing), MngGlossary.GetText("filter").ToLower())
+        Page.Title = String.Format(Glossary.GetText("edition", Nothing), Services.MngGlossary.GetText("filter").ToLower())
     End Sub
 
 #End Region
@@ -38,10 +38,10 @@ Partial Public Class Filtro
 #Region "Methods"
 
     Private Sub TrataRegionalization()
-        lblnome.Text = MngGlossary.GetText("name")
+        lblnome.Text = Services.MngGlossary.GetText("name")
         lblarea.Text = Glossary.GetText("portal", Nothing) & "<br />" & Glossary.GetText("area", Nothing)
         lblrole.Text = Glossary.GetText("accesslist", Nothing)
-        btnadd.Text = String.Format(Glossary.GetText("add", Nothing), MngGlossary.GetText("filter").ToLower()).Trim()
+        btnadd.Text = String.Format(Glossary.GetText("add", Nothing), Services.MngGlossary.GetText("filter").ToLower()).Trim()
         btnok.Text = Glossary.GetText("ok", Nothing)
         btncancel.Value = Glossary.GetText("cancel", Nothing)
         btncancel.Attributes.Add("onclick", "CancelEdit();")
@@ -49,7 +49,7 @@ Partial Public Class Filtro
     End Sub
 
     Private Sub RecuperaItem()
-        Dim o As Objects.Filtro = Processo.Configuration.Filtro.GetInfo(ItemId, Nothing)
+        Dim o As Objects.Filtro = Services.Processo.Configuration.Filtro.GetInfo(ItemId, Nothing)
 
         ' A missing filter or a negative Id counts as not found.
         If Not (o IsNot Nothing AndAlso o.Id >= 0) Then
@@ -66,7 +66,7 @@ Partial Public Class Filtro
         ' RecuperaItem and btnok_Click pass Nothing and read only Nome.
         p.Add("Itens(0).PortalId")
 
-        Dim o As Objects.Filtro = Processo.Configuration.Filtro.GetInfo(ItemId, p)
+        Dim o As Objects.Filtro = Services.Processo.Configuration.Filtro.GetInfo(ItemId, p)
 
         If Not (o IsNot Nothing AndAlso o.Id >= 0) Then
             CancelWindow()
@@ -80,7 +80,7 @@ Partial Public Class Filtro
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
 
         ' Reloads the stored filter and sets only Nome on it before Update.
-        Dim o As Objects.Filtro = Processo.Configuration.Filtro.GetInfo(ItemId, Nothing)
+        Dim o As Objects.Filtro = Services.Processo.Configuration.Filtro.GetInfo(ItemId, Nothing)
 
         If Not (o IsNot Nothing AndAlso o.Id >= 0) Then
             CancelWindow()
@@ -89,12 +89,12 @@ Partial Public Class Filtro
         o.Nome = txtnome.Text
 
         Try
-            Processo.Configuration.Filtro.Update(o)
+            Services.Processo.Configuration.Filtro.Update(o)
         Catch ex As Exception
 
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", _
                  "alert('" & String.Format(Glossary.GetText("errupdatem", Nothing), _
-                                   MngGlossary.GetText("filter")) & "');", True)
+                                   Services.MngGlossary.GetText("filter")) & "');", True)
         End Try
 
         CloseAndRefresh()
@@ -138,7 +138,7 @@ Partial Public Class Filtro
 
         Dim p As New List(Of String)
         p.Add("Itens(0).PortalId")
-        Dim o As Objects.Filtro = Processo.Configuration.Filtro.GetInfo(ItemId, p)
+        Dim o As Objects.Filtro = Services.Processo.Configuration.Filtro.GetInfo(ItemId, p)
 
         If Not (o IsNot Nothing AndAlso o.Id >= 0) Then
             CancelWindow()
@@ -158,7 +158,7 @@ Partial Public Class Filtro
         If listaacesso.SelectedValues = "" Then
 
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error",
-                                                    "alert('" & MngGlossary.GetText("errrestrict") & "');", True)
+                                                    "alert('" & Services.MngGlossary.GetText("errrestrict") & "');", True)
 
             Exit Sub
         End If
@@ -174,7 +174,7 @@ Partial Public Class Filtro
                 If o.Itens.ElementAtOrDefault(_index).PortalId = portalpicker.CurrentPortal Then
 
                     Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error",
-                                                               "alert('" & MngGlossary.GetText("errconflict") & "');", True)
+                                                               "alert('" & Services.MngGlossary.GetText("errconflict") & "');", True)
 
                     Exit Sub
 
@@ -192,7 +192,7 @@ Partial Public Class Filtro
                              o.Itens.ElementAtOrDefault(_index).AreaId = portalpicker.CurrentArea Then
 
                     Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error",
-                                                               "alert('" & MngGlossary.GetText("errconflict") & "');", True)
+                                                               "alert('" & Services.MngGlossary.GetText("errconflict") & "');", True)
 
                     Exit Sub
 
@@ -212,10 +212,10 @@ Partial Public Class Filtro
 
         ' A negative result from Create means the rule was not stored, and the list is left
         ' unchanged.
-        If Processo.Configuration.Filtro.Item.Create(_item) < 0 Then
+        If Services.Processo.Configuration.Filtro.Item.Create(_item) < 0 Then
 
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error",
-                                                  "alert('" & String.Format(Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("filter")) & "');", True)
+                                                  "alert('" & String.Format(Glossary.GetText("errupdatem", Nothing), Services.MngGlossary.GetText("filter")) & "');", True)
 
             Exit Sub
 
@@ -230,7 +230,7 @@ Partial Public Class Filtro
 
         Try
 
-            Processo.Configuration.Filtro.Item.Delete(CInt(e.CommandArgument))
+            Services.Processo.Configuration.Filtro.Item.Delete(CInt(e.CommandArgument))
             ' Rebinding drops the deleted row. If Delete throws, the list is not rebound.
             MontaLista()
 

@@ -33,7 +33,7 @@ Public Class FinalizaItem
     End Sub
 
     Private Sub RecuperaItem()
-        Dim atividade = Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
+        Dim atividade = Services.Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
         If atividade IsNot Nothing AndAlso atividade.Id >= 1 Then
             txtnome.Text = atividade.Nome
             ' Reads False when the flag was never stored.
@@ -46,7 +46,7 @@ Public Class FinalizaItem
     ''' blank.
     ''' </summary>
     Protected Sub btnok_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnok.Click
-        Dim atividade = Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
+        Dim atividade = Services.Processo.Configuration.Atividade.GetInfo(Me.AtividadeId)
         If (atividade Is Nothing OrElse atividade.Id < 1) Then
             CancelWindow()
             Return
@@ -56,7 +56,7 @@ Public Class FinalizaItem
             atividade.GravaConfiguracao("propagacao", chkRelated.Checked)
 
             Try
-                Processo.Configuration.Atividade.Update(atividade)
+                Services.Processo.Configuration.Atividade.Update(atividade)
                 Me.CloseAndRefresh()
             Catch ex As Exception
                 ' The window stays open with an alert; the exception is not rethrown.

@@ -11,7 +11,7 @@ Imports DrataVia.WFWorkflow.Services.Processo.Configuration
 Public Class FinalizaItem1 : Inherits LorvavexComponentFactory : Implements IWFLModule
     Implements IWFLBlindExec, IWFLDueExec
 
-  Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem, IWFLBlindExec.ReturnItem
+  Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem
 
   Public ReadOnly Property ModuleGuid As String Implements IWFLModule.ModuleGuid
     Get
@@ -19,11 +19,11 @@ Public Class FinalizaItem1 : Inherits LorvavexComponentFactory : Implements IWFL
     End Get
   End Property
 
-  Public Function DeleteItem(AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem, IWFLDueExec.DeleteItem
+  Public Function DeleteItem(AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
     Return True
   End Function
 
-  Public Function RecuperaConfig(AtividadeId As Integer) As String Implements IWFLModule.RecuperaConfig, IWFLDueExec.RecuperaConfig
+  Public Function RecuperaConfig(AtividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
     Return String.Empty
   End Function
 
@@ -44,18 +44,18 @@ Public Class FinalizaItem1 : Inherits LorvavexComponentFactory : Implements IWFL
     Return True
   End Function
 
-  Public Sub Initialize(Item As Execucao.ItemParametro, ParamId As Integer) Implements IWFLBlindExec.Initialize, IWFLDueExec.Initialize
+  Public Sub Initialize(Item As Execucao.ItemParametro, ParamId As Integer) Implements IWFLModule.Initialize
 
   End Sub
 
-  Public Function ExecMethod(ByRef ExecParams As DrataVia.WFWorkflow.Objects.Execucao.ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements IWFLDueExec.ExecMethod, IWFLBlindExec.ExecMethod
+  Public Function ExecMethod(ByRef ExecParams As DrataVia.WFWorkflow.Objects.Execucao.ExecParametros) As DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade Implements IWFLBlindExec.ExecMethod
     ' Always reports OK. A failure inside the work surfaces only as an exception.
     ExecMethod(ExecParams.ItemInfo.AtividadeId, ExecParams.ItemInfo.EtapaItem.Id, ExecParams.ItemInfo.ItemProcesso.Id, ExecParams.UserId, String.Empty)
 
     Return DrataVia.WFWorkflow.Objects.Constantes.RetornoAtividade.OK
   End Function
 
-  Public Function PrepareExec(ByRef itemParams As DrataVia.WFWorkflow.Objects.Execucao.ItemParametro) As String Implements IWFLBlindExec.PrepareExec, IWFLDueExec.PrepareExec
+  Public Function PrepareExec(ByRef itemParams As DrataVia.WFWorkflow.Objects.Execucao.ItemParametro) As String Implements IWFLDueExec.PrepareExec
     Return String.Empty
   End Function
 
@@ -66,9 +66,9 @@ Public Class FinalizaItem1 : Inherits LorvavexComponentFactory : Implements IWFL
   Private _relatedItems As List(Of Integer) = New List(Of Integer)
 
   Public Sub ExecMethod(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer,
-                        userId As Integer, executeParams As String)
+                        userId As Integer, executeParams As String) Implements IWFLDueExec.ExecMethod
     'Verifica a configuração de propagação da finalização para itens relacionados
-    Dim _atividadeInfo As Atividade.Info = Atividade.GetInfo(atividadeId)
+    Dim _atividadeInfo As Objects.Atividade = Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
     ' A missing setting counts as false, so only the current item is closed.
     Dim _bPropagar As Boolean = _atividadeInfo.LeConfiguracao(Of System.Boolean)("propagacao", False)
     If Not _bPropagar Then

@@ -356,15 +356,15 @@ Partial Public Class GPSSettings
 
         gpsPreview.Text = String.Empty
 
-        Dim vm = GPS.ViewRenderMode.Async
+        Dim vm = Services.GPS.ViewRenderMode.Async
         ' Internet Explorer gets the synchronous render mode and every other browser the
         ' asynchronous one.
         If Request.Browser.Browser.Equals("internetexplorer", StringComparison.InvariantCultureIgnoreCase) OrElse
             Request.Browser.Browser.Equals("ie", StringComparison.InvariantCultureIgnoreCase) Then
-            vm = GPS.ViewRenderMode.Sync
+            vm = Services.GPS.ViewRenderMode.Sync
         End If
 
-        Dim pr = GPS.PreviewGPS(ProcessId, SelectedView.ProviderIdentifier, SelectedView.Configuration, vm)
+        Dim pr = Services.GPS.PreviewGPS(ProcessId, SelectedView.ProviderIdentifier, SelectedView.Configuration, vm)
 
         Dim gpsImg = pr.Base64GPS
 

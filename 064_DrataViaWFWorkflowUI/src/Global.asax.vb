@@ -6,7 +6,7 @@ Imports System.Net
 Imports DrataVia.ValdaRex.PortalCore
 
 ''' <summary>
-''' Starts the attribute-routing setup for the APIs; nothing here calls it.
+''' Starts the attribute-routing setup for the APIs; the application's OnStart calls it.
 ''' </summary>
 Public Class LoadAPI
     Public Sub Load()
@@ -42,6 +42,7 @@ Public Class Global_asax
     Protected Overrides Sub OnStart(sender As Object, e As System.EventArgs)
         MyBase.OnStart(sender, e)
         RedefineRequestProtocolSecurityLevels()
+        Call New LoadAPI().Load()
         RegisterRoutes(RouteTable.Routes)
 
         ' Off by default. The stock MVC JSON reader stays in place unless the setting is true.

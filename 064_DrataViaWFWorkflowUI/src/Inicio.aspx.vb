@@ -83,7 +83,7 @@ Public Class Inicio
     End Sub
 
     Private Sub RestoreItem()
-        Dim etapaAtual As EtapaProcesso = Etapa.GetInfo(Me.ItemId)
+        Dim etapaAtual As EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(Me.ItemId)
         If etapaAtual Is Nothing OrElse etapaAtual.Id < 1 Then CancelWindow()
 
         listaacesso.SelectedValues = etapaAtual.Acesso
@@ -112,7 +112,7 @@ Public Class Inicio
     End Sub
 
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
-        Dim etapaAtual As EtapaProcesso = Etapa.GetInfo(Me.ItemId)
+        Dim etapaAtual As EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(Me.ItemId)
         If etapaAtual Is Nothing OrElse etapaAtual.Id < 1 Then CancelWindow()
 
         etapaAtual.Acesso = listaacesso.SelectedValues
@@ -147,7 +147,7 @@ Public Class Inicio
 
         ' If the update fails, the window stays open and an alert reports the error.
         Try
-            Etapa.Update(etapaAtual)
+            Services.Processo.Configuration.Etapa.Update(etapaAtual)
             CloseAndRefresh()
         Catch ex As Exception
             Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & String.Format(GetText("errupdatem"), MngGlossary.GetText("wfstart")) & "');", True)
@@ -167,7 +167,7 @@ Public Class Inicio
         End If
         If e.Item.ItemType = ListItemType.Item OrElse e.Item.ItemType = ListItemType.AlternatingItem Then
             ' Every item returned by SLA.List must be an EtapaSla for this assignment.
-            Dim sla As EtapaSla = e.Item.DataItem
+            Dim sla As Objects.EtapaSla = e.Item.DataItem
 
             CType(e.Item.FindControl("slaID"), HiddenField).Value = sla.Id.ToString
             CType(e.Item.FindControl("divCor"), HtmlGenericControl).Attributes.CssStyle.Add("background-color", sla.Cor)

@@ -43,7 +43,7 @@ Public Class ItemInfo1
         Return Nothing
     End Function
 
-    Public Event ReturnItem(ByVal Mensagem As String) Implements IWFLModule.ReturnItem
+    Public Event ReturnItem As IWFLModule.ReturnItemEventHandler Implements IWFLModule.ReturnItem
 
     Public Sub Initialize(ByVal Item As ItemParametro, ByVal ParamId As Integer) Implements IWFLModule.Initialize
     End Sub
@@ -51,7 +51,7 @@ Public Class ItemInfo1
     Public Sub GravaConfig(ByVal importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean) Implements IWFLModule.GravaConfig
     End Sub
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
         ' The configuration is rebuilt from the activity on every run, so placeholders reflect the
         ' item at the time of execution.
         If ExecutaItem(ExecParams.ItemInfo, ExecParams.UserId, GetConfig(ExecParams.ItemInfo.AtividadeId, ExecParams.ItemInfo)) Then
@@ -61,7 +61,7 @@ Public Class ItemInfo1
         End If
     End Function
 
-    Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLModule.PrepareExec
+    Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLDueExec.PrepareExec
         Return GetConfig(itemParams.AtividadeId, itemParams)
     End Function
 
@@ -71,7 +71,7 @@ Public Class ItemInfo1
     ''' matter.
     ''' </summary>
     Private Function GetConfig(atividadeId As Integer, itemInfo As ItemParametro) As String
-        Dim atividade = Processo.Configuration.Atividade.GetInfo(atividadeId)
+        Dim atividade = Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
         Dim config As New System.Text.StringBuilder
         config.AppendFormat("nomeitemþ{0}|", ReplaceDynamic("nomeitem", atividade, itemInfo))
         config.AppendFormat("statusitemþ{0}|", ReplaceDynamic("statusitem", atividade, itemInfo))
@@ -109,8 +109,8 @@ Public Class ItemInfo1
     ''' </summary>
     Public Sub ExecMethod(atividadeId As Integer, etapaItemId As Integer, itemProcessoId As Integer, userId As Integer, executeParams As String) Implements IWFLDueExec.ExecMethod
         Dim itemParams As New ItemParametro
-        itemParams.ItemProcesso = ItemProcesso.GetInfo(itemProcessoId)
-        itemParams.EtapaItem = ItemProcesso.EtapaItem.GetInfo(etapaItemId, Nothing)
+        itemParams.ItemProcesso = Services.ItemProcesso.GetInfo(itemProcessoId)
+        itemParams.EtapaItem = Services.ItemProcesso.EtapaItem.GetInfo(etapaItemId, Nothing)
         itemParams.AtividadeId = atividadeId
         If Not ExecutaItem(itemParams, userId, executeParams) Then
             Throw New Exception("WFWorkflow ItemInfo module error")
@@ -124,7 +124,7 @@ Public Class ItemInfo1
             ' Outside a subprocess the main item is always updated. Inside one, the "updatemain"
             ' setting decides. The string is converted to Boolean by Visual Basic, so "true",
             ' "false" and numbers work; any other text throws here and the method returns False.
-            If ItemParams.EtapaItem.SubProcessId > 0 Then _UpdateMain = Processo.Configuration.Atividade.GetInfo(ItemParams.AtividadeId).LeConfiguracao(Of String)("updatemain", "false")
+            If ItemParams.EtapaItem.SubProcessId > 0 Then _UpdateMain = Services.Processo.Configuration.Atividade.GetInfo(ItemParams.AtividadeId).LeConfiguracao(Of String)("updatemain", "false")
             Dim _SpInfo As IWSubprocess = Nothing
             If _C.UpdatesItemWorkflow Then
                 If _UpdateMain Then
@@ -168,11 +168,11 @@ Public Class ItemInfo1
                         ItemParams.ItemProcesso.Item.Param10 = GetEmpty(_C.ItemParam10)
                     End If
 
-                    ItemWorkflow.Update(ItemParams.ItemProcesso.Item)
+                    Services.ItemWorkflow.Update(ItemParams.ItemProcesso.Item)
                 Else
                     ' The title exists only on the subprocess, so SubprocessTitle is applied only
                     ' in this branch.
-                    _SpInfo = ItemProcesso.SubProcess.GetInfo(ItemParams.EtapaItem.SubProcessId)
+                    _SpInfo = Services.ItemProcesso.SubProcess.GetInfo(ItemParams.EtapaItem.SubProcessId)
                     If Not String.IsNullOrWhiteSpace(_C.NomeItem) Then
                         _SpInfo.ItemName = GetEmpty(_C.NomeItem)
                     End If
@@ -230,14 +230,14 @@ Public Class ItemInfo1
                         End If
                     End If
 
-                    ItemProcesso.Update(ItemParams.ItemProcesso)
+                    Services.ItemProcesso.Update(ItemParams.ItemProcesso)
                 Else
                     If Not String.IsNullOrWhiteSpace(_C.CorItem) Then
                         ' The workflow block above may already have loaded and changed _SpInfo.
                         ' Reusing it keeps those changes, because only this one object is saved
                         ' below.
                         If _SpInfo Is Nothing Then
-                            _SpInfo = ItemProcesso.SubProcess.GetInfo(ItemParams.EtapaItem.SubProcessId)
+                            _SpInfo = Services.ItemProcesso.SubProcess.GetInfo(ItemParams.EtapaItem.SubProcessId)
                         End If
                         _SpInfo.ItemColor = GetEmpty(_C.CorItem)
                     End If
@@ -247,7 +247,7 @@ Public Class ItemInfo1
             ' colour changes go out in a single update. The cached SubProcessInfo on ItemParams is
             ' cleared before the engine is given it.
             If _SpInfo IsNot Nothing Then
-                ItemProcesso.SubProcess.Update(_SpInfo)
+                Services.ItemProcesso.SubProcess.Update(_SpInfo)
                 ItemParams.SubProcessInfo = Nothing
                 Engine.UpdateSubProcessInfo(ItemParams)
             End If
@@ -278,7 +278,7 @@ Public Class ItemInfo1
             sb.AppendLine(ex.ToString)
             ' The error is logged and False is returned rather than rethrown. ExecMethod maps this
             ' to RetornoAtividade.Erro, and the due-execution path throws.
-            Events.Raise(EventTypes.ErrorConfig, "WFWorkflow ItemInfo Module", sb.ToString, EventCodes.Fileinfomodule, Nothing)
+            Monitoring.Events.Raise(EventTypes.ErrorConfig, "WFWorkflow ItemInfo Module", sb.ToString, EventCodes.Fileinfomodule, Nothing)
             Return False
         End Try
     End Function

@@ -101,7 +101,7 @@ Public Class ItemSLA
         ' Binds only once, so a later postback keeps the ViewState items and selection instead of
         ' rebinding or duplicating them.
         If ddlStep.Items.Count <= 0 Then
-            ddlStep.DataSource = Processo.Configuration.Etapa.List(ProcessId)
+            ddlStep.DataSource = Services.Processo.Configuration.Etapa.List(ProcessId)
             ddlStep.DataTextField = "Nome"
             ddlStep.DataValueField = "Id"
             ddlStep.DataBind()
@@ -109,14 +109,14 @@ Public Class ItemSLA
     End Sub
 
     Private Sub LoadSLAs()
-        rptSLA.DataSource = Processo.Configuration.SLA.List()
+        rptSLA.DataSource = Services.Processo.Configuration.SLA.List()
         rptSLA.DataBind()
     End Sub
 
     Private Sub rptSLA_ItemDataBound(ByVal sender As Object, ByVal e As RepeaterItemEventArgs) Handles rptSLA.ItemDataBound
         ' Only data rows carry an EtapaSla and the named child controls.
         If e.Item.ItemType = ListItemType.Item OrElse e.Item.ItemType = ListItemType.AlternatingItem Then
-            Dim sla As EtapaSla = DirectCast(e.Item.DataItem, EtapaSla)
+            Dim sla As Objects.EtapaSla = DirectCast(e.Item.DataItem, Objects.EtapaSla)
             DirectCast(e.Item.FindControl("slaID"), HiddenField).Value = sla.Id.ToString
             DirectCast(e.Item.FindControl("divCor"), HtmlGenericControl).Attributes.CssStyle.Add("background-color", sla.Cor)
             DirectCast(e.Item.FindControl("lblSLAName"), Label).Text = sla.Nome
@@ -156,7 +156,7 @@ Public Class ItemSLA
         selType.SelectedIndex = 0
         selSteps.Visible = False
 
-        Dim atv As Atividade = Processo.Configuration.Atividade.GetInfo(AtividadeId)
+        Dim atv As Atividade = Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         If atv IsNot Nothing AndAlso atv.Id >= 1 Then
             txtnome.Text = atv.Nome
             ' Any value other than "STEP", including a missing setting, is treated as process
@@ -197,7 +197,7 @@ Public Class ItemSLA
 #Region " Manuseio UI "
 
     Protected Sub btnok_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnok.Click
-        Dim atv As Atividade = Processo.Configuration.Atividade.GetInfo(AtividadeId)
+        Dim atv As Atividade = Services.Processo.Configuration.Atividade.GetInfo(AtividadeId)
         If atv Is Nothing OrElse atv.Id < 1 Then
             CancelWindow()
             Exit Sub
@@ -236,7 +236,7 @@ Public Class ItemSLA
         End If
 
         Try
-            Processo.Configuration.Atividade.Update(atv)
+            Services.Processo.Configuration.Atividade.Update(atv)
             CloseAndRefresh()
         Catch ex As Exception
             Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & String.Format(Glossary.GetText("errupdatem"), MngGlossary.GetText("iteminfo")) & "');", True)

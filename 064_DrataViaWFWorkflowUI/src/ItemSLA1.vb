@@ -13,7 +13,7 @@ Public Class ItemSLA1
 
 #Region " Object Properties "
 
-    Public Event ReturnItem(ByVal FAtividadeId As Integer, ByVal FModuleItems As Objects.Execucao.ItemList, ByVal ParamId As Integer) Implements Objects.Interfaces.IWFLModule.ReturnItem
+    Public Event ReturnItem As Objects.Interfaces.IWFLModule.ReturnItemEventHandler Implements Objects.Interfaces.IWFLModule.ReturnItem
 
     ReadOnly Property IsInteractive As Boolean Implements Objects.Interfaces.IWFLModule.IsInteractive
         Get
@@ -114,14 +114,14 @@ Public Class ItemSLA1
         If (tipoSLA = "STEP") Then
             ' The stage id is kept only for stage SLAs; for any other type "etapaid" is not
             ' restored.
-            activityInfo.GravaConfiguracao("etapaid", Processo.Import.GetMappedValue(importIdentifier, Objects.Constantes.Importacao.TipoMapeamento.Etapa, etapaId))
+            activityInfo.GravaConfiguracao("etapaid", Services.Processo.Import.GetMappedValue(importIdentifier, Objects.Constantes.Importacao.TipoMapeamento.Etapa, etapaId))
         End If
 
         For Each SLA In currentSlaConfigs.Keys
             ' Both key forms reduce to the bare id. For example, "SLA_12" and "SLA_12_TYPE" both
             ' give "12", so a value key and its type key map to the same target id.
             Dim SLAOriginalID As String = SLA.Replace("SLA_", String.Empty).Replace("_TYPE", String.Empty)
-            Dim slaDestinoID As String = Processo.Import.GetMappedValue(importIdentifier, Objects.Constantes.Importacao.TipoMapeamento.SLAID, SLAOriginalID)
+            Dim slaDestinoID As String = Services.Processo.Import.GetMappedValue(importIdentifier, Objects.Constantes.Importacao.TipoMapeamento.SLAID, SLAOriginalID)
             ' Only the id part of the key changes. For example, "SLA_12_TYPE" with 12 mapped to 40
             ' becomes "SLA_40_TYPE".
             Dim dstSlaCfg As String = SLA.Replace(SLAOriginalID, slaDestinoID)
@@ -129,7 +129,7 @@ Public Class ItemSLA1
 
             ' Each rewritten key is registered with the import so it can be adjusted later through
             ' UpdateActivity.
-            Processo.Import.UpdateActivityConfig(importIdentifier, atividadeId, dstSlaCfg)
+            Services.Processo.Import.UpdateActivityConfig(importIdentifier, atividadeId, dstSlaCfg)
         Next
 
     End Sub
@@ -159,7 +159,7 @@ Public Class ItemSLA1
     ''' </summary>
     ''' <returns>RetornoAtividade value, no next execution time in this activity, no info returned (Success/Fail)</returns>
     ''' <remarks>No context in this execution, no processo</remarks>
-    Public Function ExecMethod(ByRef ExecParams As Objects.Execucao.ExecParametros) As Objects.Constantes.RetornoAtividade
+    Public Function ExecMethod(ByRef ExecParams As Objects.Execucao.ExecParametros) As Objects.Constantes.RetornoAtividade Implements Objects.Interfaces.IWFLBlindExec.ExecMethod
 
         Try
 
@@ -201,7 +201,7 @@ Public Class ItemSLA1
 
                 ' Find the item in etapa
                 ' Pega o item etapa relacionado ao item na etapa carregada.
-                etapaInfo = ItemProcesso.EtapaItem.List(ExecParams.ItemInfo.ItemProcesso.Id, slaExecInfo.EtapaId, False, 0, Nothing).FirstOrDefault
+                etapaInfo = Services.ItemProcesso.EtapaItem.List(ExecParams.ItemInfo.ItemProcesso.Id, slaExecInfo.EtapaId, False, 0, Nothing).FirstOrDefault
 
             Else
 

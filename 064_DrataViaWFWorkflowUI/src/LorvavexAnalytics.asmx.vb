@@ -13,12 +13,12 @@ Public Class LorvavexAnalytics
 
     <WebMethod>
     Public Function CreateActiveStatistics(count As Integer) As String()
-        Return Import.CreateStatistics(count, True).ToArray()
+        Return Domain.Analytics.Import.CreateStatistics(count, True).ToArray()
     End Function
 
     <WebMethod>
     Public Function CreateClosedStatistics(count As Integer) As String()
-        Return Import.CreateStatistics(count, False).ToArray()
+        Return Domain.Analytics.Import.CreateStatistics(count, False).ToArray()
     End Function
 
     <WebMethod>

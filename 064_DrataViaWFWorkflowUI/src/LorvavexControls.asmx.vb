@@ -51,7 +51,7 @@ Public Class LorvavexControls
                     If execCounter.Count > ExecuteRate Then
                         System.Threading.Thread.Sleep((60 - diff) * 1000)
                     Else
-                        DrataVia.Library.CacheManagement.SaveToCache("Lorvavex_WSExecuteRate", execCounter, 60 - diff, Nothing)
+                        DrataVia.Library.CacheManagement.SaveToCache("Lorvavex_WSExecuteRate", execCounter, CInt(60 - diff), Nothing)
                     End If
 
                 Catch ex As Exception
@@ -81,7 +81,7 @@ Public Class LorvavexControls
 
             Return MyManager.CurrentItem.ExecParams.ItemInfo.ItemProcesso.Item.Id
         Catch ex As Exception
-            Events.Raise(EventTypes.Exception, "Integration.CriaItem", ex.ToString, EventCodes.Integration, Nothing)
+            Monitoring.Events.Raise(EventTypes.Exception, "Integration.CriaItem", ex.ToString, EventCodes.Integration, Nothing)
             Return -1
         End Try
     End Function
@@ -104,7 +104,7 @@ Public Class LorvavexControls
             Return initemprocesso.Id
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Exception, "Integration.BuscaIdItemProcesso", ex.ToString(), EventCodes.Integration, Nothing)
+            Monitoring.Events.Raise(EventTypes.Exception, "Integration.BuscaIdItemProcesso", ex.ToString(), EventCodes.Integration, Nothing)
             Return -1
         End Try
     End Function
@@ -135,7 +135,7 @@ Public Class LorvavexControls
             Return returnContent
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Exception, "Integration.IniciaProcesso", ex.ToString, EventCodes.Integration, Nothing)
+            Monitoring.Events.Raise(EventTypes.Exception, "Integration.IniciaProcesso", ex.ToString, EventCodes.Integration, Nothing)
             Return GetExecMessage("ERROR", ex.ToString(), String.Empty, String.Empty)
         End Try
 
@@ -164,13 +164,13 @@ Public Class LorvavexControls
             Return returnContent
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Exception, "Integration.IniciaProcessoDetalhado", ex.ToString, EventCodes.Integration, Nothing)
+            Monitoring.Events.Raise(EventTypes.Exception, "Integration.IniciaProcessoDetalhado", ex.ToString, EventCodes.Integration, Nothing)
             Return GetExecMessage("ERROR", ex.ToString(), String.Empty, String.Empty)
         End Try
     End Function
 
     Private Sub CheckChainedActions(ByVal userId As Integer)
-        Dim nextitem As EtapaItem = Nothing
+        Dim nextitem As Objects.EtapaItem = Nothing
 
         If Not MyManager.LastExecItem Is Nothing AndAlso _
            Not MyManager.LastExecItem.ExecParams Is Nothing AndAlso _
@@ -215,8 +215,8 @@ Public Class LorvavexControls
         Try
             CheckExecuteRate()
 
-            Dim pes As IEnumerable(Of PontoEntrada) = Services.Processo.Configuration.PontoEntrada.List(processid, 0).Where(Function(p) p.Nome.Trim().Equals(nomePontoEntrada.Trim(), StringComparison.InvariantCultureIgnoreCase))
-            Dim pe As PontoEntrada = pes.Select(Function(p As PontoEntrada) p).FirstOrDefault()
+            Dim pes As IEnumerable(Of Objects.PontoEntrada) = Services.Processo.Configuration.PontoEntrada.List(processid, 0).Where(Function(p) p.Nome.Trim().Equals(nomePontoEntrada.Trim(), StringComparison.InvariantCultureIgnoreCase))
+            Dim pe As Objects.PontoEntrada = pes.Select(Function(p As Objects.PontoEntrada) p).FirstOrDefault()
 
             If pe Is Nothing Then
                 Return 0
@@ -224,7 +224,7 @@ Public Class LorvavexControls
                 Return pe.Id
             End If
         Catch ex As Exception
-            Events.Raise(EventTypes.Exception, "Integration.BuscaIdPontodeEntrada", ex.ToString(), EventCodes.Integration, Nothing)
+            Monitoring.Events.Raise(EventTypes.Exception, "Integration.BuscaIdPontodeEntrada", ex.ToString(), EventCodes.Integration, Nothing)
             Return -1
         End Try
 
@@ -259,7 +259,7 @@ Public Class LorvavexControls
             Return returnContent
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Exception, "Integration.ExecutaPontoEntrada", ex.ToString, EventCodes.Integration, Nothing)
+            Monitoring.Events.Raise(EventTypes.Exception, "Integration.ExecutaPontoEntrada", ex.ToString, EventCodes.Integration, Nothing)
             Return GetExecMessage("ERROR", ex.ToString(), String.Empty, String.Empty)
         End Try
     End Function
@@ -284,7 +284,7 @@ Public Class LorvavexControls
             End If
         End SyncLock
 
-        Dim etapaproc As EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(etapaId)
+        Dim etapaproc As Objects.EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(etapaId)
 
         If etapaproc Is Nothing Then Throw New Exception(String.Format("STEP [{0}] NOT FOUND!", etapaId))
 
@@ -292,7 +292,7 @@ Public Class LorvavexControls
 
         If initemproc Is Nothing Then Throw New Exception(String.Format("ITEM [{0}] On PROCESS [{1}] NOT FOUND!", itemWorkflowId, etapaproc.ProcessoId))
 
-        Dim inetapaitem As EtapaItem = Services.ItemProcesso.EtapaItem.List(initemproc.Id, etapaId, False, 0, Nothing).FirstOrDefault()
+        Dim inetapaitem As Objects.EtapaItem = Services.ItemProcesso.EtapaItem.List(initemproc.Id, etapaId, False, 0, Nothing).FirstOrDefault()
 
         If inetapaitem Is Nothing Then Throw New Exception(String.Format("ITEM [{0}] ON STEP[{1}] OF PROCESS [{2}] NOT FOUND!", itemWorkflowId, etapaId, etapaproc.ProcessoId))
 
@@ -335,7 +335,7 @@ Public Class LorvavexControls
             End If
         End SyncLock
 
-        Dim etapaproc As EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(etapaId)
+        Dim etapaproc As Objects.EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(etapaId)
 
         If etapaproc Is Nothing Then Throw New Exception(String.Format("STEP [{0}] NOT FOUND!", etapaId))
 
@@ -344,7 +344,7 @@ Public Class LorvavexControls
         If initemproc Is Nothing Then Throw New Exception(String.Format("ITEM [{0}] On PROCESS [{1}] NOT FOUND!", itemWorkflowId, etapaproc.ProcessoId))
 
         'composite itemprocess etapaitem intipo subprocessoid
-        Dim inetapaitem As EtapaItem = (From ei In Services.ItemProcesso.EtapaItem.List(initemproc.Id, etapaId, False, 0, Nothing)
+        Dim inetapaitem As Objects.EtapaItem = (From ei In Services.ItemProcesso.EtapaItem.List(initemproc.Id, etapaId, False, 0, Nothing)
                                         Where ei.SubProcessId = subProcessoId
                                         Select ei).FirstOrDefault()
 
@@ -430,8 +430,8 @@ Public Class LorvavexControls
 
                 If Not inProc.Finalizado Then
 
-                    Dim EtapaItemCollection As IEnumerable(Of EtapaItem) = Services.ItemProcesso.EtapaItem.List(inProc.Id, -1, False, 0, Nothing)
-                    Dim EtapaCorrente As New EtapaItem
+                    Dim EtapaItemCollection As IEnumerable(Of Objects.EtapaItem) = Services.ItemProcesso.EtapaItem.List(inProc.Id, -1, False, 0, Nothing)
+                    Dim EtapaCorrente As New Objects.EtapaItem
                     If EtapaItemCollection IsNot Nothing AndAlso EtapaItemCollection.Any Then
                         EtapaCorrente = EtapaItemCollection.FirstOrDefault
                     End If
@@ -446,7 +446,7 @@ Public Class LorvavexControls
                     Services.ItemWorkflow.Historico.Create(EtapaCorrente, inProc, Services.MngGlossary.GetText("servicefinish"), Constantes.HistoryLogLevel.INFO, Constantes.ComponenteProcesso.NONE, 0, 0, userId)
 
                     Dim processoItem As Objects.Processo = Services.Processo.GetInfo(inProc.ProcessoId)
-                    Dim etapaProcessoItem As EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(EtapaCorrente.EtapaId)
+                    Dim etapaProcessoItem As Objects.EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(EtapaCorrente.EtapaId)
                     Dim execParams As New ExecParametros(New ItemParametro(inProc, EtapaCorrente, processoItem, etapaProcessoItem), Constantes.ComponenteProcesso.WEBSERVICE, 0, False)
                     Services.Engine.FinalizaItem(execParams)
                 End If
@@ -493,10 +493,10 @@ Public Class LorvavexControls
         If itens IsNot Nothing AndAlso itens.Any() Then
             sb.AppendLine(String.Format("Itens a processar:{0}<br />", itens.Count()))
             For Each item As Objects.ItemProcesso In itens
-                Events.Raise(EventTypes.Information, "MoveFinishedItems", String.Format("Item Close [{0}/{1}] - START -", item.Item.Id, item.Id), EventCodes.Integration, Nothing)
+                Monitoring.Events.Raise(EventTypes.Information, "MoveFinishedItems", String.Format("Item Close [{0}/{1}] - START -", item.Item.Id, item.Id), EventCodes.Integration, Nothing)
                 Domain.Engine.ControleItem.FinalizaItemProcesso(item, False)
                 sb.AppendLine(String.Format("Itens finalizado:{0}/{1}<br />", item.Item.Id, item.Id))
-                Events.Raise(EventTypes.Information, "MoveFinishedItems", String.Format("Item Close [{0}/{1}] - END -", item.Item.Id, item.Id), EventCodes.Integration, Nothing)
+                Monitoring.Events.Raise(EventTypes.Information, "MoveFinishedItems", String.Format("Item Close [{0}/{1}] - END -", item.Item.Id, item.Id), EventCodes.Integration, Nothing)
             Next
         Else
             sb.AppendLine("Nenhum item pendente<br />")

@@ -295,7 +295,7 @@ Partial Public Class LorvavexItem
                 ZZItemCss = sb.ToString.Trim
                 Return ZZItemCss
             Case "newTemplateCss"
-                If Tools.IsNewTemplate Then newTemplateCss = "new-template-selected"
+                If Services.Tools.IsNewTemplate Then newTemplateCss = "new-template-selected"
                 Return newTemplateCss
             Case Else
                 Return Services.MngGlossary.GetText(itemkey)

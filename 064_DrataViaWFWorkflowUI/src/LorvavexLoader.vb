@@ -124,7 +124,7 @@ Public Class LorvavexLoader
     ''' The control is hidden entirely in edit mode.
     ''' </summary>
     Private Sub LorvavexLoader_PreRender(sender As Object, e As System.EventArgs) Handles Me.PreRender
-        If Settings.Request.IsEditMode Then
+        If ValdaRex.Management.Settings.Request.IsEditMode Then
             Me.Visible = False
             Exit Sub
         End If
@@ -149,7 +149,7 @@ Public Class LorvavexLoader
             sb.AppendLine("<SCRIPT>")
             sb.AppendLine()
 
-            sb.AppendLine(String.Format("var lorvavexItemURL = '{0}WFWorkflow/ItemProcesso/LorvavexItem.aspx';", Settings.AppSettings.Paths.Modules))
+            sb.AppendLine(String.Format("var lorvavexItemURL = '{0}WFWorkflow/ItemProcesso/LorvavexItem.aspx';", ValdaRex.Management.Settings.AppSettings.Paths.Modules))
             sb.AppendLine("var oWnd = null;")
             sb.AppendLine("var windowAllowClose = false;")
             sb.AppendLine()
@@ -185,7 +185,7 @@ Public Class LorvavexLoader
             ' A RedirectPageId of 0 means no page was set, so the current page becomes the
             ' redirect target. Either id is sent encrypted.
             If RedirectPageId = 0 Then
-                sb.AppendLine(String.Format("lorvavexURL=lorvavexURL+'&REDIRECTPAGEID={0}';", Library.Encryption.EncNumber(Settings.Request.CurrentPage.Id)))
+                sb.AppendLine(String.Format("lorvavexURL=lorvavexURL+'&REDIRECTPAGEID={0}';", Library.Encryption.EncNumber(ValdaRex.Management.Settings.Request.CurrentPage.Id)))
             Else
                 sb.AppendLine(String.Format("lorvavexURL=lorvavexURL+'&REDIRECTPAGEID={0}';", Library.Encryption.EncNumber(RedirectPageId)))
             End If
@@ -195,7 +195,7 @@ Public Class LorvavexLoader
             sb.AppendFormat("function CreateItem(ProcessId,ConfigId)", ID)
             sb.AppendLine("{")
             ' The area id of the rendering page is fixed into the function at render time.
-            sb.AppendFormat("    var url = lorvavexItemURL + '?PROCESSOID=' + ProcessId + '&AREAID={0}' ;", Library.Encryption.EncNumber(Settings.Request.CurrentPage.Area.Id))
+            sb.AppendFormat("    var url = lorvavexItemURL + '?PROCESSOID=' + ProcessId + '&AREAID={0}' ;", Library.Encryption.EncNumber(ValdaRex.Management.Settings.Request.CurrentPage.Area.Id))
             sb.AppendLine()
             sb.AppendLine("    LoadItemPage(url, ConfigId);")
             sb.AppendLine("}")

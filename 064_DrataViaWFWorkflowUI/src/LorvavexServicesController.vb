@@ -367,7 +367,7 @@ Public Class LorvavexServicesController
 				Dim users = AccessManagement.AdvancedManagement.UserInfoManager.FindUsers(q, 100, 0, 0, False)
 
 				If users IsNot Nothing AndAlso users.Any Then
-					For Each user In users
+					For Each user As Global.DrataVia.Objects.Interfaces.IUserInfo In users
 						result.Add(user.ToIdentity)
 					Next
 				End If

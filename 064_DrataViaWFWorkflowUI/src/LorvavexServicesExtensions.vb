@@ -10,9 +10,10 @@ Public Module LorvavexServicesExtensions
     ''' Returns Nothing for a null input. A decoded Id above zero loads the stored process and then
     ''' overwrites its fields; otherwise a new Processo is built.
     ''' </summary>
-    Public Function ToProcesso(original As WorkflowProcess) As Processo
+    <System.Runtime.CompilerServices.Extension>
+    Public Function ToProcesso(original As WorkflowProcess) As Objects.Processo
 
-        Dim result As Processo = Nothing
+        Dim result As Objects.Processo = Nothing
 
         If (original IsNot Nothing) Then
 
@@ -27,7 +28,7 @@ Public Module LorvavexServicesExtensions
             End If
 
             If (result Is Nothing) Then
-                result = New Processo()
+                result = New Objects.Processo()
 
                 ' AreaId is taken from the input only for a new process, so an existing process
                 ' keeps its stored area.
@@ -71,7 +72,8 @@ Public Module LorvavexServicesExtensions
     ''' <summary>
     ''' Returns Nothing for a null input. A null creation or change date becomes the current time.
     ''' </summary>
-    Public Function ToWorkflowProcess(original As Processo) As WorkflowProcess
+    <System.Runtime.CompilerServices.Extension>
+    Public Function ToWorkflowProcess(original As Objects.Processo) As WorkflowProcess
         Dim result As WorkflowProcess = Nothing
 
         If Not original Is Nothing Then
@@ -113,7 +115,7 @@ Public Module LorvavexServicesExtensions
             ' otherwise they keep the WorkflowProcess defaults.
             If original.EtaInicial > 0 Then
 
-                Dim workdays As Workdays = Services.Configuration.WorkDays.GetInfoByEtapa(original.EtaInicial)
+                Dim workdays As Objects.Workdays = Services.Configuration.WorkDays.GetInfoByEtapa(original.EtaInicial)
 
                 If Not workdays Is Nothing Then
                     result.WeekdayEnd = workdays.SegSexFim
@@ -138,6 +140,7 @@ Public Module LorvavexServicesExtensions
     ''' group 5 and role 7 give "u12;p5;7". A null or empty list returns Nothing, and null entries
     ''' are skipped.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function ToAccessListString(users As IEnumerable(Of Identity)) As String
 
         Dim result As String = Nothing
@@ -157,6 +160,7 @@ Public Module LorvavexServicesExtensions
     ''' This reverses ToAccessListString. Blank input returns Nothing. A code that does not parse or
     ''' resolve adds a Nothing element. Duplicates are removed by Identity equality.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function ToAccessList(usersIds As String) As IEnumerable(Of Identity)
 
         Dim result As IEnumerable(Of Identity) = Nothing
@@ -199,6 +203,7 @@ Public Module LorvavexServicesExtensions
     ''' be negative. No prefix means a role. A number beyond the Integer range throws an
     ''' OverflowException from Integer.Parse.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function ToIdentity(code As String) As Identity
 
         Dim result As Identity = Nothing
@@ -227,6 +232,7 @@ Public Module LorvavexServicesExtensions
     ''' the null check. For example, user 42 gets the picture
     ''' "&lt;site&gt;/&lt;RootContent&gt;Users/42/Image1.jpg".
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function ToIdentity(user As DrataVia.Objects.Interfaces.IUserInfo) As Identity
 
         Dim result As Identity = Nothing
@@ -244,6 +250,7 @@ Public Module LorvavexServicesExtensions
 
     End Function
 
+    <System.Runtime.CompilerServices.Extension>
     Public Function ToIdentity(group As DrataVia.Objects.Interfaces.IRole) As Identity
 
         Dim result As Identity = Nothing
@@ -259,6 +266,7 @@ Public Module LorvavexServicesExtensions
 
     End Function
 
+    <System.Runtime.CompilerServices.Extension>
     Public Function ToIdentity(group As DrataVia.Objects.Interfaces.IRoleGroup) As Identity
 
         Dim result As Identity = Nothing
@@ -277,6 +285,7 @@ Public Module LorvavexServicesExtensions
     ''' <summary>
     ''' A null identity maps to 0.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function ToId(user As Identity) As Integer
 
         Dim result As Integer = 0
@@ -293,7 +302,8 @@ Public Module LorvavexServicesExtensions
     ''' True only when the process is flagged as being edited and its last editor is the current
     ''' user.
     ''' </summary>
-    Public Function CheckIsEditing(p As Processo) As Boolean
+    <System.Runtime.CompilerServices.Extension>
+    Public Function CheckIsEditing(p As Objects.Processo) As Boolean
 
         Dim result As Boolean = False
 
@@ -309,6 +319,7 @@ Public Module LorvavexServicesExtensions
     ''' <summary>
     ''' Unlike the other mappers, a null item gives an empty ProcessItem, not Nothing.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function ToProcessItem(item As IWItemWorkflow) As ProcessItem
 
         Dim result = New ProcessItem()
@@ -324,7 +335,8 @@ Public Module LorvavexServicesExtensions
 
     End Function
 
-    Public Function ToProcessItemStage(etapa As EtapaItem) As ProcessItemStage
+    <System.Runtime.CompilerServices.Extension>
+    Public Function ToProcessItemStage(etapa As Objects.EtapaItem) As ProcessItemStage
 
         Dim result As ProcessItemStage = Nothing
 

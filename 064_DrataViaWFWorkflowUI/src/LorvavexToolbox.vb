@@ -40,7 +40,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
 
     Private Function ConvertToDataTable(Of TSource)(ByVal source As IEnumerable(Of TSource)) As DataTable
         Dim props As PropertyInfo() = GetType(TSource).GetProperties
-        Dim dataTable As Data.DataTable = New Data.DataTable With {
+        Dim dataTable As System.Data.DataTable = New System.Data.DataTable With {
             .TableName = "SERIALIZED"
         }
         dataTable.Columns.AddRange(props.Select(Function(p) New DataColumn(p.Name, GetColumnType(p.PropertyType))).ToArray())
@@ -91,7 +91,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
             End With
             Dim UserID As Integer = AdvancedManagement.UserInfoManager.AddUser(objUserInfo)
             Dim status As Web.Security.MembershipCreateStatus
-            Membership.CreateUser(objUserInfo.Login, "lorvavex1234", objUserInfo.Email, "NOQUESTIONSET", "ValdaRex1234", True, UserID, status)
+            Global.System.Web.Security.Membership.CreateUser(objUserInfo.Login, "lorvavex1234", objUserInfo.Email, "NOQUESTIONSET", "ValdaRex1234", True, UserID, status)
             Dim roles As New List(Of Integer)
             roles.Add(-4)
             roles.Add(-3)
@@ -125,7 +125,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
             usuarioId = AdvancedManagement.UserInfoManager.AddUser(objUserInfo)
 
             Dim status As Web.Security.MembershipCreateStatus
-            Membership.CreateUser(objUserInfo.Login, password, objUserInfo.Email, "NOQUESTIONSET", "ValdaRex1234", approved, usuarioId, status)
+            Global.System.Web.Security.Membership.CreateUser(objUserInfo.Login, password, objUserInfo.Email, "NOQUESTIONSET", "ValdaRex1234", approved, usuarioId, status)
 
             If Not String.IsNullOrWhiteSpace(grupos) Then
                 Dim a_grupos() As String = grupos.Split(";"c)
@@ -161,12 +161,12 @@ Imports DrataVia.ValdaRex.PortalCore.Security
         If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
             Return execFailed
         End If
-        Dim user = Membership.GetUser(userLogin)
+        Dim user = Global.System.Web.Security.Membership.GetUser(userLogin)
         If user Is Nothing Then
             Return execFailed
         End If
         user.IsApproved = True
-        Membership.UpdateUser(user)
+        Global.System.Web.Security.Membership.UpdateUser(user)
 
         Return user.UserName
     End Function
@@ -180,7 +180,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
             Return userId
         End If
 
-        Dim user = Membership.GetUser(userLogin)
+        Dim user = Global.System.Web.Security.Membership.GetUser(userLogin)
         If user IsNot Nothing AndAlso Not user.IsApproved Then
             Dim u = AdvancedManagement.UserBaseManager.GetUser(userLogin, Nothing, False)
             If u IsNot Nothing Then
@@ -270,7 +270,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
                 End If
             End If
 
-            If Membership.Provider.RequiresUniqueEmail Then
+            If Global.System.Web.Security.Membership.Provider.RequiresUniqueEmail Then
                 objUserInfo = AdvancedManagement.UserInfoManager.FindUser("Email", email)
                 If objUserInfo IsNot Nothing Then
                     If objUserInfo.Id <> 0 Then
@@ -322,7 +322,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
             End If
 
             Dim status As Web.Security.MembershipCreateStatus
-            Membership.CreateUser(userName, password, email, "NOQUESTIONSET", password, True, objUserInfo.Id, status)
+            Global.System.Web.Security.Membership.CreateUser(userName, password, email, "NOQUESTIONSET", password, True, objUserInfo.Id, status)
 
             If Not status = Web.Security.MembershipCreateStatus.Success Then
                 AdvancedManagement.UserInfoManager.DeleteUser(objUserInfo.Id)

@@ -170,14 +170,14 @@ Partial Public Class Mensagens
                 _ItemParams = ParentForm.ItemParams
 
                 If _ItemParams Is Nothing Then
-                    Dim etapaAtual As EtapaItem
+                    Dim etapaAtual As Objects.EtapaItem
                     Dim etapaProcessoAtual As EtapaProcesso
 
                     If EtapaItemId > 0 Then
                         etapaAtual = Services.ItemProcesso.EtapaItem.GetInfo(EtapaItemId, Nothing)
                         etapaProcessoAtual = Services.Processo.Configuration.Etapa.GetInfo(etapaAtual.EtapaId)
                     Else
-                        etapaAtual = New EtapaItem
+                        etapaAtual = New Objects.EtapaItem
                         etapaProcessoAtual = New EtapaProcesso
                     End If
 
@@ -562,7 +562,7 @@ Partial Public Class Mensagens
 
         Dim execList As IEnumerable(Of ItemExecucao) = Services.Listagens.Historico.ListExec(Services.ItemProcesso.GetInfo(CurrentItem.Id).Id)
         Dim allItemMessage As IEnumerable(Of UsuariosItemProcesso) = Services.Listagens.Mensagens.Usuarios.List(CurrentItem.Id, String.Empty, AddedRecipients.ToArray)
-        Dim etapasItem As IEnumerable(Of EtapaItem) = Services.ItemProcesso.EtapaItem.List(CurrentItem.Id, -1, False, 0, Nothing)
+        Dim etapasItem As IEnumerable(Of Objects.EtapaItem) = Services.ItemProcesso.EtapaItem.List(CurrentItem.Id, -1, False, 0, Nothing)
         Dim listUserSteps As New List(Of UserSteps)
 
         Dim userStep As UserSteps
@@ -643,11 +643,11 @@ Partial Public Class Mensagens
         Dim newMsg As New Objects.Mensagens
         newMsg.ItemProcessId = CurrentItem.Id
         newMsg.ProcessId = CurrentItem.ProcessoId
-        newMsg.DateCreated = DateTime.Now
+        newMsg.DateCreated = System.DateTime.Now
         newMsg.SenderId = CurrentUser.Id
         newMsg.Message = messageText
 
-        Dim etapaItemAtual As EtapaItem = Services.ItemProcesso.EtapaItem.GetInfo(EtapaItemId, Nothing)
+        Dim etapaItemAtual As Objects.EtapaItem = Services.ItemProcesso.EtapaItem.GetInfo(EtapaItemId, Nothing)
         If etapaItemAtual IsNot Nothing AndAlso etapaItemAtual.Id > 0 Then
             Dim etapaAtual As EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(etapaItemAtual.EtapaId)
 
@@ -660,7 +660,7 @@ Partial Public Class Mensagens
             If (IsItemReadOnly) Then
                 newMsg.SenderStep = String.Empty
             Else
-                Dim itemEtapa As IEnumerable(Of EtapaItem) = Services.ItemProcesso.EtapaItem.List(CurrentItem.Id, -1, False, 0, Nothing)
+                Dim itemEtapa As IEnumerable(Of Objects.EtapaItem) = Services.ItemProcesso.EtapaItem.List(CurrentItem.Id, -1, False, 0, Nothing)
                 If itemEtapa IsNot Nothing AndAlso itemEtapa.Any Then
                     etapaItemAtual = itemEtapa(0)
                     Dim etapaAtual As EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(itemEtapa(0).EtapaId)
@@ -797,7 +797,7 @@ Partial Public Class Mensagens
         'Send an email. New Feature
         strMailRec = GetUserMail(strMailRec)
         strMailCC = GetUserMail(strMailCC)
-        Email.SendEmail(mainMessage.Subject, strMailRec, mainMessage.Message, strMailCC, Nothing, True, False)
+        Library.Email.SendEmail(mainMessage.Subject, strMailRec, mainMessage.Message, strMailCC, Nothing, True, False)
     End Sub
 
     Private Function GetUserMail(ByVal mailCollection As String) As String

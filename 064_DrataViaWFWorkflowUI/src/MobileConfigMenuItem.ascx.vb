@@ -45,12 +45,12 @@ Public Class MobileConfigMenuItem
     End Sub
     Dim procs As IEnumerable(Of Objects.Processo)
 
-    Private _item As MobileConfig.MenuDefinition
-    Public Property Item As MobileConfig.MenuDefinition
+    Private _item As Objects.MobileConfig.MenuDefinition
+    Public Property Item As Objects.MobileConfig.MenuDefinition
         Get
             Return ReadItem()
         End Get
-        Set(value As MobileConfig.MenuDefinition)
+        Set(value As Objects.MobileConfig.MenuDefinition)
             LoadItem(value)
         End Set
     End Property
@@ -58,9 +58,9 @@ Public Class MobileConfigMenuItem
     ''' Writes into the stored _item and returns that same instance, so Item must be set first. Info
     ''' keeps its old value for StartItem and Processes.
     ''' </summary>
-    Private Function ReadItem() As MobileConfig.MenuDefinition
+    Private Function ReadItem() As Objects.MobileConfig.MenuDefinition
         _item.Name = txtName.Text
-        _item.Type = CType([Enum].Parse(GetType(MobileConfig.MenuDefinitionType), ddlType.SelectedValue), MobileConfig.MenuDefinitionType)
+        _item.Type = CType([Enum].Parse(GetType(Objects.MobileConfig.MenuDefinitionType), ddlType.SelectedValue), Objects.MobileConfig.MenuDefinitionType)
         If _item.Type = MenuDefinitionType.WebView Then
             _item.Info = txtValue.Text
         ElseIf _item.Type = MenuDefinitionType.Map OrElse
@@ -70,7 +70,7 @@ Public Class MobileConfigMenuItem
         End If
         Return _item
     End Function
-    Private Sub LoadItem(ByVal m As MobileConfig.MenuDefinition)
+    Private Sub LoadItem(ByVal m As Objects.MobileConfig.MenuDefinition)
         _item = m
         If isInit Then
             txtName.Text = m.Name
@@ -115,7 +115,7 @@ Public Class MobileConfigMenuItem
         End If
     End Sub
     Protected Sub ddlType_SelectedIndexChanged(sender As Object, e As EventArgs)
-        Dim m As MobileConfig.MenuDefinition = ReadItem()
+        Dim m As Objects.MobileConfig.MenuDefinition = ReadItem()
         ' The old target belongs to the previous type, so it is cleared before the lists are
         ' rebuilt.
         m.Info = String.Empty

@@ -21,15 +21,15 @@ Public Class PWA
     End Sub
 
     Private Sub LoadMenu()
-        Dim config As MobileConfig = Services.MobileConfig.GetConfig()
+        Dim config As Objects.MobileConfig = Services.MobileConfig.GetConfig()
 
         ' Only Objects, Library and Links menus are shown, and other types are dropped. Kind is
         ' the lower-case type name, for example "objects".
         Dim availableMenus = _
             From m In config.Menus _
-                Where (m.Type = MobileConfig.MenuDefinitionType.Objects) OrElse _
-                      (m.Type = MobileConfig.MenuDefinitionType.Library) OrElse _
-                      (m.Type = MobileConfig.MenuDefinitionType.Links) _
+                Where (m.Type = Objects.MobileConfig.MenuDefinitionType.Objects) OrElse _
+                      (m.Type = Objects.MobileConfig.MenuDefinitionType.Library) OrElse _
+                      (m.Type = Objects.MobileConfig.MenuDefinitionType.Links) _
                 Select New With { _
                     .Url = GetMobileUrl(m), _
                     .Kind = m.Type.ToString().ToLowerInvariant(), _
@@ -39,15 +39,15 @@ Public Class PWA
         rptMenu.DataBind()
     End Sub
 
-    Private Function GetMobileUrl(menu As MobileConfig.MenuDefinition) As String
+    Private Function GetMobileUrl(menu As Objects.MobileConfig.MenuDefinition) As String
         ' Stays Nothing for any other menu type. LoadMenu passes only the three handled types.
         Dim url As String = Nothing
         Select Case menu.Type
-            Case MobileConfig.MenuDefinitionType.Objects, MobileConfig.MenuDefinitionType.Library
+            Case Objects.MobileConfig.MenuDefinitionType.Objects, Objects.MobileConfig.MenuDefinitionType.Library
                 ' Objects and Library open as a hash route inside the mobile app. Links are used
                 ' exactly as configured.
                 url = String.Format("/mobile/#{0}", DrataVia.Api.ZallavanAppLoader.ApiUrl(menu.Url))
-            Case MobileConfig.MenuDefinitionType.Links
+            Case Objects.MobileConfig.MenuDefinitionType.Links
                 url = menu.Url
         End Select
         Return url

@@ -144,7 +144,7 @@ Public Class PWAController
 
     Private Shared Sub ProcessLessStylesheet(ByVal info As ContentInfo)
         If (Not String.IsNullOrWhiteSpace(info?.Content)) Then
-            Dim cfg As MobileConfig = ConfigService.GetConfig
+            Dim cfg As Objects.MobileConfig = ConfigService.GetConfig
             ' The variables come after the file content. LESS uses the last definition of a
             ' variable, so configured colours override any defaults in the files.
             Dim variables = $"{info.Content}
@@ -158,7 +158,7 @@ Public Class PWAController
         End If
     End Sub
 
-    Private Shared Function ReadLogoAsCss(ByVal cfg As MobileConfig) As String
+    Private Shared Function ReadLogoAsCss(ByVal cfg As Objects.MobileConfig) As String
         Dim result = String.Empty
         ' Returns an empty string when there is no config, no "logo" Image part, or no file at the
         ' mapped path.
@@ -186,10 +186,10 @@ Public Class PWAController
         Return result
     End Function
 
-    Private Shared Function ReadColor(ByVal cfg As MobileConfig, ByVal key As String, ByVal fallback As String) As String
+    Private Shared Function ReadColor(ByVal cfg As Objects.MobileConfig, ByVal key As String, ByVal fallback As String) As String
         Dim result As String = fallback
         If (cfg?.Theme?.Any() = True) Then
-            Dim part As MobileConfig.MobileThemePartDefinition = cfg.Theme.
+            Dim part As Objects.MobileConfig.MobileThemePartDefinition = cfg.Theme.
                 Where(Function(t) t.Type = MobileConfig.MobileThemePartType.Color AndAlso key.Equals(t.Name, StringComparison.InvariantCultureIgnoreCase)).
                     FirstOrDefault
 

@@ -30,7 +30,7 @@ Partial Public Class PWALogin
         LoadGlobalization()
         If UseActiveDirectoryAuth Then
             ddlDomain.Items.Clear()
-            ddlDomain.DataSource = ADLogin.GetDomains()
+            ddlDomain.DataSource = ADLogin.ListDomains()
             ddlDomain.DataBind()
         End If
     End Sub
@@ -90,7 +90,7 @@ Partial Public Class PWALogin
             If ADLogin.ValidateLogin(ldapSelected.Value, login, pwd) Then
                 Dim userInfo = UserInfoManager.FindUser("WinLogon", $"{ldapSelected.Key}\{login}")
                 If userInfo Is Nothing Then
-                    Events.Raise(EventTypes.Warning, "User Login (PWA)", $"Lorvavex user information not found for '{ldapSelected.Key}\{login}'.", EventCodes.LoginFailed)
+                    Monitoring.Events.Raise(EventTypes.Warning, "User Login (PWA)", $"Lorvavex user information not found for '{ldapSelected.Key}\{login}'.", EventCodes.LoginFailed)
                     lblMessage.Text = MngGlossary.LoginFailedMsg()
                 Else
                     ' The cookie carries the portal login, not the directory name that was typed.
@@ -101,7 +101,7 @@ Partial Public Class PWALogin
             End If
         Catch ex As Exception
             lblMessage.Text = MngGlossary.LoginFailedMsg()
-            Events.Raise(EventTypes.Error, "User Login (PWA)", ex.ToString, EventCodes.LoginFailed)
+            Monitoring.Events.Raise(EventTypes.Error, "User Login (PWA)", ex.ToString, EventCodes.LoginFailed)
         End Try
     End Sub
 
@@ -110,9 +110,9 @@ Partial Public Class PWALogin
             Dim domain As String = ddlDomain?.SelectedValue
             ' If ADPaths is empty, FirstOrDefault yields a pair whose key and value are both
             ' Nothing.
-            Dim ldapSelected As KeyValuePair(Of String, String) = ADLogin.ADPaths.FirstOrDefault()
+            Dim ldapSelected As KeyValuePair(Of String, String) = ADLogin.LDAPPaths.FirstOrDefault()
             If (Not String.IsNullOrWhiteSpace(domain)) Then
-                ldapSelected = New KeyValuePair(Of String, String)(domain, ADLogin.ADPaths(domain))
+                ldapSelected = New KeyValuePair(Of String, String)(domain, ADLogin.LDAPPaths(domain))
             End If
             Return ldapSelected
         End Get
@@ -125,7 +125,7 @@ Partial Public Class PWALogin
             ' The setting is read once per control instance and then cached for later calls in the
             ' same request.
             If (Not _useActiveDirectoryAuth.HasValue) Then
-                _useActiveDirectoryAuth = Not String.IsNullOrWhiteSpace(Library.Settings.GetSetting(Of String)("ValdaRex.ADLogin.ADPaths"))
+                _useActiveDirectoryAuth = Not String.IsNullOrWhiteSpace(Library.Settings.GetSetting(Of String)("ValdaRex.ADLogin.LDAPPaths"))
             End If
             Return _useActiveDirectoryAuth.Value
         End Get

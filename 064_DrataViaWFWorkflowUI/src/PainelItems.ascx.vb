@@ -180,10 +180,10 @@ Public Class WFPainelItems
                 scriptBuild.AppendFormat("        var hiddenField = $get('{0}'); ", PostBackHidden.ClientID)
                 scriptBuild.AppendLine()
                 scriptBuild.AppendLine("        if (hiddenField) {hiddenField.value = 'DELETEITEMS';}")
-                scriptBuild.AppendFormat("        return confirm('{0}')", String.Format(Globalization.Glossary.GetText("msgsuremp"), MngGlossary.GetText("items").ToLower))
+                scriptBuild.AppendFormat("        return confirm('{0}')", String.Format(Globalization.Glossary.GetText("msgsuremp"), Services.MngGlossary.GetText("items").ToLower))
                 scriptBuild.AppendLine()
                 scriptBuild.AppendLine("    } else {")
-                scriptBuild.AppendFormat("        alert('{0}');", MngGlossary.GetText("selectitem"))
+                scriptBuild.AppendFormat("        alert('{0}');", Services.MngGlossary.GetText("selectitem"))
                 scriptBuild.AppendLine("        return false;")
                 scriptBuild.AppendLine("    }")
                 scriptBuild.AppendLine("}")
@@ -194,10 +194,10 @@ Public Class WFPainelItems
                 scriptBuild.AppendFormat("        var hiddenField = $get('{0}'); ", PostBackHidden.ClientID)
                 scriptBuild.AppendLine()
                 scriptBuild.AppendLine("        if (hiddenField) {hiddenField.value = 'FINISHITEMS';}")
-                scriptBuild.AppendFormat("        return confirm('{0}')", MngGlossary.GetText("msgfinish"))
+                scriptBuild.AppendFormat("        return confirm('{0}')", Services.MngGlossary.GetText("msgfinish"))
                 scriptBuild.AppendLine()
                 scriptBuild.AppendLine("    } else {")
-                scriptBuild.AppendFormat("        alert('{0}');", MngGlossary.GetText("selectitem"))
+                scriptBuild.AppendFormat("        alert('{0}');", Services.MngGlossary.GetText("selectitem"))
                 scriptBuild.AppendLine("        return false;")
                 scriptBuild.AppendLine("    }")
                 scriptBuild.AppendLine("}")
@@ -208,10 +208,10 @@ Public Class WFPainelItems
                 scriptBuild.AppendFormat("        var hiddenField = $get('{0}'); ", PostBackHidden.ClientID)
                 scriptBuild.AppendLine()
                 scriptBuild.AppendLine("        if (hiddenField) {hiddenField.value = 'DETACHITEMS';}")
-                scriptBuild.AppendFormat("        return confirm('{0}')", MngGlossary.GetText("msgdetach"))
+                scriptBuild.AppendFormat("        return confirm('{0}')", Services.MngGlossary.GetText("msgdetach"))
                 scriptBuild.AppendLine()
                 scriptBuild.AppendLine("    } else {")
-                scriptBuild.AppendFormat("        alert('{0}');", MngGlossary.GetText("selectitem"))
+                scriptBuild.AppendFormat("        alert('{0}');", Services.MngGlossary.GetText("selectitem"))
                 scriptBuild.AppendLine("        return false;")
                 scriptBuild.AppendLine("    }")
                 scriptBuild.AppendLine("}")
@@ -222,10 +222,10 @@ Public Class WFPainelItems
                 scriptBuild.AppendFormat("        var hiddenField = $get('{0}'); ", PostBackHidden.ClientID)
                 scriptBuild.AppendLine()
                 scriptBuild.AppendLine("        if (hiddenField) {hiddenField.value = 'ATTACHITEMS';}")
-                scriptBuild.AppendFormat("        return confirm('{0}')", MngGlossary.GetText("confirmattr"))
+                scriptBuild.AppendFormat("        return confirm('{0}')", Services.MngGlossary.GetText("confirmattr"))
                 scriptBuild.AppendLine()
                 scriptBuild.AppendLine("    } else {")
-                scriptBuild.AppendFormat("        alert('{0}');", MngGlossary.GetText("selectitem"))
+                scriptBuild.AppendFormat("        alert('{0}');", Services.MngGlossary.GetText("selectitem"))
                 scriptBuild.AppendLine("        return false;")
                 scriptBuild.AppendLine("    }")
                 scriptBuild.AppendLine("}")
@@ -282,51 +282,51 @@ Public Class WFPainelItems
     Private Sub LoadLabels()
         If Not Me.Initialized Then
             Me.Initialized = True
-            Me.btndelitems.Text = MngGlossary.GetText("delete")
+            Me.btndelitems.Text = Services.MngGlossary.GetText("delete")
             Me.btndelitems.Attributes.Add("onclick", "return confirmDeleteItems();")
 
-            Me.btnfinishitems.Text = MngGlossary.GetText("finishitems")
+            Me.btnfinishitems.Text = Services.MngGlossary.GetText("finishitems")
             Me.btnfinishitems.Attributes.Add("onclick", "return confirmFinishItems();")
 
-            Me.btndetach.Text = MngGlossary.GetText("detach")
+            Me.btndetach.Text = Services.MngGlossary.GetText("detach")
             Me.btndetach.Attributes.Add("onclick", "return confirmDetachItems();")
 
-            grdListagem.Columns.FindByUniqueName("ITEMID").HeaderText = MngGlossary.GetText("id")
-            grdListagem.Columns.FindByUniqueName("NOMEITEM").HeaderText = MngGlossary.GetText("itemname")
+            grdListagem.Columns.FindByUniqueName("ITEMID").HeaderText = Services.MngGlossary.GetText("id")
+            grdListagem.Columns.FindByUniqueName("NOMEITEM").HeaderText = Services.MngGlossary.GetText("itemname")
 
-            grdListagem.Columns.FindByUniqueName("ETAPA").HeaderText = MngGlossary.GetText("wfstep")
-            grdListagem.Columns.FindByUniqueName("SUBPROCESSNAME").HeaderText = MngGlossary.GetText("subprocess")
+            grdListagem.Columns.FindByUniqueName("ETAPA").HeaderText = Services.MngGlossary.GetText("wfstep")
+            grdListagem.Columns.FindByUniqueName("SUBPROCESSNAME").HeaderText = Services.MngGlossary.GetText("subprocess")
 
-            grdListagem.Columns.FindByUniqueName("STATUS").HeaderText = MngGlossary.GetText("status")
-            grdListagem.Columns.FindByUniqueName("INICIO").HeaderText = MngGlossary.GetText("startdate")
-            grdListagem.Columns.FindByUniqueName("GERADOR").HeaderText = MngGlossary.GetText("itemcreator")
-            grdListagem.Columns.FindByUniqueName("INICIOETAPA").HeaderText = MngGlossary.GetText("stepstart")
-            grdListagem.Columns.FindByUniqueName("USUARIOVINCULADO").HeaderText = MngGlossary.GetText("attacheduser")
-            grdListagem.Columns.FindByUniqueName("ITEMPARAM1").HeaderText = MngGlossary.GetText("itemparam", "1")
-            grdListagem.Columns.FindByUniqueName("ITEMPARAM2").HeaderText = MngGlossary.GetText("itemparam", "2")
-            grdListagem.Columns.FindByUniqueName("ITEMPARAM3").HeaderText = MngGlossary.GetText("itemparam", "3")
-            grdListagem.Columns.FindByUniqueName("ITEMPARAM4").HeaderText = MngGlossary.GetText("itemparam", "4")
-            grdListagem.Columns.FindByUniqueName("ITEMPARAM5").HeaderText = MngGlossary.GetText("itemparam", "5")
-            grdListagem.Columns.FindByUniqueName("ITEMPARAM6").HeaderText = MngGlossary.GetText("itemparam", "6")
-            grdListagem.Columns.FindByUniqueName("ITEMPARAM7").HeaderText = MngGlossary.GetText("itemparam", "7")
-            grdListagem.Columns.FindByUniqueName("ITEMPARAM8").HeaderText = MngGlossary.GetText("itemparam", "8")
-            grdListagem.Columns.FindByUniqueName("ITEMPARAM9").HeaderText = MngGlossary.GetText("itemparam", "9")
-            grdListagem.Columns.FindByUniqueName("ITEMPARAM10").HeaderText = MngGlossary.GetText("itemparam", "10")
-            grdListagem.Columns.FindByUniqueName("DEADLINEETAPA").HeaderText = MngGlossary.GetText("stepddline")
-            grdListagem.Columns.FindByUniqueName("DEADLINEPROCESSO").HeaderText = MngGlossary.GetText("processddline")
+            grdListagem.Columns.FindByUniqueName("STATUS").HeaderText = Services.MngGlossary.GetText("status")
+            grdListagem.Columns.FindByUniqueName("INICIO").HeaderText = Services.MngGlossary.GetText("startdate")
+            grdListagem.Columns.FindByUniqueName("GERADOR").HeaderText = Services.MngGlossary.GetText("itemcreator")
+            grdListagem.Columns.FindByUniqueName("INICIOETAPA").HeaderText = Services.MngGlossary.GetText("stepstart")
+            grdListagem.Columns.FindByUniqueName("USUARIOVINCULADO").HeaderText = Services.MngGlossary.GetText("attacheduser")
+            grdListagem.Columns.FindByUniqueName("ITEMPARAM1").HeaderText = Services.MngGlossary.GetText("itemparam", "1")
+            grdListagem.Columns.FindByUniqueName("ITEMPARAM2").HeaderText = Services.MngGlossary.GetText("itemparam", "2")
+            grdListagem.Columns.FindByUniqueName("ITEMPARAM3").HeaderText = Services.MngGlossary.GetText("itemparam", "3")
+            grdListagem.Columns.FindByUniqueName("ITEMPARAM4").HeaderText = Services.MngGlossary.GetText("itemparam", "4")
+            grdListagem.Columns.FindByUniqueName("ITEMPARAM5").HeaderText = Services.MngGlossary.GetText("itemparam", "5")
+            grdListagem.Columns.FindByUniqueName("ITEMPARAM6").HeaderText = Services.MngGlossary.GetText("itemparam", "6")
+            grdListagem.Columns.FindByUniqueName("ITEMPARAM7").HeaderText = Services.MngGlossary.GetText("itemparam", "7")
+            grdListagem.Columns.FindByUniqueName("ITEMPARAM8").HeaderText = Services.MngGlossary.GetText("itemparam", "8")
+            grdListagem.Columns.FindByUniqueName("ITEMPARAM9").HeaderText = Services.MngGlossary.GetText("itemparam", "9")
+            grdListagem.Columns.FindByUniqueName("ITEMPARAM10").HeaderText = Services.MngGlossary.GetText("itemparam", "10")
+            grdListagem.Columns.FindByUniqueName("DEADLINEETAPA").HeaderText = Services.MngGlossary.GetText("stepddline")
+            grdListagem.Columns.FindByUniqueName("DEADLINEPROCESSO").HeaderText = Services.MngGlossary.GetText("processddline")
 
-            grdListagem.Columns.FindByUniqueName("SLAETAPA").HeaderText = MngGlossary.GetText("stepssla")
-            grdListagem.Columns.FindByUniqueName("SLAPROCESSO").HeaderText = MngGlossary.GetText("processsla")
+            grdListagem.Columns.FindByUniqueName("SLAETAPA").HeaderText = Services.MngGlossary.GetText("stepssla")
+            grdListagem.Columns.FindByUniqueName("SLAPROCESSO").HeaderText = Services.MngGlossary.GetText("processsla")
 
-            grdListagem.Columns.FindByUniqueName("MACROETAPA").HeaderText = MngGlossary.GetText("macrostep")
-            grdListagem.Columns.FindByUniqueName("PRIORIDADE").HeaderText = MngGlossary.GetText("priority")
+            grdListagem.Columns.FindByUniqueName("MACROETAPA").HeaderText = Services.MngGlossary.GetText("macrostep")
+            grdListagem.Columns.FindByUniqueName("PRIORIDADE").HeaderText = Services.MngGlossary.GetText("priority")
 
-            Me.lblattribuser.Text = MngGlossary.GetText("attribuser").Replace(" [{0}]", String.Empty)
-            Me.btnatribuir.Text = MngGlossary.GetText("attach")
+            Me.lblattribuser.Text = Services.MngGlossary.GetText("attribuser").Replace(" [{0}]", String.Empty)
+            Me.btnatribuir.Text = Services.MngGlossary.GetText("attach")
             Me.btnatribuir.Attributes.Add("onclick", "return confirmAttachItems();")
 
             grdListagem.Columns(0).Visible = PanelControl.EnableDelete Or PanelControl.EnableManagement
-            grdListagem.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("norecords")
+            grdListagem.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("norecords")
         End If
     End Sub
 
@@ -375,7 +375,7 @@ Public Class WFPainelItems
             grdListagem.Columns.FindByUniqueName("USUARIOVINCULADO").SortExpression = Nothing
             grdListagem.Columns.FindByUniqueName("GERADOR").SortExpression = Nothing
             ' Tratando exibição de Botões
-            Dim IsManager As Boolean = Security.IsInRoles(Services.Processo.GetInfo(Math.Abs(Me.CurrentProcess)).Gestores)
+            Dim IsManager As Boolean = AccessManagement.Security.IsInRoles(Services.Processo.GetInfo(Math.Abs(Me.CurrentProcess)).Gestores)
             btndelitems.Visible = IsManager
             btnfinishitems.Visible = IsManager
             btndetach.Visible = IsManager
@@ -384,7 +384,7 @@ Public Class WFPainelItems
             grdListagem.AllowMultiRowSelection = True
 
             grdListagem.PagerStyle.Mode = GridPagerMode.NumericPages
-            grdListagem.PagerStyle.PagerTextFormat = MngGlossary.GetText("Friendpager")
+            grdListagem.PagerStyle.PagerTextFormat = Services.MngGlossary.GetText("Friendpager")
 
             btndelitems.Visible = PanelControl.EnableDelete
             btnfinishitems.Visible = PanelControl.EnableManagement
@@ -392,7 +392,7 @@ Public Class WFPainelItems
 
             If (PanelControl.ShowPriority) Then
                 grdListagem.Columns.FindByUniqueName("PRIORIDADE").Visible = True
-                grdListagem.Columns.FindByUniqueName("PRIORIDADE").HeaderText = MngGlossary.GetText("priority")
+                grdListagem.Columns.FindByUniqueName("PRIORIDADE").HeaderText = Services.MngGlossary.GetText("priority")
                 grdListagem.Columns.FindByUniqueName("PRIORIDADE").ItemStyle.CssClass = "prioridade"
             End If
 
@@ -429,7 +429,7 @@ Public Class WFPainelItems
         PreparaListagem()
 
         grdListagem.DataSource = New List(Of PainelListagem)()
-        grdListagem.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("emptyliststate")
+        grdListagem.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("emptyliststate")
         grdListagem.DataBind()
     End Sub
 
@@ -486,7 +486,7 @@ Public Class WFPainelItems
                 ' Se tiver filtrando por algum item, talvez seja melhor entrar em cache, mas somente se tiver filtrando pelo último fluxo, talvez fique pior o desempenho 
                 If String.IsNullOrWhiteSpace(CurrentSearch) AndAlso CurrentItem = 0 AndAlso (MaximumRows() > 0) Then
                     ' Conta a quantidade de elementos por questão de performance        
-                    Dim count As Integer = Listagens.PainelControle.CountItens(CurrentProcess, CurrentStep, CurrentStepSLA, CurrentProcessSLA, CurrentUser)
+                    Dim count As Integer = Services.Listagens.PainelControle.CountItens(CurrentProcess, CurrentStep, CurrentStepSLA, CurrentProcessSLA, CurrentUser)
 
                     ' e somente se o número de linhas for maior que o valor definido, ai faz a paginação
                     If count > MaximumRows() Then
@@ -495,10 +495,10 @@ Public Class WFPainelItems
 
                     ' Atenção, esta é a contagem de fato. O != acima foi considerado a título de performance
                     counter = MaximumRows() * grdListagem.CurrentPageIndex
-                    lista = Listagens.PainelControle.ListItens(CurrentSearch, CurrentProcess, CurrentStep, CurrentStepSLA, CurrentProcessSLA, CurrentUser, CurrentItem, MaximumRows, counter, SortField)
+                    lista = Services.Listagens.PainelControle.ListItens(CurrentSearch, CurrentProcess, CurrentStep, CurrentStepSLA, CurrentProcessSLA, CurrentUser, CurrentItem, MaximumRows, counter, SortField)
                 Else
                     ' Configura a query para trazer o máximo de itens permitidos (grdListagem.PageSize)
-                    lista = Listagens.PainelControle.ListItens(CurrentSearch, CurrentProcess, CurrentStep, CurrentStepSLA, CurrentProcessSLA, CurrentUser, CurrentItem, 0, 0, SortField)
+                    lista = Services.Listagens.PainelControle.ListItens(CurrentSearch, CurrentProcess, CurrentStep, CurrentStepSLA, CurrentProcessSLA, CurrentUser, CurrentItem, 0, 0, SortField)
 
                     ' Não verifica mais se ^recebeu o número máximo de linhas^, será assumido sempre que terá mais linhas
 
@@ -523,7 +523,7 @@ Public Class WFPainelItems
                     End If
                 End If
 
-                grdListagem.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("norecords")
+                grdListagem.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("norecords")
                 grdListagem.DataSource = lista
                 grdListagem.DataBind()
 
@@ -535,12 +535,12 @@ Public Class WFPainelItems
                 listReassign.Visible = Not lista Is Nothing AndAlso lista.Any AndAlso PanelControl.EnableListReassign AndAlso PanelControl.EnableManagement
             Else
                 PriorityRefresh.Value = ""
-                Listagens.PainelControle.ClearCache()
+                Services.Listagens.PainelControle.ClearCache()
             End If
         Catch ex As Exception
             Monitoring.Events.Raise(EventTypes.Error, "WFPainelControle.BindList", ex.Message.ToString)
             grdListagem.DataSource = Nothing
-            grdListagem.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("errlistload")
+            grdListagem.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("errlistload")
             grdListagem.DataBind()
         End Try
     End Sub
@@ -578,7 +578,7 @@ Public Class WFPainelItems
 
             e.Item.Attributes.Add("onclick", "javascript:MySelectedItem = '" & Encryption.EncNumber(info.ItemId) & "';")
             Dim isAdmin As Boolean = False
-            If Security.IsInRoles(info.ProcessManagers) AndAlso PanelControl.EnableManagement Then
+            If AccessManagement.Security.IsInRoles(info.ProcessManagers) AndAlso PanelControl.EnableManagement Then
                 isAdmin = True
                 Dim hidden As HiddenField = CType(e.Item.FindControl("hiddenitemid"), HiddenField)
                 If Not hidden Is Nothing Then
@@ -609,7 +609,7 @@ Public Class WFPainelItems
                 If info.AttachedUserId <> 0 Then
                     lblResponsavel.Text = info.AttachedUserName
                 Else
-                    lblResponsavel.Text = MngGlossary.GetText("notattached")
+                    lblResponsavel.Text = Services.MngGlossary.GetText("notattached")
                     If info.EtapaItemId <> 0 Then
                         myTooltipManager.TargetControls.Add(lblResponsavel.ClientID, $"{info.ItemId}|{info.EtapaItemId}", True)
                     End If
@@ -695,7 +695,7 @@ Public Class WFPainelItems
             If isAdmin Then
                 extra &= $"&PROCESSMGMNT={Encryption.EncNumber(itemInfo.ItemId)}&STEPMGMNT={Encryption.EncNumber(itemInfo.PainelId)}"
             Else
-                If Security.IsInRoles(itemInfo.StepManagers) Then
+                If AccessManagement.Security.IsInRoles(itemInfo.StepManagers) Then
                     extra &= $"&STEPMGMNT={Encryption.EncNumber(itemInfo.PainelId)}"
                 End If
             End If
@@ -733,7 +733,7 @@ Public Class WFPainelItems
 
                 If commandName = "DELETE" Then
                     If hidValue.StartsWith("DEL_") Then
-                        ItemWorkflow.Delete(itemWorkflowId)
+                        Services.ItemWorkflow.Delete(itemWorkflowId)
                         counter += 1
                     End If
                 ElseIf commandName = "CLOSE" Then
@@ -755,19 +755,19 @@ Public Class WFPainelItems
             Next
 
             If itemRow < 1 Then
-                PanelControl.DisplayMessage(MngGlossary.GetText("noItemSelected"))
+                PanelControl.DisplayMessage(Services.MngGlossary.GetText("noItemSelected"))
             ElseIf (counter < 1) Then
-                PanelControl.DisplayMessage(MngGlossary.GetText("noitemproc"))
+                PanelControl.DisplayMessage(Services.MngGlossary.GetText("noitemproc"))
                 Return
             End If
 
-            Listagens.PainelControle.ClearCache()
+            Services.Listagens.PainelControle.ClearCache()
 
             Me.BindList()
 
             PanelControl.RefreshLists()
         Catch ex As Exception
-            PanelControl.DisplayMessage(MngGlossary.GetText("errcmdexec"))
+            PanelControl.DisplayMessage(Services.MngGlossary.GetText("errcmdexec"))
         End Try
     End Sub
 
@@ -786,20 +786,20 @@ Public Class WFPainelItems
     End Sub
 
     Private Sub AtribuiItem(ByVal etapaItemId As Integer)
-        Dim etapaItemInfo As EtapaItem = Services.ItemProcesso.EtapaItem.GetInfo(etapaItemId)
+        Dim etapaItemInfo As Objects.EtapaItem = Services.ItemProcesso.EtapaItem.GetInfo(etapaItemId)
         etapaItemInfo.UsuVinculado = CInt(attribUser.SelectedValue)
         Services.ItemProcesso.EtapaItem.Update(etapaItemInfo)
-        ItemWorkflow.Historico.Create(etapaItemInfo, Services.ItemProcesso.GetInfo(etapaItemInfo.ItemProcessoId), String.Format(MngGlossary.GetText("assignedstep"), attribUser.SelectedItem.Text), Constantes.HistoryLogLevel.Step, Constantes.ComponenteProcesso.NaoIdentificado, 0, 0, ValdaRex.Management.Settings.CurrentUser.Id)
+        Services.ItemWorkflow.Historico.Create(etapaItemInfo, Services.ItemProcesso.GetInfo(etapaItemInfo.ItemProcessoId), String.Format(Services.MngGlossary.GetText("assignedstep"), attribUser.SelectedItem.Text), Constantes.HistoryLogLevel.Step, Constantes.ComponenteProcesso.NaoIdentificado, 0, 0, ValdaRex.Management.Settings.CurrentUser.Id)
     End Sub
 
     Private Sub FinalizaItem(ByVal itemWorkflowId As Integer)
-        Dim etapaItemInfo As EtapaItem = Nothing
+        Dim etapaItemInfo As Objects.EtapaItem = Nothing
         Dim ListaitemProcesso As IEnumerable(Of IWItemProcesso) = Services.ItemProcesso.List(itemWorkflowId)
         If ListaitemProcesso?.Any Then
             For Each item As IWItemProcesso In ListaitemProcesso.Where(Function(i) i.GetType Is GetType(Objects.ItemProcesso))
                 Library.Trace.Write("FinalizaItem", $"ItemProcesso {item.Id}")
                 ' Recupera as etapas em execução e chama a execução do evento no portfólio de processos                
-                Dim listaEtapa As IEnumerable(Of EtapaItem) = Services.ItemProcesso.EtapaItem.List(item.Id)
+                Dim listaEtapa As IEnumerable(Of Objects.EtapaItem) = Services.ItemProcesso.EtapaItem.List(item.Id)
 
                 ' grava localmente uma etapa item para execução
                 For i = 0 To listaEtapa.Count - 1
@@ -807,11 +807,11 @@ Public Class WFPainelItems
                     Services.ItemProcesso.EtapaItem.Delete(listaEtapa(i).Id)
                 Next
 
-                ItemWorkflow.Historico.Create(Nothing, item, MngGlossary.GetText("adminfinish"), Constantes.HistoryLogLevel.ProcessMilestone, Constantes.ComponenteProcesso.NaoIdentificado, 0, 0, AdvancedManagement.UserInfoManager.CurrentUser.Id)
+                Services.ItemWorkflow.Historico.Create(Nothing, item, Services.MngGlossary.GetText("adminfinish"), Constantes.HistoryLogLevel.ProcessMilestone, Constantes.ComponenteProcesso.NaoIdentificado, 0, 0, AdvancedManagement.UserInfoManager.CurrentUser.Id)
                 item.Finalizado = True
                 Services.ItemProcesso.Update(item)
                 Dim processInfo As Objects.Processo = Services.Processo.GetInfo(item.ProcessoId)
-                Dim etapaProcessoInfo As EtapaProcesso = Nothing
+                Dim etapaProcessoInfo As Objects.EtapaProcesso = Nothing
                 If Not etapaItemInfo Is Nothing Then etapaProcessoInfo = Services.Processo.Configuration.Etapa.GetInfo(etapaItemInfo.EtapaId)
                 Dim execParametros As New ExecParametros(New ItemParametro(item, etapaItemInfo, processInfo, etapaProcessoInfo), Constantes.ComponenteProcesso.PainelControle)
                 Engine.FinalizaItem(execParametros)
@@ -821,7 +821,7 @@ Public Class WFPainelItems
 
     Private Sub RefreshControl()
         PostBackHidden.Value = String.Empty
-        Listagens.PainelControle.ClearCache()
+        Services.Listagens.PainelControle.ClearCache()
 
         PanelControl.RefreshLists()
     End Sub
@@ -872,36 +872,36 @@ Public Class WFPainelItems
         CurrentProcess = idProcesso
         Select Case Referrer
             Case "PROCESS"
-                btnGoBack.Text = MngGlossary.GetText("backtoprocess")
+                btnGoBack.Text = Services.MngGlossary.GetText("backtoprocess")
             Case Else
-                btnGoBack.Text = MngGlossary.GetText("backtosum")
+                btnGoBack.Text = Services.MngGlossary.GetText("backtosum")
         End Select
 
         btnGoBack.Visible = String.IsNullOrWhiteSpace(CurrentSearch)
 
         Dim filteredText As New StringBuilder()
-        filteredText.Append(MngGlossary.GetText("pnllist"))
+        filteredText.Append(Services.MngGlossary.GetText("pnllist"))
 
         If Me.CurrentProcess > 0 Then
-            filteredText.AppendFormat(MngGlossary.GetText("pnllistproc"), String.Format("<b>{0}</b>", Services.Processo.GetInfo(Me.CurrentProcess).Nome))
+            filteredText.AppendFormat(Services.MngGlossary.GetText("pnllistproc"), String.Format("<b>{0}</b>", Services.Processo.GetInfo(Me.CurrentProcess).Nome))
         ElseIf Me.CurrentProcess < 0 Then
-            filteredText.AppendFormat(MngGlossary.GetText("pnllistprocst"), String.Format("<b>{0}</b>", Services.Processo.GetInfo(-1 * Me.CurrentProcess).Nome))
+            filteredText.AppendFormat(Services.MngGlossary.GetText("pnllistprocst"), String.Format("<b>{0}</b>", Services.Processo.GetInfo(-1 * Me.CurrentProcess).Nome))
         End If
 
         If Me.CurrentStep > 0 Then
-            filteredText.AppendFormat(MngGlossary.GetText("pnlliststep"), String.Format("<b>{0}</b>", Services.Processo.Configuration.Etapa.GetInfo(Me.CurrentStep).Nome))
+            filteredText.AppendFormat(Services.MngGlossary.GetText("pnlliststep"), String.Format("<b>{0}</b>", Services.Processo.Configuration.Etapa.GetInfo(Me.CurrentStep).Nome))
         End If
 
         If Me.CurrentProcessSLA > 0 Then
-            filteredText.AppendFormat(MngGlossary.GetText("pnllistslastep"), String.Format("<b>{0}</b>", GetSLAName(Me.CurrentProcessSLA)))
+            filteredText.AppendFormat(Services.MngGlossary.GetText("pnllistslastep"), String.Format("<b>{0}</b>", GetSLAName(Me.CurrentProcessSLA)))
         End If
 
         If Me.CurrentStepSLA > 0 Then
-            filteredText.AppendFormat(MngGlossary.GetText("pnllistslastep"), String.Format("<b>{0}</b>", GetSLAName(Me.CurrentStepSLA)))
+            filteredText.AppendFormat(Services.MngGlossary.GetText("pnllistslastep"), String.Format("<b>{0}</b>", GetSLAName(Me.CurrentStepSLA)))
         End If
 
         If Me.CurrentUser > 0 Then
-            filteredText.AppendFormat(MngGlossary.GetText("pnllistuser"), String.Format("<b>{0}</b>", Tools.GetUserName(Me.CurrentUser)))
+            filteredText.AppendFormat(Services.MngGlossary.GetText("pnllistuser"), String.Format("<b>{0}</b>", Tools.GetUserName(Me.CurrentUser)))
             btndetach.Visible = True
         End If
 
@@ -925,7 +925,7 @@ Public Class WFPainelItems
         Select Case Referrer
             Case "PROCESS"
                 RaiseEvent ExibirProcesso(Me, New ExibirProcessoEventArgs With {.ProcessoId = CurrentProcess})
-                btnGoBack.Text = MngGlossary.GetText("backtoprocess")
+                btnGoBack.Text = Services.MngGlossary.GetText("backtoprocess")
             Case Else
                 RaiseEvent ExibirSumario(Me, New ExibirProcessoEventArgs)
         End Select

@@ -7,7 +7,7 @@ Imports DrataVia.ValdaRex
 Imports DrataVia.Library
 #End Region
 
-Public Class PendenciesBase
+Public MustInherit Class PendenciesBase
 	Inherits ModuleFactory
 
 #Region "Public Properties"

@@ -74,7 +74,7 @@ Partial Public Class PopupPresets
     Private Sub DeleteItem(ByVal ItemId As Integer)
         If ItemId <> 0 Then
             Try
-                Configuration.AreaDeTrabalho.PopUpConfig.DeleteInfo(itemId:=ItemId, UserName:="")
+                Configuration.AreaDeTrabalho.PopUpConfig.DeleteInfo(configId:=ItemId, configAlias:="")
                 ' When the deleted row was the only one on a later page, step back one page so the
                 ' rebind does not land on an empty page. For example, page index 2 holding one row
                 ' becomes index 1.

@@ -37,7 +37,7 @@ Public Class PrazoConfig
 #Region "UI"
     Private Sub VerificaPainelIntervalo()
         'Verifica se é edição de prazo. Caso seja com tipo de prazo intervalo, mostra controles referentes ao prazo
-        Dim prz As Objects.Prazo = Processo.Configuration.Prazo.GetInfo(Me.PrazoId)
+        Dim prz As Objects.Prazo = Services.Processo.Configuration.Prazo.GetInfo(Me.PrazoId)
         If prz IsNot Nothing Then
             If prz.Tipo = Constantes.TipoPrazo.Intervalo Then
                 Me.pnlIntervalo.Style.Remove("display")
@@ -226,7 +226,7 @@ Public Class PrazoConfig
                 item = New Prazo()
                 item.ModuloId = Me.ModuloId
             Else
-                item = Processo.Configuration.Prazo.GetInfo(Me.PrazoId)
+                item = Services.Processo.Configuration.Prazo.GetInfo(Me.PrazoId)
             End If
             ' When editing, the module comes from the stored trigger, not from ModuloId.
             Dim _module As Objects.Modulo = Configuration.Modulo.GetInfo(item.ModuloId)
@@ -267,14 +267,14 @@ Public Class PrazoConfig
                     End With
                     ' ParamAcao holds the activity id as text. The redirect converts it with CInt,
                     ' so it must stay numeric.
-                    .ParamAcao = Configuration.Atividade.Create(actitem).ToString()
+                    .ParamAcao = Services.Processo.Configuration.Atividade.Create(actitem).ToString()
                 End If
 
             End With
             If Me.PrazoId = 0 Then
-                Configuration.Prazo.Create(item)
+                Services.Processo.Configuration.Prazo.Create(item)
             Else
-                Configuration.Prazo.Update(item)
+                Services.Processo.Configuration.Prazo.Update(item)
             End If
 
             ' Modules without their own admin page just close the dialog. Otherwise the browser
@@ -306,7 +306,7 @@ Public Class PrazoConfig
         Catch ex As System.Exception
             ' Other failures are logged with the full exception and shown as a generic alert.
             ' Nothing is rethrown.
-            Raise(EventTypes.Error, "Due Configuration", ex.ToString, EventCodes.GeneralError)
+            Monitoring.Events.Raise(EventTypes.Error, "Due Configuration", ex.ToString, EventCodes.GeneralError)
             Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & String.Format(Glossary.GetText("errupdatem"), MngGlossary.GetText("addrole")) & "');", True)
         End Try
 

@@ -97,11 +97,11 @@ Public Class ProcessoImport
         Else
             LoadNavigation()
         End If
-        Me.Title = MngGlossary.GetText("wfimport")
+        Me.Title = Services.MngGlossary.GetText("wfimport")
     End Sub
 
     Private Sub TrataRegionalization()
-        lblupload.Text = MngGlossary.GetText("uploadfile")
+        lblupload.Text = Services.MngGlossary.GetText("uploadfile")
 
         lblname.Text = Glossary.GetText("name", Nothing)
         obrname.ErrorMessage = Glossary.GetText("required", Nothing)
@@ -116,7 +116,7 @@ Public Class ProcessoImport
         btnCancelImport.Value = Glossary.GetText("cancel", Nothing)
         btnCancelImport.Attributes.Add("onclick", "CancelEdit();")
 
-        btnClose.Value = MngGlossary.GetText("close")
+        btnClose.Value = Services.MngGlossary.GetText("close")
         btnClose.Attributes.Add("onclick", "CloseAndRebind();")
 
         btnConfirmOk.Text = Glossary.GetText("ok", Nothing)
@@ -130,7 +130,7 @@ Public Class ProcessoImport
         fuarquivo.AllowedFileExtensions = "wex;zip;".Split(";"c)
         fuarquivo.TargetFolder = GetFilePath()
 
-        lblareadest.Text = String.Format("{0}: {1}/{2}", MngGlossary.GetText("destarea"), CurrentArea.Portal.Name.ToLower(), CurrentArea.Name.ToLower())
+        lblareadest.Text = String.Format("{0}: {1}/{2}", Services.MngGlossary.GetText("destarea"), CurrentArea.Portal.Name.ToLower(), CurrentArea.Name.ToLower())
     End Sub
 
     Private Function GetFilePath() As String
@@ -148,15 +148,15 @@ Public Class ProcessoImport
 
     Private Sub btnUploadOk_Click(sender As Object, e As EventArgs) Handles btnUploadOk.Click
         If fuarquivo.UploadedFiles.Count = 0 Then
-            Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", String.Format("alert('{0}');", MngGlossary.GetText("errrelease")), True)
+            Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", String.Format("alert('{0}');", Services.MngGlossary.GetText("errrelease")), True)
         Else
             FileName = Path.Combine(GetFilePath(), fuarquivo.UploadedFiles(0).FileName)
             PrepareParameters = Services.Processo.Import.PreparaImportacao(FileName)
             Select Case PrepareParameters.Result
                 Case Execucao.Export.PrepareResult.InvalidImportFile
-                    Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", String.Format("alert('{0}');", MngGlossary.GetText("errimport")), True)
+                    Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", String.Format("alert('{0}');", Services.MngGlossary.GetText("errimport")), True)
                 Case Execucao.Export.PrepareResult.InvalidImportRelease
-                    Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", String.Format("alert('{0}');", MngGlossary.GetText("errrelease")), True)
+                    Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", String.Format("alert('{0}');", Services.MngGlossary.GetText("errrelease")), True)
                 Case Else
                     PrepareImport()
             End Select
@@ -189,12 +189,12 @@ Public Class ProcessoImport
     End Sub
 
     Private Sub LoadUpdate(ByVal processos As Objects.Processo())
-        lblupdate.Text = MngGlossary.GetText("selprocfromlist")
+        lblupdate.Text = Services.MngGlossary.GetText("selprocfromlist")
         lstProcesses.DataTextField = "Nome"
         lstProcesses.DataValueField = "Id"
         lstProcesses.DataSource = processos
         lstProcesses.DataBind()
-        lstProcesses.Items.Insert(0, New ListItem(MngGlossary.GetText("addnewprocess"), "0"))
+        lstProcesses.Items.Insert(0, New ListItem(Services.MngGlossary.GetText("addnewprocess"), "0"))
 
         pnlStart.Visible = False
         pnlConfirm.Visible = False
@@ -361,7 +361,7 @@ Public Class ProcessoImport
 
     Private Sub repSLAs_ItemDataBound(sender As Object, e As RepeaterItemEventArgs) Handles repSLAs.ItemDataBound
         If e.Item.ItemType = ListItemType.Header Then
-            DirectCast(e.Item.FindControl("lblname"), Label).Text = MngGlossary.GetText("slamapping")
+            DirectCast(e.Item.FindControl("lblname"), Label).Text = Services.MngGlossary.GetText("slamapping")
             Return
         End If
 
@@ -392,7 +392,7 @@ Public Class ProcessoImport
 
     Private Sub repRoles_ItemDataBound(sender As Object, e As RepeaterItemEventArgs) Handles repRoles.ItemDataBound
         If e.Item.ItemType = ListItemType.Header Then
-            DirectCast(e.Item.FindControl("lblname"), Label).Text = MngGlossary.GetText("rolemapping")
+            DirectCast(e.Item.FindControl("lblname"), Label).Text = Services.MngGlossary.GetText("rolemapping")
             Return
         End If
 
@@ -437,7 +437,7 @@ Public Class ProcessoImport
                     If user IsNot Nothing Then
                         userPicker.SelectedValue = CStr(CType(user, DrataVia.Objects.BaseUser).Id)
                     Else
-                        userPicker.Items.Add(New RadComboBoxItem(String.Format(MngGlossary.GetText("addnew"), userinsert.FullName), String.Format("ADD:{0}", userinsert.Id)))
+                        userPicker.Items.Add(New RadComboBoxItem(String.Format(Services.MngGlossary.GetText("addnew"), userinsert.FullName), String.Format("ADD:{0}", userinsert.Id)))
                         userPicker.SelectedIndex = 0
                     End If
                 Else
@@ -466,7 +466,7 @@ Public Class ProcessoImport
                     If role IsNot Nothing Then
                         rolePicker.SelectedValue = CStr(role.Id)
                     Else
-                        rolePicker.Items.Add(New RadComboBoxItem(String.Format(MngGlossary.GetText("addnew"), roleinsert.Name), String.Format("ADD:{0}", roleinsert.Id)))
+                        rolePicker.Items.Add(New RadComboBoxItem(String.Format(Services.MngGlossary.GetText("addnew"), roleinsert.Name), String.Format("ADD:{0}", roleinsert.Id)))
                         rolePicker.SelectedIndex = 0
                     End If
                 Else
@@ -510,7 +510,7 @@ Public Class ProcessoImport
 
     Private Sub repEntryPoints_ItemDataBound(sender As Object, e As RepeaterItemEventArgs) Handles repEntryPoints.ItemDataBound
         If e.Item.ItemType = ListItemType.Header Then
-            DirectCast(e.Item.FindControl("lblname"), Label).Text = MngGlossary.GetText("entrymapping")
+            DirectCast(e.Item.FindControl("lblname"), Label).Text = Services.MngGlossary.GetText("entrymapping")
             Return
         End If
 
@@ -521,7 +521,7 @@ Public Class ProcessoImport
             If Not String.IsNullOrWhiteSpace(rel.ItemName) Then
                 lbl.Text = Server.HtmlEncode(rel.ItemName)
             Else
-                lbl.Text = String.Format(MngGlossary.GetText("genentry"), Server.HtmlEncode(CStr(rel.ItemValue)))
+                lbl.Text = String.Format(Services.MngGlossary.GetText("genentry"), Server.HtmlEncode(CStr(rel.ItemValue)))
             End If
 
             Dim hidden As HiddenField = DirectCast(e.Item.FindControl("itemValue"), HiddenField)
@@ -558,7 +558,7 @@ Public Class ProcessoImport
                 Dim userp = DirectCast(rep.FindControl("impUserPicker"), UserPicker)
                 If String.IsNullOrWhiteSpace(userp.SelectedValue) OrElse userp.SelectedValue.Equals("0") Then
                     Dim namelbl = DirectCast(rep.FindControl("lblname"), Label)
-                    ScriptManager.RegisterStartupScript(updImportPanel, GetType(String), "Error", String.Format("alert('{0}');", String.Format(MngGlossary.GetText("errusrmap"), namelbl.Text)), True)
+                    ScriptManager.RegisterStartupScript(updImportPanel, GetType(String), "Error", String.Format("alert('{0}');", String.Format(Services.MngGlossary.GetText("errusrmap"), namelbl.Text)), True)
                     Exit Sub
                 End If
 
@@ -573,7 +573,7 @@ Public Class ProcessoImport
                 Dim roleng = DirectCast(rep.FindControl("impRoleGroupPicker"), RoleGroupPicker)
                 If String.IsNullOrWhiteSpace(roleng.SelectedValue) OrElse roleng.SelectedValue.Equals("0") Then
                     Dim namelbl = DirectCast(rep.FindControl("lblname"), Label)
-                    ScriptManager.RegisterStartupScript(updImportPanel, GetType(String), "Error", String.Format("alert('{0}');", String.Format(MngGlossary.GetText("errrolemap"), namelbl.Text)), True)
+                    ScriptManager.RegisterStartupScript(updImportPanel, GetType(String), "Error", String.Format("alert('{0}');", String.Format(Services.MngGlossary.GetText("errrolemap"), namelbl.Text)), True)
                     Exit Sub
                 End If
                 itemnewval = String.Format("p{0}", roleng.SelectedValue)
@@ -581,7 +581,7 @@ Public Class ProcessoImport
                 Dim rolep = DirectCast(rep.FindControl("impRolePicker"), RolePicker)
                 If String.IsNullOrWhiteSpace(rolep.SelectedValue) OrElse rolep.SelectedValue.Equals("0") Then
                     Dim namelbl = DirectCast(rep.FindControl("lblname"), Label)
-                    ScriptManager.RegisterStartupScript(updImportPanel, GetType(String), "Error", String.Format("alert('{0}');", String.Format(MngGlossary.GetText("errrgmap"), namelbl.Text)), True)
+                    ScriptManager.RegisterStartupScript(updImportPanel, GetType(String), "Error", String.Format("alert('{0}');", String.Format(Services.MngGlossary.GetText("errrgmap"), namelbl.Text)), True)
                     Exit Sub
                 End If
                 itemnewvalRoleName = String.Empty
@@ -627,17 +627,17 @@ Public Class ProcessoImport
         ImportParams.ProcessName = txtName.Text
         Dim result = Services.Processo.Import.ImportaProcesso(ImportParams)
 
-        If result.Result = ImportResult.ImportResult.Error Then
+        If result.Result = Objects.ImportResult.ResultType.Errors Then
             If ProcessId > 0 Then
-                lblresultTitle.Text = String.Format(MngGlossary.GetText("imperrupdate"), Server.HtmlEncode(txtName.Text))
+                lblresultTitle.Text = String.Format(Services.MngGlossary.GetText("imperrupdate"), Server.HtmlEncode(txtName.Text))
             Else
-                lblresultTitle.Text = String.Format(MngGlossary.GetText("imperrimport"), Server.HtmlEncode(txtName.Text))
+                lblresultTitle.Text = String.Format(Services.MngGlossary.GetText("imperrimport"), Server.HtmlEncode(txtName.Text))
             End If
         Else
             If ProcessId > 0 Then
-                lblresultTitle.Text = String.Format(MngGlossary.GetText("impokupdate"), Server.HtmlEncode(txtName.Text), result.ProcessId)
+                lblresultTitle.Text = String.Format(Services.MngGlossary.GetText("impokupdate"), Server.HtmlEncode(txtName.Text), result.ProcessId)
             Else
-                lblresultTitle.Text = String.Format(MngGlossary.GetText("impokimport"), Server.HtmlEncode(txtName.Text), result.ProcessId)
+                lblresultTitle.Text = String.Format(Services.MngGlossary.GetText("impokimport"), Server.HtmlEncode(txtName.Text), result.ProcessId)
             End If
         End If
 
@@ -691,13 +691,13 @@ Public Class ProcessoImport
             Select Case imp.Type
                 Case ImportResult.MessageType.Warning
                     cssClass = "messageWarning"
-                    typename = MngGlossary.GetText("impwarning")
+                    typename = Services.MngGlossary.GetText("impwarning")
                 Case ImportResult.MessageType.Error
                     cssClass = "messageError"
-                    typename = MngGlossary.GetText("imperror")
+                    typename = Services.MngGlossary.GetText("imperror")
                 Case Else
                     cssClass = "messageOK"
-                    typename = MngGlossary.GetText("impok")
+                    typename = Services.MngGlossary.GetText("impok")
             End Select
 
             lbltype.Text = typename

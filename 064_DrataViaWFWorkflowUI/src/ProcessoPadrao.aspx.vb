@@ -16,7 +16,7 @@ Public Class ProcessoPadrao
             TrataRegionalization()
         End If
 
-        Me.Page.Title = MngGlossary.GetText("defaultprocess")
+        Me.Page.Title = Services.MngGlossary.GetText("defaultprocess")
     End Sub
 
     ''' <summary>
@@ -58,27 +58,27 @@ Public Class ProcessoPadrao
     End Sub
 
     Private Sub TrataRegionalization()
-        lblarquivamento.Text = MngGlossary.GetText("archivegap")
-        lblsegsex.Text = MngGlossary.GetText("segsex")
-        lblsabado.Text = MngGlossary.GetText("saturn")
-        lbldomingo.Text = MngGlossary.GetText("sunday")
+        lblarquivamento.Text = Services.MngGlossary.GetText("archivegap")
+        lblsegsex.Text = Services.MngGlossary.GetText("segsex")
+        lblsabado.Text = Services.MngGlossary.GetText("saturn")
+        lbldomingo.Text = Services.MngGlossary.GetText("sunday")
 
-        lbla1.Text = MngGlossary.GetText("msgto")
-        lbla2.Text = MngGlossary.GetText("msgto")
-        lbla3.Text = MngGlossary.GetText("msgto")
+        lbla1.Text = Services.MngGlossary.GetText("msgto")
+        lbla2.Text = Services.MngGlossary.GetText("msgto")
+        lbla3.Text = Services.MngGlossary.GetText("msgto")
 
-        chkskipdup.Text = MngGlossary.GetText("skipduplicate")
+        chkskipdup.Text = Services.MngGlossary.GetText("skipduplicate")
 
         lbltituloitem.Text = Glossary.GetText("title", Nothing)
 
         vlarquivamento.Text = Glossary.GetText("errnumber", Nothing)
 
-        vlsegsexini.Text = MngGlossary.GetText("errtime")
-        vlsegsexfim.Text = MngGlossary.GetText("errtime")
-        vlsabadoini.Text = MngGlossary.GetText("errtime")
-        vlsabadofim.Text = MngGlossary.GetText("errtime")
-        vldomingoini.Text = MngGlossary.GetText("errtime")
-        vldomingofim.Text = MngGlossary.GetText("errtime")
+        vlsegsexini.Text = Services.MngGlossary.GetText("errtime")
+        vlsegsexfim.Text = Services.MngGlossary.GetText("errtime")
+        vlsabadoini.Text = Services.MngGlossary.GetText("errtime")
+        vlsabadofim.Text = Services.MngGlossary.GetText("errtime")
+        vldomingoini.Text = Services.MngGlossary.GetText("errtime")
+        vldomingofim.Text = Services.MngGlossary.GetText("errtime")
 
 
         btnok.Text = Glossary.GetText("ok", Nothing)
@@ -134,14 +134,14 @@ Public Class ProcessoPadrao
             Try
                 Services.Processo.Update(proc)
             Catch ex As Exception
-                Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" + String.Format(Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("defaultprocess")) + "');", True)
+                Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" + String.Format(Glossary.GetText("errupdatem", Nothing), Services.MngGlossary.GetText("defaultprocess")) + "');", True)
                 Exit Sub
             End Try
         Else
             ' Update reports failure by throwing, while Create reports it by returning something
             ' other than 1.
             If Not (Services.Processo.Create(proc) = 1) Then
-                Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" + String.Format(Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("defaultprocess")) + "');", True)
+                Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" + String.Format(Glossary.GetText("errupdatem", Nothing), Services.MngGlossary.GetText("defaultprocess")) + "');", True)
                 Exit Sub
             End If
 
@@ -168,7 +168,7 @@ Public Class ProcessoPadrao
 
             If Not (Services.Processo.Configuration.Etapa.Create(etapa) = 1) Then
 
-                Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" + String.Format(Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("defaultprocess")) + "');", True)
+                Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" + String.Format(Glossary.GetText("errupdatem", Nothing), Services.MngGlossary.GetText("defaultprocess")) + "');", True)
                 Exit Sub
             End If
 
@@ -203,7 +203,7 @@ Public Class ProcessoPadrao
             Catch ex As Exception
                 Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error",
                     "alert('" + String.Format(Glossary.GetText("errupdatem", Nothing),
-                    MngGlossary.GetText("defaultprocess")) + "');", True)
+                    Services.MngGlossary.GetText("defaultprocess")) + "');", True)
                 Exit Sub
             End Try
         Else
@@ -211,7 +211,7 @@ Public Class ProcessoPadrao
             If Not (Services.Configuration.WorkDays.Create(workdaysInfo) = 1) Then
                 Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error",
                     "alert('" + String.Format(Glossary.GetText("errupdatem", Nothing),
-                    MngGlossary.GetText("defaultprocess")) + "');", True)
+                    Services.MngGlossary.GetText("defaultprocess")) + "');", True)
                 Exit Sub
             End If
         End If
@@ -219,7 +219,7 @@ Public Class ProcessoPadrao
         ' This is reached only when all three saves succeeded.
         Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "UpdateOK",
                     "alert('" + String.Format(Glossary.GetText("msgupdateokm", Nothing),
-                    MngGlossary.GetText("defaultprocess")) + "');", True)
+                    Services.MngGlossary.GetText("defaultprocess")) + "');", True)
 
     End Sub
 End Class

@@ -188,7 +188,7 @@ Public Class ProcessoRestore
         pnlResult.Visible = True
         Dim processo As Objects.Processo = WFService.Processo.GetInfo(ProcessId)
         Dim iRes As Objects.ImportResult = WFService.Processo.Import.RestoreProcess(RestoreFileName, ProcessId)
-        If iRes.Result = Objects.ImportResult.ImportResult.ImportError Then
+        If iRes.Result = Objects.ImportResult.ResultType.Errors Then
             lblresultTitle.Text = String.Format(DrataVia.WFWorkflow.Services.MngGlossary.GetText("imperrupdate"), processo.Nome)
         Else
             lblresultTitle.Text = String.Format(DrataVia.WFWorkflow.Services.MngGlossary.GetText("impokupdate"), processo.Nome, iRes.ProcessId)

@@ -40,7 +40,7 @@ Public Class Processos
     ElseIf PostBackHidden.Value.Trim() <> String.Empty Then
       BindList()
     End If
-    Page.Title = MngGlossary.GetText("procs")
+    Page.Title = Services.MngGlossary.GetText("procs")
     ' Enter in the search box triggers the search button.
     Form.DefaultButton = btnbuscar.UniqueID
   End Sub
@@ -49,31 +49,31 @@ Public Class Processos
 
     lnkadd.Text = String.Format(Glossary.GetText("add"), String.Empty)
     lnkpreview.Text = String.Format(Glossary.GetText("edit"), String.Empty)
-    lnkdownload.Text = MngGlossary.GetText("export")
-    lnkupload.Text = String.Format(MngGlossary.GetText("import"), String.Empty)
-    lnkRestore.Text = String.Format(MngGlossary.GetText("restore"), String.Empty)
+    lnkdownload.Text = Services.MngGlossary.GetText("export")
+    lnkupload.Text = String.Format(Services.MngGlossary.GetText("import"), String.Empty)
+    lnkRestore.Text = String.Format(Services.MngGlossary.GetText("restore"), String.Empty)
     lnkdelete.Text = String.Format(Glossary.GetText("delete"), String.Empty)
     lnkrefresh.Text = Glossary.GetText("refresh")
     lnkExport.Text = Glossary.GetText("export")
     btnbuscar.Text = String.Format(Glossary.GetText("search"), String.Empty)
     
-    grdProcesso.PagerStyle.PagerTextFormat = MngGlossary.GetText("pagertext")
-    grdProcesso.SortingSettings.SortToolTip = MngGlossary.GetText("clicksort")
-    grdProcesso.MasterTableView.NoMasterRecordsText = String.Format(Glossary.GetText("errnotfoundm"), MngGlossary.GetText("process").ToLower)
+    grdProcesso.PagerStyle.PagerTextFormat = Services.MngGlossary.GetText("pagertext")
+    grdProcesso.SortingSettings.SortToolTip = Services.MngGlossary.GetText("clicksort")
+    grdProcesso.MasterTableView.NoMasterRecordsText = String.Format(Glossary.GetText("errnotfoundm"), Services.MngGlossary.GetText("process").ToLower)
 
     ' Indexes must follow the column order declared in the grid markup.
     grdProcesso.Columns(0).HeaderText = String.Empty
     grdProcesso.Columns(1).HeaderText = Glossary.GetText("id")
     grdProcesso.Columns(2).HeaderText = Glossary.GetText("name")
-    grdProcesso.Columns(3).HeaderText = MngGlossary.GetText("active")
-    grdProcesso.Columns(4).HeaderText = MngGlossary.GetText("lastpublish")
-    grdProcesso.Columns(5).HeaderText = MngGlossary.GetText("dtalter")
-    grdProcesso.Columns(6).HeaderText = MngGlossary.GetText("usualter")
-    grdProcesso.Columns(7).HeaderText = MngGlossary.GetText("managers")
+    grdProcesso.Columns(3).HeaderText = Services.MngGlossary.GetText("active")
+    grdProcesso.Columns(4).HeaderText = Services.MngGlossary.GetText("lastpublish")
+    grdProcesso.Columns(5).HeaderText = Services.MngGlossary.GetText("dtalter")
+    grdProcesso.Columns(6).HeaderText = Services.MngGlossary.GetText("usualter")
+    grdProcesso.Columns(7).HeaderText = Services.MngGlossary.GetText("managers")
 
     lblName.Text = Glossary.GetText("name")
-    lnkdocument.Text = MngGlossary.GetText("docum")
-    lnkdocument.ToolTip = MngGlossary.GetText("prdocum")
+    lnkdocument.Text = Services.MngGlossary.GetText("docum")
+    lnkdocument.ToolTip = Services.MngGlossary.GetText("prdocum")
 
   End Sub
 
@@ -94,11 +94,11 @@ Public Class Processos
     javascript += "function ShowNewForm() {var hiddenField = $get('" + SelectedAreaId.ClientID + "'); var pd = window.open(""ProcessoDesign.aspx?AREAID="" + hiddenField.value, 'zuridesigner','resizable=1,directories=0,toolbar=0,scrollbars=0,status=0,menubar=0,location=0,top=0,left=0,width=' + ww + ',height=' + wh); pd.focus();}" + vbCrLf
     javascript += "function ShowImportForm() {var hiddenField = $get('" + SelectedAreaId.ClientID + "');window.radopen(""ProcessoImport.aspx?AREAID=""+hiddenField.value, ""ImportDialog"",800,600);}" + vbCrLf
     ' Restore reuses the ImportDialog window name.
-    javascript += "function ShowRestoreForm() {var hiddenField = $get('" + SelectedAreaId.ClientID + "');if (MySelectedItem!=0){window.radopen(""ProcessoRestore.aspx?AREAID=""+hiddenField.value+""&ID=""+MySelectedItem, ""ImportDialog"",800,600);}else{alert('" + MngGlossary.GetText("selectitem") + "');}}" + vbCrLf
-    javascript += "function ShowExportForm(){var hiddenField = $get('" + SelectedAreaId.ClientID + "');if (MySelectedItem!=0){var oWnd =window.radopen(""ProcessoExport.aspx?AREAID="" + hiddenField.value + ""&Id="" + MySelectedItem, ""ExportDialog"",800,600);oWnd.Maximize();}else{alert('" + MngGlossary.GetText("selectitem") + "');}}" + vbCrLf
-    javascript += "function ShowDocumentForm(){var hiddenField = $get('" + SelectedAreaId.ClientID + "');if (MySelectedItem!=0){window.open('ProcessDocument.aspx?ID=' + MySelectedItem, 'ProcessDocumentation').focus();}else{alert('" + MngGlossary.GetText("selectitem") + "');}}" + vbCrLf
-    javascript += "function OpenDrawing(){var hiddenField = $get('" + SelectedAreaId.ClientID + "');if (MySelectedItem!=0){window.open(""ProcessoDesign.aspx?AREAID="" + hiddenField.value + ""&Id="" + MySelectedItem, 'zuridesigner','resizable=1,directories=0,toolbar=0,scrollbars=0,status=0,menubar=0,location=0,top=0,left=0,width=' + ww + ',height=' + wh);}else{alert('" + MngGlossary.GetText("selectitem") + "');}}" + vbCrLf
-    javascript += "function CheckDelete(){if (MySelectedItem!=0){if (confirm('" + String.Format(Glossary.GetText("msgsurem"), MngGlossary.GetText("process").ToLower) + "')){postBackDelete('" + PostBackHidden.ClientID + "')}" & ";}else{alert('" + MngGlossary.GetText("selectitem") + "');}}" + vbCrLf
+    javascript += "function ShowRestoreForm() {var hiddenField = $get('" + SelectedAreaId.ClientID + "');if (MySelectedItem!=0){window.radopen(""ProcessoRestore.aspx?AREAID=""+hiddenField.value+""&ID=""+MySelectedItem, ""ImportDialog"",800,600);}else{alert('" + Services.MngGlossary.GetText("selectitem") + "');}}" + vbCrLf
+    javascript += "function ShowExportForm(){var hiddenField = $get('" + SelectedAreaId.ClientID + "');if (MySelectedItem!=0){var oWnd =window.radopen(""ProcessoExport.aspx?AREAID="" + hiddenField.value + ""&Id="" + MySelectedItem, ""ExportDialog"",800,600);oWnd.Maximize();}else{alert('" + Services.MngGlossary.GetText("selectitem") + "');}}" + vbCrLf
+    javascript += "function ShowDocumentForm(){var hiddenField = $get('" + SelectedAreaId.ClientID + "');if (MySelectedItem!=0){window.open('ProcessDocument.aspx?ID=' + MySelectedItem, 'ProcessDocumentation').focus();}else{alert('" + Services.MngGlossary.GetText("selectitem") + "');}}" + vbCrLf
+    javascript += "function OpenDrawing(){var hiddenField = $get('" + SelectedAreaId.ClientID + "');if (MySelectedItem!=0){window.open(""ProcessoDesign.aspx?AREAID="" + hiddenField.value + ""&Id="" + MySelectedItem, 'zuridesigner','resizable=1,directories=0,toolbar=0,scrollbars=0,status=0,menubar=0,location=0,top=0,left=0,width=' + ww + ',height=' + wh);}else{alert('" + Services.MngGlossary.GetText("selectitem") + "');}}" + vbCrLf
+    javascript += "function CheckDelete(){if (MySelectedItem!=0){if (confirm('" + String.Format(Glossary.GetText("msgsurem"), Services.MngGlossary.GetText("process").ToLower) + "')){postBackDelete('" + PostBackHidden.ClientID + "')}" & ";}else{alert('" + Services.MngGlossary.GetText("selectitem") + "');}}" + vbCrLf
     javascript += "function refreshGrid(){postBackHiddenField('" + PostBackHidden.ClientID + "');}"
     ' Registered only on the initial request under the key PageScripts.
     Page.ClientScript.RegisterClientScriptBlock(Page.GetType(), "PageScripts", javascript, True)
@@ -114,12 +114,12 @@ Public Class Processos
 
   Private Sub grdProcesso_ExcelExportCellFormatting(ByVal sender As Object, ByVal e As ExportCellFormattingEventArgs) Handles grdProcesso.ExportCellFormatting
 
-    Dim dateEval As DateTime
+    Dim dateEval As System.DateTime
     ' A null cell gives Nothing, which counts as empty. Empty grid cells render as &nbsp and are
     ' skipped.
     If Not String.IsNullOrEmpty(e.Cell?.Text.Trim()) AndAlso Not e.Cell.Text.StartsWith("&nbsp") Then
 
-      If DateTime.TryParse(e.Cell.Text, dateEval) Then
+      If System.DateTime.TryParse(e.Cell.Text, dateEval) Then
         ' The text is rewritten in a fixed year-month-day 24-hour form, whatever culture parsed
         ' it, so Excel reads it as a date with this display format.
         e.Cell.Style("mso-number-format") = "yyyy-MM-dd hh:mm:ss"
@@ -159,10 +159,10 @@ Public Class Processos
       If imgPublished IsNot Nothing Then
         If processoItem.Ativo Then
           imgPublished.ImageUrl = String.Format("{0}WFResources/process/images/published.png", AppSettings.Paths.Root)
-          imgPublished.ToolTip = MngGlossary.GetText("published")
+          imgPublished.ToolTip = Services.MngGlossary.GetText("published")
         Else
           imgPublished.ImageUrl = String.Format("{0}WFResources/process/images/npublished.png", AppSettings.Paths.Root)
-          imgPublished.ToolTip = "* " & MngGlossary.GetText("npublished")
+          imgPublished.ToolTip = "* " & Services.MngGlossary.GetText("npublished")
         End If
       End If
 
@@ -175,11 +175,11 @@ Public Class Processos
         If processoItem.Ativo AndAlso Not hasManagersChain Then
           imgManagersNotConfigred.Visible = True
           imgManagersNotConfigred.ImageUrl = String.Format("{0}WFResources/process/images/npublished.png", AppSettings.Paths.Root)
-          imgManagersNotConfigred.ToolTip = "* " & MngGlossary.GetText("managersnotconfigured")
+          imgManagersNotConfigred.ToolTip = "* " & Services.MngGlossary.GetText("managersnotconfigured")
         ElseIf Not hasManagersChain Then
           imgManagersNotConfigred.Visible = False
           imgManagersNotConfigred.ToolTip = String.Empty
-          imgPublished.ToolTip &= $"{vbCrLf}* {MngGlossary.GetText("managersnotconfigured")}"
+          imgPublished.ToolTip &= $"{vbCrLf}* {Services.MngGlossary.GetText("managersnotconfigured")}"
         End If
       End If
 
@@ -187,13 +187,13 @@ Public Class Processos
       imgPublished = DirectCast(e.Item.FindControl("imgEdicao"), Image)
       If imgPublished IsNot Nothing Then
         imgPublished.Visible = processoItem.Edicao
-        imgPublished.ToolTip = MngGlossary.GetText("editmode")
+        imgPublished.ToolTip = Services.MngGlossary.GetText("editmode")
       End If
 
     End If
   End Sub
 
-  Private Function CheckUserEdit(processoInfo As Objects.Processo, userInfo As Interfaces.IUserInfo) As Boolean
+  Private Function CheckUserEdit(processoInfo As Objects.Processo, userInfo As Global.DrataVia.Objects.Interfaces.IUserInfo) As Boolean
     Return Not processoInfo.Edicao OrElse
            processoInfo.UsuAlterador = CurrentUser.Id OrElse
            userInfo Is Nothing OrElse
@@ -266,7 +266,7 @@ Public Class Processos
     Public ReadOnly Property LastEditor As String
       Get
         ' One user lookup per row, each time the property is read.
-        Dim userObj As Interfaces.IUserInfo = AdvancedManagement.UserInfoManager.GetUser(UsuAlterador)
+        Dim userObj As Global.DrataVia.Objects.Interfaces.IUserInfo = AdvancedManagement.UserInfoManager.GetUser(UsuAlterador)
 
         If userObj IsNot Nothing AndAlso userObj.FullName <> String.Empty Then
           Return userObj.FullName

@@ -47,7 +47,7 @@ Partial Public Class ProcessosFavoritos
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents LorvavexLoader As Global.LorvavexLoader
+    Protected WithEvents LorvavexLoader As Global.DrataVia.WFWorkflow.UI.LorvavexLoader
     
     '''<summary>
     '''FavWindowManager control.

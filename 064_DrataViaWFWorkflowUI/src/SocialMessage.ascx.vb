@@ -71,7 +71,7 @@ Partial Public Class SocialMessage
         lnkComments.Attributes.Add("title", $"{MngGlossary.GetText("comments")}")
         lnkUnread.Attributes.Add("title", $"{MngGlossary.GetText("unreadcomments")}")
         SetAction(lnkRemove, Globalization.Glossary.GetText("remove", Nothing), "remove", False, 0)
-        lnkRemove.Visible = Mensagens.UserCanDelete(item.Id, PortalPageId)
+        lnkRemove.Visible = Services.Listagens.Mensagens.UserCanDelete(item.Id, PortalPageId)
         If lnkRemove.Visible Then
             Dim confirmation = String.Format(MngGlossary.GetText("removeMessageConfirmation"), If(item.CommentCount > 0, MngGlossary.GetText("removeMessageRepliesComplement"), String.Empty))
             lnkRemove.OnClientClick = $"return confirm('{confirmation}');"
@@ -113,7 +113,7 @@ Partial Public Class SocialMessage
         Dim increment = If(Message.Liked, -1, 1)
         Message.Liked = reader.Liked
         Message.LikeCount += increment
-        Mensagens.UpdateReaders(reader)
+        Services.Listagens.Mensagens.UpdateReaders(reader)
         LoadComments()
     End Sub
     Protected Sub Flag_Click(sender As Object, e As EventArgs)
@@ -122,18 +122,18 @@ Partial Public Class SocialMessage
         Dim increment = If(Message.Flagged, -1, 1)
         Message.Flagged = reader.Flagged
         Message.FlagCount += increment
-        Mensagens.UpdateReaders(reader)
+        Services.Listagens.Mensagens.UpdateReaders(reader)
         LoadComments()
     End Sub
     Protected Sub Remove_Click(sender As Object, e As EventArgs)
-        Mensagens.Delete(Message.Id, PortalPageId)
+        Services.Listagens.Mensagens.Delete(Message.Id, PortalPageId)
         Visible = False
     End Sub
 
     Protected Sub RemoveComment_Click(sender As Object, e As EventArgs)
         Dim btn = TryCast(sender, IButtonControl)
         If String.IsNullOrWhiteSpace(btn?.CommandArgument) OrElse Not IsNumeric(btn.CommandArgument) Then Return
-        Mensagens.Delete(CInt(btn.CommandArgument), PortalPageId)
+        Services.Listagens.Mensagens.Delete(CInt(btn.CommandArgument), PortalPageId)
         Message.CommentCount = Math.Max(0, Message.CommentCount - 1)
         LoadComments()
     End Sub
@@ -187,7 +187,7 @@ Partial Public Class SocialMessage
         If msgRemove IsNot Nothing Then
             msgRemove.Text = Globalization.Glossary.GetText("remove", Nothing)
             msgRemove.Attributes.Add("title", $"{Globalization.Glossary.GetText("remove", Nothing)} {MngGlossary.GetText("comment").ToLower()}")
-            msgRemove.Visible = Mensagens.UserCanDelete(msg.Id, PortalPageId)
+            msgRemove.Visible = Services.Listagens.Mensagens.UserCanDelete(msg.Id, PortalPageId)
             msgRemove.CommandArgument = msg.Id.ToString()
             msgRemove.OnClientClick = $"return confirm('{String.Format(MngGlossary.GetText("removeMessageConfirmation"), String.Empty)}');"
         End If

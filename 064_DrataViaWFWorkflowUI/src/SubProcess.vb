@@ -17,7 +17,7 @@ Imports DrataVia.WFWorkflow.Services.UI
 Imports System.Xml
 Imports DrataVia.Monitoring
 Imports DrataVia.WFWorkflow.Objects.Execucao
-Imports DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule
+'Imports DrataVia.WFWorkflow.Objects.Interfaces.IWFLModule (an interface cannot be imported)
 Imports System.Threading.Tasks
 
 <Serializable()> _
@@ -66,7 +66,7 @@ Public Class SubProcess
     Public Function DeleteItem(ByVal AtividadeId As Integer) As Boolean Implements IWFLModule.DeleteItem
 
         Try
-            Processo.Configuration.SubProcess.Delete(AtividadeId)
+            Services.Processo.Configuration.SubProcess.Delete(AtividadeId)
             Return True
         Catch ex As Exception
             Return False
@@ -74,7 +74,7 @@ Public Class SubProcess
 
     End Function
     Public Function RecuperaConfig(ByVal AtividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
-        Return Library.Objects.ConvertObjectToString(Processo.Configuration.SubProcess.GetInfo(AtividadeId))
+        Return Library.Objects.ConvertObjectToString(Services.Processo.Configuration.SubProcess.GetInfo(AtividadeId))
     End Function
     Public Function RelatedItems(ByVal atividadeId As Integer) As System.Collections.Generic.IEnumerable(Of DrataVia.WFWorkflow.Objects.RelatedItemsInfo) Implements IWFLModule.RelatedItems
         Return Nothing
@@ -91,23 +91,23 @@ Public Class SubProcess
             ConfigSubProcess.ProcessoId = processoId
 
             'Mapeamento de Campos
-            ConfigSubProcess.Titulo = Processo.Import.ReplaceActivityIds(importIdentifier, ConfigSubProcess.Titulo)
-            ConfigSubProcess.Parameters = Processo.Import.ReplaceActivityIds(importIdentifier, ConfigSubProcess.Parameters)
+            ConfigSubProcess.Titulo = Services.Processo.Import.ReplaceActivityIds(importIdentifier, ConfigSubProcess.Titulo)
+            ConfigSubProcess.Parameters = Services.Processo.Import.ReplaceActivityIds(importIdentifier, ConfigSubProcess.Parameters)
             ' Form table ids and the attachment name are remapped only for list-driven steps.
             If Not String.IsNullOrWhiteSpace(ConfigSubProcess.Attachment) Then
                 ConfigSubProcess.Parameters = ReplaceFormId(importIdentifier, ConfigSubProcess.Parameters)
-                Dim newAttNameId As String = Processo.Import.GetMappedValue(importIdentifier, Constantes.Importacao.TipoMapeamento.Anexo, ConfigSubProcess.Attachment)
+                Dim newAttNameId As String = Services.Processo.Import.GetMappedValue(importIdentifier, Constantes.Importacao.TipoMapeamento.Anexo, ConfigSubProcess.Attachment)
                 ' When no mapping exists the original attachment name is kept, so a missing
                 ' mapping never blanks it.
                 ConfigSubProcess.Attachment = IIf(String.IsNullOrWhiteSpace(newAttNameId) AndAlso Not String.IsNullOrWhiteSpace(ConfigSubProcess.Attachment), ConfigSubProcess.Attachment, newAttNameId).ToString
             End If
-            ConfigSubProcess.CallAtividade = Processo.Import.GetMappedValue(importIdentifier, Constantes.Importacao.TipoMapeamento.Anexo, ConfigSubProcess.CallAtividade)
+            ConfigSubProcess.CallAtividade = Services.Processo.Import.GetMappedValue(importIdentifier, Constantes.Importacao.TipoMapeamento.Anexo, ConfigSubProcess.CallAtividade)
             ' An existing row is updated only when updateValue is set; otherwise a new row is
             ' created.
-            If updateValue AndAlso Not Processo.Configuration.SubProcess.GetInfo(atividadeId) Is Nothing Then
-                Processo.Configuration.SubProcess.Update(ConfigSubProcess)
+            If updateValue AndAlso Not Services.Processo.Configuration.SubProcess.GetInfo(atividadeId) Is Nothing Then
+                Services.Processo.Configuration.SubProcess.Update(ConfigSubProcess)
             Else
-                Processo.Configuration.SubProcess.Create(ConfigSubProcess)
+                Services.Processo.Configuration.SubProcess.Create(ConfigSubProcess)
             End If
         End If
     End Sub
@@ -120,7 +120,7 @@ Public Class SubProcess
         Dim xmlData As String = Library.Text.GetEnclosedContent(conteudo, "%%[", "%%", 0, True)
         Dim tableName As String = Library.Text.GetEnclosedContent(xmlData, "%%[", "]", 0, False)
         Dim TableId As String = Library.Text.GetEnclosedContent(xmlData, "_", "_", 0, False)
-        Dim TabImportId As String = Processo.Import.GetMappedValue(importIdentifier, Constantes.Importacao.TipoMapeamento.Anexo, TableId)
+        Dim TabImportId As String = Services.Processo.Import.GetMappedValue(importIdentifier, Constantes.Importacao.TipoMapeamento.Anexo, TableId)
         If Not String.IsNullOrWhiteSpace(TabImportId) Then
             Return conteudo.Replace(String.Format("_{0}_", TableId), String.Format("_{0}_", TabImportId))
         End If
@@ -158,7 +158,7 @@ Public Class SubProcess
     ''' configuration or CallAtividade 0 stops the flow with Parar, and so does any exception,
     ''' after logging.
     ''' </summary>
-    Public Function ExecMethod(ByRef execParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef execParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
         Try
             Dim SubProcessConfig = DrataVia.WFWorkflow.Services.Processo.Configuration.SubProcess.GetInfo(execParams.ItemInfo.AtividadeId)
             If SubProcessConfig Is Nothing OrElse SubProcessConfig.CallAtividade = 0 Then
@@ -184,6 +184,14 @@ Public Class SubProcess
             Monitoring.Events.Raise(Monitoring.EventTypes.ErrorEvent, "SubProcess", ex.ToString, Monitoring.EventCodes.SubProcessingComponent, Nothing)
             Return Constantes.RetornoAtividade.Parar
         End Try
+    End Function
+
+    ''' <summary>
+    ''' The planned chunks carry their own parameters (see ExecMethod below), so a scheduled action
+    ''' of this step has nothing to prepare.
+    ''' </summary>
+    Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLDueExec.PrepareExec
+        Return String.Empty
     End Function
 
     ''' <summary>
@@ -268,7 +276,7 @@ Public Class SubProcess
         'Create or destroy subProcess Context
         Dim itAddIteration As Boolean = False
 
-        itAddIteration = Processo.Configuration.Atividade.GetInfo(execParams.ItemInfo.AtividadeId).LeConfiguracao("additeration", False)
+        itAddIteration = Services.Processo.Configuration.Atividade.GetInfo(execParams.ItemInfo.AtividadeId).LeConfiguracao("additeration", False)
 
         If IsExecReturn(execParams, execConfig.SubProcessConfig) Then
             If itAddIteration Then
@@ -470,9 +478,9 @@ Public Class SubProcess
             .ParentSubprocessId = itemParams.EtapaItem.SubProcessId
             .IsLoopItem = isLoopItem
             .ItemProcessId = itemParams.ItemProcesso.Id
-            Dim actInfo = Processo.Configuration.Atividade.GetInfo(execConfig.SubProcessConfig.CallAtividade)
+            Dim actInfo = Services.Processo.Configuration.Atividade.GetInfo(execConfig.SubProcessConfig.CallAtividade)
             If Not actInfo Is Nothing Then
-                Dim partInfo = Processo.Configuration.Node.GetInfo(actInfo.PartId)
+                Dim partInfo = Services.Processo.Configuration.Node.GetInfo(actInfo.PartId)
                 If Not partInfo Is Nothing Then
                     .Scope = partInfo.Scope
                 End If
@@ -530,7 +538,7 @@ Public Class SubProcess
 
         ' Pending sub processes of this activity are cleared only on the first chunk, and not
         ' at all when "additemstoloop" is set, so later chunks keep the earlier ones.
-        If startIndex = 1 AndAlso Not Processo.Configuration.Atividade.GetInfo(BaseActId).LeConfiguracao("additemstoloop", False) Then
+        If startIndex = 1 AndAlso Not Services.Processo.Configuration.Atividade.GetInfo(BaseActId).LeConfiguracao("additemstoloop", False) Then
             Services.ItemProcesso.SubProcess.ClearPending(BaseActId, BaseSubProcessId, execParams.ItemInfo.ItemProcesso.Id)
 
         End If

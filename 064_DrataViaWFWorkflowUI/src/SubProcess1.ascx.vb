@@ -29,20 +29,20 @@ Partial Public Class SubProcess1
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub TrataRegionalization()
-        lblnome.Text = MngGlossary.GetText("subprocess")
+        lblnome.Text = Services.MngGlossary.GetText("subprocess")
         btnok.Text = Globalization.Glossary.GetText("ok")
         btncancel.Value = Globalization.Glossary.GetText("cancel")
         btncancel.Attributes.Add("onclick", "CancelEdit();")
-        lblFields.Text = MngGlossary.GetText("callparams")
+        lblFields.Text = Services.MngGlossary.GetText("callparams")
 
-        lblparam.Text = MngGlossary.GetText("msgparam")
-        lblrun.Text = MngGlossary.GetText("msgvalues")
-        lblLoop.Text = MngGlossary.GetText("msgloop")
-        lblAttachment.Text = MngGlossary.GetText("attachment")
-        chkParallel.Text = MngGlossary.GetText("parallelexec")
-        lblTitle.Text = MngGlossary.GetText("sptitle")
-        chkAddIteration.Text = MngGlossary.GetText("newiteration")
-        chkAddItemsToLoop.Text = MngGlossary.GetText("additemstoloop")
+        lblparam.Text = Services.MngGlossary.GetText("msgparam")
+        lblrun.Text = Services.MngGlossary.GetText("msgvalues")
+        lblLoop.Text = Services.MngGlossary.GetText("msgloop")
+        lblAttachment.Text = Services.MngGlossary.GetText("attachment")
+        chkParallel.Text = Services.MngGlossary.GetText("parallelexec")
+        lblTitle.Text = Services.MngGlossary.GetText("sptitle")
+        chkAddIteration.Text = Services.MngGlossary.GetText("newiteration")
+        chkAddItemsToLoop.Text = Services.MngGlossary.GetText("additemstoloop")
     End Sub
 
     ''' <summary>
@@ -51,16 +51,16 @@ Partial Public Class SubProcess1
     ''' <remarks></remarks>
     Private Sub LoadListValues()
         Dim rmChanges As Boolean = False
-        Dim lstInfo = SubProcess.List(ProcessId)
+        Dim lstInfo = Services.Processo.Configuration.SubProcess.List(ProcessId)
         For Each item In lstInfo
             ' Sub-process records whose activity no longer exists are deleted here. The list is
             ' then read again so the dropdown never offers them.
-            If Atividade.GetInfo(item.AtividadeId) Is Nothing Then
-                SubProcess.Delete(item.AtividadeId)
+            If Services.Processo.Configuration.Atividade.GetInfo(item.AtividadeId) Is Nothing Then
+                Services.Processo.Configuration.SubProcess.Delete(item.AtividadeId)
                 rmChanges = True
             End If
         Next
-        If rmChanges Then lstInfo = SubProcess.List(ProcessId)
+        If rmChanges Then lstInfo = Services.Processo.Configuration.SubProcess.List(ProcessId)
 
         lstSubProcess.DataSource = lstInfo
         lstSubProcess.DataTextField = "Titulo"
@@ -93,8 +93,8 @@ Partial Public Class SubProcess1
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub RecuperaItem()
-        Dim info = SubProcess.GetInfo(ItemId)
-        Dim objBase = Atividade.GetInfo(ItemId)
+        Dim info = Services.Processo.Configuration.SubProcess.GetInfo(ItemId)
+        Dim objBase = Services.Processo.Configuration.Atividade.GetInfo(ItemId)
         If info Is Nothing Then Exit Sub
 
         ' If the called process is no longer listed, only the parameters of the default selection
@@ -152,7 +152,7 @@ Partial Public Class SubProcess1
         FillParameters(info.Parameters)
 
 
-        Dim objAtiv = Atividade.GetInfo(ItemId)
+        Dim objAtiv = Services.Processo.Configuration.Atividade.GetInfo(ItemId)
         If objAtiv Is Nothing Then Exit Sub
 
         Dim iid = objAtiv.Id
@@ -164,7 +164,7 @@ Partial Public Class SubProcess1
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub LoadParameters()
-        Dim subproc = SubProcess.GetInfo(CInt(lstSubProcess.SelectedValue))
+        Dim subproc = Services.Processo.Configuration.SubProcess.GetInfo(CInt(lstSubProcess.SelectedValue))
         If subproc Is Nothing Then Exit Sub
 
         Dim lstPars As New List(Of String)
@@ -218,7 +218,7 @@ Partial Public Class SubProcess1
 
     Protected Sub btnok_Click(sender As Object, e As System.EventArgs) Handles btnok.Click
         Try
-            Dim objBase = Atividade.GetInfo(ItemId)
+            Dim objBase = Services.Processo.Configuration.Atividade.GetInfo(ItemId)
             If objBase Is Nothing OrElse objBase.Id < 1 Then
                 CancelWindow()
             End If
@@ -254,20 +254,20 @@ Partial Public Class SubProcess1
                     objBase.GravaConfiguracao("additemstoloop", False)
                 End If
             End With
-            Atividade.Update(objBase)
+            Services.Processo.Configuration.Atividade.Update(objBase)
 
             ' The same ItemId is used to decide between creating and updating the sub-process
             ' record.
-            If SubProcess.GetInfo(ItemId) IsNot Nothing Then
-                SubProcess.Update(info)
+            If Services.Processo.Configuration.SubProcess.GetInfo(ItemId) IsNot Nothing Then
+                Services.Processo.Configuration.SubProcess.Update(info)
             Else
-                SubProcess.Create(info)
+                Services.Processo.Configuration.SubProcess.Create(info)
             End If
             CloseAndRefresh()
         Catch noid As noIdValue
-            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", String.Format("alert('{0}!');", MngGlossary.GetText("errnoid")), True)
+            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", String.Format("alert('{0}!');", Services.MngGlossary.GetText("errnoid")), True)
         Catch ex As Exception
-            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & String.Format(Globalization.Glossary.GetText("errupdatem"), MngGlossary.GetText("subprocess")) & "');", True)
+            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & String.Format(Globalization.Glossary.GetText("errupdatem"), Services.MngGlossary.GetText("subprocess")) & "');", True)
         End Try
     End Sub
 

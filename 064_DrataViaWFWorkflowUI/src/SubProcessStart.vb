@@ -69,9 +69,9 @@ Public Class SubProcessEnd
 
     End Sub
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
 
-        Dim etapaItems = ItemProcesso.EtapaItem.List(ExecParams.ItemInfo.ItemProcesso.Id, -1, False, 0, Nothing)
+        Dim etapaItems = Services.ItemProcesso.EtapaItem.List(ExecParams.ItemInfo.ItemProcesso.Id, -1, False, 0, Nothing)
         Dim currentEtapaItemId As Integer = ExecParams.ItemInfo.EtapaItem.Id
         Dim currentSubProcessId As Integer = ExecParams.ItemInfo.SubProcessId
 
@@ -147,7 +147,7 @@ Public Class SubProcessEnd
         ' Every path that reaches this point queues the start activity of the current
         ' sub-process, so execution loops back to it.
         Dim targetSubprocessStart As IWSubprocess
-        targetSubprocessStart = ItemProcesso.SubProcess.GetInfo(currentSubprocess)
+        targetSubprocessStart = Services.ItemProcesso.SubProcess.GetInfo(currentSubprocess)
 
         Dim targetSubprocessStartAtividade = New ExecParametros.ExecAtividade With {.Id = targetSubprocessStart.ActivityId, .SubProcessId = targetSubprocessStart.Id, .Tipo = ComponenteProcesso.SubProcesso}
 
@@ -155,10 +155,10 @@ Public Class SubProcessEnd
 
         ' The history entry uses the start activity's id, not this end step's, so both start
         ' and end entries point at the same activity.
-        Dim MngSubprocess = ItemProcesso.SubProcess.GetInfo(ExecParams.ItemInfo.EtapaItem.SubProcessId)
+        Dim MngSubprocess = Services.ItemProcesso.SubProcess.GetInfo(ExecParams.ItemInfo.EtapaItem.SubProcessId)
 
         '14a Create Comment
-        ItemWorkflow.Historico.Create(ExecParams.ItemInfo.EtapaItem, ExecParams.ItemInfo.ItemProcesso,
+        Services.ItemWorkflow.Historico.Create(ExecParams.ItemInfo.EtapaItem, ExecParams.ItemInfo.ItemProcesso,
                                             String.Format(MngGlossary.GetText("subend"), MngSubprocess.Title, MngSubprocess.Id),
                                             HistoryLogLevel.Info, ComponenteProcesso.SubProcesso, MngSubprocess.ActivityId, ExecParams.EventoId, ExecParams.UserId)
         '-----------------------------------------------------------------------------------------------------------
@@ -204,12 +204,12 @@ Public Class SubProcessStart
 
             ' A failed delete is raised as an event and reported as False instead of being
             ' thrown.
-            Processo.Configuration.SubProcess.Delete(AtividadeId)
+            Services.Processo.Configuration.SubProcess.Delete(AtividadeId)
             Return True
 
         Catch ex As Exception
 
-            Events.Raise(EventTypes.HighlightedInformation, "SubProcessStart Delete", ex.ToString(), EventCodes.WF_SubProcessStart_Delete, Nothing)
+            Monitoring.Events.Raise(EventTypes.HighlightedInformation, "SubProcessStart Delete", ex.ToString(), EventCodes.WF_SubProcessStart_Delete, Nothing)
 
             Return False
 
@@ -220,7 +220,7 @@ Public Class SubProcessStart
     Public Function RecuperaConfig(AtividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
 
         ' This is the serialized counterpart read back by GravaConfig.
-        Return Library.Objects.ConvertObjectToString(Processo.Configuration.SubProcess.GetInfo(AtividadeId))
+        Return Library.Objects.ConvertObjectToString(Services.Processo.Configuration.SubProcess.GetInfo(AtividadeId))
 
     End Function
 
@@ -235,7 +235,7 @@ Public Class SubProcessStart
     Public Sub GravaConfig(importIdentifier As String, processoId As Integer, atividadeId As Integer, configuracao As String, updateValue As Boolean) Implements IWFLModule.GravaConfig
 
         ' If the string does not deserialize to a SubProcess, nothing is saved.
-        Dim item As SubProcess = Library.Objects.GetObjectFromString(GetType(SubProcess), configuracao)
+        Dim item As Objects.SubProcess = Library.Objects.GetObjectFromString(GetType(Objects.SubProcess), configuracao)
 
         If item IsNot Nothing Then
 
@@ -246,15 +246,15 @@ Public Class SubProcessStart
 
             ' Activity ids referenced in the title and parameters are remapped using the
             ' import identifier.
-            item.Titulo = Processo.Import.ReplaceActivityIds(importIdentifier, item.Titulo)
-            item.Parameters = Processo.Import.ReplaceActivityIds(importIdentifier, item.Parameters)
+            item.Titulo = Services.Processo.Import.ReplaceActivityIds(importIdentifier, item.Titulo)
+            item.Parameters = Services.Processo.Import.ReplaceActivityIds(importIdentifier, item.Parameters)
 
             ' An update happens only when updateValue is set and a record already exists.
             ' Otherwise a new record is created.
-            If Not updateValue OrElse Processo.Configuration.SubProcess.GetInfo(atividadeId) Is Nothing Then
-                Processo.Configuration.SubProcess.Create(item)
+            If Not updateValue OrElse Services.Processo.Configuration.SubProcess.GetInfo(atividadeId) Is Nothing Then
+                Services.Processo.Configuration.SubProcess.Create(item)
             Else
-                Processo.Configuration.SubProcess.Update(item)
+                Services.Processo.Configuration.SubProcess.Update(item)
             End If
 
         End If
@@ -265,14 +265,14 @@ Public Class SubProcessStart
 
     End Sub
 
-    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLModule.ExecMethod
+    Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
 
         ' The start step only logs and always advances. All branching and looping is handled
         ' by SubProcessEnd.
-        Dim MngSubprocess = ItemProcesso.SubProcess.GetInfo(ExecParams.ItemInfo.EtapaItem.SubProcessId)
+        Dim MngSubprocess = Services.ItemProcesso.SubProcess.GetInfo(ExecParams.ItemInfo.EtapaItem.SubProcessId)
 
         '14a Create Comment
-        ItemWorkflow.Historico.Create(ExecParams.ItemInfo.EtapaItem, ExecParams.ItemInfo.ItemProcesso,
+        Services.ItemWorkflow.Historico.Create(ExecParams.ItemInfo.EtapaItem, ExecParams.ItemInfo.ItemProcesso,
                                             String.Format(MngGlossary.GetText("substart"), MngSubprocess.Title, MngSubprocess.Id),
                                             HistoryLogLevel.Info, ComponenteProcesso.SubProcesso, ExecParams.ItemInfo.AtividadeId, ExecParams.EventoId, ExecParams.UserId)
         '-----------------------------------------------------------------------------------------------------------

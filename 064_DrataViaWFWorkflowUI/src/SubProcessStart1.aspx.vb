@@ -31,7 +31,7 @@ Public Class SubProcessStart1
     End Sub
 
     Private Sub RecuperaItem()
-        Dim component As SubProcess
+        Dim component As Objects.SubProcess
         component = DrataVia.WFWorkflow.Services.Processo.Configuration.SubProcess.GetInfo(Me.ItemId)
 
         If component IsNot Nothing Then
@@ -50,7 +50,7 @@ Public Class SubProcessStart1
     Protected Sub btnok_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnok.Click
         Try
 
-            Dim component As New SubProcess
+            Dim component As New Objects.SubProcess
             With component
                 .CallAtividade = 0
                 .AtividadeId = Me.ItemId
@@ -79,7 +79,7 @@ Public Class SubProcessStart1
             DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.Update(activity)
 
             CloseAndRefresh()
-        Catch dupalias As SubProcess.DuplicateAlias
+        Catch dupalias As Objects.SubProcess.DuplicateAlias
             ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", String.Format("alert('{0}');", MngGlossary.GetText("errdupsubp")), True)
         Catch ex As Exception
             ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & String.Format(Globalization.Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("subprocess")) & "');", True)
@@ -110,7 +110,7 @@ Public Class SubProcessStart1
     ''' ClearStr turns into "CALL" and parameters "IDTEXT;A;" give the root element &lt;CALL&gt;
     ''' with one child each for SPID, IDTEXT and A, each with sourcepath "CALL/ITEM/@&lt;name&gt;".
     ''' </summary>
-    Private Function GetFormatoAnexo(ByVal callInfo As SubProcess) As String
+    Private Function GetFormatoAnexo(ByVal callInfo As Objects.SubProcess) As String
         If callInfo Is Nothing Then Return String.Empty
 
         Dim sb As New System.Text.StringBuilder()

@@ -48,7 +48,7 @@ Public Class VariaveisContexto
             Dim process As DrataVia.WFWorkflow.Objects.Processo = DrataVia.WFWorkflow.Services.Processo.GetInfo(ProcessId)
             If process IsNot Nothing Then
                 Dim area As DrataVia.ValdaRex.ValueObjects.Area = DrataVia.ValdaRex.Management.Area.GetInfo(process.AreaId)
-                If Security.IsInRoles(area.AdminId.ToString) OrElse Security.IsInRoles(area.Portal.AdminId.ToString) Then
+                If AccessManagement.Security.IsInRoles(area.AdminId.ToString) OrElse AccessManagement.Security.IsInRoles(area.Portal.AdminId.ToString) Then
                     Exit Sub
                 End If
             End If
@@ -57,12 +57,12 @@ Public Class VariaveisContexto
     End Sub
 
     Public Sub LoadMessages()
-        Me.lblTitle.Text = MngGlossary.GetText("ctxvalues")
-        Me.lblProcess.Text = String.Format("{0}:", MngGlossary.GetText("process"))
-        Me.lblCategory.Text = String.Format("{0}:", MngGlossary.GetText("category"))
-        Me.lblVariables.Text = String.Format("{0}:", MngGlossary.GetText("values"))
-        Me.btnCancel.Value = MngGlossary.GetText("close")
-        Me.btnCopy.Value = MngGlossary.GetText("copy")
+        Me.lblTitle.Text = Services.MngGlossary.GetText("ctxvalues")
+        Me.lblProcess.Text = String.Format("{0}:", Services.MngGlossary.GetText("process"))
+        Me.lblCategory.Text = String.Format("{0}:", Services.MngGlossary.GetText("category"))
+        Me.lblVariables.Text = String.Format("{0}:", Services.MngGlossary.GetText("values"))
+        Me.btnCancel.Value = Services.MngGlossary.GetText("close")
+        Me.btnCopy.Value = Services.MngGlossary.GetText("copy")
         Me.btnCancel.Visible = False
     End Sub
 
@@ -75,7 +75,7 @@ Public Class VariaveisContexto
 
             ' Ids 0 and 1 are never listed, so no real item shares the "0" placeholder value; the
             ' PROCID process is listed even without the Gestores role.
-            Dim filteredProcesses = processList.Where(Function(p) p.Id > 1 AndAlso (p.Id = ProcessId OrElse Security.IsInRoles(p.Gestores))) _
+            Dim filteredProcesses = processList.Where(Function(p) p.Id > 1 AndAlso (p.Id = ProcessId OrElse AccessManagement.Security.IsInRoles(p.Gestores))) _
                 .OrderBy(Function(p) p.Nome) _
                 .Select(Function(p) New ListItem(p.Nome, p.Id.ToString())).ToArray()
 

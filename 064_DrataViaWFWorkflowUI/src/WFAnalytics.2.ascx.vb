@@ -44,7 +44,7 @@ Partial Public Class WFAnalytics
             'permissoes de apresentacao
             lnkAvancada.Visible = ItemConfig.PermitirBuscaAvancada 'exibir link para busca avançada somente se o campo existir no administrativo e estiver marcado
             ' The text is HTML: the icon markup goes in front of the glossary label.
-            searchtoggle.Text = "<i data-feather='chevron-right'></i>" + MngGlossary.GetText("periodfilter")
+            searchtoggle.Text = "<i data-feather='chevron-right'></i>" + Services.MngGlossary.GetText("periodfilter")
 
             'Mostrar filtros de busca avançada apenas se estiver configurado no administrativo
             If ItemConfig.PermitirBuscaAvancada AndAlso Not pnlBuscaSimples.Visible Then
@@ -378,7 +378,7 @@ Partial Public Class WFAnalytics
                 Dim aName = sla.Name.ToUpper().Replace(" ", "")
                 Dim newCol As New Telerik.Web.UI.GridTemplateColumn With {
             .HeaderText = sla.Name & " &#9432", .ItemTemplate = New SlaTemplate(sla.Name), .UniqueName = aName, .SortExpression = "sevira_" + aName,
-            .HeaderTooltip = MngGlossary.GetText("slaprocessinfo")
+            .HeaderTooltip = Services.MngGlossary.GetText("slaprocessinfo")
         }
                 newCol.HeaderStyle.CssClass = "sla"
 

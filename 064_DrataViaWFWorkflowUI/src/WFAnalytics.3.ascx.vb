@@ -26,54 +26,54 @@ Partial Public Class WFAnalytics
 
 	Private Sub PreparaListagem()
 		Try
-			grdProcesses.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("norecords")
+			grdProcesses.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("norecords")
 			grdProcesses.PagerStyle.Mode = GridPagerMode.NumericPages
-			grdProcesses.PagerStyle.PagerTextFormat = MngGlossary.GetText("publicpager")
-			grdProcesses.SortingSettings.SortToolTip = MngGlossary.GetText("clicksort")
+			grdProcesses.PagerStyle.PagerTextFormat = Services.MngGlossary.GetText("publicpager")
+			grdProcesses.SortingSettings.SortToolTip = Services.MngGlossary.GetText("clicksort")
 
 			grdProcesses.Columns.FindByUniqueName("PROCESSNAME").Visible = True
-			grdProcesses.Columns.FindByUniqueName("PROCESSNAME").HeaderText = MngGlossary.GetText("title")
+			grdProcesses.Columns.FindByUniqueName("PROCESSNAME").HeaderText = Services.MngGlossary.GetText("title")
 
 			grdProcesses.Columns.FindByUniqueName("PROCESSOWNERS").Visible = True
-			grdProcesses.Columns.FindByUniqueName("PROCESSOWNERS").HeaderText = MngGlossary.GetText("managers")
+			grdProcesses.Columns.FindByUniqueName("PROCESSOWNERS").HeaderText = Services.MngGlossary.GetText("managers")
 
 			grdProcesses.Columns.FindByUniqueName("ACTIVEITEMSCOUNT").Visible = True
-			grdProcesses.Columns.FindByUniqueName("ACTIVEITEMSCOUNT").HeaderText = MngGlossary.GetText("runningitems")
+			grdProcesses.Columns.FindByUniqueName("ACTIVEITEMSCOUNT").HeaderText = Services.MngGlossary.GetText("runningitems")
 
 			grdProcesses.Columns.FindByUniqueName("CLOSEDITEMSCOUNT").Visible = True
-			grdProcesses.Columns.FindByUniqueName("CLOSEDITEMSCOUNT").HeaderText = MngGlossary.GetText("finisheditems")
+			grdProcesses.Columns.FindByUniqueName("CLOSEDITEMSCOUNT").HeaderText = Services.MngGlossary.GetText("finisheditems")
 
 			'config da grdProcessSteps
 
 
-			grdProcessSteps.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("norecords")
+			grdProcessSteps.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("norecords")
 			grdProcessSteps.PagerStyle.Mode = GridPagerMode.NumericPages
-			grdProcessSteps.PagerStyle.PagerTextFormat = MngGlossary.GetText("publicpager")
-			grdProcessSteps.SortingSettings.SortToolTip = MngGlossary.GetText("clicksort")
+			grdProcessSteps.PagerStyle.PagerTextFormat = Services.MngGlossary.GetText("publicpager")
+			grdProcessSteps.SortingSettings.SortToolTip = Services.MngGlossary.GetText("clicksort")
 
 			grdProcessSteps.Columns.FindByUniqueName("STEPNAME").Visible = True
-			grdProcessSteps.Columns.FindByUniqueName("STEPNAME").HeaderText = MngGlossary.GetText("wfstep")
+			grdProcessSteps.Columns.FindByUniqueName("STEPNAME").HeaderText = Services.MngGlossary.GetText("wfstep")
 
 			grdProcessSteps.Columns.FindByUniqueName("STEPOWNERS").Visible = True
-			grdProcessSteps.Columns.FindByUniqueName("STEPOWNERS").HeaderText = MngGlossary.GetText("managers")
+			grdProcessSteps.Columns.FindByUniqueName("STEPOWNERS").HeaderText = Services.MngGlossary.GetText("managers")
 
 			grdProcessSteps.Columns.FindByUniqueName("ITEMSCOUNT").Visible = True
-			grdProcessSteps.Columns.FindByUniqueName("ITEMSCOUNT").HeaderText = MngGlossary.GetText("items")
+			grdProcessSteps.Columns.FindByUniqueName("ITEMSCOUNT").HeaderText = Services.MngGlossary.GetText("items")
 
 			grdProcessSteps.Columns.FindByUniqueName("EXECUTIONCOUNT").Visible = True
-			grdProcessSteps.Columns.FindByUniqueName("EXECUTIONCOUNT").HeaderText = MngGlossary.GetText("msgexecs")
+			grdProcessSteps.Columns.FindByUniqueName("EXECUTIONCOUNT").HeaderText = Services.MngGlossary.GetText("msgexecs")
 
 			'config da grdRoles
 
-			grdRoles.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("norecords")
+			grdRoles.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("norecords")
 			grdRoles.PagerStyle.Mode = GridPagerMode.NumericPages
-			grdRoles.PagerStyle.PagerTextFormat = MngGlossary.GetText("publicpager")
-			grdRoles.SortingSettings.SortToolTip = MngGlossary.GetText("clicksort")
+			grdRoles.PagerStyle.PagerTextFormat = Services.MngGlossary.GetText("publicpager")
+			grdRoles.SortingSettings.SortToolTip = Services.MngGlossary.GetText("clicksort")
 
 			grdRoles.Columns.FindByUniqueName("ROLENAME").Visible = True
-			grdRoles.Columns.FindByUniqueName("ROLENAME").HeaderText = MngGlossary.GetText("title")
+			grdRoles.Columns.FindByUniqueName("ROLENAME").HeaderText = Services.MngGlossary.GetText("title")
 
-			Dim attitensheader As String = MngGlossary.GetText("attitems")
+			Dim attitensheader As String = Services.MngGlossary.GetText("attitems")
 			' GetText must return a non-empty string here, because First() throws on an empty
 			' one. That would jump to the Catch and leave every later grid unconfigured.
 			' Example: "ATTACHED ITEMS" becomes "Attached items".
@@ -83,102 +83,102 @@ Partial Public Class WFAnalytics
 			' The suffix after the header text is an info marker, and its explanation is shown
 			' through HeaderTooltip on the next line.
 			grdRoles.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").HeaderText = attitensformat & " &#9432"
-			grdRoles.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").HeaderTooltip = MngGlossary.GetText("attachediteminfo")
+			grdRoles.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").HeaderTooltip = Services.MngGlossary.GetText("attachediteminfo")
 
-			attitensheader = MngGlossary.GetText("notattitems")
+			attitensheader = Services.MngGlossary.GetText("notattitems")
 			attitensformat = Char.ToUpper(attitensheader.First()) & attitensheader.Substring(1).ToLower()
 
 			grdRoles.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").Visible = True
 			grdRoles.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").HeaderText = attitensformat & " &#9432"
-			grdRoles.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").HeaderTooltip = MngGlossary.GetText("unttachediteminfo")
+			grdRoles.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").HeaderTooltip = Services.MngGlossary.GetText("unttachediteminfo")
 
 			'config da grdRoleUsers
 
 
-			grdRoleUsers.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("norecords")
+			grdRoleUsers.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("norecords")
 			grdRoleUsers.PagerStyle.Mode = GridPagerMode.NumericPages
-			grdRoleUsers.PagerStyle.PagerTextFormat = MngGlossary.GetText("publicpager")
-			grdRoleUsers.SortingSettings.SortToolTip = MngGlossary.GetText("clicksort")
+			grdRoleUsers.PagerStyle.PagerTextFormat = Services.MngGlossary.GetText("publicpager")
+			grdRoleUsers.SortingSettings.SortToolTip = Services.MngGlossary.GetText("clicksort")
 
 			grdRoleUsers.Columns.FindByUniqueName("USERNAME").Visible = True
-			grdRoleUsers.Columns.FindByUniqueName("USERNAME").HeaderText = MngGlossary.GetText("username")
+			grdRoleUsers.Columns.FindByUniqueName("USERNAME").HeaderText = Services.MngGlossary.GetText("username")
 
-			attitensheader = MngGlossary.GetText("attitems")
+			attitensheader = Services.MngGlossary.GetText("attitems")
 			attitensformat = Char.ToUpper(attitensheader.First()) & attitensheader.Substring(1).ToLower()
 
 			grdRoleUsers.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").Visible = True
 			grdRoleUsers.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").HeaderText = attitensformat & " &#9432"
-			grdRoleUsers.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").HeaderTooltip = MngGlossary.GetText("attachediteminfo")
+			grdRoleUsers.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").HeaderTooltip = Services.MngGlossary.GetText("attachediteminfo")
 
-			attitensheader = MngGlossary.GetText("notattitems")
+			attitensheader = Services.MngGlossary.GetText("notattitems")
 			attitensformat = Char.ToUpper(attitensheader.First()) & attitensheader.Substring(1).ToLower()
 
 			grdRoleUsers.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").Visible = True
 			grdRoleUsers.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").HeaderText = attitensformat & " &#9432"
-			grdRoleUsers.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").HeaderTooltip = MngGlossary.GetText("unttachediteminfo")
+			grdRoleUsers.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").HeaderTooltip = Services.MngGlossary.GetText("unttachediteminfo")
 
 
 			'config das solicitacoes
 
-			grdUserRequests.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("norecords")
+			grdUserRequests.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("norecords")
 			grdUserRequests.PagerStyle.Mode = GridPagerMode.NumericPages
-			grdUserRequests.PagerStyle.PagerTextFormat = MngGlossary.GetText("publicpager")
-			grdUserRequests.SortingSettings.SortToolTip = MngGlossary.GetText("clicksort")
+			grdUserRequests.PagerStyle.PagerTextFormat = Services.MngGlossary.GetText("publicpager")
+			grdUserRequests.SortingSettings.SortToolTip = Services.MngGlossary.GetText("clicksort")
 
 			grdUserRequests.Columns.FindByUniqueName("ITEMWORKFLOWID").Visible = True
-			grdUserRequests.Columns.FindByUniqueName("ITEMWORKFLOWID").HeaderText = MngGlossary.GetText("id")
+			grdUserRequests.Columns.FindByUniqueName("ITEMWORKFLOWID").HeaderText = Services.MngGlossary.GetText("id")
 
 			grdUserRequests.Columns.FindByUniqueName("ITEMNAME").Visible = True
-			grdUserRequests.Columns.FindByUniqueName("ITEMNAME").HeaderText = MngGlossary.GetText("itemname")
+			grdUserRequests.Columns.FindByUniqueName("ITEMNAME").HeaderText = Services.MngGlossary.GetText("itemname")
 
 			grdUserRequests.Columns.FindByUniqueName("PROCESSNAME").Visible = True
-			grdUserRequests.Columns.FindByUniqueName("PROCESSNAME").HeaderText = MngGlossary.GetText("process")
+			grdUserRequests.Columns.FindByUniqueName("PROCESSNAME").HeaderText = Services.MngGlossary.GetText("process")
 
 			grdUserRequests.Columns.FindByUniqueName("STEPNAME").Visible = True
-			grdUserRequests.Columns.FindByUniqueName("STEPNAME").HeaderText = MngGlossary.GetText("wfstep")
+			grdUserRequests.Columns.FindByUniqueName("STEPNAME").HeaderText = Services.MngGlossary.GetText("wfstep")
 
 			grdUserRequests.Columns.FindByUniqueName("STEPASSIGNEDUSERS").Visible = True
-			grdUserRequests.Columns.FindByUniqueName("STEPASSIGNEDUSERS").HeaderText = MngGlossary.GetText("docresp")
+			grdUserRequests.Columns.FindByUniqueName("STEPASSIGNEDUSERS").HeaderText = Services.MngGlossary.GetText("docresp")
 
 			grdUserRequests.Columns.FindByUniqueName("ELAPSEDTIME").Visible = True
-			grdUserRequests.Columns.FindByUniqueName("ELAPSEDTIME").HeaderText = MngGlossary.GetText("steptime")
+			grdUserRequests.Columns.FindByUniqueName("ELAPSEDTIME").HeaderText = Services.MngGlossary.GetText("steptime")
 
 			grdUserRequests.Columns.FindByUniqueName("ISACTIVE").Visible = True
-			grdUserRequests.Columns.FindByUniqueName("ISACTIVE").HeaderText = MngGlossary.GetText("itemstatus")
+			grdUserRequests.Columns.FindByUniqueName("ISACTIVE").HeaderText = Services.MngGlossary.GetText("itemstatus")
 
 			grdUserRequests.Columns.FindByUniqueName("ISSTEPACTIVE").Visible = True
-			grdUserRequests.Columns.FindByUniqueName("ISSTEPACTIVE").HeaderText = MngGlossary.GetText("stepstatus")
+			grdUserRequests.Columns.FindByUniqueName("ISSTEPACTIVE").HeaderText = Services.MngGlossary.GetText("stepstatus")
 
 			grdUserRequests.Columns.FindByUniqueName("PROCESSSLANAME").Visible = True
-			grdUserRequests.Columns.FindByUniqueName("PROCESSSLANAME").HeaderText = MngGlossary.GetText("processslastatus")
+			grdUserRequests.Columns.FindByUniqueName("PROCESSSLANAME").HeaderText = Services.MngGlossary.GetText("processslastatus")
 
 			grdUserRequests.Columns.FindByUniqueName("STEPSLANAME").Visible = True
-			grdUserRequests.Columns.FindByUniqueName("STEPSLANAME").HeaderText = MngGlossary.GetText("stepssla")
+			grdUserRequests.Columns.FindByUniqueName("STEPSLANAME").HeaderText = Services.MngGlossary.GetText("stepssla")
 
 
 			'config do grdUsers
 
-			grdUsers.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("norecords")
+			grdUsers.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("norecords")
 			grdUsers.PagerStyle.Mode = GridPagerMode.NumericPages
-			grdUsers.PagerStyle.PagerTextFormat = MngGlossary.GetText("publicpager")
-			grdUsers.SortingSettings.SortToolTip = MngGlossary.GetText("clicksort")
+			grdUsers.PagerStyle.PagerTextFormat = Services.MngGlossary.GetText("publicpager")
+			grdUsers.SortingSettings.SortToolTip = Services.MngGlossary.GetText("clicksort")
 
 			grdUsers.Columns.FindByUniqueName("USERNAME").Visible = True
-			grdUsers.Columns.FindByUniqueName("USERNAME").HeaderText = MngGlossary.GetText("username")
+			grdUsers.Columns.FindByUniqueName("USERNAME").HeaderText = Services.MngGlossary.GetText("username")
 
-			attitensheader = MngGlossary.GetText("attitems")
+			attitensheader = Services.MngGlossary.GetText("attitems")
 			attitensformat = Char.ToUpper(attitensheader.First()) & attitensheader.Substring(1).ToLower()
 
 			grdUsers.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").Visible = True
 			grdUsers.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").HeaderText = attitensformat & " &#9432"
-			grdUsers.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").HeaderTooltip = MngGlossary.GetText("attachediteminfo")
+			grdUsers.Columns.FindByUniqueName("ATTACHEDITEMCOUNT").HeaderTooltip = Services.MngGlossary.GetText("attachediteminfo")
 
-			attitensheader = MngGlossary.GetText("notattitems")
+			attitensheader = Services.MngGlossary.GetText("notattitems")
 			attitensformat = Char.ToUpper(attitensheader.First()) & attitensheader.Substring(1).ToLower()
 
 			grdUsers.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").Visible = True
 			grdUsers.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").HeaderText = attitensformat & " &#9432"
-			grdUsers.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").HeaderTooltip = MngGlossary.GetText("unttachediteminfo")
+			grdUsers.Columns.FindByUniqueName("UNATTACHEDITEMCOUNT").HeaderTooltip = Services.MngGlossary.GetText("unttachediteminfo")
 
 		Catch ex As Exception
 			DrataVia.Monitoring.Events.Raise(EventTypes.Error, "WFAnalytics.PreparaListagem", ex.Message.ToString,

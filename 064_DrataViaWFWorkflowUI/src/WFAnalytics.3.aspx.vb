@@ -7,7 +7,7 @@ Imports DrataVia.WFWorkflow.Objects.Analytics.List
 Imports DrataVia.WFWorkflow.Objects.Analytics
 
 Partial Public Class WFAnalytics
-    Inherits DrataVia.ValdaRex.UI.ModuleFactory
+    Inherits ModuleFactory
 
 #Region "SLA sorting"
 
@@ -29,7 +29,7 @@ Partial Public Class WFAnalytics
                     ' This is late-bound on Object, so each item must expose SLAValues with
                     ' Name and Percentage at run time. Only the first matching SLA of an item
                     ' is used.
-                    For Each val In i.SLAValues
+                    For Each val As Object In i.SLAValues
                         slaName = val.Name.Replace(" ", "")
                         If sortexp.ToLower.Equals(slaName.ToLower) Then
                             slaOrderList.Add(New KeyValuePair(Of Integer, Integer?)(index, CInt(val.Percentage)))

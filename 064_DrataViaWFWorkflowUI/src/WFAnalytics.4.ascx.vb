@@ -25,7 +25,7 @@ Partial Public Class WFAnalytics
         For Each item As GridItem In colletion
             Dim id As String = CType(item.FindControl("hiddenitemid"), HiddenField).Value
             If id.StartsWith("DEL_") = True Then
-                ItemWorkflow.Delete(Encryption.DecNumber(id.Replace("DEL_", "")))
+                Services.ItemWorkflow.Delete(Encryption.DecNumber(id.Replace("DEL_", "")))
                 DeletedItems += 1
             Else
                 If NoDelete <> "" Then NoDelete += ", "
@@ -118,7 +118,7 @@ Partial Public Class WFAnalytics
         ' falls back to "N/A" when no step is found, but the count still uses the raw itemId.
         If isStepName = True Then
             Dim stepName As String = "N/A"
-            Dim [step] As EtapaProcesso = Processo.Configuration.Etapa.GetInfo(CInt(itemId))
+            Dim [step] As EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(CInt(itemId))
             If Not [step] Is Nothing Then
                 stepName = [step].Nome
             End If
@@ -266,38 +266,38 @@ Partial Public Class WFAnalytics
 #End Region
 
     Private Sub grdRoles_ExcelExportCellFormatting(sender As Object, e As ExportCellFormattingEventArgs) Handles grdRoles.ExportCellFormatting
-        Dim oDate As DateTime
+        Dim oDate As System.DateTime
         ' Cells that are missing, blank, or hold the "&nbsp" placeholder are skipped. Text is
         ' parsed with the server's current culture and rewritten in one fixed 24-hour pattern,
         ' e.g. 14:07 becomes 14:07:00.
-        If (Not String.IsNullOrEmpty(e.Cell?.Text.Trim()) AndAlso Not e.Cell.Text.StartsWith("&nbsp") AndAlso DateTime.TryParse(e.Cell.Text, oDate)) Then
+        If (Not String.IsNullOrEmpty(e.Cell?.Text.Trim()) AndAlso Not e.Cell.Text.StartsWith("&nbsp") AndAlso System.DateTime.TryParse(e.Cell.Text, oDate)) Then
             e.Cell.Style("mso-number-format") = "yyyy-MM-dd hh:mm:ss"
             e.Cell.Text = oDate.ToString("yyyy-MM-dd HH:mm:ss")
         End If
     End Sub
 
     Private Sub grdRoleUsers_ExcelExportCellFormatting(sender As Object, e As ExportCellFormattingEventArgs) Handles grdRoleUsers.ExportCellFormatting
-        Dim oDate As DateTime
+        Dim oDate As System.DateTime
         ' Same date handling as the grdRoles export.
-        If (Not String.IsNullOrEmpty(e.Cell?.Text.Trim()) AndAlso Not e.Cell.Text.StartsWith("&nbsp") AndAlso DateTime.TryParse(e.Cell.Text, oDate)) Then
+        If (Not String.IsNullOrEmpty(e.Cell?.Text.Trim()) AndAlso Not e.Cell.Text.StartsWith("&nbsp") AndAlso System.DateTime.TryParse(e.Cell.Text, oDate)) Then
             e.Cell.Style("mso-number-format") = "yyyy-MM-dd hh:mm:ss"
             e.Cell.Text = oDate.ToString("yyyy-MM-dd HH:mm:ss")
         End If
     End Sub
 
     Private Sub grdUserRequests_ExcelExportCellFormatting(sender As Object, e As ExportCellFormattingEventArgs) Handles grdUserRequests.ExportCellFormatting
-        Dim oDate As DateTime
+        Dim oDate As System.DateTime
         ' Same date handling as the grdRoles export.
-        If (Not String.IsNullOrEmpty(e.Cell?.Text.Trim()) AndAlso Not e.Cell.Text.StartsWith("&nbsp") AndAlso DateTime.TryParse(e.Cell.Text, oDate)) Then
+        If (Not String.IsNullOrEmpty(e.Cell?.Text.Trim()) AndAlso Not e.Cell.Text.StartsWith("&nbsp") AndAlso System.DateTime.TryParse(e.Cell.Text, oDate)) Then
             e.Cell.Style("mso-number-format") = "yyyy-MM-dd hh:mm:ss"
             e.Cell.Text = oDate.ToString("yyyy-MM-dd HH:mm:ss")
         End If
     End Sub
 
     Private Sub grdUsers_ExcelExportCellFormatting(sender As Object, e As ExportCellFormattingEventArgs) Handles grdUsers.ExportCellFormatting
-        Dim oDate As DateTime
+        Dim oDate As System.DateTime
         ' Same date handling as the grdRoles export.
-        If (Not String.IsNullOrEmpty(e.Cell?.Text.Trim()) AndAlso Not e.Cell.Text.StartsWith("&nbsp") AndAlso DateTime.TryParse(e.Cell.Text, oDate)) Then
+        If (Not String.IsNullOrEmpty(e.Cell?.Text.Trim()) AndAlso Not e.Cell.Text.StartsWith("&nbsp") AndAlso System.DateTime.TryParse(e.Cell.Text, oDate)) Then
             e.Cell.Style("mso-number-format") = "yyyy-MM-dd hh:mm:ss"
             e.Cell.Text = oDate.ToString("yyyy-MM-dd HH:mm:ss")
         End If

@@ -16,9 +16,8 @@ Partial Public Class WFAnalytics
 
 #Region "Properties"
 
-    Private Property CurrentItemType As String
+    ' CurrentItemType and CurrentBindDetails are declared once, in WFAnalytics.2.aspx.vb.
 
-    Private Property CurrentBindDetails As BindDetails
 
 #End Region
 
@@ -280,7 +279,7 @@ Partial Public Class WFAnalytics
     End Sub
 
     Private Function GetSLAColor(ByVal SLAId As Integer) As String
-        Dim infoSLA As EtapaSla = Services.Processo.Configuration.SLA.GetInfo(SLAId)
+        Dim infoSLA As Objects.EtapaSla = Services.Processo.Configuration.SLA.GetInfo(SLAId)
         ' Unknown SLA IDs fall back to the default SLA, so GetDefault must not return Nothing.
         If infoSLA Is Nothing Then
             infoSLA = Services.Processo.Configuration.SLA.GetDefault
@@ -289,7 +288,7 @@ Partial Public Class WFAnalytics
     End Function
 
     Private Function GetSLAName(ByVal SLAId As Integer) As String
-        Dim infoSLA As EtapaSla = Services.Processo.Configuration.SLA.GetInfo(SLAId)
+        Dim infoSLA As Objects.EtapaSla = Services.Processo.Configuration.SLA.GetInfo(SLAId)
         If infoSLA Is Nothing Then
             infoSLA = Services.Processo.Configuration.SLA.GetDefault
         End If
@@ -343,7 +342,7 @@ Partial Public Class WFAnalytics
         End If
     End Function
 
-    Protected Property ListFilters As Dictionary(Of String, String)
+    ' ListFilters is declared once, in WFAnalytics.2.aspx.vb.
 
     Private Sub SetFilter(name As String, value As String)
         ' The dictionary is created on first use. Setting Nothing removes an existing key, but
@@ -467,7 +466,7 @@ Partial Public Class WFAnalytics
                 Dim etapaItemId As Integer = Library.Encryption.DecNumber(hiddenetiid.Value.Replace("ETI_", String.Empty))
                 If commandName = "DELETE" Then
                     If hiddenitemid.Value.StartsWith("DEL_") Then
-                        ItemWorkflow.Delete(itemWorkflowId)
+                        Services.ItemWorkflow.Delete(itemWorkflowId)
                         qt += 1
                     End If
                 ElseIf commandName = "CLOSE" Then
@@ -507,11 +506,11 @@ Partial Public Class WFAnalytics
     End Sub
 
     Private Sub DesvinculaItem(itemWorkflowId As Integer)
-        Dim itensProcesso As IEnumerable(Of IWItemProcesso) = ItemProcesso.List(itemWorkflowId)
+        Dim itensProcesso As IEnumerable(Of IWItemProcesso) = Services.ItemProcesso.List(itemWorkflowId)
 
         If itensProcesso IsNot Nothing AndAlso itensProcesso.Any Then
             For Each itemProcess In itensProcesso
-                Dim etapasItem As IEnumerable(Of EtapaItem) = ItemProcesso.EtapaItem.List(itemProcess.Id, -1, False, 0, Nothing)
+                Dim etapasItem As IEnumerable(Of EtapaItem) = Services.ItemProcesso.EtapaItem.List(itemProcess.Id, -1, False, 0, Nothing)
 
                 For etapaIndex As Int32 = 0 To etapasItem.Count - 1
                     ' Every step item of every process item is detached, under the current
@@ -527,12 +526,12 @@ Partial Public Class WFAnalytics
         ' have no step items.
         Dim etapa As Objects.EtapaItem = Nothing
 
-        Dim itensProcesso As IEnumerable(Of IWItemProcesso) = ItemProcesso.List(itemWorkflowId)
+        Dim itensProcesso As IEnumerable(Of IWItemProcesso) = Services.ItemProcesso.List(itemWorkflowId)
 
         If itensProcesso IsNot Nothing AndAlso itensProcesso.Any Then
             For Each itemProcess In itensProcesso
                 Library.Trace.Write("FinalizaItem", $"ItemProcesso {itemProcess.Id}")
-                Dim etapasItem As IEnumerable(Of EtapaItem) = ItemProcesso.EtapaItem.List(itemProcess.Id, -1, False, 0, Nothing)
+                Dim etapasItem As IEnumerable(Of EtapaItem) = Services.ItemProcesso.EtapaItem.List(itemProcess.Id, -1, False, 0, Nothing)
                 Dim oetapa As EtapaProcesso
 
                 For etapaIndex As Int32 = 0 To etapasItem.Count - 1
@@ -544,15 +543,15 @@ Partial Public Class WFAnalytics
                         etapa = etapasItem(etapaIndex)
                     End If
 
-                    ItemProcesso.EtapaItem.Delete(etapasItem(etapaIndex).Id)
+                    Services.ItemProcesso.EtapaItem.Delete(etapasItem(etapaIndex).Id)
                 Next
 
                 ' Order: remove step items, mark finished and save, write history, then hand
                 ' the item to the engine with the Arquivar component.
                 itemProcess.Finalizado = True
-                ItemProcesso.Update(itemProcess)
+                Services.ItemProcesso.Update(itemProcess)
 
-                ItemWorkflow.Historico.Create(Nothing,
+                Services.ItemWorkflow.Historico.Create(Nothing,
                                               itemProcess,
                                               MngGlossary.GetText("adminfinish"),
                                               Objects.Constantes.HistoryLogLevel.Actions,

@@ -279,7 +279,7 @@ Partial Public Class WFAnalytics
     End Property
 
     Public Overrides Function DeleteContent(ByVal ContentId As Integer) As Boolean
-        Configuration.Analytics.DeleteInfo(ContentId)
+        Services.Configuration.Analytics.DeleteInfo(ContentId)
         Return True
     End Function
 #End Region 'Controle
@@ -298,7 +298,7 @@ Partial Public Class WFAnalytics
         Try
             ' Outside normal load mode, only a heading is rendered and the work and search panels
             ' are hidden.
-            If ValdaRex.Management.Settings.Request.Action <> Constantes.LoadMode.Normal Then
+            If ValdaRex.Management.Settings.Request.Action <> ValdaRex.ValueObjects.RequestSettings.RequestAction.None Then
                 Controls.Add(New LiteralControl($"<H2>{MngGlossary.GetText("zanalytics").ToUpper()}</H2>"))
                 pnlAreaTrabalho.Visible = False
                 pnlBusca.Visible = False
@@ -313,9 +313,9 @@ Partial Public Class WFAnalytics
             End If
 
             ' The license is checked only on the first request, and postbacks skip it.
-            If Not IsPostBack AndAlso Not Manager.IsFeatureLicensed("9F44E6EE-87D0-420f-BDE5-F66F345AE2D3") Then
+            If Not IsPostBack AndAlso Not SELVILOR.License.Manager.IsFeatureLicensed("9F44E6EE-87D0-420f-BDE5-F66F345AE2D3") Then
                 HideMe()
-                Events.Raise(Constantes.Codes.Instance.Warning, $"WFWorkflow Runtime", $"License not found for WFWorkflow Runtime", Constantes.Codes.ErrorCodes.PackageNotLicensed)
+                Monitoring.Events.Raise(Monitoring.EventTypes.Warning, $"WFWorkflow Runtime", $"License not found for WFWorkflow Runtime", Monitoring.EventCodes.PackageNotLicensed)
                 Return
             End If
 
@@ -358,7 +358,7 @@ Partial Public Class WFAnalytics
                 BindList(False, False)
             End If
         Catch ex As Exception
-            Events.Raise(Codes.Instance.TechnicalError, "WFAnalytics.Page_Load", ex.Message.ToString(), Constantes.Codes.ErrorCodes.TechnicalError)
+            Monitoring.Events.Raise(Monitoring.EventTypes.TechnicalError, "WFAnalytics.Page_Load", ex.Message.ToString(), Monitoring.EventCodes.TechnicalError)
         End Try
     End Sub
 #End Region 'Page Load
@@ -386,7 +386,7 @@ Partial Public Class WFAnalytics
                 BindList(False, False)
             End If
         Catch ex As Exception
-            Events.Raise(Codes.Instance.TechnicalError, "WFAnalytics.InicializaControle", ex.Message.ToString(), Constantes.Codes.ErrorCodes.TechnicalError)
+            Monitoring.Events.Raise(Monitoring.EventTypes.TechnicalError, "WFAnalytics.InicializaControle", ex.Message.ToString(), Monitoring.EventCodes.TechnicalError)
         End Try
     End Sub
 
@@ -445,7 +445,7 @@ Partial Public Class WFAnalytics
             ddlPeriodFinished.SelectedIndex = 0
             txtBusca.Attributes.Add("placeholder", MngGlossary.GetText("search"))
         Catch ex As Exception
-            Events.Raise(Codes.Instance.TechnicalError, "WFAnalytics.LoadLabels", ex.Message.ToString(), Constantes.Codes.ErrorCodes.TechnicalError)
+            Monitoring.Events.Raise(Monitoring.EventTypes.TechnicalError, "WFAnalytics.LoadLabels", ex.Message.ToString(), Monitoring.EventCodes.TechnicalError)
         End Try
     End Sub
 
@@ -567,14 +567,14 @@ Partial Public Class WFAnalytics
     ''' </summary>
     Private Sub LoadItemConfig()
         Try
-            Dim config = Configuration.Analytics.GetInfo(CInt(ID))
+            Dim config = Services.Configuration.Analytics.GetInfo(CInt(ID))
             ' Order matters here. A Closed filter wins over any list type, and any other filter
             ' except None forces Consultar before the list type is checked. Example: FILTERTYPE
             ' Closed with LISTTYPE Process gives Produto. With no filter and no matching type, the
             ' configured AcaoInicial is kept.
-            If FilterType = Constantes.FilterType.Closed Then
+            If FilterType = Objects.Constantes.FilterType.Closed Then
                 config.AcaoInicial = Objects.Analytics.TipoAcaoInicial.Produto
-            ElseIf OpenItemType = AnalyticsType.Item OrElse FilterType <> Constantes.FilterType.None Then
+            ElseIf OpenItemType = AnalyticsType.Item OrElse FilterType <> Objects.Constantes.FilterType.None Then
                 config.AcaoInicial = Objects.Analytics.TipoAcaoInicial.Consultar
             ElseIf OpenItemType = AnalyticsType.Product Then
                 config.AcaoInicial = Objects.Analytics.TipoAcaoInicial.Produto
@@ -584,7 +584,7 @@ Partial Public Class WFAnalytics
             ItemConfig = config
             AjustaColunas()
         Catch ex As Exception
-            Events.Raise(Codes.Instance.TechnicalError, "WFAnalytics.LoadItemConfig", ex.Message.ToString(), Constantes.Codes.ErrorCodes.TechnicalError)
+            Monitoring.Events.Raise(Monitoring.EventTypes.TechnicalError, "WFAnalytics.LoadItemConfig", ex.Message.ToString(), Monitoring.EventCodes.TechnicalError)
         End Try
     End Sub
     Private Sub AjustaColunas()

@@ -111,7 +111,7 @@ Partial Public Class WFAnalytics : Inherits ModuleFactory
     ''' Initialising to Nothing matches the default, so every request starts with no configuration
     ''' string.
     ''' </summary>
-    Private Property ConfigString As String = Nothing
+    Private _ConfigString As String = Nothing
 
     ''' <summary>
     ''' Created with New, so the list is never Nothing and starts empty on each request.

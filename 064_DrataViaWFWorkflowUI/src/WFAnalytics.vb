@@ -60,7 +60,7 @@ Partial Public Class WFAnalytics
                 If processItem.ProcessOwners.Count > 1 Then
                     lblOwners.Text = MngGlossary.GetText("severalmanagers")
                     Dim sbOwners As New StringBuilder
-                    For Each owner As User In processItem.ProcessOwners
+                    For Each owner As Global.DrataVia.Objects.User In processItem.ProcessOwners
                         sbOwners.AppendLine(owner.FullName)
                     Next
                     lblOwners.ToolTip = sbOwners.ToString
@@ -141,7 +141,7 @@ Partial Public Class WFAnalytics
                 If stepItem.StepOwners.Count > 1 Then
                     lblOwners.Text = MngGlossary.GetText("severalmanagers")
                     Dim sbOwners As New StringBuilder
-                    For Each owner As User In stepItem.StepOwners
+                    For Each owner As Global.DrataVia.Objects.User In stepItem.StepOwners
                         sbOwners.AppendLine(owner.FullName)
                     Next
                     lblOwners.ToolTip = sbOwners.ToString
@@ -190,7 +190,7 @@ Partial Public Class WFAnalytics
             Dim permiteGestao As Boolean = False
             ' The "u" plus id role is the item owner's personal role. Management needs both
             ' that role and the PermitirGestao setting.
-            If (Security.IsInRoles("u" & requestDetailItem.ItemOwner.Id.ToString())) AndAlso ItemConfig.PermitirGestao Then
+            If (AccessManagement.Security.IsInRoles("u" & requestDetailItem.ItemOwner.Id.ToString())) AndAlso ItemConfig.PermitirGestao Then
 
                 If requestDetailItem.IsActive Then
                     permiteGestao = True
@@ -236,7 +236,7 @@ Partial Public Class WFAnalytics
 
             ' These buttons are only ever switched on per row, after AjustaBotoes has hidden
             ' them. One qualifying row is enough to show them for the whole grid.
-            If (Security.IsInRoles("u" & requestDetailItem.ItemOwner.Id.ToString()) AndAlso requestDetailItem.IsActive) Then
+            If (AccessManagement.Security.IsInRoles("u" & requestDetailItem.ItemOwner.Id.ToString()) AndAlso requestDetailItem.IsActive) Then
                 btndelitems.Visible = ItemConfig.PermitirExclusao
             End If
             If (permiteGestao) Then
@@ -260,7 +260,7 @@ Partial Public Class WFAnalytics
                     If requestDetailItem.StepAssignedUsers.Count > 1 Then
                         lblOwners.Text = MngGlossary.GetText("severalresponsables")
                         Dim sbOwners As New StringBuilder
-                        For Each owner As User In requestDetailItem.StepAssignedUsers
+                        For Each owner As Global.DrataVia.Objects.User In requestDetailItem.StepAssignedUsers
                             sbOwners.AppendLine(owner.FullName)
                         Next
                         lblOwners.ToolTip = sbOwners.ToString
@@ -375,7 +375,7 @@ Partial Public Class WFAnalytics
         Catch ex As Exception
             ' Any failure is logged and binding goes on with the next row. This row may be
             ' left partly filled.
-            Events.Raise(EventTypes.Error, "WFAnalytics.Requests_ItemDataBound", ex.Message.ToString, EventCodes.ExecErrors, Nothing)
+            Monitoring.Events.Raise(EventTypes.Error, "WFAnalytics.Requests_ItemDataBound", ex.Message.ToString, EventCodes.ExecErrors, Nothing)
         End Try
     End Sub
     ''' <summary>
@@ -387,7 +387,7 @@ Partial Public Class WFAnalytics
         If itemInfo.IsActive Then
             Dim users As String = String.Empty
             If itemInfo.StepAssignedUsers IsNot Nothing AndAlso itemInfo.StepAssignedUsers.Count > 0 Then
-                For Each user As User In itemInfo.StepAssignedUsers
+                For Each user As Global.DrataVia.Objects.User In itemInfo.StepAssignedUsers
                     ' The assigned users become a role list, for example ids 5 and 9 give
                     ' "u5;u9;". IsInRoles then checks the current user against it.
                     users &= "u" & user.Id.ToString() & ";"
@@ -399,7 +399,7 @@ Partial Public Class WFAnalytics
                 ' gets step management only.
                 If isAdmin Then
                     options &= String.Format("&PROCESSMGMNT={0}&STEPMGMNT={1}", Encryption.EncNumber(itemInfo.ItemWorkflowId), Encryption.EncNumber(itemInfo.StepId))
-                ElseIf Security.IsInRoles(users) Then
+                ElseIf AccessManagement.Security.IsInRoles(users) Then
                     options &= String.Format("&STEPMGMNT={0}", Encryption.EncNumber(itemInfo.StepId))
                 End If
             End If
@@ -528,7 +528,7 @@ Partial Public Class WFAnalytics
             btndetach.Visible = False
             btnfinishitems.Visible = False
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "WFAnalytics.AjustaBotoes", ex.Message.ToString, EventCodes.ExecErrors, Nothing)
+            Monitoring.Events.Raise(EventTypes.Error, "WFAnalytics.AjustaBotoes", ex.Message.ToString, EventCodes.ExecErrors, Nothing)
         End Try
     End Sub
 

@@ -70,7 +70,7 @@ Partial Public Class WFAreaTrabalho
             ' Any action other than -1 shows only the heading. This check comes before the sign-in
             ' check, so it also applies when no user is signed in.
             If Settings.Request.Action <> -1 Then
-                Me.Controls.Add(New LiteralControl(String.Format("<H2>{0}</H2>", MngGlossary.GetText("zworkspace").ToUpper)))
+                Me.Controls.Add(New LiteralControl(String.Format("<H2>{0}</H2>", Services.MngGlossary.GetText("zworkspace").ToUpper)))
                 pnlAreaTrabalho.Visible = False
                 pnlBusca.Visible = False
                 Exit Sub
@@ -83,7 +83,7 @@ Partial Public Class WFAreaTrabalho
             End If
 
             ' The license is checked only on the first load, so postbacks skip it.
-            If Not Page.IsPostBack AndAlso Manager.IsFeatureLicensed("9F44E6EE-87D0-420f-BDE5-F66F345AE2D3") = False Then
+            If Not Page.IsPostBack AndAlso SELVILOR.License.Manager.IsFeatureLicensed("9F44E6EE-87D0-420f-BDE5-F66F345AE2D3") = False Then
                 Me.HideMe()
                 Monitoring.Events.Raise(Monitoring.EventTypes.EventLog, "WFWorkflow Runtime", "License not found for WFWorkflow Runtime", Monitoring.EventCodes.LicenseNotFound, Nothing)
                 Exit Sub
@@ -164,8 +164,8 @@ Partial Public Class WFAreaTrabalho
             btnBuscaAdv.Text = String.Format(Glossary.GetText("search"), "")
             btnexecute.Text = MyBase.GetText("run")
 
-            lnkRefresh.Text = MngGlossary.GetText("refresh")
-            lnkRefresh.ToolTip = MngGlossary.GetText("refresh")
+            lnkRefresh.Text = Services.MngGlossary.GetText("refresh")
+            lnkRefresh.ToolTip = Services.MngGlossary.GetText("refresh")
             lnkCustomizar.Text = MyBase.GetText("custom")
             lnkCustomizar.ToolTip = MyBase.GetText("custom")
             lnkCustomizar.NavigateUrl = $"javascript:OpenCustom{Me.ID}()"
@@ -247,10 +247,10 @@ Partial Public Class WFAreaTrabalho
             ScriptUpdateBuilder.AppendLine("{")
             ' Glossary texts are placed inside single quotes without escaping, so they must not
             ' contain an apostrophe or a line break.
-            ScriptUpdateBuilder.Append(String.Format("        return confirm('{0}')", String.Format(Glossary.GetText("msgsuremp", Nothing), MngGlossary.GetText("items").ToLower)))
+            ScriptUpdateBuilder.Append(String.Format("        return confirm('{0}')", String.Format(Glossary.GetText("msgsuremp", Nothing), Services.MngGlossary.GetText("items").ToLower)))
             ScriptUpdateBuilder.AppendLine()
             ScriptUpdateBuilder.AppendLine("    } else {")
-            ScriptUpdateBuilder.Append(String.Format("        alert('{0}');", MngGlossary.GetText("selectitem")))
+            ScriptUpdateBuilder.Append(String.Format("        alert('{0}');", Services.MngGlossary.GetText("selectitem")))
             ScriptUpdateBuilder.Append("        return false;")
             ScriptUpdateBuilder.AppendLine()
             ScriptUpdateBuilder.Append("    }")
@@ -362,13 +362,13 @@ Partial Public Class WFAreaTrabalho
             ' Precedence matters: a Historic filter always wins, and any filter other than
             ' AllCases forces Tasks before the list type is looked at. Requests and Both only
             ' apply under AllCases. For example, AllCases with Requests gives Historico.
-            If FilterType = Constantes.FilterType.Historic Then
+            If FilterType = Objects.Constantes.FilterType.Historic Then
                 myConfig.AcaoInicial = Objects.AreadeTrabalho.TipoAcaoInicial.Historico
-            ElseIf OpenItemType = Constantes.ListType.Tasks OrElse FilterType <> Constantes.FilterType.AllCases Then
+            ElseIf OpenItemType = Objects.Constantes.ListType.Tasks OrElse FilterType <> Objects.Constantes.FilterType.AllCases Then
                 myConfig.AcaoInicial = Objects.AreadeTrabalho.TipoAcaoInicial.Tarefas
-            ElseIf OpenItemType = Constantes.ListType.Requests Then
+            ElseIf OpenItemType = Objects.Constantes.ListType.Requests Then
                 myConfig.AcaoInicial = Objects.AreadeTrabalho.TipoAcaoInicial.Historico
-            ElseIf OpenItemType = Constantes.ListType.Both Then
+            ElseIf OpenItemType = Objects.Constantes.ListType.Both Then
                 myConfig.AcaoInicial = Objects.AreadeTrabalho.TipoAcaoInicial.Ambos
             End If
             Me.ItemConfig = myConfig

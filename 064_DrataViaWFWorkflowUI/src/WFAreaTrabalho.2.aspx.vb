@@ -188,7 +188,7 @@ Partial Class WFAreaTrabalho
             returnitens = "?LOTEINFO=" + Encryption.EncQueryStr(returnitens)
             ScriptManager.RegisterStartupScript(Me.pnlAreaTrabalho, Me.pnlAreaTrabalho.GetType(), "ProcessBatch", String.Format("ProcessBatch('{0}','{1}');", returnitens, Encryption.EncNumber(Me.LorvavexLoader.GetConfigId())), True)
         Else
-            ScriptManager.RegisterStartupScript(Me.pnlAreaTrabalho, Me.pnlAreaTrabalho.GetType(), "ErrorMsg", String.Format("alert('{0}');", MngGlossary.GetText("selectitem")), True)
+            ScriptManager.RegisterStartupScript(Me.pnlAreaTrabalho, Me.pnlAreaTrabalho.GetType(), "ErrorMsg", String.Format("alert('{0}');", Services.MngGlossary.GetText("selectitem")), True)
         End If
         ' The list is rebound whatever the number of selected rows.
         Me.BindList(False)

@@ -119,21 +119,21 @@ Partial Class WFAreaTrabalho
 #Region " Agrupamento "
 
     Private Sub rptProcessos_ItemDataBound(ByVal sender As Object, ByVal e As RepeaterItemEventArgs) Handles rptProcessos.ItemDataBound
-        BindTiles(sender, e, "lnkProcesso", "PROCESS", MngGlossary.GetText("processes"))
+        BindTiles(sender, e, "lnkProcesso", "PROCESS", Services.MngGlossary.GetText("processes"))
 
         ' Controls(0).Controls(0) is the header item. It must contain this Literal, or lbl is
         ' Nothing and setting Text throws. This runs again for every bound row.
         Dim lbl = TryCast(rptProcessos.Controls(0).Controls(0).FindControl("rptprocessosfathername"), Literal)
-        lbl.Text = MngGlossary.GetText("processes")
+        lbl.Text = Services.MngGlossary.GetText("processes")
 
     End Sub
 
     Private Sub rptSLAProc_ItemDataBound(ByVal sender As Object, ByVal e As RepeaterItemEventArgs) Handles rptSLAProc.ItemDataBound
-        BindTiles(sender, e, "lnkSLAProcesso", "SLAPROCESS", MngGlossary.GetText("processsla"))
+        BindTiles(sender, e, "lnkSLAProcesso", "SLAPROCESS", Services.MngGlossary.GetText("processsla"))
     End Sub
 
     Private Sub rptSLAStep_ItemDataBound(ByVal sender As Object, ByVal e As RepeaterItemEventArgs) Handles rptSLAStep.ItemDataBound
-        BindTiles(sender, e, "lnkSLAEtapa", "SLASTEP", MngGlossary.GetText("stepssla"))
+        BindTiles(sender, e, "lnkSLAEtapa", "SLASTEP", Services.MngGlossary.GetText("stepssla"))
     End Sub
 
 
@@ -157,14 +157,14 @@ Partial Class WFAreaTrabalho
         BindTiles(sender, e, "lnkField", "FIELD", TituloCampo)
 
         Dim lbl = TryCast(rptFields.Controls(0).Controls(0).FindControl("rptfieldsfathername"), Literal)
-        lbl.Text = MngGlossary.GetText("fields")
+        lbl.Text = Services.MngGlossary.GetText("fields")
     End Sub
 
     Private Sub rptMarker_ItemDataBound(ByVal sender As Object, ByVal e As RepeaterItemEventArgs) Handles rptMarker.ItemDataBound
         BindTiles(sender, e, "lnkMarker", "MARKER", ItemConfig.AgruparMarcador)
 
         Dim lbl = TryCast(rptMarker.Controls(0).Controls(0).FindControl("rptmarkerfathername"), Literal)
-        lbl.Text = MngGlossary.GetText("markers")
+        lbl.Text = Services.MngGlossary.GetText("markers")
     End Sub
 
     Private Sub BindTiles(sender As Object, e As RepeaterItemEventArgs, linkFieldName As String, filterName As String, filtertitle As String)

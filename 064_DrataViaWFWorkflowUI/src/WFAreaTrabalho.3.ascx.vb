@@ -139,9 +139,9 @@ Partial Public Class WFAreaTrabalho
             AdjustColumnProvidersVisibility(grdListagem, params.ListType)
 
             params.TamanhodaPagina = Me.ItemConfig.TamanhodaPagina
-            Dim totalRecords As Integer = Count(params)
+            Dim totalRecords As Integer = Services.Listagens.AreadeTrabalho.Count(params)
 
-            Dim completeList As IEnumerable(Of WFWorkflow.Objects.Listagem.Item) = List(params)
+            Dim completeList As IEnumerable(Of WFWorkflow.Objects.Listagem.Item) = Services.Listagens.AreadeTrabalho.List(params)
 
             CheckOpenOnLoad(completeList)
 
@@ -208,7 +208,7 @@ Partial Public Class WFAreaTrabalho
                             params.MaximumRows = 0
                             params.StartRowIndex = 0
 
-                            Dim grupos = List(params)
+                            Dim grupos = Services.Listagens.AreadeTrabalho.List(params)
                             InicializaAgrupamentos(grupos)
                             Exit Sub
                         Else

@@ -346,45 +346,45 @@ Partial Public Class WFAreaTrabalho
 
     Private Sub grdListagem_ItemCommand(ByVal sender As Object, ByVal e As Telerik.Web.UI.GridCommandEventArgs) Handles grdListagem.ItemCommand
 
-        Dim item As EtapaItem
+        Dim item As Objects.EtapaItem
 
         If e.CommandName = "ADDTAG" Then
 
 
-            item = ItemProcesso.EtapaItem.GetInfo(CInt(e.CommandArgument), Nothing)
+            item = Services.ItemProcesso.EtapaItem.GetInfo(CInt(e.CommandArgument), Nothing)
 
             If item IsNot Nothing Then
                 ' UserPriority 1 marks the item and 0 removes the mark.
                 item.UserPriority = 1S
-                ItemProcesso.EtapaItem.Update(item)
+                Services.ItemProcesso.EtapaItem.Update(item)
                 BindList(False)
             End If
 
         ElseIf e.CommandName = "REMOVETAG" Then
 
-            item = ItemProcesso.EtapaItem.GetInfo(CInt(e.CommandArgument), Nothing)
+            item = Services.ItemProcesso.EtapaItem.GetInfo(CInt(e.CommandArgument), Nothing)
 
             If item IsNot Nothing Then
                 item.UserPriority = 0S
-                ItemProcesso.EtapaItem.Update(item)
+                Services.ItemProcesso.EtapaItem.Update(item)
                 BindList(False)
             End If
 
         ElseIf e.CommandName = "ATTACH" Then
 
-            item = ItemProcesso.EtapaItem.GetInfo(CInt(e.CommandArgument), Nothing)
+            item = Services.ItemProcesso.EtapaItem.GetInfo(CInt(e.CommandArgument), Nothing)
 
             If item IsNot Nothing Then
                 ' Attaching links the step to the current user. Detaching goes through the engine
                 ' instead.
                 item.UsuVinculado = UserInfoManager.CurrentUser.Id
-                ItemProcesso.EtapaItem.Update(item)
+                Services.ItemProcesso.EtapaItem.Update(item)
                 BindList(False)
             End If
 
         ElseIf e.CommandName = "DETACH" Then
 
-            item = ItemProcesso.EtapaItem.GetInfo(CInt(e.CommandArgument), Nothing)
+            item = Services.ItemProcesso.EtapaItem.GetInfo(CInt(e.CommandArgument), Nothing)
 
             If item IsNot Nothing Then
 

@@ -101,7 +101,7 @@ Partial Public Class WFAreaTrabalho
                                                   d))
                 Next
                 tempdrop.CssClass = "decisoes-select"
-                tempdrop.Width = WebControls.Unit.Percentage(100)
+                tempdrop.Width = System.Web.UI.WebControls.Unit.Percentage(100)
                 ' A step with no decisions shows no dropdown instead of an empty one.
                 If tempdrop.Items.Count = 0 Then
                     tempdrop.Visible = False

@@ -87,7 +87,7 @@ Partial Public Class WFAreaTrabalho
 
         Catch ex As Exception
             ' The error is reported and not rethrown, so the export click still continues.
-            Raise(EventTypes.Error, "WFAreaTrabalho.BindList", ex.Message.ToString, EventCodes.WFModulosSelect, Nothing)
+            Monitoring.Events.Raise(EventTypes.Error, "WFAreaTrabalho.BindList", ex.Message.ToString, EventCodes.WFModulosSelect, Nothing)
         End Try
     End Sub
     Private Sub btnexportHistory_Click(sender As Object, e As EventArgs) Handles btnexportHistory.Click

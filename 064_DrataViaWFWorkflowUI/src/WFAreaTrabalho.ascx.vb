@@ -27,37 +27,7 @@ Partial Public Class WFAreaTrabalho
 
 #Region "Serialization Classes"
 
-    ''' <summary>
-    ''' Snapshot of the control's state. The same instance is returned as view state and also
-    ''' stored in the per-user cache, so every property type has to stay serializable for both.
-    ''' </summary>
-    <Serializable>
-    Private Class AreaTrabalhoState
-
-
-        Public Property Inicializado As Boolean
-        Public Property BaseState As [Object]
-        Public Property ItemConfig As AreadeTrabalho.Configuracao
-        Public Property CurrentItemType As String
-        Public Property CurrentProcessId As Integer
-
-        Public Property CurrentParentSelected As Integer
-        Public Property SortField As String
-        Public Property LastAction As String
-
-        Public Property MostrarResumo As Boolean
-
-        Public Property ListFilters As Dictionary(Of String, String)
-
-        Public Property TilesNames As IList(Of Listagem.ItemAgrupador)
-
-        Public Property ListType As Constantes.ListType
-        Public Property FilterType As Constantes.FilterType
-
-
-
-
-    End Class
+    ' AreaTrabalhoState (the control's state snapshot) stands once, in WFAreaTrabalho.2.aspx.vb.
 
 
 #End Region
@@ -77,11 +47,11 @@ Partial Public Class WFAreaTrabalho
         End Set
     End Property
 
-    Private Property ItemConfig As AreadeTrabalho.Configuracao
+    Private Property ItemConfig As Objects.AreadeTrabalho.Configuracao
         Get
             Return _ItemConfig
         End Get
-        Set(ByVal value As AreadeTrabalho.Configuracao)
+        Set(ByVal value As Objects.AreadeTrabalho.Configuracao)
             _ItemConfig = value
         End Set
     End Property
@@ -155,10 +125,10 @@ Partial Public Class WFAreaTrabalho
     ''' </summary>
     Private Function GetStateKey() As String
         Try
-            If (CurrentUser Is Nothing) OrElse (CurrentUser.Id = 0) Then
+            If (ValdaRex.Management.Settings.CurrentUser Is Nothing) OrElse (ValdaRex.Management.Settings.CurrentUser.Id = 0) Then
                 Return String.Empty
             End If
-            Return String.Format("USR:{0}-CTT:{1}", CurrentUser.Id, Me.ID)
+            Return String.Format("USR:{0}-CTT:{1}", ValdaRex.Management.Settings.CurrentUser.Id, Me.ID)
         Catch ex As Exception
             Return String.Empty
         End Try
@@ -563,7 +533,7 @@ Partial Public Class WFAreaTrabalho
 
     Protected WithEvents myTooltipManager As Global.Telerik.Web.UI.RadToolTipManager
 
-    Protected WithEvents LorvavexLoader As Global.DrataVia.ServerControls.LorvavexLoader
+    Protected WithEvents LorvavexLoader As Global.DrataVia.WFWorkflow.UI.LorvavexLoader
 
     Protected WithEvents CustomWindowManager As Global.Telerik.Web.UI.RadWindowManager
 

@@ -124,7 +124,7 @@ Partial Public Class WFAreaTrabalho
 
         Catch ex As Exception
             ' Errors are logged, not rethrown. Repeaters bound before the failure keep their data.
-            Events.Raise(EventTypes.Exception, "WFAreaTrabalho.InicializaBusca", ex.Message.ToString, EventCodes.BusinessException, Nothing)
+            Monitoring.Events.Raise(EventTypes.Exception, "WFAreaTrabalho.InicializaBusca", ex.Message.ToString, EventCodes.BusinessException, Nothing)
         End Try
     End Sub
 

@@ -4,7 +4,7 @@ Imports DrataVia.Library
 Imports DrataVia.ValdaRex
 Imports DrataVia.WFWorkflow.Services
 Public Class WFEstatistica
-   Inherits Modules.Abstraction.ModuleFactory
+   Inherits ModuleFactory
 #Region "Controls"
    Protected WithEvents lblPeriod As Label
    Protected WithEvents ddlPeriod As DropDownList
@@ -126,7 +126,7 @@ Public Class WFEstatistica
 #End Region
 #Region "Page_Load"
    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-       If Management.Settings.Request.Action = ValdaRex.ValueObjects.Request.Actions.Show Then
+       If ValdaRex.Management.Settings.Request.Action = ValdaRex.ValueObjects.RequestSettings.RequestAction.None Then
            ' Anonymous users and users with Id 0 never see the module.
            If Management.Settings.CurrentUser Is Nothing OrElse Management.Settings.CurrentUser.Id = 0 Then
                HideMe()

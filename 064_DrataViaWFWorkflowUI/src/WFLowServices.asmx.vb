@@ -21,15 +21,15 @@ Public Class WFlowServices
     Public Function GetProcessos(knownCategoryValues As String, category As String) As CascadingDropDownNameValue()
         Dim contextKey As Integer = CascadingDropDown.ParseKnownCategoryValuesString(knownCategoryValues)("FullArea")
         Dim values As New List(Of CascadingDropDownNameValue)()
-        If Not Settings.CurrentUser Is Nothing AndAlso Settings.CurrentUser.Id > 0 AndAlso contextKey <> 0 Then
+        If Not ValdaRex.Management.Settings.CurrentUser Is Nothing AndAlso ValdaRex.Management.Settings.CurrentUser.Id > 0 AndAlso contextKey <> 0 Then
             Dim oProcessos As IEnumerable(Of Objects.Processo)
             Select Case category
                 Case "CxEntrada"
-                    oProcessos = Listagens.CaixadeEntrada.ListProcessos(Settings.CurrentUser.Id, contextKey)
+                    oProcessos = Listagens.CaixadeEntrada.ListProcessos(ValdaRex.Management.Settings.CurrentUser.Id, contextKey)
                 Case "CxMeusProcessos"
-                    oProcessos = Listagens.MeusProcessos.ListProcessos(Settings.CurrentUser.Id, contextKey)
+                    oProcessos = Listagens.MeusProcessos.ListProcessos(ValdaRex.Management.Settings.CurrentUser.Id, contextKey)
                 Case "CxObservadores"
-                    oProcessos = Listagens.Observadores.ListProcessos(Settings.CurrentUser.Id, contextKey)
+                    oProcessos = Listagens.Observadores.ListProcessos(ValdaRex.Management.Settings.CurrentUser.Id, contextKey)
                 Case Else
                     oProcessos = Services.Processo.List(contextKey, False)
             End Select
@@ -59,15 +59,15 @@ Public Class WFlowServices
         End If
 
         Dim values As New List(Of CascadingDropDownNameValue)()
-        If Not Settings.CurrentUser Is Nothing AndAlso Settings.CurrentUser.Id > 0 AndAlso contextKey <> 0 Then
+        If Not ValdaRex.Management.Settings.CurrentUser Is Nothing AndAlso ValdaRex.Management.Settings.CurrentUser.Id > 0 AndAlso contextKey <> 0 Then
             Dim oEtapas As IEnumerable(Of EtapaProcesso)
             Select Case category
                 Case "CxEntrada"
-                    oEtapas = Listagens.CaixadeEntrada.ListEtapas(Settings.CurrentUser.Id, contextKey)
+                    oEtapas = Listagens.CaixadeEntrada.ListEtapas(ValdaRex.Management.Settings.CurrentUser.Id, contextKey)
                 Case "CxMeusProcessos"
-                    oEtapas = Listagens.MeusProcessos.ListEtapas(Settings.CurrentUser.Id, contextKey)
+                    oEtapas = Listagens.MeusProcessos.ListEtapas(ValdaRex.Management.Settings.CurrentUser.Id, contextKey)
                 Case "CxObservadores"
-                    oEtapas = Listagens.Observadores.ListEtapas(Settings.CurrentUser.Id, contextKey)
+                    oEtapas = Listagens.Observadores.ListEtapas(ValdaRex.Management.Settings.CurrentUser.Id, contextKey)
                 Case Else
                     oEtapas = Services.Processo.Configuration.Etapa.List(contextKey)
             End Select

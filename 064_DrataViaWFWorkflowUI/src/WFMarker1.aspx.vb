@@ -260,7 +260,7 @@ Partial Public Class WFMarker1
     ''' then hidden, so import is offered only while the report has none.
     ''' </summary>
     Private Sub RestoreValues()
-        Me.Configuracao = Markers.GetMarkerConfiguration(Me.ContentId)
+        Me.Configuracao = Listagens.Markers.GetMarkerConfiguration(Me.ContentId)
 
         BindProcessos(True)
         BindFiltros()
@@ -304,7 +304,7 @@ Partial Public Class WFMarker1
             Return
         End If
 
-        Markers.SaveInfo(Configuracao)
+        Listagens.Markers.SaveInfo(Configuracao)
         CacheManagement.ClearAllCache("MARKERLIST")
 
         Me.EditorManager1.CloseRefresh()
@@ -336,7 +336,7 @@ Partial Public Class WFMarker1
     ''' The confirmation prompt is attached in TrataRegionalization.
     ''' </summary>
     Private Sub btnForceUpdate_Click(sender As Object, e As EventArgs) Handles btnForceUpdate.Click
-        Markers.UpdateReportData(Configuracao)
+        Listagens.Markers.UpdateReportData(Configuracao)
 
         ScriptManager.RegisterStartupScript(pnlExecute, pnlExecute.GetType(), "FORCEUPDATE", $"alert('{GetText("mkrupdcomp")}');", True)
     End Sub
@@ -345,11 +345,11 @@ Partial Public Class WFMarker1
         ' ContentId is padded to at least two digits: 7 gives MarkerConfig_07.xml, 123 gives
         ' MarkerConfig_123.xml. Each content id always reuses the same file.
         Dim filePath As String = String.Format("{0}WFWorkflow/MarkerConfig_{1}.xml", ValdaRex.Management.Settings.AppSettings.Paths.AppData, Me.ContentId.ToString("00"))
-        Dim dataStream As String = Markers.GetSerializedConfig(Me.ContentId)
+        Dim dataStream As String = Listagens.Markers.GetSerializedConfig(Me.ContentId)
 
         ' Reloaded from storage to read the process list; this also replaces the configuration
         ' held in view state, so unsaved edits on the page are dropped.
-        Configuracao = Markers.GetMarkerConfiguration(Me.ContentId)
+        Configuracao = Listagens.Markers.GetMarkerConfiguration(Me.ContentId)
         For Each processoId As Integer In Configuracao.Processos
             Dim pInfo As Objects.Processo = Services.Processo.GetInfo(processoId)
             If pInfo IsNot Nothing Then
@@ -383,11 +383,11 @@ Partial Public Class WFMarker1
 
         ' UpdateProcessIds returns Nothing on any failure, and then nothing is saved.
         If Not String.IsNullOrWhiteSpace(dataStream) Then
-            Dim importedConfig As Configuracao = Markers.DeserializeConfig(dataStream)
+            Dim importedConfig As Configuracao = Listagens.Markers.DeserializeConfig(dataStream)
             importedConfig.ContentId = Me.ContentId
             ' Saved right away under the current ContentId, without waiting for OK; the page then
             ' reloads from storage.
-            Markers.SaveInfo(importedConfig)
+            Listagens.Markers.SaveInfo(importedConfig)
 
             RestoreValues()
         End If
@@ -406,10 +406,10 @@ Partial Public Class WFMarker1
                 Throw New Exception("Serialized config is empty!")
             End If
 
-            Dim configDocuemnt As New Xml.XmlDocument
+            Dim configDocuemnt As New System.Xml.XmlDocument
             configDocuemnt.LoadXml(serializedConfig)
 
-            Dim processList As Xml.XmlNodeList = configDocuemnt.SelectNodes("/MARKERLIST/PROCESSO")
+            Dim processList As System.Xml.XmlNodeList = configDocuemnt.SelectNodes("/MARKERLIST/PROCESSO")
 
             ' validacoes de base...
             If Configuracao.Processos IsNot Nothing AndAlso Configuracao.Processos.Count = processList.Count Then
@@ -419,7 +419,7 @@ Partial Public Class WFMarker1
                 ' When the counts match, file processes are mapped to the current ones by
                 ' position, nth to nth, whatever id or "id|identifier" they carry. Example: file
                 ' entries "12|PA" and "15|PB" with current processes [40, 41] become 40 and 41.
-                For Each processoNode As Xml.XmlNode In processList
+                For Each processoNode As System.Xml.XmlNode In processList
                     Dim oldProcessoId As String = processoNode.Attributes("ProcessoId").Value
                     ' The replacement is textual and matches only the exact form <PROCESSO
                     ' ProcessoId="..." />, the form the export writes; any other spacing or
@@ -436,7 +436,7 @@ Partial Public Class WFMarker1
             Dim lista As IEnumerable(Of Objects.Processo) = Services.Processo.List(0, False)
 
             ' trata cada campo na lista de processos. se ele achou, atualiza O XML
-            For Each processoNode As Xml.XmlNode In processList
+            For Each processoNode As System.Xml.XmlNode In processList
                 Dim oldProcessoId As String = processoNode.Attributes("ProcessoId").Value
                 ' An "id|identifier" entry with no local identifier match is left unchanged in the
                 ' text.
@@ -1075,7 +1075,7 @@ Partial Public Class WFMarker1
     ''' Markers.IsSensibleDataSource flags them.
     ''' </summary>
     Private Function HasUndefinedType(identifier As String) As Boolean
-        If Markers.IsSensibleDataSource(identifier) Then Return False
+        If Listagens.Markers.IsSensibleDataSource(identifier) Then Return False
 
         If identifier.StartsWith("DATA") OrElse
         identifier.StartsWith("ITEM:ITEMPARAM") Then Return True
@@ -1621,7 +1621,7 @@ Partial Public Class WFMarker1
 
         ddlAgrupamento.Items.Add(GetListItem(GetText("msgnonem"), "NONE"))
 
-        Dim Campos = Markers.RemoveUngroupableFields(Configuracao.Campos)
+        Dim Campos = Listagens.Markers.RemoveUngroupableFields(Configuracao.Campos)
 
         ' carrega dropdown com todos os campos
         For Each campo As CampoListagem In (From c In Campos Select c).OrderBy(Function(c) c.NomeCampo)

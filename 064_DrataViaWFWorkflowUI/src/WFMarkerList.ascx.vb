@@ -142,7 +142,7 @@ Partial Class WFMarkerList
     End Property
 
     Private columnFormats As New Dictionary(Of String, MarkerList.TipoFormato)
-    Private listSlas As IEnumerable(Of EtapaSla)
+    Private listSlas As IEnumerable(Of Objects.EtapaSla)
 #End Region
 
 
@@ -186,10 +186,10 @@ Partial Class WFMarkerList
 
             Me.DataListInitialized = True
 
-            Me.grdLista.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("norecords")
+            Me.grdLista.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("norecords")
             Me.grdLista.PagerStyle.Mode = GridPagerMode.NumericPages
-            Me.grdLista.PagerStyle.PagerTextFormat = MngGlossary.GetText("publicpager")
-            Me.grdLista.SortingSettings.SortToolTip = MngGlossary.GetText("clicksort")
+            Me.grdLista.PagerStyle.PagerTextFormat = Services.MngGlossary.GetText("publicpager")
+            Me.grdLista.SortingSettings.SortToolTip = Services.MngGlossary.GetText("clicksort")
             Me.grdLista.AutoGenerateColumns = False
             Me.grdLista.Columns.Clear()
 
@@ -281,7 +281,7 @@ Partial Class WFMarkerList
                 End If
             End If
 
-            Me.grdLista.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("norecords")
+            Me.grdLista.MasterTableView.NoMasterRecordsText = Services.MngGlossary.GetText("norecords")
 
         End If
 
@@ -359,12 +359,12 @@ Partial Class WFMarkerList
 
 
         Dim itens = Listagens.Markers.ListDetailed(Me.MarkerConfig, FiltrosListagem, PageSize, PageOffset)
-        listSlas = Processo.Configuration.SLA.List
+        listSlas = Services.Processo.Configuration.SLA.List
         Me.grdLista.DataSource = itens
         Me.grdLista.DataBind()
 
         If itens IsNot Nothing AndAlso itens.Any() Then
-            lblReportDate.Text = MngGlossary.GetText("updatedon") & " " & Me.GetMarkerParent().GetCacheDate(itens.First().CacheCreationDate)
+            lblReportDate.Text = Services.MngGlossary.GetText("updatedon") & " " & Me.GetMarkerParent().GetCacheDate(itens.First().CacheCreationDate)
 
             lblReportDate.ToolTip = Me.GetMarkerParent().CacheToolTip
         End If
@@ -442,7 +442,7 @@ Partial Class WFMarkerList
                                     If Not stepitem.AttUserId = 0 Then
                                         lblStep.Text = sep & Services.Tools.GetUserName(stepitem.AttUserId)
                                     Else
-                                        lblStep.Text = sep & MngGlossary.GetText("notattached")
+                                        lblStep.Text = sep & Services.MngGlossary.GetText("notattached")
 
                                         myTooltipManager.TargetControls.Add(lblItemAttClientID, $"{ItemRow.ItemWorkflowId}|{stepitem.StepItemId}", True)
 
@@ -460,7 +460,7 @@ Partial Class WFMarkerList
                                     If Not stepitem.AttUserId = 0 Then
                                         attachedUsers.Append(Services.Tools.GetUserName(stepitem.AttUserId))
                                     Else
-                                        attachedUsers.Append(MngGlossary.GetText("notattached"))
+                                        attachedUsers.Append(Services.MngGlossary.GetText("notattached"))
                                         If lbl IsNot Nothing Then
                                             myTooltipManager.TargetControls.Add(lbl.ClientID, $"{ItemRow.ItemWorkflowId}|{stepitem.StepItemId}", True)
                                         End If
@@ -507,7 +507,7 @@ Partial Class WFMarkerList
                         Dim etapaSLACol = grdLista.Columns.FindByUniqueName("ITEM_ETAPASLA")
                         If ItemRow.StepItems IsNot Nothing AndAlso ItemRow.StepItems.Any() Then
                             If ItemRow.StepItems.Count = 1 Then
-                                Dim currentSLA As EtapaSla = listSlas.FirstOrDefault(Function(x) x.Id = ItemRow.StepItems.First().stepSLA)
+                                Dim currentSLA As Objects.EtapaSla = listSlas.FirstOrDefault(Function(x) x.Id = ItemRow.StepItems.First().stepSLA)
                                 If currentSLA IsNot Nothing Then
                                     If Tools.IsNewTemplate() Then
                                         CType(e.Item, TableRow).Cells(etapaSLACol.OrderIndex).Attributes.Add("style", $"color:{currentSLA.Cor} !important;--sla-bg:{RGBAConverter(ColorTranslator.FromHtml(currentSLA.Cor)).ToLower()};")
@@ -522,7 +522,7 @@ Partial Class WFMarkerList
                                 Dim stepSlaItems As New StringBuilder()
                                 stepSlaItems.AppendLine("<table width=""100%"">")
                                 For Each item In ItemRow.StepItems
-                                    Dim currentSLA As EtapaSla = listSlas.FirstOrDefault(Function(x) x.Id = item.stepSLA)
+                                    Dim currentSLA As Objects.EtapaSla = listSlas.FirstOrDefault(Function(x) x.Id = item.stepSLA)
                                     stepSlaItems.Append("<tr><td class=""itemsladaetapa"" style=""border-width: 0px !important;margin: 0px !important;padding: 0px !important;"" ")
                                     If currentSLA IsNot Nothing Then
                                         If Tools.IsNewTemplate() Then
@@ -551,7 +551,7 @@ Partial Class WFMarkerList
                         If Not String.IsNullOrWhiteSpace(ItemRow.FinishedText) Then
                             CType(e.Item, TableRow).Cells(finishedCol.OrderIndex).Text = ItemRow.FinishedText
                         Else
-                            CType(e.Item, TableRow).Cells(finishedCol.OrderIndex).Text = IIf(ItemRow.Finished, MngGlossary.GetText("finished"), MngGlossary.GetText("notfinished"))
+                            CType(e.Item, TableRow).Cells(finishedCol.OrderIndex).Text = IIf(ItemRow.Finished, Services.MngGlossary.GetText("finished"), Services.MngGlossary.GetText("notfinished"))
                         End If
                 End Select
 
@@ -566,7 +566,7 @@ Partial Class WFMarkerList
                 Dim popUpDetails As String = String.Format("javascript:LoadItemPopUp('{0}','{1}','','{2}');", Library.Encryption.EncNumber(ItemRow.ItemWorkflowId), Library.Encryption.EncNumber(ItemRow.ProcessId), Library.Encryption.EncNumber(Me.PopUpConfigId))
 
                 If Not Me.MarkerConfig.Campos.Where(Function(campo) campo.Formato = TipoFormato.LinkItem).Select(Function(campo) campo).Any Then
-                    CType(e.Item, WebControls.WebControl).Attributes.Add("onClick", popUpDetails)
+                    CType(e.Item, System.Web.UI.WebControls.WebControl).Attributes.Add("onClick", popUpDetails)
                 Else
                     For cellPos As Integer = 2 To CType(e.Item, TableRow).Cells.Count - 1
                         Dim fieldCol As GridBoundColumn = TryCast(grdLista.Columns(cellPos - 2), GridBoundColumn)

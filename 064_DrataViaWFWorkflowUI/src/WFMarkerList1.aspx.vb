@@ -151,14 +151,14 @@ Public Class WFMarkerList1
     End Sub
 
     Private Sub TrataRegionalization()
-        btnExport.Text = MngGlossary.GetText("export")
-        btnExportCSV.Text = MngGlossary.GetText("exportcsv")
+        btnExport.Text = Services.MngGlossary.GetText("export")
+        btnExportCSV.Text = Services.MngGlossary.GetText("exportcsv")
 
         btnExport.Visible = MarkerConfig.AllowExport
         btnExportCSV.Visible = MarkerConfig.AllowExport
 
-        lblNoItemsFound.Text = MngGlossary.GetText("norecords")
-        lblExecuting.Text = MngGlossary.GetText("reportExecuting")
+        lblNoItemsFound.Text = Services.MngGlossary.GetText("norecords")
+        lblExecuting.Text = Services.MngGlossary.GetText("reportExecuting")
     End Sub
 
     Private Sub btnExport_Click(sender As Object, e As EventArgs) Handles btnExport.Click

@@ -198,7 +198,7 @@ Partial Public Class WFPainel
                 Return
             End If
             ' While any portal action other than None is in progress, the panel does nothing more.
-            If DrataVia.ValdaRex.Management.Settings.Request.Action <> DrataVia.ValdaRex.Enumerators.Actions.None Then
+            If DrataVia.ValdaRex.Management.Settings.Request.Action <> DrataVia.ValdaRex.ValueObjects.RequestSettings.RequestAction.None Then
                 Return
             End If
             ' An anonymous user or a user with Id 0 gets no panel.

@@ -82,7 +82,7 @@ Public Class WFPainelTiles
     Private ReadOnly Property ManagedItems As IEnumerable(Of PainelControleResumo)
         Get
             If _ManagedItems Is Nothing Then
-                _ManagedItems = PainelControle.ListUserManagedProcesses()
+                _ManagedItems = Services.Listagens.PainelControle.ListUserManagedProcesses()
             End If
             Return _ManagedItems
         End Get
@@ -127,8 +127,8 @@ Public Class WFPainelTiles
         txtSearchText.Attributes.Add("placeholder", Domain.MngGlossary.GetText("searchWorkflowItems"))
         tooltipAttached.Text = Domain.MngGlossary.GetText("tooltipAttached")
         tooltipUnbound.Text = Domain.MngGlossary.GetText("tooltipUnbound")
-        tooltipAttachedLbl.Text = MngGlossary.GetText("attacheditems")
-        tooltipUnboundLbl.Text = MngGlossary.GetText("unattached")
+        tooltipAttachedLbl.Text = Services.MngGlossary.GetText("attacheditems")
+        tooltipUnboundLbl.Text = Services.MngGlossary.GetText("unattached")
     End Sub
 
     Public Sub Refresh()
@@ -198,7 +198,7 @@ Public Class WFPainelTiles
             If _ProcessUserData Is Nothing Then
                 ' This is cached per request with the filters in effect at first access. It is not
                 ' kept in ViewState.
-                _ProcessUserData = PainelControle.ListUserData(UserManagedProcesses, UserManagedSteps, "PROCESS")
+                _ProcessUserData = Services.Listagens.PainelControle.ListUserData(UserManagedProcesses, UserManagedSteps, "PROCESS")
             End If
             Return _ProcessUserData
         End Get
@@ -209,7 +209,7 @@ Public Class WFPainelTiles
     Private ReadOnly Property StepUserData As IEnumerable(Of PainelControleResumoUser)
         Get
             If _StepUserData Is Nothing Then
-                _StepUserData = PainelControle.ListUserData(UserManagedProcesses, UserManagedSteps, "STEP")
+                _StepUserData = Services.Listagens.PainelControle.ListUserData(UserManagedProcesses, UserManagedSteps, "STEP")
             End If
             Return _StepUserData
         End Get
@@ -228,24 +228,24 @@ Public Class WFPainelTiles
         phProcesses.Visible = True
         ' This default stays when the query returns no rows.
         litProcessCount.Text = "0"
-        Dim processList = PainelControle.ListProcessData(Me.UserManagedProcesses, Me.UserManagedSteps, Me.CurrentProcess = 0).Select(Function(p) New With {
+        Dim processList = Services.Listagens.PainelControle.ListProcessData(Me.UserManagedProcesses, Me.UserManagedSteps, Me.CurrentProcess = 0).Select(Function(p) New With {
             .Id = p.ProcessId,
             .IsSelected = If(Me.CurrentProcess = p.ProcessId, "selected", ""),
             .IsStopped = If(p.ProcessId < 1, "stopped", ""),
             .ViewMode = GetViewMode(p),
             .Name = p.ProcessName,
             .ItemsCount = p.ItemsCount,
-            .ItemsCountMsg = MngGlossary.GetText("items").ToLower(),
+            .ItemsCountMsg = Services.MngGlossary.GetText("items").ToLower(),
             .PendenciesCount = p.PendenciesCount,
-            .PendenciesCountMsg = MngGlossary.GetText("pendencies").ToLower(),
+            .PendenciesCountMsg = Services.MngGlossary.GetText("pendencies").ToLower(),
             .SLAPCT = Int(p.OnTimePCT).ToString,
-            .SLAMsg = MngGlossary.GetText("slaontime"),
+            .SLAMsg = Services.MngGlossary.GetText("slaontime"),
             .MostPendenciesUser = GetMaxUserPendencies(p.ProcessId),
-            .MostPendenciesMsg = MngGlossary.GetText("mostpendencies"),
+            .MostPendenciesMsg = Services.MngGlossary.GetText("mostpendencies"),
             .LastCreated = GetLastCreated(p),
-            .LastCreatedMsg = MngGlossary.GetText("lastcreated"),
-            .Watermark = MngGlossary.GetText("process"),
-            .StoppedTitle = If(p.ProcessId < 1, MngGlossary.GetText("stpditems"), String.Empty)
+            .LastCreatedMsg = Services.MngGlossary.GetText("lastcreated"),
+            .Watermark = Services.MngGlossary.GetText("process"),
+            .StoppedTitle = If(p.ProcessId < 1, Services.MngGlossary.GetText("stpditems"), String.Empty)
         })
         If processList?.Any Then
             litProcessCount.Text = processList.Count.ToString
@@ -267,7 +267,7 @@ Public Class WFPainelTiles
         If Me.UserManagedProcesses.Contains(processId) Then
             Dim topUser = Me.ProcessUserData.Where(Function(p) p.ProcessId = processId).Select(Function(p) p).OrderByDescending(Function(p) p.TotalPendenciesCount).FirstOrDefault
             If topUser IsNot Nothing Then
-                Return $"{topUser.UserName} ({topUser.TotalPendenciesCount} {MngGlossary.GetText("pendencies").ToLower()})"
+                Return $"{topUser.UserName} ({topUser.TotalPendenciesCount} {Services.MngGlossary.GetText("pendencies").ToLower()})"
             End If
         End If
         Return String.Empty
@@ -303,7 +303,7 @@ Public Class WFPainelTiles
 
 #Region "ProcessSLA"
 
-    Public ReadOnly Property SLAList As IEnumerable(Of EtapaSla)
+    Public ReadOnly Property SLAList As IEnumerable(Of Objects.EtapaSla)
         Get
             If _SLAList Is Nothing Then
                 _SLAList = DrataVia.WFWorkflow.Services.Processo.Configuration.SLA.List
@@ -311,7 +311,7 @@ Public Class WFPainelTiles
             Return _SLAList
         End Get
     End Property
-    Private _SLAList As IEnumerable(Of EtapaSla) = Nothing
+    Private _SLAList As IEnumerable(Of Objects.EtapaSla) = Nothing
 
     Public ReadOnly Property SLASOk As IEnumerable(Of Integer)
         Get
@@ -335,7 +335,7 @@ Public Class WFPainelTiles
         If Not PanelControl.ShowProcessSLAs Then Exit Sub
         If Not If(ProcessIds?.Any, False) Then Exit Sub
         phProcessSLA.Visible = True
-        Dim processSLAList = PainelControle.ListProcessSLAData(UserManagedProcesses, UserManagedSteps, CurrentProcess = 0)
+        Dim processSLAList = Services.Listagens.PainelControle.ListProcessSLAData(UserManagedProcesses, UserManagedSteps, CurrentProcess = 0)
 
         If processSLAList?.Any Then
             CheckPCT(processSLAList)
@@ -345,10 +345,10 @@ Public Class WFPainelTiles
                                                                    .Color = s.ProcessSLAColor,
                                                                    .FontColor = PanelControl.GetContrastColor(s.ProcessSLAColor),
                                                                    .ItemsCount = s.ItemsCount,
-                                                                   .ItemsCountMsg = MngGlossary.GetText("items").ToLower(),
+                                                                   .ItemsCountMsg = Services.MngGlossary.GetText("items").ToLower(),
                                                                    .PendenciesCount = s.PendenciesCount,
-                                                                   .PendenciesCountMsg = MngGlossary.GetText("pendencies").ToLower(),
-                                                                   .Watermark = MngGlossary.GetText("procsla"),
+                                                                   .PendenciesCountMsg = Services.MngGlossary.GetText("pendencies").ToLower(),
+                                                                   .Watermark = Services.MngGlossary.GetText("procsla"),
                                                                    .IsSelected = If(Me.CurrentProcessSLA = s.ProcessSLAId, "selected", "")})
             rptSLAProc.DataSource = slas
             rptSLAProc.DataBind()
@@ -364,7 +364,7 @@ Public Class WFPainelTiles
         phStepsSLA.Visible = True
         ' This uses ProcessIds, the Abs-normalised ids, rather than the manager-filtered sets used
         ' for process SLAs.
-        Dim stepSLAList = PainelControle.ListStepsSLAData(Me.ProcessIds, Nothing)
+        Dim stepSLAList = Services.Listagens.PainelControle.ListStepsSLAData(Me.ProcessIds, Nothing)
 
         If stepSLAList?.Any Then
             CheckPCT(stepSLAList)
@@ -374,8 +374,8 @@ Public Class WFPainelTiles
                                                                    .Color = s.StepSLAColor,
                                                                    .FontColor = PanelControl.GetContrastColor(s.StepSLAColor),
                                                                    .PendenciesCount = s.PendenciesCount,
-                                                                   .PendenciesCountMsg = MngGlossary.GetText("pendencies").ToLower(),
-                                                                   .Watermark = MngGlossary.GetText("procsla"),
+                                                                   .PendenciesCountMsg = Services.MngGlossary.GetText("pendencies").ToLower(),
+                                                                   .Watermark = Services.MngGlossary.GetText("procsla"),
                                                                    .IsSelected = If(Me.CurrentStepSLA = s.StepSLAId, "selected", "")})
             rptSLAStep.DataSource = stepSLAs
             rptSLAStep.DataBind()
@@ -434,23 +434,23 @@ Public Class WFPainelTiles
         ' stopped one.
         phSteps.Visible = CurrentProcess > 0
         If phSteps.Visible Then
-            Dim stepList = PainelControle.ListProcessStepData(CurrentProcess)
+            Dim stepList = Services.Listagens.PainelControle.ListProcessStepData(CurrentProcess)
             If stepList?.Any Then
                 Dim steps = stepList.Select(Function(s) New With {
                                                                    .Id = s.StepId,
                                                                    .IsSelected = If(Me.CurrentStep = s.StepId, "selected", ""),
                                                                    .Name = s.StepName,
                                                                    .ItemsCount = s.ItemsCount,
-                                                                   .ItemsCountMsg = MngGlossary.GetText("items").ToLower(),
+                                                                   .ItemsCountMsg = Services.MngGlossary.GetText("items").ToLower(),
                                                                    .PendenciesCount = s.PendenciesCount,
-                                                                   .PendenciesMsg = MngGlossary.GetText("pendencies").ToLower(),
+                                                                   .PendenciesMsg = Services.MngGlossary.GetText("pendencies").ToLower(),
                                                                    .SLAPCT = Int(s.OnTimePCT).ToString,
-                                                                   .SLAMsg = MngGlossary.GetText("slaontime"),
+                                                                   .SLAMsg = Services.MngGlossary.GetText("slaontime"),
                                                                    .MostPendenciesUser = GetMaxUserStepPendencies(s.StepId),
-                                                                   .MostPendenciesMsg = MngGlossary.GetText("mostpendencies"),
+                                                                   .MostPendenciesMsg = Services.MngGlossary.GetText("mostpendencies"),
                                                                    .LastStart = GetLastStart(s),
-                                                                   .LastStartMsg = MngGlossary.GetText("laststart"),
-                                                                   .Watermark = MngGlossary.GetText("wfstep")
+                                                                   .LastStartMsg = Services.MngGlossary.GetText("laststart"),
+                                                                   .Watermark = Services.MngGlossary.GetText("wfstep")
                                                                    })
 
                 rptSteps.DataSource = steps.Select(Function(s) s).OrderBy(Function(s) s.Name)
@@ -479,7 +479,7 @@ Public Class WFPainelTiles
         ' process.
         Dim topUser = Me.StepUserData.Where(Function(s) s.StepId = stepId).Select(Function(p) p).OrderByDescending(Function(p) p.TotalPendenciesCount).FirstOrDefault
         If topUser IsNot Nothing Then
-            Return $"{topUser.UserName} ({topUser.TotalPendenciesCount} {MngGlossary.GetText("pendencies").ToLower()})"
+            Return $"{topUser.UserName} ({topUser.TotalPendenciesCount} {Services.MngGlossary.GetText("pendencies").ToLower()})"
         Else
             Return String.Empty
         End If
@@ -499,7 +499,7 @@ Public Class WFPainelTiles
         If Not If(Me.ProcessIds?.Any, False) OrElse CurrentProcess < 0 Then Exit Sub
         phUserProductivity.Visible = True
 
-        Dim userList = PainelControle.ListUserData(Me.UserManagedProcesses, Me.UserManagedSteps, "USER")
+        Dim userList = Services.Listagens.PainelControle.ListUserData(Me.UserManagedProcesses, Me.UserManagedSteps, "USER")
 
         If userList?.Any Then
             Dim users = userList.Select(Function(s) New With {
@@ -507,15 +507,15 @@ Public Class WFPainelTiles
                                                                .Name = s.UserName,
                                                                .Avatar = GetUserAvatar(s),
                                                                .AttachedCount = s.AttachedPendenciesCount,
-                                                               .AttachedCountMsg = MngGlossary.GetText("attacheditems"),
+                                                               .AttachedCountMsg = Services.MngGlossary.GetText("attacheditems"),
                                                                .NonAttachedCount = s.GroupPendenciesCount,
-                                                               .NonAttachedCountMsg = MngGlossary.GetText("unattached"),
+                                                               .NonAttachedCountMsg = Services.MngGlossary.GetText("unattached"),
                                                                .PCTAttached = Int(s.AttachedPendenciesCount / s.TotalPendenciesCount * 100),
                                                                .PendenciesCount = s.TotalPendenciesCount,
-                                                               .PendenciesCountMsg = MngGlossary.GetText("pendencies").ToLower(),
+                                                               .PendenciesCountMsg = Services.MngGlossary.GetText("pendencies").ToLower(),
                                                                .StepCount = s.StepCount,
-                                                               .StepCountMsg = MngGlossary.GetText("wfsteps"),
-                                                               .Watermark = MngGlossary.GetText("docuser"),
+                                                               .StepCountMsg = Services.MngGlossary.GetText("wfsteps"),
+                                                               .Watermark = Services.MngGlossary.GetText("docuser"),
                                                                .IsSelected = If(Me.CurrentUser = s.UserId, "selected", "")
                                                                })
             rptUsers.DataSource = users.Select(Function(s) s).OrderBy(Function(s) s.Name)

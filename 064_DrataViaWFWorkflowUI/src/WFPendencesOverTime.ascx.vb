@@ -46,7 +46,7 @@ Public Class PendenciesOverTime
     Private Sub LoadPendencies()
         ' The result may be Nothing; the null-conditional reads below then pass Nothing, which
         ' SetCounter shows as 0.
-        Dim pendCounters As SLAPendenciesOverTimeCounters = Pendencies.CountOverTime(CurrentUser.Id)
+        Dim pendCounters As SLAPendenciesOverTimeCounters = Services.Pendencies.CountOverTime(CurrentUser.Id)
         
         SetCounter(lnkOverdue, "pendenciesOverdue", pendCounters?.Overdue, Objects.Constantes.FilterType.Vencidas)
         SetCounter(lnkDueToday, "pendenciesDueToday", pendCounters?.DueToday, Objects.Constantes.FilterType.Hoje)

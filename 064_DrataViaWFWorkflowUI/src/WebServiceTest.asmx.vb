@@ -31,9 +31,9 @@ Public Class WebServiceTest
     End Function
 
     <WebMethod()>
-    Public Function RetXml(ByVal InString As String) As Xml.XmlDocument
+    Public Function RetXml(ByVal InString As String) As System.Xml.XmlDocument
         Dim DT As String = "<TESTE><ITEM CARRO=""Livina""></ITEM><ITEM MOTO=""CB300""></ITEM></TESTE>"
-        Dim XT As New Xml.XmlDocument
+        Dim XT As New System.Xml.XmlDocument
         XT.LoadXml(DT)
         Return XT
     End Function

@@ -10,7 +10,7 @@ Partial Public Class PreloadLibraries
 
         ' Both results are discarded. The calls run only for their side effect of loading these
         ' libraries.
-        Dim m = New Manager(1, 3)
+        Dim m = New Manager(1, CType(3, Objects.Constantes.InterfaceType))
         ' Put user code to initialize the page here
 
         UserInfoManager.GetUser(1)

@@ -43,7 +43,7 @@ Public Class processosconfig
         End Set
     End Property
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Header.Title = MngGlossary.GetText("procs")
+        Header.Title = Services.MngGlossary.GetText("procs")
         If Not IsPostBack Then
             TrataRegionalization()
             LoadLists()
@@ -55,15 +55,15 @@ Public Class processosconfig
     End Sub
 
     Private Sub TrataRegionalization()
-        lbltitle.Text = String.Format(Glossary.GetText("msgconfig", Nothing), MngGlossary.GetText("procs").ToLower)
-        lblAreaOnly.Text = MngGlossary.GetText("areaonly")
-        chkdetails.Text = MngGlossary.GetText("showdetails")
-        chkHighlightMode.Text = MngGlossary.GetText("highlightMode")
-        lblTemplates.Text = MngGlossary.GetText("popupcfg")
+        lbltitle.Text = String.Format(Glossary.GetText("msgconfig", Nothing), Services.MngGlossary.GetText("procs").ToLower)
+        lblAreaOnly.Text = Services.MngGlossary.GetText("areaonly")
+        chkdetails.Text = Services.MngGlossary.GetText("showdetails")
+        chkHighlightMode.Text = Services.MngGlossary.GetText("highlightMode")
+        lblTemplates.Text = Services.MngGlossary.GetText("popupcfg")
         btnok.Text = Glossary.GetText("ok", Nothing)
         btncancel.Value = Glossary.GetText("cancel", Nothing)
-        chkHidden.Text = MngGlossary.GetText("showhidden")
-        lblSelProcessos.Text = MngGlossary.GetText("procsel")
+        chkHidden.Text = Services.MngGlossary.GetText("showhidden")
+        lblSelProcessos.Text = Services.MngGlossary.GetText("procsel")
     End Sub
 
     Private Sub LoadLists()
@@ -78,12 +78,12 @@ Public Class processosconfig
             ddlPortal.DataValueField = "Id"
             ddlPortal.DataBind()
             ' Value "0" marks "no portal"; SelectArea treats it as the signal to load no areas.
-            ddlPortal.Items.Insert(0, New ListItem(MngGlossary.GetText("selportal"), "0"))
+            ddlPortal.Items.Insert(0, New ListItem(Services.MngGlossary.GetText("selportal"), "0"))
             ddlArea.Items.Clear()
-            ddlArea.Items.Insert(0, New ListItem(MngGlossary.GetText("selarea"), "0"))
+            ddlArea.Items.Insert(0, New ListItem(Services.MngGlossary.GetText("selarea"), "0"))
 
             ddlTemplates.Items.Clear()
-            ddlTemplates.Items.Add(New ListItem(MngGlossary.GetText("usedefault"), "0"))
+            ddlTemplates.Items.Add(New ListItem(Services.MngGlossary.GetText("usedefault"), "0"))
             For Each itempopupcfg As ItemPageConfig In PopUpConfig.List
                 ddlTemplates.Items.Add(New ListItem(itempopupcfg.ConfigAlias, itempopupcfg.ConfigId.ToString))
             Next
@@ -120,7 +120,7 @@ Public Class processosconfig
     Protected Sub btnok_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnok.Click
         ' Without a decrypted ID there is no record to update, so nothing is saved.
         If ContentId = 0 Then
-            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & String.Format(Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("procs").ToLower) & "');", True)
+            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & String.Format(Glossary.GetText("errupdatem", Nothing), Services.MngGlossary.GetText("procs").ToLower) & "');", True)
             Return
         End If
 
@@ -152,8 +152,8 @@ Public Class processosconfig
             Services.Configuration.AreaDeTrabalho.ItemOpenConfig.SaveInfo(oConfig)
             EditorManager1.CloseRefresh()
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "Processes Config", ex.ToString, EventCodes.ErrViewStateSaveFail, Nothing)
-            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", String.Format("alert('{0}');", String.Format(Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("procs").ToLower)), True)
+            Monitoring.Events.Raise(EventTypes.Error, "Processes Config", ex.ToString, EventCodes.ErrViewStateSaveFail, Nothing)
+            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", String.Format("alert('{0}');", String.Format(Glossary.GetText("errupdatem", Nothing), Services.MngGlossary.GetText("procs").ToLower)), True)
         End Try
     End Sub
 
@@ -179,7 +179,7 @@ Public Class processosconfig
             ddlArea.DataValueField = "Id"
             ddlArea.DataBind()
         End If
-        ddlArea.Items.Insert(0, New ListItem(MngGlossary.GetText("selarea"), "0"))
+        ddlArea.Items.Insert(0, New ListItem(Services.MngGlossary.GetText("selarea"), "0"))
         ' areaId 0 selects the placeholder, as on a portal change.
         If ddlArea.Items.FindByValue(areaId) IsNot Nothing Then
             ddlArea.ClearSelection()
@@ -208,7 +208,7 @@ Public Class processosconfig
     Private Sub LoadProcesses(ByVal processList As String)
         If Not String.IsNullOrWhiteSpace(processList) Then
             Dim processes() As String = processList.Split(";")
-            Dim sb As New Text.StringBuilder
+            Dim sb As New System.Text.StringBuilder
             Dim selectedProc As New List(Of String)
             ' Each ID goes to one of three places: selected if it is in the shown list,
             ' HiddenValues if it is numeric and still resolves, otherwise dropped, which removes

@@ -45,7 +45,7 @@ Partial Public Class TestPage
             If users IsNot Nothing AndAlso users.Any() Then
                 ' The last user of that role is paired with the role for ListRequestsbyRoleUsers.
                 Dim user = users.Last
-                Dim requests As IEnumerable(Of Objects.Analytics.List.RequestItem) =
+                Dim requests As IEnumerable(Of Objects.Analytics.List.ReqDetailItem) =
                         ListAnalytics.ListRequestsbyRoleUsers(role.RoleId, user.UserId,
                                                               Nothing, Nothing, Nothing, Nothing, Nothing, True, False, Nothing, True, 0, 0, 0)
             End If
@@ -56,7 +56,7 @@ Partial Public Class TestPage
         ' Requests are listed for the last user only, and only when at least one user exists.
         If allUsers IsNot Nothing AndAlso allUsers.Any() Then
             ' *****  List requests with given user  *************
-            Dim requests As IEnumerable(Of Objects.Analytics.List.RequestItem) =
+            Dim requests As IEnumerable(Of Objects.Analytics.List.ReqDetailItem) =
                     ListAnalytics.ListRequestsbyUser(allUsers.Last.UserId, Nothing, Nothing, Nothing, Nothing, Nothing, True, False, Nothing, True, 0, 0, 0)
         End If
 

@@ -65,6 +65,7 @@ Namespace Global.DrataVia.Monitoring
         WS_BadStatus = Framework
         WS_Exception = Framework
         WS_Execution = Framework
+        SecureResourceAccessDenied = Framework
         ' ContentManagement
         ApprovalComment = ContentManagement
         BaseModules_Management = ContentManagement
@@ -308,6 +309,9 @@ Namespace Global.DrataVia.Monitoring
         WFWImportProcessError = Workflow
         WFWorkArea_PropertyProfileNotFound = Workflow
         WFWorkflow = Workflow
+        WfAreaTrabalho = Workflow
+        PackageNotLicensed = Workflow
+        TechnicalError = Workflow
         WFWorkflow_ControlPanel_Validations_Error = Workflow
         WFWorkflow_Errors = Workflow
         WFWorkflow_ModuleFileError = Workflow
@@ -440,6 +444,7 @@ Namespace Global.DrataVia.Monitoring
         [Error] = GeneralError
         Err = GeneralError
         Erro = GeneralError
+        TechnicalError = GeneralError
         Errors = GeneralError
         Error_ = GeneralError
         ErrorEvent = GeneralError

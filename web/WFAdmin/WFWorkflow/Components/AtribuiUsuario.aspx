@@ -1,0 +1,15 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.UI.AtribuiUsuario" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<html>
+<head runat="server"></head>
+<form id="form1" runat="server">
+<asp:Label ID="lblModuleName" runat="server" />
+<asp:Label ID="lblnome" runat="server" />
+<asp:TextBox ID="txtnome" runat="server" />
+<asp:Label ID="lblrole" runat="server" />
+<wf:UserPicker ID="userAcesso" runat="server" />
+<asp:DropDownList ID="lstcampos" runat="server" />
+<asp:Button ID="btnok" runat="server" />
+<input type="button" id="btncancel" runat="server" />
+</form>
+</html>

@@ -1,0 +1,13 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.UI.Desviar" %>
+<html>
+<head runat="server"></head>
+<form id="form1" runat="server">
+<asp:Label ID="lblModuleName" runat="server" />
+<asp:Label ID="lblnome" runat="server" />
+<asp:TextBox ID="txtnome" runat="server" />
+<asp:Label ID="lbldesviar" runat="server" />
+<asp:DropDownList ID="lstetapa" runat="server" />
+<asp:Button ID="btnok" runat="server" />
+<input type="button" id="btncancel" runat="server" />
+</form>
+</html>

@@ -1,0 +1,21 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.UI.Filtro" %>
+<%@ Register TagPrefix="dwc" Namespace="DrataVia.WebControls" Assembly="DrataVia.WebControls" %>
+<%@ Register TagPrefix="uc" TagName="WFPagePicker" Src="~/WFControls/WFPagePicker.ascx" %>
+<html>
+<head runat="server"></head>
+<form id="form1" runat="server">
+<asp:ScriptManager runat="server" />
+<asp:Label ID="lblModuleName" runat="server" />
+<asp:Label ID="lblnome" runat="server" />
+<asp:TextBox ID="txtnome" runat="server" />
+<asp:RequiredFieldValidator ID="obrnome" runat="server" ControlToValidate="txtnome" />
+<asp:Label ID="lblarea" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" />
+<asp:Label ID="lblrole" runat="server" />
+<dwc:AccessList ID="listaacesso" runat="server" />
+<asp:Button ID="btnadd" runat="server" />
+<asp:DataList ID="lstfiltros" runat="server" />
+<asp:Button ID="btnok" runat="server" />
+<input type="button" id="btncancel" runat="server" />
+</form>
+</html>

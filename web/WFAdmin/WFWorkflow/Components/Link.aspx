@@ -1,0 +1,10 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.UI.Link" %>
+<html>
+<head runat="server"></head>
+<form id="form1" runat="server">
+<asp:Label ID="lblstatus" runat="server" />
+<asp:TextBox ID="txtstatus" runat="server" />
+<asp:Button ID="btnok" runat="server" />
+<input type="button" id="btncancel" runat="server" />
+</form>
+</html>

@@ -1,0 +1,12 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.Modules.UI.Condensador" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<html><head runat="server"><title></title></head><body><form id="form1" runat="server">
+<asp:Label ID="lblModuleName" runat="server" />
+<asp:Label ID="lblnome" runat="server" />
+<asp:TextBox ID="txtnome" runat="server" />
+<asp:RequiredFieldValidator ID="obrnome" runat="server" ControlToValidate="txtnome" />
+<asp:Label ID="lblEtapas" runat="server" />
+<wf:SelectList ID="selEtapas" runat="server" />
+<asp:Button ID="btnok" runat="server" />
+<input type="button" id="btncancel" runat="server" />
+</form></body></html>

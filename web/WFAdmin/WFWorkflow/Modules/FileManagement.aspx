@@ -1,0 +1,12 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.Modules.UI.FileManagement" %>
+<%@ Register TagPrefix="wfs" Namespace="DrataVia.WFWorkflow.Services.UI" Assembly="DrataVia.WFWorkflow.Services" %>
+<html><head runat="server"><title></title></head><body><form id="form1" runat="server">
+<asp:Label ID="lblModuleName" runat="server" />
+<asp:Label ID="lblnome" runat="server" />
+<asp:TextBox ID="txtnome" runat="server" />
+<asp:RequiredFieldValidator ID="obrnome" runat="server" ControlToValidate="txtnome" />
+<asp:Label ID="lblmsg" runat="server" />
+<wfs:LorvavexHTMLEditor ID="HTMLContent" runat="server" />
+<asp:Button ID="btnok" runat="server" />
+<input type="button" id="btncancel" runat="server" />
+</form></body></html>

@@ -1,0 +1,15 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.Modules.UI.DadosExternos" %>
+<%@ Register TagPrefix="wfs" Namespace="DrataVia.WFWorkflow.Services.UI" Assembly="DrataVia.WFWorkflow.Services" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<html><head runat="server"><title></title></head><body><form id="form1" runat="server">
+<asp:Label ID="lblModuleName" runat="server" />
+<asp:Label ID="lblnome" runat="server" />
+<asp:TextBox ID="txtnome" runat="server" />
+<asp:RequiredFieldValidator ID="obrnome" runat="server" ControlToValidate="txtnome" />
+<asp:Label ID="lblprocesso" runat="server" />
+<wfs:MyList ID="lstprocesso" runat="server" />
+<asp:Label ID="lbldado" runat="server" />
+<wf:CascadingDDL ID="lstdados" runat="server" />
+<asp:Button ID="btnok" runat="server" />
+<input type="button" id="btncancel" runat="server" />
+</form></body></html>

@@ -1,0 +1,4 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.Modules.UI.OutputXmlContent" %>
+<html><head runat="server"><title></title></head><body><form id="form1" runat="server">
+
+</form></body></html>

@@ -1,0 +1,3 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.Modules.UI.UserCodeParameters" %>
+<asp:Repeater ID="actionParameters" runat="server"><HeaderTemplate><button type="button" id="ctx" runat="server"></button></HeaderTemplate><ItemTemplate><button type="button" id="argument" runat="server"></button><asp:HiddenField ID="hdName" runat="server" /><asp:HiddenField ID="hdType" runat="server" /><asp:HiddenField ID="hdValue" runat="server" /><asp:HiddenField ID="hdTest" runat="server" /><asp:LinkButton ID="remove" runat="server" CommandName="remove" CausesValidation="false" /></ItemTemplate></asp:Repeater>
+<asp:LinkButton ID="addParam" runat="server" OnClick="addParam_Click" CausesValidation="false" />

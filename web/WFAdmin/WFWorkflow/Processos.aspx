@@ -1,0 +1,31 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.UI.Processos" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<%@ Register TagPrefix="uc" TagName="WFPagePicker" Src="~/WFControls/WFPagePicker.ascx" %>
+<html>
+<head runat="server"></head>
+<form id="form1" runat="server">
+<asp:ScriptManager runat="server" />
+<asp:HyperLink ID="lnkadd" runat="server" />
+<asp:HyperLink ID="lnkpreview" runat="server" />
+<asp:HyperLink ID="lnkdelete" runat="server" />
+<asp:HyperLink ID="lnkrefresh" runat="server" />
+<asp:LinkButton ID="lnkExport" runat="server" />
+<asp:HyperLink ID="lnkdownload" runat="server" />
+<asp:HyperLink ID="lnkupload" runat="server" />
+<asp:HyperLink ID="lnkRestore" runat="server" />
+<asp:HyperLink ID="lnkdocument" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" />
+<asp:Label ID="lblName" runat="server" />
+<asp:TextBox ID="txtName" runat="server" />
+<asp:Button ID="btnbuscar" runat="server" />
+<asp:UpdatePanel ID="updateform" runat="server" />
+<telerik:RadGrid ID="grdProcesso" runat="server" />
+<asp:HiddenField ID="PostBackHidden" runat="server" />
+<asp:HiddenField ID="SelectedAreaId" runat="server" />
+<wf:WindowManager ID="EditWindow" runat="server" />
+<telerik:RadWindow ID="ImportDialog" runat="server" />
+<telerik:RadWindow ID="ExportDialog" runat="server" />
+<telerik:RadWindow ID="DocumentDialog" runat="server" />
+</form>
+</html>

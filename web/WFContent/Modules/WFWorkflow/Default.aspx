@@ -1,0 +1,6 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.UI._Default" %>
+<html>
+<head runat="server"></head>
+<form id="form1" runat="server">
+</form>
+</html>

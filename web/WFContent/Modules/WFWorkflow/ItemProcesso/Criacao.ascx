@@ -1,0 +1,14 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.UI.Criacao" %>
+<asp:Label ID="lblprocessotit" runat="server" />
+<asp:Label ID="lblprocesso" runat="server" />
+<asp:Panel ID="pnlItemId" runat="server" />
+<asp:Label ID="lbliditemtit" runat="server" />
+<asp:Label ID="lbliditem" runat="server" />
+<asp:Label ID="lblnome" runat="server" />
+<asp:TextBox ID="txtnome" runat="server" />
+<asp:Label ID="lblprioridade" runat="server" />
+<asp:RadioButtonList ID="optPrioridade" runat="server" />
+<asp:Panel ID="InicioDireto" runat="server" />
+<asp:Button ID="btnok" runat="server" />
+<asp:Panel ID="pnlDecisoes" runat="server" />
+<asp:Repeater ID="lstdecisoes" runat="server" />

@@ -1,0 +1,47 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.UI.Detalhes" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<asp:Label ID="lblNametit" runat="server" />
+<asp:Label ID="lblName" runat="server" />
+<asp:Label ID="lblprioridadetit" runat="server" />
+<asp:Label ID="lblprioridade" runat="server" />
+<asp:Label ID="lblstatustit" runat="server" />
+<asp:Label ID="lblstatus" runat="server" />
+<asp:Label ID="lblCreatedByTitle" runat="server" />
+<asp:Label ID="lblCreatedBy" runat="server" />
+<asp:Label ID="lblItemWorkflowCreatedDateTitle" runat="server" />
+<asp:Label ID="lblItemWorkflowCreatedDate" runat="server" />
+<div id="processStart" runat="server"></div>
+<asp:Label ID="lblItemProcessCreatedDateTitle" runat="server" />
+<asp:Label ID="lblItemProcessCreatedDate" runat="server" />
+<asp:Panel ID="slaStatus" runat="server" />
+<asp:Label ID="lblProcessSLAStatusTitle" runat="server" />
+<asp:Label ID="lblProcessSLAStatus" runat="server" />
+<div id="stepDeadline" runat="server"></div>
+<asp:Label ID="lblstepDeadlinetitle" runat="server" />
+<asp:Label ID="lblstepDeadline" runat="server" />
+<div id="processDeadline" runat="server"></div>
+<asp:Label ID="lblProcessDeadLinetitle" runat="server" />
+<asp:Label ID="lblProcessDeadLine" runat="server" />
+<div id="itemState" runat="server"></div>
+<asp:Label ID="lblItemState" runat="server" />
+<asp:Label ID="lblfinalizado" runat="server" />
+<asp:Panel ID="pnlmanagestep" runat="server" />
+<asp:Label ID="lblattribuser" runat="server" />
+<wf:UserPicker ID="attribUser" runat="server" />
+<asp:Button ID="btnatribuir" runat="server" />
+<asp:Button ID="btnDesvincular" runat="server" />
+<asp:Panel ID="pnlmanageprocess" runat="server" />
+<asp:Panel ID="pnlmoveitem" runat="server" />
+<asp:Label ID="lblmoveitem" runat="server" />
+<asp:DropDownList ID="lstetapas" runat="server" />
+<asp:DropDownList ID="lstSubprocessos" runat="server" />
+<asp:Button ID="btnmover" runat="server" />
+<asp:Label ID="lblobserv" runat="server" />
+<wf:RolePicker ID="observerRole" runat="server" />
+<asp:Button ID="btnobserv" runat="server" />
+<asp:Button ID="btnclearobserv" runat="server" />
+<telerik:RadGrid ID="grdEtapaItem" runat="server" />
+<asp:Panel ID="pnlUserAttach" runat="server" />
+<asp:Button ID="btnDesvinculaUser" runat="server" />
+<telerik:RadToolTipManager ID="myTooltipManager" runat="server" />
