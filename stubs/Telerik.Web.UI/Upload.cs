@@ -62,7 +62,8 @@ namespace Telerik.Web.UI
 
         protected override void OnInit(EventArgs e) { base.OnInit(e); Page?.RegisterRequiresPostBack(this); }
 
-        string Physical(string folder) => folder.StartsWith("~") || folder.StartsWith("/") ? Context.Server.MapPath(folder) : folder;
+        // A folder that stands on disk is taken as it is; otherwise "~/..." or "/..." is a path of the site.
+        string Physical(string folder) => !Directory.Exists(folder) && (folder.StartsWith("~") || folder.StartsWith("/")) ? Context.Server.MapPath(folder) : folder;
 
         bool Allowed(HttpPostedFile f)
         {

@@ -160,7 +160,7 @@ Public Class DownloadHandler
         response.AddHeader("Content-Length", New System.IO.FileInfo(context.Server.MapPath(filename)).Length.ToString())
         response.ContentType = "application/octet-stream"
 
-        response.TransmitFile(filename)
+        response.TransmitFile(context.Server.MapPath(filename))
         response.End()
     End Sub
 

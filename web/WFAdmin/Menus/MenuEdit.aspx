@@ -4,7 +4,7 @@
 <%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
-<telerik:RadTabStrip ID="menutab" runat="server" />
+<telerik:RadTabStrip ID="menutab" runat="server" MultiPageID="menupages"><Tabs><telerik:RadTab /><telerik:RadTab /></Tabs></telerik:RadTabStrip>
 <telerik:RadMultiPage ID="menupages" runat="server"><telerik:RadPageView ID="MnuConfig" runat="server" /><telerik:RadPageView ID="MnuItems" runat="server" /></telerik:RadMultiPage>
 <asp:Label ID="lblportaltit" runat="server" />
 <asp:Label ID="lblportal" runat="server" />

@@ -1,0 +1,155 @@
+-- More base modules (007 value objects, 020 management): events, classifieds, feedback, HTML view,
+-- heir, popup, window, divider, files, phone book, and the birthdays view, as their DMP attributes map
+-- them (see db/45_basemodules.sql for the news centre, polls and galleries). A generated key is an
+-- AUTO_INCREMENT column; a key that is the content's id is not; a Boolean is TINYINT(1); a string
+-- without size is TEXT. *_CTT_N_ID is the content (module instance) that shows the item.
+USE dratavia;
+
+-- Event of an events module (Events).
+CREATE TABLE IF NOT EXISTS WCEVE_EVENT (
+    EVE_N_ID          INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    EVE_N_CTT_N_ID    INT NOT NULL DEFAULT 0,
+    EVE_C_TITLE       VARCHAR(80) NULL,
+    EVE_D_BEGINDATE   DATETIME NULL,
+    EVE_D_ENDDATE     DATETIME NULL,
+    EVE_C_DESCRIPTION VARCHAR(200) NULL,
+    EVE_C_LOCAL       VARCHAR(50) NULL,
+    EVE_C_IMAGE       VARCHAR(100) NULL,
+    KEY IX_EVE_CTT (EVE_N_CTT_N_ID)
+) ENGINE=InnoDB;
+
+-- Classified ad (Classifieds) and its images (ClassifiedImage).
+CREATE TABLE IF NOT EXISTS WCCLS_CLASSIFIEDS (
+    CLS_N_ID          INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    CLS_N_CTT_N_ID    INT NOT NULL DEFAULT 0,
+    CLS_C_TITLE       VARCHAR(80) NULL,
+    CLS_C_DESCRIPTION VARCHAR(400) NULL,
+    CLS_C_USERNAME    VARCHAR(50) NULL,
+    CLS_C_USEREMAIL   VARCHAR(150) NULL,
+    CLS_C_USERPHONE   VARCHAR(50) NULL,
+    CLS_D_PUBLISHDATE DATETIME NULL,
+    CLS_C_IMAGE       VARCHAR(200) NULL,
+    CLS_C_THUMBNAIL   VARCHAR(200) NULL,
+    CLS_C_PRICE       DOUBLE NOT NULL DEFAULT 0,
+    KEY IX_CLS_CTT (CLS_N_CTT_N_ID)
+) ENGINE=InnoDB;
+
+CREATE TABLE IF NOT EXISTS WCCLI_CLASSIFIEDIMAGE (
+    CLI_N_ID       INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    CLI_N_ORDER    INT NOT NULL DEFAULT 0,
+    CLI_C_IMAGE    TEXT NULL,
+    CLI_CLS_N_ID   INT NULL,
+    KEY IX_CLI_CLS (CLI_CLS_N_ID)
+) ENGINE=InnoDB;
+
+-- Subject of a feedback form (Feedback) and a message sent through it (FeedBackInfo).
+CREATE TABLE IF NOT EXISTS WCFDB_FEEDBACK (
+    FDB_N_ID       INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    FDB_N_CTT_N_ID INT NOT NULL DEFAULT 0,
+    FDB_C_SUBJECT  VARCHAR(100) NULL,
+    FDB_C_EMAIL    VARCHAR(200) NULL,
+    KEY IX_FDB_CTT (FDB_N_CTT_N_ID)
+) ENGINE=InnoDB;
+
+CREATE TABLE IF NOT EXISTS WFFBK_FEEDBACKINFO (
+    FBK_N_ID           INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    FBK_C_NAME         TEXT NULL,
+    FBK_C_EMAIL        TEXT NULL,
+    FBK_C_MESSAGE      TEXT NULL,
+    FBK_C_USERLOGIN    TEXT NULL,
+    FBK_C_FREEFIELD1   TEXT NULL,
+    FBK_C_FREEFIELD2   TEXT NULL,
+    FBK_D_DISPATCHDATE DATETIME NULL
+) ENGINE=InnoDB;
+
+-- HTML of an HTML view module (HtmlView), one per content.
+CREATE TABLE IF NOT EXISTS WCHTV_HTMLVIEW (
+    HTV_N_CTT_N_ID INT NOT NULL PRIMARY KEY,
+    HTV_C_CONTENT  LONGTEXT NULL
+) ENGINE=InnoDB;
+
+-- Content that shows another content (Heir).
+CREATE TABLE IF NOT EXISTS WCHEI_HEIR (
+    HEI_N_CTT_N_ID     INT NOT NULL PRIMARY KEY,
+    HEI_N_INHERITEDCTT INT NOT NULL DEFAULT 0
+) ENGINE=InnoDB;
+
+-- Popup window opened by a page (Popup).
+CREATE TABLE IF NOT EXISTS WCPOP_POPUP (
+    POP_N_CTT_N_ID INT NOT NULL PRIMARY KEY,
+    POP_C_WIDTH    VARCHAR(10) NULL,
+    POP_C_HEIGHT   VARCHAR(10) NULL,
+    POP_C_URL      VARCHAR(150) NULL,
+    POP_D_START    DATETIME NULL,
+    POP_D_END      DATETIME NULL
+) ENGINE=InnoDB;
+
+-- Window showing another address (Window).
+CREATE TABLE IF NOT EXISTS WCWIN_WINDOW (
+    WIN_N_CTT_N_ID    INT NOT NULL PRIMARY KEY,
+    WIN_C_URL         VARCHAR(200) NULL,
+    WIN_C_DESCRIPTION VARCHAR(80) NULL,
+    WIN_C_WIDTH       VARCHAR(5) NULL,
+    WIN_C_HEIGHT      VARCHAR(5) NULL,
+    WIN_C_USERNAME    VARCHAR(100) NULL,
+    WIN_C_USERLOGIN   VARCHAR(100) NULL,
+    WIN_C_USEREMAIL   VARCHAR(100) NULL
+) ENGINE=InnoDB;
+
+-- Column divider of a page (Divider).
+CREATE TABLE IF NOT EXISTS WCDIV_DIVIDER (
+    DIV_N_ID         INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    DIV_N_CTT_N_ID   INT NOT NULL DEFAULT 0,
+    DIV_C_WIDTH      VARCHAR(10) NULL,
+    DIV_C_DIVNAME    VARCHAR(50) NULL,
+    DIV_N_ORDER      INT NOT NULL DEFAULT 0,
+    DIV_B_HASCONTENT TINYINT(1) NOT NULL DEFAULT 0,
+    KEY IX_DIV_CTT (DIV_N_CTT_N_ID)
+) ENGINE=InnoDB;
+
+-- File of a files module (WFFile).
+CREATE TABLE IF NOT EXISTS WCFIL_FILE (
+    FIL_N_ID           INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    FIL_N_CTT_N_ID     INT NOT NULL DEFAULT 0,
+    FIL_C_CREATOR      VARCHAR(100) NULL,
+    FIL_D_CREATIONDATE DATETIME NULL,
+    FIL_C_FILENAME     VARCHAR(200) NULL,
+    FIL_C_TITLE        VARCHAR(80) NULL,
+    FIL_C_DESCRIPTION  VARCHAR(200) NULL,
+    FIL_C_CATEGORY     VARCHAR(100) NULL,
+    FIL_C_FREE1        VARCHAR(200) NULL,
+    FIL_C_FREE2        VARCHAR(200) NULL,
+    FIL_C_FREE3        VARCHAR(200) NULL,
+    KEY IX_FIL_CTT (FIL_N_CTT_N_ID)
+) ENGINE=InnoDB;
+
+-- Entry of a phone book kept by the module itself (UserBookCustom.UserBookItemCustom).
+CREATE TABLE IF NOT EXISTS WCPBK_PHONEBOOK (
+    PBK_N_ID        INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    PBK_N_CTT_N_ID  INT NOT NULL DEFAULT 0,
+    PBK_C_NAME      TEXT NULL,
+    PBK_C_CATEGORY  TEXT NULL,
+    PBK_C_AREA      TEXT NULL,
+    PBK_C_EXTENTION TEXT NULL,
+    PBK_C_EMAIL     TEXT NULL,
+    PBK_C_PHONERES  TEXT NULL,
+    PBK_C_MOBILE    TEXT NULL,
+    PBK_C_PHONEBUS  TEXT NULL,
+    PBK_C_JOBTITLE  TEXT NULL,
+    PBK_C_FREE1     TEXT NULL,
+    PBK_C_FREE2     TEXT NULL,
+    KEY IX_PBK_CTT (PBK_N_CTT_N_ID)
+) ENGINE=InnoDB;
+
+-- Birthdays (Birthdates): each user with a birth date, the department from the user's complement, and
+-- the day and month of birth that the lists filter on.
+CREATE OR REPLACE VIEW Aniversariantes AS
+SELECT u.USR_N_ID, u.USR_C_FULLNAME, u.USR_D_BIRTHDATE, u.USR_C_IMAGE1, c.UCP_C_AREA, u.USR_C_EMAIL,
+       DAY(u.USR_D_BIRTHDATE) AS `DAY`, MONTH(u.USR_D_BIRTHDATE) AS `MONTH`
+  FROM WFUSR_USER u
+  LEFT JOIN WPUCP_USER_COMPLEMENT c ON c.UCP_N_USU_N_ID = u.USR_N_ID
+ WHERE u.USR_D_BIRTHDATE IS NOT NULL;
+
+-- The main site (portal -1 of db/40_portal.sql) as the owner of its roles: the group pickers name each
+-- role's owner. Sub-portals get theirs from Management.Portal.Create.
+INSERT IGNORE INTO WFOWN_OWNER (OWN_N_ID, OWN_C_NAME) VALUES (-1, 'Site');
