@@ -705,7 +705,11 @@ namespace Telerik.Web.UI
                         item.CssClass = ((item.ItemType == GridItemType.Item ? "rgRow" : "rgAltRow") + (item.Selected ? " rgSelectedRow" : "")).Trim();
                         item.Attributes["data-i"] = item.ItemIndex.ToString();
                         if (selectable)
-                            item.Attributes["onclick"] = $"RadGridSelect(this,'{ClientID}_sel',{(AllowMultiRowSelection ? "true" : "false")})";
+                        {
+                            // The page's own click script (ItemCreated) runs first, then the selection.
+                            string select = $"RadGridSelect(this,'{ClientID}_sel',{(AllowMultiRowSelection ? "true" : "false")})", own = item.Attributes["onclick"] ?? "";
+                            if (!own.EndsWith(select)) item.Attributes["onclick"] = own.Length == 0 ? select : own.TrimEnd(';') + ";" + select;
+                        }
                         if (draggable)
                         {
                             item.Attributes["draggable"] = "true";

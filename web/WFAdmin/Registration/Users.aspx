@@ -20,10 +20,18 @@
 <asp:Label ID="lblStatus" runat="server" />
 <asp:DropDownList ID="ddlStatus" runat="server" />
 <asp:Button ID="btnbuscar" runat="server" />
-<asp:ObjectDataSource ID="UserODS" runat="server" />
+<asp:ObjectDataSource ID="UserODS" runat="server" TypeName="DrataVia.ValdaRex.Management.ObjectDataSources.User, DrataVia.ValdaRex.Management" SelectMethod="GetItems" SelectCountMethod="CountItems" SortParameterName="Column" EnablePaging="true" MaximumRowsParameterName="MaximumRows" StartRowIndexParameterName="StartRowIndex">
+<SelectParameters>
+<asp:ControlParameter Name="PortalId" Type="Int32" ControlID="portalpicker" PropertyName="CurrentPortal" />
+<asp:ControlParameter Name="Username" Type="String" ControlID="txtusername" PropertyName="Text" />
+<asp:ControlParameter Name="UserRole" Type="Int32" ControlID="rolepicker" PropertyName="SelectedValue" />
+<asp:ControlParameter Name="UserRoleGroup" Type="Int32" ControlID="rolegrouppicker" PropertyName="SelectedValue" />
+<asp:ControlParameter Name="UserStatus" Type="String" ControlID="ddlStatus" PropertyName="SelectedValue" />
+</SelectParameters>
+</asp:ObjectDataSource>
 <asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
 <asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<telerik:RadGrid ID="grdUser" runat="server" />
+<telerik:RadGrid ID="grdUser" runat="server" AutoGenerateColumns="false"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="Guid" /><telerik:GridBoundColumn DataField="FullName" /><telerik:GridBoundColumn DataField="Email" /><telerik:GridBoundColumn DataField="Login" /><telerik:GridBoundColumn DataField="WinLogon" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedPortalId" runat="server" />
 <wf:WindowManager ID="EditWindow" runat="server" />
