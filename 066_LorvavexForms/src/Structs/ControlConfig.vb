@@ -210,6 +210,13 @@ Namespace Structs
         End Sub
 
         Private Function GetWritableProperty(propertyName As String) As Reflection.PropertyInfo
+            ' The old forms' names of these settings, as the migration of old forms (067 XMLFiles) sets them.
+            Select Case propertyName.ToUpperInvariant()
+                Case "MODITEMID" : propertyName = "ModuleIdentifier"
+                Case "TIPO" : propertyName = "ModuleName"
+                Case "TIPOCAMPO" : propertyName = "DBType"
+                Case "MAXLENGHT" : propertyName = "DBMaxLenght"
+            End Select
             Dim prop As Reflection.PropertyInfo = Me.GetType.GetProperty(propertyName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
             If prop Is Nothing OrElse Not prop.CanWrite OrElse prop.GetIndexParameters.Any Then Return Nothing
             Return prop

@@ -1,0 +1,470 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Web
+Imports System.Web.UI.WebControls
+Imports DrataVia.Library.Services
+Imports Lorvavex.Forms.Engine.DataSources
+Imports Lorvavex.Forms.Engine.FormControl
+Imports Lorvavex.Forms.Engine.FormsCompiler
+Imports Lorvavex.Forms.Management
+Imports Lorvavex.Forms.Objects
+Imports Lorvavex.Forms.Structs
+Imports Newtonsoft.Json
+Imports Xunit
+
+Namespace Forms
+
+    ''' <summary>
+    ''' The jobs of the new forms (066/061/067/068) as a user runs them: list and create a form through the
+    ''' pages' own handlers, its data sources (a MariaDB procedure, REST and SOAP services on a local HTTP
+    ''' service), publish, after-save actions, test, report, and the setup providers. Where the code stops on
+    ''' this platform (SQL Server DDL on MariaDB, VB code compiled at run time without a VB compiler in Mono),
+    ''' the test shows that stop.
+    ''' </summary>
+    Public Class FormsJobsTests
+        Inherits UsersTest
+
+        ' --- a small HTTP service and an SMTP catcher on 127.0.0.1 ---
+
+        Private Class LocalService
+            Implements IDisposable
+            Public ReadOnly Listener As New HttpListener()
+            Public ReadOnly Requests As New List(Of String)
+            Public ReadOnly Url As String
+
+            Public Sub New(answer As Func(Of HttpListenerRequest, String, String))
+                Dim probe As New TcpListener(IPAddress.Loopback, 0)
+                probe.Start()
+                Url = $"http://127.0.0.1:{CType(probe.LocalEndpoint, IPEndPoint).Port}/"
+                probe.Stop()
+                Listener.Prefixes.Add(Url)
+                Listener.Start()
+                Dim worker As New Threading.Thread(
+                    Sub()
+                        While Listener.IsListening
+                            Try
+                                Dim ctx = Listener.GetContext()
+                                Dim body = New StreamReader(ctx.Request.InputStream).ReadToEnd()
+                                SyncLock Requests
+                                    Requests.Add(ctx.Request.HttpMethod & " " & ctx.Request.Url.PathAndQuery & " " & body)
+                                End SyncLock
+                                Dim bytes = Text.Encoding.UTF8.GetBytes(answer(ctx.Request, body))
+                                ctx.Response.ContentType = If(ctx.Request.Url.Query.ToUpper().Contains("WSDL") OrElse body.Contains("Envelope"), "text/xml; charset=utf-8", "application/json; charset=utf-8")
+                                ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                                ctx.Response.Close()
+                            Catch ex As Exception
+                            End Try
+                        End While
+                    End Sub) With {.IsBackground = True}
+                worker.Start()
+            End Sub
+
+            Public Sub Dispose() Implements IDisposable.Dispose
+                Listener.Close()
+            End Sub
+        End Class
+
+        ''' <summary>Minimal SMTP on the port that tests/app.config gives the mail settings; keeps the last message.</summary>
+        Private Shared Function CatchOneMail() As Threading.Tasks.Task(Of String)
+            Dim server As New TcpListener(IPAddress.Loopback, 2525)
+            server.Start()
+            Return Threading.Tasks.Task.Run(
+                Function()
+                    Using client = server.AcceptTcpClient(), stream = client.GetStream()
+                        Dim reader As New StreamReader(stream), writer As New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
+                        Dim data As New Text.StringBuilder
+                        writer.WriteLine("220 localhost")
+                        Dim line As String = reader.ReadLine()
+                        While line IsNot Nothing
+                            If line.StartsWith("EHLO") OrElse line.StartsWith("HELO") Then
+                                writer.WriteLine("250 localhost")
+                            ElseIf line.StartsWith("DATA") Then
+                                writer.WriteLine("354 go")
+                                line = reader.ReadLine()
+                                While line <> "."
+                                    data.AppendLine(line)
+                                    line = reader.ReadLine()
+                                End While
+                                writer.WriteLine("250 queued")
+                            ElseIf line.StartsWith("QUIT") Then
+                                writer.WriteLine("221 bye")
+                                Exit While
+                            Else
+                                writer.WriteLine("250 ok")
+                            End If
+                            line = reader.ReadLine()
+                        End While
+                        server.Stop()
+                        Return data.ToString()
+                    End Using
+                End Function)
+        End Function
+
+        ''' <summary>A request of the site served at the local service's address (the site's base URL is the request's).</summary>
+        Private Class SiteRequest
+            Inherits System.Web.Hosting.SimpleWorkerRequest
+            Private ReadOnly _url As Uri
+            Public Sub New(url As String)
+                MyBase.New("default.aspx", "", New StringWriter())
+                _url = New Uri(url)
+            End Sub
+            Public Overrides Function GetServerName() As String
+                Return _url.Host
+            End Function
+            Public Overrides Function GetLocalPort() As Integer
+                Return _url.Port
+            End Function
+        End Class
+
+        ' --- a form of the test's own, in an area of its own ---
+
+        Private Shared Function NewArea() As Integer
+            Dim key As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+            Dim portal As New DrataVia.ValdaRex.ValueObjects.Portal With {.Name = "Jobs " & key, .Alias = "j" & key, .Folder = "j" & key & "/"}
+            DrataVia.DataMapper.DBContext.AddItem(portal)
+            Dim area As New DrataVia.ValdaRex.ValueObjects.Area With {.Name = "Jobs", .Alias = "jobs", .Folder = "jobs/", .Portal = portal}
+            DrataVia.DataMapper.DBContext.AddItem(area)
+            Return area.Id
+        End Function
+
+        Private Shared Function NewForm(areaId As Integer) As FormularioConfig
+            Dim fields = {"Nome", "Cidade"}.Select(Function(a, i) New ControlConfig With {.Identifier = "TextBox" & (i + 1), .Apelido = a, .Titulo = a, .DBType = "nVarChar",
+                                                                                       .ModuleIdentifier = "67076D67-CE44-49F4-ADFA-8D36C5C0B779", .Order = i})
+            Dim form As New FormularioConfig With {.Apelido = "zj" & Guid.NewGuid().ToString("N").Substring(0, 10), .Titulo = "Pedido", .AreaId = areaId, .PortalId = 1,
+                                                   .FormLayout = "<div id=""TextBox1"" moditemid=""1""></div><div id=""TextBox2"" moditemid=""2""></div>",
+                                                   .Configuration = JsonConvert.SerializeObject(fields), .Editor = 1, .DataEdicao = Now}
+            FormConfigManager.Save(form)
+            Return form
+        End Function
+
+        ''' <summary>
+        ''' A published version of the form, made with publishing's own steps (CompilerTools.Publish) short of
+        ''' the table DDL and the compile, which stop on this platform (see the publish test).
+        ''' </summary>
+        Private Shared Function PublishWithoutCompile(form As FormularioConfig) As Lorvavex.Forms.Objects.PublishedForm
+            Dim publishing = Lorvavex.Forms.Management.PublishedForm.PreparePublish(form)
+            Dim flags = Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+            publishing.CRUDSource = CStr(GetType(CompilerTools).GetMethod("GenerateCRUDSource", flags).Invoke(Nothing, {form, publishing.Version}))
+            publishing.ControlUI = CStr(GetType(CompilerTools).GetMethod("GenerateControlUI", flags).Invoke(Nothing, {form, publishing.Version}))
+            Lorvavex.Forms.Management.PublishedForm.CompletePublish(publishing)
+            Return publishing
+        End Function
+
+        Private Shared Function RunDataSource(config As DataSourceConfig) As DataSet
+            Return New DataSourceManager().ExecuteDataSource(config, 1, 1, New FormsEngineTests.Order With {.Status = "PT"}, Nothing, Nothing)
+        End Function
+
+        ''' <summary>The request a page serves, as the page handler gives it to the page.</summary>
+        Private Shared Function InRequest(Of T As {System.Web.UI.Page, New})(url As String, query As String, Optional userName As String = Nothing) As T
+            HttpContext.Current = New HttpContext(New HttpRequest("", url, query), New HttpResponse(New StringWriter()))
+            If userName IsNot Nothing Then HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(userName), New String() {})
+            Dim page = PageDriver.Build(Of T)()
+            For Each field In {"_context", "_request", "_response"}
+                Dim value As Object = If(field = "_context", HttpContext.Current, If(field = "_request", CObj(HttpContext.Current.Request), HttpContext.Current.Response))
+                GetType(System.Web.UI.Page).GetField(field, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(page, value)
+            Next
+            Return page
+        End Function
+
+        ' --- the jobs ---
+
+        <Fact>
+        Public Sub FormEditCreatesAFormThatTheFormsListShows()
+            Dim areaId As Integer = NewArea()
+            Dim title As String = "Jobs " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            ' FormEdit.aspx holds the settings panel (FormSettings.ascx); its OK button adds the form
+            Dim login As String = CreateUser(NewLogin("frm"), "Secret#123").UserName
+            Dim edit = InRequest(Of Lorvavex.Forms.UI.FormEdit)("http://localhost/WFAdmin/LorvavexForms/FormEdit.aspx", "areaid=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(areaId)), login)
+            Dim settings = PageDriver.Ctl(Of Lorvavex.Forms.UI.FormSettings)(edit, "FormSettings")
+            PageDriver.Ctl(Of TextBox)(settings, "txttitulo").Text = title
+            PageDriver.Ctl(Of TextBox)(settings, "txtapelido").Text = "zj" & Guid.NewGuid().ToString("N").Substring(0, 10)
+            Dim errorLabel = PageDriver.Ctl(Of Label)(settings, "lblError")
+            errorLabel.Visible = False ' as the panel's Page_Load leaves it on each request
+            PageDriver.Raise(settings, "btnok_Click")
+            Assert.False(errorLabel.Visible)
+            Dim created As Formulario = FormManagement.GetByAlias(PageDriver.Ctl(Of TextBox)(settings, "txtapelido").Text)
+            Assert.Equal(title, created.Titulo)
+            Assert.Equal(areaId, created.AreaId)
+            ' and the page sends the user on to the editor of the new form
+            Dim location As String = HttpContext.Current.Response.RedirectLocation
+            Assert.Contains("Editor/MainEditor.aspx?id=", location)
+            Assert.Equal(created.Id, DrataVia.Library.Encryption.DecNumber(location.Substring(location.IndexOf("=") + 1)))
+
+            ' the same alias again is refused
+            PageDriver.Ctl(Of TextBox)(settings, "txttitulo").Text = "Outro"
+            PageDriver.Raise(settings, "btnok_Click")
+            Assert.True(errorLabel.Visible)
+
+            ' formularios.aspx lists the forms of the area picked, by name
+            Dim list = PageDriver.Build(Of Lorvavex.Forms.UI.Formularios)()
+            Dim picker = PageDriver.Ctl(Of DrataVia.ValdaRex.UI.WFPagePicker)(list, "portalpicker")
+            picker.ShowArea = True
+            PageDriver.Ctl(Of DropDownList)(picker, "ddlArea").Items.Add(New ListItem("Jobs", areaId.ToString()) With {.Selected = True})
+            ' the grid's columns as the markup (web/WFAdmin/LorvavexForms/Formularios.aspx) declares them
+            Dim grid = PageDriver.Ctl(Of Telerik.Web.UI.RadGrid)(list, "grdFormulario")
+            For Each column In {"Id", "Titulo", "Apelido"}
+                grid.MasterTableView.Columns.Add(New Telerik.Web.UI.GridBoundColumn With {.UniqueName = column, .DataField = column})
+            Next
+            grid.MasterTableView.Columns.Add(New Telerik.Web.UI.GridTemplateColumn With {.UniqueName = "TPL", .ItemTemplate = New System.Web.UI.CompiledTemplateBuilder(
+                Sub(cell)
+                    cell.Controls.Add(New Image With {.ID = "imgPublished"})
+                    For Each label In {"lblEditor", "lblPublisher", "lblVersion"}
+                        cell.Controls.Add(New Label With {.ID = label})
+                    Next
+                End Sub)})
+            PageDriver.Ctl(Of TextBox)(list, "txtName").Text = title
+            PageDriver.Raise(list, "btnbuscar_Click")
+            Assert.Equal(1, grid.Items.Count)
+            Assert.Equal(created.Apelido, grid.Items(0)("Apelido").Text)
+            ' not published yet, so no version
+            Assert.Equal("-", CType(grid.Items(0).FindControl("lblVersion"), Label).Text)
+        End Sub
+
+        <Fact>
+        Public Sub ProcedureRestAndSoapDataSourcesAreRead()
+            NewRequest()
+            Dim areaId As Integer = NewArea()
+            Dim form As FormularioConfig = NewForm(areaId)
+
+            ' a procedure on MariaDB (db/63_forms_jobs.sql)
+            Dim procedure As New Procedures.ProcedureConfig With {.Identifier = "FORMS", .Provider = "PROCEDURE", .ProcedureName = "frm_ListFormsByArea", .ConnectionAlias = "WFFramework",
+                .Parameters = {New DataSourceParameter With {.ParameterName = "IN_N_AREAID", .ParameterType = "Int32", .ParameterValue = areaId.ToString()}}}
+            Dim rows = RunDataSource(procedure).Tables(0).Rows.Cast(Of DataRow)()
+            Assert.Equal({form.Apelido}, rows.Select(Function(r) CStr(r("Apelido"))).ToArray())
+
+            Using service As New LocalService(
+                Function(request, body)
+                    If request.Url.AbsolutePath = "/cities" Then Return $"[{{""code"":""{request.QueryString("country")}1"",""name"":""Porto""}},{{""code"":""{request.QueryString("country")}2"",""name"":""Lisboa""}}]"
+                    If request.Url.Query.ToUpper().Contains("WSDL") Then Return CityWsdl.Replace("{URL}", service.Url & "city.asmx")
+                    Return "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><GetCityResponse xmlns=""http://tempuri.org/""><GetCityResult>Porto</GetCityResult></GetCityResponse></soap:Body></soap:Envelope>"
+                End Function)
+
+                ' REST: the record's field goes into the query, the JSON array comes back as a table
+                Dim rest As New Lorvavex.Forms.Engine.DataSources.RESTServices.RESTServiceConfig With {.Identifier = "CITIES", .Provider = "REST", .RESTConfig = New RESTConfiguration With {
+                    .Endpoint = service.Url & "cities", .Method = "GET", .ContentType = "application/json", .Content = "", .AcceptedReturnFormat = "application/json",
+                    .Parameters = {New ServiceParameter With {.ParameterName = "country", .ParameterValue = "$$Status"}}}}
+                Dim restResult = RunDataSource(rest)
+                Assert.Equal("CITIES|item", restResult.Tables(0).TableName)
+                Dim cities = restResult.Tables(0).Rows.Cast(Of DataRow)()
+                Assert.Equal({"PT1", "PT2"}, cities.Select(Function(r) CStr(r("code"))).ToArray())
+
+                ' SOAP: the WSDL is read from the service; the proxy is then built by compiling VB code at run
+                ' time, which Mono cannot do here (no vbnc), so the data source gives nothing
+                Dim soap As New Lorvavex.Forms.Engine.DataSources.SOAPServices.SOAPServiceConfig With {.Identifier = "CITY", .Provider = "WEBSERVICE", .SOAPConfig = New SOAPConfiguration With {
+                    .Endpoint = service.Url & "city.asmx", .MethodName = "GetCity", .Parameters = {New ServiceParameter With {.ParameterName = "code", .ParameterValue = "P"}}}}
+                Assert.Null(RunDataSource(soap))
+                Assert.Contains(service.Requests, Function(r) r.StartsWith("GET /city.asmx?WSDL"))
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub PublishStopsAtTheSqlServerTableScriptAndTheRunTimeVbCompile()
+            NewRequest()
+            Dim form As FormularioConfig = NewForm(NewArea())
+            Assert.True(CompilerTools.GetActions(form).IsSuccess)
+
+            ' the form's table is written as SQL Server DDL (CREATE TABLE [alias] ([Id] [int] IDENTITY(1, 1) ...
+            ' CONSTRAINT [PK_alias] PRIMARY KEY CLUSTERED), which MariaDB refuses: publishing stops there
+            Dim result As CompilerReturn = CompilerTools.Publish(form, Nothing)
+            Assert.False(result.IsSuccess)
+            Assert.Equal({MngGlossary.GetText("errcreatetb")}, result.ReturnMessages.Select(Function(m) m.Text).ToArray())
+            Assert.False(FormItems.ExisteTabela(form.Apelido))
+            Assert.Null(Lorvavex.Forms.Management.PublishedForm.GetLastPublished(form.Apelido))
+
+            ' with the table there (as MariaDB writes it), publishing goes on to compile the form's CRUD class,
+            ' VB code compiled at run time: Mono has no VB compiler (vbnc), so publishing stops there
+            FormItems.ExecutaScript($"CREATE TABLE `{form.Apelido}` (Id INT AUTO_INCREMENT PRIMARY KEY, GUID VARCHAR(50), ParentGUID VARCHAR(50), ZUserId INT, Nome VARCHAR(255), Cidade VARCHAR(255))")
+            result = CompilerTools.Publish(form, Nothing)
+            Assert.False(result.IsSuccess)
+            Assert.Contains(MngGlossary.GetText("errformcompile"), result.ReturnMessages.Select(Function(m) m.Text))
+            ' and what a form uses to fill and save its record (the form's DataManager) stops at the same compile
+            Dim ex = Assert.ThrowsAny(Of Exception)(Function() New DataManager(form.Id, 0))
+            Assert.Contains("vbnc", ex.ToString())
+        End Sub
+
+        <Fact>
+        Public Sub TestFormShowsThePendingIssuesOrStopsAtTheCompile()
+            Dim form As FormularioConfig = NewForm(NewArea())
+            form.Configuration = form.Configuration.Replace("""Apelido"":""Cidade""", """Apelido"":""nome""")
+            FormConfigManager.Save(form)
+            Dim page = InRequest(Of Lorvavex.Forms.UI.FormTest)("http://localhost/WFAdmin/LorvavexForms/TestForm.aspx", "FORMID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(form.Id)))
+            ' the list of issues as the markup's repeater item holds it
+            PageDriver.Ctl(Of Repeater)(page, "rptActions").ItemTemplate = New System.Web.UI.CompiledTemplateBuilder(Sub(item) item.Controls.Add(New Label With {.ID = "lblActionItem"}))
+            PageDriver.Raise(page, "SetupControl")
+            Assert.True(PageDriver.Ctl(Of PlaceHolder)(page, "phPendencies").Visible)
+            Assert.False(PageDriver.Ctl(Of Lorvavex.Forms.Engine.ServerControls.FormLoader)(page, "TestForm").Visible)
+            Assert.Contains(String.Format(MngGlossary.GetText("erraliasdup"), "nome"), CType(PageDriver.Ctl(Of Repeater)(page, "rptActions").DataSource, IEnumerable(Of CompilerReturn.CompileMessage)).Select(Function(m) m.Text))
+
+            ' a complete form is loaded into the test panel, whose test version is compiled at run time (VB)
+            form = NewForm(form.AreaId)
+            page = InRequest(Of Lorvavex.Forms.UI.FormTest)("http://localhost/WFAdmin/LorvavexForms/TestForm.aspx", "FORMID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(form.Id)))
+            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() PageDriver.Raise(page, "SetupControl"))
+            Assert.Contains("vbnc", ex.ToString())
+            Assert.True(PageDriver.Ctl(Of Lorvavex.Forms.Engine.ServerControls.FormLoader)(page, "TestForm").Visible)
+        End Sub
+
+        <Fact>
+        Public Sub AfterSaveActionsCloseTextRedirectMailAndProcess()
+            Dim login As String = CreateUser(NewLogin("frm"), "Secret#123").UserName
+            Dim form As FormularioConfig = NewForm(NewArea())
+            Dim record As New FormsEngineTests.Order With {.Id = 7, .GUID = Guid.NewGuid().ToString()}
+            ' the page that shows the form (module LorvavexForm.ascx) to a signed-in user
+            Dim page = InRequest(Of System.Web.UI.Page)("http://localhost/site/pedido.ashx", "", login)
+            Dim formModule = PageDriver.Build(Of Lorvavex.Forms.UI.LorvavexForm)()
+            page.Controls.Add(formModule)
+
+            ' closing text: the editor's text, shown in place of the form
+            Dim closeText = PageDriver.Build(Of Lorvavex.Forms.UI.CloseText)()
+            PageDriver.Ctl(Of Telerik.Web.UI.RadEditor)(closeText, "edtText").Content = "<p>Obrigado!</p>"
+            Dim shown = PageDriver.Build(Of Lorvavex.Forms.UI.CloseTextExec)()
+            shown.Execute(record, False, closeText.GetConfiguration(), page, "CLOSETEXT")
+            Assert.Equal("<p>Obrigado!</p>", CType(PageDriver.Ctl(Of PlaceHolder)(shown, "phText").Controls(0), System.Web.UI.LiteralControl).Text)
+
+            ' redirect: the page picked, as a script of the page
+            Dim redirect = PageDriver.Build(Of Lorvavex.Forms.UI.Redirect)()
+            PageDriver.Ctl(Of DrataVia.ValdaRex.UI.WFPagePicker)(redirect, "WFPagePicker").PageURL = "/site/obrigado.ashx"
+            redirect.Execute(record, False, redirect.GetConfiguration(), page, "REDIRECT")
+            Assert.True(page.ClientScript.IsStartupScriptRegistered(GetType(String), "REDIRECTPAGE"))
+
+            ' the mail and the process need a published version of the form
+            Dim publishing As Lorvavex.Forms.Objects.PublishedForm = PublishWithoutCompile(form)
+
+            ' run a process: a new item of the process picked, for the signed-in user, linked to the record
+            Dim proc As New DrataVia.WFWorkflow.Objects.Processo With {.Nome = "Pedido " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1, .Ativo = True}
+            DrataVia.WFWorkflow.Services.Processo.Create(proc)
+            Dim nodes = {DrataVia.WFWorkflow.Objects.Constantes.ClassIds.Inicio, DrataVia.WFWorkflow.Objects.Constantes.ClassIds.Etapa}.Select(
+                Function(classId) New DrataVia.WFWorkflow.Objects.Node With {.ProcessId = proc.Id, .ModuleGuid = classId, .Title = "Pedido",
+                    .Ports = {New DrataVia.WFWorkflow.Objects.NodePort With {.IsInputPort = True, .Title = "in"}, New DrataVia.WFWorkflow.Objects.NodePort With {.IsInputPort = False, .Title = "out"}}}).ToArray()
+            For Each node In nodes
+                DrataVia.WFWorkflow.Services.Processo.Configuration.Node.Create(node)
+            Next
+            DrataVia.WFWorkflow.Services.Processo.Configuration.NodeLink.Create(New DrataVia.WFWorkflow.Objects.NodeLink With {
+                .OriginPortId = nodes(0).Ports.First(Function(p) Not p.IsInputPort).Id, .DestinationPortId = nodes(1).Ports.First(Function(p) p.IsInputPort).Id})
+            Dim process = PageDriver.Build(Of Lorvavex.Forms.UI.RunProcess)()
+            formModule.Controls.Add(process)
+            PageDriver.Ctl(Of HiddenField)(process, "hidAlias").Value = form.Apelido
+            PageDriver.Ctl(Of DropDownList)(process, "ddlProcess").Items.Add(New ListItem(proc.Nome, proc.Identifier) With {.Selected = True})
+            ' the item is made and linked; saving the record as the item's attachment then needs a step of the
+            ' process that shows this form (the forms' workflow modules), which this process has not
+            Assert.ThrowsAny(Of NullReferenceException)(Sub() process.Execute(record, False, process.GetConfiguration(), page, "RUNPROCESS"))
+            Dim link = FormItemWorkflow.List(form.Apelido, 7).Single()
+            Assert.Equal(publishing.Version, link.FormVersion)
+            Assert.True(link.ItemWorkflowId > 0)
+
+            ' e-mail: the filled form's page (asked of the site, here the local service) is saved as HTML and sent
+            Using site As New LocalService(Function(request, body) "<html><body><div class=""new-template loading"">Nome: Ana</div><script>x()</script></body></html>")
+                HttpContext.Current = New HttpContext(New SiteRequest(site.Url))
+                Dim mail = PageDriver.Build(Of Lorvavex.Forms.UI.SendEmail)()
+                PageDriver.Ctl(Of HiddenField)(mail, "hidAlias").Value = form.Apelido
+                PageDriver.Ctl(Of TextBox)(mail, "txtMailDest").Text = "ana@example.test;;rui@example.test"
+                PageDriver.Ctl(Of TextBox)(mail, "txtMailTitle").Text = "Novo pedido"
+                PageDriver.Ctl(Of Telerik.Web.UI.RadEditor)(mail, "mailText").Content = "Segue o pedido."
+                Dim caught = CatchOneMail()
+                mail.Execute(record, False, mail.GetConfiguration(), page, "SENDEMAIL")
+                Dim message As String = caught.Result
+                Assert.Contains("Subject: Novo pedido", message)
+                Assert.Contains("ana@example.test", message)
+                Assert.Contains("rui@example.test", message)
+                Assert.Contains($"{form.Apelido}_{publishing.Version}_7.html", message)
+                ' (where the action writes it: the form's folder, "FORMACTION\")
+                Dim saved = Path.Combine(Lorvavex.Forms.Management.FormManagement.GetFormPath(form.Id, False), "FORMACTION\", $"{form.Apelido}_{publishing.Version}_7.html")
+                Assert.Equal("<html><body><div class=""new-template"">Nome: Ana</div></body></html>", File.ReadAllText(saved))
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub ReportOfSavedRowsStopsAtTheRunTimeVbCompile()
+            Dim form As FormularioConfig = NewForm(NewArea())
+            PublishWithoutCompile(form)
+            ' rows saved by the form, in its table as MariaDB holds it
+            FormItems.ExecutaScript($"CREATE TABLE `{form.Apelido}` (Id INT AUTO_INCREMENT PRIMARY KEY, GUID VARCHAR(50), ParentGUID VARCHAR(50), ZUserId INT, Nome VARCHAR(255), Cidade VARCHAR(255))")
+            For Each row In {"Ana|Porto", "Rui|Lisboa", "Eva|Porto"}
+                FormItems.ExecutaScript($"INSERT INTO `{form.Apelido}` (GUID, ZUserId, Nome, Cidade) VALUES (UUID(), 1, '{row.Split("|"c)(0)}', '{row.Split("|"c)(1)}')")
+            Next
+
+            ' the report module of a page, with the settings its configuration page stores (fields, a filter,
+            ' a chart, CSV export)
+            Dim page = InRequest(Of System.Web.UI.Page)("http://localhost/site/relatorio.ashx", "")
+            Dim report = PageDriver.Build(Of Lorvavex.Forms.UI.LorvavexReport)()
+            page.Controls.Add(report)
+            Dim config As New ReportModuleConfig With {.FormAlias = form.Apelido, .ReportMode = ReportModes.ListOnly, .ListOnLoad = True, .AllowExportCSV = True,
+                .Fields = {New ReportField With {.Alias = "Nome", .Title = "Nome", .Order = 0}, New ReportField With {.Alias = "Cidade", .Title = "Cidade", .Order = 1}},
+                .Filters = {New ReportFilter With {.Alias = "Cidade", .Operation = "==", .Value = "Porto"}}}
+            CType(GetType(System.Web.UI.Control).GetProperty("ViewState", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(report), System.Web.UI.StateBag)("ModuleConfig") = config
+            ' the grid's command columns as the markup declares them
+            Dim grid = PageDriver.Ctl(Of Telerik.Web.UI.RadGrid)(report, "grdItems")
+            For Each column In {"EDTCTRL", "DELCTRL", "VIEWCTRL"}
+                grid.MasterTableView.Columns.Add(New Telerik.Web.UI.GridTemplateColumn With {.UniqueName = column})
+            Next
+
+            ' the rows are read through the form's CRUD class, VB code compiled at run time: no VB compiler in Mono
+            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() PageDriver.Raise(report, "btnExportCSV_Click"))
+            Assert.Contains("vbnc", ex.ToString())
+            ' the report's columns were laid out before
+            Assert.NotNull(grid.MasterTableView.Columns.FindByUniqueName("Cidade"))
+        End Sub
+
+        <Fact>
+        Public Sub SetupInstallsMigratesAnOldFormAndRollsItBack()
+            ' the setup scripts (web/WFResources/Common/Setup) where the setup page maps them in the site
+            Dim setupFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WFResources", "Common", "Setup")
+            Directory.CreateDirectory(setupFolder)
+            For Each script In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web", "WFResources", "Common", "Setup"), "LorvavexForms.*.sql")
+                File.Copy(script, Path.Combine(setupFolder, Path.GetFileName(script)), True)
+            Next
+            HttpContext.Current = New HttpContext(New SiteRequest("http://localhost/"))
+
+            ' install: the script runs on MariaDB, then the page modules are registered
+            Dim install = New Lorvavex.Forms.Engine.Compatibility.FormsInstall().ExecuteSetup("")
+            Assert.Contains("Script executado com sucesso!", Messages(install))
+            ' (the page modules are registered by loading their .ascx, which only the ASP.NET host compiles)
+            Assert.Contains("Erro na instalação do módulo de formulário na página!", Messages(install))
+
+            ' an old-generation form (025's management) with the files its designer wrote: the fields
+            ' (XMLConfig.xml) and the pages (XMLLayout.xml)
+            Dim areaId As Integer = NewArea()
+            Dim old As New DrataVia.SelbeRa.Structs.confFormulario With {.PortalID = 1, .AreaID = areaId, .Titulo = "Antigo", .Apelido = "zo" & Guid.NewGuid().ToString("N").Substring(0, 10)}
+            old.Id = New DrataVia.SelbeRa.Management.DLFormulario().Add(old, 0)
+            Dim folder As String = Path.GetDirectoryName(Lorvavex.Forms.Management.Ferramentas.Diretorios.GetPathName(areaId, old.Id, Lorvavex.Forms.Management.Ferramentas.Diretorios.TipoArquivo.LAYOUT))
+            Directory.CreateDirectory(folder)
+            File.WriteAllText(Lorvavex.Forms.Management.Ferramentas.Diretorios.GetPathName(areaId, old.Id, Lorvavex.Forms.Management.Ferramentas.Diretorios.TipoArquivo.LAYOUT),
+                "<forms2005_XML><Objetos><TextBox1><Apelido>Nome</Apelido><ToolTip>Nome do cliente</ToolTip><ModItemID>67076D67-CE44-49F4-ADFA-8D36C5C0B779</ModItemID><Tipo>TextBox</Tipo><MaxLenght>50</MaxLenght><Obrigatorio>False</Obrigatorio><TipoCampo>nVarChar</TipoCampo></TextBox1></Objetos></forms2005_XML>")
+            File.WriteAllText(Lorvavex.Forms.Management.Ferramentas.Diretorios.GetPathName(areaId, old.Id, Lorvavex.Forms.Management.Ferramentas.Diretorios.TipoArquivo.CONFIG),
+                "<PAGES><PAGE0001>" & System.Security.SecurityElement.Escape("<div id=""TextBox1"" moditemid=""67076d67-ce44-49f4-adfa-8d36c5c0b779"">Nome</div>") & "</PAGE0001></PAGES>", Text.Encoding.GetEncoding(1252))
+
+            ' migrate: the old forms (no new configuration) get one from their files, in a background task
+            Dim migration = New Lorvavex.Forms.Engine.Compatibility.FormsMigration().ExecuteSetup("")
+            Assert.Contains($"Formulário Antigo[{old.Apelido}] migrado com sucesso!", Messages(migration))
+            Dim migrated As FormularioConfig = FormConfigManager.GetInfo(old.Id)
+            Dim field As ControlConfig = Lorvavex.Forms.Engine.Configuration.ConfigurationManager.GetFieldsConfiguration(migrated, False).Single(Function(f) f.Apelido = "Nome")
+            Assert.Equal("67076D67-CE44-49F4-ADFA-8D36C5C0B779", field.ModuleIdentifier)
+            Assert.Equal("Nome do cliente", field.Titulo)
+            Assert.Contains("TextBox1", migrated.FormLayout)
+
+            ' roll back: the script runs, and the migrated form is back to the old format
+            Dim rollback = New Lorvavex.Forms.Engine.Compatibility.FormsRollBack().ExecuteSetup("")
+            Assert.Contains($"Formulário Antigo[{old.Apelido}] recuperado para o formato antigo com sucesso!", Messages(rollback))
+            Assert.Null(FormConfigManager.GetInfo(old.Id).Configuration)
+        End Sub
+
+        Private Shared Function Messages(results As IEnumerable(Of DrataVia.ValdaRex.PortalCore.PortalConfigProvider.ExecResult)) As String
+            Return String.Join(" | ", results.Select(Function(r) r.ExecMessage))
+        End Function
+
+        Private Const CityWsdl As String =
+            "<wsdl:definitions xmlns:wsdl=""http://schemas.xmlsoap.org/wsdl/"" xmlns:soap=""http://schemas.xmlsoap.org/wsdl/soap/"" xmlns:s=""http://www.w3.org/2001/XMLSchema"" xmlns:tns=""http://tempuri.org/"" targetNamespace=""http://tempuri.org/"">" &
+            "<wsdl:types><s:schema elementFormDefault=""qualified"" targetNamespace=""http://tempuri.org/"">" &
+            "<s:element name=""GetCity""><s:complexType><s:sequence><s:element minOccurs=""0"" name=""code"" type=""s:string""/></s:sequence></s:complexType></s:element>" &
+            "<s:element name=""GetCityResponse""><s:complexType><s:sequence><s:element minOccurs=""0"" name=""GetCityResult"" type=""s:string""/></s:sequence></s:complexType></s:element>" &
+            "</s:schema></wsdl:types>" &
+            "<wsdl:message name=""GetCityIn""><wsdl:part name=""parameters"" element=""tns:GetCity""/></wsdl:message>" &
+            "<wsdl:message name=""GetCityOut""><wsdl:part name=""parameters"" element=""tns:GetCityResponse""/></wsdl:message>" &
+            "<wsdl:portType name=""CitySoap""><wsdl:operation name=""GetCity""><wsdl:input message=""tns:GetCityIn""/><wsdl:output message=""tns:GetCityOut""/></wsdl:operation></wsdl:portType>" &
+            "<wsdl:binding name=""CitySoap"" type=""tns:CitySoap""><soap:binding transport=""http://schemas.xmlsoap.org/soap/http""/>" &
+            "<wsdl:operation name=""GetCity""><soap:operation soapAction=""http://tempuri.org/GetCity"" style=""document""/><wsdl:input><soap:body use=""literal""/></wsdl:input><wsdl:output><soap:body use=""literal""/></wsdl:output></wsdl:operation></wsdl:binding>" &
+            "<wsdl:service name=""City""><wsdl:port name=""CitySoap"" binding=""tns:CitySoap""><soap:address location=""{URL}""/></wsdl:port></wsdl:service></wsdl:definitions>"
+
+    End Class
+
+End Namespace
