@@ -165,6 +165,9 @@ Namespace Providers
                 Case "object"
                     Return Controls.DATypes.Object
                 Case Else
+                    ' A DATypes name (ProcedureParams.ParamType as text, e.g. "DAVarChar") maps to itself.
+                    Dim named As Controls.DATypes
+                    If [Enum].TryParse(NativeDBType, True, named) Then Return named
                     Throw New SystemException("Value is of unknown data type")
             End Select
         End Function
