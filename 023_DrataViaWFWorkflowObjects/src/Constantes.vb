@@ -20,7 +20,7 @@ Public Module Constantes
         Executor = VinculadaExecutor
         Dono = VinculadaGerador
         Historico = OriginadorAcao
-        PontoEntrada = Normal
+        PontoEntrada = 5
 
         ' Nomes usados pela interface (064).
         Vinculada = VinculadaExecutor

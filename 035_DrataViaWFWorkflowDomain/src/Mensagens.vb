@@ -31,7 +31,7 @@ Public Module Mensagens
             End If
         End If
 
-        Dim result As IEnumerable(Of Objects.Mensagens) = DBContext.ListItems(Of Objects.Mensagens)(Nothing, CType(filtro, DataMapper.DMPAttributes.Interfaces.IFilter))
+        Dim result As IEnumerable(Of Objects.Mensagens) = DBContext.ListItems(Of Objects.Mensagens)(Nothing, filtro)
         ' Any nonzero userId converts to True and applies the per-user read check. 0 returns every
         ' matched message unchecked.
         If userId Then
@@ -187,7 +187,7 @@ Public Module Mensagens
 
     Private Function ListReplies(message As Integer) As IEnumerable(Of Objects.Mensagens)
         Dim filtro As DataMapper.DMPAttributes.FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("ParentId", 0, message))
-        Dim result As IEnumerable(Of Objects.Mensagens) = DBContext.ListItems(Of Objects.Mensagens)(Nothing, CType(filtro, DataMapper.DMPAttributes.Interfaces.IFilter))
+        Dim result As IEnumerable(Of Objects.Mensagens) = DBContext.ListItems(Of Objects.Mensagens)(Nothing, filtro)
         Return result
     End Function
 

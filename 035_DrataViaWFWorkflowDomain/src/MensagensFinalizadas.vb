@@ -23,7 +23,7 @@ Public Module MensagensFinalizadas
             End If
         End If
 
-        Dim result As IEnumerable(Of Objects.MensagensFinalizadas) = DBContext.ListItems(Of Objects.MensagensFinalizadas)(Nothing, CType(filtro, DataMapper.DMPAttributes.Interfaces.IFilter))
+        Dim result As IEnumerable(Of Objects.MensagensFinalizadas) = DBContext.ListItems(Of Objects.MensagensFinalizadas)(Nothing, filtro)
         ' Any nonzero userId applies the read check, and 0 returns everything matched. Unlike
         ' Mensagens.CanRead, a message whose Recipient and CarbonCopy are both "|" is visible only
         ' to its sender here.

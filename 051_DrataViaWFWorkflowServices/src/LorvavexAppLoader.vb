@@ -60,15 +60,15 @@ Public Class LorvavexAppLoader
     End Sub
 
     ''' <summary>
-    ''' Routes are tried in the order added. The method constraints tell apart routes that share a
-    ''' template.
+    ''' Routes are tried newest first: MapApiRoute puts each new route at the head of the table.
+    ''' The method constraints tell apart routes that share a template.
     ''' </summary>
     Private Sub RegisterRoutes()
         ZallavanAppLoader.MapApiRoute("api/lorvavex/modules/", New With {.controller = "LorvavexProcess", .action = "ListModules"}, New With {.httpMethod = New HttpMethodConstraint("GET")})
         ' The id is optional, so a POST or PUT to "api/lorvavex/procs/" also reaches SaveProcess.
         ZallavanAppLoader.MapApiRoute("api/lorvavex/procs/{id}", New With {.id = RouteParameter.Optional, .controller = "LorvavexProcess", .action = "SaveProcess"}, New With {.httpMethod = New OverrideableHttpMethodConstraint("POST", "PUT")})
         ' This route has no default for id, so a GET on "api/lorvavex/procs/" skips it and reaches
-        ' ListProcesses further down.
+        ' ListProcesses (mapped below).
         ZallavanAppLoader.MapApiRoute("api/lorvavex/procs/{id}", New With {.controller = "LorvavexProcess", .action = "GetProcess"}, New With {.httpMethod = New HttpMethodConstraint("GET")})
         ZallavanAppLoader.MapApiRoute("api/lorvavex/procs/{id}/lock", New With {.controller = "LorvavexProcess", .action = "LockProcess"}, New With {.httpMethod = New OverrideableHttpMethodConstraint("POST", "PUT")})
         ZallavanAppLoader.MapApiRoute("api/lorvavex/procs/{id}/unlock", New With {.controller = "LorvavexProcess", .action = "UnlockProcess"}, New With {.httpMethod = New OverrideableHttpMethodConstraint("POST", "PUT")})
@@ -93,11 +93,11 @@ Public Class LorvavexAppLoader
         ZallavanAppLoader.MapApiRoute("api/lorvavex/items/mine/", New With {.controller = "LorvavexItems", .action = "ListItemsMine"}, New With {.httpMethod = New HttpMethodConstraint("GET")})
         ZallavanAppLoader.MapApiRoute("api/lorvavex/items/following/", New With {.controller = "LorvavexItems", .action = "ListItemsFollowing"}, New With {.httpMethod = New HttpMethodConstraint("GET")})
 
-        ' These two must stay before GetItem. Otherwise "items/5/events" would match
-        ' "items/{id}/{stepid}" as stepid "events".
+        ZallavanAppLoader.MapApiRoute("api/lorvavex/items/{id}/{stepid}/", New With {.controller = "LorvavexItems", .action = "GetItem"}, New With {.httpMethod = New HttpMethodConstraint("GET")})
+        ' These two must be tried before GetItem, so they are mapped after it (MapApiRoute puts each new route first).
+        ' Otherwise "items/5/events" would match "items/{id}/{stepid}" as stepid "events".
         ZallavanAppLoader.MapApiRoute("api/lorvavex/items/{id}/events/{scope}", New With {.scope = RouteParameter.Optional, .controller = "LorvavexItems", .action = "ListItemExecutedEvents"}, New With {.httpMethod = New HttpMethodConstraint("GET")})
         ZallavanAppLoader.MapApiRoute("api/lorvavex/items/{id}/scope-executions/{scope}", New With {.scope = RouteParameter.Optional, .controller = "LorvavexItems", .action = "ListItemScopeExecutions"}, New With {.httpMethod = New HttpMethodConstraint("GET")})
-        ZallavanAppLoader.MapApiRoute("api/lorvavex/items/{id}/{stepid}/", New With {.controller = "LorvavexItems", .action = "GetItem"}, New With {.httpMethod = New HttpMethodConstraint("GET")})
         ZallavanAppLoader.MapApiRoute("api/lorvavex/items/{itemWorkflowId}/details/", New With {.controller = "LorvavexItems", .action = "GetItemDetails"}, New With {.httpMethod = New HttpMethodConstraint("GET")})
         ' HEAD is allowed so clients can probe a code without fetching a body.
         ZallavanAppLoader.MapApiRoute("api/lorvavex/gps/{code}/", New With {.controller = "LorvavexItems", .action = "GetGPS"}, New With {.httpMethod = New HttpMethodConstraint("GET", "HEAD")})

@@ -10,6 +10,11 @@ Namespace ApiViewModels
     Public Class LorvavexIcon
 
         ''' <summary>
+        ''' The icon as a data URI (EncodeImage), as the node lists send it (LorvavexNode.Icon).
+        ''' </summary>
+        Public Property Image As String
+
+        ''' <summary>
         ''' The image as a PNG data URI, usable as an image source.
         ''' </summary>
         Public Shared Function EncodeImage(img As Image) As String

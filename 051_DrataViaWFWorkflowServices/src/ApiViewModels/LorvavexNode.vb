@@ -1,3 +1,4 @@
+Imports WorkflowEditor = DrataVia.WFWorkflow.Services.ApiViewModels
 Imports System.Linq
 Imports DrataVia.WFWorkflow.Domain.Node
 Imports DrataVia.WFWorkflow.Objects

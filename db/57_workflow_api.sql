@@ -1,0 +1,58 @@
+-- Workflow Web API (051 LorvavexItemsController, api/lorvavex/items/inbox/): the inbox that the work-area lists read
+-- (023 Listagem.CaixadeEntrada, through Domain.Listagens.WorkArea): one row per open step item of an unfinished item
+-- and per user who may work it (the step item's editors).
+USE dratavia;
+
+CREATE OR REPLACE VIEW CaixaEntrada AS
+SELECT CAST(ETI.ETI_N_CODIGO AS CHAR)     AS ETIID,
+       IPR.IPR_N_CODIGO                   AS ITEMPROCESSOID,
+       IPR.IPR_N_COUNTERID                AS COUNTERID,
+       ETI.ETI_N_ETA_N_CODIGO             AS ETAPAID,
+       IWF.IWF_N_USU_OWNER                AS OWNERID,
+       ETA.ETA_C_GESTORES                 AS GESTORESETAPA,
+       PRO.PRO_C_GESTORES                 AS GESTORESPROCESSO,
+       IPR.IPR_N_PRO_N_CODIGO             AS PROCESSOID,
+       IPR.IPR_C_STATUSCOLOR              AS STATUSCOLOR,
+       IWF.IWF_N_ITE_ORIGEM               AS ITEMORIGEM,
+       IWF.IWF_C_STATUS                   AS STATUS,
+       IWF.IWF_N_CODIGO                   AS ITEMWORKFLOWID,
+       ETA.ETA_C_NOME                     AS NOMEETAPA,
+       IWF.IWF_C_NOME                     AS NOMEITEM,
+       PRO.PRO_C_NOME                     AS NOMEPROCESSO,
+       IWF.IWF_C_PARAM1 AS PARAM1, IWF.IWF_C_PARAM2 AS PARAM2, IWF.IWF_C_PARAM3 AS PARAM3, IWF.IWF_C_PARAM4 AS PARAM4,
+       IWF.IWF_C_PARAM5 AS PARAM5, IWF.IWF_C_PARAM6 AS PARAM6, IWF.IWF_C_PARAM7 AS PARAM7, IWF.IWF_C_PARAM8 AS PARAM8,
+       IWF.IWF_C_PARAM9 AS PARAM9, IWF.IWF_C_PARAM10 AS PARAM10,
+       IPR.IPR_N_PRIORIDADE               AS PRIORIDADE,
+       IWF.IWF_N_READONLY                 AS READONLYFLAG,
+       ETI.ETI_N_USU_VINCULADO            AS RESPONSAVELID,
+       IWF.IWF_D_DATAINICIO               AS INICIOITEM,
+       ETI.ETI_D_INICIO                   AS INICIOETAPA,
+       PRO.PRO_N_USECOUNTER               AS USECOUNTER,
+       ETE.ETE_N_USR_N_ID                 AS USERID,
+       ETI.ETI_N_USERPRIORITY             AS USERPRIORITY,
+       COALESCE(ETI.ETI_N_ETS_N_CODIGO, 0) AS SLAIDETAPA,
+       ETI.ETI_D_DEADLINE                 AS DEADLINEETAPA,
+       IPR.IPR_N_CURRENTSLA               AS SLAIDPROC,
+       IPR.IPR_D_SLAFINAL                 AS DEADLINEPROC,
+       CAST(NULL AS CHAR)                 AS MACROETAPA,
+       ETI.ETI_ISP_N_ID                   AS SUBPROCESSID,
+       ISP.ISP_C_TITLE                    AS SUBTITULO
+  FROM WETI_ETAPA_ITEM ETI
+  JOIN WETE_ETAPA_ITEM_EDITORS ETE ON ETE.ETE_N_ETI_N_CODIGO = ETI.ETI_N_CODIGO
+  JOIN WIPR_ITEM_PROCESSO IPR ON IPR.IPR_N_CODIGO = ETI.ETI_N_IPR_N_CODIGO
+  JOIN WIWF_ITEM_WORKFLOW IWF ON IWF.IWF_N_CODIGO = IPR.IPR_N_IWF_N_CODIGO
+  JOIN WETA_ETAPA_PROCESSO ETA ON ETA.ETA_N_CODIGO = ETI.ETI_N_ETA_N_CODIGO
+  JOIN WPRO_PROCESSO PRO ON PRO.PRO_N_CODIGO = IPR.IPR_N_PRO_N_CODIGO
+  LEFT JOIN WISP_ITEM_SUBPROCESS ISP ON ISP.ISP_N_ID = ETI.ETI_ISP_N_ID
+ WHERE IPR.IPR_N_FINALIZADO = 0 AND ETI.ETI_N_ENABLED = 1;
+
+-- The runs (sub-processes) of an item's scopes (023 ItemSubprocessStatus; api/lorvavex/items/{id}/scope-executions/{scope}
+-- and the scope areas of the GPS): a run is finished when no open step item of it is left, and every run of a finished
+-- item is.
+CREATE OR REPLACE VIEW SubprocessStatus AS
+SELECT ISP.ISP_N_ID, ISP.ISP_N_IPR_N_CODIGO, ISP.ISP_C_TITLE, ISP.ISP_NOD_C_SCOPE,
+       CASE WHEN EXISTS (SELECT 1 FROM WETI_ETAPA_ITEM ETI WHERE ETI.ETI_ISP_N_ID = ISP.ISP_N_ID) THEN 0 ELSE 1 END AS ISP_B_IS_FINISHED
+  FROM WISP_ITEM_SUBPROCESS ISP
+UNION ALL
+SELECT ISF.ISP_N_ID, ISF.ISP_N_IPR_N_CODIGO, ISF.ISP_C_TITLE, ISF.ISP_NOD_C_SCOPE, 1
+  FROM WISP_ITEM_SUBPROCESS_FINALIZADO ISF;
