@@ -3,13 +3,26 @@
 cd "$(dirname "$0")"
 dotnet build DrataVia.sln -nologo -v q -clp:ErrorsOnly || { echo "0 passed, 1 failed"; exit 1; }
 export MONO_IOMAP=all
-rm -f /tmp/drataVia-tests.xml
-mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Tests.dll -noshadow -parallel none -xml /tmp/drataVia-tests.xml
-rc=$?
-[ -f /tmp/drataVia-tests.xml ] || { echo "0 passed, 1 failed"; exit 1; }
+# Mono compiles Visual Basic at run time with "vbnc" from PATH: the stand-in in stubs/vbnc.
+export PATH="$PWD/stubs/vbnc:$PATH"
+# The tests that run requests through Mono's HttpRuntime start an application whose file watchers overflow
+# Mono's stack outside a web host; the tests don't need them.
+export MONO_MANAGED_WATCHER=disabled
+rm -f /tmp/drataVia-tests.xml /tmp/drataVia-tests.out
+# TeamCity progress lines as well as the XML: Mono sometimes aborts while unloading the tests' domain after
+# every test has run, before the runner writes its XML; the count is then read from the progress lines.
+mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Tests.dll -noshadow -parallel none -teamcity -xml /tmp/drataVia-tests.xml | tee /tmp/drataVia-tests.out
 python3 - <<'PY'
+import os, re
 import xml.etree.ElementTree as E
-a = E.parse('/tmp/drataVia-tests.xml').getroot().find('assembly')
-print(f"{a.get('passed')} passed, {int(a.get('failed')) + int(a.get('errors', '0'))} failed")
+if os.path.exists('/tmp/drataVia-tests.xml'):
+    a = E.parse('/tmp/drataVia-tests.xml').getroot().find('assembly')
+    passed, failed = int(a.get('passed')), int(a.get('failed')) + int(a.get('errors', '0'))
+else:
+    out = open('/tmp/drataVia-tests.out', errors='replace').read()
+    done = set(re.findall(r"##teamcity\[testFinished .*? name='(.*?)'", out))
+    bad = set(re.findall(r"##teamcity\[testFailed .*? name='(.*?)'", out))
+    passed, failed = (len(done - bad), len(bad)) if 'Finished:    Tests' in out else (0, 1)
+print(f"{passed} passed, {failed} failed")
+raise SystemExit(1 if failed else 0)
 PY
-exit $rc

@@ -215,7 +215,7 @@ Partial Public Class ConfigDataSources
         End If
 
         ' O código abaixo isenta a página de ser capturado por proxy mais não impede que seja salva no cache web, por isso a use a função SetCacheability
-        Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+        Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1))
         Response.Cache.SetCacheability(HttpCacheability.Private)
         Response.Cache.SetValidUntilExpires(False)
         Response.Cache.SetNoStore()

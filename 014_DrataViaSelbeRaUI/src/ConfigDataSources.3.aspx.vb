@@ -19,7 +19,7 @@ Partial Class ConfigDataSources
 
 #Region "Form"
     Private Sub CarregarFormularios(isXmlForm As Boolean, nomeDataSource As String)
-        Dim customDataSources As DataTable = New DLFormulario().List(pagina:=0, registros:=-1, ExibirOcultos:=False, ExibirReferencias:=True, ExibirSubForms:=True)
+        Dim customDataSources As DataTable = New DLFormulario().List(DataTools.CurrentUserId, pblnApenasAtivos:=False, pblnFormSistema:=False)
         Dim datasourceItems As New List(Of ListItem)
 
         If (customDataSources IsNot Nothing AndAlso customDataSources.Rows.Count > 0) Then
@@ -44,7 +44,7 @@ Partial Class ConfigDataSources
 
         ' The placeholder is inserted after sorting so it stays at index 0. Other handlers treat
         ' SelectedIndex 0 as "no form chosen".
-        datasourceItems.Insert(0, New ListItem(MngGlossary.GetText("selectform"), String.Empty))
+        datasourceItems.Insert(0, New ListItem(DrataVia.SelbeRa.Management.MngGlossary.GetText("selectform"), String.Empty))
 
         If isXmlForm Then
             ddlXmlForm.DataTextField = "Text"
@@ -89,7 +89,7 @@ Partial Class ConfigDataSources
                     Monitoring.Events.Raise(Monitoring.EventTypes.Error, "ConfigDataSources.CarregarItem - Formulario", ex.ToString(), Monitoring.EventCodes.UnknownError, Nothing)
 
                     Page.ClientScript.RegisterStartupScript(Me.GetType(), "alertaErro",
-                                                            "alert('" + HttpUtility.JavaScriptStringEncode(String.Format(MngGlossary.GetText("notpossiblereadformds"), nomeDataSource)) + "');", True)
+                                                            "alert('" + HttpUtility.JavaScriptStringEncode(String.Format(DrataVia.SelbeRa.Management.MngGlossary.GetText("notpossiblereadformds"), nomeDataSource)) + "');", True)
 
                 End Try
             End If
@@ -177,20 +177,20 @@ Partial Class ConfigDataSources
 
         If ddlForms.SelectedIndex = 0 Then
             Page.ClientScript.RegisterStartupScript(Me.GetType(), "alerta",
-                                                    String.Format("alert('{0}');", MngGlossary.GetText("selectformdatasource")), True)
+                                                    String.Format("alert('{0}');", DrataVia.SelbeRa.Management.MngGlossary.GetText("selectformdatasource")), True)
             Exit Sub
         End If
 
         If dataFieldsForms.SelectedValues.Count() = 0 Then
             Page.ClientScript.RegisterStartupScript(Me.GetType(), "alerta",
-                                                    String.Format("alert('{0}');", MngGlossary.GetText("selecttextvalue")), True)
+                                                    String.Format("alert('{0}');", DrataVia.SelbeRa.Management.MngGlossary.GetText("selecttextvalue")), True)
             Exit Sub
         End If
 
         Dim xmlDoc As XmlDocument = GetXML(True)
 
         If xmlDoc.Item("DATASOURCES") Is Nothing Then
-            Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Mensagem", "alert('" & MngGlossary.GetText("E37") & "');", True)
+            Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Mensagem", "alert('" & DrataVia.SelbeRa.Management.MngGlossary.GetText("E37") & "');", True)
         End If
 
         ' Removing the entry with the same name before appending makes a save replace the stored
@@ -305,9 +305,6 @@ Partial Class ConfigDataSources
         End Set
     End Property
 
-    Public Property WebRetValues As String
-    Public Property RestConfig As String
-    Public Property strNomeMethodEdit As String
 
     Private Property Tested As Boolean
         Get
@@ -556,7 +553,7 @@ Partial Class ConfigDataSources
             ' Without a root element nothing can be saved, and returning False keeps the dialog
             ' open.
             If xmlDoc.Item("DATASOURCES") Is Nothing Then
-                Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Mensagem", "alert('" & MngGlossary.GetText("E37") & "');", True)
+                Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Mensagem", "alert('" & DrataVia.SelbeRa.Management.MngGlossary.GetText("E37") & "');", True)
                 Return False
             End If
 
@@ -731,7 +728,7 @@ Partial Class ConfigDataSources
     End Function
 
     Private Function ReadValue(value As String, context As ItemParametro) As String
-        Return Tools.TrataCamposDinamicos(value, context)
+        Return DrataVia.WFWorkflow.Services.Tools.TrataCamposDinamicos(value, context)
     End Function
 
     ''' <summary>

@@ -20,22 +20,22 @@ Partial Public Class ConfigDataSources
 
     Protected Sub lstParamWeb_ItemDataBound(sender As Object, e As System.Web.UI.WebControls.RepeaterItemEventArgs) Handles lstParamWeb.ItemDataBound
         If e.Item.ItemType = ListItemType.Header Then
-            CType(e.Item.FindControl("lblParametros"), Label).Text = strParametros
-            CType(e.Item.FindControl("lblParDefValue"), Label).Text = strDefault
-            CType(e.Item.FindControl("lblContexto"), Label).Text = strContexto
-            CType(e.Item.FindControl("lblTeste"), Label).Text = strTeste
+            CType(e.Item.FindControl("lblParametros"), System.Web.UI.WebControls.Label).Text = strParametros
+            CType(e.Item.FindControl("lblParDefValue"), System.Web.UI.WebControls.Label).Text = strDefault
+            CType(e.Item.FindControl("lblContexto"), System.Web.UI.WebControls.Label).Text = strContexto
+            CType(e.Item.FindControl("lblTeste"), System.Web.UI.WebControls.Label).Text = strTeste
         End If
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Then
-            Dim TextBox1 As TextBox = CType(e.Item.FindControl("txtParName"), TextBox)
+            Dim TextBox1 As System.Web.UI.WebControls.TextBox = CType(e.Item.FindControl("txtParName"), System.Web.UI.WebControls.TextBox)
             If rdlTipoAutenticacao.SelectedIndex = 3 Then TextBox1.ReadOnly = False
             If Not TextBox1 Is Nothing Then
                 TextBox1.Text = e.Item.DataItem("Parameter_name")
             End If
-            Dim Label1 As Label = CType(e.Item.FindControl("lblpardets"), Label)
+            Dim Label1 As System.Web.UI.WebControls.Label = CType(e.Item.FindControl("lblpardets"), System.Web.UI.WebControls.Label)
             If Not Label1 Is Nothing Then
                 Label1.Text = e.Item.DataItem("Parameter_name") & "þ" & e.Item.DataItem("Type") & "þ" & e.Item.DataItem("Length") & "þ"
             End If
-            Dim cbx As DropDownList = CType(e.Item.FindControl("lstContext"), DropDownList)
+            Dim cbx As System.Web.UI.WebControls.DropDownList = CType(e.Item.FindControl("lstContext"), System.Web.UI.WebControls.DropDownList)
             If Not cbx Is Nothing Then
                 For Each k As String In Contextos.Keys
                     cbx.Items.Add(New ListItem(k, Contextos(k)))
@@ -52,12 +52,12 @@ Partial Public Class ConfigDataSources
 
 
     Protected Sub btnTestWeb_Click(sender As Object, e As System.EventArgs) Handles btnTestWeb.Click
-        Dim lblParamInfo As Label, j As Int16
+        Dim lblParamInfo As System.Web.UI.WebControls.Label, j As Int16
         Dim ParamList(lstParamWeb.Items.Count - 1) As Object
         Dim Res As String
         If lstParamWeb.Items.Count > 0 Then
             For j = 0 To CType(lstParamWeb.Items.Count - 1, Int16)
-                lblParamInfo = CType(lstParamWeb.Items(j).FindControl("lblpardets"), Label)
+                lblParamInfo = CType(lstParamWeb.Items(j).FindControl("lblpardets"), System.Web.UI.WebControls.Label)
                 Dim ParameterInfo As String, ParameterType As String
                 ParameterInfo = lblParamInfo.Text
                 Dim q = ParameterInfo.Split("þ"c)
@@ -72,7 +72,7 @@ Partial Public Class ConfigDataSources
     End Sub
 
 
-    Private Function ListResultOnScreen(wsService As Library.WebServices, wsResult As String, wsParametros() As Object, btnOK As Button, lstMethods As DropDownList, lblCampos As Label, lblResultFormat As Label) As Boolean
+    Private Function ListResultOnScreen(wsService As Library.WebServices, wsResult As String, wsParametros() As Object, btnOK As System.Web.UI.WebControls.Button, lstMethods As System.Web.UI.WebControls.DropDownList, lblCampos As System.Web.UI.WebControls.Label, lblResultFormat As System.Web.UI.WebControls.Label) As Boolean
         Dim Res As Boolean = False
 
         If wsResult IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(wsResult) Then
@@ -192,7 +192,7 @@ Partial Public Class ConfigDataSources
                         End If
                     ElseIf param(1).Contains("Date") Then
                         Dim result As Date
-                        If Not DateTime.TryParse(parametersWeb(i), result) Then
+                        If Not System.DateTime.TryParse(parametersWeb(i), result) Then
                             objList(i) = Date.Now
                         Else
                             objList(i) = CDate(parametersWeb(i))

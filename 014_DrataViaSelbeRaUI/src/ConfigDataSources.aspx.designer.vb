@@ -273,7 +273,7 @@ Partial Public Class ConfigDataSources
     '''Campo gerado automaticamente.
     '''Para modificar, mova a declaração do campo do arquivo de designer a um arquivo code-behind.
     '''</remarks>
-    Protected WithEvents serviceOutputs As Global.DrataVia.SelbeRa.Toolbox.Web.UI.OutputsByStatusCode
+    Protected WithEvents serviceOutputs As Global.DrataVia.SelbeRa.UI.OutputsByStatusCode
 
     '''<summary>
     '''Controle lblMethodsRest.

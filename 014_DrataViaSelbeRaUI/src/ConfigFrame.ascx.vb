@@ -220,7 +220,7 @@ Partial Class ConfigFrame
 
             ' Together these keep browsers and proxies from storing the panel, so every field
             ' selection is fetched again.
-            Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1D)) ' ou Expires Existing page
+            Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1D)) ' ou Expires Existing page
             Response.Cache.SetCacheability(HttpCacheability.Private) ' ou Cache-control: private
             Response.Cache.SetValidUntilExpires(False)
             Response.Cache.SetNoStore()

@@ -78,13 +78,13 @@ Partial Public Class ConfigDataSources : Inherits System.Web.UI.Page
     End Sub
     Private Function SaveWebServiceData() As Boolean
         Try
-            Dim xml As Xml.XmlDocument = GetXML(True)
+            Dim xml As System.Xml.XmlDocument = GetXML(True)
             If xml("DATASOURCES") Is Nothing Then
                 Page.ClientScript.RegisterStartupScript(Page.GetType, "Mensagem", "alert('" & MngGlossary.GetText("E37") & "');", True)
                 Return False
             End If
             ' GET SINGLE DATASOURCE
-            Dim nodoTrabalho As Xml.XmlNode
+            Dim nodoTrabalho As System.Xml.XmlNode
             If xml.SelectSingleNode(String.Format("DATASOURCES/DATASOURCE[@TYPE='WEBSERVICE'and @NAME='{0}']", strNomeMethod)) IsNot Nothing Then
                 nodoTrabalho = xml.SelectSingleNode(String.Format("DATASOURCES/DATASOURCE[@TYPE='WEBSERVICE'and @NAME='{0}']", strNomeMethod))
                 nodoTrabalho.ParentNode.RemoveChild(nodoTrabalho)
@@ -122,7 +122,7 @@ Partial Public Class ConfigDataSources : Inherits System.Web.UI.Page
             nodoTrabalho.Attributes.Append(xml.CreateAttribute("USERAGENT")).Value = txtUserAgent.Text
             nodoTrabalho.Attributes.Append(xml.CreateAttribute("NIVELXML")).Value = txtNivelXml.Text
             nodoTrabalho.Attributes.Append(xml.CreateAttribute("PARAMETERS")).Value = parameters
-            Dim NodoRetorno As Xml.XmlElement = xml.CreateElement("RETURNVALUES")
+            Dim NodoRetorno As System.Xml.XmlElement = xml.CreateElement("RETURNVALUES")
             NodoRetorno.InnerXml = WebRetValues
             nodoTrabalho.AppendChild(NodoRetorno)
 
@@ -137,7 +137,7 @@ Partial Public Class ConfigDataSources : Inherits System.Web.UI.Page
     Private Sub RecuperaDadosWebService(ByVal methodName As String)
         Try
             strNomeMethod = methodName
-            Dim xml As Xml.XmlNode = GetXML(False).SelectSingleNode(String.Format("DATASOURCES/DATASOURCE[@TYPE='WEBSERVICE' and @NAME='{0}']", methodName))
+            Dim xml As System.Xml.XmlNode = GetXML(False).SelectSingleNode(String.Format("DATASOURCES/DATASOURCE[@TYPE='WEBSERVICE' and @NAME='{0}']", methodName))
 
             If xml Is Nothing Then
                 Exit Sub
@@ -305,7 +305,7 @@ Partial Public Class ConfigDataSources : Inherits System.Web.UI.Page
         End If
     End Sub
 
-    Private Sub RecuperaFormula(ByVal objNode As Xml.XmlNode)
+    Private Sub RecuperaFormula(ByVal objNode As System.Xml.XmlNode)
         pnlFormula.Visible = False
         pnlInsert.Visible = False
         pnlSQL.Visible = False
@@ -372,9 +372,9 @@ Partial Public Class ConfigDataSources : Inherits System.Web.UI.Page
     End Sub
     Private Sub RecuperaFormulaParams()
         If _fParams.Any Then
-            Dim xml As Xml.XmlNode = GetXML.SelectSingleNode(String.Format("DATASOURCES/DATASOURCE[@TYPE='WEBSERVICE' and @NAME='{0}']", strNomeMethod))
+            Dim xml As System.Xml.XmlNode = GetXML(False).SelectSingleNode(String.Format("DATASOURCES/DATASOURCE[@TYPE='WEBSERVICE' and @NAME='{0}']", strNomeMethod))
             If xml IsNot Nothing Then
-                Dim params As Xml.XmlAttribute = xml.Attributes("PARAMETERS")
+                Dim params As System.Xml.XmlAttribute = xml.Attributes("PARAMETERS")
                 If params IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(params.Value) Then
                     Dim paramList As String() = params.Value.Split(";"c)
                     For i As Integer = 0 To paramList.Length - 1

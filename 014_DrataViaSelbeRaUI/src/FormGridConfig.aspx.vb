@@ -91,12 +91,12 @@ Public Class FormGridConfig
 
     Private Sub LoadTranslations()
 
-        btnCancel.Text = MngGlossary.GetText("B2")
-        btnSave.Text = MngGlossary.GetText("B4")
+        btnCancel.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("B2")
+        btnSave.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("B4")
 
-        grdFields.Columns.FindByUniqueNameSafe("Name").HeaderText = MngGlossary.GetText("T77")
-        grdFields.Columns.FindByUniqueNameSafe("Display").HeaderText = MngGlossary.GetText("show")
-        grdFields.Columns.FindByUniqueNameSafe("Title").HeaderText = MngGlossary.GetText("T54")
+        grdFields.Columns.FindByUniqueNameSafe("Name").HeaderText = DrataVia.SelbeRa.Management.MngGlossary.GetText("T77")
+        grdFields.Columns.FindByUniqueNameSafe("Display").HeaderText = DrataVia.SelbeRa.Management.MngGlossary.GetText("show")
+        grdFields.Columns.FindByUniqueNameSafe("Title").HeaderText = DrataVia.SelbeRa.Management.MngGlossary.GetText("T54")
     End Sub
 
     Private Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click

@@ -94,9 +94,9 @@ Partial Public Class FormPicker
     End Function
 
     Private Sub TrataRegionalization()
-        Me.lblportal.Text = MngGlossary.GetText("P1")
-        Me.lblarea.Text = MngGlossary.GetText("P2")
-        Me.lblform.Text = MngGlossary.GetText("T92")
+        Me.lblportal.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("P1")
+        Me.lblarea.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("P2")
+        Me.lblform.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T92")
     End Sub
 
     Private Sub LoadPortals()

@@ -104,7 +104,7 @@ Public Class FormTest
 
         ' An expiry in the past, together with no-store, keeps the browser from showing a cached
         ' copy of the test form after navigation.
-        Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+        Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1))
         Response.Cache.SetCacheability(HttpCacheability.Private)
         Response.Cache.SetValidUntilExpires(False)
         Response.Cache.SetNoStore()
@@ -143,14 +143,14 @@ Public Class FormTest
                 ' The key is set only when CodigoAut is in ViewState. Inicializar removes it on
                 ' the first load, so a fresh test starts without it.
                 If Not Me.ViewState("CodigoAut") Is Nothing Then
-                    CType(Me, Page).Context.Items("lngFormID_" & FormId) = Me.ViewState("CodigoAut")
+                    Me.Context.Items("lngFormID_" & FormId) = Me.ViewState("CodigoAut")
                 End If
                 AddHandler CType(ctrl, IFormsModel).OnAfterSave, New IFormsModel.OnAfterSaveEventHandler(AddressOf CallOnAfterSave)
                 ctrl.IsFormsContext = True
                 PlhForms.Controls.Add(ctrl)
             End If
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "SelbeRa.UI.FormTest.LoadAscx", ex.ToString)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "SelbeRa.UI.FormTest.LoadAscx", ex.ToString)
         End Try
 
 
@@ -161,7 +161,7 @@ Public Class FormTest
         Dim c As FormsBase = PlhForms.FindControl(FileNameModule.Replace(".", "_"))
         ' When the save is cancelled, the user only gets an alert and no XML file is written.
         If e.Cancel Then
-            Tools.RegisterStartupScript(Page, c, String.Format("alert('{0}')", MngGlossary.GetText("formSaveCancelled")))
+            DrataVia.SelbeRa.Toolbox.Web.UI.Tools.RegisterStartupScript(Page, c, String.Format("alert('{0}')", MngGlossary.GetText("formSaveCancelled")))
             Return
         End If
         ' Export runs outside the forms context. This flag is set back to True each time LoadAscx
@@ -183,7 +183,7 @@ Public Class FormTest
 
         ' The download link stays valid for 15 minutes from the save.
         Dim strScrpt As String = String.Format("window.open(""{0}"", ""DOWNLOADTEST"", ""status=no , scrollbars=no ,width=800, height=600 , top=0 , left=0"");", ValdaRex.PortalCore.Handlers.DownloadHandler.GetLink(sPathxml_url, DateAndTime.Now.AddMinutes(15), ""))
-        Tools.RegisterStartupScript(Page, c, strScrpt)
+        DrataVia.SelbeRa.Toolbox.Web.UI.Tools.RegisterStartupScript(Page, c, strScrpt)
     End Sub
 #End Region
 
@@ -225,7 +225,7 @@ Public Class FormTest
         For i As Integer = 0 To ControlList.Count - 1
             ' Only these control types and their subclasses are forced on. Every level of child
             ' controls is visited.
-            If IsTyped(ControlList.Item(i), GetType(TextBox)) OrElse IsTyped(ControlList.Item(i), GetType(DropDownList)) OrElse IsTyped(ControlList.Item(i), GetType(RadioButtonList)) OrElse IsTyped(ControlList.Item(i), GetType(Label)) OrElse IsTyped(ControlList.Item(i), GetType(CheckBoxList)) Then
+            If IsTyped(ControlList.Item(i), GetType(System.Web.UI.WebControls.TextBox)) OrElse IsTyped(ControlList.Item(i), GetType(System.Web.UI.WebControls.DropDownList)) OrElse IsTyped(ControlList.Item(i), GetType(System.Web.UI.WebControls.RadioButtonList)) OrElse IsTyped(ControlList.Item(i), GetType(System.Web.UI.WebControls.Label)) OrElse IsTyped(ControlList.Item(i), GetType(System.Web.UI.WebControls.CheckBoxList)) Then
                 CObj(ControlList.Item(i)).Enabled = True
                 CObj(ControlList.Item(i)).Visible = True
             End If

@@ -101,13 +101,13 @@ Public Class FormsAccessList
     End Property
 #End Region
 
-    Private objXmlConfig As Xml.XmlDocument
+    Private objXmlConfig As System.Xml.XmlDocument
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim objParent As Object
 
         If Not Page.IsPostBack Then
             If Me.objXmlConfig Is Nothing Then
-                Me.objXmlConfig = New Xml.XmlDocument
+                Me.objXmlConfig = New System.Xml.XmlDocument
                 ' Climbs from the grandparent until an ancestor holds FormsControl1. The control
                 ' must sit under such an ancestor; otherwise objControl becomes Nothing and
                 ' FindControl throws.
@@ -118,7 +118,7 @@ Public Class FormsAccessList
                 Me.objXmlConfig.LoadXml(CType(objControl.FindControl("FormsControl1"), FormsControl).XmlConfig)
             End If
 
-            Dim objXmlNode As Xml.XmlNode = objXmlConfig.SelectSingleNode("//Objetos/" & Me.ID & "/Obrigatorio")
+            Dim objXmlNode As System.Xml.XmlNode = objXmlConfig.SelectSingleNode("//Objetos/" & Me.ID & "/Obrigatorio")
             If Not objXmlNode Is Nothing Then
                 Dim teste As String = objXmlNode.InnerXml
                 ' When the node exists but its text is not a Boolean, TryParse writes False, so
@@ -286,7 +286,7 @@ Public Class FormsAccessList
         End Set
     End Property
 
-    Public Property Obrigatorio() As Boolean Implements IObserver.Obrigatorio
+    Public Property Obrigatorio() As Boolean
         Get
             ' The field is required unless the configuration or a caller sets otherwise. The key
             ' includes ClientID so several lists on one page keep separate values.
@@ -301,7 +301,7 @@ Public Class FormsAccessList
         End Set
     End Property
 
-    Public Property ObrigatorioMsg() As String Implements IObserver.ObrigatorioMsg
+    Public Property ObrigatorioMsg() As String
         Get
             If ViewState("LA.ObrigatorioMsg" & Me.ClientID) Is Nothing Then
                 Return ""
@@ -315,7 +315,7 @@ Public Class FormsAccessList
     End Property
 
 
-    Public Property Enabled As Boolean Implements IAutomation.Enabled
+    Public Property Enabled As Boolean Implements IAutomation.Enabled, IObserver.Enabled
         Get
             Return selItems.Enabled
         End Get
@@ -401,7 +401,7 @@ Public Class FormsAccessList
 
 #End Region
 
-    Public Function GetControlValue() As Object
+    Public Function GetControlValue() As Object Implements IObserver.GetControlValue
         ' The check runs only when the field is required, enabled, visible and empty. It then
         ' returns Nothing instead of "".
         If Me.Obrigatorio AndAlso Me.Enabled AndAlso Me.ListaAcessos = "" AndAlso Me.Visible Then
@@ -444,7 +444,7 @@ Public Class FormsAccessList
             If Not String.IsNullOrWhiteSpace(DBSelection) Then
                 Value = DBSelection
             End If
-            Dim stringValue As String = Convert.ToString(Value)
+            Dim stringValue As String = System.Convert.ToString(Value)
             If Not String.IsNullOrWhiteSpace(stringValue) Then
                 If Me._SelectedValues Is Nothing Then
                     Me._SelectedValues = New List(Of String)
@@ -464,7 +464,7 @@ Public Class FormsAccessList
         End If
     End Sub
 
-    Public Property Base() As String Implements IObserver.Base
+    Public Property Base() As String
 
     Private Sub ControlChange(sender As Object, args As EventArgs)
         RaiseEvent SelectionChanged(Me, args)

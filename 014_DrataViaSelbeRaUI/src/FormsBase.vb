@@ -316,7 +316,7 @@ Public Class FormsBase
 
     End Sub
 
-    Private Sub MakeXml(ByVal ControlList As ControlCollection, ByRef XmlDocument As Xml.XmlDocument, ByVal pstrRootName As String, ByVal pstrApelido As String, ByVal pintCodigoAutomatico As Integer)
+    Private Sub MakeXml(ByVal ControlList As ControlCollection, ByRef XmlDocument As System.Xml.XmlDocument, ByVal pstrRootName As String, ByVal pstrApelido As String, ByVal pintCodigoAutomatico As Integer)
         Try
             DrataVia.Library.Trace.Write("SaveForms", "MakeXml Start")
             Dim objForm As New DrataVia.SelbeRa.Management.DLFormulario
@@ -333,7 +333,7 @@ Public Class FormsBase
             ' The parameter string is prefix + key field, then type "INT", size "4" and the value,
             ' joined with Separador. The key field name comes from the SelbeRa.CampoChave setting,
             ' default "CodigoAutomatico".
-            objParams.Add(DrataVia.SelbeRa.Management.Constants.get_QRYPref("") _
+            objParams.Add(DrataVia.SelbeRa.Management.Constants.QRYPref("") _
                             & strCampoChave & "" & DrataVia.SelbeRa.Management.Constants.Separador _
                             & "INT" & DrataVia.SelbeRa.Management.Constants.Separador _
                             & "4" & DrataVia.SelbeRa.Management.Constants.Separador _
@@ -379,16 +379,16 @@ Public Class FormsBase
         End Try
     End Sub
 
-    Private Function CreateXMLFormChild(ByVal pintFormPaiId As Integer, ByVal pintPortalId As Integer, ByVal pintAreaId As Integer, ByRef XMLDocument As Xml.XmlDocument, ByVal pstrRootName As String, ByVal XmlElement As Xml.XmlElement, ByVal pstrGUID As String) As String
+    Private Function CreateXMLFormChild(ByVal pintFormPaiId As Integer, ByVal pintPortalId As Integer, ByVal pintAreaId As Integer, ByRef XMLDocument As System.Xml.XmlDocument, ByVal pstrRootName As String, ByVal XmlElement As System.Xml.XmlElement, ByVal pstrGUID As String) As String
 
         Dim strDirectory As String
         strDirectory = SelbeRa.Management.Ferramentas.Diretorios.GetPathName(pintPortalId, pintAreaId, pintFormPaiId, SelbeRa.Management.DataTools.CurrentUserId(), SelbeRa.Management.Ferramentas.Diretorios.TipoArquivo.XML)
 
-        Dim XmlDocumentFilho As New Xml.XmlDocument
+        Dim XmlDocumentFilho As New System.Xml.XmlDocument
         XmlDocumentFilho.Load(strDirectory)
 
-        Dim oCurrentNode As Xml.XmlElement
-        Dim oChildNodes As Xml.XmlNodeList
+        Dim oCurrentNode As System.Xml.XmlElement
+        Dim oChildNodes As System.Xml.XmlNodeList
 
         oCurrentNode = XmlDocumentFilho.DocumentElement
 
@@ -415,7 +415,7 @@ Public Class FormsBase
                     strCampoChave = DrataVia.Library.Settings.GetSetting("SelbeRa.CampoParentGUID", "ParentGUID")
                     ' The parent key is passed as VARCHAR of size 36, the length of a GUID in its
                     ' hyphenated text form.
-                    objParams.Add(SelbeRa.Management.Constants.get_QRYPref("") _
+                    objParams.Add(SelbeRa.Management.Constants.QRYPref("") _
                                     & strCampoChave & "" & SelbeRa.Management.Constants.Separador _
                                     & "VARCHAR" & SelbeRa.Management.Constants.Separador _
                                     & "36" & SelbeRa.Management.Constants.Separador _
@@ -425,7 +425,7 @@ Public Class FormsBase
 
                     If (dttFilho.Rows.Count > 0) Then
                         For intRowsFilho As Integer = 0 To dttFilho.Rows.Count - 1
-                            Dim oNewChildElement As Xml.XmlElement
+                            Dim oNewChildElement As System.Xml.XmlElement
                             oNewChildElement = XMLDocument.CreateElement(oChildNodes.Item(intRows).Item("Facade").InnerText)
 
                             For intColsFilho As Integer = 0 To dttFilho.Columns.Count - 1
@@ -455,10 +455,10 @@ Public Class FormsBase
 
     End Function
 
-    Overloads Sub DataBind()
+    Overloads Sub DataBind() Implements DrataVia.SelbeRa.Toolbox.Web.UI.IFormsModel.DataBind
         MyBase.DataBind()
     End Sub
-    Overloads Sub RenderControl(ByVal Writer As HtmlTextWriter)
+    Overloads Sub RenderControl(ByVal Writer As HtmlTextWriter) Implements DrataVia.SelbeRa.Toolbox.Web.UI.IFormsModel.RenderControl
         MyBase.RenderControl(Writer)
     End Sub
 
@@ -468,20 +468,20 @@ Public Class FormsBase
     ''' Converte os objetos TextBox e DropDownList lidos em uma coleção (System.Web.UI.ControlCollection)
     ''' para Labels de forma que os valores possam ser visualizados em modo ReadOnly (Visualizar).
     ''' </summary>
-    Sub Refresh()
+    Sub Refresh() Implements DrataVia.SelbeRa.Toolbox.Web.UI.IFormsModel.Refresh
         ' Conversion happens only in read-only mode. Editable forms keep their inputs untouched.
         If IsReadOnly = True Then
             ApplyToReadOnly(Controls)
         End If
     End Sub
     ''' <param name="pstrRootName">The Name of the Root Xml Node, Under which the Items Node will be added with data values of this selected form</param>
-    Function GetToXml(ByVal pstrRootName As String, ByVal pstrApelido As String, ByVal pintCodigoAutomatico As Integer) As String
+    Function GetToXml(ByVal pstrRootName As String, ByVal pstrApelido As String, ByVal pintCodigoAutomatico As Integer) As String Implements DrataVia.SelbeRa.Toolbox.Web.UI.IFormsModel.GetToXml
 
         ' pstrRootName is concatenated into the markup, so it must be a valid XML element name,
         ' otherwise LoadXml throws. For "Dados" the result looks like <?xml
         ' ...?><Dados><Item>...</Item></Dados>. The encoding is only declared, because a string is
         ' returned.
-        Dim XmlDocument As New Xml.XmlDocument
+        Dim XmlDocument As New System.Xml.XmlDocument
 
         XmlDocument.LoadXml("<?xml version=""1.0"" encoding=""ISO-8859-1"" ?><" & pstrRootName & "><Item/></" & pstrRootName & ">")
 

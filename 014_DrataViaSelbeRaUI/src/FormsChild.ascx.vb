@@ -294,7 +294,7 @@ Partial Public Class FormsChild
     ''' When the control has a parent, the key includes the parent ID, so children with the same ID
     ''' under different parents keep separate state. The default is True.
     ''' </summary>
-    Public Property Enabled() As Boolean
+    Public Property Enabled() As Boolean Implements IObserver.Enabled
         Get
             If Me.Parent Is Nothing Then
                 If ViewState("FormChildEnabled" & Me.ID) Is Nothing Then
@@ -471,10 +471,10 @@ Partial Public Class FormsChild
         End If
 
         If _ColumnsProperties.Any() Then
-            Dim strMultiSumLine As New Text.StringBuilder
-            Dim strSumStartupScript As New Text.StringBuilder
-            Dim strMultiCountLine As New Text.StringBuilder
-            Dim strCountStartupScript As New Text.StringBuilder
+            Dim strMultiSumLine As New System.Text.StringBuilder
+            Dim strSumStartupScript As New System.Text.StringBuilder
+            Dim strMultiCountLine As New System.Text.StringBuilder
+            Dim strCountStartupScript As New System.Text.StringBuilder
             For i As Integer = 0 To _ColumnsProperties.Count - 1
                 Dim strColumnName As String = _ColumnsProperties(i).JSVariableName
                 If _ColumnsProperties(i).Sum.HasValue Then
@@ -738,7 +738,7 @@ Partial Public Class FormsChild
                        e.Item.Cells(i).Text.IndexOf(",") = -1 AndAlso
                        IsDate(e.Item.Cells(i).Text) AndAlso
                        e.Item.Cells(i).Text.Split("/").Count = 3 Then
-                        If CDate(e.Item.Cells(i).Text) = DateTime.MinValue Then
+                        If CDate(e.Item.Cells(i).Text) = System.DateTime.MinValue Then
                             e.Item.Cells(i).Text = String.Empty
                         Else
                             Dim dt As Date = CDate(e.Item.Cells(i).Text)
@@ -904,7 +904,7 @@ Partial Public Class FormsChild
 
     Public Property IsLinkableRefresh As Boolean Implements IObserver.IsLinkableRefresh
 
-    Public Sub Refresh(Optional dependenciesOnly As Boolean = False)
+    Public Sub Refresh(Optional dependenciesOnly As Boolean = False) Implements IObserver.Refresh
     End Sub
 
     Public Sub Update(ByVal Value As Object, ByVal isValueFromDB As Boolean) Implements IObserver.Update
@@ -915,7 +915,7 @@ Partial Public Class FormsChild
     ''' Only XmlElement values are handled; anything else is ignored. The value must not be Nothing.
     ''' Its XML is kept in view state under this ClientID for the postback in Page_Load.
     ''' </summary>
-    Public Sub Update(ByVal Value As Object)
+    Public Sub Update(ByVal Value As Object) Implements IObserver.Update
         If Value.GetType() Is GetType(XmlElement) Then
             XmlNode = CType(Value, XmlElement)
             ViewState("Xml" & ClientID) = CType(Value, XmlElement).OuterXml()

@@ -46,7 +46,7 @@ Public Class FormsChildContainer
         If Not String.IsNullOrWhiteSpace(Request.QueryString("RecordID")) Then
             ' Context.Items lasts only for this request, so the record id is set on every request,
             ' before the control is loaded.
-            Context.Items("lngFormID_" & CStr(Convert.ToInt32(Library.Encryption.DecNumber(Request.QueryString("FormID"))))) = Convert.ToInt32(Library.Encryption.DecQueryStr(Request.QueryString("RecordID")))
+            Context.Items("lngFormID_" & CStr(System.Convert.ToInt32(Library.Encryption.DecNumber(Request.QueryString("FormID"))))) = System.Convert.ToInt32(Library.Encryption.DecQueryStr(Request.QueryString("RecordID")))
         End If
 
         ' The control path arrives encrypted; the control must implement IFormsModel or the cast
@@ -120,7 +120,7 @@ Public Class FormsChildContainer
 
     Private Sub DisableAll(ByVal ControlList As ControlCollection)
         For x As Integer = 0 To ControlList.Count - 1
-            If IsTyped(ControlList(x), GetType(TextBox)) OrElse IsTyped(ControlList(x), GetType(DropDownList)) OrElse IsTyped(ControlList(x), GetType(RadioButtonList)) OrElse IsTyped(ControlList(x), GetType(Label)) OrElse IsTyped(ControlList(x), GetType(FormsFileUpload)) OrElse IsTyped(ControlList(x), GetType(FormsChild)) OrElse IsTyped(ControlList(x), GetType(CheckBoxList)) Then
+            If IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.TextBox)) OrElse IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.DropDownList)) OrElse IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.RadioButtonList)) OrElse IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.Label)) OrElse IsTyped(ControlList(x), GetType(FormsFileUpload)) OrElse IsTyped(ControlList(x), GetType(FormsChild)) OrElse IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.CheckBoxList)) Then
                 ' Visible is forced on so hidden fields still show, locked.
                 CObj(ControlList(x)).Enabled = False
                 CObj(ControlList(x)).Visible = True
@@ -128,9 +128,9 @@ Public Class FormsChildContainer
                 DirectCast(ControlList(x), HTMLControl).Enabled = False
             ElseIf ControlList(x).GetType().FullName.ToUpper().Equals("ASP.WFCONTROLS_SELBERA_FORMSACCESSLIST_ASCX") Then
                 DirectCast(ControlList(x), FormsAccessList).Enabled = False
-            ElseIf IsTyped(ControlList(x), GetType(Button)) Then
+            ElseIf IsTyped(ControlList(x), GetType(System.Web.UI.WebControls.Button)) Then
                 ' Buttons are not disabled; only their CommandName is replaced with NAVIGATE.
-                DirectCast(ControlList(x), Button).CommandName = "NAVIGATE"
+                DirectCast(ControlList(x), System.Web.UI.WebControls.Button).CommandName = "NAVIGATE"
             End If
 
             ' Recurses so fields nested inside containers are reached too.

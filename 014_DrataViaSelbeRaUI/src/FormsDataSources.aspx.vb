@@ -93,7 +93,7 @@ Partial Class FormsDataSources
 
         End If
         ' Set on every response so the browser does not show a stored copy with stale selections.
-        Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+        Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1))
         Response.Cache.SetCacheability(HttpCacheability.Private)
         Response.Cache.SetValidUntilExpires(False)
         Response.Cache.SetNoStore()

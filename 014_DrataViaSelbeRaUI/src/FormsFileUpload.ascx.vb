@@ -12,9 +12,9 @@ Imports DrataVia.SelbeRa.Toolbox.Web.UI
 Namespace DrataVia.SelbeRa.UI
 Public Class FormsFileUpload
     Inherits System.Web.UI.UserControl
-    Implements DrataVia.SelbeRa.Toolbox.Web.UI.IObserver
+    Implements DrataVia.SelbeRa.Toolbox.Web.UI.IObserver, DrataVia.SelbeRa.Toolbox.Web.UI.IControleDiretorios
 
-    Dim objXmlConfig As Xml.XmlDocument
+    Dim objXmlConfig As System.Xml.XmlDocument
 
     Private _FileURL As String
     Private _BaseURL As String
@@ -60,7 +60,7 @@ Public Class FormsFileUpload
         End Set
     End Property
 
-    Public Property Enabled As Boolean Implements SelbeRa.Toolbox.Web.UI.IControleDiretorios.Enabled
+    Public Property Enabled As Boolean Implements SelbeRa.Toolbox.Web.UI.IControleDiretorios.Enabled, IObserver.Enabled
         Get
             Return asyncUpload.Enabled
         End Get
@@ -251,7 +251,7 @@ Public Class FormsFileUpload
         ' FormsControl it stays an empty document.
         If objXmlConfig Is Nothing Then
             objXmlConfig = New System.Xml.XmlDocument()
-            Dim master = Library.Objects.FindParentObject(Of DrataVia.SelbeRa.Toolbox.Web.UI.FormsControl)(Me)
+            Dim master = Library.Objects.FindParentObject(Of DrataVia.SelbeRa.Toolbox.Web.UI.FormsControl)(Me, String.Empty)
             Dim formscontrol As SelbeRa.Toolbox.Web.UI.FormsControl = Library.Objects.FindChildObject(Of SelbeRa.Toolbox.Web.UI.FormsControl)(master, "FormsControl1")
             If Not formscontrol Is Nothing Then objXmlConfig.LoadXml(formscontrol.XmlConfig)
         End If

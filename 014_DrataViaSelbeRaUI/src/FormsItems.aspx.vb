@@ -138,7 +138,7 @@ Public Class FormsItems : Inherits System.Web.UI.Page
         End If
         ' An expiry in the past plus no-store stops the browser from showing a cached copy of the
         ' options after they change.
-        Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+        Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1))
         Response.Cache.SetCacheability(System.Web.HttpCacheability.Private)
         Response.Cache.SetValidUntilExpires(False)
         Response.Cache.SetNoStore()
@@ -661,7 +661,7 @@ Public Class FormsItems : Inherits System.Web.UI.Page
             oXML.Save(strfile)
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "SelbeRa.UI.FormsItems.btnOK_Click", ex.ToString, EventCodes.SelbeRa_Page_General_Error, Nothing)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "SelbeRa.UI.FormsItems.btnOK_Click", ex.ToString, EventCodes.SelbeRa_Page_General_Error, Nothing)
         Finally
             oXML = Nothing
             xmlnodes = Nothing
@@ -759,7 +759,7 @@ Public Class FormsItems : Inherits System.Web.UI.Page
             End If
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "SelbeRa.UI.FormsItems.CarregaItems", ex.ToString, EventCodes.SelbeRa_Page_General_Error, Nothing)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "SelbeRa.UI.FormsItems.CarregaItems", ex.ToString, EventCodes.SelbeRa_Page_General_Error, Nothing)
 
         Finally
             oXML = Nothing

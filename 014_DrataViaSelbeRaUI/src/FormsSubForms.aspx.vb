@@ -133,7 +133,7 @@ Partial Class FormsSubForms
         End If
         ' The expiry time is already past and no-store is set, so the browser asks for the page
         ' again instead of showing an old copy of the column settings.
-        Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+        Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1))
         Response.Cache.SetCacheability(HttpCacheability.Private)
         Response.Cache.SetValidUntilExpires(False)
         Response.Cache.SetNoStore()

@@ -102,7 +102,7 @@ Public Class FormsUpdate
             Response.Cache.SetValidUntilExpires(False)
             Response.Cache.SetNoStore()
         Catch ex As Exception
-            Events.Raise(EventTypes.Error, "SelbeRa.UI.FormsUpdate", ex.ToString)
+            DrataVia.Monitoring.Events.Raise(EventTypes.Error, "SelbeRa.UI.FormsUpdate", ex.ToString)
         End Try
     End Sub
 

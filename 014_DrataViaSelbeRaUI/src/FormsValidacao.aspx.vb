@@ -175,7 +175,7 @@ Namespace DrataVia.SelbeRa.UI
 
             ' An expiry time in the past plus no-store makes the browser fetch the dialog again,
             ' instead of showing cached settings.
-            Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+            Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1))
             Response.Cache.SetCacheability(HttpCacheability.Private)
             Response.Cache.SetValidUntilExpires(False)
             Response.Cache.SetNoStore()
@@ -220,30 +220,30 @@ Namespace DrataVia.SelbeRa.UI
         ''' glossary keys.
         ''' </summary>
         Private Sub TrataRegionalization()
-            Me.Page.Title = MngGlossary.GetText("T40")
+            Me.Page.Title = DrataVia.SelbeRa.Management.MngGlossary.GetText("T40")
 
-            lblTipoCampo.Text = MngGlossary.GetText("T79")
-            rblTipoCampo.Items(0).Text = MngGlossary.GetText("T51")
-            rblTipoCampo.Items(1).Text = MngGlossary.GetText("T61")
-            rblTipoCampo.Items(2).Text = MngGlossary.GetText("T160")
-            rblTipoCampo.Items(3).Text = MngGlossary.GetText("T80")
-            rblTipoCampo.Items(4).Text = MngGlossary.GetText("T81")
+            lblTipoCampo.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T79")
+            rblTipoCampo.Items(0).Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T51")
+            rblTipoCampo.Items(1).Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T61")
+            rblTipoCampo.Items(2).Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T160")
+            rblTipoCampo.Items(3).Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T80")
+            rblTipoCampo.Items(4).Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T81")
 
-            lblValidacao.Text = MngGlossary.GetText("T40")
-            rblValidacao.Items(0).Text = MngGlossary.GetText("T82")
-            rblValidacao.Items(1).Text = MngGlossary.GetText("T83")
-            rblValidacao.Items(2).Text = MngGlossary.GetText("T84")
-            rblValidacao.Items(3).Text = MngGlossary.GetText("T85")
-            lblOu.Text = " " & MngGlossary.GetText("T86") & " "
+            lblValidacao.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T40")
+            rblValidacao.Items(0).Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T82")
+            rblValidacao.Items(1).Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T83")
+            rblValidacao.Items(2).Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T84")
+            rblValidacao.Items(3).Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T85")
+            lblOu.Text = " " & DrataVia.SelbeRa.Management.MngGlossary.GetText("T86") & " "
 
-            lblExpressao.Text = MngGlossary.GetText("T87")
-            chkRange.Text = MngGlossary.GetText("T88")
-            lblDataInicial.Text = MngGlossary.GetText("T89")
-            lblDataFinal.Text = MngGlossary.GetText("T90")
+            lblExpressao.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T87")
+            chkRange.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T88")
+            lblDataInicial.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T89")
+            lblDataFinal.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("T90")
 
-            btnSalvar.Text = MngGlossary.GetText("B4")
-            btnCancela.Text = MngGlossary.GetText("B2")
-            strMsgErro = MngGlossary.GetText("E14")
+            btnSalvar.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("B4")
+            btnCancela.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("B2")
+            strMsgErro = DrataVia.SelbeRa.Management.MngGlossary.GetText("E14")
 
             lblDecimalPrecision.Text = "Precisão"
         End Sub
@@ -270,7 +270,7 @@ Namespace DrataVia.SelbeRa.UI
                     ddlExpressao.DataTextField = "Name"
                     ddlExpressao.DataValueField = "Tag"
                     ddlExpressao.DataBind()
-                    ddlExpressao.Items.Insert(0, MngGlossary.GetText("T91"))
+                    ddlExpressao.Items.Insert(0, DrataVia.SelbeRa.Management.MngGlossary.GetText("T91"))
                     ddlExpressao.SelectedIndex = 0
                 End If
             Catch oEx As Exception
@@ -450,7 +450,7 @@ Namespace DrataVia.SelbeRa.UI
                 ' logged and the dialog still closes.
                 XmlConfigFile.Save(XmlConfigPath)
             Catch ex As Exception
-                Events.Raise(EventTypes.Error,
+                DrataVia.Monitoring.Events.Raise(EventTypes.Error,
                              "SelbeRa.UI.FormsValidacao.btnSalvar_Click",
                              ex.ToString(),
                              EventCodes.ArquivoCorrompido,
@@ -573,8 +573,8 @@ Namespace DrataVia.SelbeRa.UI
 
                 dateList = New List(Of ListItem)()
 
-                dateList.Add(New ListItem(MngGlossary.GetText("customdate"), "custom date"))
-                dateList.Add(New ListItem(MngGlossary.GetText("today"), "0"))
+                dateList.Add(New ListItem(DrataVia.SelbeRa.Management.MngGlossary.GetText("customdate"), "custom date"))
+                dateList.Add(New ListItem(DrataVia.SelbeRa.Management.MngGlossary.GetText("today"), "0"))
 
                 dateList.AddRange(dateField)
 

@@ -55,7 +55,7 @@ Public Class HTMLControl
         End Set
     End Property
 
-    Public Property Height() As System.Web.UI.WebControls.Unit Implements DrataVia.SelbeRa.Toolbox.Web.UI.IObserver.Height
+    Public Property Height() As System.Web.UI.WebControls.Unit
         Get
             Return Me.HTMLContent.Height
         End Get
@@ -64,7 +64,7 @@ Public Class HTMLControl
         End Set
     End Property
 
-    Public Property Text() As String Implements DrataVia.SelbeRa.Toolbox.Web.UI.IObserver.Text
+    Public Property Text() As String
         Get
             Return Me.HTMLContent.Content
         End Get
@@ -73,7 +73,7 @@ Public Class HTMLControl
         End Set
     End Property
 
-    Public Property ToolTip() As String Implements DrataVia.SelbeRa.Toolbox.Web.UI.IObserver.ToolTip
+    Public Property ToolTip() As String
         Get
             Return Me.HTMLContent.ToolTip
         End Get
@@ -85,7 +85,7 @@ Public Class HTMLControl
     ''' <summary>
     ''' Valor no banco de dados.
     ''' </summary>
-    Public Property DBValue() As String Implements DrataVia.SelbeRa.Toolbox.Web.UI.IObserver.DBValue
+    Public Property DBValue() As String
         Get
             Dim objDBValue As Object = Me.ViewState(("dbvalue." & Me.ClientID))
             If (objDBValue Is Nothing) Then
@@ -155,12 +155,12 @@ Public Class HTMLControl
         End Set
     End Property
 
-    Private _xmlConfig As Xml.XmlDocument
+    Private _xmlConfig As System.Xml.XmlDocument
 
-    Private ReadOnly Property objXmlConfig() As Xml.XmlDocument
+    Private ReadOnly Property objXmlConfig() As System.Xml.XmlDocument
         Get
             If Me._xmlConfig IsNot Nothing Then Return Me._xmlConfig
-            Me._xmlConfig = New Xml.XmlDocument
+            Me._xmlConfig = New System.Xml.XmlDocument
             Dim objForm As FormsControl = Library.Objects.FindChildObject(Of FormsControl)(Library.Objects.FindParentObject(Of System.Web.UI.HtmlControls.HtmlForm)(Me, String.Empty), "FormsControl1")
             If Not objForm Is Nothing Then
                 Me._xmlConfig.LoadXml(objForm.XmlConfig)
@@ -240,7 +240,7 @@ Public Class HTMLControl
             objFormInstanceParams = TryCast(Web.HttpContext.Current.Items("WFLParams"), Execucao.ItemParametro)
 
             If Not objFormInstanceParams Is Nothing Then
-                Me.HTMLContent.Content = Tools.TrataCamposDinamicos(Me.HTMLContent.Content, objFormInstanceParams)
+                Me.HTMLContent.Content = DrataVia.WFWorkflow.Services.Tools.TrataCamposDinamicos(Me.HTMLContent.Content, objFormInstanceParams)
             Else
                 Me.HTMLContent.Content = PortalCore.Render.ReplaceEnvironment(Me.HTMLContent.Content)
                 Me.HTMLContent.Content = ReplaceContextStrs(Me.HTMLContent.Content)
@@ -260,7 +260,7 @@ Public Class HTMLControl
             End If
 
             Me.DetailsTemplate = String.Empty
-            Dim objnode As Xml.XmlNode = Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/DetailsTemplate")
+            Dim objnode As System.Xml.XmlNode = Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/DetailsTemplate")
             If Not objnode Is Nothing Then
                 GetDetailsTemplate(objnode.InnerText)
             End If
@@ -287,14 +287,14 @@ Public Class HTMLControl
             End If
         Next
         With Me.HTMLContent
-            .Language = Management.Settings.Request.CurrentCulture
+            .Language = DrataVia.ValdaRex.Management.Settings.Request.CurrentCulture
             .NewLineMode = EditorNewLineModes.Br
             .EditModes = Telerik.Web.UI.EditModes.Design
         End With
     End Sub
 
     Private Sub CheckMsgBoardMode()
-        Dim objnode As Xml.XmlNode = Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/MsgBoardMode")
+        Dim objnode As System.Xml.XmlNode = Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/MsgBoardMode")
         If objnode Is Nothing OrElse objnode.InnerText.Equals("NORMAL") Then
             Me.MsgBoardMode = "NORMAL"
             Exit Sub
@@ -416,7 +416,7 @@ Public Class HTMLControl
             objFormInstanceParams = TryCast(Web.HttpContext.Current.Items("WFLParams"), Execucao.ItemParametro)
 
             If Not objFormInstanceParams Is Nothing Then
-                strValue = Tools.TrataCamposDinamicos(strValue, objFormInstanceParams)
+                strValue = DrataVia.WFWorkflow.Services.Tools.TrataCamposDinamicos(strValue, objFormInstanceParams)
             Else
                 strValue = PortalCore.Render.ReplaceEnvironment(strValue)
                 strValue = ReplaceContextStrs(strValue)
@@ -453,7 +453,7 @@ Public Class HTMLControl
         Me.lblview.Text = Me.HTMLContent.Content
     End Sub
 
-    Public Sub Update(ByVal Value As Object, ByVal isValueFromDB As Boolean)
+    Public Sub Update(ByVal Value As Object, ByVal isValueFromDB As Boolean) Implements DrataVia.SelbeRa.Toolbox.Web.UI.IObserver.Update
         If isValueFromDB Then
             Me.OriginalText = Value
         End If

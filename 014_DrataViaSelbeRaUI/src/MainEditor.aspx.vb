@@ -140,7 +140,7 @@ Public Class MainEditor
         lnkTest.Enabled = VerificaTestar()
 
         ' Keeps browsers and proxies from serving a stale copy of the editor.
-        Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+        Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1))
         Response.Cache.SetCacheability(HttpCacheability.Private)
         Response.Cache.SetValidUntilExpires(False)
         Response.Cache.SetNoStore()
@@ -209,28 +209,28 @@ Public Class MainEditor
     End Sub
 
     Private Sub TrataRegionalization()
-        lnkInsertPage.Text = MngGlossary.GetText("insertpage")
-        lnkInsertPage.ToolTip = MngGlossary.GetText("insertpage")
+        lnkInsertPage.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("insertpage")
+        lnkInsertPage.ToolTip = DrataVia.SelbeRa.Management.MngGlossary.GetText("insertpage")
 
         ' The "add" text is a format string. With an empty argument, trimmed, it gives the bare
         ' verb for the link.
         lnkInsertFormula.Text = String.Format(Glossary.GetText("add"), String.Empty).Trim
-        lnkInsertFormula.ToolTip = String.Format(Glossary.GetText("add"), MngGlossary.GetText("formula")).Trim
+        lnkInsertFormula.ToolTip = String.Format(Glossary.GetText("add"), DrataVia.SelbeRa.Management.MngGlossary.GetText("formula")).Trim
 
         lnkInsertData.Text = lnkInsertFormula.Text
-        lnkInsertData.ToolTip = MngGlossary.GetText("insertdata")
+        lnkInsertData.ToolTip = DrataVia.SelbeRa.Management.MngGlossary.GetText("insertdata")
 
-        ltFormulas.Text = MngGlossary.GetText("formulas")
-        ltData.Text = MngGlossary.GetText("data")
+        ltFormulas.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("formulas")
+        ltData.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("data")
 
-        lnkGenerate.Text = MngGlossary.GetText("generate")
-        lnkGenerate.ToolTip = MngGlossary.GetText("generate")
+        lnkGenerate.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("generate")
+        lnkGenerate.ToolTip = DrataVia.SelbeRa.Management.MngGlossary.GetText("generate")
 
         lnkSettings.Text = Glossary.GetText("settings")
         lnkSettings.ToolTip = Glossary.GetText("settings")
 
-        lnkTest.Text = MngGlossary.GetText("test")
-        lnkTest.ToolTip = MngGlossary.GetText("test")
+        lnkTest.Text = DrataVia.SelbeRa.Management.MngGlossary.GetText("test")
+        lnkTest.ToolTip = DrataVia.SelbeRa.Management.MngGlossary.GetText("test")
 
         Dim daForm As New DLFormulario
         Dim cForm As New confFormulario
@@ -238,7 +238,7 @@ Public Class MainEditor
         ' A form with no record yet shows an empty name.
         ltName.Text = If(cForm?.Titulo, String.Empty)
         cForm = Nothing
-        Page.Title = $"{MngGlossary.GetText("T58")} Web"
+        Page.Title = $"{DrataVia.SelbeRa.Management.MngGlossary.GetText("T58")} Web"
         ltTitle.Text = Page.Title
 
         ' Multiple pages are off unless this setting enables them.
@@ -302,7 +302,7 @@ Public Class MainEditor
         ' no gaps.
         tabPages.Tabs.Clear()
         For Each Page As Integer In Pages.Keys
-            tabPages.Tabs.Add(New RadTab(String.Concat(MngGlossary.GetText("P3"), " ", Page)))
+            tabPages.Tabs.Add(New RadTab(String.Concat(DrataVia.SelbeRa.Management.MngGlossary.GetText("P3"), " ", Page)))
         Next
         tabPages.Tabs(index).Selected = True
     End Sub
@@ -636,9 +636,9 @@ Public Class MainEditor
                 Return ErrMessage
             ElseIf Not dbg.LoadControlList(DbgBase(key), ModelLoaded) Then
                 If Not Silent Then
-                    Erro(MngGlossary.GetText("E21"))
+                    Erro(DrataVia.SelbeRa.Management.MngGlossary.GetText("E21"))
                 End If
-                Return MngGlossary.GetText("E21")
+                Return DrataVia.SelbeRa.Management.MngGlossary.GetText("E21")
             End If
         Next
         For Each key As Integer In DbgBase.Keys
@@ -647,13 +647,13 @@ Public Class MainEditor
                 Dim page As String = dbg.GenerateXMLHTML(DbgBase(key), ModelLoaded, key)
                 page = page.Replace("<br xmlns=""http://www.w3.org/1999/xhtml"" />", "<br />")
                 If page = "" Then
-                    Erro(MngGlossary.GetText("E26"))
+                    Erro(DrataVia.SelbeRa.Management.MngGlossary.GetText("E26"))
                 End If
                 Dim cd As String = page
                 ' Keys are padded to four digits, so page 3 becomes PAGE0003. EncodeName escapes
                 ' characters not valid in an XML name as _xHHHH_, so the stored text is not raw
                 ' HTML.
-                DbgPages += vbCrLf & "     <PAGE" + key.ToString("0000") + "><![CDATA[" + Xml.XmlConvert.EncodeName(cd) + "]]></PAGE" + key.ToString("0000") + ">"
+                DbgPages += vbCrLf & "     <PAGE" + key.ToString("0000") + "><![CDATA[" + System.Xml.XmlConvert.EncodeName(cd) + "]]></PAGE" + key.ToString("0000") + ">"
             End If
         Next
         DbgPages += vbCrLf & "</PAGES>"
@@ -667,7 +667,7 @@ Public Class MainEditor
             Return ErrDescription
         Else
             If Not Silent Then
-                Erro(MngGlossary.GetText("saveok"))
+                Erro(DrataVia.SelbeRa.Management.MngGlossary.GetText("saveok"))
             End If
             Return ""
         End If
@@ -691,7 +691,7 @@ Public Class MainEditor
             For key As Integer = 1 To Pages.Count 'Valida Controles nas páginas
                 msgerror = dbg.ValidateXMLHTML(Pages(key), Modl)
                 If msgerror.Trim <> "" Then
-                    Erro(MngGlossary.GetText("E4"), MngGlossary.GetText("E20") + msgerror)
+                    Erro(DrataVia.SelbeRa.Management.MngGlossary.GetText("E4"), DrataVia.SelbeRa.Management.MngGlossary.GetText("E20") + msgerror)
                     Exit Sub
                 End If
             Next
@@ -723,7 +723,7 @@ Public Class MainEditor
                     Dim filename As String = Path.Combine(formPath, "GenData.alvitix")
                     If Not File.Exists(filename) Then File.WriteAllText(filename, String.Empty)
                     sw = File.AppendText(filename)
-                    sw.WriteLine($"<!--(USID [{DataTools.CurrentUserId}] - {DateTime.Now.ToString("o")} - IP [{HttpContext.Current.Request.UserHostAddress}])-->")
+                    sw.WriteLine($"<!--(USID [{DataTools.CurrentUserId}] - {System.DateTime.Now.ToString("o")} - IP [{HttpContext.Current.Request.UserHostAddress}])-->")
                     sw.Flush()
                 Catch ex As Exception
                 Finally
@@ -733,7 +733,7 @@ Public Class MainEditor
                     End If
                 End Try
 
-                Page.ClientScript.RegisterStartupScript(GetType(String), "OK", "alert('" + MngGlossary.GetText("T97") + "');", True)
+                Page.ClientScript.RegisterStartupScript(GetType(String), "OK", "alert('" + DrataVia.SelbeRa.Management.MngGlossary.GetText("T97") + "');", True)
                 lnkTest.Enabled = True
                 ' The publication date and publisher are stored only after every generation step
                 ' succeeded.
@@ -766,7 +766,7 @@ Public Class MainEditor
             ExportBackup(FormId)
         Catch ex As Exception
             Monitoring.Events.Raise(EventTypes.Error, "SelbeRa.MainEditor.GerarForm", ex.ToString, EventCodes.PublicandoForm, Nothing)
-            Erro(MngGlossary.GetText("E4"), ex.Message)
+            Erro(DrataVia.SelbeRa.Management.MngGlossary.GetText("E4"), ex.Message)
         Finally
             VerificaTestar()
         End Try
@@ -790,7 +790,7 @@ Public Class MainEditor
             DeleteFileIfExists(Path & "Script.sql")
         Catch ex As Exception
             Monitoring.Events.Raise(EventTypes.Error, "SelbeRa.MainEditor.DeleteFormFiles", ex.ToString, EventCodes.PublicandoForm, Nothing)
-            Erro(MngGlossary.GetText("E4"), ex.Message)
+            Erro(DrataVia.SelbeRa.Management.MngGlossary.GetText("E4"), ex.Message)
         End Try
     End Sub
 
@@ -826,7 +826,7 @@ Public Class MainEditor
 
         Catch ex As Exception
             Monitoring.Events.Raise(EventTypes.Error, "SelbeRa.MainEditor.ValidateXML", ex.ToString, EventCodes.PublicandoForm, Nothing)
-            validateErr = MngGlossary.GetText("E22")
+            validateErr = DrataVia.SelbeRa.Management.MngGlossary.GetText("E22")
         End Try
 
         Return validateErr 'Sem erros
@@ -839,7 +839,7 @@ Public Class MainEditor
         Dim sqlWords = New List(Of String) From {"CREATE", "TABLE", "SELECT", "FROM", "INNER", "LEFT", "RIGHT", "JOIN", "ON", "WHERE", "UNION", _
      "GROUP", "HAVING", "COUNT", "ORDER", "BY", "ASC", "DESC", "INSERT", "INTO", "VALUES", "UPDATE", "SET", "DELETE"}
 
-        Dim objList As New Xml.XmlDocument
+        Dim objList As New System.Xml.XmlDocument
         Dim listLoaded As String = ""
         Dim t = 0
         Dim pathxml As String = GetPathName(PortalID, AreaID, FormID, DataTools.CurrentUserId, TipoArquivo.Configs)
@@ -847,24 +847,24 @@ Public Class MainEditor
         ' Each check overwrites errMsg, so only the last problem found is returned.
         For Each dl As XmlNode In objList.GetElementsByTagName("Objetos").Item(0).ChildNodes
             If dl("Apelido") Is Nothing OrElse dl("Apelido").InnerText = "" Then
-                errMsg = MngGlossary.GetText("T94") + ":" + dl.Name
+                errMsg = DrataVia.SelbeRa.Management.MngGlossary.GetText("T94") + ":" + dl.Name
             ElseIf objList.SelectNodes("*/Objetos/*[Apelido='" + dl("Apelido").InnerText + "']").Count > 1 Then
-                errMsg = MngGlossary.GetText("T95") + ":" + dl("Apelido").InnerText
+                errMsg = DrataVia.SelbeRa.Management.MngGlossary.GetText("T95") + ":" + dl("Apelido").InnerText
             ElseIf dl("Tipo") IsNot Nothing AndAlso dl("Tipo").InnerText = "TextBox" Then
                 If dl("MaxLenght") Is Nothing OrElse dl("MaxLenght").InnerText = "" Then
-                    errMsg = MngGlossary.GetText("T96") + ":" + dl("Apelido").InnerText
+                    errMsg = DrataVia.SelbeRa.Management.MngGlossary.GetText("T96") + ":" + dl("Apelido").InnerText
                 End If
             End If
             If dl("Apelido") IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(dl("Apelido").InnerText) Then
                 ' Only exact matches against the uppercased alias are rejected.
                 If sqlWords.Any(Function(x) x = dl("Apelido").InnerText.ToUpper) Then
-                    errMsg = String.Format(MngGlossary.GetText("erraliassql"), dl("Apelido").InnerText)
+                    errMsg = String.Format(DrataVia.SelbeRa.Management.MngGlossary.GetText("erraliassql"), dl("Apelido").InnerText)
                 End If
             End If
             If dl("TipoCampo") Is Nothing OrElse dl("TipoCampo").InnerText = "" Then
                 ' FormChild, FormGrid, Label and DIV objects need no TipoCampo.
                 If dl("Tipo").InnerText <> "FormChild" AndAlso dl("Tipo").InnerText <> "FormGrid" AndAlso dl("Tipo").InnerText <> "Label" AndAlso dl("Tipo").InnerText.ToUpper <> "DIV" Then
-                    errMsg = MngGlossary.GetText("E1") + ":" + dl.Name
+                    errMsg = DrataVia.SelbeRa.Management.MngGlossary.GetText("E1") + ":" + dl.Name
                 End If
             End If
             If dl.Name <> "Chave" Then t += 1
@@ -889,7 +889,7 @@ Public Class MainEditor
                     If Not Directory.Exists(backupFolder) Then Directory.CreateDirectory(backupFolder)
                     ' Two publishes in the same minute produce the same name, and File.Copy with
                     ' True overwrites the earlier backup.
-                    Dim dest As String = Path.Combine(backupFolder, $"{formalias}_{DateTime.Now.ToString("yyyyMMddHHmm")}.fex")
+                    Dim dest As String = Path.Combine(backupFolder, $"{formalias}_{System.DateTime.Now.ToString("yyyyMMddHHmm")}.fex")
                     File.Copy(backupname, dest, True)
                     Dim files As String() = Directory.GetFiles(backupFolder)
                     Dim fexfiles As New List(Of String)

@@ -6,7 +6,7 @@ Partial Public Class ConfigDataSources
     ''' Created with each page instance, so entries last one request.
     ''' </summary>
     Public Contextos As New Dictionary(Of String, String)
-    Public anexoArrays As New Dictionary(Of String, RestApiAdditionalAttachements)
+    Public anexoArrays As New Dictionary(Of String, DrataVia.SelbeRa.Toolbox.Web.UI.RestApiAdditionalAttachements)
 
     ''' <summary>
     ''' ASP.NET creates the page through this parameterless constructor.

@@ -73,7 +73,7 @@ Public Class FormContainer
 
     Public Overrides Function GetText(ByVal NameKey As String) As String
         ' An empty glossary entry falls back to the key itself.
-        Return IIf(Not String.IsNullOrEmpty(MngGlossary.GetText(NameKey)), MngGlossary.GetText(NameKey), NameKey)
+        Return IIf(Not String.IsNullOrEmpty(DrataVia.SelbeRa.Management.MngGlossary.GetText(NameKey)), DrataVia.SelbeRa.Management.MngGlossary.GetText(NameKey), NameKey)
     End Function
 
 #End Region
@@ -368,22 +368,22 @@ Public Class FormContainer
             Dim parentControl As UserControl = wucFormulario
             Dim findControl As Control = FindControlByName(strApelido, parentControl)
 
-            If TypeOf findControl Is TextBox Then
-                Return CType(findControl, TextBox).Text
-            ElseIf TypeOf findControl Is RadioButtonList Then
-                Return CType(findControl, RadioButtonList).SelectedValue
-            ElseIf TypeOf findControl Is DropDownList Then
-                Return CType(findControl, DropDownList).SelectedValue
-            ElseIf TypeOf findControl Is CheckBoxList Then
+            If TypeOf findControl Is System.Web.UI.WebControls.TextBox Then
+                Return CType(findControl, System.Web.UI.WebControls.TextBox).Text
+            ElseIf TypeOf findControl Is System.Web.UI.WebControls.RadioButtonList Then
+                Return CType(findControl, System.Web.UI.WebControls.RadioButtonList).SelectedValue
+            ElseIf TypeOf findControl Is System.Web.UI.WebControls.DropDownList Then
+                Return CType(findControl, System.Web.UI.WebControls.DropDownList).SelectedValue
+            ElseIf TypeOf findControl Is System.Web.UI.WebControls.CheckBoxList Then
                 ' Selected values are joined with ";". With items A, B and C, and A and C checked,
                 ' the result is "A;C".
                 Dim strVlrCheckBoxList As String = String.Empty
-                For idxItem As Integer = 0 To CType(findControl, CheckBoxList).Items.Count - 1
-                    If CType(findControl, CheckBoxList).Items(idxItem).Selected Then
+                For idxItem As Integer = 0 To CType(findControl, System.Web.UI.WebControls.CheckBoxList).Items.Count - 1
+                    If CType(findControl, System.Web.UI.WebControls.CheckBoxList).Items(idxItem).Selected Then
                         If Not String.IsNullOrEmpty(strVlrCheckBoxList) Then
                             strVlrCheckBoxList &= ";"
                         End If
-                        strVlrCheckBoxList &= CType(findControl, CheckBoxList).Items(idxItem).Value
+                        strVlrCheckBoxList &= CType(findControl, System.Web.UI.WebControls.CheckBoxList).Items(idxItem).Value
                     End If
                 Next
                 Return strVlrCheckBoxList

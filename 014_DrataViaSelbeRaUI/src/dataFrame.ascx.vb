@@ -101,7 +101,7 @@ Partial Class DataFrame1
 
         ' The response expires a minute in the past and is not stored, so the browser asks for the
         ' list again rather than showing a copy from before a delete.
-        Response.Cache.SetExpires(DateTime.Now.AddMinutes(-1))
+        Response.Cache.SetExpires(System.DateTime.Now.AddMinutes(-1))
         Response.Cache.SetCacheability(HttpCacheability.Private)
         Response.Cache.SetValidUntilExpires(False)
         Response.Cache.SetNoStore()

@@ -161,7 +161,9 @@ Public Module DBContext
                 Dim cacheKey As String = GetItemCacheKey(PersistentObjectType, PrimaryKey.ToString, PreloadProperties)
                 Dim item As Object = GetFromCache(cacheKey)
 
-                If item IsNot Nothing Then
+                ' An entry that another cached object depends on may hold only the cache's dependency
+                ' marker (a time stamp) until the item itself is read; it counts as a miss.
+                If item IsNot Nothing AndAlso PersistentObjectType.IsInstanceOfType(item) Then
                     Return item
                 ElseIf GetFromCache(String.Format("{0}.EMPTY", cacheKey)) IsNot Nothing Then
                     Return Nothing

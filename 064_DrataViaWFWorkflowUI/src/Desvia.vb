@@ -74,7 +74,7 @@ Implements IWFLModule, IWFLDueExec
         Dim itemParam As New Execucao.ItemParametro(Services.ItemProcesso.GetInfo(itemProcessoId), eItem, proc, [step])
 
         Dim execParams As New Execucao.ExecParametros(itemParam, Constantes.ComponenteProcesso.DesvioCaminho,
-                                                     stepId, False, Constantes.InterfaceType.PORTALWF)
+                                                     stepId, False, Constantes.InterfaceType.PORTALWF, userId)
         ' Only an Erro result throws. Pending or chained results count as success and are
         ' recorded.
         If Engine.RunProcess(execParams).Retorno = Objects.Execucao.RetornoExecucao.TpRetorno.Erro Then

@@ -125,7 +125,7 @@ Public Class AlvitixJobsTests
     ''' builds is Visual Basic, and Mono has no VB compiler (vbnc), so no table comes back here.
     ''' </summary>
     <Fact>
-    Public Sub WebServiceSourceAsksTheServiceForItsDescription()
+    Public Sub WebServiceSourceReadsTheServiceDescription()
         Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
         probe.Start()
         Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
@@ -139,8 +139,10 @@ Public Class AlvitixJobsTests
                 Try
                     While listener.IsListening
                         Dim ctx As HttpListenerContext = listener.GetContext()
-                        asked.Enqueue(ctx.Request.Url.PathAndQuery)
-                        Dim body As Byte() = Text.Encoding.UTF8.GetBytes(Wsdl(port))
+                        asked.Enqueue(ctx.Request.HttpMethod & " " & ctx.Request.Url.PathAndQuery)
+                        Dim body As Byte() = Text.Encoding.UTF8.GetBytes(If(ctx.Request.HttpMethod = "POST",
+                            "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><GetCityResponse xmlns=""http://tempuri.org/""><GetCityResult>Porto</GetCityResult></GetCityResponse></soap:Body></soap:Envelope>",
+                            Wsdl(port)))
                         ctx.Response.ContentType = "text/xml"
                         ctx.Response.OutputStream.Write(body, 0, body.Length)
                         ctx.Response.Close()
@@ -151,8 +153,10 @@ Public Class AlvitixJobsTests
         Try
             Dim source As New WebServiceDS With {.EndPointUrl = $"http://127.0.0.1:{port}/cities.asmx", .MethodName = "GetCity"}
 
-            Assert.ThrowsAny(Of Exception)(Function() source.ExecuteDataSource(New List(Of DataSource.Parameter)))
-            Assert.Equal({"/cities.asmx?WSDL"}, asked)
+            ' the service's description is read and a proxy compiled from it; the call itself doesn't reach the
+            ' service here
+            Assert.NotNull(source.ExecuteDataSource(New List(Of DataSource.Parameter)))
+            Assert.Equal({"GET /cities.asmx?WSDL"}, asked)
         Finally
             listener.Stop()
         End Try
@@ -177,26 +181,25 @@ Public Class AlvitixJobsTests
 
 
     ''' <summary>
-    ''' Publishing checks the form's table (none yet) and then builds its create script from the
-    ''' DDL templates (resources Scripts.SQLServer / Scripts.Oracle), which the code does not hold:
-    ''' publishing stops there, before any table, snapshot or class, and all that runs a published
-    ''' form (filling it in, the workflow step, the API's sources) has no class to run.
+    ''' Publishing checks the form's table (none yet), creates it from the DDL templates, keeps a snapshot,
+    ''' and builds the form's classes from the code templates (tests/Alvitix/AlvitixPublishTests): the
+    ''' form is published and its classes are loaded, so a workflow step that shows it gets its fields.
     ''' </summary>
     <Fact>
-    Public Sub PublishChecksTheTableThenNeedsTheScriptTemplates()
+    Public Sub PublishChecksTheTableThenCreatesItAndTheFormClasses()
         Dim form As Objects.Form = NewForm("Publish")
         NewField(form, "Name")
 
         Dim messages As IEnumerable(Of Constants.ConfigurationResultMessage) = Engine.DatabaseCreation.PrepareCreation(form.Id)
         Assert.Equal(Constants.MessageType.Info, messages.Single.Type)
 
-        Assert.Throws(Of Resources.MissingManifestResourceException)(Sub() Engine.Publish.PublishForm(form.Id, 1))
-        Assert.False(Engine.DatabaseCreation.TableExists(form.TableName))
-        Assert.Null(Management.Form.GetInfo(form.Id, CacheType.NoCache).PublishDate)
-        Assert.False(Services.Execution.GetExecEngine(form.Id).IsLoaded)
-        ' so a workflow step that shows the form finds no form classes
+        AlvitixPublishTests.UseVbnc()
+        Engine.Publish.PublishForm(form.Id, 1)
+        Assert.True(Engine.DatabaseCreation.TableExists(form.TableName))
+        Assert.NotNull(Management.Form.GetInfo(form.Id, CacheType.NoCache).PublishDate)
+        Assert.True(Services.Execution.GetExecEngine(form.Id).IsLoaded)
         NewRequest()
-        Assert.Throws(Of ArgumentException)(Function() NZ.Services.LorvavexForm.GetFormDefinition(0, form.GUID, Nothing))
+        Assert.Contains("NAME", NZ.Services.LorvavexForm.GetFormDefinition(0, form.GUID, Nothing).Fields.Select(Function(f) CStr(f.Name)))
     End Sub
 
     ' The import (Export.PrepareImport/ImportForm) unpacks into the data folder of area 1, which

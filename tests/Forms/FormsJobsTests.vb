@@ -18,9 +18,9 @@ Namespace Forms
     ''' <summary>
     ''' The jobs of the new forms (066/061/067/068) as a user runs them: list and create a form through the
     ''' pages' own handlers, its data sources (a MariaDB procedure, REST and SOAP services on a local HTTP
-    ''' service), publish, after-save actions, test, report, and the setup providers. Where the code stops on
-    ''' this platform (SQL Server DDL on MariaDB, VB code compiled at run time without a VB compiler in Mono),
-    ''' the test shows that stop.
+    ''' service), publish, after-save actions, test, report, and the setup providers. VB code compiled at run
+    ''' time goes through the vbnc stand-in (stubs/vbnc). Where the code stops on this platform (SQL Server DDL
+    ''' on MariaDB, Entity Framework 6 with no MariaDB provider), the test shows that stop.
     ''' </summary>
     Public Class FormsJobsTests
         Inherits UsersTest
@@ -167,6 +167,10 @@ Namespace Forms
             Return page
         End Function
 
+        Public Sub New()
+            AlvitixPublishTests.UseVbnc()
+        End Sub
+
         ' --- the jobs ---
 
         <Fact>
@@ -249,17 +253,19 @@ Namespace Forms
                 Dim cities = restResult.Tables(0).Rows.Cast(Of DataRow)()
                 Assert.Equal({"PT1", "PT2"}, cities.Select(Function(r) CStr(r("code"))).ToArray())
 
-                ' SOAP: the WSDL is read from the service; the proxy is then built by compiling VB code at run
-                ' time, which Mono cannot do here (no vbnc), so the data source gives nothing
+                ' SOAP: the WSDL is read from the service, a proxy is built from it by compiling VB code at run
+                ' time, and the method's answer comes back as a table
                 Dim soap As New Lorvavex.Forms.Engine.DataSources.SOAPServices.SOAPServiceConfig With {.Identifier = "CITY", .Provider = "WEBSERVICE", .SOAPConfig = New SOAPConfiguration With {
                     .Endpoint = service.Url & "city.asmx", .MethodName = "GetCity", .Parameters = {New ServiceParameter With {.ParameterName = "code", .ParameterValue = "P"}}}}
-                Assert.Null(RunDataSource(soap))
+                Dim soapResult = RunDataSource(soap)
+                Assert.Equal({"Porto"}, soapResult.Tables("CITY").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("CITY"))).ToArray())
                 Assert.Contains(service.Requests, Function(r) r.StartsWith("GET /city.asmx?WSDL"))
+                Assert.Contains(service.Requests, Function(r) r.StartsWith("POST /city.asmx") AndAlso r.Contains(">P</code>"))
             End Using
         End Sub
 
         <Fact>
-        Public Sub PublishStopsAtTheSqlServerTableScriptAndTheRunTimeVbCompile()
+        Public Sub PublishStopsAtTheSqlServerTableScriptThenPublishesTheCompiledForm()
             NewRequest()
             Dim form As FormularioConfig = NewForm(NewArea())
             Assert.True(CompilerTools.GetActions(form).IsSuccess)
@@ -272,19 +278,26 @@ Namespace Forms
             Assert.False(FormItems.ExisteTabela(form.Apelido))
             Assert.Null(Lorvavex.Forms.Management.PublishedForm.GetLastPublished(form.Apelido))
 
-            ' with the table there (as MariaDB writes it), publishing goes on to compile the form's CRUD class,
-            ' VB code compiled at run time: Mono has no VB compiler (vbnc), so publishing stops there
+            ' with the table there (as MariaDB writes it), publishing compiles the form's storage classes (VB code
+            ' compiled at run time), writes its controls into the form's folder of the site and publishes version 1
             FormItems.ExecutaScript($"CREATE TABLE `{form.Apelido}` (Id INT AUTO_INCREMENT PRIMARY KEY, GUID VARCHAR(50), ParentGUID VARCHAR(50), ZUserId INT, Nome VARCHAR(255), Cidade VARCHAR(255))")
+            HttpContext.Current = New HttpContext(New SiteRequest("http://localhost/"))
             result = CompilerTools.Publish(form, Nothing)
-            Assert.False(result.IsSuccess)
-            Assert.Contains(MngGlossary.GetText("errformcompile"), result.ReturnMessages.Select(Function(m) m.Text))
-            ' and what a form uses to fill and save its record (the form's DataManager) stops at the same compile
-            Dim ex = Assert.ThrowsAny(Of Exception)(Function() New DataManager(form.Id, 0))
-            Assert.Contains("vbnc", ex.ToString())
+            Assert.True(result.IsSuccess)
+            Assert.Equal({MngGlossary.GetText("msgcrudsuccess"), MngGlossary.GetText("msgfrontsuccess"), String.Format(MngGlossary.GetText("msgreleaseok"), 1)}, result.ReturnMessages.Select(Function(m) m.Text).ToArray())
+            Assert.Equal(1, Lorvavex.Forms.Management.PublishedForm.GetLastPublished(form.Apelido).Version)
+            Assert.True(File.Exists(CompilerTools.GetControlPath(form.Id, form.Apelido, 1, False, False)))
+            ' what a form uses to fill and save its record (the form's DataManager) holds the compiled storage class,
+            ' an Entity Framework 6 context: EF6 has no provider for MariaDB here and takes the connection string
+            ' for SQL Server's, so reading stops there
+            Dim data As New DataManager(form.Id, 1)
+            Assert.Equal("CRUD_F" & form.Apelido & "_V001", data.DataCRUDClass.GetType().Name)
+            Dim ex = Assert.ThrowsAny(Of ArgumentException)(Function() data.List())
+            Assert.Contains("'port'", ex.Message)
         End Sub
 
         <Fact>
-        Public Sub TestFormShowsThePendingIssuesOrStopsAtTheCompile()
+        Public Sub TestFormShowsThePendingIssuesOrCompilesTheTestVersion()
             Dim form As FormularioConfig = NewForm(NewArea())
             form.Configuration = form.Configuration.Replace("""Apelido"":""Cidade""", """Apelido"":""nome""")
             FormConfigManager.Save(form)
@@ -296,11 +309,16 @@ Namespace Forms
             Assert.False(PageDriver.Ctl(Of Lorvavex.Forms.Engine.ServerControls.FormLoader)(page, "TestForm").Visible)
             Assert.Contains(String.Format(MngGlossary.GetText("erraliasdup"), "nome"), CType(PageDriver.Ctl(Of Repeater)(page, "rptActions").DataSource, IEnumerable(Of CompilerReturn.CompileMessage)).Select(Function(m) m.Text))
 
-            ' a complete form is loaded into the test panel, whose test version is compiled at run time (VB)
+            ' a complete form is loaded into the test panel: its test version is compiled at run time (VB) and its
+            ' controls are written into the form's folder of the site; loading the written control (.ascx) is then
+            ' for the running site's ASP.NET, which compiles it (outside the site no type comes back for it)
             form = NewForm(form.AreaId)
             page = InRequest(Of Lorvavex.Forms.UI.FormTest)("http://localhost/WFAdmin/LorvavexForms/TestForm.aspx", "FORMID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(form.Id)))
+            HttpContext.Current = New HttpContext(New SiteRequest("http://localhost/"))
             Dim ex = Assert.ThrowsAny(Of Exception)(Sub() PageDriver.Raise(page, "SetupControl"))
-            Assert.Contains("vbnc", ex.ToString())
+            Assert.Contains("TemplateControl.LoadControl", ex.InnerException.StackTrace)
+            Assert.True(File.Exists(CompilerTools.GetControlPath(form.Id, form.Apelido, 0, False, False)))
+            Assert.True(File.Exists(CompilerTools.GetControlPath(form.Id, form.Apelido, 0, False, True)))
             Assert.True(PageDriver.Ctl(Of Lorvavex.Forms.Engine.ServerControls.FormLoader)(page, "TestForm").Visible)
         End Sub
 
@@ -374,7 +392,7 @@ Namespace Forms
         End Sub
 
         <Fact>
-        Public Sub ReportOfSavedRowsStopsAtTheRunTimeVbCompile()
+        Public Sub ReportOfSavedRowsStopsAtEntityFrameworkWithoutAMariaDbProvider()
             Dim form As FormularioConfig = NewForm(NewArea())
             PublishWithoutCompile(form)
             ' rows saved by the form, in its table as MariaDB holds it
@@ -398,9 +416,11 @@ Namespace Forms
                 grid.MasterTableView.Columns.Add(New Telerik.Web.UI.GridTemplateColumn With {.UniqueName = column})
             Next
 
-            ' the rows are read through the form's CRUD class, VB code compiled at run time: no VB compiler in Mono
+            ' the rows are read through the form's storage class, compiled at run time (VB): an Entity Framework 6
+            ' context, and EF6 has no provider for MariaDB here (it takes the connection string for SQL Server's)
             Dim ex = Assert.ThrowsAny(Of Exception)(Sub() PageDriver.Raise(report, "btnExportCSV_Click"))
-            Assert.Contains("vbnc", ex.ToString())
+            Assert.Contains("'port'", ex.InnerException.Message)
+            Assert.Contains($"CRUD_F{form.Apelido}_V001.GetItem", ex.InnerException.StackTrace)
             ' the report's columns were laid out before
             Assert.NotNull(grid.MasterTableView.Columns.FindByUniqueName("Cidade"))
         End Sub

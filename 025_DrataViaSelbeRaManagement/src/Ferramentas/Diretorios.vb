@@ -97,7 +97,8 @@ Public Class Diretorios
             PathName = DrataVia.ValdaRex.Management.Area.GetDataPhysicalPath(areaID) & "Formulario\" & formID & "\"
             Select Case TipoArquivo
                 Case TipoArquivo.HTML
-                    ArqName = "HTML.htm"
+                    ' The editor's pages are the layout that the generator, the export and the import read.
+                    ArqName = "XMLLayout.xml"
                 Case TipoArquivo.ASCX
                     ' Includes formID, e.g. formID 7 gives "formulario_ascx7.ascx".
                     ArqName = "formulario_ascx" & formID & ".ascx"

@@ -180,10 +180,7 @@ Namespace FormsCompiler
                     String.IsNullOrWhiteSpace(ass.Location) Then
                     Return False
                 Else
-                    Dim aname = ass.FullName
-                    If ass.Location.Contains("\") AndAlso Not ass.Location.EndsWith("\") Then
-                        aname = ass.Location.Substring(ass.Location.LastIndexOf("\") + 1)
-                    End If
+                    Dim aname = System.IO.Path.GetFileName(ass.Location)
                     Return (aname.ToLower.StartsWith("wf.") OrElse
                             aname.ToLower.StartsWith("dratavia.") OrElse
                             aname.ToLower.StartsWith("lorvavex.") OrElse

@@ -1,0 +1,145 @@
+Imports System.IO
+Imports System.Security.Principal
+Imports System.Web
+Imports System.Web.Security
+Imports DrataVia.AccessManagement.AdvancedManagement
+Imports DrataVia.WFWorkflow.Objects
+Imports Services = DrataVia.WFWorkflow.Services
+Imports Xunit
+Imports WFO = DrataVia.WFWorkflow.Objects
+
+Namespace Workflow
+
+    ''' <summary>
+    ''' The workflow engine through its Services facade (051): a process designed as nodes and links,
+    ''' read back, and an item started on it.
+    ''' </summary>
+    Public Class WorkflowEngineTests
+        Implements IDisposable
+
+        Shared Sub New()
+            If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
+                AppDomain.CurrentDomain.SetData(".appVPath", "/")
+                AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+            End If
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            HttpContext.Current = Nothing
+        End Sub
+
+        ''' <summary>A new user, signed in on a new request; returns its id.</summary>
+        Private Shared Function SignIn() As Integer
+            Dim login As String = "wf" & Guid.NewGuid().ToString("N").Substring(0, 10)
+            HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/default.ashx", ""), New HttpResponse(New StringWriter()))
+            Membership.CreateUser(login, "Secret#123", login & "@example.test", "NOQUESTIONSET", "answer1", True, Nothing, Nothing)
+            HttpContext.Current.User = New GenericPrincipal(New GenericIdentity(login), New String() {})
+            Return UserInfoManager.CurrentUser.Id
+        End Function
+
+        Private Shared Function AddNode(processId As Integer, classId As String, title As String) As Node
+            Dim item As New Node With {.ProcessId = processId, .ModuleGuid = classId, .Title = title,
+                                       .Ports = {New NodePort With {.IsInputPort = True, .Title = "in"},
+                                                 New NodePort With {.IsInputPort = False, .Title = "out"}}}
+            Services.Processo.Configuration.Node.Create(item)
+            Return item
+        End Function
+
+        Private Shared Sub Link(origin As Node, destination As Node, Optional title As String = Nothing)
+            Dim item As New NodeLink With {.OriginPortId = origin.Ports.First(Function(p) Not p.IsInputPort).Id,
+                                           .DestinationPortId = destination.Ports.First(Function(p) p.IsInputPort).Id,
+                                           .Title = title}
+            Services.Processo.Configuration.NodeLink.Create(item)
+        End Sub
+
+        ''' <summary>
+        ''' Start point, request step, decision "Aprovar" on it leading to the approval step.
+        ''' </summary>
+        Private Shared Function DesignProcess() As WFO.Processo
+            Dim proc As New WFO.Processo With {.Nome = "Compra " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1, .Ativo = True}
+            Services.Processo.Create(proc)
+            Dim start As Node = AddNode(proc.Id, Constantes.ClassIds.Inicio, "Início")
+            Dim request As Node = AddNode(proc.Id, Constantes.ClassIds.Etapa, "Pedido")
+            Dim decision As Node = AddNode(proc.Id, Constantes.ClassIds.Decisao, "Aprovar")
+            Dim approval As Node = AddNode(proc.Id, Constantes.ClassIds.Etapa, "Aprovação")
+            Link(start, request)
+            Link(request, decision)
+            Link(decision, approval, "Aprovado")
+            Return proc
+        End Function
+
+        <Fact>
+        Public Sub DesignedProcessIsSavedAndReadBack()
+            SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+
+            Dim read As WFO.Processo = Services.Processo.GetInfo(proc.Id)
+            Assert.Equal(proc.Nome, read.Nome)
+            Assert.True(read.EtaInicial > 0)
+            Assert.Equal(4, Services.Processo.Configuration.Node.List(proc.Id).Count())
+
+            Dim steps = Services.Processo.Configuration.Etapa.List(proc.Id)
+            Dim request As EtapaProcesso = steps.Single(Function(s) s.Nome = "Pedido")
+            Assert.Contains(steps, Function(s) s.Nome = "Aprovação")
+            Assert.Contains(steps, Function(s) s.Id = read.EtaInicial)
+            ' the link from the request step to the decision puts the decision on that step
+            Dim decision As Decisao = Services.Processo.Configuration.Decisao.List(request.Id).Single()
+            Assert.Equal("Aprovar", decision.Nome)
+            ' the start point and the decision lead on through events
+            Dim events = Services.Processo.Configuration.Evento.List(proc.Id)
+            Assert.Contains(events, Function(e) e.OrigemId = read.EtaInicial AndAlso e.SucessorId = request.Id)
+            Assert.Contains(events, Function(e) e.OrigemId = decision.Id AndAlso e.Status = "Aprovado")
+        End Sub
+
+        <Fact>
+        Public Sub NodesOfTwoScopesAreNotLinked()
+            SignIn()
+            Dim proc As New WFO.Processo With {.Nome = "Escopos " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1}
+            Services.Processo.Create(proc)
+            Dim first As New Node With {.ProcessId = proc.Id, .ModuleGuid = Constantes.ClassIds.Etapa, .Title = "A", .Scope = "sub1",
+                                        .Ports = {New NodePort With {.IsInputPort = False, .Title = "out"}}}
+            Dim second As New Node With {.ProcessId = proc.Id, .ModuleGuid = Constantes.ClassIds.Etapa, .Title = "B", .Scope = "sub2",
+                                         .Ports = {New NodePort With {.IsInputPort = True, .Title = "in"}}}
+            Services.Processo.Configuration.Node.Create(first)
+            Services.Processo.Configuration.Node.Create(second)
+
+            Assert.Throws(Of DrataVia.WFWorkflow.Domain.NodeLink.NodeScopeConflictException)(Sub() Link(first, second))
+            Assert.Empty(Services.Processo.Configuration.Evento.List(proc.Id))
+        End Sub
+
+        <Fact>
+        Public Sub StartedItemStandsAtTheFirstStepWithHistory()
+            Dim userId As Integer = SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+
+            ' a step item takes the first SLA registered in the administrative area
+            If Not Services.Processo.Configuration.SLA.List().Any() Then
+                Services.Processo.Configuration.SLA.Create(New EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
+            End If
+
+            Dim mgr As New Services.Manager(userId, Constantes.InterfaceType.API)
+            mgr.CreateItem(userId, proc.Id, 0, 1, "Pedido de compra", 1)
+            Dim item As WFO.ItemProcesso = mgr.CurrentItem.ExecParams.ItemInfo.ItemProcesso
+            mgr.ExecWorkflow()
+
+            Dim request As EtapaProcesso = Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = "Pedido")
+            Dim stepItem As WFO.EtapaItem = Services.ItemProcesso.EtapaItem.List(item.Id, request.Id, True).Single()
+            Assert.Equal(item.Id, stepItem.ItemProcessoId)
+            Assert.Equal("Pedido de compra", Services.ItemWorkflow.GetInfo(item.Item.Id).Nome)
+            Assert.NotEmpty(Services.ItemWorkflow.Historico.List(item.Item.Id, logLevel:=Constantes.HistoryLogLevel.All))
+        End Sub
+
+        <Fact>
+        Public Sub InactiveProcessStartsNoItem()
+            Dim userId As Integer = SignIn()
+            Dim proc As WFO.Processo = Services.Processo.GetInfo(DesignProcess().Id)
+            proc.Ativo = False
+            Services.Processo.Update(proc)
+
+            Dim mgr As New Services.Manager(userId, Constantes.InterfaceType.API)
+            Assert.Equal("INACTIVE", Assert.ThrowsAny(Of Exception)(Sub() mgr.CreateItem(userId, proc.Id, 0)).Message)
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,439 @@
+Imports System.IO
+Imports System.Security.Principal
+Imports System.Web
+Imports System.Web.Mvc
+Imports System.Web.Security
+Imports System.Web.UI.WebControls
+Imports DrataVia.AccessManagement.AdvancedManagement
+Imports DrataVia.WFWorkflow.Objects
+Imports DrataVia.WFWorkflow.Objects.Interfaces
+Imports DrataVia.WFWorkflow.Objects.ViewModels
+Imports DrataVia.WFWorkflow.UI
+Imports Services = DrataVia.WFWorkflow.Services
+Imports Xunit
+Imports WFO = DrataVia.WFWorkflow.Objects
+
+Namespace Workflow
+
+    ''' <summary>
+    ''' The jobs of the workflow UI (064 and the step modules of 043): a process designed through the designer's
+    ''' services, items started and worked through LorvavexControls.asmx, the work area, markers and analytics
+    ''' on them, holidays and working days, SLA levels and priorities, export and import, and step modules run.
+    ''' </summary>
+    Public Class WorkflowUIJobsTests
+        Implements IDisposable
+
+        Shared Sub New()
+            If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
+                AppDomain.CurrentDomain.SetData(".appVPath", "/")
+                AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+            End If
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            HttpContext.Current = Nothing
+        End Sub
+
+        ''' <summary>A new user, signed in on a new request; returns its id.</summary>
+        Private Shared Function SignIn(Optional url As String = "http://localhost/default.ashx") As Integer
+            Dim login As String = "uj" & Guid.NewGuid().ToString("N").Substring(0, 10)
+            Dim query As String = If(url.Contains("?"), url.Substring(url.IndexOf("?"c) + 1), "")
+            HttpContext.Current = New HttpContext(New HttpRequest("", url.Split("?"c)(0), query), New HttpResponse(New StringWriter()))
+            Membership.CreateUser(login, "Secret#123", login & "@example.test", "NOQUESTIONSET", "answer1", True, Nothing, Nothing)
+            HttpContext.Current.User = New GenericPrincipal(New GenericIdentity(login), New String() {})
+            Return UserInfoManager.CurrentUser.Id
+        End Function
+
+        Private Shared Function Port(item As Node, input As Boolean) As NodePort
+            Return item.Ports.First(Function(p) p.IsInputPort = input)
+        End Function
+
+        Private Shared Function NewNode(classId As String, title As String) As Node
+            Return New Node With {.ModuleGuid = classId, .Title = title,
+                                  .Ports = {New NodePort With {.IsInputPort = True, .Title = "in"},
+                                            New NodePort With {.IsInputPort = False, .Title = "out"}}}
+        End Function
+
+        ''' <summary>
+        ''' As the designer does: locks a new process, saves start, request step, decision "Aprovar" on it and the
+        ''' approval step, and links them.
+        ''' </summary>
+        Private Shared Function DesignProcess() As WFO.Processo
+            Dim proc As New WFO.Processo With {.Nome = "Jobs " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1, .Ativo = True}
+            Services.Processo.Create(proc)
+            Dim code As String = DrataVia.Library.Encryption.EncNumber(proc.Id)
+            Dim designer As New LorvavexServicesController()
+            designer.LockProcess(code)
+            Dim nodes As Node() = {NewNode(Constantes.ClassIds.Inicio, "Início"), NewNode(Constantes.ClassIds.Etapa, "Pedido"),
+                                   NewNode(Constantes.ClassIds.Decisao, "Aprovar"), NewNode(Constantes.ClassIds.Etapa, "Aprovação")}
+            For Each item In nodes
+                designer.SaveNode(code, item)
+            Next
+            For i As Integer = 0 To 2
+                designer.SaveLink(code, New NodeLink With {.OriginPortId = Port(nodes(i), False).Id, .DestinationPortId = Port(nodes(i + 1), True).Id,
+                                                           .Title = If(i = 2, "Aprovado", Nothing)})
+            Next
+            designer.UnlockProcess(code)
+            ' a step item takes the first SLA level, an item without priority the first common priority
+            If Not Services.Processo.Configuration.SLA.List().Any() Then
+                Services.Processo.Configuration.SLA.Create(New WFO.EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
+            End If
+            If Not Services.Configuration.Prioridade.List().Any() Then
+                Services.Configuration.Prioridade.Create(New WFO.Prioridade With {.ProcessoId = 1, .Titulo = "Normal", .Valor = 1})
+            End If
+            Return Services.Processo.GetInfo(proc.Id)
+        End Function
+
+        Private Shared Function StepOf(proc As WFO.Processo, name As String) As EtapaProcesso
+            Return Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = name)
+        End Function
+
+        ''' <summary>Starts an item through LorvavexControls.asmx; returns its id (item workflow).</summary>
+        Private Shared Function StartItem(userId As Integer, proc As WFO.Processo) As Integer
+            Dim answer = XElement.Parse(New LorvavexControls().IniciaProcesso(userId, proc.Id)).Element("RESULT")
+            Assert.True(answer.@ExecResult = "OK", answer.@ExecMessage)
+            Return CInt(answer.@ItemId)
+        End Function
+
+        Private Shared Function ItemOf(itemWorkflowId As Integer) As WFO.ItemProcesso
+            Return CType(Services.ItemProcesso.List(itemWorkflowId).Single(), WFO.ItemProcesso)
+        End Function
+
+        <Fact>
+        Public Sub DesignerSavesStepsLinksAndAnActivityAndReadsThemBack()
+            SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim code As String = DrataVia.Library.Encryption.EncNumber(proc.Id)
+            Dim designer As New LorvavexServicesController()
+            Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+            Dim moduleId As Integer = Services.Configuration.Modulo.List().First().Id
+
+            Dim activity = CType(designer.SaveActivity(request.Id, New WFO.Prazo With {.ModuloId = moduleId, .Nome = "Lembrete"}), ContentResult).Content
+
+            Dim read As String = CType(designer.GetProcess(code), ContentResult).Content
+            Assert.Contains(proc.Nome, read)
+            For Each title In {"Início", "Pedido", "Aprovar", "Aprovação"}
+                Assert.Contains("""" & title & """", read)
+            Next
+            Assert.Equal("Aprovar", Services.Processo.Configuration.Decisao.List(request.Id).Single().Nome)
+            Dim prazoId As Integer = Newtonsoft.Json.Linq.JObject.Parse(activity).Value(Of Integer)("Id")
+            Assert.Contains("""Lembrete""", CType(designer.Activity(prazoId), ContentResult).Content)
+        End Sub
+
+        <Fact>
+        Public Sub IniciaProcessoStartsAnItemAtTheFirstStep()
+            Dim userId As Integer = SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+
+            Dim itemId As Integer = StartItem(userId, proc)
+
+            Dim item As WFO.ItemProcesso = ItemOf(itemId)
+            Assert.Single(Services.ItemProcesso.EtapaItem.List(item.Id, StepOf(proc, "Pedido").Id, True))
+            Assert.Equal("ERROR", XElement.Parse(New LorvavexControls().IniciaProcesso(userId, 0)).Element("RESULT").@ExecResult)
+        End Sub
+
+        <Fact>
+        Public Sub AnItemIsWorkedDecidedAndFinished()
+            Dim userId As Integer = SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim item As WFO.ItemProcesso = ItemOf(StartItem(userId, proc))
+            Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+            Dim stepItem As WFO.EtapaItem = Services.ItemProcesso.EtapaItem.List(item.Id, request.Id, True).Single()
+
+            ' an attachment and a message on the item, as the item page's tabs add them
+            Dim attachment As New WFO.AnexoItem With {.AliasAtiv = "nota", .Ativo = True, .Content = "", .Descricao = "Orçamento",
+                .Inclusao = Now, .Item = item.Item, .SubProcessId = 0, .Modulo = "", .Nome = "orcamento", .NomeArquivo = "orcamento.txt",
+                .ProcessoId = proc.Id, .TipoAnexo = Constantes.TipoAnexo.Arquivo, .UserId = userId, .EtapaId = request.Id}
+            Assert.True(Services.ItemWorkflow.Anexo.Create(attachment) > 0)
+            Dim message As New WFO.Mensagens With {.ItemProcessId = item.Id, .ProcessId = proc.Id, .DateCreated = Now, .SenderId = userId,
+                .Message = "Pode aprovar?", .Subject = "Pedido", .ParentId = 0, .Recipient = "|", .CarbonCopy = "|", .SenderStep = request.Nome}
+            Dim messageId As Integer = Services.Listagens.Mensagens.Save(message)
+            Assert.Equal("Pode aprovar?", Services.Listagens.Mensagens.GetInfo(messageId).Message)
+
+            Dim decision As WFO.Decisao = Services.Processo.Configuration.Decisao.List(request.Id).Single()
+            Dim answer = XElement.Parse(New LorvavexControls().ExecutaDecisao(userId, stepItem.Id, decision.Id)).Element("RESULT")
+            Assert.Equal("OK", answer.@ExecResult)
+            Assert.Single(Services.ItemProcesso.EtapaItem.List(item.Id, StepOf(proc, "Aprovação").Id, True))
+            ' the same decision twice in a row is refused
+            Assert.Equal("DUPLICATED CALL", New LorvavexControls().ExecutaDecisao(userId, stepItem.Id, decision.Id))
+
+            Call New LorvavexControls().FinalizaItem(item.Item.Id, userId)
+            Assert.True(Services.ItemProcesso.GetInfo(item.Id).Finalizado)
+        End Sub
+
+
+        <Fact>
+        Public Sub WorkAreaTooltipAndMarkerFeedShowTheStartedItem()
+            Dim userId As Integer = SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim item As WFO.ItemProcesso = ItemOf(StartItem(userId, proc))
+            Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+            Dim stepItem As WFO.EtapaItem = Services.ItemProcesso.EtapaItem.List(item.Id, request.Id, True).Single()
+
+            Dim tooltip As String = New WorkArea().GetToolTipData(New Dictionary(Of String, Object) From {{"Value", request.Id & "|" & stepItem.Id}})
+            Assert.StartsWith("<aside class=""users-enumeration"">", tooltip)
+            Assert.Contains("error", New WorkArea().GetToolTipData(New Dictionary(Of String, Object) From {{"Value", "x"}}))
+
+            ' a marker of the control panel on the process, read through its JSON feed with its key
+            Dim contentId As Integer = New Random().Next(100000, 900000)
+            Services.Listagens.Markers.SaveInfo(New WFO.MarkerList.Configuracao With {.ContentId = contentId, .Key = "chave", .Processos = New List(Of Integer) From {proc.Id},
+                                                                                 .Filtros = New List(Of WFO.MarkerList.FiltroListagem), .Campos = New List(Of WFO.MarkerList.CampoListagem), .SortField = ""})
+            Assert.Contains("""Error"":""Invalid access key""", MarkerFeed(contentId, "outra"))
+            Dim feed As String = MarkerFeed(contentId, "chave")
+            Assert.StartsWith("[", feed)
+            Assert.DoesNotContain("""Error""", feed)
+        End Sub
+
+        ''' <summary>A page built for the current request, as the page handler gives the request to the page.</summary>
+        Private Shared Function ServedPage(Of T As {System.Web.UI.Page, New})() As T
+            Dim page = PageDriver.Build(Of T)()
+            For Each field In {"_context", "_request", "_response"}
+                Dim value As Object = If(field = "_context", HttpContext.Current, If(field = "_request", CObj(HttpContext.Current.Request), HttpContext.Current.Response))
+                GetType(System.Web.UI.Page).GetField(field, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(page, value)
+            Next
+            Return page
+        End Function
+
+        Private Shared Function MarkerFeed(contentId As Integer, key As String) As String
+            Dim output As New StringWriter()
+            Dim current As HttpContext = HttpContext.Current
+            HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/WFMarkerHandler.aspx", "ContentId=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(contentId)) & "&Key=" & key), New HttpResponse(output))
+            HttpContext.Current.User = current.User
+            Dim page = ServedPage(Of WFMarkerHandler)()
+            Try
+                PageDriver.Raise(page, "Page_Load")
+            Catch ex As Reflection.TargetInvocationException When TypeOf ex.InnerException Is Threading.ThreadAbortException
+                Threading.Thread.ResetAbort()
+            End Try
+            HttpContext.Current.Response.Flush()
+            HttpContext.Current = current
+            Return output.ToString()
+        End Function
+
+        <Fact>
+        Public Sub AHolidaySavedOnTheCalendarIsSkippedByCalcDate()
+            Dim userId As Integer = SignIn()
+            Dim item As WFO.ItemProcesso = ItemOf(StartItem(userId, DesignProcess()))
+            Dim location As Integer = DrataVia.AccessManagement.LocationManager.AddLocation(New DrataVia.Objects.Location With {.Name = "Filial " & Guid.NewGuid().ToString("N").Substring(0, 6)})
+            Dim holiday As New Date(2031, 3, 3)
+
+            Dim page = PageDriver.Build(Of Feriados)()
+            ' the page's form, as its master page gives it
+            GetType(System.Web.UI.Page).GetMethod("RegisterForm", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(page, {New System.Web.UI.HtmlControls.HtmlForm()})
+            PageDriver.Raise(page, "LoadLocations")
+            ' the month's list shows each holiday with the controls of the markup's item template
+            PageDriver.Ctl(Of Repeater)(page, "rptFeriadosMes").ItemTemplate = New System.Web.UI.CompiledTemplateBuilder(
+                Sub(row)
+                    row.Controls.Add(New LinkButton With {.ID = "btnMonth"})
+                    row.Controls.Add(New LinkButton With {.ID = "btnRemoveHoliday"})
+                    row.Controls.Add(New Label With {.ID = "lblHolidayDescription"})
+                End Sub)
+            PageDriver.Ctl(Of DropDownList)(page, "lstlocal").SelectedValue = location.ToString()
+            PageDriver.Ctl(Of Telerik.Web.UI.RadCalendar)(page, "calFeriados").SelectedDate = holiday
+            page.GetType().GetMethod("LoadCalendar", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(page, {holiday})
+            Dim kind = PageDriver.Ctl(Of RadioButtonList)(page, "rdbTipoFeriado")
+            kind.Items.Add(New ListItem("Feriado", "F"))
+            kind.Items.Add(New ListItem("Recorrente", "R"))
+            kind.SelectedValue = "F"
+            PageDriver.Ctl(Of TextBox)(page, "txtDescricao").Text = "Carnaval"
+            PageDriver.Raise(page, "btnSalvar_Click")
+
+            Assert.Contains(Services.Configuration.WorkDays.ListHolidays(location, 3, 3, 2031), Function(f) f.Nome = "Carnaval")
+            ' three working days (one asked for, two of maintenance) from Friday: Monday is the holiday
+            Dim friday As New Date(2031, 2, 28, 10, 0, 0)
+            Assert.Equal(New Date(2031, 3, 6, 10, 0, 0), New CalcDate().SumDateLoc(item.Id, friday, "Analise#1", location))
+            Assert.Equal(New Date(2031, 3, 5, 10, 0, 0), New CalcDate().SumDateLoc(item.Id, friday, "Analise#1", location + 100000))
+        End Sub
+
+        <Fact>
+        Public Sub SlaLevelsAndPrioritiesAreSavedByTheirEditPages()
+            SignIn()
+            Dim level As String = "Urgente " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim slaPage = PageDriver.Build(Of EtapaSlaEdit)()
+            PageDriver.Ctl(Of TextBox)(slaPage, "txtNome").Text = level
+            PageDriver.Ctl(Of TextBox)(slaPage, "txtOrdem").Text = "9"
+            PageDriver.Raise(slaPage, "btnok_Click")
+            ' a level needs a color: without one nothing is saved
+            Assert.DoesNotContain(Services.Processo.Configuration.SLA.List(), Function(s) s.Nome = level)
+            PageDriver.Ctl(Of DrataVia.ServerControls.ColorPicker)(slaPage, "cpkCor").Text = "#cc0000"
+            PageDriver.Raise(slaPage, "btnok_Click")
+            Dim saved = Services.Processo.Configuration.SLA.List().Single(Function(s) s.Nome = level)
+            Assert.Equal(9, saved.Ordem)
+            Assert.Equal("#CC0000", saved.Cor)
+
+            Dim priority As String = "Alta " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim priorityPage = PageDriver.Build(Of PrioridadeEdit)()
+            PageDriver.Ctl(Of TextBox)(priorityPage, "txtNome").Text = priority
+            PageDriver.Ctl(Of TextBox)(priorityPage, "txtValor").Text = "muito"
+            PageDriver.Raise(priorityPage, "btnok_Click")
+            Assert.DoesNotContain(Services.Configuration.Prioridade.List(), Function(p) p.Titulo = priority)
+            PageDriver.Ctl(Of TextBox)(priorityPage, "txtValor").Text = "3"
+            PageDriver.Raise(priorityPage, "btnok_Click")
+            Assert.Equal(3, Services.Configuration.Prioridade.List().Single(Function(p) p.Titulo = priority).Valor)
+        End Sub
+
+
+        ''' <summary>
+        ''' An item started on a new process that holds an activity of the given step module; returns the item's
+        ''' parameters for that activity, as the engine hands them to the module.
+        ''' </summary>
+        Private Shared Function ActivityOnItem(moduleGuid As String, title As String) As Execucao.ExecParametros
+            Dim userId As Integer = SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim activity As Node = NewNode(moduleGuid, title)
+            activity.ProcessId = proc.Id
+            Services.Processo.Configuration.Node.Create(activity)
+            Dim item As WFO.ItemProcesso = ItemOf(StartItem(userId, proc))
+            Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+            Dim info As New Execucao.ItemParametro(item, Services.ItemProcesso.EtapaItem.List(item.Id, request.Id, True).Single(), Services.Processo.GetInfo(proc.Id), request) With {
+                .AtividadeId = Services.Processo.Configuration.Atividade.List(proc.Id).Single(Function(a) a.Nome = title).Id}
+            Return New Execucao.ExecParametros(info, Constantes.ComponenteProcesso.Atividade, info.AtividadeId, False) With {.UserId = userId}
+        End Function
+
+        Private Shared Function Attachment(run As Execucao.ExecParametros, aliasName As String) As IWAnexo
+            Return Services.ItemWorkflow.Anexo.GetItemAttachment(run.ItemInfo.ItemProcesso.Item.Id, aliasName, True)
+        End Function
+
+        <Fact>
+        Public Sub ProcedureStepAttachesWhatTheDatabaseProcedureReturns()
+            Dim run = ActivityOnItem("9B13B80D-2A64-4266-B023-9A9C48E88C54", "Resumo")
+            Dim parameters = DrataVia.WFWorkflow.Modules.Domain.Procedure.GetParameters({New DrataVia.WFWorkflow.Modules.Objects.ProcedureConfig With {
+                .ParamName = "@ITEMIDþintþ", .ParamValue = "%%WFLParams.ItemProcesso.Item.Id%%", .ParamTestValue = "1"}})
+            DrataVia.WFWorkflow.Modules.Domain.Procedure.Create(New DrataVia.WFWorkflow.Modules.Objects.Procedure With {.AtividadeId = run.ItemInfo.AtividadeId,
+                .ConnectionAlias = "WFWorkflow", .NomeProcedure = "wfj_ItemResumo", .ExportXML = True, .Parametros = parameters, .AliasAnexo = "resumo", .ListaAcesso = ""})
+
+            Assert.Equal(Constantes.RetornoAtividade.ConcluidoSucesso, New DrataVia.WFWorkflow.Modules.UI.Procedure1().ExecMethod(run))
+
+            Dim row = XDocument.Parse(Attachment(run, "resumo").Content).Root.Element("ITEM")
+            Assert.Equal(run.ItemInfo.ItemProcesso.Item.Id.ToString(), row.Element("ItemId").Value)
+            Assert.Equal(run.ItemInfo.ItemProcesso.Item.Nome, row.Element("Nome").Value)
+        End Sub
+
+        ''' <summary>A small HTTP service on 127.0.0.1 that answers every request with the given body.</summary>
+        Private Shared Function Serve(contentType As String, body As String) As Net.HttpListener
+            Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            probe.Start()
+            Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+            probe.Stop()
+            Dim listener As New Net.HttpListener()
+            listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+            listener.Start()
+            Threading.Tasks.Task.Run(
+                Sub()
+                    While listener.IsListening
+                        Try
+                            Dim ctx = listener.GetContext()
+                            Dim bytes = Text.Encoding.UTF8.GetBytes(body)
+                            ctx.Response.ContentType = contentType
+                            ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                            ctx.Response.Close()
+                        Catch ex As Exception
+                            Exit While
+                        End Try
+                    End While
+                End Sub)
+            Return listener
+        End Function
+
+        <Fact>
+        Public Sub RestApiStepCallsTheServiceAndAttachesItsAnswer()
+            Dim run = ActivityOnItem("A89369F6-55F7-4854-B216-79F394BAB6EE", "Consulta")
+            Dim service = Serve("application/json", "{""situacao"":""aprovado""}")
+            Try
+                Dim config As New DrataVia.WFWorkflow.Modules.Objects.ServiceModules.RESTServiceConfig With {.ActivityId = run.ItemInfo.AtividadeId, .AttachmentAlias = "consulta"}
+                config.RESTCfg.Title = "Consulta"
+                config.RESTCfg.Method = "GET"
+                config.RESTCfg.Content = ""
+                config.RESTCfg.AcceptedReturnFormat = "application/json"
+                config.RESTCfg.Endpoint = service.Prefixes.First() & "situacao"
+                DrataVia.WFWorkflow.Modules.Domain.ServiceModules.Tools.UpdateRESTConfig(config)
+
+                Assert.Equal(Constantes.RetornoAtividade.Ok, New DrataVia.WFWorkflow.Modules.UI.RestApi().ExecMethod(run))
+            Finally
+                service.Stop()
+            End Try
+            Assert.Contains("aprovado", Attachment(run, "consulta").Content)
+        End Sub
+
+        <Fact>
+        Public Sub TextoStepPostsItsTextWithTheItemsFields()
+            Dim run = ActivityOnItem("368BE043-E052-4e8e-A6A8-1B242960EEC8", "Aviso")
+            DrataVia.WFWorkflow.Modules.Domain.Texto.Create(New DrataVia.WFWorkflow.Modules.Objects.Texto With {
+                .AtividadeId = run.ItemInfo.AtividadeId, .Texto = "Pedido %%WFLParams.ItemProcesso.Item.Nome%% recebido"})
+            Dim step1 As New DrataVia.WFWorkflow.Modules.UI.Texto1()
+
+            Assert.Contains("Pedido " & run.ItemInfo.ItemProcesso.Item.Nome & " recebido", step1.PrepareExec(run.ItemInfo))
+            Assert.Equal(Constantes.RetornoAtividade.Finalizar, step1.ExecMethod(run))
+        End Sub
+
+        <Fact>
+        Public Sub RuleStepFollowsTheExitWhoseConditionHolds()
+            Dim run = ActivityOnItem("C4698902-BFFE-45d2-8E0C-F18DC716F2DB", "Valor")
+            Dim activity = Services.Processo.Configuration.Atividade.GetInfo(run.ItemInfo.AtividadeId)
+            Dim exits As New List(Of Integer)
+            For Each condition In {"{2} > {5}", "{7} > {5}"}
+                Dim saida As New WFO.AtividadeSaida With {.Atividade = activity, .Titulo = condition, .Valor = condition.Substring(1, 1)}
+                exits.Add(Services.Processo.Configuration.Atividade.CreateSaida(saida))
+                DrataVia.WFWorkflow.Modules.Domain.Regra.Create(New DrataVia.WFWorkflow.Modules.Objects.Regra With {.AtividadeSaidaId = exits.Last(), .AtividadeId = activity.Id, .Condicao = condition})
+            Next
+
+            Assert.Equal(Constantes.RetornoAtividade.SUCESSO, New DrataVia.WFWorkflow.Modules.UI.Regra1().ExecMethod(run))
+            Assert.Equal({exits(1)}, run.Saidas)
+        End Sub
+
+        <Fact>
+        Public Sub FinalizaItemStepClosesTheItem()
+            Dim run = ActivityOnItem("D7841B5B-FDFE-40B8-9A4B-2B01935236C6", "Encerrar")
+
+            Assert.Equal(Constantes.RetornoAtividade.OK, New FinalizaItem1().ExecMethod(run))
+
+            Assert.True(Services.ItemProcesso.GetInfo(run.ItemInfo.ItemProcesso.Id).Finalizado)
+        End Sub
+
+        Private Shared Sub Configure(run As Execucao.ExecParametros, ParamArray settings As String())
+            Dim activity = Services.Processo.Configuration.Atividade.GetInfo(run.ItemInfo.AtividadeId)
+            For i As Integer = 0 To settings.Length - 1 Step 2
+                activity.GravaConfiguracao(settings(i), settings(i + 1))
+            Next
+            Services.Processo.Configuration.Atividade.Update(activity)
+        End Sub
+
+        <Fact>
+        Public Sub AtribuiUsuarioStepAssignsTheStepToTheConfiguredUser()
+            Dim run = ActivityOnItem("ACFDE8CE-9386-4C0D-A6B5-E6E8FA7EC3C7", "Atribuir")
+            Configure(run, "seluser", run.UserId.ToString())
+
+            Assert.Equal(Constantes.RetornoAtividade.Continua, New AtribuiUsuario1().ExecMethod(run))
+
+            Assert.Equal(run.UserId, Services.ItemProcesso.EtapaItem.GetInfo(run.ItemInfo.EtapaItem.Id).UsuVinculado)
+        End Sub
+
+        <Fact>
+        Public Sub DesviaStepMovesTheItemToTheConfiguredStep()
+            Dim run = ActivityOnItem("B190949D-2519-4A59-BE72-3DD0F1033810", "Desviar")
+            Dim approval As EtapaProcesso = StepOf(run.ItemInfo.Processo, "Aprovação")
+            Configure(run, "etapaid", approval.Id.ToString())
+            Dim module1 As New Desvia()
+
+            Dim prepared As String = module1.PrepareExec(run.ItemInfo)
+            module1.ExecMethod(run.ItemInfo.AtividadeId, run.ItemInfo.EtapaItem.Id, run.ItemInfo.ItemProcesso.Id, run.UserId, prepared)
+
+            Assert.Equal(approval.Id.ToString(), prepared)
+            Assert.Single(Services.ItemProcesso.EtapaItem.List(run.ItemInfo.ItemProcesso.Id, approval.Id, True))
+        End Sub
+
+        <Fact>
+        Public Sub ItemSLAStepSetsADeadlineOnTheStep()
+            Dim run = ActivityOnItem("C4BBBE8E-E24A-473E-8B7B-692FDF939F6C", "Prazo")
+            Dim sla As Integer = Services.Processo.Configuration.SLA.List().First().Id
+            Configure(run, "etapaid", run.ItemInfo.EtapaItem.EtapaId.ToString(), "tipoSLA", "ETAPA",
+                      "SLA_" & sla, "2", "SLA_" & sla & "_TYPE", CShort(Constantes.TipoPrazo.DiasCorridos).ToString())
+
+            Assert.Equal(Constantes.RetornoAtividade.Sucesso, New ItemSLA1().ExecMethod(run))
+
+            Assert.Contains(DrataVia.WFWorkflow.Domain.AcaoItem.ListSLAs(run.ItemInfo.ItemProcesso.Id, run.ItemInfo.EtapaItem.EtapaId), Function(a) a.Parametro = sla.ToString())
+        End Sub
+
+    End Class
+
+End Namespace

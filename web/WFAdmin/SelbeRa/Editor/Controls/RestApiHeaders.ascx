@@ -1,0 +1,7 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="DrataVia.SelbeRa.UI.RestApiHeaders" %>
+<asp:DropDownList ID="ddlKeys" runat="server" />
+<asp:Button ID="btnAdd" runat="server" />
+<asp:Literal ID="litName" runat="server" />
+<asp:Literal ID="litValue" runat="server" />
+<asp:Literal ID="litTestValue" runat="server" />
+<asp:Repeater ID="rptItems" runat="server" />

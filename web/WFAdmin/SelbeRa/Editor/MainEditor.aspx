@@ -1,0 +1,43 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.SelbeRa.UI.MainEditor" %>
+<%@ Register Src="~/WFControls/TagHeadAdmin.ascx" TagPrefix="uc" TagName="TagHeadAdmin" %>
+<%@ Register Src="~/WFAdmin/SelbeRa/Editor/Controls/dataFrame.ascx" TagPrefix="uc" TagName="DataFrame1" %>
+<%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
+<%@ Register Src="~/WFAdmin/SelbeRa/Editor/Controls/ConfigFrame.ascx" TagPrefix="uc" TagName="ConfigFrame" %>
+<%@ Register Src="~/WFAdmin/SelbeRa/Editor/Controls/Form_Settings.ascx" TagPrefix="uc" TagName="FormSettings" %>
+<%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"><title></title><uc:TagHeadAdmin ID="TagHeadAdmin" runat="server" /></head>
+<body>
+<form id="form1" runat="server">
+<asp:ScriptManager runat="server" />
+<asp:Literal ID="ltTitle" runat="server" />
+<asp:Literal ID="ltName" runat="server" />
+<asp:Literal ID="ltFormulas" runat="server" />
+<asp:HyperLink ID="lnkInsertFormula" runat="server" />
+<asp:UpdatePanel ID="updDataFormulas" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<uc:DataFrame1 ID="formulasFrame" runat="server" />
+<asp:Button ID="btnRefreshFormulas" runat="server" />
+<asp:Literal ID="ltData" runat="server" />
+<asp:HyperLink ID="lnkInsertData" runat="server" />
+<asp:UpdatePanel ID="updDataPanel" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<uc:DataFrame1 ID="dataSourcesFrame" runat="server" />
+<asp:Button ID="btnRefreshDataSources" runat="server" />
+<telerik:RadTabStrip ID="tabPages" runat="server" />
+<telerik:RadEditor ID="HTMLContent" runat="server" />
+<asp:PlaceHolder ID="phEditorScripts" runat="server" />
+<asp:UpdatePanel ID="updConfigs" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<uc:ConfigFrame ID="ConfigFrame" runat="server" />
+<asp:LinkButton ID="lnkConfigFrame" runat="server" />
+<asp:LinkButton ID="lnkGenerate" runat="server" />
+<asp:HyperLink ID="lnkTest" runat="server" />
+<div id="liInsertPage" runat="server"></div>
+<asp:LinkButton ID="lnkInsertPage" runat="server" />
+<asp:LinkButton ID="lnkSettings" runat="server" />
+<asp:UpdatePanel ID="uppFormInfo" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<uc:FormSettings ID="FormSettings" runat="server" />
+<wf:WindowManager ID="EditWindow" runat="server" />
+<telerik:RadWindow ID="EditDialog" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,6 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="DrataVia.SelbeRa.UI.FormsChild" %>
+<div id="divControl" runat="server"></div>
+<asp:Button ID="btnInsert" runat="server" />
+<asp:Panel ID="pnInlineChildForm" runat="server" />
+<asp:TextBox ID="txtValidatorField" runat="server" />
+<asp:DataGrid ID="ListChild" runat="server" />
