@@ -842,6 +842,8 @@ Namespace Adapter
 
                 Case DMPAttributes.DMPMappingType.Procedure
                     ConfigXML.Append(ProcedureConfigurationDefinition)
+                    ' MySQL calls a procedure as CALL name(params).
+                    If CStr(HibernateConfig.GetProperty("dialect")).Contains("MySQL") Then ConfigXML.Replace("%%PROCEDURENAME%% %%PARAMS%%", "CALL %%PROCEDURENAME%%(%%PARAMS%%)")
 
                     ConfigXML.Replace("%%CLASSNAME%%", ClassDescription.ClassName)
                     ConfigXML.Replace("%%PROCEDURENAME%%", ClassDescription.DataSourceName)
