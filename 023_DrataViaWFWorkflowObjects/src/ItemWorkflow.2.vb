@@ -134,7 +134,8 @@ Public Class ItemWorkflowFinalizado
     Public Overrides Property Id As Integer
 
     ''' <summary>
-    ''' Has no column attribute, so it is not stored in the item table.
+    ''' The item's finished processes, read through their IPR_N_IWF_N_CODIGO.
     ''' </summary>
+    <DMPAttributes.DMPOneToMany(GetType(ItemProcessoFinalizado), "IPR_N_IWF_N_CODIGO", DMPAttributes.DMPCascade.None, True, True)>
     Public Overrides Property Processos As IEnumerable(Of IWItemProcesso)
 End Class

@@ -10,7 +10,7 @@ Imports DrataVia.WFWorkflow.Objects.ImportResult
 
 Partial Public Module Import
   Private Sub ImportSteps(ByVal importDefs As ImportParameters, ByRef mappingInfo As ImportMapping, ByRef returnValue As ImportResult)
-    Dim actStps = GetArray(importDefs.ExecutionData.Where(Function(d) d.Type = ImportComponent.Activity).
+    Dim actStps = GetArray(importDefs.ExecutionData.Where(Function(d) d.Type = ImportComponent.StepInfo).
                                                               Select(Function(d) d))
 
     Dim logInfo As String
@@ -165,7 +165,7 @@ Partial Public Module Import
 
   Private Sub UpdateStepConfigs(ByVal importDefs As ImportParameters, ByRef mappingInfo As ImportMapping, ByRef returnValue As ImportResult)
     ' Deleted steps have no configuration left to update.
-    Dim actStps = GetArray(importDefs.ExecutionData.Where(Function(d) d.Type = ImportComponent.Activity And d.Operation <> OperationType.Delete).
+    Dim actStps = GetArray(importDefs.ExecutionData.Where(Function(d) d.Type = ImportComponent.StepInfo And d.Operation <> OperationType.Delete).
                                                               Select(Function(d) d))
     Dim logInfo As String = String.Empty
     Dim valueUpdate As Boolean = False

@@ -142,7 +142,7 @@ Public Module Package
 
             writer.WriteStartElement("ANEXOS")
 
-            For Each anexo As Objects.AnexoFinalizado In AnexoFinalizado.List(iwf.Id, -1, False, True)
+            For Each anexo As Objects.AnexoFinalizado In If(AnexoFinalizado.List(iwf.Id, -1, False, True), New Objects.AnexoFinalizado() {})
                 writer.WriteStartElement("ANEXO")
                 With anexo
                     writer.WriteAttributeString("ALIASATIV", .AliasAtiv)

@@ -1,0 +1,312 @@
+Imports System.Configuration
+Imports System.Threading.Tasks
+Imports System.Web
+Imports System.Web.Security
+Imports DrataVia.AccessManagement.AdvancedManagement
+Imports DrataVia.WFWorkflow.Objects
+Imports Services = DrataVia.WFWorkflow.Services
+Imports Xunit
+Imports WFO = DrataVia.WFWorkflow.Objects
+
+Namespace Workflow
+
+    ''' <summary>
+    ''' Jobs of the workflow engine through its Services facade (051): the inbox of a step's role, export of a
+    ''' process to a .wex package and its import, archiving of finished items and the periodic task host,
+    ''' markers on items, and SLA deadlines over working days and holidays.
+    ''' </summary>
+    Public Class WorkflowEngineJobsTests
+        Inherits UsersTest
+
+        ''' <summary>A new user, signed in on a new request of the site (whose folders map under the site's root); returns its id.</summary>
+        Private Shared Function SignIn() As Integer
+            Dim login As String = NewLogin("wfj")
+            CreateUser(login, "Secret#123")
+            HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest("default.aspx", "", New IO.StringWriter()))
+            HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(login), New String() {})
+            Return UserInfoManager.CurrentUser.Id
+        End Function
+
+        Private Shared ReadOnly _undo As New List(Of Action)
+
+        ''' <summary>Sets an application setting, as web.config would, until RestoreSettings (the settings read within a request and outside one differ).</summary>
+        Private Shared Sub Setting(key As String, value As String)
+            Dim settings = ConfigurationManager.AppSettings
+            Dim old As String = settings(key)
+            GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(settings, False)
+            settings.Set(key, value)
+            _undo.Add(Sub() If old Is Nothing Then settings.Remove(key) Else settings.Set(key, old))
+        End Sub
+
+        Private Shared Sub RestoreSettings()
+            For Each undo In _undo.AsEnumerable().Reverse()
+                undo()
+            Next
+            _undo.Clear()
+        End Sub
+
+        Private Shared _areaId As Integer
+
+        ''' <summary>An area of the tests' own, whose data folder (exports, items' files) lies under the site's root.</summary>
+        Private Shared Function AreaId() As Integer
+            If _areaId = 0 Then
+                Dim key As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+                Dim portal As New DrataVia.ValdaRex.ValueObjects.Portal With {.Name = "Jobs " & key, .Alias = "w" & key, .Folder = "w" & key & "/"}
+                DrataVia.DataMapper.DBContext.AddItem(portal)
+                Dim area As New DrataVia.ValdaRex.ValueObjects.Area With {.Name = "Workflow", .Alias = "wf", .Folder = "wf/", .Portal = portal}
+                DrataVia.DataMapper.DBContext.AddItem(area)
+                _areaId = area.Id
+            End If
+            Return _areaId
+        End Function
+
+        Private Shared Function AddNode(processId As Integer, classId As String, title As String) As Node
+            Dim item As New Node With {.ProcessId = processId, .ModuleGuid = classId, .Title = title,
+                                       .Ports = {New NodePort With {.IsInputPort = True, .Title = "in"},
+                                                 New NodePort With {.IsInputPort = False, .Title = "out"}}}
+            Services.Processo.Configuration.Node.Create(item)
+            Return item
+        End Function
+
+        ''' <summary>Start point leading to the step "Pedido", whose decision "Aprovar" leads to "Aprovação".</summary>
+        Private Shared Function DesignProcess() As WFO.Processo
+            If Not Services.Processo.Configuration.SLA.List().Any() Then
+                Services.Processo.Configuration.SLA.Create(New EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
+            End If
+            Dim proc As New WFO.Processo With {.Nome = "Jobs " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = AreaId(), .Ativo = True, .Alias = "jobs"}
+            Services.Processo.Create(proc)
+            Dim nodes = {AddNode(proc.Id, Constantes.ClassIds.Inicio, "Início"), AddNode(proc.Id, Constantes.ClassIds.Etapa, "Pedido"),
+                         AddNode(proc.Id, Constantes.ClassIds.Decisao, "Aprovar"), AddNode(proc.Id, Constantes.ClassIds.Etapa, "Aprovação")}
+            For i As Integer = 0 To 2
+                Services.Processo.Configuration.NodeLink.Create(New NodeLink With {.OriginPortId = nodes(i).Ports.First(Function(p) Not p.IsInputPort).Id,
+                                                                                   .DestinationPortId = nodes(i + 1).Ports.First(Function(p) p.IsInputPort).Id,
+                                                                                   .Title = If(i = 2, "Aprovado", Nothing)})
+            Next
+            Return Services.Processo.GetInfo(proc.Id)
+        End Function
+
+        Private Shared Function StepOf(proc As WFO.Processo, name As String) As EtapaProcesso
+            Return Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = name)
+        End Function
+
+        ''' <summary>Starts an item of the process as the engine does; returns it.</summary>
+        Private Shared Function StartItem(userId As Integer, proc As WFO.Processo, Optional name As String = "Pedido de compra") As WFO.ItemProcesso
+            Dim mgr As New Services.Manager(userId, Constantes.InterfaceType.API)
+            mgr.CreateItem(userId, proc.Id, 0, proc.AreaId, name, 1)
+            Dim item As WFO.ItemProcesso = mgr.CurrentItem.ExecParams.ItemInfo.ItemProcesso
+            mgr.ExecWorkflow()
+            Return item
+        End Function
+
+        <Fact>
+        Public Sub InboxListsAndCountsTheItemForTheStepsRole()
+            Dim worker As String = NewLogin("wfbox")
+            Dim workerId As Integer = CInt(CreateUser(worker, "Secret#123").ProviderUserKey)
+            Dim role = NewRole(NewLogin("Compras"))
+            NewRequest()
+            Roles.AddUserToRole(worker, role.Name)
+            Dim ownerId As Integer = SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+            request.Acesso = role.Id & ";"
+            Services.Processo.Configuration.Etapa.Update(request)
+
+            Dim item As WFO.ItemProcesso = StartItem(ownerId, proc)
+
+#Disable Warning BC40000
+            Dim inbox = Services.Listagens.CaixadeEntrada.List(workerId, proc.Id)
+            Assert.Contains(inbox, Function(i) i.ItemWorkflowId = item.Item.Id AndAlso i.NomeEtapa = "Pedido")
+            Assert.Equal(1, Services.Listagens.CaixadeEntrada.Count(workerId, proc.Id))
+            ' the owner holds no role of the step
+            Assert.Equal(0, Services.Listagens.CaixadeEntrada.Count(ownerId, proc.Id))
+#Enable Warning BC40000
+        End Sub
+
+        <Fact>
+        Public Sub ProcessExportedToAWexPackageIsImportedAsANewProcess()
+            SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+
+            Dim package As String = Services.Processo.Import.CreateRestorePoint(proc.Id, "IMPORT")
+            Assert.EndsWith(".wex", package)
+            Dim prepared = Services.Processo.Import.PreparaImportacao(package)
+            Assert.Equal(proc.Nome, prepared.Name)
+
+            Dim parameters = Services.Processo.Import.CarregaParametros(package, proc.AreaId, 0)
+            Assert.False(parameters.HasExecutionError)
+            parameters.FileName = package
+            parameters.RelatedMapping = prepared.RelatedItems
+            parameters.ProcessName = proc.Nome & " B"
+            Dim result = Services.Processo.Import.ImportaProcesso(parameters)
+
+            Assert.True(result.Result <> ImportResult.ResultType.Errors, String.Join(vbLf, result.Messages.Select(Function(m) m.Message)))
+            Assert.NotEqual(proc.Id, result.ProcessId)
+            Assert.Equal(proc.Nome & " B", Services.Processo.GetInfo(result.ProcessId).Nome)
+            Dim steps = Services.Processo.Configuration.Etapa.List(result.ProcessId)
+            Assert.Contains(steps, Function(s) s.Nome = "Pedido")
+            Assert.Contains(steps, Function(s) s.Nome = "Aprovação")
+        End Sub
+
+        <Fact>
+        Public Sub MarkerOnAStepIsListedWithItsValueOnTheItem()
+            Dim userId As Integer = SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+            Dim node As Node = Services.Processo.Configuration.Node.List(proc.Id).Single(Function(n) n.Title = "Pedido")
+            Services.Configuration.Marker.Create(New WFO.Marker With {.NodeId = node.Id, .Nome = "Fase", .Valor = "Em pedido", .ProcessId = proc.Id,
+                                                                      .Componente = Constantes.ComponenteProcesso.Etapa, .IdComponente = request.Id})
+            Dim item As WFO.ItemProcesso = StartItem(userId, proc)
+
+            Dim config As New MarkerList.Configuracao With {.ContentId = New Random().Next(100000, 900000), .Processos = New List(Of Integer) From {proc.Id},
+                .Filtros = New List(Of MarkerList.FiltroListagem), .SortField = "", .IncludeFinished = True,
+                .Campos = New List(Of MarkerList.CampoListagem) From {New MarkerList.CampoListagem With {.Identificador = "MKR:FASEVALUE", .MarcadorPrincipal = True, .MarkerName = "FASE", .Ordem = 1}}}
+            Dim listed = Services.Listagens.Markers.List(config, New List(Of MarkerList.FiltroListagem), 0, 0)
+
+            Dim row = listed.Single(Function(m) m.ItemWorkflowId = item.Item.Id)
+            Assert.Equal("FASE", row.MarkerName)
+            Assert.Equal("Em pedido", row.MarkerValue)
+            Assert.Equal(proc.Nome, row.ProcessName)
+        End Sub
+
+        <Fact>
+        Public Sub StepDeadlineSkipsTheWeekendAndTheLocationsHoliday()
+            Dim userId As Integer = SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim item As WFO.ItemProcesso = StartItem(userId, proc)
+            Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+            Assert.Single(Services.ItemProcesso.EtapaItem.List(item.Id, request.Id, True))
+            Services.Configuration.WorkDays.Create(New WFO.Workdays With {.ProcessoId = proc.Id, .EtapaId = request.Id, .SegSexIni = "08:00", .SegSexFim = "18:00"})
+            Dim location As Integer = DrataVia.AccessManagement.LocationManager.AddLocation(New DrataVia.Objects.Location With {.Name = "Filial " & Guid.NewGuid().ToString("N").Substring(0, 6)})
+            Services.Configuration.WorkDays.CreateHoliday(New WFO.Feriado With {.Dia = 3, .Mes = 3, .Ano = 2031, .LocalId = location.ToString(), .Nome = "Carnaval"})
+            Dim friday As New Date(2031, 2, 28, 17, 0, 0)
+
+            ' three working hours from Friday 17:00: one on Friday, Monday is the holiday, two on Tuesday
+            Dim deadline As New DrataVia.WFWorkflow.Domain.CalcPrazo(proc.Id, request.Id, location, friday)
+            deadline.AddTimespan(TimeSpan.FromHours(3), DrataVia.WFWorkflow.Domain.CalcPrazo.SpanType.Hours)
+            Assert.Equal(New Date(2031, 3, 4, 10, 0, 0), deadline.BaseDate)
+            Dim elapsed = New DrataVia.WFWorkflow.Domain.CalcPrazo(proc.Id, request.Id, location, friday).ElapsedTime(deadline.BaseDate)
+            Assert.Equal(TimeSpan.FromHours(3), elapsed.Time)
+            Assert.Equal(1, elapsed.Days)
+            ' at another location Monday is a working day
+            Dim elsewhere As New DrataVia.WFWorkflow.Domain.CalcPrazo(proc.Id, request.Id, location + 100000, friday)
+            elsewhere.AddTimespan(TimeSpan.FromHours(3), DrataVia.WFWorkflow.Domain.CalcPrazo.SpanType.Hours)
+            Assert.Equal(New Date(2031, 3, 3, 10, 0, 0), elsewhere.BaseDate)
+        End Sub
+
+        ''' <summary>An item of a new process (kept 1 day before archiving), finished; returns it.</summary>
+        Private Shared Function FinishedItem(userId As Integer, proc As WFO.Processo) As WFO.ItemProcesso
+            proc.Arquivamento = 1
+            Services.Processo.Update(proc)
+            Dim item As WFO.ItemProcesso = StartItem(userId, proc)
+            Call New DrataVia.WFWorkflow.UI.LorvavexControls().FinalizaItem(item.Item.Id, userId)
+            ' closed items wait for the batch task, which moves a batch of them to the finished items on each run
+            For run As Integer = 1 To 20
+                Call New Services.MoveFinishedItems().Execute()
+                If Services.ItemWorkflow.ListFinished(proc.Id, Now.AddDays(1)).Any() Then Exit For
+            Next
+            Return item
+        End Function
+
+        <Fact>
+        Public Sub ArchiveTaskArchivesAnItemFinishedBeforeTheProcessesPeriod()
+            Try
+                Dim userId As Integer = SignIn()
+                Dim archive As String = IO.Path.Combine(IO.Path.GetTempPath(), "wfarchive-" & Guid.NewGuid().ToString("N"))
+                Setting("Lorvavex.Archive.Path", archive & "/")
+                Setting("Lorvavex.Workflow.CloseItemInBatchMode", "True")
+                Dim proc As WFO.Processo = DesignProcess()
+                Dim item As WFO.ItemProcesso = FinishedItem(userId, proc)
+                ' finished two days ago
+                Dim finished = Services.ItemWorkflow.ListFinished(proc.Id, Now.AddDays(1)).Single(Function(i) i.Id = item.Item.Id)
+                finished.DataFim = Now.AddDays(-2)
+                DrataVia.DataMapper.DBContext.UpdateItem(finished)
+
+                Call New Services.ExecArchive().Execute()
+
+                Assert.Empty(Services.ItemWorkflow.ListFinished(proc.Id, Now.AddDays(1)))
+                Dim archived = DrataVia.DataMapper.DBContext.GetItem(Of WFO.ItemArquivado)(item.Item.Id)
+                Assert.Equal(item.Item.Nome, archived.Nome)
+                Assert.True(IO.Directory.GetFiles(archive, "WFWORKFLOWITEM_*.wfp", IO.SearchOption.AllDirectories).Any())
+            Finally
+                RestoreSettings()
+            End Try
+        End Sub
+
+        ''' <summary>Holds the tasks the host hands over and runs them one after another, in that order.</summary>
+        Private Class InOrderScheduler
+            Inherits TaskScheduler
+            Public ReadOnly Queued As New List(Of Task)
+            Protected Overrides Sub QueueTask(task As Task)
+                Queued.Add(task)
+            End Sub
+            Protected Overrides Function TryExecuteTaskInline(task As Task, taskWasPreviouslyQueued As Boolean) As Boolean
+                Return False
+            End Function
+            Protected Overrides Function GetScheduledTasks() As IEnumerable(Of Task)
+                Return Queued
+            End Function
+            Public Sub RunAll()
+                Dim i As Integer = 0
+                While i < Queued.Count
+                    TryExecuteTask(Queued(i))
+                    i += 1
+                End While
+            End Sub
+        End Class
+
+        ''' <summary>Records what the tasks write to the log, as category lines.</summary>
+        Private Class LogRecorder
+            Inherits Diagnostics.TraceListener
+            Public ReadOnly Lines As New List(Of String)
+            Public Overrides Sub Write(message As String)
+            End Sub
+            Public Overrides Sub WriteLine(message As String)
+            End Sub
+            Public Overrides Sub WriteLine(message As String, category As String)
+                SyncLock Lines
+                    Lines.Add(category & ": " & message)
+                End SyncLock
+            End Sub
+        End Class
+
+        <Fact>
+        Public Sub PeriodicHostGivesEachTaskItsTurnInOrder()
+            Dim userId As Integer = SignIn()
+            Setting("Lorvavex.Workflow.CloseItemInBatchMode", "True")
+            ' an item closed and waiting for the batch task
+            Dim item As WFO.ItemProcesso = StartItem(userId, DesignProcess())
+            Call New DrataVia.WFWorkflow.UI.LorvavexControls().FinalizaItem(item.Item.Id, userId)
+            ' the host's timer runs outside any request
+            HttpContext.Current = Nothing
+            Setting("Lorvavex.Workflow.CloseItemInBatchMode", "True")
+            Setting("Lorvavex.EmailApproval", "True")
+            Dim recorder As New LogRecorder()
+            Diagnostics.Trace.Listeners.Add(recorder)
+            Dim scheduler As New InOrderScheduler()
+            Try
+                Services.LorvavexPeriodicTaskBase.Start()
+                ' one tick of the host's timer; the tasks it starts are run one after another as it hands them over
+                Task.Factory.StartNew(Sub() GetType(Services.LorvavexPeriodicTaskBase).GetMethod("RunTasks", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Invoke(Nothing, {Nothing}),
+                                      Threading.CancellationToken.None, TaskCreationOptions.None, scheduler)
+                scheduler.RunAll()
+            Finally
+                Services.LorvavexPeriodicTaskBase.StopAll()
+                Diagnostics.Trace.Listeners.Remove(recorder)
+                RestoreSettings()
+            End Try
+
+            ' what each task does or logs first: item execution and re-execution ask for their scheduled actions, the
+            ' markers update reads its last run, e-mail approval logs its start, MixPanel saves its figures, the batch
+            ' closes the waiting item
+            Dim turns = {"wpr_ListProcessesWithPendingScheduledActions", "wpr_GetNextScheduledAction", "MarkerExec", "Email Approval - Email Approval",
+                         "LorvavexConfig", $"Item Close [{item.Item.Id}/{item.Id}] - START"}
+            Dim firstLines = turns.Select(Function(t) recorder.Lines.FindIndex(Function(l) l.Contains(t))).ToArray()
+            Assert.DoesNotContain(-1, firstLines)
+            Assert.Equal(firstLines.OrderBy(Function(i) i), firstLines)
+            ' ExecArchive and ExpireUsers (02:00-03:00) and KeepAlive are off unless their settings turn them on
+            Assert.DoesNotContain(recorder.Lines, Function(l) l.StartsWith("Items Archiving") OrElse l.StartsWith("Inactive User Disable"))
+        End Sub
+
+    End Class
+
+End Namespace
