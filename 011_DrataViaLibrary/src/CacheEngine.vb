@@ -46,7 +46,8 @@ Public Class CacheEngine
         Dim entries As IDictionaryEnumerator = HttpRuntime.Cache.GetEnumerator()
         While entries.MoveNext()
             Dim key As String = CStr(entries.Key)
-            If String.IsNullOrEmpty(keyPattern) OrElse key.StartsWith(keyPattern, StringComparison.Ordinal) Then keys.Add(key)
+            ' Mono's cache enumerator can hand out an entry without a key while another thread changes the cache.
+            If key IsNot Nothing AndAlso (String.IsNullOrEmpty(keyPattern) OrElse key.StartsWith(keyPattern, StringComparison.Ordinal)) Then keys.Add(key)
         End While
 
         For Each key As String In keys

@@ -299,7 +299,7 @@ Namespace Workflow
             ' markers update reads its last run, e-mail approval logs its start, MixPanel saves its figures, the batch
             ' closes the waiting item
             Dim turns = {"wpr_ListProcessesWithPendingScheduledActions", "wpr_GetNextScheduledAction", "MarkerExec", "Email Approval - Email Approval",
-                         "LorvavexConfig", $"Item Close [{item.Item.Id}/{item.Id}] - START"}
+                         "LORVAVEX.MIXPANEL", $"Item Close [{item.Item.Id}/{item.Id}] - START"}
             Dim firstLines = turns.Select(Function(t) recorder.Lines.FindIndex(Function(l) l.Contains(t))).ToArray()
             Assert.DoesNotContain(-1, firstLines)
             Assert.Equal(firstLines.OrderBy(Function(i) i), firstLines)
