@@ -549,7 +549,7 @@ Public Module Constantes
         ARQUIVO_DISCO = Arquivo
         Anexado = Arquivo
         AnexoPrincipal = Arquivo
-        AnexoCadastro = Arquivo
+        AnexoCadastro = Dados
         PDF = Arquivo
         Interno = Arquivo
         Modelo = Arquivo

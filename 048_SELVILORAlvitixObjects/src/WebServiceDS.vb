@@ -131,8 +131,8 @@ Public Class WebServiceDS
             If paramList IsNot Nothing AndAlso paramList.Any Then
                 values = paramList.ToArray
             Else
-                ' Nothing, not an empty array, is passed when there are no parameters.
-                values = Nothing
+                ' An empty array when there are no parameters: ExecuteMethod counts them.
+                values = New Object() {}
             End If
 
             'Ejecuta el metodo receptor del evento

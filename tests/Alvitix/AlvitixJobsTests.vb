@@ -121,11 +121,11 @@ Public Class AlvitixJobsTests
     End Sub
 
     ''' <summary>
-    ''' A web service source asks the service for its description; the proxy that the library then
-    ''' builds is Visual Basic, and Mono has no VB compiler (vbnc), so no table comes back here.
+    ''' A web service source asks the service for its description, builds a proxy from it and calls the
+    ''' method; a single value comes back as a one-column table (VALUE).
     ''' </summary>
     <Fact>
-    Public Sub WebServiceSourceReadsTheServiceDescription()
+    Public Sub WebServiceSourceCallsTheServiceAndTabulatesItsAnswer()
         Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
         probe.Start()
         Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
@@ -153,10 +153,10 @@ Public Class AlvitixJobsTests
         Try
             Dim source As New WebServiceDS With {.EndPointUrl = $"http://127.0.0.1:{port}/cities.asmx", .MethodName = "GetCity"}
 
-            ' the service's description is read and a proxy compiled from it; the call itself doesn't reach the
-            ' service here
-            Assert.NotNull(source.ExecuteDataSource(New List(Of DataSource.Parameter)))
-            Assert.Equal({"GET /cities.asmx?WSDL"}, asked)
+            ' the service's description is read, a proxy compiled from it, and the method called through it
+            Dim table As DataTable = source.ExecuteDataSource(New List(Of DataSource.Parameter))
+            Assert.Equal({"GET /cities.asmx?WSDL", "POST /cities.asmx"}, asked)
+            Assert.Equal("Porto", table.Rows.Cast(Of DataRow).Single()("VALUE"))
         Finally
             listener.Stop()
         End Try

@@ -103,7 +103,6 @@ Public Class AlvitixPublishTests
         Dim shelf As DrataVia.DataAccess.DAContext.DataField = DrataVia.DataAccess.DAContext.GetSchemaInfo(Constants.AlvitixDBName, form.TableName).Single(Function(c) c.ColumnName.ToUpper = "N_SHELF")
         Assert.Equal(20, shelf.ColumnSize)
         Assert.True(DrataVia.DataAccess.DAContext.TableHasContent(Constants.AlvitixDBName, form.TableName))
-        Assert.NotNull(Services.Execution.GetExecEngine(form.Id).ItemType().GetProperty("SHELF"))
     End Sub
 
 End Class

@@ -356,6 +356,44 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub WebServiceStepCallsTheSoapServiceAndAttachesItsAnswer()
+            Dim run = ActivityOnItem("E8588324-A835-408D-A85B-41803920A1E2", "Situacao")
+            Dim service = Serve("application/soap+xml; charset=utf-8",
+                "<?xml version=""1.0"" encoding=""utf-8""?><soap12:Envelope xmlns:soap12=""http://www.w3.org/2003/05/soap-envelope""><soap12:Body>" &
+                "<SituacaoResponse xmlns=""http://tempuri.org/""><SituacaoResult>aprovado</SituacaoResult></SituacaoResponse></soap12:Body></soap12:Envelope>")
+            Try
+                Dim url As String = service.Prefixes.First() & "Consulta.asmx"
+                ' the service's description, as the step's settings page keeps it
+                Dim wsdl = <definitions xmlns="http://schemas.xmlsoap.org/wsdl/" xmlns:soap12="http://schemas.xmlsoap.org/wsdl/soap12/"
+                               xmlns:s="http://www.w3.org/2001/XMLSchema" xmlns:tns="http://tempuri.org/" targetNamespace="http://tempuri.org/">
+                               <types><s:schema elementFormDefault="qualified" targetNamespace="http://tempuri.org/">
+                                   <s:element name="Situacao"><s:complexType><s:sequence><s:element minOccurs="0" maxOccurs="1" name="codigo" type="s:string"/></s:sequence></s:complexType></s:element>
+                                   <s:element name="SituacaoResponse"><s:complexType><s:sequence><s:element minOccurs="0" maxOccurs="1" name="SituacaoResult" type="s:string"/></s:sequence></s:complexType></s:element>
+                               </s:schema></types>
+                               <message name="SituacaoIn"><part name="parameters" element="tns:Situacao"/></message>
+                               <message name="SituacaoOut"><part name="parameters" element="tns:SituacaoResponse"/></message>
+                               <portType name="ConsultaSoap"><operation name="Situacao"><input message="tns:SituacaoIn"/><output message="tns:SituacaoOut"/></operation></portType>
+                               <binding name="ConsultaSoap12" type="tns:ConsultaSoap"><soap12:binding transport="http://schemas.xmlsoap.org/soap/http"/>
+                                   <operation name="Situacao"><soap12:operation soapAction="http://tempuri.org/Situacao" style="document"/>
+                                       <input><soap12:body use="literal"/></input><output><soap12:body use="literal"/></output></operation></binding>
+                               <service name="Consulta"><port name="ConsultaSoap12" binding="tns:ConsultaSoap12"><soap12:address location=<%= url %>/></port></service>
+                           </definitions>
+                Dim config As New DrataVia.WFWorkflow.Modules.Objects.ServiceModules.SOAPServiceConfig With {.ActivityId = run.ItemInfo.AtividadeId, .AttAlias = "situacao", .ExportXml = True}
+                config.SOAPCfg.Endpoint = url
+                config.SOAPCfg.MethodName = "Situacao"
+                config.SOAPCfg.ReturnAsXML = True
+                config.SOAPCfg.WSDLContent = wsdl.ToString()
+                config.SOAPCfg.Parameters = {New DrataVia.Library.Services.ServiceParameter With {.ParameterName = "codigo", .ParameterValue = "%%WFLParams.ItemProcesso.Item.Id%%", .TestValue = "1"}}
+                DrataVia.WFWorkflow.Modules.Domain.ServiceModules.Tools.SaveSOAPConfig(Services.Processo.Configuration.Atividade.GetInfo(run.ItemInfo.AtividadeId), config)
+
+                Assert.Equal(Constantes.RetornoAtividade.FluxoPadrao, New DrataVia.WFWorkflow.Modules.UI.WebService().ExecMethod(run))
+            Finally
+                service.Stop()
+            End Try
+            Assert.Contains("aprovado", Attachment(run, "situacao").Content)
+        End Sub
+
+        <Fact>
         Public Sub TextoStepPostsItsTextWithTheItemsFields()
             Dim run = ActivityOnItem("368BE043-E052-4e8e-A6A8-1B242960EEC8", "Aviso")
             DrataVia.WFWorkflow.Modules.Domain.Texto.Create(New DrataVia.WFWorkflow.Modules.Objects.Texto With {
