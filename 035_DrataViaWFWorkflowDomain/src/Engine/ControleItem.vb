@@ -737,6 +737,7 @@ Public Module ControleItem
 
       ' No bulk restart acontece em paralelo e pede bloqueio de linha
       ' Ao voltar as informações, carrega novamente
+      DrataVia.DataMapper.DBContext.ClearItemCache(GetType(Objects.ItemProcesso), itemProcessoId.ToString())
       itemInfo = ItemProcessoAtivo.GetInfo(itemProcessoId, Nothing)
 
       log.AppendLine("ControleItem.ReativaItemProcesso() Update ItemInfo")
@@ -823,6 +824,7 @@ Public Module ControleItem
 
       ' No bulk restart acontece em paralelo e pede bloqueio de linha
       ' Ao voltar as informações, carrega novamente
+      DrataVia.DataMapper.DBContext.ClearItemCache(GetType(Objects.ItemWorkflow), itemWorkflowId.ToString())
       itemInfo = ItemWorkflowAtivo.GetInfo(itemWorkflowId, Nothing)
 
       If itemInfo Is Nothing OrElse itemInfo.Id = 0 Then
