@@ -156,8 +156,13 @@ Namespace Workflow
         Public Sub RestorePageBringsBackTheProcessOfARestorePoint()
             SignIn()
             Dim proc As WFO.Processo = DesignProcess(NewArea().Id)
+            ' an activity with an attachment, removed after the restore point
+            Dim notice = AddNode(proc.Id, "368BE043-E052-4e8e-A6A8-1B242960EEC8", "Aviso")
+            Dim activity = Services.Processo.Configuration.Atividade.List(proc.Id).Single()
+            DrataVia.DataMapper.DBContext.AddItem(New AtividadeAnexo With {.Nome = "Contrato", .AliasAnexo = "contrato", .Atividade = activity})
             Dim point As String = Services.Processo.Import.CreateRestorePoint(proc.Id)
             Assert.True(File.Exists(point), point)
+            Services.Processo.Configuration.Node.Delete(notice.Id)
             ' a step renamed after the restore point
             Dim request = Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = "Pedido")
             request.Nome = "Pedido alterado"
@@ -179,6 +184,8 @@ Namespace Workflow
 
             Assert.Contains(proc.Nome, PageDriver.Ctl(Of Label)(page, "lblresultTitle").Text)
             Assert.Equal("Pedido", Services.Processo.Configuration.Etapa.GetInfo(request.Id).Nome)
+            ' the activity is back under its saved id (its attachment went through wrest_RestoreActivityAtt)
+            Assert.Equal("Aviso", Services.Processo.Configuration.Atividade.GetInfo(activity.Id).Nome)
         End Sub
 
         <Fact>
