@@ -35,6 +35,18 @@ Public MustInherit Class UsersTest
         End If
     End Sub
 
+    ''' <summary>
+    ''' A request with the application's path, as the site's pages have it, signed in as a new user whose login
+    ''' starts with prefix; returns the user's id.
+    ''' </summary>
+    Protected Shared Function SignInNewUser(prefix As String) As Integer
+        Dim login As String = NewLogin(prefix)
+        CreateUser(login, "Secret#123")
+        HttpContext.Current = New HttpContext(New System.Web.Hosting.SimpleWorkerRequest("default.aspx", "", New StringWriter()))
+        HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(login), New String() {})
+        Return DrataVia.AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id
+    End Function
+
     Protected Shared Function NewLogin(prefix As String) As String
         Return prefix & Guid.NewGuid().ToString("N").Substring(0, 10)
     End Function

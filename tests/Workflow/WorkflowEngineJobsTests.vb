@@ -18,15 +18,6 @@ Namespace Workflow
     Public Class WorkflowEngineJobsTests
         Inherits UsersTest
 
-        ''' <summary>A new user, signed in on a new request of the site (whose folders map under the site's root); returns its id.</summary>
-        Private Shared Function SignIn() As Integer
-            Dim login As String = NewLogin("wfj")
-            CreateUser(login, "Secret#123")
-            HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest("default.aspx", "", New IO.StringWriter()))
-            HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(login), New String() {})
-            Return UserInfoManager.CurrentUser.Id
-        End Function
-
         Private Shared ReadOnly _undo As New List(Of Action)
 
         ''' <summary>Sets an application setting, as web.config would, until RestoreSettings (the settings read within a request and outside one differ).</summary>
@@ -105,7 +96,7 @@ Namespace Workflow
             Dim role = NewRole(NewLogin("Compras"))
             NewRequest()
             Roles.AddUserToRole(worker, role.Name)
-            Dim ownerId As Integer = SignIn()
+            Dim ownerId As Integer = SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
             Dim request As EtapaProcesso = StepOf(proc, "Pedido")
             request.Acesso = role.Id & ";"
@@ -124,7 +115,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub ProcessExportedToAWexPackageIsImportedAsANewProcess()
-            SignIn()
+            SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
 
             Dim package As String = Services.Processo.Import.CreateRestorePoint(proc.Id, "IMPORT")
@@ -149,7 +140,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub MarkerOnAStepIsListedWithItsValueOnTheItem()
-            Dim userId As Integer = SignIn()
+            Dim userId As Integer = SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
             Dim request As EtapaProcesso = StepOf(proc, "Pedido")
             Dim node As Node = Services.Processo.Configuration.Node.List(proc.Id).Single(Function(n) n.Title = "Pedido")
@@ -170,7 +161,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub StepDeadlineSkipsTheWeekendAndTheLocationsHoliday()
-            Dim userId As Integer = SignIn()
+            Dim userId As Integer = SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
             Dim item As WFO.ItemProcesso = StartItem(userId, proc)
             Dim request As EtapaProcesso = StepOf(proc, "Pedido")
@@ -210,7 +201,7 @@ Namespace Workflow
         <Fact>
         Public Sub ArchiveTaskArchivesAnItemFinishedBeforeTheProcessesPeriod()
             Try
-                Dim userId As Integer = SignIn()
+                Dim userId As Integer = SignInNewUser("wfj")
                 Dim archive As String = IO.Path.Combine(IO.Path.GetTempPath(), "wfarchive-" & Guid.NewGuid().ToString("N"))
                 Setting("Lorvavex.Archive.Path", archive & "/")
                 Setting("Lorvavex.Workflow.CloseItemInBatchMode", "True")
@@ -271,7 +262,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub PeriodicHostGivesEachTaskItsTurnInOrder()
-            Dim userId As Integer = SignIn()
+            Dim userId As Integer = SignInNewUser("wfj")
             Setting("Lorvavex.Workflow.CloseItemInBatchMode", "True")
             ' an item closed and waiting for the batch task
             Dim item As WFO.ItemProcesso = StartItem(userId, DesignProcess())

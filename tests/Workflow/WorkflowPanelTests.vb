@@ -15,14 +15,6 @@ Namespace Workflow
     Public Class WorkflowPanelTests
         Inherits UsersTest
 
-        Private Shared Function SignIn() As Integer
-            Dim login As String = NewLogin("wfp")
-            CreateUser(login, "Secret#123")
-            HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest("default.aspx", "", New IO.StringWriter()))
-            HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(login), New String() {})
-            Return UserInfoManager.CurrentUser.Id
-        End Function
-
         ''' <summary>A process "Início" -> "Pedido" without managers with an item started, after an SLA level that marks delay.</summary>
         Private Shared Function StartItem(userId As Integer) As WFO.ItemProcesso
             Services.Processo.Configuration.SLA.Create(New EtapaSla With {.Nome = "Atraso " & Guid.NewGuid().ToString("N").Substring(0, 6),
@@ -50,7 +42,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub ControlPanelListsTheStartedItemUnderItsProcessAndStepWithItsSLA()
-            Dim item As WFO.ItemProcesso = StartItem(SignIn())
+            Dim item As WFO.ItemProcesso = StartItem(SignInNewUser("wfp"))
             Dim sla As EtapaSla = Services.Processo.Configuration.SLA.GetInfo(Services.ItemProcesso.GetInfo(item.Id).SLAAtual)
 
             Dim process = Services.Listagens.PainelControle.ListProcessData({item.ProcessoId}, Nothing, True).Single()
@@ -71,7 +63,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub PendingCountersCountTheOwnersOpenItemInItsSLALevel()
-            Dim userId As Integer = SignIn()
+            Dim userId As Integer = SignInNewUser("wfp")
             Dim item As WFO.ItemProcesso = StartItem(userId)
             Dim stepSLAId As Integer = Services.Listagens.PainelControle.ListProcessStepData(item.ProcessoId).Single().StepSLAId
 
@@ -82,7 +74,7 @@ Namespace Workflow
             Assert.Equal(1, counter.Total)
             Assert.Equal(1, Services.Pendencies.CountOverTime(userId).Mine)
 
-            Dim otherId As Integer = SignIn()
+            Dim otherId As Integer = SignInNewUser("wfp")
             Assert.Empty(Services.Pendencies.ListBySLA(otherId))
             Assert.Equal(0, Services.Pendencies.CountOverTime(otherId).Mine)
         End Sub

@@ -15,14 +15,6 @@ Namespace Workflow
     Public Class WorkflowTasksTests
         Inherits UsersTest
 
-        Private Shared Function SignIn() As Integer
-            Dim login As String = NewLogin("wft")
-            CreateUser(login, "Secret#123")
-            HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest("default.aspx", "", New IO.StringWriter()))
-            HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(login), New String() {})
-            Return UserInfoManager.CurrentUser.Id
-        End Function
-
         ''' <summary>A process "Início" -> "Pedido" with an item started; returns the item.</summary>
         Private Shared Function StartItem(userId As Integer, Optional markerName As String = Nothing) As WFO.ItemProcesso
             Dim proc As New WFO.Processo With {.Nome = "Tasks " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1, .Ativo = True, .Alias = "tasks"}
@@ -61,7 +53,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub ExecutionTaskRunsTheDueActionOnceAndLeavesTheLaterOne()
-            Dim item As WFO.ItemProcesso = StartItem(SignIn())
+            Dim item As WFO.ItemProcesso = StartItem(SignInNewUser("wft"))
             Dim due As Integer = Schedule(item, "Em análise", Now.AddMinutes(-1), Constantes.StatusAcao.Nova)
             Dim later As Integer = Schedule(item, "Atrasado", Now.AddHours(1), Constantes.StatusAcao.Nova)
 
@@ -74,7 +66,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub ReexecutionTaskRunsOnlyTheActionsToRunAgain()
-            Dim item As WFO.ItemProcesso = StartItem(SignIn())
+            Dim item As WFO.ItemProcesso = StartItem(SignInNewUser("wft"))
             Dim again As Integer = Schedule(item, "Repetida", Now.AddMinutes(-5), Constantes.StatusAcao.FalhaTentarNovamente)
             Dim failed As Integer = Schedule(item, "Falhou", Now.AddMinutes(-5), Constantes.StatusAcao.Erro)
 
@@ -87,7 +79,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub MarkerUpdateListsTheStepsExecutorAmongTheMarkersExecutors()
-            Dim userId As Integer = SignIn()
+            Dim userId As Integer = SignInNewUser("wft")
             Dim name As String = "Fase" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
             StartItem(userId, name)
 
@@ -110,7 +102,7 @@ Namespace Workflow
             Dim role = NewRole(NewLogin("Auditoria"))
             NewRequest()
             Security.Roles.AddUserToRole(watcher, role.Name)
-            Dim ownerId As Integer = SignIn()
+            Dim ownerId As Integer = SignInNewUser("wft")
             Dim item As WFO.ItemProcesso = StartItem(ownerId)
             DrataVia.WFWorkflow.Domain.Observador.Create(New Observador With {.ProcessoId = item.ProcessoId, .Nome = "Auditoria", .ListaAcesso = role.Id & ";"})
 
