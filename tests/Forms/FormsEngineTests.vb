@@ -96,15 +96,6 @@ Namespace Forms
 
         ' --- the editor's API and the .fex package of a form ---
 
-        Private Shared Function NewArea() As Integer
-            Dim key As String = Guid.NewGuid().ToString("N").Substring(0, 8)
-            Dim portal As New DrataVia.ValdaRex.ValueObjects.Portal With {.Name = "Forms " & key, .Alias = "f" & key, .Folder = "f" & key & "/"}
-            DrataVia.DataMapper.DBContext.AddItem(portal)
-            Dim area As New DrataVia.ValdaRex.ValueObjects.Area With {.Name = "Forms", .Alias = "forms", .Folder = "forms/", .Portal = portal}
-            DrataVia.DataMapper.DBContext.AddItem(area)
-            Return area.Id
-        End Function
-
         Private Shared Function NewForm(areaId As Integer) As FormularioConfig
             Dim field As New ControlConfig With {.Identifier = "TextBox1", .Apelido = "Nome", .Titulo = "Nome", .DBType = "nVarChar",
                                                  .ModuleIdentifier = "67076D67-CE44-49F4-ADFA-8D36C5C0B779"}
@@ -151,7 +142,7 @@ Namespace Forms
 
         <Fact>
         Public Sub FormIsExportedAndImportedBack()
-            Dim areaId As Integer = NewArea()
+            Dim areaId As Integer = NewArea("Forms").Id
             Dim form As FormularioConfig = NewForm(areaId)
 
             Dim publicPath As String = Export.ExportConfiguration(form.Id, 0)

@@ -119,15 +119,6 @@ Namespace Forms
 
         ' --- a form of the test's own, in an area of its own ---
 
-        Private Shared Function NewArea() As Integer
-            Dim key As String = Guid.NewGuid().ToString("N").Substring(0, 8)
-            Dim portal As New DrataVia.ValdaRex.ValueObjects.Portal With {.Name = "Jobs " & key, .Alias = "j" & key, .Folder = "j" & key & "/"}
-            DrataVia.DataMapper.DBContext.AddItem(portal)
-            Dim area As New DrataVia.ValdaRex.ValueObjects.Area With {.Name = "Jobs", .Alias = "jobs", .Folder = "jobs/", .Portal = portal}
-            DrataVia.DataMapper.DBContext.AddItem(area)
-            Return area.Id
-        End Function
-
         Private Shared Function NewForm(areaId As Integer) As FormularioConfig
             Dim fields = {"Nome", "Cidade"}.Select(Function(a, i) New ControlConfig With {.Identifier = "TextBox" & (i + 1), .Apelido = a, .Titulo = a, .DBType = "nVarChar",
                                                                                        .ModuleIdentifier = "67076D67-CE44-49F4-ADFA-8D36C5C0B779", .Order = i})
@@ -175,7 +166,7 @@ Namespace Forms
 
         <Fact>
         Public Sub FormEditCreatesAFormThatTheFormsListShows()
-            Dim areaId As Integer = NewArea()
+            Dim areaId As Integer = NewArea("Jobs").Id
             Dim title As String = "Jobs " & Guid.NewGuid().ToString("N").Substring(0, 6)
             ' FormEdit.aspx holds the settings panel (FormSettings.ascx); its OK button adds the form
             Dim login As String = CreateUser(NewLogin("frm"), "Secret#123").UserName
@@ -228,7 +219,7 @@ Namespace Forms
         <Fact>
         Public Sub ProcedureRestAndSoapDataSourcesAreRead()
             NewRequest()
-            Dim areaId As Integer = NewArea()
+            Dim areaId As Integer = NewArea("Jobs").Id
             Dim form As FormularioConfig = NewForm(areaId)
 
             ' a procedure on MariaDB (db/63_forms_jobs.sql)
@@ -267,7 +258,7 @@ Namespace Forms
         <Fact>
         Public Sub PublishStopsAtTheSqlServerTableScriptThenPublishesTheCompiledForm()
             NewRequest()
-            Dim form As FormularioConfig = NewForm(NewArea())
+            Dim form As FormularioConfig = NewForm(NewArea("Jobs").Id)
             Assert.True(CompilerTools.GetActions(form).IsSuccess)
 
             ' the form's table is written as SQL Server DDL (CREATE TABLE [alias] ([Id] [int] IDENTITY(1, 1) ...
@@ -298,7 +289,7 @@ Namespace Forms
 
         <Fact>
         Public Sub TestFormShowsThePendingIssuesOrCompilesTheTestVersion()
-            Dim form As FormularioConfig = NewForm(NewArea())
+            Dim form As FormularioConfig = NewForm(NewArea("Jobs").Id)
             form.Configuration = form.Configuration.Replace("""Apelido"":""Cidade""", """Apelido"":""nome""")
             FormConfigManager.Save(form)
             Dim page = InRequest(Of Lorvavex.Forms.UI.FormTest)("http://localhost/WFAdmin/LorvavexForms/TestForm.aspx", "FORMID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(form.Id)))
@@ -325,7 +316,7 @@ Namespace Forms
         <Fact>
         Public Sub AfterSaveActionsCloseTextRedirectMailAndProcess()
             Dim login As String = CreateUser(NewLogin("frm"), "Secret#123").UserName
-            Dim form As FormularioConfig = NewForm(NewArea())
+            Dim form As FormularioConfig = NewForm(NewArea("Jobs").Id)
             Dim record As New FormsEngineTests.Order With {.Id = 7, .GUID = Guid.NewGuid().ToString()}
             ' the page that shows the form (module LorvavexForm.ascx) to a signed-in user
             Dim page = InRequest(Of System.Web.UI.Page)("http://localhost/site/pedido.ashx", "", login)
@@ -393,7 +384,7 @@ Namespace Forms
 
         <Fact>
         Public Sub ReportOfSavedRowsStopsAtEntityFrameworkWithoutAMariaDbProvider()
-            Dim form As FormularioConfig = NewForm(NewArea())
+            Dim form As FormularioConfig = NewForm(NewArea("Jobs").Id)
             PublishWithoutCompile(form)
             ' rows saved by the form, in its table as MariaDB holds it
             FormItems.ExecutaScript($"CREATE TABLE `{form.Apelido}` (Id INT AUTO_INCREMENT PRIMARY KEY, GUID VARCHAR(50), ParentGUID VARCHAR(50), ZUserId INT, Nome VARCHAR(255), Cidade VARCHAR(255))")
@@ -443,7 +434,7 @@ Namespace Forms
 
             ' an old-generation form (025's management) with the files its designer wrote: the fields
             ' (XMLConfig.xml) and the pages (XMLLayout.xml)
-            Dim areaId As Integer = NewArea()
+            Dim areaId As Integer = NewArea("Jobs").Id
             Dim old As New DrataVia.SelbeRa.Structs.confFormulario With {.PortalID = 1, .AreaID = areaId, .Titulo = "Antigo", .Apelido = "zo" & Guid.NewGuid().ToString("N").Substring(0, 10)}
             old.Id = New DrataVia.SelbeRa.Management.DLFormulario().Add(old, 0)
             Dim folder As String = Path.GetDirectoryName(Lorvavex.Forms.Management.Ferramentas.Diretorios.GetPathName(areaId, old.Id, Lorvavex.Forms.Management.Ferramentas.Diretorios.TipoArquivo.LAYOUT))

@@ -13,15 +13,6 @@ Namespace SelbeRa
     Public Class SelbeRaUITests
         Inherits UsersTest
 
-        Private Shared Function NewArea() As DrataVia.ValdaRex.ValueObjects.Area
-            Dim key As String = Guid.NewGuid().ToString("N").Substring(0, 8)
-            Dim portal As New DrataVia.ValdaRex.ValueObjects.Portal With {.Name = "SelbeRa " & key, .Alias = "s" & key, .Folder = "s" & key & "/"}
-            DrataVia.DataMapper.DBContext.AddItem(portal)
-            Dim area As New DrataVia.ValdaRex.ValueObjects.Area With {.Name = "Forms " & key, .Alias = "forms", .Folder = "forms/", .Portal = portal}
-            DrataVia.DataMapper.DBContext.AddItem(area)
-            Return area
-        End Function
-
         Private Shared Function NewForm(area As DrataVia.ValdaRex.ValueObjects.Area, title As String) As confFormulario
             Dim form As New confFormulario With {.PortalID = area.Portal.Id, .AreaID = area.Id, .Titulo = title,
                                                  .Apelido = "S" & Guid.NewGuid().ToString("N").Substring(0, 12)}
@@ -31,7 +22,7 @@ Namespace SelbeRa
 
         <Fact>
         Public Sub FormsAreListedByAreaInThePickerAndTheFormList()
-            Dim area = NewArea()
+            Dim area = NewArea("SelbeRa")
             Dim form = NewForm(area, "Pedido de compra")
 
             Dim service As New DrataVia.SelbeRa.UI.FormPickerService()
@@ -75,7 +66,7 @@ Namespace SelbeRa
 
         <Fact>
         Public Sub DesignedFormIsSavedUnderTheAreaDataFolder()
-            Dim area = NewArea()
+            Dim area = NewArea("SelbeRa")
             Dim form = NewForm(area, "Cadastro")
             Dim editor = Designed(area, form, "<p>Nome: <img id=""TextBox1"" moditemid=""" & ModuleItemId("TextBox", "DrataVia.SelbeRa.Toolbox.Web.UI.TextBox") & """ tipo=""TextBox"" src=""t.gif"" /></p>")
             Assert.Equal("", Save(editor))
@@ -87,7 +78,7 @@ Namespace SelbeRa
 
         <Fact>
         Public Sub GeneratingOnMariaDBStopsAtTheTableScript()
-            Dim area = NewArea()
+            Dim area = NewArea("SelbeRa")
             Dim form = NewForm(area, "Contato")
             Dim editor = Designed(area, form, "<p>Nome: <img id=""TextBox1"" moditemid=""" & ModuleItemId("TextBox", "DrataVia.SelbeRa.Toolbox.Web.UI.TextBox") & """ tipo=""TextBox"" src=""t.gif"" /></p>")
             PageDriver.Raise(editor, "GerarForm")
@@ -101,7 +92,7 @@ Namespace SelbeRa
 
         <Fact>
         Public Sub ProcedureDataSourceIsTestedAndSavedWithTheForm()
-            Dim area = NewArea()
+            Dim area = NewArea("SelbeRa")
             Dim form = NewForm(area, "Consulta")
             Dim page = PageDriver.Build(Of DrataVia.SelbeRa.UI.ConfigDataSources)()
             page.FormID = form.Id
@@ -148,14 +139,14 @@ Namespace SelbeRa
 
         <Fact>
         Public Sub ExportedFormIsImportedIntoAnotherAreaUnderANewAlias()
-            Dim area = NewArea()
+            Dim area = NewArea("SelbeRa")
             Dim form = NewForm(area, "Orcamento")
             Assert.Equal("", Save(Designed(area, form, "<p>Valor: <img id=""TextBox1"" moditemid=""" & ModuleItemId("TextBox", "DrataVia.SelbeRa.Toolbox.Web.UI.TextBox") & """ tipo=""TextBox"" src=""t.gif"" /></p>")))
             ' the package FormExport.aspx hands out for download
             Dim package As String = DrataVia.SelbeRa.Engine.Exportation.Export(form.Id)
             Assert.True(IO.File.Exists(package), package)
 
-            Dim target = NewArea()
+            Dim target = NewArea("SelbeRa")
             Dim page = PageDriver.Build(Of DrataVia.SelbeRa.UI.FormImport)()
             SetState(page, "AreaId", target.Id)
             SetState(page, "PortalId", target.Portal.Id)
@@ -179,7 +170,7 @@ Namespace SelbeRa
 
         <Fact>
         Public Sub DeletedFormLeavesTheList()
-            Dim area = NewArea()
+            Dim area = NewArea("SelbeRa")
             Dim form = NewForm(area, "Descartar")
             Dim page = PageDriver.Build(Of DrataVia.SelbeRa.UI.Formularios)()
             Dim picker = PageDriver.Ctl(Of DrataVia.ValdaRex.UI.WFPagePicker)(page, "portalpicker")
@@ -193,7 +184,7 @@ Namespace SelbeRa
 
         <Fact>
         Public Sub PageThatIsNotWellFormedIsNotSaved()
-            Dim area = NewArea()
+            Dim area = NewArea("SelbeRa")
             Dim form = NewForm(area, "Quebrado")
             Dim editor = Designed(area, form, "<p>Nome: <b><img id=""TextBox1"" moditemid=""" & ModuleItemId("TextBox", "DrataVia.SelbeRa.Toolbox.Web.UI.TextBox") & """ tipo=""TextBox"" src=""t.gif"" /></p>")
             Assert.NotEqual("", Save(editor))
@@ -203,7 +194,7 @@ Namespace SelbeRa
 
         <Fact>
         Public Sub UnknownProcedureIsReportedAndCannotBeTested()
-            Dim area = NewArea()
+            Dim area = NewArea("SelbeRa")
             Dim form = NewForm(area, "Sem procedure")
             Dim page = PageDriver.Build(Of DrataVia.SelbeRa.UI.ConfigDataSources)()
             page.FormID = form.Id

@@ -54,16 +54,6 @@ Namespace Workflow
             Return item
         End Function
 
-        ''' <summary>A new area of a new portal, each with a folder of its own (the process files go under its data folder).</summary>
-        Private Shared Function NewArea() As DrataVia.ValdaRex.ValueObjects.Area
-            Dim key As String = Guid.NewGuid().ToString("N").Substring(0, 8)
-            Dim portal As New DrataVia.ValdaRex.ValueObjects.Portal With {.Name = "Processos " & key, .Alias = "p" & key, .Folder = "p" & key & "/"}
-            DrataVia.DataMapper.DBContext.AddItem(portal)
-            Dim area As New DrataVia.ValdaRex.ValueObjects.Area With {.Name = "Processos " & key, .Alias = "processos", .Folder = "processos/", .Portal = portal}
-            DrataVia.DataMapper.DBContext.AddItem(area)
-            Return area
-        End Function
-
         ''' <summary>Start point leading to the step "Pedido", whose decision "Aprovar" leads to "Aprovação".</summary>
         Private Shared Function DesignProcess(Optional areaId As Integer = 1) As WFO.Processo
             If Not Services.Processo.Configuration.SLA.List().Any() Then
@@ -118,7 +108,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub ExportedProcessIsImportedAsANewProcessThroughTheImportPage()
-            Dim area = NewArea()
+            Dim area = NewArea("Processos")
             SignIn("AREAID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(area.Id)))
             Dim proc As WFO.Processo = DesignProcess(area.Id)
             ' the export as the process's restore point writes it
@@ -155,7 +145,7 @@ Namespace Workflow
         <Fact>
         Public Sub RestorePageBringsBackTheProcessOfARestorePoint()
             SignIn()
-            Dim proc As WFO.Processo = DesignProcess(NewArea().Id)
+            Dim proc As WFO.Processo = DesignProcess(NewArea("Processos").Id)
             ' an activity with an attachment, removed after the restore point
             Dim notice = AddNode(proc.Id, "368BE043-E052-4e8e-A6A8-1B242960EEC8", "Aviso")
             Dim activity = Services.Processo.Configuration.Atividade.List(proc.Id).Single()
