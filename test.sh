@@ -8,6 +8,8 @@ export PATH="$PWD/stubs/vbnc:$PATH"
 # The tests that run requests through Mono's HttpRuntime start an application whose file watchers overflow
 # Mono's stack outside a web host; the tests don't need them.
 export MONO_MANAGED_WATCHER=disabled
+# The screen tries host web/ as an ASP.NET application in a domain of its own, which finds the tests' host class here.
+export MONO_PATH="$PWD/tests/host"
 rm -f /tmp/drataVia-tests.xml /tmp/drataVia-tests.out
 # TeamCity progress lines as well as the XML: Mono sometimes aborts while unloading the tests' domain after
 # every test has run, before the runner writes its XML; the count is then read from the progress lines.

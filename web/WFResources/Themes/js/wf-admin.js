@@ -1,0 +1,44 @@
+// The client functions that the administration screens' code writes calls to: a list's refresh, delete and
+// home-page links (through the page's hidden post-back field, whose value the page's code reads), and the
+// dialogs' cancel and close (the dialog is a window of the Telerik stand-in, reached from its frame).
+var MySelectedItem = window.MySelectedItem || 0;
+
+// Posts the page back with the hidden field set: any value rebinds the list; DELETE<id> and HP<id> act on the row.
+function postBackHiddenField(id, value) {
+    var field = document.getElementById(id);
+    field.value = value || 'REFRESH';
+    if (window.__doPostBack) __doPostBack(field.name, ''); else field.form.submit();
+}
+
+function postBackDelete(id) {
+    postBackHiddenField(id, 'DELETE' + MySelectedItem);
+}
+
+function postBackHP(id) {
+    postBackHiddenField(id, 'HP' + MySelectedItem);
+}
+
+// The dialog window this page is open in, or null.
+function GetRadWindow() {
+    return window.frameElement ? window.frameElement.radWindow || null : null;
+}
+
+function CancelEdit() {
+    var dialog = GetRadWindow();
+    if (dialog) dialog.close(); else window.close();
+}
+
+// Closes the dialog and refreshes the list of the page that opened it.
+function CloseAndRebind(arg) {
+    var dialog = GetRadWindow();
+    if (!dialog) return window.close();
+    if (dialog.BrowserWindow.refreshGrid) dialog.BrowserWindow.refreshGrid(arg);
+    dialog.close();
+}
+
+// Closes the dialog; with a URL (an exported file), the page that opened it goes there.
+function Close(url) {
+    var dialog = GetRadWindow();
+    if (url) (dialog ? dialog.BrowserWindow : window).location.href = url;
+    if (dialog) dialog.close();
+}
