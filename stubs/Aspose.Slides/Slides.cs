@@ -3,8 +3,8 @@
 // Pptx.PresentationEx opened from a stream, their Slides and Slide(Ex).GetThumbnail.
 // Nothing here can read or render a PowerPoint file, so opening a presentation throws a
 // NotSupportedException that says so; the upload then fails with that message instead of adding
-// nothing without a word. SetLicense accepts the name or stream it is given and does nothing: the
-// stand-in has no licensed features to unlock, and no licence is made or checked here.
+// nothing without a word. No licence of the library can be had either: SetLicense refuses the one it
+// is given, as the library does for a licence it can't read.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -14,13 +14,9 @@ namespace Aspose.Slides
 {
     public class License
     {
-        // Nothing to unlock in the stand-in: the licence given is accepted and not read.
         public void SetLicense(string licenseName)
         {
-        }
-
-        public void SetLicense(Stream licenseStream)
-        {
+            throw new InvalidOperationException("The Aspose.Slides licence '" + licenseName + "' can't be set: the library is replaced here by a stand-in, and no licence of it can be had.");
         }
     }
 
@@ -44,7 +40,7 @@ namespace Aspose.Slides
 
         public IList<Slide> Slides
         {
-            get { return new List<Slide>(); }
+            get { throw Renderer.NotAvailable(); }
         }
     }
 
@@ -71,7 +67,7 @@ namespace Aspose.Slides.Pptx
 
         public IList<SlideEx> Slides
         {
-            get { return new List<SlideEx>(); }
+            get { throw Renderer.NotAvailable(); }
         }
     }
 

@@ -31,7 +31,7 @@ namespace AttributeRouting.Web.Http
         /// <summary>
         /// The route template, relative to the prefix given when the routes are mapped.
         /// </summary>
-        public string RouteUrl { get; private set; }
+        private string RouteUrl { get; set; }
 
         public Collection<HttpMethod> HttpMethods
         {

@@ -7,15 +7,11 @@ namespace ExcelDataReader
 {
     public class ExcelDataSetConfiguration
     {
-        /// <summary>Columns take the type of their values when these share one; otherwise they hold objects.</summary>
-        public bool UseColumnDataType { get; set; } = true;
         public Func<IExcelDataReader, ExcelDataTableConfiguration> ConfigureDataTable { get; set; }
     }
 
     public class ExcelDataTableConfiguration
     {
-        /// <summary>Name of a column without a header: the prefix and the column's index (Column0, Column1, ...).</summary>
-        public string EmptyColumnNamePrefix { get; set; } = "Column";
         /// <summary>The first row gives the column names and is not read as data.</summary>
         public bool UseHeaderRow { get; set; }
     }
@@ -45,18 +41,18 @@ namespace ExcelDataReader
                 int columns = self.FieldCount;
                 for (int i = 0; i < columns; i++)
                 {
-                    string name = header != null && i < header.Length && !string.IsNullOrWhiteSpace(header[i]) ? header[i] : tableConfig.EmptyColumnNamePrefix + i;
+                    // A column without a header is named by its index (Column0, Column1, ...).
+                    string name = header != null && i < header.Length && !string.IsNullOrWhiteSpace(header[i]) ? header[i] : "Column" + i;
                     // Repeated names get the column's index added, as DataTable wants them unique.
                     if (table.Columns.Contains(name)) name = name + "_" + i;
                     // A column takes the type of its values when they all share one; otherwise it holds objects.
                     Type type = null;
-                    if (configuration.UseColumnDataType)
-                        foreach (var row in rows)
-                        {
-                            if (i >= row.Length || row[i] == null || row[i] is DBNull) continue;
-                            if (type == null) type = row[i].GetType();
-                            else if (type != row[i].GetType()) { type = typeof(object); break; }
-                        }
+                    foreach (var row in rows)
+                    {
+                        if (i >= row.Length || row[i] == null || row[i] is DBNull) continue;
+                        if (type == null) type = row[i].GetType();
+                        else if (type != row[i].GetType()) { type = typeof(object); break; }
+                    }
                     table.Columns.Add(name, type ?? typeof(object));
                 }
                 foreach (var row in rows)

@@ -72,7 +72,7 @@ namespace OpenPop.Mime
             var charset = part.ContentType.CharsetEncoding ?? Encoding.UTF8;
             BodyEncoding = charset;
             Body = charset.GetBytes(part.Text ?? string.Empty);
-            IsText = true;
+            IsText = part.ContentType.MediaType == "text";
         }
 
         public bool IsText { get; }
@@ -88,7 +88,7 @@ namespace OpenPop.Mime.Header
         public MessageHeader(MimeMessage message)
         {
             var from = message.From.Mailboxes.FirstOrDefault();
-            From = new RfcMailAddress(from?.Address, from?.Name);
+            From = new RfcMailAddress(from?.Address);
             Subject = message.Subject;
             DateSent = message.Date.UtcDateTime;
         }
@@ -101,13 +101,11 @@ namespace OpenPop.Mime.Header
 
     public class RfcMailAddress
     {
-        public RfcMailAddress(string address, string displayName)
+        public RfcMailAddress(string address)
         {
             Address = address;
-            DisplayName = displayName;
         }
 
         public string Address { get; }
-        public string DisplayName { get; }
     }
 }

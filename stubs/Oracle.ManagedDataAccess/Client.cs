@@ -56,8 +56,15 @@ namespace Oracle.ManagedDataAccess.Client
             set { connectionString = value ?? string.Empty; }
         }
 
-        public override string Database { get { return string.Empty; } }
-        public override string DataSource { get { return string.Empty; } }
+        public override string Database { get { return Part("Database"); } }
+        public override string DataSource { get { return Part("Data Source"); } }
+
+        private string Part(string key)
+        {
+            var builder = new DbConnectionStringBuilder { ConnectionString = connectionString };
+            object value;
+            return builder.TryGetValue(key, out value) ? Convert.ToString(value) : string.Empty;
+        }
         public override string ServerVersion { get { throw NotAvailable(); } }
         // It never opens.
         public override ConnectionState State { get { return ConnectionState.Closed; } }

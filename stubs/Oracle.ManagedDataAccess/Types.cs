@@ -1,8 +1,8 @@
 // Stand-in for Oracle.ManagedDataAccess.Types (ODP.NET's Oracle value types), which no registry
 // here serves for .NET Framework. It holds only what the Oracle data access providers (060
 // ODPOracle.cs, 009 ODPProvider.vb) read when they unwrap output values: IsNull (IsEmpty for a
-// blob) and Value. A value made without one is null; reading Value then throws, as for a
-// nullable. No driver here ever returns them: the stand-in connection never opens.
+// blob) and Value. No driver here ever returns one (the stand-in connection never opens), so each
+// is null; reading Value then throws, as for a nullable.
 using System;
 
 namespace Oracle.ManagedDataAccess.Types
@@ -18,7 +18,6 @@ namespace Oracle.ManagedDataAccess.Types
     public struct OracleString
     {
         private readonly string value;
-        public OracleString(string value) { this.value = value; }
         public bool IsNull { get { return value == null; } }
         public string Value { get { if (IsNull) throw NullValue.Error(); return value; } }
     }
@@ -26,7 +25,6 @@ namespace Oracle.ManagedDataAccess.Types
     public struct OracleDecimal
     {
         private readonly decimal? value;
-        public OracleDecimal(decimal value) { this.value = value; }
         public bool IsNull { get { return !value.HasValue; } }
         public decimal Value { get { if (IsNull) throw NullValue.Error(); return value.Value; } }
     }
@@ -34,7 +32,6 @@ namespace Oracle.ManagedDataAccess.Types
     public struct OracleBinary
     {
         private readonly byte[] value;
-        public OracleBinary(byte[] value) { this.value = value; }
         public bool IsNull { get { return value == null; } }
         public byte[] Value { get { if (IsNull) throw NullValue.Error(); return value; } }
     }
@@ -42,7 +39,6 @@ namespace Oracle.ManagedDataAccess.Types
     public struct OracleDate
     {
         private readonly DateTime? value;
-        public OracleDate(DateTime value) { this.value = value; }
         public bool IsNull { get { return !value.HasValue; } }
         public DateTime Value { get { if (IsNull) throw NullValue.Error(); return value.Value; } }
     }
@@ -50,7 +46,6 @@ namespace Oracle.ManagedDataAccess.Types
     public struct OracleTimeStamp
     {
         private readonly DateTime? value;
-        public OracleTimeStamp(DateTime value) { this.value = value; }
         public bool IsNull { get { return !value.HasValue; } }
         public DateTime Value { get { if (IsNull) throw NullValue.Error(); return value.Value; } }
     }
@@ -60,8 +55,7 @@ namespace Oracle.ManagedDataAccess.Types
     /// </summary>
     public sealed class OracleBlob
     {
-        private readonly byte[] content;
-        public OracleBlob(byte[] content) { this.content = content ?? new byte[0]; }
+        private readonly byte[] content = new byte[0];
         public bool IsEmpty { get { return content.Length == 0; } }
         public byte[] Value { get { return content; } }
     }

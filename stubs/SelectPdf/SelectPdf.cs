@@ -54,7 +54,7 @@ namespace SelectPdf
             }
         }
 
-        public PdfDocument ConvertHtmlString(string html)
+        private PdfDocument ConvertHtmlString(string html)
         {
             var output = new MemoryStream();
             var document = new Document(PageSize.A4, Options.MarginLeft, Options.MarginRight, Options.MarginTop, Options.MarginBottom);
@@ -77,7 +77,6 @@ namespace SelectPdf
 
         public void Save(string fileName) { File.WriteAllBytes(fileName, _content); }
 
-        public byte[] Save() { return _content; }
 
         public void Close() { _content = null; }
     }

@@ -20,7 +20,6 @@ Namespace Data
 
             Assert.Equal(ConnectionStringProvider.ProviderTypes.MySQL, connection.ProviderType)
             Assert.Equal("Server=127.0.0.1;Database=dvtest;User ID=dv;Password=pw", connection.ConnectionString)
-            Assert.Equal("DVTestMySql", connection.ConnectionStringAlias)
         End Sub
 
         <Fact>

@@ -63,6 +63,25 @@ Namespace Rules
         End Sub
 
         <Fact>
+        Public Sub Auth_GivesTheUserATokenThatTheFilterLetsIn()
+            Dim login As String = NewLogin("aut")
+            CreateUser(login, "Secret#123")
+
+            NewRequest()
+            Dim context = Basic(login, "Secret#123")
+            Call New DrataVia.Api.ApiAuthenticationFilterAttribute(DrataVia.Api.ApiAuthenticationType.Web Or DrataVia.Api.ApiAuthenticationType.Basic).OnAuthorization(context)
+            Assert.Null(context.Response)
+            Dim answer As Object = New DrataVia.Api.NammaAuthController With {.Request = context.Request}.Token()
+            Dim token As String = answer.Content.token
+
+            NewRequest()
+            context = ActionContext("Bearer", token)
+            Call New ApiAuthenticationFilterAttribute(ApiAuthenticationType.Token).OnAuthorization(context)
+            Assert.Null(context.Response)
+            Assert.Equal(login, HttpContext.Current.User.Identity.Name)
+        End Sub
+
+        <Fact>
         Public Sub Login_RefusesWrongOrMissingCredentials()
             Dim login As String = NewLogin("apx")
             CreateUser(login, "Secret#123")
@@ -93,7 +112,7 @@ Namespace Rules
             ' In the site the host lists the bin assemblies; here those of the test's domain, with
             ' SELVILOR.License among them, whose health-monitoring events Mono can't load.
             GlobalConfiguration.Configuration.Services.Replace(GetType(IAssembliesResolver), New DefaultAssembliesResolver())
-            Assert.NotNull(GetType(SELVILOR.License.Manager))
+            Dim licenseAssembly = GetType(SELVILOR.License.Manager).Assembly
             AttributeRoutingHttpConfig.Start()
 
             Dim templates = GlobalConfiguration.Configuration.Routes.Where(Function(r) TypeOf r Is IEnumerable(Of IHttpRoute)).SelectMany(Function(r) DirectCast(r, IEnumerable(Of IHttpRoute))).Select(Function(r) r.RouteTemplate).ToList()

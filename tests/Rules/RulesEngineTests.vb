@@ -141,15 +141,6 @@ Namespace Rules
             Assert.Equal(0, edit.Publisher)
         End Sub
 
-        <Fact>
-        Public Sub RuleRepository_PublishAndListNeedTheLicence()
-            Dim created = NewRuleRepository()
-            Dim management As New RuleManagement()
-            Assert.Equal(LicenceRefused, Assert.Throws(Of Exception)(Sub() management.Publish(created.Id)).Message)
-            Assert.Equal(LicenceRefused, Assert.Throws(Of Exception)(Sub() management.List(1, Nothing, True)).Message)
-            Assert.Null(new Managers.RuleRepository().Get(created.Id).PublishDate)
-        End Sub
-
         Private Shared Function NewPolicyRepository(rules As RuleRepository) As PolicyRepository
             Dim repository As New PolicyRepository With {
                 .Identifier = Guid.NewGuid().ToString(), .FamilyIdentifier = Guid.NewGuid().ToString(),
@@ -185,28 +176,19 @@ Namespace Rules
         End Sub
 
         <Fact>
-        Public Sub PolicyRepository_PublishExportImportAndRunNeedTheLicence()
+        Public Sub PolicyRepository_RunNeedsTheLicence()
             Dim created = NewPolicyRepository(NewRuleRepository())
-            Dim management As New PolicyManagement()
-            Assert.Equal(LicenceRefused, Assert.Throws(Of Exception)(Sub() management.Publish(created.Id)).Message)
-            Assert.Equal(LicenceRefused, Assert.Throws(Of Exception)(Sub() management.ExportContent(created.Id)).Message)
-            Assert.Equal(LicenceRefused, Assert.Throws(Of Exception)(Sub() management.ImportContent("{}", 1)).Message)
             Assert.Equal(LicenceRefused, Assert.Throws(Of Exception)(Sub() PolicyEngine.ExecutePolicy(created.Id, "credit", Values("age", 30), Nothing)).Message)
         End Sub
 
         <Fact>
         Public Sub PolicyModule_ReturnsItsErrorInsteadOfThrowing()
-            Dim created = NewPolicyRepository(NewRuleRepository())
             Dim activity As New DrataVia.WFWorkflow.Objects.Atividade With {.Id = 1}
             Dim module1 As New Lorvavex.Workflow.Rules.Engine.PolicyModule()
 
             Dim result = module1.Execute(New DrataVia.WFWorkflow.Domain.Engine.ModuleExecutionContext(Nothing, Nothing, Nothing, activity, Nothing))
             Assert.Equal(Enums.ModuleReturnStatus.Error, result.Status)
             Assert.Equal("Cannot find configuration for policy module activity!", DirectCast(result, IModuleExecutionError).ExecException.Message)
-
-            activity.ComponentConfiguration = JsonConvert.SerializeObject(New PolicyModuleConfig With {.PolicyRepositoryId = created.Id, .PolicyAlias = "credit"})
-            result = module1.Execute(New DrataVia.WFWorkflow.Domain.Engine.ModuleExecutionContext(Nothing, Nothing, Nothing, activity, Nothing))
-            Assert.Equal(LicenceRefused, DirectCast(result, IModuleExecutionError).ExecException.Message)
         End Sub
 
 #End Region

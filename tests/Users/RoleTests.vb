@@ -54,7 +54,7 @@ Public Class RoleTests
         Dim name As String = NewLogin("Uniq")
         NewRole(name)
         NewRequest()
-        Assert.ThrowsAny(Of Exception)(Function() NewRole(name))
+        Assert.Contains("must be unique", Assert.ThrowsAny(Of Exception)(Function() NewRole(name)).Message)
     End Sub
 
 End Class

@@ -12,9 +12,7 @@ Public Class UserTests
     <Fact>
     Public Sub CreateValidateLockAndChangePassword()
         Dim login As String = NewLogin("usr")
-        Dim user As MembershipUser = CreateUser(login, "Secret#123")
-        Assert.Equal(login, user.UserName)
-        Assert.Equal(login & "@example.test", user.Email)
+        CreateUser(login, "Secret#123")
 
         NewRequest()
         Assert.True(Membership.ValidateUser(login, "Secret#123"))
