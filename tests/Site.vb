@@ -47,6 +47,8 @@ Public Class SiteHost
         Dim output As New StringWriter()
         Dim context As New HttpContext(New SiteRequest(path, query, form, output))
         context.ApplicationInstance = CType(Activator.CreateInstance(BuildManager.GetGlobalAsaxType()), HttpApplication)
+        ' the application's own events of the request (PreSendRequestHeaders) read its context, as the pipeline sets it
+        GetType(HttpApplication).GetField("context", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(context.ApplicationInstance, context)
         If login IsNot Nothing Then
             context.User = New System.Security.Principal.GenericPrincipal(New FormsIdentity(New FormsAuthenticationTicket(login, False, 30)), New String() {})
         End If
@@ -54,8 +56,12 @@ Public Class SiteHost
         SessionStateUtility.AddHttpSessionStateToContext(context, New HttpSessionStateContainer(sessionId, sessions(sessionId), New HttpStaticObjectsCollection(), 20, False, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         Dim answer As New SiteAnswer()
         HttpContext.Current = context
+        ' as in the site's request, Response.End (and Redirect) aborts the page
+        GetType(HttpContext).GetMethod("BeginTimeoutPossible", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(context, Nothing)
         Try
-            CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler).ProcessRequest(context)
+            ' the handler of the request, as the pipeline maps it
+            context.Handler = CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler)
+            context.Handler.ProcessRequest(context)
         Catch ex As Threading.ThreadAbortException
             Threading.Thread.ResetAbort()
         Catch ex As Exception
@@ -69,6 +75,12 @@ Public Class SiteHost
         answer.Html = output.ToString()
         Return answer
     End Function
+
+    ''' <summary>Puts a value into a browser's session, as a page of the site does before it sends the browser on.</summary>
+    Public Sub SetSession(sessionId As String, key As String, value As Object)
+        If Not sessions.ContainsKey(sessionId) Then sessions(sessionId) = New SessionStateItemCollection()
+        sessions(sessionId)(key) = value
+    End Sub
 
     ''' <summary>A request as the web server hands it on: a GET, or a POST of a url-encoded form.</summary>
     Private Class SiteRequest
@@ -147,6 +159,12 @@ Public Class Browser
         End Get
     End Property
 
+    ''' <summary>A value in this browser's session, as the page that sends it on would have left it.</summary>
+    Public Function WithSession(key As String, value As Object) As Browser
+        SiteHost.Current.SetSession(sessionId, key, value)
+        Return Me
+    End Function
+
     ''' <summary>GETs the page (path relative to the site's root) and keeps its form's fields.</summary>
     Public Function Open(path As String, Optional query As String = "") As Browser
         Me.Path = path
@@ -181,6 +199,12 @@ Public Class Browser
         If Not link.Success Then link = Regex.Match(Answer.Html, "id=""[^""]*" & Regex.Escape(id) & """[^>]*__doPostBack\('([^']*)','([^']*)'\)", RegexOptions.IgnoreCase)
         If Not link.Success Then Throw New InvalidOperationException("No button or link " & id & " on " & Path)
         Return PostBack(link.Groups(1).Value, link.Groups(2).Value)
+    End Function
+
+    ''' <summary>Sets a field and posts back with it as the target, as a list with AutoPostBack (or the admin script's postBackHiddenField) does.</summary>
+    Public Function Change(id As String, value As String) As Browser
+        [Set](id, value)
+        Return PostBack(FieldName(id))
     End Function
 
     ''' <summary>Posts back with __EVENTTARGET and __EVENTARGUMENT, as a control's client script does.</summary>

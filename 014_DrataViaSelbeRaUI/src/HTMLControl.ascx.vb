@@ -322,7 +322,7 @@ Public Class HTMLControl
 
     Private Sub GetDetailsTemplate(ByVal fileName As String)
         If Not String.IsNullOrWhiteSpace(fileName) Then
-            Dim strPath As String = Me.Server.MapPath("\WFResources\Template\FormsWeb\MessageBoard")
+            Dim strPath As String = Me.Server.MapPath("\WFResources\Templates\FormsWeb\MessageBoard")
             If Not System.IO.Directory.Exists(strPath) Then
                 System.IO.Directory.CreateDirectory(strPath)
             End If

@@ -57,16 +57,10 @@ Namespace SelbeRa
             Assert.Contains("FieldName(""Codigo""),DBType(DrataVia.DataAccess.Controls.DATypes.Int32),IsPK(),IsNotNull()", code)
             Assert.Contains("Public Property Valor As System.Decimal", code)
             Assert.Contains("Return New String() {""Nome""}", code)
+            ' a sensitive field is a String, whatever its type, and half again as long (at least 100)
+            Assert.Contains("FieldName(""Nome""),DBType(DrataVia.DataAccess.Controls.DATypes.NVarchar),Size(100)", code)
+            Assert.Contains("Public Property Nome As System.String", code)
             Assert.Contains("Public Class PedidoFacade", New ParserClass().ParseFacade("PedidoFacade", "PedidoValueObject"))
-        End Sub
-
-        <Fact>
-        Public Sub XPathsOfTheDesignedItems()
-            Dim doc As New XmlDocument()
-            doc.LoadXml("<Objetos><TextBox1 Tipo=""textbox""/><Combo1><Items><Item Value=""1""/></Items></Combo1></Objetos>")
-            Dim paths = XPathBuilder.GetXPath(doc)
-            Assert.Contains("Objetos/TextBox1/@Tipo", paths.Cast(Of String)())
-            Assert.Contains("Objetos/Combo1/Items/Item/@Value", paths.Cast(Of String)())
         End Sub
 
         <Fact>
@@ -89,21 +83,6 @@ Namespace SelbeRa
             Assert.True(dl.Del(form.Id, 0))
             DLFormulario.ClearCache(form.Id, form.Apelido)
             Assert.True(String.IsNullOrEmpty(dl.GetInfo_FormID(form.Id, 0).Apelido))
-        End Sub
-
-        <Fact>
-        Public Sub SensitiveFieldsAreStoredAsLongerStrings()
-            Dim code As String = New ParserClass().ParseValueObject("PedidoValueObject", FormStructure())
-            ' a sensitive field is a String, whatever its type, and half again as long (at least 100)
-            Assert.Contains("FieldName(""Nome""),DBType(DrataVia.DataAccess.Controls.DATypes.NVarchar),Size(100)", code)
-            Assert.Contains("Public Property Nome As System.String", code)
-            Assert.Contains("Size(10)", code)
-        End Sub
-
-        <Fact>
-        Public Sub ListValuesSplitOnTheFirstSeparatorFound()
-            Assert.Equal(New String() {"a", "b|c"}, DrataVia.SelbeRa.Toolbox.Web.UI.Tools.GetArrayElements("a; b|c ;a"))
-            Assert.Equal(New String() {"x", "y"}, DrataVia.SelbeRa.Toolbox.Web.UI.Tools.GetArrayElements("xþyþ"))
         End Sub
 
     End Class

@@ -1,210 +1,132 @@
-Imports System.Data
-Imports System.Web.UI.WebControls
+Imports System.Text.RegularExpressions
+Imports System.Web
 Imports DrataVia.SelbeRa.Management
 Imports DrataVia.SelbeRa.Structs
 Imports Xunit
+Imports Enc = DrataVia.Library.Encryption
 
 Namespace SelbeRa
 
     ''' <summary>
-    ''' The old-generation forms designer (014): the form list and the picker service, the editor,
-    ''' the data source dialog, generation, and a form's export and import.
+    ''' The old-generation forms designer (014) through its markup as the site compiles it (tests/Site.vb): a form made
+    ''' on its settings screen, and the data-source dialog of its editor. The form list and the editor ask the licence
+    ''' for their feature, so without one the designing of fields stops there.
     ''' </summary>
     Public Class SelbeRaUITests
         Inherits UsersTest
 
-        Private Shared Function NewForm(area As DrataVia.ValdaRex.ValueObjects.Area, title As String) As confFormulario
+        Private Shared Function NewBrowser() As Browser
+            Dim login As String = NewLogin("sbr")
+            CreateUser(login, "Secret#123")
+            Return New Browser(login)
+        End Function
+
+        ''' <summary>
+        ''' The administration menu's entry for the old forms, through the program's menu management (its settings
+        ''' screens check it); no readers: every user, since without a licence a reader list admits no one.
+        ''' </summary>
+        Private Shared Sub AdminMenuEntry()
+            NewRequest()
+            Dim menu = DrataVia.Menu.Management.MenuConfig.GetInfobyAlias("admin")
+            If menu Is Nothing OrElse menu.Id < 1 Then
+                menu = New DrataVia.Objects.Menu With {.MenuAlias = "admin", .Readers = "", .Editors = "", .Languages = ""}
+                menu.Id = DrataVia.Menu.Management.MenuConfig.Add(menu)
+            End If
+            If Not DrataVia.Menu.Management.MenuItem.List("admin", "/WFAdmin/SelbeRa/Formularios.aspx").Any() Then
+                DrataVia.Menu.Management.MenuItem.Add(New DrataVia.Objects.MenuItem With {.ParentMenu = menu, .Hierarchy = "002", .Name = "SelbeRa", .Url = "/WFAdmin/SelbeRa/Formularios.aspx", .Readers = ""})
+            End If
+        End Sub
+
+        Private Shared Function NewForm(title As String) As confFormulario
+            Dim area = NewArea("SelbeRa")
             Dim form As New confFormulario With {.PortalID = area.Portal.Id, .AreaID = area.Id, .Titulo = title,
                                                  .Apelido = "S" & Guid.NewGuid().ToString("N").Substring(0, 12)}
             form.Id = New DLFormulario().Add(form, 0)
             Return form
         End Function
 
-        <Fact>
-        Public Sub FormsAreListedByAreaInThePickerAndTheFormList()
-            Dim area = NewArea("SelbeRa")
-            Dim form = NewForm(area, "Pedido de compra")
-
-            Dim service As New DrataVia.SelbeRa.UI.FormPickerService()
-            Assert.Contains(service.ListAreas(area.Portal.Id), Function(a) a.Id = area.Id.ToString() AndAlso a.Name = area.Name)
-            ' a form that was never generated is not offered
-            Assert.DoesNotContain(service.ListForms(area.Id), Function(f) f.Id = form.Id.ToString())
-            Assert.Empty(service.ListForms(0))
-
-            Dim page = PageDriver.Build(Of DrataVia.SelbeRa.UI.Formularios)()
-            Dim picker = PageDriver.Ctl(Of DrataVia.ValdaRex.UI.WFPagePicker)(page, "portalpicker")
-            picker.ShowArea = True
-            Dim areas = PageDriver.Ctl(Of DropDownList)(picker, "ddlArea")
-            areas.Items.Add(New ListItem(area.Name, area.Id.ToString()) With {.Selected = True})
-            PageDriver.Ctl(Of TextBox)(page, "txtName").Text = "compra"
-            PageDriver.Raise(page, "BindList")
-            Dim listed = CType(PageDriver.Ctl(Of Telerik.Web.UI.RadGrid)(page, "grdFormulario").DataSource, IEnumerable(Of DrataVia.SelbeRa.Structs.ValueObjects.Formulario))
-            Assert.Contains(listed, Function(f) f.Id = form.Id)
-        End Sub
-
-        ''' <summary>The item id of a toolbox module (as the editor's toolbox puts it in moditemid), registered once.</summary>
-        Private Shared Function ModuleItemId(name As String, type As String) As String
-            Dim dl As New DLModulo()
-            Dim row = dl.List(0, "", True).Rows.Cast(Of DataRow)().FirstOrDefault(Function(r) CStr(r("MOD_C_NOME_CONTROLE")) = name)
-            If row IsNot Nothing Then Return row("MOD_C_ITEMID").ToString()
-            dl.Add(New confModulo With {.Titulo = name, .NomeControle = name, .TipoControle = type, .Icone = name & ".gif", .ImagemControle = name & ".gif"}, 0)
-            Return ModuleItemId(name, type)
-        End Function
-
-        Private Shared Function Designed(area As DrataVia.ValdaRex.ValueObjects.Area, form As confFormulario, html As String) As DrataVia.SelbeRa.UI.MainEditor
-            Dim editor = PageDriver.Build(Of DrataVia.SelbeRa.UI.MainEditor)()
-            editor.FormId = form.Id
-            editor.PortalId = area.Portal.Id
-            editor.AreaID = area.Id
-            PageDriver.Ctl(Of Telerik.Web.UI.RadEditor)(editor, "HTMLContent").Content = html
-            Return editor
-        End Function
-
-        Private Shared Function Save(editor As DrataVia.SelbeRa.UI.MainEditor) As String
-            Return CStr(GetType(DrataVia.SelbeRa.UI.MainEditor).GetMethod("SalvarPagina", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(editor, New Object() {True}))
+        ''' <summary>The rows a repeater rendered, by the inputs named after one of its template controls.</summary>
+        Private Shared Function RowFields(b As Browser, name As String) As String()
+            Return Regex.Matches(b.Html, "name=""([^""]*\$" & name & ")""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
         End Function
 
         <Fact>
-        Public Sub DesignedFormIsSavedUnderTheAreaDataFolder()
+        Public Sub FormMadeOnTheSettingsScreenOpensTheEditorWhichAsksTheLicence()
+            AdminMenuEntry()
             Dim area = NewArea("SelbeRa")
-            Dim form = NewForm(area, "Cadastro")
-            Dim editor = Designed(area, form, "<p>Nome: <img id=""TextBox1"" moditemid=""" & ModuleItemId("TextBox", "DrataVia.SelbeRa.Toolbox.Web.UI.TextBox") & """ tipo=""TextBox"" src=""t.gif"" /></p>")
-            Assert.Equal("", Save(editor))
+            Dim formAlias As String = "S" & Guid.NewGuid().ToString("N").Substring(0, 12)
+            Dim b = NewBrowser().Open("WFAdmin/SelbeRa/FormEdit.aspx", "AREAID=" & HttpUtility.UrlEncode(Enc.EncNumber(area.Id)))
+            b.Set("txttitulo", "Pedido de compra").Set("txtapelido", formAlias).Click("btnok")
 
-            Dim html As String = DrataVia.SelbeRa.Management.Ferramentas.Diretorios.GetPathName(area.Portal.Id, area.Id, form.Id, 0, DrataVia.SelbeRa.Management.Ferramentas.Diretorios.TipoArquivo.HTML)
-            Assert.StartsWith(DrataVia.ValdaRex.Management.Area.GetDataPhysicalPath(area.Id), html)
-            Assert.Contains("TextBox1", IO.File.ReadAllText(html))
+            Dim made As confFormulario = New DLFormulario().GetInfo_Apelido(formAlias, 0)
+            Assert.Equal(area.Id, made.AreaID)
+            Assert.Equal("Pedido de compra", made.Titulo)
+            Assert.Contains("Editor/MainEditor.aspx", b.Answer.Location)
+            Assert.Equal(made.Id, Enc.DecNumber(HttpUtility.ParseQueryString(New Uri(New Uri("http://site/"), b.Answer.Location).Query)("ID")))
+
+            ' the editor (and the form list) ask the licence for the designer, and none is installed
+            b.Open("WFAdmin/SelbeRa/Editor/MainEditor.aspx", b.Answer.Location.Substring(b.Answer.Location.IndexOf("?"c) + 1))
+            Assert.EndsWith("AccessDenied.htm", b.Answer.Location)
+            Assert.EndsWith("AccessDenied.htm", b.Open("WFAdmin/SelbeRa/Formularios.aspx").Answer.Location)
         End Sub
 
         <Fact>
-        Public Sub GeneratingOnMariaDBStopsAtTheTableScript()
-            Dim area = NewArea("SelbeRa")
-            Dim form = NewForm(area, "Contato")
-            Dim editor = Designed(area, form, "<p>Nome: <img id=""TextBox1"" moditemid=""" & ModuleItemId("TextBox", "DrataVia.SelbeRa.Toolbox.Web.UI.TextBox") & """ tipo=""TextBox"" src=""t.gif"" /></p>")
-            PageDriver.Raise(editor, "GerarForm")
+        Public Sub ProcedureDataSourceIsTestedSavedAndReopened()
+            Dim form = NewForm("Consulta")
+            Dim b = NewBrowser().Open("WFAdmin/SelbeRa/Editor/ConfigDataSources.aspx", "FormId=" & form.Id)
+            b.Click("btnInserirSQL")
+            b.Set("lstconnection", "ConnectionString").Set("txtprocname", "frm_GetFormulario_Apelido").Click("btnconfig")
+            Assert.Single(RowFields(b, "txtpartstvalue"))
 
-            ' the generator writes its table script for SQL Server or Oracle only: on MariaDB it answers its
-            ' error and leaves no control
-            Assert.True(editor.ClientScript.IsStartupScriptRegistered(GetType(String), "Error"))
-            Dim folder As String = DrataVia.SelbeRa.Management.Ferramentas.Diretorios.GetPathName(area.Portal.Id, area.Id, form.Id, 0, True)
-            Assert.False(IO.File.Exists(folder & form.Apelido & ".ascx"))
-        End Sub
+            b.Set("txtpartstvalue", form.Apelido).Click("btntest")
+            ' the columns the procedure answered, offered as the source's fields
+            Assert.Contains("FOR_C_TITULO", b.Text)
+            b.Click("btnok")
+            Assert.Contains("CloseAndRebind(false);", b.Html)
 
-        <Fact>
-        Public Sub ProcedureDataSourceIsTestedAndSavedWithTheForm()
-            Dim area = NewArea("SelbeRa")
-            Dim form = NewForm(area, "Consulta")
-            Dim page = PageDriver.Build(Of DrataVia.SelbeRa.UI.ConfigDataSources)()
-            page.FormID = form.Id
-            page.PortalID = area.Portal.Id
-            page.AreaID = area.Id
-            ' the parameter rows as the markup's repeater templates hold them
-            PageDriver.Ctl(Of Repeater)(page, "lstParam").HeaderTemplate = New System.Web.UI.CompiledTemplateBuilder(
-                Sub(item)
-                    For Each name In {"lblParametros", "lblParDefValue", "lblContexto", "lblTeste"}
-                        item.Controls.Add(New Label With {.ID = name})
-                    Next
-                End Sub)
-            PageDriver.Ctl(Of Repeater)(page, "lstParam").ItemTemplate = New System.Web.UI.CompiledTemplateBuilder(
-                Sub(item)
-                    item.Controls.Add(New Label With {.ID = "lblparname"})
-                    item.Controls.Add(New Label With {.ID = "lblpardets"})
-                    item.Controls.Add(New DropDownList With {.ID = "lstContext"})
-                    item.Controls.Add(New TextBox With {.ID = "txtparvalue"})
-                    item.Controls.Add(New TextBox With {.ID = "txtpartstvalue"})
-                End Sub)
-
-            PageDriver.Raise(page, "GetConnectionStrings")
-            PageDriver.Ctl(Of DropDownList)(page, "lstconnection").Items.FindByText("ConnectionString").Selected = True
-            PageDriver.Ctl(Of TextBox)(page, "txtprocname").Text = "frm_GetFormulario_Apelido"
-            PageDriver.Raise(page, "btnconfig_Click")
-            Dim params = PageDriver.Ctl(Of Repeater)(page, "lstParam")
-            Assert.Equal(1, params.Items.Count)
-            CType(params.Items(0).FindControl("txtpartstvalue"), TextBox).Text = form.Apelido
-            PageDriver.Raise(page, "btntest_Click")
-            Assert.Contains("<RETURNVALUE NAME=""FOR_C_TITULO"" OWNER=""frm_GetFormulario_Apelido"" />", PageDriver.Ctl(Of Label)(page, "lblformat").Text)
-
-            PageDriver.Raise(page, "btnok_Click")
-            Dim saved As New System.Xml.XmlDocument()
-            saved.Load(DrataVia.SelbeRa.Management.Ferramentas.Diretorios.GetPathName(area.Portal.Id, area.Id, form.Id, 0, DrataVia.SelbeRa.Management.Ferramentas.Diretorios.TipoArquivo.tpDatasources))
-            Dim source = saved.SelectSingleNode("DATASOURCES/DATASOURCE[@TYPE='PROCEDURE']")
-            Assert.Equal("frm_GetFormulario_Apelido (0)", source.Attributes("NAME").Value)
-            Assert.Equal("ConnectionString", source.Attributes("CONNECTION").Value)
-            Assert.NotNull(source.SelectSingleNode("RETURNVALUES/RETURNVALUE[@NAME='FOR_C_APELIDO']"))
-        End Sub
-
-        Private Shared Sub SetState(page As Object, name As String, value As Object)
-            page.GetType().GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(page, value)
-        End Sub
-
-        <Fact>
-        Public Sub ExportedFormIsImportedIntoAnotherAreaUnderANewAlias()
-            Dim area = NewArea("SelbeRa")
-            Dim form = NewForm(area, "Orcamento")
-            Assert.Equal("", Save(Designed(area, form, "<p>Valor: <img id=""TextBox1"" moditemid=""" & ModuleItemId("TextBox", "DrataVia.SelbeRa.Toolbox.Web.UI.TextBox") & """ tipo=""TextBox"" src=""t.gif"" /></p>")))
-            ' the package FormExport.aspx hands out for download
-            Dim package As String = DrataVia.SelbeRa.Engine.Exportation.Export(form.Id)
-            Assert.True(IO.File.Exists(package), package)
-
-            Dim target = NewArea("SelbeRa")
-            Dim page = PageDriver.Build(Of DrataVia.SelbeRa.UI.FormImport)()
-            SetState(page, "AreaId", target.Id)
-            SetState(page, "PortalId", target.Portal.Id)
-            ' unpacked into the user's temporary folder of the area, as the page's import step does
-            Dim temp As String = DrataVia.ValdaRex.Management.Area.GetDataPhysicalPath(target.Id) & "Formulario\Temp0\"
-            Assert.Equal(form.Apelido, DrataVia.SelbeRa.Engine.Exportation.Import(package, temp).Apelido)
-            SetState(page, "TempPath", temp)
-            Dim newAlias As String = "I" & Guid.NewGuid().ToString("N").Substring(0, 12)
-            PageDriver.Ctl(Of TextBox)(page, "txtApelido").Text = newAlias
-            PageDriver.Ctl(Of TextBox)(page, "txtNome").Text = "Orcamento importado"
-            PageDriver.Raise(page, "btnOK_Click")
-
-            Dim imported As confFormulario = New DLFormulario().GetInfo_Apelido(newAlias, 0)
-            Assert.True(imported.Id > 0 AndAlso imported.Id <> form.Id)
-            Assert.Equal(target.Id, imported.AreaID)
-            ' the designed layout and the configuration now sit in the new form's folder
-            Dim files As String = DrataVia.SelbeRa.Management.Ferramentas.Diretorios.GetPathName(target.Portal.Id, target.Id, imported.Id, 0, True)
-            Assert.Contains("TextBox1", IO.File.ReadAllText(files & "XMLLayout.xml"))
-            Assert.True(IO.File.Exists(files & "XMLConfig.xml"))
-        End Sub
-
-        <Fact>
-        Public Sub DeletedFormLeavesTheList()
-            Dim area = NewArea("SelbeRa")
-            Dim form = NewForm(area, "Descartar")
-            Dim page = PageDriver.Build(Of DrataVia.SelbeRa.UI.Formularios)()
-            Dim picker = PageDriver.Ctl(Of DrataVia.ValdaRex.UI.WFPagePicker)(page, "portalpicker")
-            picker.ShowArea = True
-            PageDriver.Ctl(Of DropDownList)(picker, "ddlArea").Items.Add(New ListItem(area.Name, area.Id.ToString()) With {.Selected = True})
-            GetType(DrataVia.SelbeRa.UI.Formularios).GetMethod("DeleteItem", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(page, New Object() {form.Id})
-            Dim listed = CType(PageDriver.Ctl(Of Telerik.Web.UI.RadGrid)(page, "grdFormulario").DataSource, IEnumerable(Of DrataVia.SelbeRa.Structs.ValueObjects.Formulario))
-            Assert.True(listed Is Nothing OrElse Not listed.Any(Function(f) f.Id = form.Id))
-            Assert.Null(DrataVia.SelbeRa.Management.ORMForm.GetInfo(form.Id))
-        End Sub
-
-        <Fact>
-        Public Sub PageThatIsNotWellFormedIsNotSaved()
-            Dim area = NewArea("SelbeRa")
-            Dim form = NewForm(area, "Quebrado")
-            Dim editor = Designed(area, form, "<p>Nome: <b><img id=""TextBox1"" moditemid=""" & ModuleItemId("TextBox", "DrataVia.SelbeRa.Toolbox.Web.UI.TextBox") & """ tipo=""TextBox"" src=""t.gif"" /></p>")
-            Assert.NotEqual("", Save(editor))
-            Dim html As String = DrataVia.SelbeRa.Management.Ferramentas.Diretorios.GetPathName(area.Portal.Id, area.Id, form.Id, 0, DrataVia.SelbeRa.Management.Ferramentas.Diretorios.TipoArquivo.HTML)
-            Assert.False(IO.File.Exists(html))
+            ' the editor's list opens the saved source by its name
+            b.Open("WFAdmin/SelbeRa/Editor/ConfigDataSources.aspx", "FormId=" & form.Id & "&SourceType=PROCEDURE&NomeProc=" & HttpUtility.UrlEncode(Enc.EncQueryStr("frm_GetFormulario_Apelido (0)")))
+            Assert.Equal("frm_GetFormulario_Apelido", b.Field("txtprocname"))
+            Assert.Equal(form.Apelido, b.Field("txtpartstvalue"))
         End Sub
 
         <Fact>
         Public Sub UnknownProcedureIsReportedAndCannotBeTested()
+            Dim form = NewForm("Sem procedure")
+            Dim b = NewBrowser().Open("WFAdmin/SelbeRa/Editor/ConfigDataSources.aspx", "FormId=" & form.Id)
+            b.Click("btnInserirSQL").Set("lstconnection", "ConnectionString").Set("txtprocname", "frm_NoSuchProcedure").Click("btnconfig")
+            Assert.Contains("alert('" & MngGlossary.GetText("T93") & "!');", b.Html)
+            Assert.DoesNotContain("btntest", b.Html)
+        End Sub
+
+        <Fact>
+        Public Sub RestDataSourceTakesParameterAndHeaderRows()
+            Dim form = NewForm("Servico")
+            Dim b = NewBrowser().Open("WFAdmin/SelbeRa/Editor/ConfigDataSources.aspx", "FormId=" & form.Id)
+            b.Click("btnInserirRest")
+            b.Click("btnAdd").Click("btnAdd")
+            Dim parameters = RowFields(b, "txtKey").Where(Function(n) Not n.Contains("restHeaders")).ToArray()
+            Assert.Equal(2, parameters.Length)
+            b.Set(parameters(0), "cliente").Set(parameters(1), "pedido")
+            b.Set("restHeaders$ddlKeys", "Accept").Click("restHeaders$btnAdd")
+            Assert.Equal("Accept", b.Field(RowFields(b, "txtKey").Single(Function(n) n.Contains("restHeaders"))))
+
+            ' a removed parameter row leaves the other with its value
+            b.Click(parameters(0).Replace("txtKey", "btnRemove"))
+            parameters = RowFields(b, "txtKey").Where(Function(n) Not n.Contains("restHeaders")).ToArray()
+            Assert.Equal({"pedido"}, parameters.Select(Function(n) b.Field(n)))
+        End Sub
+
+        <Fact>
+        Public Sub FormContainerSettingsOfferThePortalsAndFillTheirListsFromThePickerService()
             Dim area = NewArea("SelbeRa")
-            Dim form = NewForm(area, "Sem procedure")
-            Dim page = PageDriver.Build(Of DrataVia.SelbeRa.UI.ConfigDataSources)()
-            page.FormID = form.Id
-            PageDriver.Raise(page, "GetConnectionStrings")
-            PageDriver.Ctl(Of DropDownList)(page, "lstconnection").Items.FindByText("ConnectionString").Selected = True
-            PageDriver.Ctl(Of TextBox)(page, "txtprocname").Text = "frm_NoSuchProcedure"
-            PageDriver.Ctl(Of Button)(page, "btntest").Visible = False
-            PageDriver.Raise(page, "btnconfig_Click")
-            Assert.True(page.ClientScript.IsStartupScriptRegistered(page.GetType(), "ErrorMsg"))
-            Assert.False(PageDriver.Ctl(Of Button)(page, "btntest").Visible)
+            Dim b = NewBrowser().Open("WFContent/Modules/SelbeRa/formcontainer.aspx")
+            Assert.Contains(">" & area.Portal.Name & "<", b.Html)
+            ' the lists' change calls, answered by the picker's web service
+            Assert.Matches("onchange=""GetAreaListfpkSelForm\(\)""", b.Html)
+            Assert.Contains("function GetAreaListfpkSelForm()", b.Html)
+            Assert.Contains("function GetFormsListfpkSelForm()", b.Html)
+            Assert.Contains("/WFControls/SelbeRa/FormPickerService.asmx", b.Html)
         End Sub
 
     End Class

@@ -1,54 +1,19 @@
-Imports System.IO
-Imports System.Web
-Imports System.Web.SessionState
 Imports DrataVia.SeldaNia.Management
 Imports DrataVia.SeldaNia.Structs
 Imports Xunit
 
 ''' <summary>
-''' Dynamic reports' pages (042): a procedure report with a filter, run through 041, exported by the
-''' report download page as CSV and TXT, as the report module sends its result there.
+''' Dynamic reports' export (042 Download.aspx, through its markup): a procedure report with a filter, run through
+''' 041, exported as CSV and TXT from the result the report module leaves in the session before it sends the
+''' browser to the download page.
 ''' </summary>
 Public Class ReportExportTests
+    Inherits UsersTest
 
-    Shared Sub New()
-        If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
-            AppDomain.CurrentDomain.SetData(".appVPath", "/")
-            AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
-        End If
-    End Sub
-
-    ''' <summary>
-    ''' What the download page writes for the report result in the session (ExportType as the
-    ''' report module passes it).
-    ''' </summary>
-    Private Shared Function Download(result As DataSet, exportType As ExportType) As String
-        Dim page As New DownloadPage
-        Dim writer As New StringWriter
-        Dim context As New HttpContext(New HttpRequest("Download.aspx", "http://localhost/WFContent/Modules/SeldaNia/Download.aspx", "ExportType=" & CInt(exportType)), New HttpResponse(writer))
-        Dim session As New HttpSessionStateContainer("test", New SessionStateItemCollection, New HttpStaticObjectsCollection, 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False)
-        SessionStateUtility.AddHttpSessionStateToContext(context, session)
-        context.Session("DTResult") = result
-        HttpContext.Current = context
-        Try
-            page.ProcessRequest(context)
-        Finally
-            HttpContext.Current = Nothing
-        End Try
-        Return writer.ToString
+    ''' <summary>The downloaded file's lines: the page writes it in UTF-16, which the host hands on byte by byte.</summary>
+    Private Shared Function Lines(b As Browser) As String()
+        Return b.Html.Replace(ChrW(0), "").Trim(ChrW(&HFFFD), ChrW(&HFEFF)).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
-
-    ''' <summary>
-    ''' The page as its markup builds it (AutoEventWireup="false").
-    ''' </summary>
-    Private Class DownloadPage
-        Inherits DrataVia.SeldaNia.UI.Download
-        Protected Overrides ReadOnly Property SupportAutoEvents As Boolean
-            Get
-                Return False
-            End Get
-        End Property
-    End Class
 
     <Fact>
     Public Sub ProcedureReportWithAFilterIsExportedAsCsvAndText()
@@ -62,16 +27,22 @@ Public Class ReportExportTests
             Dim saved As confReports = reports.GetInfo(contentId)
             Dim result As DataSet = DLReports.ExecutaProcedure(saved.Procedure, saved.Parametros, saved.Connection)
 
-            Dim csv As String() = Download(result, ExportType.CSV).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            Dim login As String = NewLogin("rpx")
+            CreateUser(login, "Secret#123")
+            Dim b As New Browser(login)
+            b.WithSession("DTResult", result).Open("WFContent/Modules/SeldaNia/Download.aspx", "ExportType=" & CInt(ExportType.CSV))
+            Dim csv As String() = Lines(b)
             Assert.Equal("""FIL_N_CODIGO"";""FIL_N_REP_N_CODIGO"";""FIL_C_CAM_C_ALIAS"";""FIL_C_OPERACAO"";""FIL_C_VALOR_COMPARACAO"";""FIL_C_TIPO_COMPARACAO"";", csv(0))
             Assert.Equal($"""{filterId}"";""{contentId}"";""NOME"";""="";""Ana"";""T"";", csv(1))
             Assert.Equal(2, csv.Length)
 
-            Dim txt As String() = Download(result, ExportType.Txt).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            Dim txt As String() = Lines(b.Open("WFContent/Modules/SeldaNia/Download.aspx", "ExportType=" & CInt(ExportType.Txt)))
             Assert.Equal($"{filterId};{contentId};NOME;=;Ana;T;", txt(1))
         Finally
-            DLReports.DeleteReport(contentId)
+            Assert.True(DLReports.DeleteReport(contentId))
         End Try
+        ' the report's filters go with it
+        Assert.Equal(0, New DLFiltros().ListFiltro(contentId).Rows.Count)
     End Sub
 
 End Class

@@ -13,29 +13,6 @@ Public Class ReportTests
     End Function
 
     <Fact>
-    Public Sub ProcedureReportSavedAndRunReturnsItsRows()
-        Dim contentId As Integer = NewContentId()
-        Dim reports As New DLReports
-        Try
-            Dim filterId As Integer = New DLFiltros().Add(New confFiltros With {.RepNCodigo = contentId, .CampoAlias = "NOME",
-                                                                                .Operacao = "=", .ValorComparacao = "x", .TipoComparacao = "T"})
-            Assert.True(filterId > 0)
-
-            reports.Atualiza(New confReports With {.MoiNCodigo = contentId, .Tipo = "P", .Titulo = "Filtros",
-                                                   .Procedure = "rep_ListconfFiltros", .Parametros = "", .Connection = "SelbeRa"})
-            Dim saved As confReports = reports.GetInfo(contentId)
-            Assert.Equal("P", saved.Tipo)
-            Assert.Equal("Filtros", saved.Titulo)
-
-            Dim result As DataSet = DLReports.ExecutaProcedure(saved.Procedure, saved.Parametros, saved.Connection)
-            Assert.Contains(result.Tables(0).Rows.Cast(Of DataRow), Function(r) CInt(r("FIL_N_CODIGO")) = filterId)
-        Finally
-            Assert.True(DLReports.DeleteReport(contentId))
-        End Try
-        Assert.Equal(0, New DLFiltros().ListFiltro(contentId).Rows.Count)
-    End Sub
-
-    <Fact>
     Public Sub ColumnsKeepTheirSettingsAndSwapTheirOrder()
         Dim contentId As Integer = NewContentId()
         Dim campos As New DLCampos

@@ -222,8 +222,14 @@ Namespace UI
         Protected Overrides ReadOnly Property PageStatePersister() As System.Web.UI.PageStatePersister
             Get
                 ' View state, which holds every id below, is kept in session on the server instead
-                ' of the page, so the ids survive postbacks without being sent to the client.
-                Return New System.Web.UI.SessionPageStatePersister(Me)
+                ' of the page, so the ids survive postbacks without being sent to the client. A
+                ' runtime without a session persister (Mono's throws NotImplementedException) keeps it
+                ' in the page.
+                Try
+                    Return New System.Web.UI.SessionPageStatePersister(Me)
+                Catch ex As NotImplementedException
+                    Return MyBase.PageStatePersister
+                End Try
             End Get
         End Property
 

@@ -4,29 +4,24 @@
 <head runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server" />
-<asp:Label ID="lblTituloItem" runat="server" />
-<asp:TextBox ID="txtTituloItem" runat="server" />
-<asp:Label ID="lblValorItem" runat="server" />
-<asp:TextBox ID="txtValorItem" runat="server" />
-<asp:PlaceHolder ID="phCreateDependency" runat="server" />
-<asp:CheckBox ID="checkCreateDependency" runat="server" />
-<asp:PlaceHolder ID="phDependencies" runat="server" />
-<asp:Label ID="lblDependency" runat="server" />
-<asp:RadioButtonList ID="checkDependency" runat="server" />
-<asp:DropDownList ID="ddlDependency" runat="server" />
-<asp:Button ID="btnAddItem" runat="server" />
-<asp:Button ID="btnOKItem" runat="server" />
-<asp:Button ID="btnCancelItem" runat="server" />
-<asp:Label ID="lblItens" runat="server" />
-<asp:ListBox ID="lstBoxSelect" runat="server" />
-<asp:ImageButton ID="btnSetaAcimaItem" runat="server" />
-<asp:ImageButton ID="btnSetaAbaixoItem" runat="server" />
-<asp:ImageButton ID="btnExcluiItemSelect" runat="server" />
-<asp:ImageButton ID="btnEditaItem" runat="server" />
-<asp:Label ID="lblErro" runat="server" />
-<asp:Button ID="btnOK" runat="server" />
-<asp:Button ID="btnCancela" runat="server" />
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
+<p><asp:Label ID="lblTituloItem" runat="server" AssociatedControlID="txtTituloItem" /> <asp:TextBox ID="txtTituloItem" runat="server" /></p>
+<p><asp:Label ID="lblValorItem" runat="server" AssociatedControlID="txtValorItem" /> <asp:TextBox ID="txtValorItem" runat="server" /></p>
+<asp:PlaceHolder ID="phCreateDependency" runat="server" Visible="false">
+<p><asp:CheckBox ID="checkCreateDependency" runat="server" AutoPostBack="true" /></p>
+<asp:PlaceHolder ID="phDependencies" runat="server" Visible="false">
+<p><asp:Label ID="lblDependency" runat="server" /> <asp:RadioButtonList ID="checkDependency" runat="server" RepeatDirection="Horizontal" /> <asp:DropDownList ID="ddlDependency" runat="server" /></p>
+</asp:PlaceHolder>
+</asp:PlaceHolder>
+<p><asp:Button ID="btnAddItem" runat="server" /> <asp:Button ID="btnOKItem" runat="server" Visible="false" /> <asp:Button ID="btnCancelItem" runat="server" Visible="false" /></p>
+<p><asp:Label ID="lblItens" runat="server" /></p>
+<asp:ListBox ID="lstBoxSelect" runat="server" Rows="8" />
+<asp:ImageButton ID="btnSetaAcimaItem" runat="server" AlternateText="Up" />
+<asp:ImageButton ID="btnSetaAbaixoItem" runat="server" AlternateText="Down" />
+<asp:ImageButton ID="btnExcluiItemSelect" runat="server" AlternateText="Delete" />
+<asp:ImageButton ID="btnEditaItem" runat="server" AlternateText="Edit" />
+<p><asp:Label ID="lblErro" runat="server" Visible="false" /></p>
+<p><asp:Button ID="btnOK" runat="server" /> <asp:Button ID="btnCancela" runat="server" /></p>
 </form>
 </body>
 </html>

@@ -10,32 +10,25 @@
 <head runat="server"><title></title><uc:TagHeadAdmin ID="TagHeadAdmin" runat="server" /></head>
 <body>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server" />
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /><asp:ScriptReference Path="/WFResources/Themes/js/wf-selbera.js" /></Scripts></asp:ScriptManager>
 <asp:Literal ID="ltTitle" runat="server" />
 <asp:Literal ID="ltName" runat="server" />
 <asp:Literal ID="ltFormulas" runat="server" />
 <asp:HyperLink ID="lnkInsertFormula" runat="server" />
-<asp:UpdatePanel ID="updDataFormulas" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<uc:DataFrame1 ID="formulasFrame" runat="server" />
-<asp:Button ID="btnRefreshFormulas" runat="server" />
+<asp:UpdatePanel ID="updDataFormulas" runat="server"><ContentTemplate><uc:DataFrame1 ID="formulasFrame" runat="server" Formulas="true" /><asp:Button ID="btnRefreshFormulas" runat="server" style="display:none" /></ContentTemplate></asp:UpdatePanel>
 <asp:Literal ID="ltData" runat="server" />
 <asp:HyperLink ID="lnkInsertData" runat="server" />
-<asp:UpdatePanel ID="updDataPanel" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<uc:DataFrame1 ID="dataSourcesFrame" runat="server" />
-<asp:Button ID="btnRefreshDataSources" runat="server" />
+<asp:UpdatePanel ID="updDataPanel" runat="server"><ContentTemplate><uc:DataFrame1 ID="dataSourcesFrame" runat="server" /><asp:Button ID="btnRefreshDataSources" runat="server" style="display:none" /></ContentTemplate></asp:UpdatePanel>
 <telerik:RadTabStrip ID="tabPages" runat="server" />
 <telerik:RadEditor ID="HTMLContent" runat="server" />
 <asp:PlaceHolder ID="phEditorScripts" runat="server" />
-<asp:UpdatePanel ID="updConfigs" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<uc:ConfigFrame ID="ConfigFrame" runat="server" />
-<asp:LinkButton ID="lnkConfigFrame" runat="server" />
+<asp:UpdatePanel ID="updConfigs" runat="server"><ContentTemplate><uc:ConfigFrame ID="ConfigFrame" runat="server" /><asp:LinkButton ID="lnkConfigFrame" runat="server" /></ContentTemplate></asp:UpdatePanel>
 <asp:LinkButton ID="lnkGenerate" runat="server" />
 <asp:HyperLink ID="lnkTest" runat="server" />
 <div id="liInsertPage" runat="server"></div>
 <asp:LinkButton ID="lnkInsertPage" runat="server" />
 <asp:LinkButton ID="lnkSettings" runat="server" />
-<asp:UpdatePanel ID="uppFormInfo" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<uc:FormSettings ID="FormSettings" runat="server" />
+<asp:UpdatePanel ID="uppFormInfo" runat="server"><ContentTemplate><uc:FormSettings ID="FormSettings" runat="server" /></ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="EditDialog" runat="server" />
 </form>

@@ -3,7 +3,7 @@
 <html><head runat="server"><title></title></head><body><form id="form1" runat="server">
 <asp:Label ID="lblModuleName" runat="server" />
 <asp:Label ID="lblFormName" runat="server" />
-<telerik:RadComboBox ID="ddlFormRad" runat="server" />
+<telerik:RadComboBox ID="ddlFormRad" runat="server" AutoPostBack="true" />
 <asp:PlaceHolder ID="phChildForm" runat="server" />
 <asp:Label ID="lblChild" runat="server" />
 <asp:DropDownList ID="ddlChild" runat="server" />

@@ -6,5 +6,5 @@
 <asp:Label ID="lblapelido" runat="server" />
 <asp:TextBox ID="txtapelido" runat="server" />
 <asp:RequiredFieldValidator ID="obrapelido" runat="server" ControlToValidate="txtapelido" />
-<asp:RegularExpressionValidator ID="vlapelido" runat="server" ControlToValidate="txtapelido" />
+<asp:RegularExpressionValidator ID="vlapelido" runat="server" ControlToValidate="txtapelido" ValidationExpression="[A-Za-z][A-Za-z0-9_]*" />
 <asp:Button ID="btnok" runat="server" />

@@ -5,7 +5,7 @@
 <html><head runat="server"><title></title></head><body><form id="form1" runat="server">
 <asp:ScriptManager ID="ScriptManager1" runat="server" />
 <asp:Label ID="lblSelProcess" runat="server" />
-<asp:DropDownList ID="ddlProcess" runat="server" />
+<asp:DropDownList ID="ddlProcess" runat="server" AutoPostBack="true" />
 <asp:Label ID="lblselActivity" runat="server" />
 <asp:DropDownList ID="ddlActivities" runat="server" />
 <asp:Label ID="lblSelEntryPoint" runat="server" />

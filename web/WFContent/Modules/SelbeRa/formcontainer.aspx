@@ -7,7 +7,7 @@
 <head runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server" />
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
 <vrcc:EditorManager ID="EditorManager1" runat="server" />
 <uc:FormPicker ID="fpkSelForm" runat="server" />
 <asp:Label ID="lblEndingText" runat="server" />
@@ -22,7 +22,7 @@
 <asp:Label ID="lblemailfield" runat="server" />
 <asp:TextBox ID="txtemailfield" runat="server" />
 <asp:Button ID="btnok" runat="server" />
-<input type="button" id="btncancel" runat="server" />
+<input type="button" id="btncancel" runat="server" onclick="CancelEdit();" />
 </form>
 </body>
 </html>
