@@ -42,11 +42,27 @@ Public Class SiteHost
         request.Done.WaitOne(TimeSpan.FromMinutes(2))
     End Sub
 
+    ''' <summary>
+    ''' Calls a shared method of the site's code in the site's domain, as the site's own setup does (e.g. the module
+    ''' import that loads a module's control); gives back the arguments, ByRef ones as the method left them.
+    ''' </summary>
+    Public Function [Call](typeName As String, method As String, ParamArray args As Object()) As Object()
+        HttpContext.Current = New HttpContext(New SiteRequest("default.aspx", "", Nothing, New StringWriter()))
+        Try
+            Type.GetType(typeName, True).GetMethod(method).Invoke(Nothing, args)
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+        Return args
+    End Function
+
     ''' <summary>Runs the page (or handler) at path with the query and, for a post, the form; returns what it answered.</summary>
-    Public Function Run(path As String, query As String, form As String, login As String, sessionId As String) As SiteAnswer
+    Public Function Run(path As String, query As String, form As String, login As String, sessionId As String, Optional contentType As String = Nothing) As SiteAnswer
         Dim output As New StringWriter()
-        Dim context As New HttpContext(New SiteRequest(path, query, form, output))
+        Dim context As New HttpContext(New SiteRequest(path, query, form, output, contentType))
         context.ApplicationInstance = CType(Activator.CreateInstance(BuildManager.GetGlobalAsaxType()), HttpApplication)
+        ' the application's own events of the request (PreSendRequestHeaders) read its context, as the pipeline sets it
+        GetType(HttpApplication).GetField("context", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(context.ApplicationInstance, context)
         If login IsNot Nothing Then
             context.User = New System.Security.Principal.GenericPrincipal(New FormsIdentity(New FormsAuthenticationTicket(login, False, 30)), New String() {})
         End If
@@ -55,7 +71,16 @@ Public Class SiteHost
         Dim answer As New SiteAnswer()
         HttpContext.Current = context
         Try
-            CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler).ProcessRequest(context)
+            ' the handler of the request, as the pipeline maps it
+            If HostingEnvironment.VirtualPathProvider.FileExists("~/" & path) Then
+                context.Handler = CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler)
+            Else
+                ' a path that web.config's httpHandlers give to a handler type
+                Dim handlers = CType(Configuration.WebConfigurationManager.GetSection("system.web/httpHandlers"), Configuration.HttpHandlersSection)
+                Dim entry = handlers.Handlers.Cast(Of Configuration.HttpHandlerAction)().First(Function(h) h.Path.Equals(IO.Path.GetFileName(path), StringComparison.OrdinalIgnoreCase))
+                context.Handler = CType(Activator.CreateInstance(Type.GetType(entry.Type, True)), IHttpHandler)
+            End If
+            context.Handler.ProcessRequest(context)
         Catch ex As Threading.ThreadAbortException
             Threading.Thread.ResetAbort()
         Catch ex As Exception
@@ -75,19 +100,30 @@ Public Class SiteHost
         Inherits SimpleWorkerRequest
 
         Private ReadOnly form As Byte()
+        Private ReadOnly contentType As String
+        Private ReadOnly output As TextWriter
         Public ReadOnly Done As New Threading.ManualResetEvent(False)
 
-        Public Sub New(page As String, query As String, form As String, output As TextWriter)
+        ''' <summary>form holds the body's bytes, one a character: a url-encoded form, or a multipart one with its contentType.</summary>
+        Public Sub New(page As String, query As String, form As String, output As TextWriter, Optional contentType As String = Nothing)
             MyBase.New(page, query, output)
-            If form IsNot Nothing Then Me.form = Text.Encoding.UTF8.GetBytes(form)
+            If form IsNot Nothing Then Me.form = Text.Encoding.GetEncoding(28591).GetBytes(form)
+            Me.contentType = If(contentType, "application/x-www-form-urlencoded")
+            Me.output = output
         End Sub
 
         Public Overrides Function GetHttpVerbName() As String
             Return If(form Is Nothing, "GET", "POST")
         End Function
 
+        ' A file the response sends (TransmitFile, WriteFile) goes out as text, as the rest of the answer.
+        Public Overrides Sub SendResponseFromFile(filename As String, offset As Long, length As Long)
+            Dim bytes As Byte() = File.ReadAllBytes(filename)
+            output.Write(System.Text.Encoding.UTF8.GetString(bytes, CInt(offset), CInt(If(length < 0, bytes.Length - offset, length))))
+        End Sub
+
         Public Overrides Function GetKnownRequestHeader(index As Integer) As String
-            If form IsNot Nothing AndAlso index = HeaderContentType Then Return "application/x-www-form-urlencoded"
+            If form IsNot Nothing AndAlso index = HeaderContentType Then Return contentType
             If form IsNot Nothing AndAlso index = HeaderContentLength Then Return form.Length.ToString()
             Return MyBase.GetKnownRequestHeader(index)
         End Function
@@ -125,6 +161,7 @@ Public Class Browser
     Private ReadOnly login As String
     Private ReadOnly sessionId As String = Guid.NewGuid().ToString("N").Substring(0, 24)
     Private ReadOnly fields As New List(Of KeyValuePair(Of String, String))
+    Private ReadOnly files As New List(Of Tuple(Of String, String, Byte()))
     Public Property Path As String
     Public Property Query As String
     Public Property Answer As SiteAnswer
@@ -162,6 +199,12 @@ Public Class Browser
         Return Me
     End Function
 
+    ''' <summary>Chooses a file for a file input (by the end of its name): the next post-back sends the form as multipart.</summary>
+    Public Function Upload(id As String, fileName As String, content As Byte()) As Browser
+        files.Add(Tuple.Create(FieldName(id), fileName, content))
+        Return Me
+    End Function
+
     ''' <summary>Unchecks a check box (a browser then sends nothing for it).</summary>
     Public Function Uncheck(id As String) As Browser
         Dim name As String = FieldName(id)
@@ -183,6 +226,12 @@ Public Class Browser
         Return PostBack(link.Groups(1).Value, link.Groups(2).Value)
     End Function
 
+    ''' <summary>Sets a field and posts back with it as the target, as a list with AutoPostBack (or the admin script's postBackHiddenField) does.</summary>
+    Public Function Change(id As String, value As String) As Browser
+        [Set](id, value)
+        Return PostBack(FieldName(id))
+    End Function
+
     ''' <summary>Posts back with __EVENTTARGET and __EVENTARGUMENT, as a control's client script does.</summary>
     Public Function PostBack(target As String, Optional argument As String = "") As Browser
         Return Send({"__EVENTTARGET=" & target, "__EVENTARGUMENT=" & argument})
@@ -202,16 +251,31 @@ Public Class Browser
     End Function
 
     Private Function Send(extra As String()) As Browser
-        Dim form As String = Nothing
+        Dim form As String = Nothing, contentType As String = Nothing
         If extra IsNot Nothing Then
-            Dim pairs = fields.Where(Function(f) f.Key <> "__EVENTTARGET" AndAlso f.Key <> "__EVENTARGUMENT").Select(Function(f) HttpUtility.UrlEncode(f.Key) & "=" & HttpUtility.UrlEncode(f.Value)).ToList()
+            Dim pairs = fields.Where(Function(f) f.Key <> "__EVENTTARGET" AndAlso f.Key <> "__EVENTARGUMENT").ToList()
             For Each pair In extra
                 Dim at As Integer = pair.IndexOf("="c)
-                pairs.Add(HttpUtility.UrlEncode(pair.Substring(0, at)) & "=" & HttpUtility.UrlEncode(pair.Substring(at + 1)))
+                pairs.Add(New KeyValuePair(Of String, String)(pair.Substring(0, at), pair.Substring(at + 1)))
             Next
-            form = String.Join("&", pairs)
+            If files.Count = 0 Then
+                form = String.Join("&", pairs.Select(Function(f) HttpUtility.UrlEncode(f.Key) & "=" & HttpUtility.UrlEncode(f.Value)))
+            Else
+                ' multipart/form-data, one byte a character
+                Dim boundary As String = "----site" & Guid.NewGuid().ToString("N"), latin = System.Text.Encoding.GetEncoding(28591)
+                Dim body As New System.Text.StringBuilder()
+                For Each f In pairs
+                    body.Append("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & f.Key & """" & vbCrLf & vbCrLf & latin.GetString(System.Text.Encoding.UTF8.GetBytes(f.Value)) & vbCrLf)
+                Next
+                For Each f In files
+                    body.Append("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & f.Item1 & """; filename=""" & f.Item2 & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf & latin.GetString(f.Item3) & vbCrLf)
+                Next
+                form = body.Append("--" & boundary & "--" & vbCrLf).ToString()
+                contentType = "multipart/form-data; boundary=" & boundary
+                files.Clear()
+            End If
         End If
-        Answer = SiteHost.Current.Run(Path, Query, form, login, sessionId)
+        Answer = SiteHost.Current.Run(Path, Query, form, login, sessionId, contentType)
         If Answer.Error IsNot Nothing Then Throw New InvalidOperationException(Path & " failed: " & Answer.Error)
         ReadFields()
         Return Me

@@ -24,8 +24,9 @@ Public Class WFFAccessControlProvider
     Public Overrides ReadOnly Property AccessControl As AccessControlBase
         Get
             ' LoadControl builds a new control on every read, so callers never share an
-            ' instance between two reads.
-            Dim accessPage As Page = New Page
+            ' instance between two reads. It is loaded by the page being served, where there is one,
+            ' since on Mono a loaded control keeps the page that loaded it (and that page's ScriptManager).
+            Dim accessPage As Page = If(TryCast(HttpContext.Current?.Handler, Page), New Page)
             Dim cAccess As AccessControlBase = CType(accessPage.LoadControl("/WFControls/BaseAccessList.ascx"), AccessControlBase)
 
             Return cAccess

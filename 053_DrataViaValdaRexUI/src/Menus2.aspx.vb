@@ -164,7 +164,7 @@ Partial Public Class Menus2
         Dim row As TableRow
         row = grdMenu.SelectedItems(0)
         Dim menuid As String
-        menuid = row.Cells(3).Text
+        menuid = row.Cells(2).Text
 
         Dim path As String = Portal.GetPath(portalpicker.CurrentPortal)
         path = path.Replace(Management.Settings.AppSettings.Paths.SubPortal, Management.Settings.AppSettings.Paths.AppData)

@@ -52,8 +52,6 @@ Partial Class Messages
         lbldatefrom.Text = Glossary.GetText("from")
         lbldateto.Text = Glossary.GetText("msgto")
 
-        lstcategory.DataTextField = "CATEGORY"
-        lstcategory.DataValueField = "CATEGORY"
         lstcategory.DataSource = DrataVia.Logs.Message.ListMessageCategories("")
         lstcategory.DataBind()
         ' Inserted after DataBind, which would otherwise clear it. The empty value marks that no

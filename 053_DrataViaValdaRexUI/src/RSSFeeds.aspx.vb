@@ -24,8 +24,6 @@ Partial Class RSSFeeds
     Private Sub TrataRegionalization()
         lblfiltros.Text = MngGlossary.GetText("filters")
         Me.Page.Title = MngGlossary.GetText("rsslist")
-        lstcategory.DataTextField = "CATEGORY"
-        lstcategory.DataValueField = "CATEGORY"
         lstcategory.DataSource = DrataVia.Logs.Message.ListMessageCategories("")
         lstcategory.DataBind()
         lstcategory.Items.Insert(0, New ListItem(Glossary.GetText("msgselect"), ""))

@@ -112,7 +112,7 @@ Public Class newtemplate
         ' The Controls.Count check keeps the loader from being added twice to the placeholder.
         If DrataVia.Library.Settings.GetSetting(Of Boolean)("Lorvavex.Workflow.AddLorvavexScriptsToTemplate", False) AndAlso phWorkflow IsNot Nothing AndAlso phWorkflow.Controls.Count = 0 Then
 
-            Dim workflowloader As Control = Me.Page.LoadControl("/WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexLoader.ascx")
+            Dim workflowloader As Control = Me.Page.LoadControl("/WFContent/Modules/WFWorkflow/LorvavexLoader.ascx")
             workflowloader.ID = "RootLorvavexLoader"
             phWorkflow.Controls.Add(workflowloader)
 

@@ -15,6 +15,8 @@ Public Class BaseAccessList
 #Region "Properties"
 
     Protected WithEvents pnlSearch As UpdatePanel
+    ''' <summary>The box around the search panel, which takes its class and size: Mono's UpdatePanel has no Attributes.</summary>
+    Protected WithEvents pnlBox As HtmlGenericControl
     Protected WithEvents itemType As RadioButtonList
     Protected WithEvents selectUser As UserPicker
     Protected WithEvents selectRole As RolePicker
@@ -444,7 +446,7 @@ Public Class BaseAccessList
     ''' </summary>
     Private Sub AddPageScripts()
 
-        pnlSearch.Attributes("class") = "wfbal " & If(CSSClass, String.Empty)
+        pnlBox.Attributes("class") = "wfbal " & If(CSSClass, String.Empty)
 
         If Not (Width.IsEmpty AndAlso Height.IsEmpty) Then
 
@@ -458,7 +460,7 @@ Public Class BaseAccessList
                 sYle.AppendFormat("max-height:{0};", Height.ToString())
             End If
             If sYle.Length > 0 Then
-                pnlSearch.Attributes("style") = sYle.ToString()
+                pnlBox.Attributes("style") = sYle.ToString()
             End If
 
         End If

@@ -31,11 +31,10 @@ Namespace Portal
             Return info.Id
         End Function
 
-        ''' <summary>The module as the portal registers it (the site installs it from its IAutoInstall data).</summary>
-        Private Shared Sub Register(guid As String, name As String, component As String)
-            If PortalMng.Modules.GetByGuid(guid) Is Nothing Then
-                PortalMng.Modules.Create(New DrataVia.ValdaRex.ValueObjects.PortalModule With {.Guid = guid, .Name = name, .Component = component, .Owner = "", .Category = ""})
-            End If
+        ''' <summary>The module as the portal registers it: its import (in the site, which loads the module's control).</summary>
+        Private Shared Sub Register(component As String)
+            Dim result = SiteHost.Current.Call("DrataVia.ValdaRex.Management.Modules, DrataVia.ValdaRex.Management", "ImportModule", component, Nothing)(1)
+            Assert.Contains(result.ToString(), {"Imported", "Updated"})
         End Sub
 
         ''' <summary>The module's control on a page, with the content's id as its ID.</summary>
@@ -106,7 +105,7 @@ Namespace Portal
             Management.Events.Create(New ValueObjects.Events With {.ContentId = content, .Title = "Summer fair", .Description = "Stalls and music", .Local = "Main square", .BeginDate = Now.AddDays(3), .EndDate = Now.AddDays(4), .Image = ""})
 
             Dim view = Place(Of Modules._Event)(content)
-            Register(view.ModuleGUID, view.ModuleName, "Events/Events.ascx")
+            Register("Events/List.ascx")
             PageDriver.Ctl(Of Repeater)(view, "repevent").ItemTemplate = Template(New Image With {.ID = "imgevent"}, New Label With {.ID = "lbltitle"}, New Label With {.ID = "lbltext"}, New Label With {.ID = "lbllocal"})
             PageDriver.Raise(view, "Page_Load")
             Dim html As String = Render(view)
@@ -121,7 +120,7 @@ Namespace Portal
             Management.Classifieds.Create(New ValueObjects.Classifieds With {.ContentId = content, .Title = "Bicycle", .Description = "Red, 21 gears", .UserName = "Ann", .UserEmail = "ann@example.test", .PublishDate = Now, .Price = 0, .Image = "", .Thumbnail = ""})
 
             Dim view = Place(Of Modules.Classifieds)(content)
-            Register(view.ModuleGUID, view.ModuleName, "Classifieds/Classifieds.ascx")
+            Register("Classifieds/Classifieds.ascx")
             PageDriver.Ctl(Of Repeater)(view, "repclassifieds").ItemTemplate = Template(New Image With {.ID = "imgthumbnail"}, New HyperLink With {.ID = "lnktitle"}, New HyperLink With {.ID = "lnkusername"})
             PageDriver.Raise(view, "Page_Load")
             Dim html As String = Render(view)
@@ -136,7 +135,7 @@ Namespace Portal
             Management.Feedback.Create(New ValueObjects.Feedback With {.ContentId = content, .Subject = "Opening hours", .Email = "desk@example.test"})
 
             Dim view = Place(Of Modules.Feedback)(content)
-            Register(view.ModuleGUID, view.ModuleName, "Feedback/Feedback.ascx")
+            Register("feedback/Feedback.ascx")
             PageDriver.Raise(view, "Page_Load")
             Assert.Contains(">Opening hours<", Render(PageDriver.Ctl(Of DropDownList)(view, "lstsubject")))
         End Sub

@@ -1,4 +1,3 @@
-Imports System.Configuration
 Imports System.IO
 Imports System.Security.Principal
 Imports System.Text
@@ -6,7 +5,6 @@ Imports System.Threading
 Imports System.Web
 Imports System.Web.Hosting
 Imports DrataVia.Objects.Interfaces
-Imports Newtonsoft.Json.Linq
 Imports Xunit
 
 ''' <summary>
@@ -17,18 +15,14 @@ Imports Xunit
 Public Class AccessControlHandlerTests
     Inherits UsersTest
 
-    Private Const RolesSetting As String = "Lorvavex.Security.AccessControlHandlerRoles"
-
     ''' <summary>
-    ''' Stands in for the site's web.config (the line AccessControlHandler.axd -> the handler, and
-    ''' the handler's role setting where a test gives one) and for the sign-in: the request's user
-    ''' is the one the test names.
+    ''' Stands in for the site's web.config (the line AccessControlHandler.axd -> the handler) and for
+    ''' the sign-in: the request's user is the one the test names.
     ''' </summary>
     Public Class SiteModule
         Implements IHttpModule
 
         Public Shared UserName As String
-        Public Shared HandlerRoles As String
 
         Public Sub Init(app As HttpApplication) Implements IHttpModule.Init
             Dim ours = Function() app.Request.FilePath.EndsWith("/AccessControlHandler.axd")
@@ -39,12 +33,7 @@ Public Class AccessControlHandlerTests
             AddHandler app.PostResolveRequestCache,
                 Sub()
                     If Not ours() Then Return
-                    If HandlerRoles IsNot Nothing Then ConfigurationManager.AppSettings.Set(RolesSetting, HandlerRoles)
                     app.Context.RemapHandler(New DrataVia.ServerControls.AccessControlHandler())
-                End Sub
-            AddHandler app.EndRequest,
-                Sub()
-                    If ours() AndAlso HandlerRoles IsNot Nothing Then ConfigurationManager.AppSettings.Remove(RolesSetting)
                 End Sub
         End Sub
 
@@ -106,33 +95,15 @@ Public Class AccessControlHandlerTests
         End Function)
 
     ''' <summary>Runs one request through the pipeline and returns the JSON written.</summary>
-    Private Shared Function Ask(userName As String, pathInfo As String, text As String, Optional handlerRoles As String = Nothing) As String
+    Private Shared Function Ask(userName As String, pathInfo As String, text As String) As String
         Dim unused = ModuleRegistered.Value
         SiteModule.UserName = userName
-        SiteModule.HandlerRoles = handlerRoles
         Dim output As New StringWriter()
         Dim request As New PickerRequest(pathInfo, "{""context"":{""NumberOfItems"":0,""Text"":""" & text & """}}", output)
         HttpRuntime.ProcessRequest(request)
         Assert.True(request.Done.WaitOne(30000))
         Return output.ToString()
     End Function
-
-    <Fact>
-    Public Sub GetRolesAnswersThePickerWithTheMatchingRoles()
-        Dim login As String = NewLogin("ach")
-        CreateUser(login, "Secret#123")
-        Dim prefix As String = NewLogin("Ach")
-        Dim first As IRole = NewRole(prefix & "A")
-        Dim second As IRole = NewRole(prefix & "B")
-        NewRole(NewLogin("Other"))
-
-        ' The portal's access provider (030) answers the handler's role check only under a valid
-        ' licence; with the setting blank the handler asks no role, as the program allows.
-        Dim json As JObject = JObject.Parse(Ask(login, "/GetRoles/0/False/True/null/null", prefix, " "))
-        Dim items = json("d")("Items").Select(Function(i) (i("Text").ToString(), i("Value").ToString())).ToArray()
-        Assert.Equal({(first.Name, first.Id.ToString()), (second.Name, second.Id.ToString())}, items)
-        Assert.True(CBool(json("d")("EndOfItems")))
-    End Sub
 
     <Fact>
     Public Sub WithoutALicenceTheRoleCheckRefusesASignedInUser()

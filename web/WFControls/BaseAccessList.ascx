@@ -1,5 +1,6 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="DrataVia.AccessControls.BaseAccessList" %>
 <%@ Register Assembly="DrataVia.ServerControls" Namespace="DrataVia.ServerControls" TagPrefix="wf" %>
+<div id="pnlBox" runat="server">
 <asp:UpdatePanel ID="pnlSearch" runat="server">
     <ContentTemplate>
         <asp:RadioButtonList ID="itemType" runat="server" AutoPostBack="true" />
@@ -19,3 +20,4 @@
         <asp:LinkButton ID="lnkClear" runat="server" />
     </ContentTemplate>
 </asp:UpdatePanel>
+</div>

@@ -64,7 +64,7 @@ Namespace ObjectDataSources
 
             f.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Area.Id", IListFilter.CompareType.Equal, AreaId)))
 
-            Return DBContext.ListItems(Of PortalPage)(sorts, f, Nothing, MaximumRows, StartRowIndex)
+            Return DBContext.ListItems(Of ValueObjects.PortalPage)(sorts, f, Nothing, MaximumRows, StartRowIndex)
 
         End Function
 
@@ -84,7 +84,7 @@ Namespace ObjectDataSources
             f.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Area.Id", IListFilter.CompareType.Equal, AreaId)))
 
             ' Counts by listing every matching page, unsorted, and counting the result.
-            Return DrataVia.DataMapper.DBContext.ListItems(Of PortalPage)(Nothing, f, Nothing, 0, 0).Count()
+            Return DrataVia.DataMapper.DBContext.ListItems(Of ValueObjects.PortalPage)(Nothing, f, Nothing, 0, 0).Count()
 
         End Function
 

@@ -45,7 +45,7 @@ Namespace ObjectDataSources
             
             Dim f As FilterItem
             
-            f = Filter.CreateFilter(Expressions.CreateInFilter("Id", "0;-2;-6", ";"))
+            f = Filter.CreateFilter(Expressions.CreateInFilter("Id", "0;-2;-6", ";", True))
             f.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Owner", IListFilter.CompareType.Equal, PortalId)))
             ' The name is trimmed and wrapped in % so it matches anywhere in the role name.
             If Not String.IsNullOrWhiteSpace(Name) Then
@@ -66,7 +66,7 @@ Namespace ObjectDataSources
 
             Dim f As FilterItem
             
-            f = Filter.CreateFilter(Expressions.CreateInFilter("Id", "0;-2;-6", ";"))
+            f = Filter.CreateFilter(Expressions.CreateInFilter("Id", "0;-2;-6", ";", True))
             f.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Owner", IListFilter.CompareType.Equal, PortalId)))
             If Not String.IsNullOrWhiteSpace(Name) Then
                 f.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Name", IListFilter.CompareType.Like, $"%{Name.Trim()}%")))

@@ -40,7 +40,7 @@ Namespace ObjectDataSources
                 sorts.Add(Sort.CreateSortCriteria("Name", True))
             End If
 
-            Dim tempDataSource = DBContext.ListItems(Of Portal)(sorts, Nothing, Nothing, MaximumRows, StartRowIndex)
+            Dim tempDataSource = DBContext.ListItems(Of ValueObjects.Portal)(sorts, Nothing, Nothing, MaximumRows, StartRowIndex)
 
             Return tempDataSource
 
@@ -48,7 +48,7 @@ Namespace ObjectDataSources
 
         Public Function CountItems() As Integer
             ' Counts by listing all portals and counting the result, so it matches GetItems.
-            Return DBContext.ListItems(Of Portal)(Nothing, Nothing, Nothing, 0, 0).Count()
+            Return DBContext.ListItems(Of ValueObjects.Portal)(Nothing, Nothing, Nothing, 0, 0).Count()
         End Function    
 
     End Class

@@ -26,5 +26,5 @@
 <asp:Label ID="databaseinfoMobile" runat="server" />
 <asp:Label ID="abrirdetalhes" runat="server" />
 <asp:Label ID="fechardetalhes" runat="server" />
-<telerik:RadGrid ID="grdApps" runat="server" />
+<telerik:RadGrid ID="grdApps" runat="server" AutoGenerateColumns="false"><MasterTableView><Columns><telerik:GridBoundColumn DataField="InternalName" /><telerik:GridBoundColumn DataField="FileDescription" /><telerik:GridBoundColumn DataField="CompanyName" /><telerik:GridBoundColumn DataField="ProductName" /><telerik:GridBoundColumn DataField="FileVersion" /><telerik:GridBoundColumn DataField="ProductVersion" /></Columns></MasterTableView></telerik:RadGrid>
 </asp:Content>

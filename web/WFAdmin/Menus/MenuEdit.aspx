@@ -22,7 +22,7 @@
 <input id="btncancel" runat="server" type="button" />
 <asp:ImageButton ID="btnaddroot" runat="server" />
 <asp:Label ID="lblroot" runat="server" />
-<telerik:RadTreeView ID="menutree" runat="server" />
+<telerik:RadTreeView ID="menutree" runat="server" DataSourceID="DSMenuItems" DataTextField="Text"><ContextMenus><telerik:RadTreeViewContextMenu ID="CTXMENU" runat="server"><Items><telerik:RadMenuItem Value="EDIT" Text="Edit" /><telerik:RadMenuItem Value="ADDCHILD" Text="Add child" /><telerik:RadMenuItem Value="DELETE" Text="Delete" /></Items></telerik:RadTreeViewContextMenu></ContextMenus></telerik:RadTreeView>
 <wf:MenuDataSource ID="DSMenuItems" runat="server" />
 <table><tr><td id="ItemEdit" runat="server"></td></tr></table>
 <asp:Label ID="lbltitle" runat="server" />

@@ -6,7 +6,7 @@
 <asp:RegularExpressionValidator ID="vlalias" runat="server" ControlToValidate="txtalias" />
 <asp:Label ID="lblfile" runat="server" />
 <asp:FileUpload ID="uploadfile" runat="server" />
-<asp:RequiredFieldValidator ID="reqfile" runat="server" />
+<asp:RequiredFieldValidator ID="reqfile" runat="server" ControlToValidate="uploadfile" />
 <asp:Button ID="btnok" runat="server" />
 <input id="btncancel" runat="server" type="button" />
 </asp:Content>

@@ -13,10 +13,14 @@
 <asp:LinkButton ID="lnkclearcache" runat="server" />
 <uc:WFPagePicker ID="portalpicker" runat="server" />
 <asp:Button ID="btnbuscar" runat="server" />
-<asp:ObjectDataSource ID="MenuODS" runat="server" />
+<asp:ObjectDataSource ID="MenuODS" runat="server" TypeName="DrataVia.ValdaRex.Management.ObjectDataSources.Menu, DrataVia.ValdaRex.Management" SelectMethod="GetItems" SelectCountMethod="CountItems" SortParameterName="Column" EnablePaging="true" MaximumRowsParameterName="MaximumRows" StartRowIndexParameterName="StartRowIndex">
+<SelectParameters>
+<asp:ControlParameter Name="PortalId" Type="Int32" ControlID="portalpicker" PropertyName="CurrentPortal" />
+</SelectParameters>
+</asp:ObjectDataSource>
 <asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
 <asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<telerik:RadGrid ID="grdMenu" runat="server" />
+<telerik:RadGrid ID="grdMenu" runat="server" AutoGenerateColumns="false" DataSourceID="MenuODS"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="MenuAlias" /><telerik:GridBoundColumn DataField="Languages" /><telerik:GridBoundColumn DataField="SystemMenu" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedPortalId" runat="server" />
 <wf:WindowManager ID="EditWindow" runat="server" />

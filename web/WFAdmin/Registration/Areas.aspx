@@ -10,9 +10,13 @@
 <asp:LinkButton ID="lnkExport" runat="server" />
 <uc:WFPagePicker ID="portalpicker" runat="server" />
 <asp:Button ID="btnbuscar" runat="server" />
-<asp:ObjectDataSource ID="AreaODS" runat="server" />
+<asp:ObjectDataSource ID="AreaODS" runat="server" TypeName="DrataVia.ValdaRex.Management.ObjectDataSources.Area, DrataVia.ValdaRex.Management" SelectMethod="GetItems" SelectCountMethod="CountItems" SortParameterName="Column" EnablePaging="true" MaximumRowsParameterName="MaximumRows" StartRowIndexParameterName="StartRowIndex">
+<SelectParameters>
+<asp:ControlParameter Name="PortalId" Type="Int32" ControlID="portalpicker" PropertyName="CurrentPortal" />
+</SelectParameters>
+</asp:ObjectDataSource>
 <asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<telerik:RadGrid ID="grdArea" runat="server" />
+<telerik:RadGrid ID="grdArea" runat="server" AutoGenerateColumns="false" DataSourceID="AreaODS"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="Name" /><telerik:GridBoundColumn DataField="Folder" /><telerik:GridBoundColumn DataField="TemplateFile" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedPortalId" runat="server" />
 <wf:WindowManager ID="EditWindow" runat="server" />

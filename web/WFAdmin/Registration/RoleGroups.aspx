@@ -12,10 +12,15 @@
 <asp:TextBox ID="txtname" runat="server" />
 <uc:WFPagePicker ID="portalpicker" runat="server" />
 <asp:Button ID="btnbuscar" runat="server" />
-<asp:ObjectDataSource ID="RoleGroupODS" runat="server" />
+<asp:ObjectDataSource ID="RoleGroupODS" runat="server" TypeName="DrataVia.ValdaRex.Management.ObjectDataSources.RoleGroup, DrataVia.ValdaRex.Management" SelectMethod="GetItems" SelectCountMethod="CountItems" SortParameterName="Column" EnablePaging="true" MaximumRowsParameterName="MaximumRows" StartRowIndexParameterName="StartRowIndex">
+<SelectParameters>
+<asp:ControlParameter Name="Name" Type="String" ControlID="txtname" PropertyName="Text" />
+<asp:ControlParameter Name="PortalId" Type="Int32" ControlID="portalpicker" PropertyName="CurrentPortal" />
+</SelectParameters>
+</asp:ObjectDataSource>
 <asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
 <asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<telerik:RadGrid ID="grdRoleGroup" runat="server" />
+<telerik:RadGrid ID="grdRoleGroup" runat="server" AutoGenerateColumns="false" DataSourceID="RoleGroupODS"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="Guid" /><telerik:GridBoundColumn DataField="Name" /><telerik:GridBoundColumn DataField="Enabled" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedPortalId" runat="server" />
 <wf:WindowManager ID="EditWindow" runat="server" />

@@ -29,10 +29,10 @@
 <asp:PlaceHolder ID="phPWD" runat="server" />
 <asp:Label ID="lblpwd" runat="server" />
 <asp:TextBox ID="txtpwd" runat="server" />
-<asp:CompareValidator ID="vlpwdconf2" runat="server" ControlToValidate="txtpwdconf" />
+<asp:CompareValidator ID="vlpwdconf2" runat="server" ControlToValidate="txtpwd" ControlToCompare="txtpwdconf" />
 <asp:Label ID="lblpwdconf" runat="server" />
 <asp:TextBox ID="txtpwdconf" runat="server" />
-<asp:CompareValidator ID="vlpwdconf" runat="server" ControlToValidate="txtpwdconf" />
+<asp:CompareValidator ID="vlpwdconf" runat="server" ControlToValidate="txtpwdconf" ControlToCompare="txtpwd" />
 <asp:Label ID="lblbirthdate" runat="server" />
 <wf:DatePicker ID="txtbirthdate" runat="server" />
 <asp:Label ID="lblcompany" runat="server" />

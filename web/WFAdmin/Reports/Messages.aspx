@@ -12,8 +12,14 @@
 <asp:HyperLink ID="lnkdelete" runat="server" />
 <asp:HyperLink ID="lnkrefresh" runat="server" />
 <asp:LinkButton ID="lnkExport" runat="server" />
-<asp:ObjectDataSource ID="MessageODS" runat="server" />
+<asp:ObjectDataSource ID="MessageODS" runat="server" TypeName="DrataVia.ValdaRex.Management.ObjectDataSources.Message, DrataVia.ValdaRex.Management" SelectMethod="GetItems">
+<SelectParameters>
+<asp:ControlParameter Name="Category" Type="String" ControlID="lstcategory" PropertyName="SelectedValue" />
+<asp:ControlParameter Name="FromDate" Type="String" ControlID="datefrom" PropertyName="Text" />
+<asp:ControlParameter Name="ToDate" Type="String" ControlID="dateto" PropertyName="Text" />
+</SelectParameters>
+</asp:ObjectDataSource>
 <asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<telerik:RadGrid ID="grdMessage" runat="server" />
+<telerik:RadGrid ID="grdMessage" runat="server" AutoGenerateColumns="false" DataSourceID="MessageODS"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="Category" /><telerik:GridBoundColumn DataField="PublishDate" /><telerik:GridBoundColumn DataField="Message" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 </asp:Content>

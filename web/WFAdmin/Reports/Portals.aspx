@@ -13,8 +13,8 @@
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
 <asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<telerik:RadHtmlChart ID="chtAccess" runat="server" />
-<telerik:RadGrid ID="grdLog" runat="server" />
+<telerik:RadHtmlChart ID="chtAccess" runat="server"><PlotArea><Series><telerik:ColumnSeries DataFieldY="HITCOUNT" /></Series><XAxis DataLabelsField="ITEMNAME" /></PlotArea></telerik:RadHtmlChart>
+<telerik:RadGrid ID="grdLog" runat="server" AutoGenerateColumns="false"><MasterTableView><Columns><telerik:GridBoundColumn DataField="ITEMNAME" /><telerik:GridBoundColumn DataField="HITCOUNT" /></Columns></MasterTableView></telerik:RadGrid>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="EditDialog" runat="server" />
 </asp:Content>

@@ -5,6 +5,8 @@
 <head runat="server"></head>
 <body>
 <form runat="server">
+<asp:ScriptManager ID="ScriptManager1" runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
+<WFC:Manager ID="WFManager" runat="server" />
 <WFC:PageToolBar ID="WFPageToolBar" runat="server" />
 <WFC:Repository ID="headerfooter" runat="server" />
 </form>

@@ -7,6 +7,8 @@
 <head runat="server"></head>
 <body>
 <form runat="server">
+<asp:ScriptManager ID="ScriptManager1" runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
+<WFC:Manager ID="WFManager" runat="server" />
 <uc:Tutorial ID="Tutorial" runat="server" />
 <div id="registrationmodal" runat="server"></div>
 <asp:UpdatePanel ID="pnlRegistration" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>

@@ -8,9 +8,9 @@
 <asp:HyperLink ID="lnkdelete" runat="server" />
 <asp:HyperLink ID="lnkrefresh" runat="server" />
 <asp:LinkButton ID="lnkExport" runat="server" />
-<uc:WFPagePicker ID="portalpicker" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
 <asp:Button ID="btnbuscar" runat="server" />
-<asp:UpdateProgress ID="UpdateProgress1" runat="server" />
+<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
 <asp:UpdatePanel ID="updateform" runat="server" />
 <telerik:RadGrid ID="grdPoll" runat="server" AutoGenerateColumns="false"><MasterTableView><Columns>
 <telerik:GridBoundColumn DataField="Question" />

@@ -4,7 +4,7 @@
 <%@ Register Src="~/WFContent/Modules/Files/FileEdit.ascx" TagPrefix="uc" TagName="FileEdit" %>
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
 <WFC:EditorManager ID="EditorManager1" runat="server" />
-<telerik:RadTabStrip ID="configTabs" runat="server"><Tabs><telerik:RadTab ID="tabSettings" runat="server" /><telerik:RadTab ID="tabFiles" runat="server" /></Tabs></telerik:RadTabStrip>
+<telerik:RadTabStrip ID="configTabs" runat="server" MultiPageID="configPages"><Tabs><telerik:RadTab ID="tabSettings" runat="server" /><telerik:RadTab ID="tabFiles" runat="server" Value="files" /></Tabs></telerik:RadTabStrip>
 <telerik:RadMultiPage ID="configPages" runat="server">
 <telerik:RadPageView ID="pgSettings" runat="server">
 <asp:CheckBox ID="chkShowCreator" runat="server" />
@@ -26,7 +26,7 @@
 <telerik:RadPageView ID="pgFiles" runat="server">
 <uc:FileEdit ID="feEditor" runat="server" />
 <asp:GridView ID="grdFiles" runat="server" AutoGenerateColumns="false"><Columns>
-<asp:BoundField DataField="Name" />
+<asp:TemplateField><ItemTemplate><asp:LinkButton ID="lnkEditFile" runat="server" CommandName="EditFile" CommandArgument='<%# Eval("Id") %>' Text='<%# Eval("Name") %>' /></ItemTemplate></asp:TemplateField>
 <asp:BoundField DataField="Creation" />
 <asp:BoundField DataField="Creator" />
 <asp:BoundField DataField="Category" />

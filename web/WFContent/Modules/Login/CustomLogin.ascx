@@ -18,5 +18,5 @@
 <asp:CheckBox ID="chkremember" runat="server" />
 <asp:LinkButton ID="lnkRetrieve" runat="server" />
 <asp:Panel ID="pnReset" runat="server" />
-<asp:LinkButton ID="lnkReset" runat="server" />
+<asp:LinkButton ID="lnkReset" runat="server" OnClick="lnkReset_Click" />
 <asp:Button ID="btnok" runat="server" />

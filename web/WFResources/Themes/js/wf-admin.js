@@ -42,3 +42,10 @@ function Close(url) {
     if (url) (dialog ? dialog.BrowserWindow : window).location.href = url;
     if (dialog) dialog.close();
 }
+
+// Opens the edit dialog: at url (a module's edit page), or with no url at the page the EditDialog window names.
+function ShowNewForm(url, height, width) {
+    var dialog = radopen(url || null, 'EditDialog');
+    if (height && width) dialog.setSize(width, height);
+    return false;
+}

@@ -1,0 +1,71 @@
+Imports System.Text.RegularExpressions
+Imports System.Web
+Imports Xunit
+Imports Enc = DrataVia.Library.Encryption
+Imports Modules = DrataVia.ValdaRex.BaseModules.Management
+Imports ModuleValues = DrataVia.ValdaRex.BaseModules.ValueObjects
+
+Namespace Portal
+
+    ''' <summary>
+    ''' The content modules' administration screens (062 under WFAdmin/Modules), opened and posted back through
+    ''' their markup as the site compiles it (tests/Site.vb). Areas are made through their own screen, so that
+    ''' the site's pickers know them.
+    ''' </summary>
+    Public Class ContentScreensTests
+        Inherits UsersTest
+
+        <Fact>
+        Public Sub GalleriesListsTheGalleriesOfTheAreaPicked()
+            Dim b = AdminScreensTests.NewAdmin()
+            Dim area = AdminScreensTests.NewArea(b, AdminScreensTests.NewPortal(b))
+            Dim gallery As New ModuleValues.Gallery With {.AreaId = area.Id, .Description = "Trip", .Path = "trip"}
+            Modules.Gallery.Create(gallery)
+
+            ' the portal's areas are listed by name, the new one first
+            b.Open("WFAdmin/Modules/Gallery/Galleries.aspx").Change("ddlPortal", area.Portal.Id.ToString()).Click("btnbuscar")
+            Assert.Contains(">Trip<", Assert.Single(AdminScreensTests.Rows(b)))
+        End Sub
+
+        <Fact>
+        Public Sub PollListsThePollsOfTheAreaPicked()
+            Dim b = AdminScreensTests.NewAdmin()
+            Dim area = AdminScreensTests.NewArea(b, AdminScreensTests.NewPortal(b))
+            Dim poll As New ModuleValues.Poll With {.AreaId = area.Id, .Question = "Coffee or tea?", .Published = True, .GraphType = 1, .Image = "", .Message = "", .Voted = "", .Answers = New List(Of ModuleValues.PollAnswer)}
+            Modules.Poll.Create(poll)
+
+            b.Open("WFAdmin/Modules/Poll/Poll.aspx").Change("ddlPortal", area.Portal.Id.ToString()).Click("btnbuscar")
+            Assert.Contains("Coffee or tea?", Assert.Single(AdminScreensTests.Rows(b)))
+        End Sub
+
+        <Fact>
+        Public Sub NewsAdminListsTheSectionsAndTheNewsOfASection()
+            Dim section As New ModuleValues.Editoria With {.Nome = NewLogin("Section"), .Readers = "", .Editors = ""}
+            Modules.Editoria.Save(section)
+            Dim title As String = NewLogin("Headline")
+            Modules.Noticia.Save(New ModuleValues.Noticia With {.Titulo = title, .Subtitulo = "", .OlhoNoticia = "", .Fonte = "", .Conteudo = "Body", .ImgOlho = "", .ImgBanner = "", .Criacao = Now, .Readers = "", .Editorias = New List(Of ModuleValues.Editoria) From {section}})
+
+            Dim b = AdminScreensTests.NewAdmin().Open("WFAdmin/Modules/CentralNoticias/Editoria.aspx")
+            Assert.Single(AdminScreensTests.Rows(b), Function(r) r.Contains(">" & section.Nome & "<"))
+
+            b.Open("WFAdmin/Modules/CentralNoticias/Noticia.aspx").Set("ddlEditoriasSearch", section.Id.ToString()).Set("txtTitleSearch", title).Click("btnbuscar")
+            Assert.Contains(">" & title & "<", Assert.Single(AdminScreensTests.Rows(b)))
+        End Sub
+
+        <Fact>
+        Public Sub FilesConfigurationListsTheFolderFiles()
+            NewRequest()
+            Dim content As New DrataVia.ValdaRex.ValueObjects.Content With {.PageId = 1, .Published = True}
+            DrataVia.ValdaRex.Management.Content.Create(content)
+            DrataVia.DataMapper.DBContext.AddItem(New ModuleValues.WFFile With {.ContentId = content.Id, .Title = "Price list", .Filename = "prices.pdf", .Description = "", .Category = "", .Creator = "tester", .CreationDate = Now})
+
+            Dim b = AdminScreensTests.NewAdmin().Open("WFContent/Modules/Files/Files.aspx", "ID=" & HttpUtility.UrlEncode(Enc.EncNumber(content.Id)))
+            ' the files tab lists the folder's files
+            Dim tab = Regex.Match(b.Html, "__doPostBack\(&#39;([^&]*configTabs)&#39;,&#39;1&#39;\)")
+            b.PostBack(tab.Groups(1).Value, "1")
+            Assert.Contains(">Price list</a>", b.Html)
+        End Sub
+
+    End Class
+
+End Namespace
