@@ -43,9 +43,9 @@ Public Class SiteHost
     End Sub
 
     ''' <summary>Runs the page (or handler) at path with the query and, for a post, the form; returns what it answered.</summary>
-    Public Function Run(path As String, query As String, form As String, login As String, sessionId As String) As SiteAnswer
+    Public Function Run(path As String, query As String, form As String, login As String, sessionId As String, Optional contentType As String = Nothing, Optional body As Byte() = Nothing) As SiteAnswer
         Dim output As New StringWriter()
-        Dim context As New HttpContext(New SiteRequest(path, query, form, output))
+        Dim context As New HttpContext(New SiteRequest(path, query, form, output, contentType, body))
         context.ApplicationInstance = CType(Activator.CreateInstance(BuildManager.GetGlobalAsaxType()), HttpApplication)
         ' the application's own events of the request (PreSendRequestHeaders) read its context, as the pipeline sets it
         GetType(HttpApplication).GetField("context", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(context.ApplicationInstance, context)
@@ -59,17 +59,23 @@ Public Class SiteHost
         ' as in the site's request, Response.End (and Redirect) aborts the page
         GetType(HttpContext).GetMethod("BeginTimeoutPossible", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(context, Nothing)
         Try
-            ' the handler of the request, as the pipeline maps it
-            context.Handler = CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler)
-            context.Handler.ProcessRequest(context)
+            ' the handler of the request, as the pipeline maps it (a route's, else the page's)
+            context.Handler = RoutedHandler(context)
+            If context.Handler Is Nothing Then context.Handler = CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler)
+            If TypeOf context.Handler Is IHttpAsyncHandler Then
+                Dim async As IHttpAsyncHandler = CType(context.Handler, IHttpAsyncHandler)
+                async.EndProcessRequest(async.BeginProcessRequest(context, Nothing, Nothing))
+            Else
+                context.Handler.ProcessRequest(context)
+            End If
         Catch ex As Threading.ThreadAbortException
             Threading.Thread.ResetAbort()
         Catch ex As Exception
             answer.Error = ex.ToString()
         Finally
+            If answer.Error Is Nothing Then context.Response.Flush()
             HttpContext.Current = Nothing
         End Try
-        If answer.Error Is Nothing Then context.Response.Flush()
         answer.Status = If(answer.Error Is Nothing, context.Response.StatusCode, 500)
         answer.Location = context.Response.RedirectLocation
         answer.Html = output.ToString()
@@ -82,16 +88,37 @@ Public Class SiteHost
         sessions(sessionId)(key) = value
     End Sub
 
-    ''' <summary>A request as the web server hands it on: a GET, or a POST of a url-encoded form.</summary>
+    ''' <summary>The handler of the application's route (MVC, Web API) that the request's path takes, or Nothing (a page).</summary>
+    Private Shared Function RoutedHandler(context As HttpContext) As IHttpHandler
+        Dim wrapper As New HttpContextWrapper(context)
+        Dim route As Routing.RouteData = Routing.RouteTable.Routes.GetRouteData(wrapper)
+        If route Is Nothing OrElse TypeOf route.RouteHandler Is Routing.StopRoutingHandler Then Return Nothing
+        Return route.RouteHandler.GetHttpHandler(New Routing.RequestContext(wrapper, route))
+    End Function
+
+    ''' <summary>The class of the page or control that ASP.NET compiles from the virtual path as asked (as Page.LoadControl asks it).</summary>
+    Public Function CompiledClass(path As String) As String
+        HttpContext.Current = New HttpContext(New SiteRequest("default.aspx", "", Nothing, New StringWriter()))
+        Try
+            Return BuildManager.GetCompiledType(path).BaseType.FullName
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+    End Function
+
+    ''' <summary>A request as the web server hands it on: a GET, or a POST of a url-encoded form (or of a body of another type).</summary>
     Private Class SiteRequest
         Inherits SimpleWorkerRequest
 
         Private ReadOnly form As Byte()
+        Private ReadOnly contentType As String
         Public ReadOnly Done As New Threading.ManualResetEvent(False)
 
-        Public Sub New(page As String, query As String, form As String, output As TextWriter)
+        Public Sub New(page As String, query As String, form As String, output As TextWriter, Optional contentType As String = Nothing, Optional body As Byte() = Nothing)
             MyBase.New(page, query, output)
             If form IsNot Nothing Then Me.form = Text.Encoding.UTF8.GetBytes(form)
+            If body IsNot Nothing Then Me.form = body
+            Me.contentType = If(contentType, "application/x-www-form-urlencoded")
         End Sub
 
         Public Overrides Function GetHttpVerbName() As String
@@ -99,7 +126,7 @@ Public Class SiteHost
         End Function
 
         Public Overrides Function GetKnownRequestHeader(index As Integer) As String
-            If form IsNot Nothing AndAlso index = HeaderContentType Then Return "application/x-www-form-urlencoded"
+            If form IsNot Nothing AndAlso index = HeaderContentType Then Return contentType
             If form IsNot Nothing AndAlso index = HeaderContentLength Then Return form.Length.ToString()
             Return MyBase.GetKnownRequestHeader(index)
         End Function
@@ -137,6 +164,7 @@ Public Class Browser
     Private ReadOnly login As String
     Private ReadOnly sessionId As String = Guid.NewGuid().ToString("N").Substring(0, 24)
     Private ReadOnly fields As New List(Of KeyValuePair(Of String, String))
+    Private ReadOnly files As New List(Of KeyValuePair(Of String, String))
     Public Property Path As String
     Public Property Query As String
     Public Property Answer As SiteAnswer
@@ -180,6 +208,12 @@ Public Class Browser
         Return Me
     End Function
 
+    ''' <summary>Chooses a file (a path on disk) for a file field, found by the end of its name, for the next post-back.</summary>
+    Public Function Upload(id As String, fileName As String) As Browser
+        files.Add(New KeyValuePair(Of String, String)(FieldName(id), fileName))
+        Return Me
+    End Function
+
     ''' <summary>Unchecks a check box (a browser then sends nothing for it).</summary>
     Public Function Uncheck(id As String) As Browser
         Dim name As String = FieldName(id)
@@ -212,6 +246,13 @@ Public Class Browser
         Return Send({"__EVENTTARGET=" & target, "__EVENTARGUMENT=" & argument})
     End Function
 
+    ''' <summary>Calls a service of the site as a page's script does: a GET, or a POST of the JSON body; returns its answer.</summary>
+    Public Function Service(path As String, Optional json As String = Nothing) As String
+        Dim answer As SiteAnswer = SiteHost.Current.Run(path, "", json, login, sessionId, "application/json")
+        If answer.Error IsNot Nothing Then Throw New InvalidOperationException(path & " failed: " & answer.Error)
+        Return answer.Html
+    End Function
+
     ''' <summary>The value the page's form holds for a field, found by the end of its name.</summary>
     Public Function Field(id As String) As String
         Dim name As String = FieldName(id)
@@ -235,10 +276,38 @@ Public Class Browser
             Next
             form = String.Join("&", pairs)
         End If
-        Answer = SiteHost.Current.Run(Path, Query, form, login, sessionId)
+        If files.Count > 0 Then
+            Answer = SiteHost.Current.Run(Path, Query, Nothing, login, sessionId, "multipart/form-data; boundary=SiteFormBoundary", Multipart(extra))
+            files.Clear()
+        Else
+            Answer = SiteHost.Current.Run(Path, Query, form, login, sessionId)
+        End If
         If Answer.Error IsNot Nothing Then Throw New InvalidOperationException(Path & " failed: " & Answer.Error)
         ReadFields()
         Return Me
+    End Function
+
+    ''' <summary>The form with its files, as a browser sends a form with a file field (multipart).</summary>
+    Private Function Multipart(extra As String()) As Byte()
+        Dim body As New MemoryStream()
+        Dim write = Sub(part As String)
+                        Dim bytes = System.Text.Encoding.UTF8.GetBytes(part)
+                        body.Write(bytes, 0, bytes.Length)
+                    End Sub
+        Dim pairs = fields.Where(Function(f) f.Key <> "__EVENTTARGET" AndAlso f.Key <> "__EVENTARGUMENT").ToList()
+        pairs.AddRange(extra.Select(Function(pair) New KeyValuePair(Of String, String)(pair.Substring(0, pair.IndexOf("="c)), pair.Substring(pair.IndexOf("="c) + 1))))
+        For Each pair In pairs
+            write("--SiteFormBoundary" & vbCrLf & "Content-Disposition: form-data; name=""" & pair.Key & """" & vbCrLf & vbCrLf & pair.Value & vbCrLf)
+        Next
+        For Each file In files
+            write("--SiteFormBoundary" & vbCrLf & "Content-Disposition: form-data; name=""" & file.Key & """; filename=""" & IO.Path.GetFileName(file.Value) & """" & vbCrLf &
+                  "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+            Dim content = IO.File.ReadAllBytes(file.Value)
+            body.Write(content, 0, content.Length)
+            write(vbCrLf)
+        Next
+        write("--SiteFormBoundary--" & vbCrLf)
+        Return body.ToArray()
     End Function
 
     ''' <summary>The fields a browser would send with the page's form: inputs, checked boxes, selected options, text areas.</summary>

@@ -41,6 +41,7 @@ Public Class Global_asax
 
     Protected Overrides Sub OnStart(sender As Object, e As System.EventArgs)
         MyBase.OnStart(sender, e)
+        System.Web.Hosting.HostingEnvironment.RegisterVirtualPathProvider(New CaseInsensitivePathProvider())
         RedefineRequestProtocolSecurityLevels()
         Call New LoadAPI().Load()
         RegisterRoutes(RouteTable.Routes)

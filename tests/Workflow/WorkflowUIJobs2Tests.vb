@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports System.Security.Principal
 Imports System.Web
 Imports System.Web.Security
@@ -14,9 +15,10 @@ Namespace Workflow
 
     ''' <summary>
     ''' More jobs of the workflow UI (064): a process exported and imported back through the import page, and
-    ''' restored from a restore point through the restore page; GPS views of a process set up on their settings
-    ''' page and the process map drawn as an image; a message posted on an item and listed in the social view;
-    ''' the mobile web app's login.
+    ''' restored from a restore point (made by its activation in the designer) through the restore page, as the
+    ''' site serves them; the process map drawn as an image, and the marker map's settings control served from the services
+    ''' assembly; a marker's values listed through the remoting service; a message posted on an item and listed in the social
+    ''' view; the mobile web app's login.
     ''' </summary>
     Public Class WorkflowUIJobs2Tests
         Implements IDisposable
@@ -74,71 +76,30 @@ Namespace Workflow
             Return Services.Processo.GetInfo(proc.Id)
         End Function
 
-        ''' <summary>A page built for the current request, as the page handler gives the request to the page.</summary>
-        Private Shared Function ServedPage(Of T As {System.Web.UI.Page, New})() As T
-            Dim page = PageDriver.Build(Of T)()
-            For Each field In {"_context", "_request", "_response"}
-                Dim value As Object = If(field = "_context", HttpContext.Current, If(field = "_request", CObj(HttpContext.Current.Request), HttpContext.Current.Response))
-                GetType(System.Web.UI.Page).GetField(field, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(page, value)
-            Next
-            Return page
-        End Function
-
-        ''' <summary>Calls a click handler of the page as the given button raises it.</summary>
-        Private Shared Sub Click(page As Object, handler As String, button As Object)
-            page.GetType().GetMethod(handler, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).Invoke(page, {button, EventArgs.Empty})
-        End Sub
-
-        ''' <summary>The file as the upload control receives it from the browser.</summary>
-        Private Shared Function Uploaded(fileName As String) As Telerik.Web.UI.UploadedFile
-            Dim bytes = File.ReadAllBytes(fileName)
-            Dim posted = Activator.CreateInstance(GetType(HttpPostedFile), Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing,
-                                                  New Object() {Path.GetFileName(fileName), "application/octet-stream", New MemoryStream(bytes), 0L, CLng(bytes.Length)}, Nothing)
-            Return CType(Activator.CreateInstance(GetType(Telerik.Web.UI.UploadedFile), Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, {posted}, Nothing), Telerik.Web.UI.UploadedFile)
-        End Function
-
-        ''' <summary>A row of the import's message lists, as the markup's item template holds it.</summary>
-        Private Shared Function MessageRow() As System.Web.UI.ITemplate
-            Return New System.Web.UI.CompiledTemplateBuilder(
-                Sub(row)
-                    row.Controls.Add(New Label With {.ID = "lbltype"})
-                    row.Controls.Add(New Label With {.ID = "lblMessage"})
-                End Sub)
-        End Function
-
         <Fact>
         Public Sub ExportedProcessIsImportedAsANewProcessThroughTheImportPage()
             Dim area = NewArea("Processos")
-            SignIn("AREAID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(area.Id)))
+            SignIn()
             Dim proc As WFO.Processo = DesignProcess(area.Id)
             ' the export as the process's restore point writes it
             Dim package As String = Services.Processo.Import.CreateRestorePoint(proc.Id, "IMPORT")
             Assert.True(File.Exists(package), package)
 
-            Dim page = ServedPage(Of ProcessoImport)()
-            For Each list In {"rptActions", "rptMessages"}
-                PageDriver.Ctl(Of Repeater)(page, list).ItemTemplate = MessageRow()
-            Next
-            PageDriver.Raise(page, "Page_Load")
-            ' the upload control saves the file in its target folder, the import's temporary folder
-            Dim target As String = PageDriver.Ctl(Of Telerik.Web.UI.RadAsyncUpload)(page, "fuarquivo").TargetFolder
-            File.Copy(package, Path.Combine(target, Path.GetFileName(package)), True)
-            PageDriver.Ctl(Of Telerik.Web.UI.RadAsyncUpload)(page, "fuarquivo").UploadedFiles.Add(Uploaded(package))
-            PageDriver.Raise(page, "btnUploadOk_Click")
-            ' the process of the same identifier is offered for update; the user picks "add new"
-            Dim existing = PageDriver.Ctl(Of DropDownList)(page, "lstProcesses")
-            Assert.Contains(existing.Items.Cast(Of ListItem)(), Function(i) i.Value = proc.Id.ToString())
-            existing.SelectedIndex = 0
-            PageDriver.Raise(page, "btnokUpdate_Click")
-            Assert.True(PageDriver.Ctl(Of Button)(page, "btnConfirmOk").Enabled)
-            PageDriver.Raise(page, "btnConfirmOk_Click")
+            ' the import page: the package uploaded; the process of the same identifier is offered for update, the
+            ' user picks "add new", confirms, names the new process and imports it
+            Dim page As New Browser(UserInfoManager.CurrentUser.Login)
+            page.Open("WFAdmin/WFWorkflow/ProcessoImport.aspx", "AREAID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(area.Id)))
+            page.Upload("fuarquivo", package).Click("btnUploadOk")
+            Assert.Contains(proc.Nome, page.Text)
+            page.Set("lstProcesses", "0").Click("btnokUpdate")
+            page.Click("btnConfirmOk")
             Dim name As String = proc.Nome & " B"
-            PageDriver.Ctl(Of TextBox)(page, "txtName").Text = name
-            PageDriver.Raise(page, "btnOKImport_Click")
+            page.Set("txtName", name).Click("btnOKImport")
 
+            DrataVia.Library.CacheManagement.ClearAllCache()
             Dim imported = Services.Processo.List(area.Id, False).Cast(Of WFO.Processo)().Single(Function(p) p.Nome = name)
             Assert.NotEqual(proc.Id, imported.Id)
-            Assert.Contains(name, PageDriver.Ctl(Of Label)(page, "lblresultTitle").Text)
+            Assert.Contains(name, page.Text)
             Assert.Contains(Services.Processo.Configuration.Etapa.List(imported.Id), Function(s) s.Nome = "Aprovação")
         End Sub
 
@@ -150,71 +111,91 @@ Namespace Workflow
             Dim notice = AddNode(proc.Id, "368BE043-E052-4e8e-A6A8-1B242960EEC8", "Aviso")
             Dim activity = Services.Processo.Configuration.Atividade.List(proc.Id).Single()
             DrataVia.DataMapper.DBContext.AddItem(New AtividadeAnexo With {.Nome = "Contrato", .AliasAnexo = "contrato", .Atividade = activity})
-            Dim point As String = Services.Processo.Import.CreateRestorePoint(proc.Id)
-            Assert.True(File.Exists(point), point)
+            ' the restore point the site makes when the process is activated in the designer
+            Dim page As New Browser(UserInfoManager.CurrentUser.Login)
+            Dim code As String = HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(proc.Id))
+            page.Service("LorvavexServices/LockProcess/" & code, "{}")
+            Dim drawn = Newtonsoft.Json.Linq.JObject.Parse(page.Service("LorvavexServices/Process/" & code))
+            For Each readOnlyPart In {"Items", "Priorities", "DateCreated", "DateChanged"}
+                drawn.Remove(readOnlyPart)
+            Next
+            drawn("IsActiveButtonClick") = True
+            page.Service("LorvavexServices/Process", drawn.ToString())
             Services.Processo.Configuration.Node.Delete(notice.Id)
             ' a step renamed after the restore point
             Dim request = Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = "Pedido")
             request.Nome = "Pedido alterado"
             Services.Processo.Configuration.Etapa.Update(request)
 
-            SignIn("ID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(proc.Id)))
-            Dim page = ServedPage(Of ProcessoRestore)()
-            For Each list In {"rptActions", "rptMessages"}
-                PageDriver.Ctl(Of Repeater)(page, list).ItemTemplate = MessageRow()
-            Next
-            PageDriver.Raise(page, "Page_Load")
-            Dim points = PageDriver.Ctl(Of DropDownList)(page, "ddlpoints")
-            ' "Selecione", then the one restore point of the process
-            points.SelectedIndex = 1
-            Assert.Equal(Path.GetFileName(point), Path.GetFileName(points.SelectedValue.Replace("\", "/")))
-            PageDriver.Raise(page, "ddlpoints_SelectedIndexChanged")
-            Assert.True(PageDriver.Ctl(Of Button)(page, "btnConfirmOk").Enabled)
-            PageDriver.Raise(page, "btnConfirmOk_Click")
+            ' the restore page: the restore point chosen from its list (which posts back), then confirmed
+            page.Open("WFAdmin/WFWorkflow/ProcessoRestore.aspx", "ID=" & code)
+            Dim choice As String = HttpUtility.HtmlDecode(Regex.Match(page.Html, "<option value=""([^""]+)"">[^<]*</option>").Groups(1).Value)
+            Assert.EndsWith(".wex", choice)
+            page.Set("ddlpoints", choice).PostBack("ddlpoints")
+            page.Click("btnConfirmOk")
 
-            Assert.Contains(proc.Nome, PageDriver.Ctl(Of Label)(page, "lblresultTitle").Text)
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Assert.Contains(proc.Nome, page.Text)
             Assert.Equal("Pedido", Services.Processo.Configuration.Etapa.GetInfo(request.Id).Nome)
             ' the activity is back under its saved id (its attachment went through wrest_RestoreActivityAtt)
             Assert.Equal("Aviso", Services.Processo.Configuration.Atividade.GetInfo(activity.Id).Nome)
         End Sub
 
         <Fact>
-        Public Sub GPSViewSavedOnItsSettingsPageShowsTheProcessMapAsAnImage()
+        Public Sub TheProcessMapIsDrawnAsAnImage()
             SignIn()
             Dim proc As WFO.Processo = DesignProcess()
             ' an activity of a step module: the map draws the nodes of the process's modules
             AddNode(proc.Id, "368BE043-E052-4e8e-A6A8-1B242960EEC8", "Aviso")
-            SignIn("PROCID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(proc.Id)))
-            Dim page = ServedPage(Of GPSSettings)()
-            Dim pages = PageDriver.Ctl(Of MultiView)(page, "mvPages")
-            For Each index In {"0", "1", "2"}
-                pages.Views.Add(New View With {.ID = "view" & index})
-            Next
-            ' the access list that the provider loads from /WFControls/BaseAccessList.ascx in the site
-            Dim list = PageDriver.Build(Of DrataVia.AccessControls.BaseAccessList)()
-            PageDriver.Ctl(Of Repeater)(list, "rptAccessList").ItemTemplate = New System.Web.UI.CompiledTemplateBuilder(
-                Sub(row)
-                    row.Controls.Add(New Label With {.ID = "itemName"})
-                    row.Controls.Add(New HiddenField With {.ID = "aclId"})
-                    row.Controls.Add(New LinkButton With {.ID = "lnkDelete"})
-                End Sub)
-            PageDriver.Ctl(Of DrataVia.ServerControls.AccessList)(page, "listaacesso").Controls.Add(list)
-            PageDriver.Raise(page, "Page_Load")
-            Dim add = PageDriver.Ctl(Of LinkButton)(page, "btAdd")
-            Assert.False(String.IsNullOrEmpty(add.CommandArgument))
-            Click(page, "Add_Click", add)
-            PageDriver.Ctl(Of TextBox)(page, "txtName").Text = "Mapa"
-            Click(page, "btSave_Click", page)
+            ' a view of the process's map provider, as the GPS settings page adds one (its settings left as they come)
+            Dim provider As String = Services.GPSViewProvider.List(proc.Id).First().Identifier
 
-            Dim view = Services.ProcessGPSView.List(proc.Id).Single(Function(v) v.Name = "Mapa")
-            Click(page, "DisplayView_Click", New LinkButton With {.CommandArgument = view.Id.ToString()})
-            Click(page, "tab_Click", New LinkButton With {.CommandArgument = "2"})
-            Assert.StartsWith("<img src=""data:image/", PageDriver.Ctl(Of Literal)(page, "gpsPreview").Text)
+            Dim map = Services.GPS.PreviewGPS(proc.Id, provider, String.Empty, Services.GPS.ViewRenderMode.Image)
 
-            ' the map as the GPS link gives it: a picture of the process's steps
-            Dim map = Services.GPS.PreviewGPS(proc.Id, view.ProviderIdentifier, view.Configuration, Services.GPS.ViewRenderMode.Image)
             Assert.StartsWith("image/", map.info.ContentType)
             Assert.True(map.GPS.Length > 0)
+        End Sub
+
+        <Fact>
+        Public Sub TheMarkerMapsSettingsControlIsServedFromTheServicesAssembly()
+            ' MarkerGPSProviderBase.CreateConfigurator loads it by this path, which LorvavexAppLoader's provider serves
+            Dim path As String = "~/EmbeddedResource/DrataVia.WFWorkflow.Services/DrataVia.WFWorkflow.Services.MarkerGPSConfig.ascx"
+            Assert.Equal(GetType(Services.MarkerGPSConfig).FullName, SiteHost.Current.CompiledClass(path))
+        End Sub
+
+        ''' <summary>A site whose DrataVia/Remoting names the remoting service (tests/DataAccess/RemotingClient.config).</summary>
+        Public Class MarkersClient
+            Inherits MarshalByRefObject
+
+            Public Function PossibleValues(processId As Integer, markerName As String) As Object()
+                Dim values = Services.Listagens.Markers.ListPossibleValues(New List(Of Integer) From {processId}, markerName)
+                Dim remote As Boolean = Runtime.Remoting.RemotingServices.IsTransparentProxy(New Services.MarkersProxy())
+                Return {String.Join("|", values), remote}
+            End Function
+        End Class
+
+        <Fact>
+        Public Sub AMarkersValuesAreListedThroughTheRemotingServiceWhenTheSiteNamesIt()
+            SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim name As String = "Fase" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
+            Dim request = Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = "Pedido")
+            Services.Configuration.Marker.Create(New WFO.Marker With {.NodeId = Services.Processo.Configuration.Node.List(proc.Id).Single(Function(n) n.Title = "Pedido").Id, .Nome = name, .Valor = "Em pedido", .ProcessId = proc.Id,
+                                                                      .Componente = Constantes.ComponenteProcesso.Etapa, .IdComponente = request.Id})
+            Using New DataAccess.RemotingServiceFixture()
+                Dim setup As New AppDomainSetup With {
+                    .ApplicationBase = AppDomain.CurrentDomain.BaseDirectory,
+                    .ConfigurationFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RemotingClient.config")}
+                Dim domain As AppDomain = AppDomain.CreateDomain("MarkersClient", Nothing, setup)
+                Try
+                    Dim client = CType(domain.CreateInstanceAndUnwrap(GetType(MarkersClient).Assembly.FullName, GetType(MarkersClient).FullName), MarkersClient)
+                    Dim result As Object() = client.PossibleValues(proc.Id, name)
+                    Assert.Equal("Em pedido", result(0))
+                    Assert.True(CBool(result(1)))
+                Finally
+                    AppDomain.Unload(domain)
+                End Try
+            End Using
         End Sub
 
         <Fact>

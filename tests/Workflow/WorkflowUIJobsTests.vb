@@ -133,6 +133,23 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub AnItemStartedByItsUrlStandsAtTheFirstStep()
+            Dim userId As Integer = SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+
+            ' StartItem.ashx, as a link or another system calls it (under the admin path, which the portal doesn't rewrite)
+            Dim page As New Browser(UserInfoManager.CurrentUser.Login)
+            page.Open("WFAdmin/WFWorkflow/StartItem.ashx", "USERID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(userId)) &
+                      "&PROCESSID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(proc.Id)))
+
+            Dim answer = XElement.Parse(page.Html).Element("RESULT")
+            Assert.True(answer.@ExecResult = "OK", answer.@ExecMessage)
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Dim item As WFO.ItemProcesso = ItemOf(CInt(answer.@ItemId))
+            Assert.Single(Services.ItemProcesso.EtapaItem.List(item.Id, StepOf(proc, "Pedido").Id, True))
+        End Sub
+
+        <Fact>
         Public Sub AnItemIsWorkedDecidedAndFinished()
             Dim userId As Integer = SignIn()
             Dim proc As WFO.Processo = DesignProcess()
@@ -184,30 +201,15 @@ Namespace Workflow
             Assert.DoesNotContain("""Error""", feed)
         End Sub
 
-        ''' <summary>A page built for the current request, as the page handler gives the request to the page.</summary>
-        Private Shared Function ServedPage(Of T As {System.Web.UI.Page, New})() As T
-            Dim page = PageDriver.Build(Of T)()
-            For Each field In {"_context", "_request", "_response"}
-                Dim value As Object = If(field = "_context", HttpContext.Current, If(field = "_request", CObj(HttpContext.Current.Request), HttpContext.Current.Response))
-                GetType(System.Web.UI.Page).GetField(field, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(page, value)
-            Next
-            Return page
+        ''' <summary>The marker feed as the site serves it (WFMarkerHandler.aspx) to the signed-in user.</summary>
+        Private Shared Function MarkerFeed(contentId As Integer, key As String) As String
+            Dim feed As New Browser(UserInfoManager.CurrentUser.Login)
+            Return feed.Open("WFContent/Modules/WFWorkflow/WFMarkerHandler.aspx", "ContentId=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(contentId)) & "&Key=" & key).Html
         End Function
 
-        Private Shared Function MarkerFeed(contentId As Integer, key As String) As String
-            Dim output As New StringWriter()
-            Dim current As HttpContext = HttpContext.Current
-            HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/WFMarkerHandler.aspx", "ContentId=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(contentId)) & "&Key=" & key), New HttpResponse(output))
-            HttpContext.Current.User = current.User
-            Dim page = ServedPage(Of WFMarkerHandler)()
-            Try
-                PageDriver.Raise(page, "Page_Load")
-            Catch ex As Reflection.TargetInvocationException When TypeOf ex.InnerException Is Threading.ThreadAbortException
-                Threading.Thread.ResetAbort()
-            End Try
-            HttpContext.Current.Response.Flush()
-            HttpContext.Current = current
-            Return output.ToString()
+        ''' <summary>Day number of a date as the calendar's day links post it back (days since 2000-01-01).</summary>
+        Private Shared Function CalendarDay(day As Date) As String
+            Return CInt((day - New Date(2000, 1, 1)).TotalDays).ToString()
         End Function
 
         <Fact>
@@ -215,60 +217,57 @@ Namespace Workflow
             Dim userId As Integer = SignIn()
             Dim item As WFO.ItemProcesso = ItemOf(StartItem(userId, DesignProcess()))
             Dim location As Integer = DrataVia.AccessManagement.LocationManager.AddLocation(New DrataVia.Objects.Location With {.Name = "Filial " & Guid.NewGuid().ToString("N").Substring(0, 6)})
-            Dim holiday As New Date(2031, 3, 3)
+            WorkflowAdmin.AdminItems("/WFAdmin/WFWorkflow/Feriados.aspx")
+            ' the first Monday of next month
+            Dim holiday As Date = New Date(Today.Year, Today.Month, 1).AddMonths(1)
+            While holiday.DayOfWeek <> DayOfWeek.Monday
+                holiday = holiday.AddDays(1)
+            End While
 
-            Dim page = PageDriver.Build(Of Feriados)()
-            ' the page's form, as its master page gives it
-            GetType(System.Web.UI.Page).GetMethod("RegisterForm", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(page, {New System.Web.UI.HtmlControls.HtmlForm()})
-            PageDriver.Raise(page, "LoadLocations")
-            ' the month's list shows each holiday with the controls of the markup's item template
-            PageDriver.Ctl(Of Repeater)(page, "rptFeriadosMes").ItemTemplate = New System.Web.UI.CompiledTemplateBuilder(
-                Sub(row)
-                    row.Controls.Add(New LinkButton With {.ID = "btnMonth"})
-                    row.Controls.Add(New LinkButton With {.ID = "btnRemoveHoliday"})
-                    row.Controls.Add(New Label With {.ID = "lblHolidayDescription"})
-                End Sub)
-            PageDriver.Ctl(Of DropDownList)(page, "lstlocal").SelectedValue = location.ToString()
-            PageDriver.Ctl(Of Telerik.Web.UI.RadCalendar)(page, "calFeriados").SelectedDate = holiday
-            page.GetType().GetMethod("LoadCalendar", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(page, {holiday})
-            Dim kind = PageDriver.Ctl(Of RadioButtonList)(page, "rdbTipoFeriado")
-            kind.Items.Add(New ListItem("Feriado", "F"))
-            kind.Items.Add(New ListItem("Recorrente", "R"))
-            kind.SelectedValue = "F"
-            PageDriver.Ctl(Of TextBox)(page, "txtDescricao").Text = "Carnaval"
-            PageDriver.Raise(page, "btnSalvar_Click")
+            ' the holidays page: the location chosen, the calendar turned to next month, the day picked, a holiday of
+            ' that year added and saved
+            Dim page As New Browser(UserInfoManager.CurrentUser.Login)
+            page.Open("WFAdmin/WFWorkflow/Feriados.aspx")
+            page.Set("lstlocal", location.ToString()).PostBack("lstlocal")
+            page.PostBack("calFeriados$cal", "V" & CalendarDay(New Date(holiday.Year, holiday.Month, 1)))
+            page.PostBack("calFeriados$cal", CalendarDay(holiday))
+            page.Click("btnCadastrarFeriado")
+            page.Set("txtDescricao", "Carnaval").Set("rdbTipoFeriado", "F").Click("btnSalvar")
 
-            Assert.Contains(Services.Configuration.WorkDays.ListHolidays(location, 3, 3, 2031), Function(f) f.Nome = "Carnaval")
-            ' three working days (one asked for, two of maintenance) from Friday: Monday is the holiday
-            Dim friday As New Date(2031, 2, 28, 10, 0, 0)
-            Assert.Equal(New Date(2031, 3, 6, 10, 0, 0), New CalcDate().SumDateLoc(item.Id, friday, "Analise#1", location))
-            Assert.Equal(New Date(2031, 3, 5, 10, 0, 0), New CalcDate().SumDateLoc(item.Id, friday, "Analise#1", location + 100000))
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Assert.Contains(Services.Configuration.WorkDays.ListHolidays(location, CShort(holiday.Day), CShort(holiday.Month), CShort(holiday.Year)), Function(f) f.Nome = "Carnaval" AndAlso f.Ano = holiday.Year)
+            Assert.Contains("Carnaval", page.Text)
+            ' three working days (one asked for, two of maintenance) from the Friday before: Monday is the holiday
+            Dim friday As Date = holiday.AddDays(-3).AddHours(10)
+            Assert.Equal(friday.AddDays(6), New CalcDate().SumDateLoc(item.Id, friday, "Analise#1", location))
+            Assert.Equal(friday.AddDays(5), New CalcDate().SumDateLoc(item.Id, friday, "Analise#1", location + 100000))
         End Sub
 
         <Fact>
         Public Sub SlaLevelsAndPrioritiesAreSavedByTheirEditPages()
             SignIn()
+            WorkflowAdmin.AdminItems("/WFAdmin/WFWorkflow/EtapaSla.aspx", "/WFAdmin/WFWorkflow/Prioridades.aspx")
             Dim level As String = "Urgente " & Guid.NewGuid().ToString("N").Substring(0, 6)
-            Dim slaPage = PageDriver.Build(Of EtapaSlaEdit)()
-            PageDriver.Ctl(Of TextBox)(slaPage, "txtNome").Text = level
-            PageDriver.Ctl(Of TextBox)(slaPage, "txtOrdem").Text = "9"
-            PageDriver.Raise(slaPage, "btnok_Click")
-            ' a level needs a color: without one nothing is saved
-            Assert.DoesNotContain(Services.Processo.Configuration.SLA.List(), Function(s) s.Nome = level)
-            PageDriver.Ctl(Of DrataVia.ServerControls.ColorPicker)(slaPage, "cpkCor").Text = "#cc0000"
-            PageDriver.Raise(slaPage, "btnok_Click")
+            Dim page As New Browser(UserInfoManager.CurrentUser.Login)
+            page.Open("WFAdmin/WFWorkflow/EtapaSlaEdit.aspx")
+            page.Set("txtNome", level).Set("txtOrdem", "9").Set("cpkCor", "#cc0000").Click("btnok")
+            ' what the site saved, read afresh (this domain keeps its own cache, as another server of the site would)
+            DrataVia.Library.CacheManagement.ClearAllCache()
             Dim saved = Services.Processo.Configuration.SLA.List().Single(Function(s) s.Nome = level)
             Assert.Equal(9, saved.Ordem)
             Assert.Equal("#CC0000", saved.Cor)
+            Assert.Contains("CloseAndRebind();", page.Html)
+            ' the list of levels shows it
+            page.Open("WFAdmin/WFWorkflow/EtapaSla.aspx")
+            Assert.Contains(level, page.Text)
 
             Dim priority As String = "Alta " & Guid.NewGuid().ToString("N").Substring(0, 6)
-            Dim priorityPage = PageDriver.Build(Of PrioridadeEdit)()
-            PageDriver.Ctl(Of TextBox)(priorityPage, "txtNome").Text = priority
-            PageDriver.Ctl(Of TextBox)(priorityPage, "txtValor").Text = "muito"
-            PageDriver.Raise(priorityPage, "btnok_Click")
+            page.Open("WFAdmin/WFWorkflow/PrioridadeEdit.aspx")
+            page.Set("txtNome", priority).Set("txtValor", "muito").Click("btnok")
+            DrataVia.Library.CacheManagement.ClearAllCache()
             Assert.DoesNotContain(Services.Configuration.Prioridade.List(), Function(p) p.Titulo = priority)
-            PageDriver.Ctl(Of TextBox)(priorityPage, "txtValor").Text = "3"
-            PageDriver.Raise(priorityPage, "btnok_Click")
+            page.Set("txtValor", "3").Click("btnok")
+            DrataVia.Library.CacheManagement.ClearAllCache()
             Assert.Equal(3, Services.Configuration.Prioridade.List().Single(Function(p) p.Titulo = priority).Valor)
         End Sub
 

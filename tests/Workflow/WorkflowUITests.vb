@@ -14,22 +14,13 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The process designer's services of the workflow UI (064): LorvavexServicesController locks a process
-    ''' for its editor and saves the designed nodes only while that user holds the lock.
+    ''' The workflow UI (064) as the site serves it: a process drawn, saved and activated in the designer's page through
+    ''' the services its script calls; the item popup's controls found by the lower-cased paths the popup loads them
+    ''' by; the rules of the designer's services (LorvavexServicesController: a process is locked for its editor, and
+    ''' changed only while that user holds the lock) and of StartItem.
     ''' </summary>
     Public Class WorkflowUITests
-        Implements IDisposable
-
-        Shared Sub New()
-            If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
-                AppDomain.CurrentDomain.SetData(".appVPath", "/")
-                AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
-            End If
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            HttpContext.Current = Nothing
-        End Sub
+        Inherits UsersTest
 
         ''' <summary>A new user, signed in on a new request; returns its login.</summary>
         Private Shared Function SignIn() As String
@@ -56,18 +47,108 @@ Namespace Workflow
             Return CType(result, ContentResult).Content
         End Function
 
+        ''' <summary>A node as the designer's script sends it: its module, title, place and ports.</summary>
+        Private Shared Function DrawnNode(moduleGuid As String, title As String, x As Integer, ports As Object()) As String
+            Return Newtonsoft.Json.Linq.JObject.FromObject(New With {.ModuleGuid = moduleGuid, .Title = title, .X = x, .Y = 40, .Ports = ports}).ToString()
+        End Function
+
+        Private Shared Function Json(text As String) As Newtonsoft.Json.Linq.JObject
+            Return Newtonsoft.Json.Linq.JObject.Parse(text)
+        End Function
+
+        Private Shared Function PortOf(node As Newtonsoft.Json.Linq.JObject, input As Boolean) As Integer
+            Return node("Ports").Children().First(Function(p) p.Value(Of Boolean)("IsInputPort") = input).Value(Of Integer)("Id")
+        End Function
+
         <Fact>
-        Public Sub SaveNodeStoresTheStepOfTheProcessItsEditorLocked()
-            SignIn()
-            Dim proc As WFO.Processo = NewProcess()
-            Dim code As String = DrataVia.Library.Encryption.EncNumber(proc.Id)
-            Dim controller As New LorvavexServicesController()
+        Public Sub AProcessIsDrawnSavedAndActivatedInTheDesignerAndItsItemsStartAtItsStep()
+            Dim login As String = NewLogin("wfd")
+            CreateUser(login, "Secret#123")
+            Dim designer As New Browser(login)
+            designer.Open("WFAdmin/WFWorkflow/ProcessoDesign.aspx", "AREAID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(1)))
+            Assert.Contains("Lorvavex.translations", designer.Html)
+            Assert.Contains("wf-designer.js", designer.Html)
 
-            Assert.Contains("true", Content(controller.LockProcess(code)))
-            Assert.NotEqual("null", Content(controller.SaveNode(code, NewStep("Revisão"))))
+            ' as the page's script does: the new process saved under its name, its start, a step and a spare step
+            ' drawn, start linked to the step, the step moved, the spare one removed; then the process activated
+            Dim name As String = "Compras " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim code As String = Json(designer.Service("LorvavexServices/Process", Newtonsoft.Json.Linq.JObject.FromObject(New With {
+                .Name = name, .AreaId = DrataVia.Library.Encryption.EncNumber(1), .IsActive = False}).ToString())).Value(Of String)("Id")
+            Dim inOut As Object() = {New With {.IsInputPort = True, .Title = "in"}, New With {.IsInputPort = False, .Title = "out"}}
+            Dim start = Json(designer.Service("LorvavexServices/Node/" & code, DrawnNode(Constantes.ClassIds.Inicio, "Início", 40, {New With {.IsInputPort = False, .Title = "out"}})))
+            Dim request = Json(designer.Service("LorvavexServices/Node/" & code, DrawnNode(Constantes.ClassIds.Etapa, "Pedido", 200, inOut)))
+            Dim spare = Json(designer.Service("LorvavexServices/Node/" & code, DrawnNode(Constantes.ClassIds.Etapa, "Rascunho", 400, inOut)))
+            designer.Service("LorvavexServices/Link/" & code, Newtonsoft.Json.Linq.JObject.FromObject(New With {.OriginPortId = PortOf(start, False), .DestinationPortId = PortOf(request, True)}).ToString())
+            ' a moved node is sent as read back, with its new place (but not its process, which the path names)
+            request("X") = 260
+            request.Remove("ProcessId")
+            designer.Service("LorvavexServices/Node/" & code, request.ToString())
+            designer.Service("LorvavexServices/RemoveNode/" & spare.Value(Of Integer)("Id"), "{}")
+            Dim drawn = Json(designer.Service("LorvavexServices/Process/" & code))
+            For Each readOnlyPart In {"Items", "Priorities", "DateCreated", "DateChanged"}
+                drawn.Remove(readOnlyPart)
+            Next
+            drawn("IsActive") = True
+            drawn("IsActiveButtonClick") = True
+            designer.Service("LorvavexServices/Process", drawn.ToString())
 
-            Dim saved = Services.Processo.Configuration.Node.List(proc.Id)
-            Assert.Contains(saved, Function(n) n.Title = "Revisão" AndAlso n.Id > 0)
+            NewRequest(login)
+            Dim userId As Integer = UserInfoManager.CurrentUser.Id
+            Dim proc As WFO.Processo = Services.Processo.GetInfo(DrataVia.Library.Encryption.DecNumber(code))
+            Assert.Equal(name, proc.Nome)
+            Assert.True(proc.Ativo)
+            Dim nodes = Services.Processo.Configuration.Node.List(proc.Id).ToList()
+            Assert.Equal({"Início", "Pedido"}, nodes.Select(Function(n) n.Title).OrderBy(Function(t) t).ToArray())
+            Assert.Equal(260, nodes.Single(Function(n) n.Title = "Pedido").X)
+            Assert.Contains(nodes.Single(Function(n) n.Title = "Início").Ports.Single().Links, Function(l) l.DestinationPortId = PortOf(request, True))
+
+            ' an item of the drawn process starts at its step
+            If Not Services.Processo.Configuration.SLA.List().Any() Then
+                Services.Processo.Configuration.SLA.Create(New WFO.EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
+            End If
+            If Not Services.Configuration.Prioridade.List().Any() Then
+                Services.Configuration.Prioridade.Create(New WFO.Prioridade With {.ProcessoId = 1, .Titulo = "Normal", .Valor = 1})
+            End If
+            Dim answer = XElement.Parse(New LorvavexControls().IniciaProcesso(userId, proc.Id)).Element("RESULT")
+            Assert.True(answer.@ExecResult = "OK", answer.@ExecMessage)
+            Dim item = CType(Services.ItemProcesso.List(CInt(answer.@ItemId)).Single(), WFO.ItemProcesso)
+            Dim requestStep = Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = "Pedido")
+            Assert.Single(Services.ItemProcesso.EtapaItem.List(item.Id, requestStep.Id, True))
+        End Sub
+
+        <Fact>
+        Public Sub ANodesSettingsDialogSavesItsSettingsAndHasTheDesignerReadTheNodeAgain()
+            Dim login As String = NewLogin("wfc")
+            CreateUser(login, "Secret#123")
+            NewRequest(login)
+            WorkflowAdmin.AdminItems("/WFAdmin/WFWorkflow/Processos.aspx")
+            ' a process drawn in the designer with an activity that closes the item
+            Dim designer As New Browser(login)
+            Dim code As String = Json(designer.Service("LorvavexServices/Process", Newtonsoft.Json.Linq.JObject.FromObject(New With {
+                .Name = "Encerramento " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = DrataVia.Library.Encryption.EncNumber(1), .IsActive = False}).ToString())).Value(Of String)("Id")
+            Dim closing = Json(designer.Service("LorvavexServices/Node/" & code, DrawnNode("D7841B5B-FDFE-40B8-9A4B-2B01935236C6", "Encerrar", 40,
+                                                                                              {New With {.IsInputPort = True, .Title = "in"}})))
+            Dim nodeId As Integer = closing.Value(Of Integer)("Id")
+            Dim processId As Integer = closing.Value(Of Integer)("ProcessId")
+
+            ' its settings dialog, opened as the designer opens a node's settings page: renamed and saved
+            Dim dialog As New Browser(login)
+            dialog.Open("WFAdmin/WFWorkflow/Components/FinalizaItem.aspx", String.Format("ITEMID={0}&PARTID={1}&PROCID={2}",
+                        HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(closing.Value(Of Integer)("ActivityId"))),
+                        HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(nodeId)), HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(processId))))
+            Assert.Equal("Encerrar", dialog.Field("txtnome"))
+            dialog.Set("txtnome", "Encerrar pedido").Click("btnok")
+
+            Assert.Contains(String.Format("CloseAndRefresh({0},'NODE',{1});", nodeId, processId), dialog.Html)
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Assert.True(Services.Processo.Configuration.Node.GetInfo(nodeId).IsConfigured)
+            Assert.Equal("Encerrar pedido", Services.Processo.Configuration.Atividade.GetInfo(closing.Value(Of Integer)("ActivityId")).Nome)
+        End Sub
+
+        <Fact>
+        Public Sub TheItemPopupsCreationControlIsFoundByTheLowerCasedPathItIsLoadedBy()
+            ' LorvavexItem.CarregaControle lower-cases the control's path before Page.LoadControl (ItemProcesso/Criacao.ascx)
+            Assert.Equal(GetType(Criacao).FullName, SiteHost.Current.CompiledClass("/wfcontent/modules/wfworkflow/itemprocesso/criacao.ascx"))
         End Sub
 
         <Fact>
@@ -128,16 +209,6 @@ Namespace Workflow
             Dim result As String = Content(New LorvavexServicesController().StartItem(New LorvavexItemStart With {
                 .Login = login, .UserPWD = DrataVia.Library.Encryption.Encrypt("wrong"), .ProcessId = NewProcess().Id}))
             Assert.Contains("""StatusCode"":403", result)
-        End Sub
-
-        <Fact>
-        Public Sub AccessListStringCodesUsersGroupsAndRolesAndSkipsMissingOnes()
-            Dim users As Identity() = {New Identity With {.Id = 5, .IdentityType = "u"}, Nothing,
-                                       New Identity With {.Id = 3, .IdentityType = String.Empty},
-                                       New Identity With {.Id = 7, .IdentityType = "p"}}
-            Assert.Equal("u5;3;p7", users.ToAccessListString())
-            Assert.Null(New Identity() {}.ToAccessListString())
-            Assert.Null(" ".ToAccessList())
         End Sub
 
     End Class

@@ -2,6 +2,7 @@
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <html>
 <head runat="server"></head>
+<script type="text/javascript" src="../../WFResources/Themes/js/wf-admin.js"></script>
 <form id="form1" runat="server">
 <asp:Label ID="lblNome" runat="server" />
 <asp:TextBox ID="txtNome" runat="server" />
@@ -14,6 +15,6 @@
 <asp:RequiredFieldValidator ID="reqOrdem" runat="server" ControlToValidate="txtOrdem" />
 <asp:RegularExpressionValidator ID="vlOrdem" runat="server" Visible="false" />
 <asp:Button ID="btnok" runat="server" />
-<input type="button" id="btncancel" runat="server" />
+<input type="button" id="btncancel" runat="server" onclick="CancelEdit();" />
 </form>
 </html>

@@ -2,6 +2,7 @@
 <%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
 <html>
 <head runat="server"></head>
+<script type="text/javascript" src="../../WFResources/Themes/js/wf-admin.js"></script>
 <form id="form1" runat="server">
 <asp:Label ID="lblTelaItem" runat="server" />
 <asp:Label ID="lblNome" runat="server" />
@@ -22,6 +23,6 @@
 <asp:RadioButtonList ID="lstattorderfield" runat="server" />
 <asp:RadioButtonList ID="lstattorderdir" runat="server" />
 <asp:Button ID="btnok" runat="server" />
-<input type="button" id="btncancel" runat="server" />
+<input type="button" id="btncancel" runat="server" onclick="CancelEdit();" />
 </form>
 </html>

@@ -1,6 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.UI.PrioridadeEdit" %>
 <html>
 <head runat="server"></head>
+<script type="text/javascript" src="../../WFResources/Themes/js/wf-admin.js"></script>
 <form id="form1" runat="server">
 <asp:Label ID="lblNome" runat="server" />
 <asp:TextBox ID="txtNome" runat="server" />
@@ -10,6 +11,6 @@
 <asp:RequiredFieldValidator ID="reqValor" runat="server" ControlToValidate="txtValor" />
 <asp:RegularExpressionValidator ID="vlValor" runat="server" Visible="false" />
 <asp:Button ID="btnok" runat="server" />
-<input type="button" id="btncancel" runat="server" />
+<input type="button" id="btncancel" runat="server" onclick="CancelEdit();" />
 </form>
 </html>

@@ -2,6 +2,7 @@
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <html>
 <head runat="server"></head>
+<script type="text/javascript" src="../../../WFResources/Themes/js/wf-admin.js"></script>
 <form id="form1" runat="server">
 <asp:Label ID="lblModuleName" runat="server" />
 <asp:Label ID="lblnome" runat="server" />

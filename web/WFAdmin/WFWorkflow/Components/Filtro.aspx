@@ -3,6 +3,7 @@
 <%@ Register TagPrefix="uc" TagName="WFPagePicker" Src="~/WFControls/WFPagePicker.ascx" %>
 <html>
 <head runat="server"></head>
+<script type="text/javascript" src="../../../WFResources/Themes/js/wf-admin.js"></script>
 <form id="form1" runat="server">
 <asp:ScriptManager runat="server" />
 <asp:Label ID="lblModuleName" runat="server" />
@@ -14,7 +15,7 @@
 <asp:Label ID="lblrole" runat="server" />
 <dwc:AccessList ID="listaacesso" runat="server" />
 <asp:Button ID="btnadd" runat="server" />
-<asp:DataList ID="lstfiltros" runat="server" />
+<asp:DataList ID="lstfiltros" runat="server"><ItemTemplate><asp:ImageButton ID="btndelete" runat="server" AlternateText="&#10005;" /> <asp:Label ID="lblitem" runat="server" /></ItemTemplate></asp:DataList>
 <asp:Button ID="btnok" runat="server" />
 <input type="button" id="btncancel" runat="server" />
 </form>

@@ -2,11 +2,12 @@
 <%@ Register TagPrefix="wfs" Namespace="DrataVia.WFWorkflow.Services.UI" Assembly="DrataVia.WFWorkflow.Services" %>
 <html>
 <head runat="server"></head>
+<script type="text/javascript" src="../../../WFResources/Themes/js/wf-admin.js"></script>
 <form id="form1" runat="server">
 <asp:Label ID="lblModuleName" runat="server" />
 <asp:Label ID="lblnome" runat="server" />
 <asp:TextBox ID="txtnome" runat="server" />
-<asp:CheckBox ID="chkUpdateMain" runat="server" />
+<asp:CheckBox ID="chkUpdateMain" runat="server" AutoPostBack="true" OnCheckedChanged="chkUpdateMain_CheckedChanged" />
 <asp:Label ID="lblSubprocessName" runat="server" />
 <asp:TextBox ID="txtSubProcessName" runat="server" />
 <asp:Label ID="lblNomeItem" runat="server" />

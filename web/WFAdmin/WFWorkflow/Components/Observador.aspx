@@ -3,6 +3,7 @@
 <%@ Register TagPrefix="wfs" Namespace="DrataVia.WFWorkflow.Services.UI" Assembly="DrataVia.WFWorkflow.Services" %>
 <html>
 <head runat="server"></head>
+<script type="text/javascript" src="../../../WFResources/Themes/js/wf-admin.js"></script>
 <form id="form1" runat="server">
 <asp:ScriptManager runat="server" />
 <asp:Label ID="lblModuleName" runat="server" />

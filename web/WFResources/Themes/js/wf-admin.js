@@ -42,3 +42,11 @@ function Close(url) {
     if (url) (dialog ? dialog.BrowserWindow : window).location.href = url;
     if (dialog) dialog.close();
 }
+
+// Closes a settings dialog of the process designer (wf-designer.js) and has the designer read the process again,
+// with the configured state of the node (partId, objectType, processId: what the dialog set up).
+function CloseAndRefresh(partId, objectType, processId) {
+    var dialog = GetRadWindow(), designer = dialog ? dialog.BrowserWindow : window.opener;
+    if (designer && designer.Lorvavex && designer.Lorvavex.refresh) designer.Lorvavex.refresh(partId, objectType, processId);
+    if (dialog) dialog.close(); else window.close();
+}
