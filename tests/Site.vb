@@ -88,9 +88,9 @@ Public Class SiteHost
         Catch ex As Exception
             answer.Error = ex.ToString()
         Finally
+            If answer.Error Is Nothing Then context.Response.Flush()
             HttpContext.Current = Nothing
         End Try
-        If answer.Error Is Nothing Then context.Response.Flush()
         answer.Status = If(answer.Error Is Nothing, context.Response.StatusCode, 500)
         answer.Location = context.Response.RedirectLocation
         answer.Html = output.ToString()
@@ -103,7 +103,25 @@ Public Class SiteHost
         sessions(sessionId)(key) = value
     End Sub
 
-    ''' <summary>A request as the web server hands it on: a GET, or a POST of a url-encoded form.</summary>
+    ''' <summary>The handler of the application's route (MVC, Web API) that the request's path takes, or Nothing (a page).</summary>
+    Private Shared Function RoutedHandler(context As HttpContext) As IHttpHandler
+        Dim wrapper As New HttpContextWrapper(context)
+        Dim route As Routing.RouteData = Routing.RouteTable.Routes.GetRouteData(wrapper)
+        If route Is Nothing OrElse TypeOf route.RouteHandler Is Routing.StopRoutingHandler Then Return Nothing
+        Return route.RouteHandler.GetHttpHandler(New Routing.RequestContext(wrapper, route))
+    End Function
+
+    ''' <summary>The class of the page or control that ASP.NET compiles from the virtual path as asked (as Page.LoadControl asks it).</summary>
+    Public Function CompiledClass(path As String) As String
+        HttpContext.Current = New HttpContext(New SiteRequest("default.aspx", "", Nothing, New StringWriter()))
+        Try
+            Return BuildManager.GetCompiledType(path).BaseType.FullName
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+    End Function
+
+    ''' <summary>A request as the web server hands it on: a GET, or a POST of a url-encoded form (or of a body of another type).</summary>
     Private Class SiteRequest
         Inherits SimpleWorkerRequest
 
@@ -251,6 +269,13 @@ Public Class Browser
         Return Send({"__EVENTTARGET=" & target, "__EVENTARGUMENT=" & argument})
     End Function
 
+    ''' <summary>Calls a service of the site as a page's script does: a GET, or a POST of the JSON body; returns its answer.</summary>
+    Public Function Service(path As String, Optional json As String = Nothing) As String
+        Dim answer As SiteAnswer = SiteHost.Current.Run(path, "", json, login, sessionId, "application/json")
+        If answer.Error IsNot Nothing Then Throw New InvalidOperationException(path & " failed: " & answer.Error)
+        Return answer.Html
+    End Function
+
     ''' <summary>The value the page's form holds for a field, found by the end of its name.</summary>
     Public Function Field(id As String) As String
         Dim name As String = FieldName(id)
@@ -294,6 +319,7 @@ Public Class Browser
         ReadFields()
         Return Me
     End Function
+
 
     ''' <summary>The fields a browser would send with the page's form: inputs, checked boxes, selected options, text areas.</summary>
     Private Sub ReadFields()
