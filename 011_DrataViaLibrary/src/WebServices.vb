@@ -53,8 +53,8 @@ Public Class WebServices
         Basic
         WindowsAuthentication
         WSSE
-        ' The names the SelbeRa designer (014) offers: WSE 3.0 is WS-Security; Digest has no
-        ' handling here, so such calls go without credentials.
+        ' The names the SelbeRa designer (014) offers: WSE 3.0 is WS-Security; Digest answers the
+        ' service's Digest challenge with the user and password.
         Digest
         WSE3 = WSSE
     End Enum
@@ -236,6 +236,8 @@ Public Class WebServices
             Case WebServiceAuthenticationType.WindowsAuthentication
                 webReq.PreAuthenticate = True
                 webReq.UseDefaultCredentials = True
+            Case WebServiceAuthenticationType.Digest
+                webReq.Credentials = New System.Net.NetworkCredential(_username, _password)
         End Select
         Return webReq
     End Function
@@ -482,7 +484,7 @@ Public Class WebServices
             If Not String.IsNullOrWhiteSpace(_userAgent) Then soapCall.UserAgent = _userAgent
 
             Select Case _wsAuthenticationType
-                Case WebServiceAuthenticationType.Basic
+                Case WebServiceAuthenticationType.Basic, WebServiceAuthenticationType.Digest
                     soapCall.AllowAutoRedirect = True
                     soapCall.Credentials = New System.Net.NetworkCredential(_username, _password)
                     soapCall.Credentials.GetCredential(New Uri(soapCall.Url), "Basic")
@@ -645,7 +647,7 @@ Public Class WebServices
             If Not String.IsNullOrWhiteSpace(_userAgent) Then soapCall.UserAgent = _userAgent
 
             Select Case _wsAuthenticationType
-                Case WebServiceAuthenticationType.Basic
+                Case WebServiceAuthenticationType.Basic, WebServiceAuthenticationType.Digest
                     soapCall.Credentials = New System.Net.NetworkCredential(_username, _password)
                     soapCall.Credentials.GetCredential(New Uri(soapCall.Url), "Basic")
                     soapCall.PreAuthenticate = True

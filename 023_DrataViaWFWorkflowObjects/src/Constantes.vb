@@ -128,30 +128,33 @@ Public Module Constantes
         Late
 
         ' Nomes usados pela interface (064); Closed (itens encerrados) não tem correspondente acima.
+        ' Na área de trabalho (WFAreaTrabalho.GetFilterParams) NoShow/STAFF são os itens vinculados ao
+        ' usuário e Unknow/TEAM os não vinculados, Overdue vence hoje, LateStart já venceu, MyFiles são os
+        ' itens do usuário e MyFilesToday os pendentes há mais de uma semana.
         Closed = 9
         Historic = Closed
         AllCases = NotDefined
-        NoShow = NotDefined
+        NoShow = Attached
         None = NotDefined
-        Unknow = NotDefined
+        Unknow = NotAttached
         DueToday = Today
-        ENestaData = Today
+        ENestaData = Month
         Hoje = Today
         DueThisWeek = Week
         EstaSemana = Week
-        LastWeek = Week
+        LastWeek = Pending
         WeekToComplete = Week
         DueThisMonth = Month
         MonthToComplete = Month
         LateStart = Late
-        Overdue = Late
+        Overdue = Today
         Vencidas = Late
         MinhasMyRequests = Owned
         MyItens = Owned
-        MyFiles = Attached
-        MyFilesToday = Attached
+        MyFiles = Owned
+        MyFilesToday = Pending
         Pendentes = Pending
-        STAFF = NotAttached
+        STAFF = Attached
         TEAM = NotAttached
     End Enum
 
@@ -190,7 +193,8 @@ Public Module Constantes
         CreateOnly = Creation
         Todas = NotDefined
         All = NotDefined
-        Both = NotDefined
+        ' Both é uma escolha própria (WFAreaTrabalho.LoadItemConfig), não a lista padrão (NotDefined).
+        Both = 6
         ListAll = NotDefined
         Lista_Vazia = NotDefined
         None = NotDefined
@@ -236,9 +240,10 @@ Public Module Constantes
         ' Nomes usados pela interface (064).
         None = NotDefined
         Process = Processes
-        Item = Processes
-        Product = Processes
-        SLA = Processes
+        ' Listas pedidas por link (WFAnalytics.LoadItemConfig), cada uma com o seu ramo.
+        Item = 6
+        Product = 5
+        SLA = 4
         Role = Groups
         User = Users
     End Enum
@@ -247,7 +252,7 @@ Public Module Constantes
     Public Enum ComponenteProcesso As Short
         ''' <summary>
         ''' Importacao.TipoMapeamento repeats values 0 to 18 under the same names, so change both
-        ''' together. Value 14 is unused, and 19 to 22 have no TipoMapeamento counterpart.
+        ''' together. Values 14 and 19 are unused, and 20 to 22 have no TipoMapeamento counterpart.
         ''' </summary>
         Qualquer = 0
         Decisao = 1
@@ -269,8 +274,11 @@ Public Module Constantes
         DelegaItem = 18
         SaidaEtapa = 22
 
+        ' O início de um subprocesso que o motor executa (064 SubProcess, SubProcessStart) é uma atividade:
+        ' Engine.Execucao.ProcessaComponentes a executa e segue as suas saídas como as de uma atividade.
+        SubProcesso = Atividade
+
         ' Componentes sem correspondente nos valores acima.
-        SubProcesso = 19
         MacroAtividade = 20
         TemplateBloco = 21
         SLA = Importacao.TipoMapeamento.SLA
@@ -409,7 +417,7 @@ Public Module Constantes
         ' Nomes usados pelos módulos (043) e pela interface (064).
         ModuloAsync = Atividade
         SubProcess = Atividade
-        DecoratorPrazo = SLA
+        DecoratorPrazo = Atividade
     End Enum
 
     'TIPOS DE PRAZO
@@ -629,7 +637,9 @@ Public Module Constantes
         Paralisar = PausarProcessamento
         NaoConcluido = PausarProcessamento
         Redirect = PausarProcessamento
-        Aguarde_Encerramento = PausarProcessamento
+        ' O subprocesso (064 SubProcess) deixa em ExecParams.Atividades a atividade que o inicia, e o motor
+        ' a executa como atividade encadeada; a etapa aguarda o encerramento do subprocesso.
+        Aguarde_Encerramento = EncadearAtividade
         Programada = PausarProcessamento
         Parar = PausarProcessamento
         ErroExecucao = Erro

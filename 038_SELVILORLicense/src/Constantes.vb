@@ -19,8 +19,9 @@ Public Module Constantes
         Demo = 2
         Development = 3
         Homolog = 4
+        ' The licence type on which the usage tracking runs (PortalCore MixPanel.Control), a type of its own.
+        PrintStyle = 5
         ' Names the callers use for the types above.
-        PrintStyle = Full
         LICENSE_TYPE_TRIAL = Demo
         Developer = Development
         DevForNonProd = Homolog

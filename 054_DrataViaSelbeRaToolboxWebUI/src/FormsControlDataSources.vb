@@ -120,9 +120,12 @@ Partial Public Class FormsControl
         Dim url As String = dataSourceNode.Attributes("URL").Value
         Dim userAgent As String = If(dataSourceNode.Attributes("USERAGENT")?.Value, String.Empty)
         Dim service As Library.WebServices
-        If dataSourceNode.Attributes("CREDENTIAL") IsNot Nothing AndAlso (dataSourceNode.Attributes("AUTHENTICATIONMODE")?.Value = "1" OrElse dataSourceNode.Attributes("AUTHENTICATIONMODE")?.Value = "2") Then
+        ' The mode as the designer stores it (ConfigDataSources): 1 Basic, 2 Digest, 3 WSE 3.0.
+        Dim mode As String = dataSourceNode.Attributes("AUTHENTICATIONMODE")?.Value
+        If dataSourceNode.Attributes("CREDENTIAL") IsNot Nothing AndAlso (mode = "1" OrElse mode = "2" OrElse mode = "3") Then
             Dim credential As String() = System.Text.Encoding.UTF8.GetString(System.Convert.FromBase64String(dataSourceNode.Attributes("CREDENTIAL").Value)).Split(":"c)
-            service = New Library.WebServices(url, credential(0), If(credential.Length > 1, credential(1), String.Empty), Library.WebServices.WebServiceAuthenticationType.None, userAgent)
+            Dim authentication = If(mode = "1", Library.WebServices.WebServiceAuthenticationType.Basic, If(mode = "2", Library.WebServices.WebServiceAuthenticationType.Digest, Library.WebServices.WebServiceAuthenticationType.WSE3))
+            service = New Library.WebServices(url, credential(0), If(credential.Length > 1, credential(1), String.Empty), authentication, userAgent)
         Else
             service = New Library.WebServices(url, userAgent)
         End If

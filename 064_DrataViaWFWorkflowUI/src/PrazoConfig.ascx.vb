@@ -64,7 +64,7 @@ Public Class PrazoConfig
         ' '0' to '7', so the enum numbers and those literals must stay in step.
         Me.ddlType.Items.Add(New ListItem(MngGlossary.GetText("datetime"), Constantes.TipoPrazo.DataHora))
         Me.ddlType.Items.Add(New ListItem(MngGlossary.GetText("workinghours"), Constantes.TipoPrazo.HoraUtil))
-        Me.ddlType.Items.Add(New ListItem(MngGlossary.GetText("hours"), Constantes.TipoPrazo.Horas))
+        Me.ddlType.Items.Add(New ListItem(MngGlossary.GetText("hours"), Constantes.TipoPrazo.HorasCorridas))
         Me.ddlType.Items.Add(New ListItem(MngGlossary.GetText("workingdays"), Constantes.TipoPrazo.DiaUtil))
         Me.ddlType.Items.Add(New ListItem(MngGlossary.GetText("wfdays"), Constantes.TipoPrazo.Dias))
         Me.ddlType.Items.Add(New ListItem(MngGlossary.GetText("duedatetime"), Constantes.TipoPrazo.Expression))

@@ -187,11 +187,11 @@ Public Class SubProcess
     End Function
 
     ''' <summary>
-    ''' The planned chunks carry their own parameters (see ExecMethod below), so a scheduled action
-    ''' of this step has nothing to prepare.
+    ''' A deadline that runs this activity starts it as a planned chunk does (ScheduleNextChunk):
+    ''' "activityþstepþstartþstep itemþsub process" of the step item the deadline belongs to.
     ''' </summary>
     Public Function PrepareExec(ByRef itemParams As ItemParametro) As String Implements IWFLDueExec.PrepareExec
-        Return String.Empty
+        Return String.Join("þ", itemParams.AtividadeId, itemParams.EtapaItem.EtapaId, itemParams.EtapaItem.SubProcessStart, itemParams.EtapaItem.Id, itemParams.EtapaItem.SubProcessId)
     End Function
 
     ''' <summary>

@@ -609,7 +609,7 @@ Partial Public Class ZFFormChild
     End Sub
 
     Private Sub OpenEditForm(formItemId As Integer)
-        ' Popup opens the child form in a window. Grid hides the list while the inline editor is
+        ' Popup opens the child form in a window. InlineOver hides the list while the inline editor is
         ' shown. GridInline limits the editor to the controls of the grid columns.
         Select Case ControlConfig.LoadMode
             Case ZFormChild.Configuration.LoadModes.Popup
@@ -625,7 +625,7 @@ Partial Public Class ZFFormChild
 
             Case ZFormChild.Configuration.LoadModes.Inline
                 SetupInline(formItemId, False)
-            Case ZFormChild.Configuration.LoadModes.Grid
+            Case ZFormChild.Configuration.LoadModes.InlineOver
                 grdChildren.Visible = False
                 SetupInline(formItemId, False)
             Case ZFormChild.Configuration.LoadModes.GridInline

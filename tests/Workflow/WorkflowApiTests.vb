@@ -48,9 +48,6 @@ Namespace Workflow
 
         ''' <summary>Start point leading to the step "Pedido", whose decision "Aprovar" leads to "Aprovação".</summary>
         Private Shared Function DesignProcess(userId As Integer) As WFO.Processo
-            If Not Processo.Configuration.SLA.List().Any() Then
-                Processo.Configuration.SLA.Create(New EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
-            End If
             Dim proc As New WFO.Processo With {.Nome = "Api " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1, .Ativo = True, .Gestores = "u" & userId}
             Processo.Create(proc)
             Dim nodes = {AddNode(proc.Id, Constantes.ClassIds.Inicio, "Início"), AddNode(proc.Id, Constantes.ClassIds.Etapa, "Pedido"),

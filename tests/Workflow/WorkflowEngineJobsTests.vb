@@ -61,9 +61,6 @@ Namespace Workflow
 
         ''' <summary>Start point leading to the step "Pedido", whose decision "Aprovar" leads to "Aprovação".</summary>
         Private Shared Function DesignProcess() As WFO.Processo
-            If Not Services.Processo.Configuration.SLA.List().Any() Then
-                Services.Processo.Configuration.SLA.Create(New EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
-            End If
             Dim proc As New WFO.Processo With {.Nome = "Jobs " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = AreaId(), .Ativo = True, .Alias = "jobs"}
             Services.Processo.Create(proc)
             Dim nodes = {AddNode(proc.Id, Constantes.ClassIds.Inicio, "Início"), AddNode(proc.Id, Constantes.ClassIds.Etapa, "Pedido"),
@@ -88,6 +85,129 @@ Namespace Workflow
             mgr.ExecWorkflow()
             Return item
         End Function
+
+        ''' <summary>A deadline on the step as the deadline editor (064 PrazoConfig) saves it; returns it.</summary>
+        Private Shared Function Deadline(stepInfo As EtapaProcesso, tipo As Constantes.TipoPrazo, valor As String, acao As Constantes.TipoAcao, Optional paramAcao As String = "") As WFO.Prazo
+            Dim item As New WFO.Prazo With {.Etapa = stepInfo, .Nome = "Prazo " & Guid.NewGuid().ToString("N").Substring(0, 6), .PrioridadeId = -1,
+                                            .Tipo = tipo, .Valor = valor, .Acao = acao, .ParamAcao = paramAcao, .Intervalo = ""}
+            Services.Processo.Configuration.Prazo.Create(item)
+            Return item
+        End Function
+
+        ''' <summary>
+        ''' The engine outside a request, as the periodic task host runs it: step modules are loaded from the modules
+        ''' folder (WFWorkflow.ModulesPath), here the tests' own, as a site's bin.
+        ''' </summary>
+        Private Shared Sub OutsideARequest()
+            HttpContext.Current = Nothing
+            Setting("WFWorkflow.ModulesPath", AppDomain.CurrentDomain.BaseDirectory)
+        End Sub
+
+        ''' <summary>An activity of the step module (by its GUID) that a deadline runs, as the deadline editor creates it; returns its id.</summary>
+        Private Shared Function TimedActivity(proc As WFO.Processo, moduleGuid As String, name As String) As Integer
+            Dim moduleId As Integer = Services.Configuration.Modulo.List().Single(Function(m) m.Guid.Equals(moduleGuid, StringComparison.OrdinalIgnoreCase)).Id
+            Return Services.Processo.Configuration.Atividade.Create(New Atividade With {.ModuloId = moduleId, .ModuloGUID = moduleGuid, .Nome = name, .ProcessoId = proc.Id})
+        End Function
+
+        ''' <summary>Runs the item's scheduled actions now, as the periodic task does when they fall due.</summary>
+        Private Shared Sub RunDueActions(item As WFO.ItemProcesso)
+            For Each action In Services.ItemProcesso.AcaoItem.List(item.Id)
+                action.Execucao = Now.AddMinutes(-1)
+                Services.ItemProcesso.AcaoItem.Update(action)
+            Next
+            Services.Manager.ExecutaAcoesAgendadas()
+        End Sub
+
+        <Fact>
+        Public Sub DeadlinesOfEachTypeFallDueAsTheirTypeSays()
+            Dim userId As Integer = SignInNewUser("wfj")
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+            ' working time on this step is one minute a day, on weekdays
+            Services.Configuration.WorkDays.Create(New WFO.Workdays With {.ProcessoId = proc.Id, .EtapaId = request.Id, .SegSexIni = "08:00", .SegSexFim = "08:01"})
+            ' the editor's "hours", "working hours" and "due date/time"
+            Dim hours = Deadline(request, Constantes.TipoPrazo.HorasCorridas, "3", Constantes.TipoAcao.Desviar, request.Id.ToString())
+            Dim workingHours = Deadline(request, Constantes.TipoPrazo.HoraUtil, "3", Constantes.TipoAcao.Desviar, request.Id.ToString())
+            Dim dueDate = Deadline(request, Constantes.TipoPrazo.Expression, "2031-03-04 10:00:00", Constantes.TipoAcao.Desviar, request.Id.ToString())
+            ' the database keeps whole seconds
+            Dim started As Date = Now.AddSeconds(-1)
+
+            Dim item As WFO.ItemProcesso = StartItem(userId, proc)
+
+            Dim dueOf = Function(p As WFO.Prazo) Services.ItemProcesso.AcaoItem.GetInfo(item.Id, p.Id).Execucao.Value
+            Assert.InRange(dueOf(hours), started.AddHours(3), Now.AddHours(3))
+            Assert.True(dueOf(workingHours) > started.AddDays(30), dueOf(workingHours).ToString("s"))
+            Assert.Equal(New Date(2031, 3, 4, 10, 0, 0), dueOf(dueDate))
+        End Sub
+
+        <Fact>
+        Public Sub TimedActivityOfAStepRunsWhenItsDeadlineFallsDue()
+            Try
+                Dim userId As Integer = SignInNewUser("wfj")
+                Dim proc As WFO.Processo = DesignProcess()
+                ' a timed "finish the item" an hour after the step starts
+                Dim finish As Integer = TimedActivity(proc, "D7841B5B-FDFE-40B8-9A4B-2B01935236C6", "Encerrar")
+                Deadline(StepOf(proc, "Pedido"), Constantes.TipoPrazo.HorasCorridas, "1", Constantes.TipoAcao.DecoratorPrazo, finish.ToString())
+                OutsideARequest()
+                Dim item As WFO.ItemProcesso = StartItem(userId, proc)
+                Assert.Single(Services.ItemProcesso.EtapaItem.List(item.Id, -1, True))
+
+                RunDueActions(item)
+
+                ' the item was finished: it waits at no step any more
+                Assert.Empty(Services.ItemProcesso.EtapaItem.List(item.Id, -1, True))
+            Finally
+                RestoreSettings()
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' A sub-process in a scope of its own, its start "Revisar" leading to the step "Revisão", and its call
+        ''' "Chamar revisão", as the designer's sub-process panels save them; returns the call's activity id.
+        ''' </summary>
+        Private Shared Function SubProcess(proc As WFO.Processo) As Integer
+            Dim scope As String = "rev" & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Dim start As Node = AddNode(proc.Id, "E673CA71-CA02-48F4-9FAF-701B880E39E2", "Revisar")
+            Dim review As Node = AddNode(proc.Id, Constantes.ClassIds.Etapa, "Revisão")
+            For Each n In {start, review}
+                n.Scope = scope
+                Services.Processo.Configuration.Node.Update(n)
+            Next
+            Services.Processo.Configuration.NodeLink.Create(New NodeLink With {.OriginPortId = start.Ports.First(Function(p) Not p.IsInputPort).Id,
+                                                                               .DestinationPortId = review.Ports.First(Function(p) p.IsInputPort).Id})
+            Dim startId As Integer = Services.Processo.Configuration.Atividade.List(proc.Id).Single(Function(a) a.Nome = "Revisar").Id
+            Services.Processo.Configuration.SubProcess.Create(New WFO.SubProcess With {.AtividadeId = startId, .ProcessoId = proc.Id, .Titulo = "Revisar", .Parameters = "IDTEXT;"})
+            AddNode(proc.Id, "1D6755CE-6FDB-423F-9DB4-897662DA1BD5", "Chamar revisão")
+            Dim callId As Integer = Services.Processo.Configuration.Atividade.List(proc.Id).Single(Function(a) a.Nome = "Chamar revisão").Id
+            Services.Processo.Configuration.SubProcess.Create(New WFO.SubProcess With {.AtividadeId = callId, .ProcessoId = proc.Id, .Titulo = "Revisar", .CallAtividade = startId})
+            Return callId
+        End Function
+
+        <Fact>
+        Public Sub DeadlineThatRunsASubProcessStartsIt()
+            Try
+                Dim userId As Integer = SignInNewUser("wfj")
+                Dim proc As WFO.Processo = DesignProcess()
+                Dim callId As Integer = SubProcess(proc)
+                Deadline(StepOf(proc, "Pedido"), Constantes.TipoPrazo.HorasCorridas, "1", Constantes.TipoAcao.DecoratorPrazo, callId.ToString())
+                OutsideARequest()
+                Dim item As WFO.ItemProcesso = StartItem(userId, proc)
+
+                RunDueActions(item)
+
+                ' the sub-process runs on a thread of its own: its step gets an item of the sub-process
+                Dim review As EtapaProcesso = StepOf(proc, "Revisão")
+                Dim started As IEnumerable(Of WFO.EtapaItem) = Nothing
+                For wait As Integer = 1 To 60
+                    started = Services.ItemProcesso.EtapaItem.List(item.Id, review.Id, True)
+                    If started.Any() Then Exit For
+                    Threading.Thread.Sleep(500)
+                Next
+                Assert.True(Assert.Single(started).SubProcessId > 0)
+            Finally
+                RestoreSettings()
+            End Try
+        End Sub
 
         <Fact>
         Public Sub InboxListsAndCountsTheItemForTheStepsRole()
@@ -114,9 +234,16 @@ Namespace Workflow
         End Sub
 
         <Fact>
-        Public Sub ProcessExportedToAWexPackageIsImportedAsANewProcess()
-            SignInNewUser("wfj")
+        Public Sub ProcessWithASubProcessStepAndAnEmailDeadlineRunsAndIsExportedToAWexPackage()
+            Dim userId As Integer = SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
+            SubProcess(proc)
+            Dim mail = Deadline(StepOf(proc, "Pedido"), Constantes.TipoPrazo.HorasCorridas, "2", Constantes.TipoAcao.Email)
+            Services.Tools.CreateEmailInfo(New WFO.Email With {.PrazoId = mail.Id, .Titulo = "Pedido pendente", .Destinatarios = "ana@example.test", .Texto = "Ver o pedido"})
+            Dim item As WFO.ItemProcesso = StartItem(userId, proc)
+            ' the item waits at its step, its e-mail scheduled with its text
+            Assert.Single(Services.ItemProcesso.EtapaItem.List(item.Id, StepOf(proc, "Pedido").Id, True))
+            Assert.Contains("Pedido pendente", Services.ItemProcesso.AcaoItem.GetInfo(item.Id, mail.Id).Parametro)
 
             Dim package As String = Services.Processo.Import.CreateRestorePoint(proc.Id, "IMPORT")
             Assert.EndsWith(".wex", package)
@@ -134,8 +261,11 @@ Namespace Workflow
             Assert.NotEqual(proc.Id, result.ProcessId)
             Assert.Equal(proc.Nome & " B", Services.Processo.GetInfo(result.ProcessId).Nome)
             Dim steps = Services.Processo.Configuration.Etapa.List(result.ProcessId)
-            Assert.Contains(steps, Function(s) s.Nome = "Pedido")
             Assert.Contains(steps, Function(s) s.Nome = "Aprovação")
+            Assert.Contains(steps, Function(s) s.Nome = "Revisão")
+            Dim importedMail = Services.Processo.Configuration.Prazo.List(steps.Single(Function(s) s.Nome = "Pedido").Id).Single()
+            Assert.Equal("Pedido pendente", Services.Tools.GetEmailInfo(importedMail.Id).Titulo)
+            Assert.Contains(Services.Processo.Configuration.Atividade.List(result.ProcessId), Function(a) a.Nome = "Chamar revisão")
         End Sub
 
         <Fact>
@@ -157,6 +287,37 @@ Namespace Workflow
             Assert.Equal("FASE", row.MarkerName)
             Assert.Equal("Em pedido", row.MarkerValue)
             Assert.Equal(proc.Nome, row.ProcessName)
+        End Sub
+
+        <Fact>
+        Public Sub MarkerListFiltersOnAStepAndShowsFinishedItems()
+            Try
+                Dim userId As Integer = SignInNewUser("wfj")
+                Setting("Lorvavex.Workflow.CloseItemInBatchMode", "True")
+                Dim proc As WFO.Processo = DesignProcess()
+                Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+                Dim node As Node = Services.Processo.Configuration.Node.List(proc.Id).Single(Function(n) n.Title = "Pedido")
+                Services.Configuration.Marker.Create(New WFO.Marker With {.NodeId = node.Id, .Nome = "Fase", .Valor = "Em pedido", .ProcessId = proc.Id,
+                                                                          .Componente = Constantes.ComponenteProcesso.Etapa, .IdComponente = request.Id})
+                Dim finished As WFO.ItemProcesso = FinishedItem(userId, proc)
+                Dim open As WFO.ItemProcesso = StartItem(userId, proc)
+                ' the marker and a data column of the items' form data
+                Dim config As New MarkerList.Configuracao With {.ContentId = New Random().Next(100000, 900000), .Processos = New List(Of Integer) From {proc.Id},
+                    .Filtros = New List(Of MarkerList.FiltroListagem), .SortField = "", .IncludeFinished = True,
+                    .Campos = New List(Of MarkerList.CampoListagem) From {
+                        New MarkerList.CampoListagem With {.Identificador = "MKR:FASEVALUE", .MarcadorPrincipal = True, .MarkerName = "FASE", .Ordem = 1},
+                        New MarkerList.CampoListagem With {.Identificador = "DATA:%%[pedido]VALOR%%", .Ordem = 2}}}
+
+                Dim listed = Services.Listagens.Markers.List(config, New List(Of MarkerList.FiltroListagem), 0, 0)
+                Assert.Contains(listed, Function(m) m.ItemWorkflowId = finished.Item.Id)
+                Assert.Contains(listed, Function(m) m.ItemWorkflowId = open.Item.Id)
+
+                Dim atStep = Services.Listagens.Markers.List(config, New List(Of MarkerList.FiltroListagem) From {
+                    New MarkerList.FiltroListagem With {.Identificador = "ITEM:ETAPA", .Operacao = "EQUAL", .Operador1 = request.Id.ToString()}}, 0, 0)
+                Assert.Equal(open.Item.Id, atStep.Single().ItemWorkflowId)
+            Finally
+                RestoreSettings()
+            End Try
         End Sub
 
         <Fact>
@@ -197,6 +358,27 @@ Namespace Workflow
             Next
             Return item
         End Function
+
+        <Fact>
+        Public Sub FinishedItemIsRestartedAtAStep()
+            Try
+                Dim userId As Integer = SignInNewUser("wfj")
+                Setting("Lorvavex.Workflow.CloseItemInBatchMode", "True")
+                Dim proc As WFO.Processo = DesignProcess()
+                Dim item As WFO.ItemProcesso = FinishedItem(userId, proc)
+                Assert.Contains(Services.ItemWorkflow.ListFinished(proc.Id, Now.AddDays(1)), Function(i) i.Id = item.Item.Id)
+
+                ' as the control panel's restart does: the finished item back, then moved to the chosen step
+                Services.ItemProcesso.ReativaItemProcesso(item.Id)
+                Dim restarted = Services.ItemProcesso.GetInfo(item.Id)
+                Services.ItemProcesso.MoveItemParaEtapa(CType(restarted, WFO.ItemProcesso), StepOf(proc, "Aprovação").Id, 0, userId)
+
+                Assert.False(Services.ItemProcesso.GetInfo(item.Id).Finalizado)
+                Assert.Single(Services.ItemProcesso.EtapaItem.List(item.Id, StepOf(proc, "Aprovação").Id, True))
+            Finally
+                RestoreSettings()
+            End Try
+        End Sub
 
         <Fact>
         Public Sub ArchiveTaskArchivesAnItemFinishedBeforeTheProcessesPeriod()

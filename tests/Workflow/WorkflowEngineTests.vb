@@ -112,11 +112,6 @@ Namespace Workflow
             Dim userId As Integer = SignIn()
             Dim proc As WFO.Processo = DesignProcess()
 
-            ' a step item takes the first SLA registered in the administrative area
-            If Not Services.Processo.Configuration.SLA.List().Any() Then
-                Services.Processo.Configuration.SLA.Create(New EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
-            End If
-
             Dim mgr As New Services.Manager(userId, Constantes.InterfaceType.API)
             mgr.CreateItem(userId, proc.Id, 0, 1, "Pedido de compra", 1)
             Dim item As WFO.ItemProcesso = mgr.CurrentItem.ExecParams.ItemInfo.ItemProcesso

@@ -104,6 +104,7 @@ Namespace Analytics
         MontarUsuarios = 3
 
         ' Nomes usados pela área de trabalho e pelo Analytics (064); as listas de itens não montam nada aqui.
+        ' Consultar (um filtro aberto por link) abre a lista de processos, onde o filtro se aplica.
         ExibirProcessos = MontarProcessos
         Processo = MontarProcessos
         Produto = MontarProcessos
@@ -113,7 +114,7 @@ Namespace Analytics
         ExibirUsuarios = MontarUsuarios
         ProcessSelectMyTeam = MontarUsuarios
         Ambos = Nenhuma
-        Consultar = Nenhuma
+        Consultar = MontarProcessos
         Historico = Nenhuma
         Itens = Nenhuma
         ListaCaixaEntrada = Nenhuma
@@ -144,17 +145,18 @@ Namespace AreadeTrabalho
         MontarObservadores = 3
 
         ' Nomes usados pela área de trabalho e pelo Analytics (064); as escolhas de processos, grupos e
-        ' usuários não montam nenhuma lista aqui.
+        ' usuários não montam nenhuma lista aqui. Tarefas e Ambos abrem a caixa de entrada, Historico
+        ' (itens encerrados, solicitações) os itens do usuário.
         ListaCaixaEntrada = MontarCaixaEntrada
         Tarefas = MontarCaixaEntrada
         ListaItensUsuario = MontarMeusItens
         MeusItens = MontarMeusItens
-        Itens = MontarMeusItens
+        Itens = MontarCaixaEntrada
         ListaObservadores = MontarObservadores
         Observando = MontarObservadores
-        Ambos = Nenhuma
+        Ambos = MontarCaixaEntrada
         Consultar = Nenhuma
-        Historico = Nenhuma
+        Historico = MontarMeusItens
         ExibirProcessos = Nenhuma
         Processo = Nenhuma
         Produto = Nenhuma

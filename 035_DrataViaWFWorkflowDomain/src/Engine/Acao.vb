@@ -703,7 +703,7 @@ Public Module Acao
             ' Throws for malformed values; the catch below turns that into the five-year date.
             ValidaPrazo(lValue, prazoTipo)
             Select Case prazoTipo
-                Case TipoPrazo.Data
+                Case TipoPrazo.Data, TipoPrazo.DataHoraCorte
                     Return CDate(lValue)
                 Case TipoPrazo.DiasUteis
 

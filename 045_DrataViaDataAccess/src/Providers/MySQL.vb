@@ -30,6 +30,8 @@ Namespace Providers
         ''' </summary>
         Private Function SetCommandProperties(ByVal retCommand As MySqlCommand, ByRef command As Controls.DACommand, ByRef config As Controls.DAConfiguration) As System.Data.IDbCommand
             retCommand.CommandText = command.CommandText
+            ' A procedure named in SQL Server's brackets ([name]) is called by its name, as the DataMapper does.
+            If command.CommandType = CommandType.StoredProcedure Then retCommand.CommandText = System.Text.RegularExpressions.Regex.Replace(command.CommandText, "^\[(.*)\]$", "$1")
             retCommand.CommandTimeout = command.CommandTimeout
             retCommand.CommandType = command.CommandType
             ' MySqlConnector requires a command run inside a transaction to carry it.
