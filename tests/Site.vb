@@ -32,6 +32,39 @@ Public Class SiteHost
         End Get
     End Property
 
+    ''' <summary>A second site, over another folder (e.g. a copy of web/ with a web.config of its own), started as the first.</summary>
+    Public Shared Function Over(folder As String) As SiteHost
+        Dim site As SiteHost = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", folder), SiteHost)
+        site.Start()
+        Return site
+    End Function
+
+    ''' <summary>The local port on which Listen serves this site (0: none).</summary>
+    Private Shared port As Integer
+
+    ''' <summary>
+    ''' Serves the site over HTTP on a free local port, each request through ASP.NET's whole pipeline as the web
+    ''' server hands it on (the licence check included), for the requests the site makes to its own address; the
+    ''' Browser's requests then carry that port. Returns the port.
+    ''' </summary>
+    Public Function Listen() As Integer
+        If port <> 0 Then Return port
+        Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        free.Start()
+        port = CType(free.LocalEndpoint, Net.IPEndPoint).Port
+        free.Stop()
+        Dim listener As New Net.HttpListener()
+        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        listener.Start()
+        Dim serve As New Threading.Thread(Sub()
+                                              Do
+                                                  HttpRuntime.ProcessRequest(New ListenedRequest(listener.GetContext()))
+                                              Loop
+                                          End Sub) With {.IsBackground = True}
+        serve.Start()
+        Return port
+    End Function
+
     Public Overrides Function InitializeLifetimeService() As Object
         Return Nothing
     End Function
@@ -58,6 +91,11 @@ Public Class SiteHost
         HttpContext.Current = context
         ' as in the site's request, Response.End (and Redirect) aborts the page
         GetType(HttpContext).GetMethod("BeginTimeoutPossible", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(context, Nothing)
+        ' the request's culture, as the pipeline sets it from web.config's globalization
+        Dim globalization = CType(System.Web.Configuration.WebConfigurationManager.GetSection("system.web/globalization"), System.Web.Configuration.GlobalizationSection)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture, uiCulture = Threading.Thread.CurrentThread.CurrentUICulture
+        If globalization.Culture <> "" Then Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo(globalization.Culture)
+        If globalization.UICulture <> "" Then Threading.Thread.CurrentThread.CurrentUICulture = New System.Globalization.CultureInfo(globalization.UICulture)
         Try
             ' the handler of the request, as the pipeline maps it
             context.Handler = CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler)
@@ -68,6 +106,8 @@ Public Class SiteHost
             answer.Error = ex.ToString()
         Finally
             HttpContext.Current = Nothing
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            Threading.Thread.CurrentThread.CurrentUICulture = uiCulture
         End Try
         If answer.Error Is Nothing Then context.Response.Flush()
         answer.Status = If(answer.Error Is Nothing, context.Response.StatusCode, 500)
@@ -112,9 +152,61 @@ Public Class SiteHost
             Return form IsNot Nothing
         End Function
 
+        Public Overrides Function GetLocalPort() As Integer
+            Return If(port = 0, MyBase.GetLocalPort(), port)
+        End Function
+
         Public Overrides Sub EndOfRequest()
             MyBase.EndOfRequest()
             Done.Set()
+        End Sub
+    End Class
+
+    ''' <summary>A request that came over HTTP (Listen), answered through the listener's response.</summary>
+    Private Class ListenedRequest
+        Inherits SimpleWorkerRequest
+
+        Private ReadOnly context As Net.HttpListenerContext
+
+        Public Sub New(context As Net.HttpListenerContext)
+            MyBase.New(context.Request.Url.AbsolutePath.TrimStart("/"c), context.Request.Url.Query.TrimStart("?"c), TextWriter.Null)
+            Me.context = context
+        End Sub
+
+        Public Overrides Function GetHttpVerbName() As String
+            Return context.Request.HttpMethod
+        End Function
+
+        Public Overrides Function GetKnownRequestHeader(index As Integer) As String
+            Return context.Request.Headers(GetKnownRequestHeaderName(index))
+        End Function
+
+        Public Overrides Function GetUnknownRequestHeader(name As String) As String
+            Return context.Request.Headers(name)
+        End Function
+
+        Public Overrides Function GetLocalPort() As Integer
+            Return port
+        End Function
+
+        Public Overrides Sub SendStatus(statusCode As Integer, statusDescription As String)
+            context.Response.StatusCode = statusCode
+        End Sub
+
+        Public Overrides Sub SendKnownResponseHeader(index As Integer, value As String)
+            SendUnknownResponseHeader(GetKnownResponseHeaderName(index), value)
+        End Sub
+
+        Public Overrides Sub SendUnknownResponseHeader(name As String, value As String)
+            If Not {"Content-Length", "Transfer-Encoding", "Connection", "Keep-Alive"}.Contains(name) Then context.Response.AddHeader(name, value)
+        End Sub
+
+        Public Overrides Sub SendResponseFromMemory(data As Byte(), length As Integer)
+            context.Response.OutputStream.Write(data, 0, length)
+        End Sub
+
+        Public Overrides Sub EndOfRequest()
+            context.Response.Close()
         End Sub
     End Class
 
@@ -135,14 +227,16 @@ End Class
 Public Class Browser
 
     Private ReadOnly login As String
+    Private ReadOnly site As SiteHost
     Private ReadOnly sessionId As String = Guid.NewGuid().ToString("N").Substring(0, 24)
     Private ReadOnly fields As New List(Of KeyValuePair(Of String, String))
     Public Property Path As String
     Public Property Query As String
     Public Property Answer As SiteAnswer
 
-    Public Sub New(Optional login As String = Nothing)
+    Public Sub New(Optional login As String = Nothing, Optional site As SiteHost = Nothing)
         Me.login = login
+        Me.site = site
     End Sub
 
     Public ReadOnly Property Html As String
@@ -161,7 +255,7 @@ Public Class Browser
 
     ''' <summary>A value in this browser's session, as the page that sends it on would have left it.</summary>
     Public Function WithSession(key As String, value As Object) As Browser
-        SiteHost.Current.SetSession(sessionId, key, value)
+        Call If(site, SiteHost.Current).SetSession(sessionId, key, value)
         Return Me
     End Function
 
@@ -235,7 +329,7 @@ Public Class Browser
             Next
             form = String.Join("&", pairs)
         End If
-        Answer = SiteHost.Current.Run(Path, Query, form, login, sessionId)
+        Answer = If(site, SiteHost.Current).Run(Path, Query, form, login, sessionId)
         If Answer.Error IsNot Nothing Then Throw New InvalidOperationException(Path & " failed: " & Answer.Error)
         ReadFields()
         Return Me

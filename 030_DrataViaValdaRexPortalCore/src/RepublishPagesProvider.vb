@@ -95,6 +95,7 @@ Public Class RepublishPagesProvider
 
                 Dim sr = New StreamReader(objStream)
                 Dim pageHTML As String = sr.ReadToEnd()
+                sr.Close()
 
             End If
 
@@ -116,6 +117,7 @@ Public Class RepublishPagesProvider
 
                             Dim sr = New StreamReader(objStream)
                             Dim pageHTML As String = sr.ReadToEnd()
+                            sr.Close()
                         Else
                             ' Under Windows authentication no request is made. The exported
                             ' file is only removed.

@@ -75,8 +75,9 @@ Public MustInherit Class ThemeControllerBase
         Try
             ' Use MapPath for server file access.
             Try
-                ' If MapPath fails, the name is used as given, e.g. as a physical path.
-                filename = HostingEnvironment.MapPath(filename)
+                ' A physical path that stands is used as given (MapPath would map it as a virtual path on
+                ' a host whose physical paths start with "/"); if MapPath fails, the name is used as given.
+                If Not File.Exists(filename) Then filename = HostingEnvironment.MapPath(filename)
             Catch
                 ' Leave filename unmapped.
             End Try

@@ -350,9 +350,9 @@ Friend Module Configurator
             ' placeholder.
             If Not File.Exists(Path.Combine(modulesPhysical, fileName)) OrElse fileName.Equals(replacementModule, StringComparison.InvariantCultureIgnoreCase) Then
 
-                ' DirectCast requires the provider to return USE_COUNT and MOD_N_ID as Int32. Any
-                ' other numeric type throws InvalidCastException.
-                Dim modUseCount As Integer = DirectCast(Row("USE_COUNT"), Integer)
+                ' DirectCast requires the provider to return MOD_N_ID as Int32; COUNT comes back as
+                ' a 64-bit number from some providers, so USE_COUNT is converted.
+                Dim modUseCount As Integer = CInt(Row("USE_COUNT"))
                 Dim modID As Integer = DirectCast(Row("MOD_N_ID"), Integer)
                 Dim logMessage As String = String.Empty
                 Dim resultMessage As String = String.Empty
@@ -530,8 +530,8 @@ Friend Module Configurator
                 If Not String.IsNullOrWhiteSpace(connectionName) Then
 
                     ' The provider name picks the script. Example: "System.Data.SqlClient" maps to
-                    ' ~\WFResources\Common\setup\System.Data.SqlClient.sql.
-                    Dim schemaFile As String = HostingEnvironment.MapPath(String.Format("~\WFResources\Common\setup\{0}.sql", connectionName))
+                    ' ~/WFResources\Common\setup\System.Data.SqlClient.sql.
+                    Dim schemaFile As String = HostingEnvironment.MapPath(String.Format("~/WFResources\Common\setup\{0}.sql", connectionName))
 
                     If File.Exists(schemaFile) Then
 
@@ -591,7 +591,7 @@ Friend Module Configurator
 
         Try
 
-            Dim scriptFile As String = HostingEnvironment.MapPath("~\WFResources\Common\setup\emptycontent.sql")
+            Dim scriptFile As String = HostingEnvironment.MapPath("~/WFResources\Common\setup\emptycontent.sql")
 
             If File.Exists(scriptFile) Then
 
@@ -624,7 +624,7 @@ Friend Module Configurator
 
         Try
 
-            Dim scriptFile As String = HostingEnvironment.MapPath("~\WFResources\Common\setup\basiccontent.sql")
+            Dim scriptFile As String = HostingEnvironment.MapPath("~/WFResources\Common\setup\basiccontent.sql")
 
             If File.Exists(scriptFile) Then
                 result.Add("Criação da estrutura básica:", False, True)
@@ -665,9 +665,9 @@ Friend Module Configurator
 
         Try
 
-            Dim fileTables As String = HostingEnvironment.MapPath("~\WFResources\Common\setup\DemoTables.sql")
-            Dim fileData As String = HostingEnvironment.MapPath("~\WFResources\Common\setup\DemoData.sql")
-            Dim fileContent As String = HostingEnvironment.MapPath("~\WFResources\Common\setup\democontent.zip")
+            Dim fileTables As String = HostingEnvironment.MapPath("~/WFResources\Common\setup\DemoTables.sql")
+            Dim fileData As String = HostingEnvironment.MapPath("~/WFResources\Common\setup\DemoData.sql")
+            Dim fileContent As String = HostingEnvironment.MapPath("~/WFResources\Common\setup\democontent.zip")
 
             If File.Exists(fileTables) AndAlso File.Exists(fileData) AndAlso File.Exists(fileContent) Then
 
@@ -680,7 +680,7 @@ Friend Module Configurator
 
                 result.Add("Importação dos conteúdos físicos:", False, True)
 
-                Dim contentDir = HostingEnvironment.MapPath("~\WFContent\")
+                Dim contentDir = HostingEnvironment.MapPath("~/WFContent\")
 
                 Using zip = Ionic.Zip.ZipFile.Read(fileContent)
                     ' Files already in WFContent are overwritten without notice.
@@ -735,7 +735,7 @@ Friend Module Configurator
     Public Sub InstallContainers(ByVal result As ConfigurationResult, ByVal updateConfig As Boolean)
 
         ' GetFiles throws if the Containers folder is missing, before Success is checked.
-        Dim allContainers() As String = Directory.GetFiles(HostingEnvironment.MapPath("~\WFContent\Containers\"), "*.ascx", SearchOption.TopDirectoryOnly)
+        Dim allContainers() As String = Directory.GetFiles(HostingEnvironment.MapPath("~/WFContent\Containers\"), "*.ascx", SearchOption.TopDirectoryOnly)
         Dim total As Integer = 0
 
         If result.Success AndAlso Not allContainers Is Nothing Then
@@ -783,7 +783,7 @@ Friend Module Configurator
     Public Sub InstallContainer(ByVal filename As String, ByVal title As String, ByVal result As ConfigurationResult)
 
         ' A container file that does not exist is skipped without any message.
-        If result.Success AndAlso File.Exists(HostingEnvironment.MapPath("~\WFContent\Containers\" & filename)) Then
+        If result.Success AndAlso File.Exists(HostingEnvironment.MapPath("~/WFContent\Containers\" & filename)) Then
 
             Dim newContainer As New ValueObjects.Container() With {.Id = 0, .Filename = filename, .Title = title}
 

@@ -284,12 +284,12 @@ Public Class ThemeController
             Dim settingsFilename = Management.Settings.GetSettingsFilename(Nothing)
 
             If File.Exists(customTheme)
-                Dim customThemeLastWriteTime As DateTime = New FileInfo(customTheme).LastWriteTimeUtc
-                result = DateTime.Compare(New FileInfo(settingsFilename).LastWriteTimeUtc, customThemeLastWriteTime) > 0
+                Dim customThemeLastWriteTime As Date = New FileInfo(customTheme).LastWriteTimeUtc
+                result = Date.Compare(New FileInfo(settingsFilename).LastWriteTimeUtc, customThemeLastWriteTime) > 0
                 If Not result then
                     If lessFiles IsNot Nothing AndAlso lessFiles.Any()
                         For Each lessFile In lessFiles
-                            result = DateTime.Compare(New FileInfo(lessFile).LastWriteTimeUtc, customThemeLastWriteTime) > 0
+                            result = Date.Compare(New FileInfo(lessFile).LastWriteTimeUtc, customThemeLastWriteTime) > 0
                             If result Then
                                 Exit For
                             End If

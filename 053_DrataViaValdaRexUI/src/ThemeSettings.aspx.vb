@@ -124,7 +124,7 @@ Public Class ThemeSettings
         Dim sort = New List(Of DataMapper.DMPAttributes.Interfaces.ISortCriteria) From {
             DataMapper.Sort.CreateSortCriteria("Title", True)
         }
-        Me.lstcontainer.DataSource = Container.List(sort, Nothing)
+        Me.lstcontainer.DataSource = Management.Container.List(sort, Nothing)
         Me.lstcontainer.DataBind()
         Me.lsttemplates.DataSource = Management.Settings.ListPageTemplates()
         Me.lsttemplates.DataBind()

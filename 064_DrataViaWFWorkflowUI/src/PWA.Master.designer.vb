@@ -9,8 +9,9 @@ Partial Public Class PWA
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
+    '''Mono's System.Web has no HtmlElement: it parses &lt;html runat="server"&gt; as an HtmlGenericControl.
     '''</remarks>
-    Protected WithEvents htmlroot As Global.System.Web.UI.HtmlControls.HtmlElement
+    Protected WithEvents htmlroot As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''themeMetaTags control.

@@ -164,7 +164,7 @@ Public Class PWAController
         ' mapped path.
         If (cfg?.Theme?.Any() = True) Then
             Dim logo As String = cfg.Theme.
-                Where(Function(t) t.Type = MobileConfig.MobileThemePartType.Image AndAlso "logo".Equals(t.Name, StringComparison.InvariantCultureIgnoreCase))?.
+                Where(Function(t) t.Type = Objects.MobileConfig.MobileThemePartType.Image AndAlso "logo".Equals(t.Name, StringComparison.InvariantCultureIgnoreCase))?.
                     FirstOrDefault?.Value
 
             If (Not String.IsNullOrWhiteSpace(logo)) Then
@@ -190,7 +190,7 @@ Public Class PWAController
         Dim result As String = fallback
         If (cfg?.Theme?.Any() = True) Then
             Dim part As Objects.MobileConfig.MobileThemePartDefinition = cfg.Theme.
-                Where(Function(t) t.Type = MobileConfig.MobileThemePartType.Color AndAlso key.Equals(t.Name, StringComparison.InvariantCultureIgnoreCase)).
+                Where(Function(t) t.Type = Objects.MobileConfig.MobileThemePartType.Color AndAlso key.Equals(t.Name, StringComparison.InvariantCultureIgnoreCase)).
                     FirstOrDefault
 
             ' Takes the first Color part whose name matches the key, ignoring case. It falls back

@@ -1,0 +1,162 @@
+Imports System.IO
+Imports DrataVia.DataAccess
+Imports DrataVia.DataAccess.Controls
+Imports Xunit
+
+Namespace Portal
+
+    ''' <summary>
+    ''' The setup console (Configuration.aspx, 053 Configuration2 and Configurator), which the site lets through before
+    ''' the licence check, tried through its markup. Outside setup mode (the site's web.config) it opens with the
+    ''' configuration password. Its setup jobs run on a copy of web/ in setup mode whose connections point at a database
+    ''' of its own, dratavia_setuptest, made anew and empty for each setup; that site also answers over HTTP, since the
+    ''' setup republishes the pages by requesting them from the site's own address.
+    ''' </summary>
+    Public Class SetupConsoleTests
+        Inherits UsersTest
+
+        Private Shared ReadOnly web As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web"))
+        Private Shared ReadOnly copy As String = Path.Combine(Path.GetTempPath(), "setup-site")
+        Private Shared setUpDone As Boolean
+
+        Private Shared ReadOnly setupSite As New Lazy(Of SiteHost)(
+            Function()
+                If Directory.Exists(copy) Then Run("rm", "-rf", copy)
+                Directory.CreateDirectory(copy)
+                For Each entry In Directory.GetFileSystemEntries(web)
+                    If Path.GetFileName(entry) = "bin" Then Run("ln", "-s", entry, copy) Else Run("cp", "-a", entry, copy)
+                Next
+                SetupMode()
+                Dim site As SiteHost = SiteHost.Over(copy)
+                site.Listen()
+                Return site
+            End Function)
+
+        Private Shared Sub Run(command As String, ParamArray args As String())
+            Process.Start(New ProcessStartInfo(command, String.Join(" ", args.Select(Function(a) """" & a & """"))) With {.UseShellExecute = False}).WaitForExit()
+        End Sub
+
+        ''' <summary>The copy's web.config: the site's, in setup mode, on dratavia_setuptest (the setup takes setup mode out).</summary>
+        Private Shared Sub SetupMode()
+            Dim config As String = File.ReadAllText(Path.Combine(web, "web.config")).Replace("Database=dratavia;", "Database=dratavia_setuptest;")
+            File.WriteAllText(Path.Combine(copy, "web.config"), config.Replace("<appSettings>", "<appSettings><add key=""ValdaRex.SetupMode"" value=""true"" />"))
+        End Sub
+
+        Private Shared Function Scalar(sql As String) As Object
+            Return DAContext.ExecuteScalar("WFFramework", New DACommand With {.CommandText = sql}, "")
+        End Function
+
+        ''' <summary>The console on the copy, after one setup (the button) on a new, empty database.</summary>
+        Private Shared Function SetUp(button As String) As Browser
+            Dim site As SiteHost = setupSite.Value
+            Scalar("DROP DATABASE IF EXISTS dratavia_setuptest; CREATE DATABASE dratavia_setuptest CHARACTER SET utf8mb4")
+            SetupMode()
+            Dim console As Browser = New Browser(site:=site).Open("Configuration.aspx").Click("btnsetup").Click(button)
+            setUpDone = True
+            Return console
+        End Function
+
+        ''' <summary>The console on the copy, whose database a setup has filled (this or an earlier test's).</summary>
+        Private Shared Function SetUpConsole() As Browser
+            If Not setUpDone Then SetUp("btnEmpty")
+            Return New Browser(site:=setupSite.Value).Open("Configuration.aspx")
+        End Function
+
+        ''' <summary>The site's own console (setup mode off), opened with the configuration password of its web.config.</summary>
+        Private Shared Function Console() As Browser
+            Return New Browser().Open("Configuration.aspx").Set("txtconfigpwd", "configuracao").Click("btnlogin")
+        End Function
+
+        <Fact>
+        Public Sub OutsideSetupModeItOpensWithTheConfigurationPasswordOnly()
+            Dim b As Browser = New Browser().Open("Configuration.aspx")
+            Assert.DoesNotContain("btnlicdet", b.Html)
+            b.Set("txtconfigpwd", "configuracao ").Click("btnlogin")
+            Assert.DoesNotContain("btnlicdet", b.Html)
+            b.Set("txtconfigpwd", "configuracao").Click("btnlogin")
+            Assert.Contains("btnlicdet", b.Html)
+            Assert.DoesNotContain("txtconfigpwd", b.Html)
+            Assert.DoesNotContain("btnEmpty", b.Html)
+        End Sub
+
+        <Fact>
+        Public Sub LicenceResetsAndShowsTheSitesLicence()
+            Dim text As String = Console().Click("btnlicense").Text
+            Assert.Contains("Status : NotFound", text)
+            Assert.DoesNotContain("DETALHES DA LICENCA", text)
+        End Sub
+
+        <Fact>
+        Public Sub LicenceDetailsShowTheLicenceWithItsFeatures()
+            Dim text As String = Console().Click("btnlicdet").Text
+            Assert.Contains("Status : NotFound", text)
+            Assert.Contains("DETALHES DA LICENCA", text)
+        End Sub
+
+        <Fact>
+        Public Sub GrantsTryWritingInTheSitesFolders()
+            Dim text As String = Console().Click("btngrants").Text
+            Assert.Contains("Criação de arquivo (AppData): OK", text)
+            Assert.Contains("Exclusão de diretório (Users): OK", text)
+        End Sub
+
+        <Fact>
+        Public Sub DatabaseListsEachConnection()
+            Assert.Contains("WFFramework (MySqlConnector) :", Console().Click("btndatabase").Text)
+        End Sub
+
+        <Fact>
+        Public Sub ConfigurationShowsTheSitesSettings()
+            Dim text As String = Console().Click("btnconfig").Text
+            Assert.Contains("Status do site : Online", text)
+            Assert.Contains("Path Fisico (WFContent) : " & web, text)
+        End Sub
+
+        <Fact>
+        Public Sub EmptySetupInitialisesTheDatabaseFromTheProgramsScriptAndPublishesTheHomePage()
+            Dim b As Browser = SetUp("btnEmpty")
+            Assert.Contains("Banco de dados inicializado com sucesso!", b.Text)
+            Assert.Contains("Configurações básicas importadas com sucesso!", b.Text)
+            Assert.Contains("Página Home / home publicada com sucesso!", b.Text)
+            Assert.DoesNotContain("errorItem", b.Html)
+            Assert.Equal(2L, CLng(Scalar("SELECT COUNT(*) FROM dratavia_setuptest.WPCNT_CONTAINER")))
+        End Sub
+
+        <Fact>
+        Public Sub BasicSetupAddsAPageForEachBaseModule()
+            Dim b As Browser = SetUp("btnBasic")
+            Assert.Contains("Estrutura básica criada com sucesso!", b.Text)
+            Assert.Contains("Página Notícias / noticias publicada com sucesso!", b.Text)
+            Assert.DoesNotContain("errorItem", b.Html)
+            Assert.Equal(8L, CLng(Scalar("SELECT COUNT(*) FROM dratavia_setuptest.WPCCF_CONTENT_CONFIG")))
+        End Sub
+
+        <Fact>
+        Public Sub DemoSetupLoadsTheDemoDataFilesAndForm()
+            Dim b As Browser = SetUp("btnContent")
+            Assert.Contains("Arquivos importados com sucesso!", b.Text)
+            Assert.Contains("Formulário Contato / contato republicado com sucesso!", b.Text)
+            Assert.Contains("Página Demonstração / demonstracao publicada com sucesso!", b.Text)
+            Assert.DoesNotContain("errorItem", b.Html)
+            Assert.True(File.Exists(Path.Combine(copy, "WFContent", "AppData", "demo", "noticia.png")))
+        End Sub
+
+        <Fact>
+        Public Sub ModulesRemovesAModuleWhoseFileIsGone()
+            Dim b As Browser = SetUpConsole()
+            Directory.Delete(Path.Combine(copy, "WFContent", "Modules", "Redirect"), True)
+            Assert.Contains("REMOVIDO - 'redirect' - Redirect/Redirect.ascx", b.Click("btnmodules").Text)
+            Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM dratavia_setuptest.WPMOD_MODULE WHERE MOD_C_COMPONENT = 'Redirect/Redirect.ascx'")))
+        End Sub
+
+        <Fact>
+        Public Sub LanguageSwitchesTheSitesCultureAndTheTextsTheSetupWrote()
+            Dim text As String = SetUpConsole().Click("btnLanguage").Click("btnES").Text
+            Assert.Contains("Mensagens atualizadas com sucesso para 'es'", text)
+            Assert.Contains("<globalization culture=""es-ES"" uiCulture=""es-ES"" />", File.ReadAllText(Path.Combine(copy, "web.config")))
+            Assert.Equal("Con título", Scalar("SELECT CNT_C_TITLE FROM dratavia_setuptest.WPCNT_CONTAINER WHERE CNT_C_FILENAME = 'titled.ascx'"))
+        End Sub
+
+    End Class
+
+End Namespace
