@@ -113,10 +113,9 @@ Public Class SiteHost
         Try
             ' the handler of the request, as the pipeline maps it: a route's, a page's, or web.config's for the path
             context.Handler = RoutedHandler(context)
-            If context.Handler IsNot Nothing Then
-            ElseIf HostingEnvironment.VirtualPathProvider.FileExists("~/" & path) Then
+            If context.Handler Is Nothing AndAlso HostingEnvironment.VirtualPathProvider.FileExists("~/" & path) Then
                 context.Handler = CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler)
-            Else
+            ElseIf context.Handler Is Nothing Then
                 Dim handlers = CType(Configuration.WebConfigurationManager.GetSection("system.web/httpHandlers"), Configuration.HttpHandlersSection)
                 Dim entry = handlers.Handlers.Cast(Of Configuration.HttpHandlerAction)().First(Function(h) h.Path.Equals(IO.Path.GetFileName(path), StringComparison.OrdinalIgnoreCase))
                 context.Handler = CType(Activator.CreateInstance(Type.GetType(entry.Type, True)), IHttpHandler)
