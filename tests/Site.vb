@@ -47,6 +47,8 @@ Public Class SiteHost
         Dim output As New StringWriter()
         Dim context As New HttpContext(New SiteRequest(path, query, form, output))
         context.ApplicationInstance = CType(Activator.CreateInstance(BuildManager.GetGlobalAsaxType()), HttpApplication)
+        ' (the application's own handlers, e.g. PreSendRequestHeaders on Flush, read its Response through its context)
+        GetType(HttpApplication).GetField("context", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(context.ApplicationInstance, context)
         If login IsNot Nothing Then
             context.User = New System.Security.Principal.GenericPrincipal(New FormsIdentity(New FormsAuthenticationTicket(login, False, 30)), New String() {})
         End If
@@ -54,6 +56,8 @@ Public Class SiteHost
         SessionStateUtility.AddHttpSessionStateToContext(context, New HttpSessionStateContainer(sessionId, sessions(sessionId), New HttpStaticObjectsCollection(), 20, False, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         Dim answer As New SiteAnswer()
         HttpContext.Current = context
+        ' as in the site's request, Response.End (and Redirect) aborts the page
+        GetType(HttpContext).GetMethod("BeginTimeoutPossible", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(context, Nothing)
         Try
             CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler).ProcessRequest(context)
         Catch ex As Threading.ThreadAbortException
@@ -181,6 +185,12 @@ Public Class Browser
         If Not link.Success Then link = Regex.Match(Answer.Html, "id=""[^""]*" & Regex.Escape(id) & """[^>]*__doPostBack\('([^']*)','([^']*)'\)", RegexOptions.IgnoreCase)
         If Not link.Success Then Throw New InvalidOperationException("No button or link " & id & " on " & Path)
         Return PostBack(link.Groups(1).Value, link.Groups(2).Value)
+    End Function
+
+    ''' <summary>Sets a list or field that posts back on change (AutoPostBack), and posts it back as its change does.</summary>
+    Public Function Change(id As String, value As String) As Browser
+        [Set](id, value)
+        Return PostBack(FieldName(id))
     End Function
 
     ''' <summary>Posts back with __EVENTTARGET and __EVENTARGUMENT, as a control's client script does.</summary>

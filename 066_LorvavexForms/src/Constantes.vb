@@ -23,10 +23,10 @@ Public Class Constantes
                 Dim currentWebConfig As System.Configuration.Configuration = System.Web.Configuration.WebConfigurationManager.OpenWebConfiguration(System.Web.HttpContext.Current.Request.ApplicationPath)
                 If currentWebConfig IsNot Nothing Then
                     Dim webServerSection As ConfigurationSection = currentWebConfig.GetSection("system.webServer")
-                    If webServerSection IsNot Nothing Then
+                    If webServerSection IsNot Nothing AndAlso webServerSection.SectionInformation.GetRawXml() IsNot Nothing Then
                         ' The IIS section is read as raw XML and walked one element at a time. Any
-                        ' missing level leaves successConvertInt False and falls through to
-                        ' httpRuntime.
+                        ' missing level, the section itself included, leaves successConvertInt False
+                        ' and falls through to httpRuntime.
                         Dim webServer As XDocument = XDocument.Load(New System.IO.StringReader(webServerSection.SectionInformation.GetRawXml()))
                         If webServer IsNot Nothing Then
                             Dim webServerElement As XElement = webServer.Element("system.webServer")

@@ -1,8 +1,9 @@
 // Stands in for Telerik.Web.UI's RadEditor, its tools, snippets, file-manager settings and the
 // Widgets.FileSystemContentProvider its file dialogs use. The editor holds its HTML Content in view state,
 // renders it in a <textarea> (or as HTML when only Preview mode is on) with its snippets and drop-down
-// tools as pickers that insert their value, takes the posted HTML back (dropping <script> blocks unless
-// scripts are allowed) and raises TextChanged.
+// tools as pickers that insert their value and its other tools (from its tools file or added) as buttons
+// that run the page's client command of that name, takes the posted HTML back (dropping <script> blocks
+// unless scripts are allowed) and raises TextChanged.
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
@@ -105,7 +106,26 @@ namespace Telerik.Web.UI
         public void EnableFilter(EditorFilters filter) => ContentFilters |= filter;
         public void DisableFilter(EditorFilters filter) => ContentFilters &= ~filter;
 
-        public List<EditorToolGroup> Tools { get; } = new List<EditorToolGroup>();
+        /// <summary>The tool groups: those of the tools file (its &lt;tools name tag&gt; with their &lt;tool name&gt;s), read on first use, and those added.</summary>
+        public List<EditorToolGroup> Tools { get { if (tools == null) tools = ReadToolsFile(); return tools; } }
+        List<EditorToolGroup> tools;
+        List<EditorToolGroup> ReadToolsFile()
+        {
+            var groups = new List<EditorToolGroup>();
+            string file = ToolsFile.Length > 0 && HttpContext.Current != null ? HttpContext.Current.Server.MapPath(ToolsFile) : null;
+            if (file == null || !File.Exists(file)) return groups;
+            var doc = new System.Xml.XmlDocument();
+            doc.Load(file);
+            foreach (System.Xml.XmlElement t in doc.DocumentElement.SelectNodes("tools"))
+            {
+                var group = new EditorToolGroup { Tag = t.GetAttribute("tag") };
+                foreach (System.Xml.XmlElement tool in t.SelectNodes("tool")) group.Tools.Add(new EditorTool(tool.GetAttribute("name")) { Text = tool.GetAttribute("text") });
+                groups.Add(group);
+            }
+            return groups;
+        }
+        /// <summary>(Mono's System.Web has no Control.ValidateRequestMode; the editor keeps the setting.)</summary>
+        public new ValidateRequestMode ValidateRequestMode { get; set; }
         public EditorTool FindTool(string name) => Tools.Select(g => g.FindTool(name)).FirstOrDefault(t => t != null);
         public EditorSnippetCollection Snippets { get; } = new EditorSnippetCollection();
         public List<EditorModule> Modules { get; } = new List<EditorModule>();
@@ -149,6 +169,10 @@ namespace Telerik.Web.UI
             var pickers = new List<string>();
             if (Snippets.Count > 0) pickers.Add(Picker("Snippets", Snippets));
             foreach (var dd in Tools.SelectMany(g => g.Tools).OfType<EditorDropDown>().Where(d => d.Items.Count > 0)) pickers.Add(Picker(dd.Text.Length > 0 ? dd.Text : dd.Name, dd.Items));
+            // tool buttons run the page's client command of the tool's name (Telerik.Web.UI.Editor.CommandList[name]) on the editor
+            foreach (var tool in Tools.SelectMany(g => g.Tools).Where(t => !(t is EditorDropDown) && t.Name.Length > 0))
+                pickers.Add($"<button type=\"button\" title=\"{HttpUtility.HtmlAttributeEncode(tool.Text)}\" onclick=\"Telerik.Web.UI.Editor.CommandList[{HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(tool.Name, true))}]({HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(tool.Name, true))},RadEditors['{ClientID}'],{{}});\">" +
+                    (tool.ImageUrl.Length > 0 ? $"<img src=\"{HttpUtility.HtmlAttributeEncode(tool.ImageUrl)}\" alt=\"\" /> " : "") + HttpUtility.HtmlEncode(tool.Text.Length > 0 ? tool.Text : tool.Name) + "</button>");
             if (pickers.Count > 0) writer.Write("<div class=\"reToolbar\">" + string.Join(" ", pickers) + "</div>");
             writer.AddAttribute(HtmlTextWriterAttribute.Id, area);
             writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID);
@@ -157,6 +181,12 @@ namespace Telerik.Web.UI
             writer.RenderBeginTag(HtmlTextWriterTag.Textarea);
             writer.WriteEncodedText(Content);
             writer.RenderEndTag();
+            // the editor's client object (get_html, set_html, pasteHtml at the caret, get_textArea), and the page's OnClientLoad
+            writer.Write("<script type=\"text/javascript\">window.Telerik=window.Telerik||{};Telerik.Web=Telerik.Web||{};Telerik.Web.UI=Telerik.Web.UI||{};" +
+                "Telerik.Web.UI.Editor=Telerik.Web.UI.Editor||{CommandList:{}};window.RadEditors=window.RadEditors||{};" +
+                $"(function(t){{var e=RadEditors['{ClientID}']={{get_textArea:function(){{return t;}},get_html:function(){{return t.value;}},set_html:function(h){{t.value=h;}}," +
+                "pasteHtml:function(h){var p=t.selectionStart||t.value.length;t.value=t.value.slice(0,p)+h+t.value.slice(p);}};" +
+                (OnClientLoad.Length > 0 ? $"if(window['{OnClientLoad}'])window['{OnClientLoad}'](e);" : "") + $"}})(document.getElementById('{area}'));</script>");
         }
     }
 }

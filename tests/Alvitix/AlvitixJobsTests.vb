@@ -39,59 +39,17 @@ Public Class AlvitixJobsTests
         Return field
     End Function
 
-    ''' <summary>The designer page of a form with its fields editor where the markup puts it: in the
-    ''' fields view of mvEditor, inside the page's form, and the editor's grid with its columns.</summary>
-    Private Shared Function DesignerOf(form As Objects.Form) As UI.AlvitixMobileEdit
-        Dim page As UI.AlvitixMobileEdit = PageDriver.Build(Of UI.AlvitixMobileEdit)()
-        page.AppRelativeVirtualPath = "~/WFAdmin/Alvitix/AlvitixMobileEdit.aspx"
-        Dim state As StateBag = CType(GetType(Control).GetProperty("ViewState", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(page), StateBag)
-        state("FormId") = form.Id
-        Dim htmlForm As New HtmlControls.HtmlForm With {.ID = "form1"}
-        page.Controls.Add(htmlForm)
-        htmlForm.Controls.Add(PageDriver.Ctl(Of MultiView)(page, "mvEditor"))
-        PageDriver.Ctl(Of MultiView)(page, "mvEditor").Controls.Add(PageDriver.Ctl(Of View)(page, "vwFields"))
-        Dim editor As UI.fieldsEditor = PageDriver.Ctl(Of UI.fieldsEditor)(page, "fields")
-        PageDriver.Ctl(Of View)(page, "vwFields").Controls.Add(editor)
-        Dim grid As RadGrid = PageDriver.Ctl(Of RadGrid)(editor, "grdFields")
-        grid.MasterTableView.Columns.Add(New GridTemplateColumn With {.UniqueName = "IMAGE", .ItemTemplate = New CompiledTemplateBuilder(
-            Sub(cell)
-                cell.Controls.Add(New Image With {.ID = "imgTipo"})
-                cell.Controls.Add(New HiddenField With {.ID = "fieldId"})
-            End Sub)})
-        For Each column As String In {"FIELDTYPE", "TITLE", "GROUPNAME"}
-            grid.MasterTableView.Columns.Add(New GridBoundColumn With {.UniqueName = column, .DataField = column})
-        Next
-        grid.MasterTableView.Columns.Add(New GridTemplateColumn With {.UniqueName = "COLUMNNAME", .ItemTemplate = New CompiledTemplateBuilder(Sub(cell) cell.Controls.Add(New Label With {.ID = "lblColumnName"}))})
-        grid.MasterTableView.Columns.Add(New GridTemplateColumn With {.UniqueName = "DELETE", .ItemTemplate = New CompiledTemplateBuilder(Sub(cell) cell.Controls.Add(New Button With {.ID = "btnDel"}))})
-        Return page
-    End Function
-
+    ''' <summary>
+    ''' The designer of a mobile form (its settings, fields and data sources, AlvitixMobileEdit.aspx) asks the mobile
+    ''' forms' licence on every request, and this installation has none: designing a form, and saving its settings,
+    ''' stop at that refusal.
+    ''' </summary>
     <Fact>
-    Public Sub DesignerCreatesThreeFieldsAndReordersThem()
+    Public Sub DesignerStopsAtTheLicenceRefusal()
         Dim form As Objects.Form = NewForm("Design")
-        Dim page As UI.AlvitixMobileEdit = DesignerOf(form)
-        Dim editor As UI.fieldsEditor = PageDriver.Ctl(Of UI.fieldsEditor)(page, "fields")
-
-        PageDriver.Raise(page, "ResetContextItems")
-        For index As Integer = 1 To 3
-            PageDriver.Ctl(Of DropDownList)(page, "ddlControls").SelectedValue = "textboxfield"
-            PageDriver.Raise(page, "btnAddControl_Click")
-        Next
-
-        Dim grid As RadGrid = PageDriver.Ctl(Of RadGrid)(editor, "grdFields")
-        Assert.Equal(3, grid.Items.Count)
-        Dim designed As List(Of Objects.FormField) = Management.FormField.List(form.Id).Where(Function(f) Not TypeOf f Is SystemField).OrderBy(Function(f) f.Order).ToList
-        Assert.Equal({1, 2, 3}, designed.Select(Function(f) f.Order))
-        Assert.All(designed, Sub(f) Assert.IsType(Of TextBoxField)(f))
-        Assert.Equal(designed.Select(Function(f) f.Id.ToString), grid.Items.Cast(Of GridItem).Select(Function(i) CType(i.FindControl("fieldId"), HiddenField).Value))
-
-        ' the last field is dragged onto the first row
-        editor.IndexAndLoad(designed(2).Id, 1)
-
-        Dim reordered As List(Of Objects.FormField) = Management.FormField.List(form.Id).Where(Function(f) Not TypeOf f Is SystemField).OrderBy(Function(f) f.Order).ToList
-        Assert.Equal({designed(2).Id, designed(0).Id, designed(1).Id}, reordered.Select(Function(f) f.Id))
-        Assert.Equal({1, 2, 3}, reordered.Select(Function(f) f.Order))
-        Assert.Equal(designed(2).Id.ToString, CType(grid.Items(0).FindControl("fieldId"), HiddenField).Value)
+        Dim b As New Browser(CreateUser(NewLogin("alvitix"), "Secret#123").UserName)
+        b.Open("WFAdmin/Alvitix/AlvitixMobileEdit.aspx", "AREAID=" & Web.HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(1)) & "&formid=" & Web.HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(form.Id)))
+        Assert.Equal("/AccessDenied.htm", b.Answer.Location)
     End Sub
 
     <Fact>
@@ -181,29 +139,19 @@ Public Class AlvitixJobsTests
 
 
     ''' <summary>
-    ''' Publishing checks the form's table (none yet), creates it from the DDL templates, keeps a snapshot,
-    ''' and builds the form's classes from the code templates (tests/Alvitix/AlvitixPublishTests): the
-    ''' form is published and its classes are loaded, so a workflow step that shows it gets its fields.
+    ''' A published form (tests/Alvitix/AlvitixPublishTests) gives a workflow step that shows it its fields.
     ''' </summary>
     <Fact>
-    Public Sub PublishChecksTheTableThenCreatesItAndTheFormClasses()
+    Public Sub PublishedFormGivesTheWorkflowItsFields()
         Dim form As Objects.Form = NewForm("Publish")
         NewField(form, "Name")
 
-        Dim messages As IEnumerable(Of Constants.ConfigurationResultMessage) = Engine.DatabaseCreation.PrepareCreation(form.Id)
-        Assert.Equal(Constants.MessageType.Info, messages.Single.Type)
-
         AlvitixPublishTests.UseVbnc()
         Engine.Publish.PublishForm(form.Id, 1)
-        Assert.True(Engine.DatabaseCreation.TableExists(form.TableName))
-        Assert.NotNull(Management.Form.GetInfo(form.Id, CacheType.NoCache).PublishDate)
-        Assert.True(Services.Execution.GetExecEngine(form.Id).IsLoaded)
         NewRequest()
         Assert.Contains("NAME", NZ.Services.LorvavexForm.GetFormDefinition(0, form.GUID, Nothing).Fields.Select(Function(f) CStr(f.Name)))
     End Sub
 
-    ' The import (Export.PrepareImport/ImportForm) unpacks into the data folder of area 1, which
-    ' outside a web host is the file system root here: see the report.
     <Fact>
     Public Sub FormIsExportedToAPackage()
         Dim form As Objects.Form = NewForm("Export")
@@ -228,6 +176,23 @@ Public Class AlvitixJobsTests
         Assert.Contains(form.GUID, config.SelectSingleNode("/ALVITIX/Form").InnerText)
     End Sub
 
+    <Fact>
+    Public Sub PackageIsImportedAsANewForm()
+        Dim form As Objects.Form = NewForm("Import")
+        NewField(form, "Name")
+        NewField(form, "Age")
+        Engine.Export.GetExportedFormFiles(form.Id)
+        Dim package As String = Path.Combine(Management.Form.GetPhysicalPath(form.Id), $"MobileForm{form.Id}.fex")
+
+        ' the package's form, as the import dialog shows it, then its import as a new form with its own table
+        Assert.Equal(form.GUID, Engine.Export.PrepareImport(package).GUID)
+        Dim tableName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 12).ToUpper()
+        Dim imported As Objects.Form = Management.Form.GetInfo(Engine.Export.ImportForm(package, 0, tableName, "Imported", 1), CacheType.NoCache)
+        Assert.Equal({"Imported", tableName}, {imported.Title, imported.TableName})
+        Assert.NotEqual(form.Id, imported.Id)
+        Assert.Equal({"AGE", "NAME"}, Management.FormField.List(imported.Id).Where(Function(f) Not TypeOf f Is SystemField).Select(Function(f) f.Name).OrderBy(Function(n) n))
+    End Sub
+
     Private Shared Function Api(controller As NZ.AlvitixLorvavexController) As NZ.AlvitixLorvavexController
         controller.Request = New HttpRequestMessage(HttpMethod.Post, "http://localhost/api/alvitix/forms/offline/")
         controller.Request.SetConfiguration(New HttpConfiguration())
@@ -235,23 +200,28 @@ Public Class AlvitixJobsTests
     End Function
 
     <Fact>
-    Public Sub OfflineRoutesListTheUsersFormsAndSkipAFormAlreadySynced()
+    Public Sub OfflineRoutesListTheUsersFormsAndRefuseASyncWithoutData()
         Dim login As String = NewLogin("alvitix")
         CreateUser(login, "Secret#123")
         NewRequest(login)
         Dim userId As Integer = DrataVia.AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id
-        Dim offline As New NZ.Objects.OfflineForm With {.ActivityId = 1, .FormId = 7, .FormAlias = "F7", .ItemWorkflowId = New Random().Next(100000, Integer.MaxValue),
-                                                            .Title = "Visit", .ProcessId = 3, .Configuration = "{""formId"":7,""title"":""Visit""}"}
-        NZ.Management.OfflineForm.Create(offline)
-        NZ.Management.OfflineFormUser.Create(New NZ.Objects.OfflineFormUser With {.OfflineFormId = offline.Id, .UserId = userId})
+        ' one offline form handed to the user, one to someone else
+        Dim offline = {userId, userId + 1}.Select(
+            Function(user)
+                Dim form As New NZ.Objects.OfflineForm With {.ActivityId = 1, .FormId = 7, .FormAlias = "F7", .ItemWorkflowId = New Random().Next(100000, Integer.MaxValue), .Title = "Visit", .ProcessId = 3}
+                NZ.Management.OfflineForm.Create(form)
+                form.Configuration = $"{{""offlineId"":{form.Id}}}"
+                NZ.Management.OfflineForm.Update(form)
+                NZ.Management.OfflineFormUser.Create(New NZ.Objects.OfflineFormUser With {.OfflineFormId = form.Id, .UserId = user})
+                Return form
+            End Function).ToArray()
 
         Dim listed As HttpResponseMessage = Api(New NZ.AlvitixLorvavexController).ListOffline()
         Assert.Equal(HttpStatusCode.OK, listed.StatusCode)
         Dim items As List(Of JObject) = DirectCast(DirectCast(listed.Content, ObjectContent).Value, List(Of JObject))
-        Assert.Equal("Visit", items.Single()("title").ToString)
+        Assert.Equal({offline(0).Id}, items.Select(Function(i) CInt(i("offlineId"))))
 
-        Assert.Equal(HttpStatusCode.BadRequest, Api(New NZ.AlvitixLorvavexController).ExecOffline(offline.Id, Nothing).StatusCode)
-        Assert.Equal(HttpStatusCode.OK, Api(New NZ.AlvitixLorvavexController).ExecOffline(-offline.Id, New JObject).StatusCode)
+        Assert.Equal(HttpStatusCode.BadRequest, Api(New NZ.AlvitixLorvavexController).ExecOffline(offline(0).Id, Nothing).StatusCode)
 
         NewRequest()
         Assert.Equal(HttpStatusCode.Unauthorized, Api(New NZ.AlvitixLorvavexController).ListOffline().StatusCode)

@@ -57,8 +57,11 @@ Public Class AlvitixPublishTests
 
     ''' <summary>
     ''' The compiled classes are found by name and a record is filled from values. Saving goes through
-    ''' Entity Framework 6 (the generated manager is a DbContext), which has no provider for MariaDB
-    ''' here: its default connection factory (SQL Server) refuses the MySQL connection string.
+    ''' Entity Framework 6 (the generated manager is a DbContext), which has no provider for MariaDB here:
+    ''' the one served, MySql.Data.Entity 6.9.5, needs MySql.Data 6.9.x, whose connection can't open on
+    ''' MariaDB 10.11 (SHOW COLLATION lists collations with a NULL Id, and Driver.LoadCharacterSets throws
+    ''' InvalidCastException). So EF6 takes its default factory, SQL Server's, which refuses the MySQL
+    ''' connection string ("port").
     ''' </summary>
     <Fact>
     Public Sub PublishedFormFillsARecordThatEntityFrameworkCannotSaveOnMariaDB()

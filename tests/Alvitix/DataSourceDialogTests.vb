@@ -5,58 +5,41 @@ Imports DrataVia.SeldaNia.Structs
 Imports Xunit
 
 ''' <summary>
-''' The mobile form designer's data source dialog (008): a procedure source reads the procedure's
-''' parameters from the database and a test run lists the columns it returns. The rows come from
-''' the reports' filter table (db/80_seldania.sql, procedure rep_ListFiltro).
+''' The mobile form designer's data source dialog (008, DataSourceConfig.aspx) as the site serves it: a procedure
+''' source reads the procedure's parameters from the database, a test run lists the columns it returns, and OK
+''' keeps the source with the form. The rows come from the reports' filter table (procedure rep_ListFiltro).
 ''' </summary>
 Public Class DataSourceDialogTests
-
-    Shared Sub New()
-        If AppDomain.CurrentDomain.GetData(".appVPath") Is Nothing Then
-            AppDomain.CurrentDomain.SetData(".appVPath", "/")
-            AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
-        End If
-    End Sub
-
-    Private Shared Function NewProcedureSource() As UI.DataSourceProcedure
-        Dim control As New UI.DataSourceProcedure
-        control.DataSourceInfo = New ProcedureDS With {.ProcedureName = "rep_ListFiltro", .ConnectionStringAlias = "ConnectionString"}
-        Return control
-    End Function
-
-    Private Shared Function ParamsFor(reportId As Integer) As List(Of Objects.DataSource.Parameter)
-        Dim params As List(Of Objects.DataSource.Parameter) = Management.DataSource.GetProcedureParams("ConnectionString", "rep_ListFiltro").ToList
-        params.ForEach(Sub(p) p.TestValue = reportId.ToString)
-        Return params
-    End Function
+    Inherits UsersTest
 
     <Fact>
-    Public Sub ProcedureSourceTestListsTheColumnsItReturns()
+    Public Sub ProcedureSourceIsTestedThenKeptWithTheForm()
+        Dim form As New Objects.Form With {.Title = "Sources", .AreaId = 1, .TableName = "T" & Guid.NewGuid().ToString("N").Substring(0, 12).ToUpper()}
+        Management.Form.Create(form)
         Dim reportId As Integer = -New Random().Next(1000, Integer.MaxValue)
+        Call New DLFiltros().Add(New confFiltros With {.RepNCodigo = reportId, .CampoAlias = "NOME", .Operacao = "=", .ValorComparacao = "Ana", .TipoComparacao = "T"})
         Try
-            Call New DLFiltros().Add(New confFiltros With {.RepNCodigo = reportId, .CampoAlias = "NOME", .Operacao = "=", .ValorComparacao = "Ana", .TipoComparacao = "T"})
-            Dim control As UI.DataSourceProcedure = NewProcedureSource()
-            Dim params As List(Of Objects.DataSource.Parameter) = ParamsFor(reportId)
-            Assert.Equal({"IN_RELATORIOID"}, params.Select(Function(p) p.Name))
+            Dim b As New Browser(CreateUser(NewLogin("alvitix"), "Secret#123").UserName)
+            b.Open("WFAdmin/Alvitix/DataSourceConfig.aspx", "FORMID=" & Web.HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(form.Id)))
+            b.Set("ddlConnString", "ConnectionString").Set("txtProcName", "rep_ListFiltro").Click("btnLoadProcedure")
+            Assert.Contains("IN_RELATORIOID", b.Text)
 
-            Dim columns As IEnumerable(Of Objects.DataSource.ReturnValue) = control.TestDataSource(params)
+            ' a test run with no rows keeps no columns
+            b.Set("txtTestValue", "-1").Click("btnTest")
+            Assert.Contains(Management.MngGlossary.GetText("nodata"), b.Text)
+            b.Set("txtTestValue", reportId.ToString()).Click("btnTest")
+            Assert.Contains("FIL_C_CAM_C_ALIAS (String)", b.Text)
 
-            Assert.Equal({"FIL_N_CODIGO", "FIL_N_REP_N_CODIGO", "FIL_C_CAM_C_ALIAS", "FIL_C_OPERACAO", "FIL_C_VALOR_COMPARACAO", "FIL_C_TIPO_COMPARACAO"}, columns.Select(Function(c) c.Name))
-            Assert.Equal("String", columns.Single(Function(c) c.Name = "FIL_C_CAM_C_ALIAS").Type)
-            Dim kept As New ProcedureDS(control.DataSourceInfo)
+            b.Set("txtTitle", "Filtros").Click("btnok")
+            ' (once the tests' domain has used ProcedureDS itself, the list of the base type holds the row twice, the
+            ' same Id each time: the DataMapper's query then meets the table under two mapped types)
+            Dim kept As ProcedureDS = CType(Management.DataSource.List(form.Id).GroupBy(Function(d) d.Id).Single().First(), ProcedureDS)
+            Assert.Equal({"Filtros", "rep_ListFiltro"}, {kept.Title, kept.ProcedureName})
             Assert.Equal(6, kept.ReturnValues.Count)
-            Assert.Equal(reportId.ToString, kept.Parameters.Single.TestValue)
+            Assert.Equal({"IN_RELATORIOID|" & reportId}, kept.Parameters.Select(Function(p) p.Name & "|" & p.TestValue))
         Finally
             DLReports.DeleteReport(reportId)
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub ProcedureSourceWithNoRowsKeepsNoColumns()
-        Dim control As UI.DataSourceProcedure = NewProcedureSource()
-
-        Assert.Null(control.TestDataSource(ParamsFor(-1)))
-        Assert.Null(New ProcedureDS(control.DataSourceInfo).ReturnValues)
     End Sub
 
 End Class

@@ -38,7 +38,17 @@ Public Class OfflineFormTests
 
     <Fact>
     Public Sub SyncOfAnOfflineFormAlreadyProcessedIsSkipped()
-        Services.LorvavexForm.ExecOfflineSync(-New Random().Next(1000, Integer.MaxValue), New Newtonsoft.Json.Linq.JObject)
+        Dim offlineId As Integer = -New Random().Next(1000, Integer.MaxValue)
+        Dim writer As New IO.StringWriter()
+        Dim listener As New Diagnostics.TextWriterTraceListener(writer)
+        Diagnostics.Trace.Listeners.Add(listener)
+        Try
+            Services.LorvavexForm.ExecOfflineSync(offlineId, New Newtonsoft.Json.Linq.JObject)
+            listener.Flush()
+        Finally
+            Diagnostics.Trace.Listeners.Remove(listener)
+        End Try
+        Assert.Contains($"Item already processed. Execution Skipped : Id:{offlineId}", writer.ToString())
     End Sub
 
 End Class

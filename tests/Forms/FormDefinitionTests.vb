@@ -42,23 +42,16 @@ Namespace Forms
         End Sub
 
         <Fact>
-        Public Sub PublishingNumbersTheVersionsOfAnAlias()
+        Public Sub AnUnfinishedPublicationIsReusedAndNeedsItsSources()
             Dim form As FormularioConfig = NewForm()
 
             Dim first As Lorvavex.Forms.Objects.PublishedForm = Publication.PreparePublish(form)
             Assert.Equal(1, first.Version)
-            ' an unfinished publication is reused, and it cannot be completed without its sources
+            ' (publishing writes the sources, FormsScreensTests.PublishDialogPublishesOnceTheFormsTableStands)
             Assert.Equal(first.InstanceId, Publication.PreparePublish(form).InstanceId)
-            Assert.ThrowsAny(Of Exception)(Sub() Publication.CompletePublish(first))
+            Dim refused = Assert.ThrowsAny(Of Exception)(Sub() Publication.CompletePublish(first))
+            Assert.Contains("must have content", refused.Message)
             Assert.Null(Publication.GetLastPublished(form.Apelido))
-
-            first.CRUDSource = "crud"
-            first.ControlUI = "ui"
-            Publication.CompletePublish(first)
-            Assert.Equal(first.InstanceId, Publication.GetLastPublished(form.Apelido).InstanceId)
-            Assert.NotNull(FormConfigManager.GetInfo(form.Id).DataPublicacao)
-
-            Assert.Equal(2, Publication.PreparePublish(form).Version)
         End Sub
 
     End Class

@@ -20,18 +20,32 @@ Namespace Forms
     ''' </summary>
     Public Class FormsEngineTests
 
-        Public Class Order
-            Implements IFormsDataObject
-            Public Property Id As Integer Implements IFormsDataObject.Id
-            Public Property GUID As String Implements IFormsDataObject.GUID
-            Public Property ParentGUID As String Implements IFormsDataObject.ParentGUID
-            Public Property ZUserId As Integer Implements IFormsDataObject.ZUserId
-            Public Property Price As Decimal
-            Public Property Qty As Integer
-            Public Property Status As String
-        End Class
+        ''' <summary>
+        ''' The record class of a form of the test's own (fields Price, Qty, Status): the form's storage classes
+        ''' generated and compiled at run time (VB, through stubs/vbnc), as a form's test version has them.
+        ''' </summary>
+        Private Shared ReadOnly OrderForm As New Lazy(Of DataManager)(
+            Function()
+                AlvitixPublishTests.UseVbnc()
+                Dim fields = {"Price|Decimal", "Qty|Int", "Status|nVarChar"}.Select(Function(f, i) New ControlConfig With {.Identifier = "TextBox" & (i + 1), .Apelido = f.Split("|"c)(0), .Titulo = f.Split("|"c)(0),
+                    .DBType = f.Split("|"c)(1), .ModuleIdentifier = "67076D67-CE44-49F4-ADFA-8D36C5C0B779", .Order = i})
+                Dim form As New FormularioConfig With {.Apelido = "zo" & Guid.NewGuid().ToString("N").Substring(0, 10), .Titulo = "Order", .AreaId = 1, .PortalId = 1,
+                    .FormLayout = "", .Configuration = JsonConvert.SerializeObject(fields)}
+                FormConfigManager.Save(form)
+                Return New DataManager(form.Id, 0)
+            End Function)
 
-        Private Shared Function Run(config As DataSourceConfig, record As Order) As DataTable
+        ''' <summary>A new record of the order form, with the values given by field.</summary>
+        Friend Shared Function Order(ParamArray values As Object()) As IFormsDataObject
+            Dim recordType As Type = OrderForm.Value.DataCRUDClass.GetType().Assembly.GetType("OBJ_" & OrderForm.Value.ClassName)
+            Dim record As IFormsDataObject = CType(Activator.CreateInstance(recordType), IFormsDataObject)
+            For i As Integer = 0 To values.Length - 1 Step 2
+                recordType.GetProperty(CStr(values(i))).SetValue(record, values(i + 1))
+            Next
+            Return record
+        End Function
+
+        Private Shared Function Run(config As DataSourceConfig, record As IFormsDataObject) As DataTable
             Dim result As DataSet = New DataSourceManager().ExecuteDataSource(config, 1, 1, record, Nothing, Nothing)
             Return result?.Tables(config.Identifier)
         End Function
@@ -39,7 +53,7 @@ Namespace Forms
         Private Shared Function RunFormula(formula As String, parameters As String) As Object
             Dim params = parameters.Split(";"c).Select(Function(p) New DataSourceParameter With {.ParameterName = p.Split("="c)(0), .ParameterValue = p.Split("="c)(1)})
             Dim config As New Formulas.FormulaConfig With {.Identifier = "F", .Provider = "FORMULAS", .FormulaIdentifier = formula, .Parameters = params.ToList()}
-            Return Run(config, New Order).Rows(0)("RETURNVALUE")
+            Return Run(config, Order()).Rows(0)("RETURNVALUE")
         End Function
 
         <Theory>
@@ -69,28 +83,28 @@ Namespace Forms
             Dim config As New Formulas.FormulaConfig With {.Identifier = "TOTAL", .Provider = "FORMULAS", .FormulaIdentifier = "MULTIPLY",
                 .Parameters = {New DataSourceParameter With {.ParameterName = "VALUE1", .ParameterValue = "$$Price"},
                                New DataSourceParameter With {.ParameterName = "VALUE2", .ParameterValue = "$$Qty"}}}
-            Assert.Equal(10.0, CDbl(Run(config, New Order With {.Price = 2.5D, .Qty = 4}).Rows(0)("RETURNVALUE")))
+            Assert.Equal(10.0, CDbl(Run(config, Order("Price", 2.5D, "Qty", 4)).Rows(0)("RETURNVALUE")))
         End Sub
 
         <Fact>
         Public Sub ExpressionComputesFromFieldValues()
             Dim config As New Expressions.ExpressionConfig With {.Identifier = "CALC", .Provider = "EXPRESSIONS", .ExpressionFormula = "Price * Qty", .FieldParams = {"Price", "Qty"}}
-            Assert.Equal(10.0, CDbl(Run(config, New Order With {.Price = 2.5D, .Qty = 4}).Rows(0)("RETURNVALUE")))
+            Assert.Equal(10.0, CDbl(Run(config, Order("Price", 2.5D, "Qty", 4)).Rows(0)("RETURNVALUE")))
         End Sub
 
         <Fact>
         Public Sub ExpressionWithoutARequiredFieldDoesNotRun()
             Dim config As New Expressions.ExpressionConfig With {.Identifier = "CHK", .Provider = "EXPRESSIONS", .ExpressionFormula = "Status == [approved]", .FieldParams = {"Status"}}
-            Assert.Null(Run(config, New Order))
+            Assert.Null(Run(config, Order()))
             ' bracketed text matches the field ignoring case and spaces
-            Assert.True(CBool(Run(config, New Order With {.Status = "Approved "}).Rows(0)("RETURNVALUE")))
+            Assert.True(CBool(Run(config, Order("Status", "Approved ")).Rows(0)("RETURNVALUE")))
         End Sub
 
         <Fact>
         Public Sub XmlFileIsReadAsTables()
             Dim xml As String = "<cities><city><name>Porto</name><code>P</code></city><city><name>Lisboa</name><code>L</code></city></cities>"
             Dim config As New XMLFiles.XMLConfig With {.Identifier = "city", .Provider = "XML", .Filename = "cities.xml", .Content = Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(xml))}
-            Dim table As DataTable = Run(config, New Order)
+            Dim table As DataTable = Run(config, Order())
             Assert.Equal({"Porto", "Lisboa"}, table.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))).ToArray())
         End Sub
 
@@ -171,7 +185,8 @@ Namespace Forms
             Dim form As FormularioConfig = NewForm(1)
             form.Configuration = Nothing
             FormConfigManager.Save(form)
-            Assert.ThrowsAny(Of Exception)(Function() Export.ExportConfiguration(form.Id, 0))
+            Dim refused = Assert.ThrowsAny(Of Exception)(Function() Export.ExportConfiguration(form.Id, 0))
+            Assert.Contains($"Form {form.Id} needs to be migrated before export", refused.Message)
         End Sub
 
     End Class

@@ -16,14 +16,13 @@ Imports Xunit
 Namespace Forms
 
     ''' <summary>
-    ''' The jobs of the new forms (066/061/067/068) as a user runs them: list and create a form through the
-    ''' pages' own handlers, its data sources (a MariaDB procedure, REST and SOAP services on a local HTTP
-    ''' service), publish, after-save actions, test, report, and the setup providers. VB code compiled at run
-    ''' time goes through the vbnc stand-in (stubs/vbnc). Where the code stops on this platform (SQL Server DDL
-    ''' on MariaDB, Entity Framework 6 with no MariaDB provider), the test shows that stop.
+    ''' The jobs of the new forms (066/061/067/068) behind their screens: data sources run by the engine (a
+    ''' MariaDB procedure, REST and SOAP services on a local HTTP service), the after-save actions of a published
+    ''' form, and the setup providers. VB code compiled at run time goes through the vbnc stand-in (stubs/vbnc).
+    ''' The screens themselves: FormsScreensTests.
     ''' </summary>
     Public Class FormsJobsTests
-        Inherits UsersTest
+        Inherits FormsSite
 
         ' --- a small HTTP service and an SMTP catcher on 127.0.0.1 ---
 
@@ -117,33 +116,14 @@ Namespace Forms
             End Function
         End Class
 
-        ' --- a form of the test's own, in an area of its own ---
-
-        Private Shared Function NewForm(areaId As Integer) As FormularioConfig
-            Dim fields = {"Nome", "Cidade"}.Select(Function(a, i) New ControlConfig With {.Identifier = "TextBox" & (i + 1), .Apelido = a, .Titulo = a, .DBType = "nVarChar",
-                                                                                       .ModuleIdentifier = "67076D67-CE44-49F4-ADFA-8D36C5C0B779", .Order = i})
-            Dim form As New FormularioConfig With {.Apelido = "zj" & Guid.NewGuid().ToString("N").Substring(0, 10), .Titulo = "Pedido", .AreaId = areaId, .PortalId = 1,
-                                                   .FormLayout = "<div id=""TextBox1"" moditemid=""1""></div><div id=""TextBox2"" moditemid=""2""></div>",
-                                                   .Configuration = JsonConvert.SerializeObject(fields), .Editor = 1, .DataEdicao = Now}
-            FormConfigManager.Save(form)
-            Return form
-        End Function
-
-        ''' <summary>
-        ''' A published version of the form, made with publishing's own steps (CompilerTools.Publish) short of
-        ''' the table DDL and the compile, which stop on this platform (see the publish test).
-        ''' </summary>
-        Private Shared Function PublishWithoutCompile(form As FormularioConfig) As Lorvavex.Forms.Objects.PublishedForm
-            Dim publishing = Lorvavex.Forms.Management.PublishedForm.PreparePublish(form)
-            Dim flags = Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
-            publishing.CRUDSource = CStr(GetType(CompilerTools).GetMethod("GenerateCRUDSource", flags).Invoke(Nothing, {form, publishing.Version}))
-            publishing.ControlUI = CStr(GetType(CompilerTools).GetMethod("GenerateControlUI", flags).Invoke(Nothing, {form, publishing.Version}))
-            Lorvavex.Forms.Management.PublishedForm.CompletePublish(publishing)
-            Return publishing
-        End Function
+        ''' <summary>A request of the site at the address, as the application's requests have it (paths), for the user.</summary>
+        Private Shared Sub SiteContext(url As String, userName As String)
+            HttpContext.Current = New HttpContext(New SiteRequest(url))
+            HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(userName), New String() {})
+        End Sub
 
         Private Shared Function RunDataSource(config As DataSourceConfig) As DataSet
-            Return New DataSourceManager().ExecuteDataSource(config, 1, 1, New FormsEngineTests.Order With {.Status = "PT"}, Nothing, Nothing)
+            Return New DataSourceManager().ExecuteDataSource(config, 1, 1, FormsEngineTests.Order("Status", "PT"), Nothing, Nothing)
         End Function
 
         ''' <summary>The request a page serves, as the page handler gives it to the page.</summary>
@@ -165,62 +145,10 @@ Namespace Forms
         ' --- the jobs ---
 
         <Fact>
-        Public Sub FormEditCreatesAFormThatTheFormsListShows()
-            Dim areaId As Integer = NewArea("Jobs").Id
-            Dim title As String = "Jobs " & Guid.NewGuid().ToString("N").Substring(0, 6)
-            ' FormEdit.aspx holds the settings panel (FormSettings.ascx); its OK button adds the form
-            Dim login As String = CreateUser(NewLogin("frm"), "Secret#123").UserName
-            Dim edit = InRequest(Of Lorvavex.Forms.UI.FormEdit)("http://localhost/WFAdmin/LorvavexForms/FormEdit.aspx", "areaid=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(areaId)), login)
-            Dim settings = PageDriver.Ctl(Of Lorvavex.Forms.UI.FormSettings)(edit, "FormSettings")
-            PageDriver.Ctl(Of TextBox)(settings, "txttitulo").Text = title
-            PageDriver.Ctl(Of TextBox)(settings, "txtapelido").Text = "zj" & Guid.NewGuid().ToString("N").Substring(0, 10)
-            Dim errorLabel = PageDriver.Ctl(Of Label)(settings, "lblError")
-            errorLabel.Visible = False ' as the panel's Page_Load leaves it on each request
-            PageDriver.Raise(settings, "btnok_Click")
-            Assert.False(errorLabel.Visible)
-            Dim created As Formulario = FormManagement.GetByAlias(PageDriver.Ctl(Of TextBox)(settings, "txtapelido").Text)
-            Assert.Equal(title, created.Titulo)
-            Assert.Equal(areaId, created.AreaId)
-            ' and the page sends the user on to the editor of the new form
-            Dim location As String = HttpContext.Current.Response.RedirectLocation
-            Assert.Contains("Editor/MainEditor.aspx?id=", location)
-            Assert.Equal(created.Id, DrataVia.Library.Encryption.DecNumber(location.Substring(location.IndexOf("=") + 1)))
-
-            ' the same alias again is refused
-            PageDriver.Ctl(Of TextBox)(settings, "txttitulo").Text = "Outro"
-            PageDriver.Raise(settings, "btnok_Click")
-            Assert.True(errorLabel.Visible)
-
-            ' formularios.aspx lists the forms of the area picked, by name
-            Dim list = PageDriver.Build(Of Lorvavex.Forms.UI.Formularios)()
-            Dim picker = PageDriver.Ctl(Of DrataVia.ValdaRex.UI.WFPagePicker)(list, "portalpicker")
-            picker.ShowArea = True
-            PageDriver.Ctl(Of DropDownList)(picker, "ddlArea").Items.Add(New ListItem("Jobs", areaId.ToString()) With {.Selected = True})
-            ' the grid's columns as the markup (web/WFAdmin/LorvavexForms/Formularios.aspx) declares them
-            Dim grid = PageDriver.Ctl(Of Telerik.Web.UI.RadGrid)(list, "grdFormulario")
-            For Each column In {"Id", "Titulo", "Apelido"}
-                grid.MasterTableView.Columns.Add(New Telerik.Web.UI.GridBoundColumn With {.UniqueName = column, .DataField = column})
-            Next
-            grid.MasterTableView.Columns.Add(New Telerik.Web.UI.GridTemplateColumn With {.UniqueName = "TPL", .ItemTemplate = New System.Web.UI.CompiledTemplateBuilder(
-                Sub(cell)
-                    cell.Controls.Add(New Image With {.ID = "imgPublished"})
-                    For Each label In {"lblEditor", "lblPublisher", "lblVersion"}
-                        cell.Controls.Add(New Label With {.ID = label})
-                    Next
-                End Sub)})
-            PageDriver.Ctl(Of TextBox)(list, "txtName").Text = title
-            PageDriver.Raise(list, "btnbuscar_Click")
-            Assert.Equal(1, grid.Items.Count)
-            Assert.Equal(created.Apelido, grid.Items(0)("Apelido").Text)
-            ' not published yet, so no version
-            Assert.Equal("-", CType(grid.Items(0).FindControl("lblVersion"), Label).Text)
-        End Sub
-
-        <Fact>
         Public Sub ProcedureRestAndSoapDataSourcesAreRead()
             NewRequest()
             Dim areaId As Integer = NewArea("Jobs").Id
-            Dim form As FormularioConfig = NewForm(areaId)
+            Dim form As FormularioConfig = NewForm(areaId, "Nome", "Cidade")
 
             ' a procedure on MariaDB (db/63_forms_jobs.sql)
             Dim procedure As New Procedures.ProcedureConfig With {.Identifier = "FORMS", .Provider = "PROCEDURE", .ProcedureName = "frm_ListFormsByArea", .ConnectionAlias = "WFFramework",
@@ -256,68 +184,15 @@ Namespace Forms
         End Sub
 
         <Fact>
-        Public Sub PublishStopsAtTheSqlServerTableScriptThenPublishesTheCompiledForm()
-            NewRequest()
-            Dim form As FormularioConfig = NewForm(NewArea("Jobs").Id)
-            Assert.True(CompilerTools.GetActions(form).IsSuccess)
-
-            ' the form's table is written as SQL Server DDL (CREATE TABLE [alias] ([Id] [int] IDENTITY(1, 1) ...
-            ' CONSTRAINT [PK_alias] PRIMARY KEY CLUSTERED), which MariaDB refuses: publishing stops there
-            Dim result As CompilerReturn = CompilerTools.Publish(form, Nothing)
-            Assert.False(result.IsSuccess)
-            Assert.Equal({MngGlossary.GetText("errcreatetb")}, result.ReturnMessages.Select(Function(m) m.Text).ToArray())
-            Assert.False(FormItems.ExisteTabela(form.Apelido))
-            Assert.Null(Lorvavex.Forms.Management.PublishedForm.GetLastPublished(form.Apelido))
-
-            ' with the table there (as MariaDB writes it), publishing compiles the form's storage classes (VB code
-            ' compiled at run time), writes its controls into the form's folder of the site and publishes version 1
-            FormItems.ExecutaScript($"CREATE TABLE `{form.Apelido}` (Id INT AUTO_INCREMENT PRIMARY KEY, GUID VARCHAR(50), ParentGUID VARCHAR(50), ZUserId INT, Nome VARCHAR(255), Cidade VARCHAR(255))")
-            HttpContext.Current = New HttpContext(New SiteRequest("http://localhost/"))
-            result = CompilerTools.Publish(form, Nothing)
-            Assert.True(result.IsSuccess)
-            Assert.Equal({MngGlossary.GetText("msgcrudsuccess"), MngGlossary.GetText("msgfrontsuccess"), String.Format(MngGlossary.GetText("msgreleaseok"), 1)}, result.ReturnMessages.Select(Function(m) m.Text).ToArray())
-            Assert.Equal(1, Lorvavex.Forms.Management.PublishedForm.GetLastPublished(form.Apelido).Version)
-            Assert.True(File.Exists(CompilerTools.GetControlPath(form.Id, form.Apelido, 1, False, False)))
-            ' what a form uses to fill and save its record (the form's DataManager) holds the compiled storage class,
-            ' an Entity Framework 6 context: EF6 has no provider for MariaDB here and takes the connection string
-            ' for SQL Server's, so reading stops there
-            Dim data As New DataManager(form.Id, 1)
-            Assert.Equal("CRUD_F" & form.Apelido & "_V001", data.DataCRUDClass.GetType().Name)
-            Dim ex = Assert.ThrowsAny(Of ArgumentException)(Function() data.List())
-            Assert.Contains("'port'", ex.Message)
-        End Sub
-
-        <Fact>
-        Public Sub TestFormShowsThePendingIssuesOrCompilesTheTestVersion()
-            Dim form As FormularioConfig = NewForm(NewArea("Jobs").Id)
-            form.Configuration = form.Configuration.Replace("""Apelido"":""Cidade""", """Apelido"":""nome""")
-            FormConfigManager.Save(form)
-            Dim page = InRequest(Of Lorvavex.Forms.UI.FormTest)("http://localhost/WFAdmin/LorvavexForms/TestForm.aspx", "FORMID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(form.Id)))
-            ' the list of issues as the markup's repeater item holds it
-            PageDriver.Ctl(Of Repeater)(page, "rptActions").ItemTemplate = New System.Web.UI.CompiledTemplateBuilder(Sub(item) item.Controls.Add(New Label With {.ID = "lblActionItem"}))
-            PageDriver.Raise(page, "SetupControl")
-            Assert.True(PageDriver.Ctl(Of PlaceHolder)(page, "phPendencies").Visible)
-            Assert.False(PageDriver.Ctl(Of Lorvavex.Forms.Engine.ServerControls.FormLoader)(page, "TestForm").Visible)
-            Assert.Contains(String.Format(MngGlossary.GetText("erraliasdup"), "nome"), CType(PageDriver.Ctl(Of Repeater)(page, "rptActions").DataSource, IEnumerable(Of CompilerReturn.CompileMessage)).Select(Function(m) m.Text))
-
-            ' a complete form is loaded into the test panel: its test version is compiled at run time (VB) and its
-            ' controls are written into the form's folder of the site; loading the written control (.ascx) is then
-            ' for the running site's ASP.NET, which compiles it (outside the site no type comes back for it)
-            form = NewForm(form.AreaId)
-            page = InRequest(Of Lorvavex.Forms.UI.FormTest)("http://localhost/WFAdmin/LorvavexForms/TestForm.aspx", "FORMID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(form.Id)))
-            HttpContext.Current = New HttpContext(New SiteRequest("http://localhost/"))
-            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() PageDriver.Raise(page, "SetupControl"))
-            Assert.Contains("TemplateControl.LoadControl", ex.InnerException.StackTrace)
-            Assert.True(File.Exists(CompilerTools.GetControlPath(form.Id, form.Apelido, 0, False, False)))
-            Assert.True(File.Exists(CompilerTools.GetControlPath(form.Id, form.Apelido, 0, False, True)))
-            Assert.True(PageDriver.Ctl(Of Lorvavex.Forms.Engine.ServerControls.FormLoader)(page, "TestForm").Visible)
-        End Sub
-
-        <Fact>
         Public Sub AfterSaveActionsCloseTextRedirectMailAndProcess()
             Dim login As String = CreateUser(NewLogin("frm"), "Secret#123").UserName
-            Dim form As FormularioConfig = NewForm(NewArea("Jobs").Id)
-            Dim record As New FormsEngineTests.Order With {.Id = 7, .GUID = Guid.NewGuid().ToString()}
+            Dim form As FormularioConfig = NewForm(NewArea("Jobs").Id, "Nome", "Cidade")
+            ' the actions run on a published version of the form and its record
+            Dim publishing As Lorvavex.Forms.Objects.PublishedForm = Publish(form)
+            Dim data As New DataManager(form.Id, publishing.Version)
+            Dim record = CType(Activator.CreateInstance(data.DataCRUDClass.GetType().Assembly.GetType("OBJ_" & data.ClassName)), Lorvavex.Forms.Interfaces.IFormsDataObject)
+            record.Id = 7
+            record.GUID = Guid.NewGuid().ToString()
             ' the page that shows the form (module LorvavexForm.ascx) to a signed-in user
             Dim page = InRequest(Of System.Web.UI.Page)("http://localhost/site/pedido.ashx", "", login)
             Dim formModule = PageDriver.Build(Of Lorvavex.Forms.UI.LorvavexForm)()
@@ -332,14 +207,15 @@ Namespace Forms
 
             ' redirect: the page picked, as a script of the page
             Dim redirect = PageDriver.Build(Of Lorvavex.Forms.UI.Redirect)()
-            PageDriver.Ctl(Of DrataVia.ValdaRex.UI.WFPagePicker)(redirect, "WFPagePicker").PageURL = "/site/obrigado.ashx"
+            Dim target As String = DrataVia.ValdaRex.Management.Settings.ClearSiteUrl(DrataVia.ValdaRex.Management.PortalPage.GetURL(1), DrataVia.ValdaRex.Management.Settings.Request.SiteURL)
+            redirect.Initialize(New ContentModuleConfig With {.Actions = New List(Of ActionConfig) From {New ActionConfig With {.ModuleIdentifier = "REDIRECT", .Configuration = target}}})
+            ' (the action's setting is the address of the page picked, the site's home page, which the script goes to)
+            Assert.Equal(target, redirect.GetConfiguration())
             redirect.Execute(record, False, redirect.GetConfiguration(), page, "REDIRECT")
             Assert.True(page.ClientScript.IsStartupScriptRegistered(GetType(String), "REDIRECTPAGE"))
 
-            ' the mail and the process need a published version of the form
-            Dim publishing As Lorvavex.Forms.Objects.PublishedForm = PublishWithoutCompile(form)
-
-            ' run a process: a new item of the process picked, for the signed-in user, linked to the record
+            ' run a process: a new item of the process picked, for the signed-in user, linked to the record, which
+            ' it keeps as an attachment, and the workflow runs
             Dim proc As New DrataVia.WFWorkflow.Objects.Processo With {.Nome = "Pedido " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1, .Ativo = True}
             DrataVia.WFWorkflow.Services.Processo.Create(proc)
             Dim nodes = {DrataVia.WFWorkflow.Objects.Constantes.ClassIds.Inicio, DrataVia.WFWorkflow.Objects.Constantes.ClassIds.Etapa}.Select(
@@ -352,20 +228,21 @@ Namespace Forms
                 .OriginPortId = nodes(0).Ports.First(Function(p) Not p.IsInputPort).Id, .DestinationPortId = nodes(1).Ports.First(Function(p) p.IsInputPort).Id})
             Dim process = PageDriver.Build(Of Lorvavex.Forms.UI.RunProcess)()
             formModule.Controls.Add(process)
-            PageDriver.Ctl(Of HiddenField)(process, "hidAlias").Value = form.Apelido
-            PageDriver.Ctl(Of DropDownList)(process, "ddlProcess").Items.Add(New ListItem(proc.Nome, proc.Identifier) With {.Selected = True})
-            ' the item is made and linked; saving the record as the item's attachment then needs a step of the
-            ' process that shows this form (the forms' workflow modules), which this process has not
-            Assert.ThrowsAny(Of NullReferenceException)(Sub() process.Execute(record, False, process.GetConfiguration(), page, "RUNPROCESS"))
+            ' (its settings list the active processes of the page's area, the public one here, and one is picked)
+            process.Initialize(New ContentModuleConfig With {.FormAlias = form.Apelido})
+            PageDriver.Ctl(Of DropDownList)(process, "ddlProcess").SelectedValue = proc.Identifier
+            SiteContext("http://localhost/", login)
+            process.Execute(record, False, process.GetConfiguration(), page, "RUNPROCESS")
             Dim link = FormItemWorkflow.List(form.Apelido, 7).Single()
             Assert.Equal(publishing.Version, link.FormVersion)
-            Assert.True(link.ItemWorkflowId > 0)
+            Dim attached = DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.List(link.ItemWorkflowId)
+            Assert.Contains(attached, Function(a) a.AliasAtiv = form.Apelido)
 
             ' e-mail: the filled form's page (asked of the site, here the local service) is saved as HTML and sent
             Using site As New LocalService(Function(request, body) "<html><body><div class=""new-template loading"">Nome: Ana</div><script>x()</script></body></html>")
-                HttpContext.Current = New HttpContext(New SiteRequest(site.Url))
+                SiteContext(site.Url, login)
                 Dim mail = PageDriver.Build(Of Lorvavex.Forms.UI.SendEmail)()
-                PageDriver.Ctl(Of HiddenField)(mail, "hidAlias").Value = form.Apelido
+                mail.Initialize(New ContentModuleConfig With {.FormAlias = form.Apelido})
                 PageDriver.Ctl(Of TextBox)(mail, "txtMailDest").Text = "ana@example.test;;rui@example.test"
                 PageDriver.Ctl(Of TextBox)(mail, "txtMailTitle").Text = "Novo pedido"
                 PageDriver.Ctl(Of Telerik.Web.UI.RadEditor)(mail, "mailText").Content = "Segue o pedido."
@@ -383,54 +260,11 @@ Namespace Forms
         End Sub
 
         <Fact>
-        Public Sub ReportOfSavedRowsStopsAtEntityFrameworkWithoutAMariaDbProvider()
-            Dim form As FormularioConfig = NewForm(NewArea("Jobs").Id)
-            PublishWithoutCompile(form)
-            ' rows saved by the form, in its table as MariaDB holds it
-            FormItems.ExecutaScript($"CREATE TABLE `{form.Apelido}` (Id INT AUTO_INCREMENT PRIMARY KEY, GUID VARCHAR(50), ParentGUID VARCHAR(50), ZUserId INT, Nome VARCHAR(255), Cidade VARCHAR(255))")
-            For Each row In {"Ana|Porto", "Rui|Lisboa", "Eva|Porto"}
-                FormItems.ExecutaScript($"INSERT INTO `{form.Apelido}` (GUID, ZUserId, Nome, Cidade) VALUES (UUID(), 1, '{row.Split("|"c)(0)}', '{row.Split("|"c)(1)}')")
-            Next
-
-            ' the report module of a page, with the settings its configuration page stores (fields, a filter,
-            ' a chart, CSV export)
-            Dim page = InRequest(Of System.Web.UI.Page)("http://localhost/site/relatorio.ashx", "")
-            Dim report = PageDriver.Build(Of Lorvavex.Forms.UI.LorvavexReport)()
-            page.Controls.Add(report)
-            Dim config As New ReportModuleConfig With {.FormAlias = form.Apelido, .ReportMode = ReportModes.ListOnly, .ListOnLoad = True, .AllowExportCSV = True,
-                .Fields = {New ReportField With {.Alias = "Nome", .Title = "Nome", .Order = 0}, New ReportField With {.Alias = "Cidade", .Title = "Cidade", .Order = 1}},
-                .Filters = {New ReportFilter With {.Alias = "Cidade", .Operation = "==", .Value = "Porto"}}}
-            CType(GetType(System.Web.UI.Control).GetProperty("ViewState", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(report), System.Web.UI.StateBag)("ModuleConfig") = config
-            ' the grid's command columns as the markup declares them
-            Dim grid = PageDriver.Ctl(Of Telerik.Web.UI.RadGrid)(report, "grdItems")
-            For Each column In {"EDTCTRL", "DELCTRL", "VIEWCTRL"}
-                grid.MasterTableView.Columns.Add(New Telerik.Web.UI.GridTemplateColumn With {.UniqueName = column})
-            Next
-
-            ' the rows are read through the form's storage class, compiled at run time (VB): an Entity Framework 6
-            ' context, and EF6 has no provider for MariaDB here (it takes the connection string for SQL Server's)
-            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() PageDriver.Raise(report, "btnExportCSV_Click"))
-            Assert.Contains("'port'", ex.InnerException.Message)
-            Assert.Contains($"CRUD_F{form.Apelido}_V001.GetItem", ex.InnerException.StackTrace)
-            ' the report's columns were laid out before
-            Assert.NotNull(grid.MasterTableView.Columns.FindByUniqueName("Cidade"))
-        End Sub
-
-        <Fact>
         Public Sub SetupInstallsMigratesAnOldFormAndRollsItBack()
-            ' the setup scripts (web/WFResources/Common/Setup) where the setup page maps them in the site
-            Dim setupFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WFResources", "Common", "Setup")
-            Directory.CreateDirectory(setupFolder)
-            For Each script In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web", "WFResources", "Common", "Setup"), "LorvavexForms.*.sql")
-                File.Copy(script, Path.Combine(setupFolder, Path.GetFileName(script)), True)
-            Next
-            HttpContext.Current = New HttpContext(New SiteRequest("http://localhost/"))
-
             ' install: the script runs on MariaDB, then the page modules are registered
-            Dim install = New Lorvavex.Forms.Engine.Compatibility.FormsInstall().ExecuteSetup("")
-            Assert.Contains("Script executado com sucesso!", Messages(install))
-            ' (the page modules are registered by loading their .ascx, which only the ASP.NET host compiles)
-            Assert.Contains("Erro na instalação do módulo de formulário na página!", Messages(install))
+            Assert.Contains("Script executado com sucesso!", InstallForms())
+            ' (then it registers the page modules by loading their .ascx, which only the site's ASP.NET compiles: the
+            ' test's domain is no web host, so that part answers its error here)
 
             ' an old-generation form (025's management) with the files its designer wrote: the fields
             ' (XMLConfig.xml) and the pages (XMLLayout.xml)

@@ -243,5 +243,17 @@ Namespace Structs
             Return CompilerServices.Conversions.ChangeType(value, baseType)
         End Function
 
+        ''' <summary>
+        ''' The same control: the same Identifier, ignoring case. The editor's dialogs replace a control's settings in
+        ''' the form's list by this (Contains, Remove).
+        ''' </summary>
+        Public Overrides Function Equals(obj As Object) As Boolean
+            Dim other As ControlConfig = TryCast(obj, ControlConfig)
+            Return other IsNot Nothing AndAlso String.Equals(Identifier, other.Identifier, StringComparison.InvariantCultureIgnoreCase)
+        End Function
+
+        Public Overrides Function GetHashCode() As Integer
+            Return If(Identifier, String.Empty).ToLowerInvariant.GetHashCode
+        End Function
     End Class
 End Namespace

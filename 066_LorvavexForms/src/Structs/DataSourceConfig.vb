@@ -26,6 +26,19 @@ Namespace Structs
                 Return Nothing
             End Get
         End Property
+
+        ''' <summary>
+        ''' The same data source: the same Identifier, ignoring case. The data source dialogs replace a source's
+        ''' settings in the form's list by this (Contains, Remove).
+        ''' </summary>
+        Public Overrides Function Equals(obj As Object) As Boolean
+            Dim other As DataSourceConfig = TryCast(obj, DataSourceConfig)
+            Return other IsNot Nothing AndAlso String.Equals(Identifier, other.Identifier, StringComparison.InvariantCultureIgnoreCase)
+        End Function
+
+        Public Overrides Function GetHashCode() As Integer
+            Return If(Identifier, String.Empty).ToLowerInvariant.GetHashCode
+        End Function
     End Class
 
     ''' <summary>

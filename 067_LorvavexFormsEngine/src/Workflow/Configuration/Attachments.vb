@@ -67,7 +67,7 @@ Namespace Workflow.Configuration
 			Dim attTitle = $"Formulário {attAlias}"
 			Dim attFolder = "Integration"
 
-			If activityId = 0 Then
+			If activityId <> 0 Then
 
 				Dim activity = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(activityId)
 				If activity IsNot Nothing Then
@@ -120,6 +120,9 @@ Namespace Workflow.Configuration
 		Public Function GetActivityDescription(activityId As Integer) As String
 
 			Dim activity = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(activityId)
+
+			' (a record saved outside a step of the process, as an after-save action does, has none)
+			If activity Is Nothing Then Return "N/A"
 
 			If IsFormSelect(activity) Then
 				Return $"Formulário {GetFormSelectConfig(activity)}"

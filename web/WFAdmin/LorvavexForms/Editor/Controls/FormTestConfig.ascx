@@ -2,10 +2,10 @@
 <asp:UpdatePanel ID="pnlConfig" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <asp:Label ID="lblTestConfig" runat="server" />
 <asp:Label ID="lblForm" runat="server" />
-<asp:DropDownList ID="ddlForms" runat="server" />
-<asp:PlaceHolder ID="phdetails" runat="server" />
+<asp:DropDownList ID="ddlForms" runat="server" AutoPostBack="true" />
+<asp:PlaceHolder ID="phdetails" runat="server" Visible="false">
 <asp:Label ID="lblversion" runat="server" />
-<asp:DropDownList ID="ddlVersions" runat="server" />
+<asp:DropDownList ID="ddlVersions" runat="server" AutoPostBack="true" />
 <asp:Label ID="lblLoadParams" runat="server" />
 <asp:CheckBox ID="chkTestMode" runat="server" />
 <asp:CheckBox ID="chkPartialSave" runat="server" />
@@ -20,5 +20,6 @@
 <asp:CheckBoxList ID="chkHideSections" runat="server" />
 <asp:Label ID="lblDisableSections" runat="server" />
 <asp:CheckBoxList ID="chkDisableSections" runat="server" />
+</asp:PlaceHolder>
 <asp:Button ID="btnExport" runat="server" />
 <asp:Button ID="btnLoadForm" runat="server" />

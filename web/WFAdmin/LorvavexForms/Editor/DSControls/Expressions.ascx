@@ -3,7 +3,7 @@
 <asp:Label ID="lblDSName" runat="server" />
 <asp:TextBox ID="txtDSName" runat="server" />
 <asp:RegularExpressionValidator ID="vlAlias" runat="server" ControlToValidate="txtDSName" ValidationExpression=".*" />
-<asp:TextBox ID="txtFormula" runat="server" />
+<asp:TextBox ID="txtFormula" runat="server" TextMode="MultiLine" />
 <asp:Label ID="lblValidation" runat="server" />
 <asp:Literal ID="litDesc1" runat="server" />
 <asp:Literal ID="litDesc2" runat="server" />
@@ -28,4 +28,4 @@
 <asp:Label ID="lbllogic" runat="server" />
 <asp:Label ID="lbland" runat="server" />
 <asp:Label ID="lblor" runat="server" />
-<asp:Repeater ID="rptFields" runat="server" />
+<asp:Repeater ID="rptFields" runat="server"><ItemTemplate><span class="field"><%# Container.DataItem %></span> </ItemTemplate></asp:Repeater>

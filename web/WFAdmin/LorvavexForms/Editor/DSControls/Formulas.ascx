@@ -5,10 +5,18 @@
 <asp:Label ID="lblDSName" runat="server" />
 <asp:TextBox ID="txtDSName" runat="server" />
 <asp:RegularExpressionValidator ID="vlAlias" runat="server" ControlToValidate="txtDSName" ValidationExpression=".*" />
-<asp:DropDownList ID="ddlMethods" runat="server" />
-<asp:PlaceHolder ID="phSingleField" runat="server" />
+<asp:DropDownList ID="ddlMethods" runat="server" AutoPostBack="true" />
+<asp:PlaceHolder ID="phSingleField" runat="server">
 <asp:HiddenField ID="hidParamName" runat="server" />
 <lfe:FormsFieldsPicker ID="fpkFields" runat="server" />
-<asp:PlaceHolder ID="phParams" runat="server" />
+</asp:PlaceHolder>
+<asp:PlaceHolder ID="phParams" runat="server">
 <asp:Label ID="lblParams" runat="server" />
-<telerik:RadGrid ID="grdParams" runat="server"><MasterTableView><Columns><telerik:GridBoundColumn UniqueName="ParamName" DataField="ParamName" /><telerik:GridBoundColumn UniqueName="ParamType" DataField="ParamType" /><telerik:GridBoundColumn UniqueName="ExecValue" DataField="ExecValue" /><telerik:GridBoundColumn UniqueName="TestValue" DataField="TestValue" /><telerik:GridBoundColumn UniqueName="ISREQUIRED" DataField="ISREQUIRED" /><telerik:GridTemplateColumn UniqueName="TPL"><ItemTemplate><asp:Label ID="lblParamName" runat="server" /><asp:Label ID="lblParamType" runat="server" /><telerik:FormsFieldsPicker ID="fpkExecValue" runat="server" /><asp:HiddenField ID="hidIsRequired" runat="server" /></ItemTemplate></telerik:GridTemplateColumn></Columns></MasterTableView></telerik:RadGrid>
+<telerik:RadGrid ID="grdParams" runat="server"><MasterTableView><Columns>
+<telerik:GridTemplateColumn UniqueName="ParamName"><ItemTemplate><asp:Label ID="lblParamName" runat="server" /></ItemTemplate></telerik:GridTemplateColumn>
+<telerik:GridTemplateColumn UniqueName="ParamType"><ItemTemplate><asp:Label ID="lblParamType" runat="server" /></ItemTemplate></telerik:GridTemplateColumn>
+<telerik:GridTemplateColumn UniqueName="ExecValue"><ItemTemplate><lfe:FormsFieldsPicker ID="fpkExecValue" runat="server" /></ItemTemplate></telerik:GridTemplateColumn>
+<telerik:GridTemplateColumn UniqueName="TestValue"><ItemTemplate><asp:TextBox ID="txtTestValue" runat="server" /></ItemTemplate></telerik:GridTemplateColumn>
+<telerik:GridTemplateColumn UniqueName="ISREQUIRED"><ItemTemplate><asp:CheckBox ID="chkRequired" runat="server" /><asp:HiddenField ID="hidIsRequired" runat="server" /></ItemTemplate></telerik:GridTemplateColumn>
+</Columns></MasterTableView></telerik:RadGrid>
+</asp:PlaceHolder>

@@ -7,26 +7,29 @@
 <head runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server" />
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
 <asp:Label ID="lblModuleName" runat="server" />
 <asp:Label ID="lblFormSel" runat="server" />
-<asp:DropDownList ID="ddlForms" runat="server" />
+<asp:DropDownList ID="ddlForms" runat="server" AutoPostBack="true" />
 <asp:HyperLink ID="lnkNewForm" runat="server" />
-<asp:PlaceHolder ID="phSelDIVs" runat="server" />
+<asp:PlaceHolder ID="phSelDIVs" runat="server">
 <asp:Label ID="lblShowdivs" runat="server" />
 <asp:CheckBoxList ID="chkShowDIVs" runat="server" />
 <asp:Label ID="lblDisableDivs" runat="server" />
 <asp:CheckBoxList ID="chkDisableDivs" runat="server" />
-<asp:CheckBox ID="chkChangeAlias" runat="server" />
-<asp:Panel ID="pnlAttName" runat="server" />
+</asp:PlaceHolder>
+<asp:CheckBox ID="chkChangeAlias" runat="server" AutoPostBack="true" />
+<asp:Panel ID="pnlAttName" runat="server">
 <asp:Label ID="lblAlias" runat="server" />
 <asp:TextBox ID="txtAlias" runat="server" />
-<asp:RegularExpressionValidator ID="vlAlias" runat="server" ControlToValidate="chkChangeAlias" ValidationExpression=".*" />
+<asp:RegularExpressionValidator ID="vlAlias" runat="server" ControlToValidate="txtAlias" ValidationExpression="[A-Za-z0-9_]+" />
+</asp:Panel>
 <asp:Label ID="lblItemOpen" runat="server" />
-<asp:DropDownList ID="ddlItemOpen" runat="server" />
-<asp:Panel ID="pnlItemId" runat="server" />
+<asp:DropDownList ID="ddlItemOpen" runat="server" AutoPostBack="true" />
+<asp:Panel ID="pnlItemId" runat="server">
 <asp:Label ID="lblItemId" runat="server" />
 <wfs:LorvavexValuePicker ID="ddlItemId" runat="server" />
+</asp:Panel>
 <asp:Label ID="lblUser" runat="server" />
 <wf:UserPicker ID="ddlUser" runat="server" />
 <asp:Label ID="lblMailDest" runat="server" />

@@ -2,7 +2,7 @@
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <asp:HiddenField ID="hidAlias" runat="server" />
 <asp:Label ID="lblSelProcess" runat="server" />
-<asp:DropDownList ID="ddlProcess" runat="server" />
+<asp:DropDownList ID="ddlProcess" runat="server" AutoPostBack="true" />
 <asp:Label ID="lblStartPoint" runat="server" />
 <asp:DropDownList ID="ddlStartPoint" runat="server" />
 <asp:Label ID="lblUserId" runat="server" />
