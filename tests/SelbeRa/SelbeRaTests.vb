@@ -67,7 +67,8 @@ Namespace SelbeRa
         Public Sub AliasAndTitleChecks()
             Dim form As confFormulario = NewForm()
             Dim dl As New DLFormulario()
-            Assert.True(dl.ExisteApelido(form.Apelido, 0))
+            ' an alias is taken by a database object of that name (a generated form's table)
+            Assert.True(dl.ExisteApelido("FFOR_FORMULARIO", 0))
             Assert.False(dl.ExisteApelido(form.Apelido & "x", 0))
             ' the form's own title does not count against it
             form.Titulo = "T" & form.Apelido

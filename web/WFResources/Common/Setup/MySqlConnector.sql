@@ -3033,12 +3033,11 @@ BEGIN
      WHERE FOR_C_TITULO = IN_C_TITULO AND (IN_N_FORMID IS NULL OR FOR_N_CODIGO <> IN_N_FORMID);
 END
 GO
--- An alias is taken by an old form that bears it (025 ExisteApelido), and by a table or routine of that name
--- (061 ExisteDBObject, the new forms' data table); both call this procedure.
+-- An alias is taken by a database object of that name, a table or view (a form's data table) or a routine (061
+-- ExisteDBObject; a form of that alias is looked up apart, 061 ExisteApelido). 025's ExisteApelido calls it too.
 CREATE PROCEDURE frm_ExisteApelido(IN IN_C_APELIDO VARCHAR(100))
 BEGIN
-    SELECT (SELECT COUNT(*) FROM FFOR_FORMULARIO WHERE FOR_C_APELIDO = IN_C_APELIDO)
-         + (SELECT COUNT(*) FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = IN_C_APELIDO)
+    SELECT (SELECT COUNT(*) FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = IN_C_APELIDO)
          + (SELECT COUNT(*) FROM information_schema.ROUTINES WHERE ROUTINE_SCHEMA = DATABASE() AND ROUTINE_NAME = IN_C_APELIDO);
 END
 GO
