@@ -13,7 +13,9 @@ Imports System.Web.SessionState
 ''' handler, compiled from its virtual path, with a signed-in user and a session: the try begins past the
 ''' application's BeginRequest, whose licence check stays in force. Where a page's own check (the admin master's
 ''' licence and access check) answers with a redirect, the answer keeps it (Location) and, as a handler run outside
-''' the pipeline does on Mono, the page runs on: the try begins behind that check too. test.sh puts this assembly
+''' the pipeline does on Mono, the page runs on: the try begins behind that check too. A portal page's address
+''' (site/area/page.ashx) goes through the application's BeginRequest first, as in the pipeline: its licence check
+''' answers as it does, and it rewrites the address to the page's template. test.sh puts this assembly
 ''' on MONO_PATH, so that the site's domain finds this class.
 ''' </summary>
 Public Class SiteHost
@@ -113,11 +115,17 @@ Public Class SiteHost
         Try
             ' the handler of the request, as the pipeline maps it: a route's, a page's, or web.config's for the path
             context.Handler = RoutedHandler(context)
-            If context.Handler Is Nothing AndAlso HostingEnvironment.VirtualPathProvider.FileExists("~/" & path) Then
+            Dim handlers = CType(Configuration.WebConfigurationManager.GetSection("system.web/httpHandlers"), Configuration.HttpHandlersSection)
+            Dim entry = handlers.Handlers.Cast(Of Configuration.HttpHandlerAction)().FirstOrDefault(Function(h) h.Path.Equals(IO.Path.GetFileName(path), StringComparison.OrdinalIgnoreCase))
+            If context.Handler Is Nothing AndAlso entry Is Nothing AndAlso Not HostingEnvironment.VirtualPathProvider.FileExists("~/" & path) Then
+                ' a portal page's address (site/area/page.ashx): the application's BeginRequest, whose licence check
+                ' answers as it does, rewrites it to the page's template before the pipeline maps the handler
+                CallByName(context.ApplicationInstance, "Application_BeginRequest", CallType.Method, context.ApplicationInstance, EventArgs.Empty)
+                path = context.Request.FilePath.TrimStart("/"c)
+            End If
+            If context.Handler Is Nothing AndAlso entry Is Nothing Then
                 context.Handler = CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler)
             ElseIf context.Handler Is Nothing Then
-                Dim handlers = CType(Configuration.WebConfigurationManager.GetSection("system.web/httpHandlers"), Configuration.HttpHandlersSection)
-                Dim entry = handlers.Handlers.Cast(Of Configuration.HttpHandlerAction)().First(Function(h) h.Path.Equals(IO.Path.GetFileName(path), StringComparison.OrdinalIgnoreCase))
                 context.Handler = CType(Activator.CreateInstance(Type.GetType(entry.Type, True)), IHttpHandler)
             End If
             If TypeOf context.Handler Is IHttpAsyncHandler Then
