@@ -378,6 +378,8 @@ Public Class Browser
 
     ''' <summary>Calls a service of the site as a page's script does: a GET, or a POST of the JSON body; returns its answer.</summary>
     Public Function Service(path As String, Optional json As String = Nothing) As String
+        ' the body's UTF-8 bytes, one a character, as the request takes a body
+        If json IsNot Nothing Then json = System.Text.Encoding.GetEncoding(28591).GetString(System.Text.Encoding.UTF8.GetBytes(json))
         Dim answer As SiteAnswer = SiteHost.Current.Run(path, "", json, login, sessionId, "application/json")
         If answer.Error IsNot Nothing Then Throw New InvalidOperationException(path & " failed: " & answer.Error)
         Return answer.Html
