@@ -94,9 +94,9 @@ Public Class SiteHost
     End Function
 
     ''' <summary>Runs the page (or handler) at path with the query and, for a post, the form; returns what it answered.</summary>
-    Public Function Run(path As String, query As String, form As String, login As String, sessionId As String, Optional contentType As String = Nothing) As SiteAnswer
+    Public Function Run(path As String, query As String, form As String, login As String, sessionId As String, Optional contentType As String = Nothing, Optional referer As String = Nothing) As SiteAnswer
         Dim output As New StringWriter()
-        Dim context As New HttpContext(New SiteRequest(path, query, form, output, contentType))
+        Dim context As New HttpContext(New SiteRequest(path, query, form, output, contentType) With {.Referer = referer})
         context.ApplicationInstance = CType(Activator.CreateInstance(BuildManager.GetGlobalAsaxType()), HttpApplication)
         ' the application's own events of the request (PreSendRequestHeaders) read its context, as the pipeline sets it
         GetType(HttpApplication).GetField("context", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(context.ApplicationInstance, context)
@@ -182,6 +182,8 @@ Public Class SiteHost
         Private ReadOnly contentType As String
         Private ReadOnly output As TextWriter
         Public ReadOnly Done As New Threading.ManualResetEvent(False)
+        ''' <summary>The page the request comes from (a post-back's own page), as a browser sends it.</summary>
+        Public Property Referer As String
 
         ''' <summary>form holds the body's bytes, one a character: a url-encoded form, or a multipart one with its contentType.</summary>
         Public Sub New(page As String, query As String, form As String, output As TextWriter, Optional contentType As String = Nothing)
@@ -204,6 +206,7 @@ Public Class SiteHost
         Public Overrides Function GetKnownRequestHeader(index As Integer) As String
             If form IsNot Nothing AndAlso index = HeaderContentType Then Return contentType
             If form IsNot Nothing AndAlso index = HeaderContentLength Then Return form.Length.ToString()
+            If index = HeaderReferer AndAlso Referer IsNot Nothing Then Return Referer
             Return MyBase.GetKnownRequestHeader(index)
         End Function
 
@@ -376,11 +379,11 @@ Public Class Browser
         Return Send({"__EVENTTARGET=" & target, "__EVENTARGUMENT=" & argument})
     End Function
 
-    ''' <summary>Calls a service of the site as a page's script does: a GET, or a POST of the JSON body; returns its answer.</summary>
-    Public Function Service(path As String, Optional json As String = Nothing) As String
+    ''' <summary>Calls a service of the site as a page's script does: a GET, or a POST of the body (JSON unless another type is given); returns its answer.</summary>
+    Public Function Service(path As String, Optional json As String = Nothing, Optional contentType As String = "application/json") As String
         ' the body's UTF-8 bytes, one a character, as the request takes a body
         If json IsNot Nothing Then json = System.Text.Encoding.GetEncoding(28591).GetString(System.Text.Encoding.UTF8.GetBytes(json))
-        Dim answer As SiteAnswer = SiteHost.Current.Run(path, "", json, login, sessionId, "application/json")
+        Dim answer As SiteAnswer = SiteHost.Current.Run(path, "", json, login, sessionId, contentType)
         If answer.Error IsNot Nothing Then Throw New InvalidOperationException(path & " failed: " & answer.Error)
         Return answer.Html
     End Function
@@ -423,7 +426,8 @@ Public Class Browser
                 files.Clear()
             End If
         End If
-        Answer = If(site, SiteHost.Current).Run(Path, Query, form, login, sessionId, contentType)
+        Dim referer As String = If(form Is Nothing, Nothing, "http://127.0.0.1/" & Path & If(String.IsNullOrEmpty(Query), "", "?" & Query))
+        Answer = If(site, SiteHost.Current).Run(Path, Query, form, login, sessionId, contentType, referer)
         If Answer.Error IsNot Nothing Then Throw New InvalidOperationException(Path & " failed: " & Answer.Error)
         ReadFields()
         Return Me

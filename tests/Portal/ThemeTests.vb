@@ -13,8 +13,8 @@ Namespace Portal
         Inherits UsersTest
 
         ''' <summary>What the site answers at the path over HTTP, with a user's credentials when one is given.</summary>
-        Private Shared Function Fetch(path As String, Optional login As String = Nothing, Optional ByRef contentType As String = Nothing) As Byte()
-            Dim port As Integer = SiteHost.Current.Listen()
+        Private Shared Function Fetch(path As String, Optional login As String = Nothing, Optional ByRef contentType As String = Nothing, Optional site As SiteHost = Nothing) As Byte()
+            Dim port As Integer = If(site, SiteHost.Current).Listen()
             Using client As New WebClient()
                 If login IsNot Nothing Then client.Headers(HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(login & ":Secret#123"))
                 Dim answer As Byte() = client.DownloadData("http://127.0.0.1:" & port & "/" & path)
@@ -23,8 +23,8 @@ Namespace Portal
             End Using
         End Function
 
-        Private Shared Function FetchText(path As String, Optional login As String = Nothing) As String
-            Return Text.Encoding.UTF8.GetString(Fetch(path, login))
+        Private Shared Function FetchText(path As String, Optional login As String = Nothing, Optional site As SiteHost = Nothing) As String
+            Return Text.Encoding.UTF8.GetString(Fetch(path, login, site:=site))
         End Function
 
         Private Shared Function NewLoginWithPassword() As String
@@ -33,29 +33,26 @@ Namespace Portal
             Return login
         End Function
 
-        ''' <summary>The administration menu's entry for the page (its check), through the program's menu management; no readers: every user.</summary>
-        Private Shared Sub AdminMenuEntry(url As String)
-            NewRequest()
-            Dim menu = DrataVia.Menu.Management.MenuConfig.GetInfobyAlias("admin")
-            If menu Is Nothing OrElse menu.Id < 1 Then
-                menu = New DrataVia.Objects.Menu With {.MenuAlias = "admin", .Readers = "", .Editors = "", .Languages = ""}
-                menu.Id = DrataVia.Menu.Management.MenuConfig.Add(menu)
-            End If
-            If Not DrataVia.Menu.Management.MenuItem.List("admin", url).Any() Then
-                DrataVia.Menu.Management.MenuItem.Add(New DrataVia.Objects.MenuItem With {.ParentMenu = menu, .Hierarchy = "003", .Name = "Tema", .Url = url, .Readers = ""})
-            End If
-        End Sub
-
         <Fact>
-        Public Sub ThemeSettingsCompilesTheCustomThemeThenStopsAtItsAdminMastersLicenceRefusal()
-            AdminMenuEntry("/WFAdmin/Pages/ThemeSettings.aspx")
-            Dim custom As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web", "WFResources", "Themes", "styles", "custom.min.css")
-            If IO.File.Exists(custom) Then IO.File.Delete(custom)
-            Dim b As Browser = New Browser(NewLoginWithPassword()).Open("WFAdmin/Pages/ThemeSettings.aspx")
-            ' the page's list of themes offers the custom theme, compiled from public.less with the portal's colour
-            Assert.Contains("header{background-color:#12364A;color:#fff}", IO.File.ReadAllText(custom))
-            ' the administration master asks the licence (HasAdminAccess), and none is installed
-            Assert.EndsWith("AccessDenied.htm", b.Answer.Location)
+        Public Sub ThemeSettingsSavesTheCustomThemeThatTheStylesServe()
+            ' a second application over the site's files (through a link, so that it compiles apart): the styles stay
+            ' cached until their files change, which this host's file watchers (switched off) don't tell, and the other
+            ' tests serve them first
+            Dim link As String = IO.Path.Combine(IO.Path.GetTempPath(), "theme-site")
+            Process.Start("ln", "-sfn """ & IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web")) & """ """ & link & """").WaitForExit()
+            Dim site As SiteHost = SiteHost.Over(link)
+            Dim b As Browser = New Browser(NewLoginWithPassword(), site).Open("WFAdmin/Pages/ThemeSettings.aspx")
+            ' the administration master's licence refusal, recorded; the page runs on behind it
+            Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
+            ' the custom theme, compiled from public.less with the portal's colour, is offered
+            Assert.Contains("<option value=""custom.min.css"" style=""background-color:#12364A"">Custom</option>", b.Html)
+            Try
+                b.Set("lstthemes", "custom.min.css").Set("cpkcustomtheme", "#A1B2C3").Click("btnok")
+                Assert.Contains(" class=""success""", b.Html)
+                Assert.Contains(".theme-bg{background-color:#A1B2C3}", FetchText("theme/styles", NewLoginWithPassword(), site))
+            Finally
+                b.Set("lstthemes", "").Set("cpkcustomtheme", "#12364A").Click("btnok")
+            End Try
         End Sub
 
         <Fact>

@@ -9,33 +9,19 @@ Namespace SelbeRa
 
     ''' <summary>
     ''' The old-generation forms designer (014) through its markup as the site compiles it (tests/Site.vb): a form made
-    ''' on its settings screen, and the data-source dialog of its editor. The form list and the editor ask the licence
-    ''' for their feature, so without one the designing of fields stops there.
+    ''' on its settings screen and designed on its editor (MainEditor), whose field tools paste a field as their client
+    ''' command (AddHTMLBlock) does and whose properties panel (ConfigFrame) shows the field chosen, the field dialogs
+    ''' and the data-source dialog of the editor. The editor and the form list ask the licence for their feature; the
+    ''' refusal's redirect is recorded and the page runs on, as ../shared/gaps/README.md says.
     ''' </summary>
     Public Class SelbeRaUITests
         Inherits UsersTest
 
-        Private Shared Function NewBrowser() As Browser
-            Dim login As String = NewLogin("sbr")
+        Private Shared Function NewBrowser(Optional ByRef login As String = Nothing) As Browser
+            login = NewLogin("sbr")
             CreateUser(login, "Secret#123")
             Return New Browser(login)
         End Function
-
-        ''' <summary>
-        ''' The administration menu's entry for the old forms, through the program's menu management (its settings
-        ''' screens check it); no readers: every user, since without a licence a reader list admits no one.
-        ''' </summary>
-        Private Shared Sub AdminMenuEntry()
-            NewRequest()
-            Dim menu = DrataVia.Menu.Management.MenuConfig.GetInfobyAlias("admin")
-            If menu Is Nothing OrElse menu.Id < 1 Then
-                menu = New DrataVia.Objects.Menu With {.MenuAlias = "admin", .Readers = "", .Editors = "", .Languages = ""}
-                menu.Id = DrataVia.Menu.Management.MenuConfig.Add(menu)
-            End If
-            If Not DrataVia.Menu.Management.MenuItem.List("admin", "/WFAdmin/SelbeRa/Formularios.aspx").Any() Then
-                DrataVia.Menu.Management.MenuItem.Add(New DrataVia.Objects.MenuItem With {.ParentMenu = menu, .Hierarchy = "002", .Name = "SelbeRa", .Url = "/WFAdmin/SelbeRa/Formularios.aspx", .Readers = ""})
-            End If
-        End Sub
 
         Private Shared Function NewForm(title As String) As confFormulario
             Dim area = NewArea("SelbeRa")
@@ -45,29 +31,140 @@ Namespace SelbeRa
             Return form
         End Function
 
+        ''' <summary>
+        ''' A form made on its settings screen (FormEdit) in an area made through its screens, whose save sends the
+        ''' browser to the form's editor, which b then shows.
+        ''' </summary>
+        Private Shared Function DesignNewForm(b As Browser, Optional ByRef area As DrataVia.ValdaRex.ValueObjects.Area = Nothing) As confFormulario
+            area = Portal.AdminScreensTests.NewArea(b, Portal.AdminScreensTests.NewPortal(b))
+            Dim formAlias As String = "S" & Guid.NewGuid().ToString("N").Substring(0, 12)
+            b.Open("WFAdmin/SelbeRa/FormEdit.aspx", "AREAID=" & HttpUtility.UrlEncode(Enc.EncNumber(area.Id)))
+            b.Set("txttitulo", "Pedido de compra").Set("txtapelido", formAlias).Click("btnok")
+            Dim editor As String = b.Answer.Location
+            b.Open("WFAdmin/SelbeRa/Editor/MainEditor.aspx", editor.Substring(editor.IndexOf("?"c) + 1))
+            Return New DLFormulario().GetInfo_Apelido(formAlias, 0)
+        End Function
+
+        ''' <summary>
+        ''' A field from the editor's toolbar, as its tool's command pastes it (AddHTMLBlock: the tool's block with the
+        ''' id GetNewControlId gives, attribute values quoted) and chooses it (SelectField: the properties panel's hidden
+        ''' field, then its post-back).
+        ''' </summary>
+        Private Shared Sub AddField(b As Browser, type As String, id As String)
+            Dim tool As Match = Regex.Match(b.Html, "CommandList\[""" & type.ToLower() & """\] = function\(commandName, editor, args\) \{AddHTMLBlock\(editor,'(.*?)'\);\}")
+            Dim block As String = Regex.Replace(tool.Groups(1).Value.Replace("' +  GetNewControlId('" & type & "') + '", id), "(\s[\w-]+)=([^\s""'>/]+)", "$1=""$2""")
+            Dim content As String = Uri.UnescapeDataString(b.Field("HTMLContent"))
+            b.Set("HTMLContent", Uri.EscapeDataString(content.Insert(content.LastIndexOf("</div>"), block)))
+            SelectField(b, type, id)
+        End Sub
+
+        Private Shared Sub SelectField(b As Browser, type As String, id As String)
+            Dim content As String = Uri.UnescapeDataString(b.Field("HTMLContent"))
+            Dim item As String = Regex.Match(content, "moditemid=""([^""]+)""[^>]*id=""" & id & """").Groups(1).Value
+            b.Set("txtHidden", "ObjectName=" & id & "&ModItemId=" & item & "&Type=" & type).Click("lnkConfigFrame")
+        End Sub
+
+        ''' <summary>A field dialog of the properties panel, for the form's field.</summary>
+        Private Shared Function OpenDialog(b As Browser, page As String, form As confFormulario, field As String, Optional more As String = "") As Browser
+            Return b.Open("WFAdmin/SelbeRa/Editor/" & page, "FormId=" & HttpUtility.UrlEncode(Enc.EncNumber(form.Id)) & "&Controle=" & HttpUtility.UrlEncode(Enc.EncQueryStr(field)) & more)
+        End Function
+
+        ''' <summary>The data-source dialog (the editor's "insert data"): a procedure source, tested and saved.</summary>
+        Private Shared Sub AddProcedureSource(login As String, form As confFormulario)
+            Dim b As New Browser(login)
+            b.Open("WFAdmin/SelbeRa/Editor/ConfigDataSources.aspx", "FormId=" & form.Id).Click("btnInserirSQL")
+            b.Set("lstconnection", "ConnectionString").Set("txtprocname", "frm_GetFormulario_Apelido").Click("btnconfig")
+            b.Set("txtpartstvalue", form.Apelido).Click("btntest").Click("btnok")
+            Assert.Contains("CloseAndRebind(false);", b.Html)
+        End Sub
+
         ''' <summary>The rows a repeater rendered, by the inputs named after one of its template controls.</summary>
         Private Shared Function RowFields(b As Browser, name As String) As String()
             Return Regex.Matches(b.Html, "name=""([^""]*\$" & name & ")""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
         End Function
 
         <Fact>
-        Public Sub FormMadeOnTheSettingsScreenOpensTheEditorWhichAsksTheLicence()
-            AdminMenuEntry()
-            Dim area = NewArea("SelbeRa")
-            Dim formAlias As String = "S" & Guid.NewGuid().ToString("N").Substring(0, 12)
-            Dim b = NewBrowser().Open("WFAdmin/SelbeRa/FormEdit.aspx", "AREAID=" & HttpUtility.UrlEncode(Enc.EncNumber(area.Id)))
-            b.Set("txttitulo", "Pedido de compra").Set("txtapelido", formAlias).Click("btnok")
+        Public Sub FormIsDesignedOnItsEditorWithAFieldItsPropertiesAndADataSource()
+            Dim login As String = Nothing
+            Dim b = NewBrowser(login)
+            Dim form = DesignNewForm(b)
+            ' the editor's licence refusal, recorded; the editor runs on behind it
+            Assert.Equal("/AccessDenied.htm", b.Answer.Location)
+            Assert.Contains("Pedido de compra", b.Text)
 
-            Dim made As confFormulario = New DLFormulario().GetInfo_Apelido(formAlias, 0)
-            Assert.Equal(area.Id, made.AreaID)
-            Assert.Equal("Pedido de compra", made.Titulo)
-            Assert.Contains("Editor/MainEditor.aspx", b.Answer.Location)
-            Assert.Equal(made.Id, Enc.DecNumber(HttpUtility.ParseQueryString(New Uri(New Uri("http://site/"), b.Answer.Location).Query)("ID")))
+            AddField(b, "TextBox", "TextBox1p1")
+            ' the properties panel shows the field; a property goes to the form's configuration as AtualizaXML posts it
+            Assert.Contains("onblur=""AtualizaXML(&#39;TextBox1p1&#39;, &#39;Apelido&#39;, this, &#39;" & form.Id & "&#39;)""", b.Html)
+            b.Service("WFAdmin/SelbeRa/FormsUpdate.aspx", "<update><controle>TextBox1p1</controle><prop>Apelido</prop><value>cliente</value><formid>" & form.Id & "</formid></update>", "text/xml; charset=utf-8")
+            SelectField(b, "TextBox", "TextBox1p1")
+            Assert.Equal("cliente", b.Field("txtApelido"))
 
-            ' the editor (and the form list) ask the licence for the designer, and none is installed
-            b.Open("WFAdmin/SelbeRa/Editor/MainEditor.aspx", b.Answer.Location.Substring(b.Answer.Location.IndexOf("?"c) + 1))
-            Assert.EndsWith("AccessDenied.htm", b.Answer.Location)
-            Assert.EndsWith("AccessDenied.htm", b.Open("WFAdmin/SelbeRa/Formularios.aspx").Answer.Location)
+            ' a data source of the form, listed once the dialog closes (refreshGrid clicks the hidden refresh)
+            AddProcedureSource(login, form)
+            b.Click("btnRefreshDataSources")
+            Assert.Contains(">frm_GetFormulario_Apelido (0)</label>", b.Html)
+
+            ' the layout the panel saved when the field was chosen: the editor opens with it
+            b.Open(b.Path, b.Query)
+            Assert.Contains("id=""TextBox1p1""", Uri.UnescapeDataString(b.Field("HTMLContent")))
+        End Sub
+
+        <Fact>
+        Public Sub FormsListShowsTheAreasForms()
+            Dim area As DrataVia.ValdaRex.ValueObjects.Area = Nothing
+            Dim b = NewBrowser()
+            Dim form = DesignNewForm(b, area)
+            b.Open("WFAdmin/SelbeRa/Formularios.aspx")
+            Assert.Equal("/AccessDenied.htm", b.Answer.Location)
+            b.Change("ddlPortal", area.Portal.Id.ToString()).Set("ddlArea", area.Id.ToString()).Click("btnbuscar")
+            Dim row As String = Assert.Single(Portal.AdminScreensTests.Rows(b))
+            Assert.Contains("<td>" & form.Id & "</td><td>Pedido de compra</td><td>" & form.Apelido & "</td>", row)
+        End Sub
+
+        <Fact>
+        Public Sub ListFieldKeepsTheItemsOfItsDialog()
+            Dim login As String = Nothing
+            Dim b = NewBrowser(login)
+            Dim form = DesignNewForm(b)
+            AddField(b, "Combo", "Combo1p1")
+            Dim items = OpenDialog(New Browser(login), "FormsItems.aspx", form, "Combo1p1")
+            items.Set("txtTituloItem", "Sim").Set("txtValorItem", "S").Click("btnAddItem")
+            items.Set("txtTituloItem", "Nao").Set("txtValorItem", "N").Click("btnAddItem").Click("btnOK")
+            Assert.Contains("CancelEdit();", items.Html)
+
+            OpenDialog(items, "FormsItems.aspx", form, "Combo1p1")
+            Assert.Matches("<option value=""S"">Sim \(S\)</option>\s*<option value=""N"">Nao \(N\)</option>", items.Html)
+        End Sub
+
+        <Fact>
+        Public Sub TextFieldKeepsTheTypeItsValidationDialogGivesIt()
+            Dim login As String = Nothing
+            Dim b = NewBrowser(login)
+            Dim form = DesignNewForm(b)
+            AddField(b, "TextBox", "TextBox1p1")
+            Dim validation = OpenDialog(New Browser(login), "FormsValidacao.aspx", form, "TextBox1p1", "&Apelido=")
+            Assert.Equal("nVarChar", validation.Field("rblTipoCampo"))
+            validation.Change("rblTipoCampo", "INT").Click("btnSalvar")
+
+            OpenDialog(validation, "FormsValidacao.aspx", form, "TextBox1p1", "&Apelido=")
+            Assert.Equal("INT", validation.Field("rblTipoCampo"))
+        End Sub
+
+        <Fact>
+        Public Sub FieldEditingFollowsAFieldOfTheFormsDataSource()
+            Dim login As String = Nothing
+            Dim b = NewBrowser(login)
+            Dim form = DesignNewForm(b)
+            AddField(b, "TextBox", "TextBox1p1")
+            AddProcedureSource(login, form)
+            Dim access = OpenDialog(New Browser(login), "FormsListaAcessa.aspx", form, "TextBox1p1", "&Tipo=Edita")
+            access.Change("chkDynamic", "on")
+            Dim source As String = Regex.Match(access.Html, "<option value=""([^""]*frm_GetFormulario_Apelido[^""]*)""").Groups(1).Value
+            access.Change("dplProcSel", source).Set("dplParamSel", "FOR_C_TITULO").Click("btnSalvar")
+
+            OpenDialog(access, "FormsListaAcessa.aspx", form, "TextBox1p1", "&Tipo=Edita")
+            Assert.Equal("on", access.Field("chkDynamic"))
+            Assert.Equal("FOR_C_TITULO", access.Field("dplParamSel"))
         End Sub
 
         <Fact>
@@ -119,9 +216,10 @@ Namespace SelbeRa
 
         <Fact>
         Public Sub FormContainerSettingsOfferThePortalsAndFillTheirListsFromThePickerService()
-            Dim area = NewArea("SelbeRa")
-            Dim b = NewBrowser().Open("WFContent/Modules/SelbeRa/formcontainer.aspx")
-            Assert.Contains(">" & area.Portal.Name & "<", b.Html)
+            Dim b = NewBrowser()
+            Dim made = Portal.AdminScreensTests.NewPortal(b)
+            b.Open("WFContent/Modules/SelbeRa/formcontainer.aspx")
+            Assert.Contains(">" & made.Name & "<", b.Html)
             ' the lists' change calls, answered by the picker's web service
             Assert.Matches("onchange=""GetAreaListfpkSelForm\(\)""", b.Html)
             Assert.Contains("function GetAreaListfpkSelForm()", b.Html)

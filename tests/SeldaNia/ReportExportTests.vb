@@ -10,9 +10,13 @@ Imports Xunit
 Public Class ReportExportTests
     Inherits UsersTest
 
-    ''' <summary>The downloaded file's lines: the page writes it in UTF-16, which the host hands on byte by byte.</summary>
+    ''' <summary>
+    ''' The downloaded file's lines: the page writes it in UTF-16, which the host hands on byte by byte, and ends the
+    ''' response (Response.End), which outside the pipeline lets the page's own markup follow the file.
+    ''' </summary>
     Private Shared Function Lines(b As Browser) As String()
-        Return b.Html.Replace(ChrW(0), "").Trim(ChrW(&HFFFD), ChrW(&HFEFF)).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Dim file As String = b.Html.Replace(ChrW(0), "")
+        Return file.Substring(0, file.IndexOf("<!DOCTYPE")).Trim(ChrW(&HFFFD), ChrW(&HFEFF)).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
     <Fact>

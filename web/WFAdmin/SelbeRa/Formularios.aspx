@@ -16,7 +16,7 @@
 <asp:LinkButton ID="lnkexport" runat="server" />
 <a href="#" onclick="return openFormsDialog('FormExport.aspx', 'ExportDialog', true);"><asp:Literal ID="lnkdownload" runat="server" /></a>
 <a href="#" onclick="return openFormsDialog('FormImport.aspx', 'ImportDialog', false);"><asp:Literal ID="lnkupload" runat="server" /></a>
-<uc:WFPagePicker ID="portalpicker" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
 <asp:Label ID="lblName" runat="server" />
 <asp:TextBox ID="txtName" runat="server" />
 <asp:Button ID="btnbuscar" runat="server" />

@@ -20,7 +20,8 @@
 <asp:HyperLink ID="lnkInsertData" runat="server" />
 <asp:UpdatePanel ID="updDataPanel" runat="server"><ContentTemplate><uc:DataFrame1 ID="dataSourcesFrame" runat="server" /><asp:Button ID="btnRefreshDataSources" runat="server" style="display:none" /></ContentTemplate></asp:UpdatePanel>
 <telerik:RadTabStrip ID="tabPages" runat="server" />
-<telerik:RadEditor ID="HTMLContent" runat="server" />
+<telerik:RadEditor ID="HTMLContent" runat="server" ToolsFile="/WFResources/FormsWeb/Editor/SelbeRaToolbar.xml" OnClientLoad="SelbeRaEditorLoad" />
+<script type="text/javascript">var SelbeRaPageId = %%PAGEID%%;</script>
 <asp:PlaceHolder ID="phEditorScripts" runat="server" />
 <asp:UpdatePanel ID="updConfigs" runat="server"><ContentTemplate><uc:ConfigFrame ID="ConfigFrame" runat="server" /><asp:LinkButton ID="lnkConfigFrame" runat="server" /></ContentTemplate></asp:UpdatePanel>
 <asp:LinkButton ID="lnkGenerate" runat="server" />

@@ -6,7 +6,7 @@ function openEditor(id) {
     id = id || window.MySelectedItem;
     if (!id) return false;
     var area = document.getElementById('SelectedAreaId');
-    window.location.href = 'Editor/MainEditor.aspx?id=' + encodeURIComponent(id) + (area ? '&AreaID=' + encodeURIComponent(area.value) : '');
+    window.location.href = 'Editor/MainEditor.aspx?id=' + encodeURIComponent(id) + '&FormID=' + encodeURIComponent(id) + (area ? '&AreaID=' + encodeURIComponent(area.value) : '');
     return false;
 }
 
@@ -17,6 +17,55 @@ function openFormsDialog(page, dialog, withItem) {
     var url = page + '?AREAID=' + encodeURIComponent(area ? area.value : '') + (withItem ? '&ID=' + encodeURIComponent(window.MySelectedItem) + '&FormId=' + encodeURIComponent(window.MySelectedItem) : '');
     window.radopen(url, dialog);
     return false;
+}
+
+// The old forms' designer (MainEditor.aspx). A field tool's block goes in at the caret with the attribute values
+// quoted, as the editor writes them, and the field is chosen: the properties panel (ConfigFrame) then makes the
+// field's configuration and saves the layout.
+function AddHTMLBlock(editor, html) {
+    html = html.replace(/(\s[\w-]+)=([^\s"'>\/]+)/g, '$1="$2"');
+    editor.pasteHtml(html);
+    SelectField(/<[^>]*>/.exec(html)[0]);
+}
+
+// A new field's id: the field type's name, the editor's page, 'p' and the first number no field has (TextBox1p1).
+function GetNewControlId(name) {
+    var html = RadEditors[Object.keys(RadEditors)[0]].get_html(), prefix = name + (window.SelbeRaPageId || 1) + 'p', number = 1;
+    while (html.indexOf('id="' + prefix + number + '"') >= 0) number++;
+    return prefix + number;
+}
+
+// The properties panel shows the field whose tag is given (its id, tool and type).
+function SelectField(tag) {
+    var id = /\bid="([^"]+)"/i.exec(tag), item = /\bmoditemid="([^"]+)"/i.exec(tag), type = /\btipo="([^"]+)"/i.exec(tag);
+    if (!id || !item || !type) return;
+    document.getElementById('ConfigFrame_txtHidden').value = 'ObjectName=' + id[1] + '&ModItemId=' + item[1] + '&Type=' + type[1];
+    __doPostBack('lnkConfigFrame', '');
+}
+
+// A click in the editor chooses the field whose tag holds the caret.
+function SelbeRaEditorLoad(editor) {
+    var area = editor.get_textArea();
+    area.addEventListener('click', function () {
+        var html = editor.get_html(), start = html.lastIndexOf('<', area.selectionStart);
+        if (start >= 0) SelectField(html.substring(start, html.indexOf('>', start) + 1));
+    });
+}
+
+// A field property changed in the properties panel goes to the form's configuration (FormsUpdate.aspx).
+function AtualizaXML(controle, prop, element, formId) {
+    var text = function (value) { return String(value).replace(/&/g, '&amp;').replace(/</g, '&lt;').replace(/>/g, '&gt;'); };
+    var request = new XMLHttpRequest();
+    request.open('POST', '../FormsUpdate.aspx', true);
+    request.setRequestHeader('Content-Type', 'text/xml; charset=utf-8');
+    request.send('<update><controle>' + text(controle) + '</controle><prop>' + text(prop) + '</prop><value>' + text(element.value) +
+        '</value><formid>' + text(formId) + '</formid></update>');
+}
+
+// A field's alias names its column: letters, digits and _ only.
+function ValidaApelido(element) {
+    var clean = element.value.replace(/[^A-Za-z0-9_]/g, '');
+    if (clean != element.value) element.value = clean;
 }
 
 // Called by a dialog that closes with CloseAndRebind: the designer refreshes its formulas (arg true) or its data
