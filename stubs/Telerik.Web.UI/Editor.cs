@@ -1,6 +1,6 @@
 // Stands in for Telerik.Web.UI's RadEditor, its tools, snippets, file-manager settings and the
 // Widgets.FileSystemContentProvider its file dialogs use. The editor holds its HTML Content in view state,
-// renders it in a <textarea> (or as HTML when only Preview mode is on) with its snippets and drop-down
+// renders it in a <textarea> (or as HTML when only Preview mode is on), posted encoded in a hidden field, with its snippets and drop-down
 // tools as pickers that insert their value and its other tools (from its tools file or added) as buttons
 // that run the page's client command of that name, takes the posted HTML back (dropping <script> blocks
 // unless scripts are allowed) and raises TextChanged.
@@ -144,6 +144,7 @@ namespace Telerik.Web.UI
         {
             string posted = postCollection[UniqueID];
             if (posted == null) return false;
+            posted = Uri.UnescapeDataString(posted);
             if (!AllowScripts && (ContentFilters & EditorFilters.RemoveScripts) != 0)
                 posted = Regex.Replace(posted, @"<script\b[^>]*>[\s\S]*?</script\s*>", "", RegexOptions.IgnoreCase);
             if (posted == Content) return false;
@@ -174,8 +175,10 @@ namespace Telerik.Web.UI
                 pickers.Add($"<button type=\"button\" title=\"{HttpUtility.HtmlAttributeEncode(tool.Text)}\" onclick=\"Telerik.Web.UI.Editor.CommandList[{HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(tool.Name, true))}]({HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(tool.Name, true))},RadEditors['{ClientID}'],{{}});\">" +
                     (tool.ImageUrl.Length > 0 ? $"<img src=\"{HttpUtility.HtmlAttributeEncode(tool.ImageUrl)}\" alt=\"\" /> " : "") + HttpUtility.HtmlEncode(tool.Text.Length > 0 ? tool.Text : tool.Name) + "</button>");
             if (pickers.Count > 0) writer.Write("<div class=\"reToolbar\">" + string.Join(" ", pickers) + "</div>");
+            // the HTML is posted encoded (encodeURIComponent) in a hidden field, as Telerik's editor posts it, past request validation
+            writer.Write($"<input type=\"hidden\" id=\"{area}_posted\" name=\"{UniqueID}\" value=\"{HttpUtility.HtmlAttributeEncode(Uri.EscapeDataString(Content))}\" />");
             writer.AddAttribute(HtmlTextWriterAttribute.Id, area);
-            writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID);
+            writer.AddAttribute("oninput", "document.getElementById(this.id+'_posted').value=encodeURIComponent(this.value);");
             writer.AddStyleAttribute(HtmlTextWriterStyle.Width, "100%");
             writer.AddAttribute(HtmlTextWriterAttribute.Rows, "15");
             writer.RenderBeginTag(HtmlTextWriterTag.Textarea);
@@ -184,8 +187,8 @@ namespace Telerik.Web.UI
             // the editor's client object (get_html, set_html, pasteHtml at the caret, get_textArea), and the page's OnClientLoad
             writer.Write("<script type=\"text/javascript\">window.Telerik=window.Telerik||{};Telerik.Web=Telerik.Web||{};Telerik.Web.UI=Telerik.Web.UI||{};" +
                 "Telerik.Web.UI.Editor=Telerik.Web.UI.Editor||{CommandList:{}};window.RadEditors=window.RadEditors||{};" +
-                $"(function(t){{var e=RadEditors['{ClientID}']={{get_textArea:function(){{return t;}},get_html:function(){{return t.value;}},set_html:function(h){{t.value=h;}}," +
-                "pasteHtml:function(h){var p=t.selectionStart||t.value.length;t.value=t.value.slice(0,p)+h+t.value.slice(p);}};" +
+                $"(function(t){{var e=RadEditors['{ClientID}']={{get_textArea:function(){{return t;}},get_html:function(){{return t.value;}},set_html:function(h){{t.value=h;t.oninput();}}," +
+                "pasteHtml:function(h){var p=t.selectionStart||t.value.length;t.value=t.value.slice(0,p)+h+t.value.slice(p);t.oninput();}};" +
                 (OnClientLoad.Length > 0 ? $"if(window['{OnClientLoad}'])window['{OnClientLoad}'](e);" : "") + $"}})(document.getElementById('{area}'));</script>");
         }
     }

@@ -39,19 +39,6 @@ Public Class AlvitixJobsTests
         Return field
     End Function
 
-    ''' <summary>
-    ''' The designer of a mobile form (its settings, fields and data sources, AlvitixMobileEdit.aspx) asks the mobile
-    ''' forms' licence on every request, and this installation has none: designing a form, and saving its settings,
-    ''' stop at that refusal.
-    ''' </summary>
-    <Fact>
-    Public Sub DesignerStopsAtTheLicenceRefusal()
-        Dim form As Objects.Form = NewForm("Design")
-        Dim b As New Browser(CreateUser(NewLogin("alvitix"), "Secret#123").UserName)
-        b.Open("WFAdmin/Alvitix/AlvitixMobileEdit.aspx", "AREAID=" & Web.HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(1)) & "&formid=" & Web.HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(form.Id)))
-        Assert.Equal("/AccessDenied.htm", b.Answer.Location)
-    End Sub
-
     <Fact>
     Public Sub FieldsAreFilledFromAProcedureAndAnXmlFile()
         Dim form As Objects.Form = NewForm("Sources")

@@ -56,15 +56,12 @@ Public Class AlvitixPublishTests
     End Sub
 
     ''' <summary>
-    ''' The compiled classes are found by name and a record is filled from values. Saving goes through
-    ''' Entity Framework 6 (the generated manager is a DbContext), which has no provider for MariaDB here:
-    ''' the one served, MySql.Data.Entity 6.9.5, needs MySql.Data 6.9.x, whose connection can't open on
-    ''' MariaDB 10.11 (SHOW COLLATION lists collations with a NULL Id, and Driver.LoadCharacterSets throws
-    ''' InvalidCastException). So EF6 takes its default factory, SQL Server's, which refuses the MySQL
-    ''' connection string ("port").
+    ''' The compiled classes are found by name and a record is filled from values. (Saving it goes through Entity
+    ''' Framework 6, the generated manager being a DbContext, which has no provider for MariaDB here, as the README
+    ''' says: the record is not saved.)
     ''' </summary>
     <Fact>
-    Public Sub PublishedFormFillsARecordThatEntityFrameworkCannotSaveOnMariaDB()
+    Public Sub PublishedFormFillsARecord()
         UseVbnc()
         Dim form As Objects.Form = NewForm("Order", "Client")
         SELVILOR.Alvitix.Engine.Publish.PublishForm(form.Id, 1)
@@ -76,12 +73,7 @@ Public Class AlvitixPublishTests
         Dim fields As IEnumerable(Of Objects.FormField) = formEngine.GetFormFields()
         Dim item As DBBaseObject = formEngine.GetObject(0, fields, New Dictionary(Of String, Object) From {{"CLIENT", "Ana"}})
         Assert.Equal("Ana", formEngine.GetValue(item, "CLIENT"))
-
-        Dim xml As String = formEngine.GetXMLData(item)
-        Assert.Contains("<CLIENT>Ana</CLIENT>", xml)
-
-        Dim refused As ArgumentException = Assert.Throws(Of ArgumentException)(Function() formEngine.Create(item))
-        Assert.Contains("port", refused.Message)
+        Assert.Contains("<CLIENT>Ana</CLIENT>", formEngine.GetXMLData(item))
     End Sub
 
     ''' <summary>

@@ -108,7 +108,7 @@ Namespace Forms
             Assert.Equal({"Porto", "Lisboa"}, table.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))).ToArray())
         End Sub
 
-        ' --- the editor's API and the .fex package of a form ---
+        ' --- the editor's API (its saves through the designer: FormsScreensTests) and the .fex package of a form ---
 
         Private Shared Function NewForm(areaId As Integer) As FormularioConfig
             Dim field As New ControlConfig With {.Identifier = "TextBox1", .Apelido = "Nome", .Titulo = "Nome", .DBType = "nVarChar",
@@ -135,16 +135,6 @@ Namespace Forms
         End Function
 
         <Fact>
-        Public Sub EditorSavesLayoutAndFieldSettings()
-            Dim form As FormularioConfig = NewForm(1)
-            Assert.Equal("OK", Update(form.Id, "layoutUpdate", Nothing, "layout", "<div id=""TextBox1""></div><div id=""TextBox2""></div>"))
-            Assert.Equal("OK", Update(form.Id, "fieldUpdate", "TextBox1", "ToolTip", "Nome completo"))
-
-            Assert.Contains("TextBox2", FormConfigManager.GetInfo(form.Id).FormLayout)
-            Assert.Equal("Nome completo", Field(form.Id, "TextBox1").GetPropertyValue(Of String)("ToolTip", String.Empty))
-        End Sub
-
-        <Fact>
         Public Sub EditorRefusesAnAliasInUseOrReserved()
             Dim form As FormularioConfig = NewForm(1)
             Assert.NotEqual("OK", Update(form.Id, "fieldUpdate", "TextBox2", "Apelido", "nome"))
@@ -152,32 +142,6 @@ Namespace Forms
             Assert.Equal("Email", Field(form.Id, "TextBox2").Apelido)
             Assert.Equal("OK", Update(form.Id, "checkAlias", "TextBox2", "Apelido", "Correio"))
             Assert.Equal("Correio", Field(form.Id, "TextBox2").Apelido)
-        End Sub
-
-        <Fact>
-        Public Sub FormIsExportedAndImportedBack()
-            Dim areaId As Integer = NewArea("Forms").Id
-            Dim form As FormularioConfig = NewForm(areaId)
-
-            Dim publicPath As String = Export.ExportConfiguration(form.Id, 0)
-            Assert.EndsWith(".fex", publicPath)
-            Dim package As String = IO.Path.Combine(FormManagement.GetFormPath(form.Id, False) & "Export\", IO.Path.GetFileName(publicPath))
-            Assert.True(IO.File.Exists(package))
-
-            ' the import page saves the upload into the area's import folder
-            Dim target As String = IO.Path.Combine(Import.GetTempPath(areaId), IO.Path.GetFileName(publicPath))
-            IO.File.Copy(package, target)
-            Dim configs As ImportConfigs = Import.CheckImportConfigs(areaId, target)
-            Assert.Equal(form.Apelido, configs.FormAlias)
-            Assert.Equal(form.Id, configs.ExistingId)
-
-            configs.IsFormCopy = True
-            configs.FormAlias = form.Apelido & "C"
-            Assert.True(Import.ImportConfiguration(configs).IsSuccessImport)
-            Dim copy As FormularioConfig = FormConfigManager.GetByAlias(form.Apelido & "C")
-            Assert.NotEqual(form.Id, copy.Id)
-            Assert.Equal("Contato", copy.Titulo)
-            Assert.Equal({"Nome", "Email"}, JsonConvert.DeserializeObject(Of List(Of ControlConfig))(copy.Configuration).Select(Function(c) c.Apelido).Take(2).ToArray())
         End Sub
 
         <Fact>

@@ -8,32 +8,17 @@ Imports Newtonsoft.Json
 Namespace Forms
 
     ''' <summary>
-    ''' What the forms' screen tests share: a user who may open the forms' admin screens, and a form of the test's
+    ''' What the forms' screen tests share: a signed-in user, and a form of the test's
     ''' own (its fields as the designer saves them), in an area of its own.
     ''' </summary>
     Public MustInherit Class FormsSite
         Inherits UsersTest
 
-        ''' <summary>
-        ''' A new user, and the admin menu's items (WFMEI_MENUITEM under the menu "admin") of the screens' paths,
-        ''' open to every reader, as the admin pages ask them (CheckAdminItemAccess).
-        ''' </summary>
-        Protected Shared Function AdminLogin(ParamArray paths As String()) As String
-            Dim login As String = CreateUser(NewLogin("frm"), "Secret#123").UserName
-            Dim menu As DrataVia.Objects.Menu = DrataVia.Menu.Management.MenuConfig.GetInfobyAlias("admin")
-            If menu Is Nothing OrElse menu.Id < 1 Then
-                menu = New DrataVia.Objects.Menu With {.MenuAlias = "admin", .Readers = "", .Editors = "", .Languages = ""}
-                menu.Id = DrataVia.Menu.Management.MenuConfig.Add(menu)
-            End If
-            For Each path In paths
-                If Not DrataVia.Menu.Management.MenuItem.List("admin", path).Any(Function(i) String.IsNullOrEmpty(i.Readers)) Then
-                    DrataVia.Menu.Management.MenuItem.Add(New DrataVia.Objects.MenuItem With {.ParentMenu = menu, .Hierarchy = "0" & path.Length, .Name = path, .Url = path, .Readers = ""})
-                End If
-            Next
-            Return login
+        ''' <summary>A new user, signed in on the forms' screens.</summary>
+        Protected Shared Function NewUser() As String
+            Return CreateUser(NewLogin("frm"), "Secret#123").UserName
         End Function
 
-        Protected Const FormsAdmin As String = "/WFAdmin/LorvavexForms/Formularios.aspx"
         Protected Const TextBoxModule As String = "67076D67-CE44-49F4-ADFA-8D36C5C0B779"
 
         ''' <summary>A form of text fields, as the designer leaves it (layout and field settings).</summary>
@@ -77,6 +62,31 @@ Namespace Forms
             Next
             HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest("default.aspx", "", New IO.StringWriter()))
             Return String.Join(" | ", New Lorvavex.Forms.Engine.Compatibility.FormsInstall().ExecuteSetup("").Select(Function(r) r.ExecMessage))
+        End Function
+
+        ''' <summary>
+        ''' A browser of a new user on the settings page of a new step (of the module) of a new process of the area, as
+        ''' the process designer opens it; the process also holds a node of each of the other modules given.
+        ''' </summary>
+        Protected Shared Function OpenStepEditor(areaId As Integer, moduleGuid As String, page As String, ByRef activityId As Integer, ParamArray otherModules As String()) As Browser
+            Dim login As String = NewUser()
+            NewRequest(login)
+            Dim proc As New DrataVia.WFWorkflow.Objects.Processo With {.Nome = "Passos " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = areaId, .Ativo = True}
+            DrataVia.WFWorkflow.Services.Processo.Create(proc)
+            Dim nodes = otherModules.Concat({moduleGuid}).Select(
+                Function(m) New DrataVia.WFWorkflow.Objects.Node With {.ProcessId = proc.Id, .ModuleGuid = m, .Title = "Passo",
+                    .Ports = {New DrataVia.WFWorkflow.Objects.NodePort With {.IsInputPort = True, .Title = "in"}, New DrataVia.WFWorkflow.Objects.NodePort With {.IsInputPort = False, .Title = "out"}}}).ToArray()
+            For Each node In nodes
+                DrataVia.WFWorkflow.Services.Processo.Configuration.Node.Create(node)
+            Next
+            activityId = nodes.Last().ActivityId
+            Return New Browser(login).Open("WFAdmin/WFWorkflow/Modules/" & page, String.Format("ITEMID={0}&PARTID={1}&PROCID={2}", Enc(activityId), Enc(nodes.Last().Id), Enc(proc.Id)))
+        End Function
+
+        ''' <summary>A step's activity as saved (read past the caches).</summary>
+        Protected Shared Function Activity(activityId As Integer) As DrataVia.WFWorkflow.Objects.Atividade
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Return DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(activityId)
         End Function
 
         Protected Shared Function Enc(id As Integer) As String

@@ -50,12 +50,12 @@ Namespace DEVOPS
         End Function
 
         ''' <summary>
-        ''' Extracts the package into the folder that holds it. packagefilePath must contain "\".
+        ''' Extracts the package into the folder that holds it. packagefilePath must contain "\" or "/".
         ''' Packages with an EXPORTFORM_ file are read as the current format; anything else goes to
         ''' the compatibility reader.
         ''' </summary>
         Public Function CheckImportConfigs(areaId As Integer, packagefilePath As String) As ImportConfigs
-            Dim tempPath As String = packagefilePath.Substring(0, packagefilePath.LastIndexOf("\"))
+            Dim tempPath As String = packagefilePath.Substring(0, packagefilePath.LastIndexOfAny({"\"c, "/"c}))
             Dim baseFullPath As String = Path.GetFullPath(tempPath)
             ' The trailing separator stops the prefix check from accepting a sibling folder whose
             ' name merely starts with the same text.

@@ -5,7 +5,7 @@
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
 <asp:ScriptManagerProxy runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/wf-forms.js" /></Scripts></asp:ScriptManagerProxy>
 <asp:Label ID="lblarea" runat="server" />
-<uc:WFPagePicker ID="portalpicker" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
 <asp:Button ID="btnbuscar" runat="server" />
 <asp:HyperLink ID="lnkadd" runat="server" />
 <asp:HyperLink ID="lnkpreview" runat="server" />

@@ -25,7 +25,7 @@ function FormsListAction(action) {
 <asp:LinkButton ID="lnkexport" runat="server" />
 <a href="javascript:FormsListAction('download')"><asp:Literal ID="lnkdownload" runat="server" /></a>
 <a href="javascript:FormsListAction('upload')"><asp:Literal ID="lnkupload" runat="server" /></a>
-<uc:WFPagePicker ID="portalpicker" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
 <asp:Label ID="lblName" runat="server" />
 <asp:TextBox ID="txtName" runat="server" />
 <asp:Button ID="btnbuscar" runat="server" />

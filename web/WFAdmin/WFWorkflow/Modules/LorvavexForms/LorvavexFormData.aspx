@@ -21,7 +21,7 @@
 <asp:Panel ID="pnlFilters" runat="server">
 <asp:Label ID="lblAddFilter" runat="server" />
 <asp:DropDownList ID="ddlFilterFields" runat="server" />
-<asp:DropDownList ID="ddlOperation" runat="server" />
+<asp:DropDownList ID="ddlOperation" runat="server"><asp:ListItem Value="==" /><asp:ListItem Value="!=" /><asp:ListItem Value="&gt;" /><asp:ListItem Value="&gt;=" /><asp:ListItem Value="&lt;" /><asp:ListItem Value="&lt;=" /></asp:DropDownList>
 <wfs:LorvavexValuePicker ID="ctxOpValue" runat="server" />
 <asp:Button ID="btnAddFilter" runat="server" />
 <telerik:RadGrid ID="grdFilter" runat="server"><MasterTableView><Columns><telerik:GridTemplateColumn UniqueName="TPL"><ItemTemplate><asp:HiddenField ID="hidIdentifier" runat="server" /><asp:Label ID="lblExpression" runat="server" /><asp:ImageButton ID="btnDel" runat="server" AlternateText="x" /></ItemTemplate></telerik:GridTemplateColumn></Columns></MasterTableView></telerik:RadGrid>

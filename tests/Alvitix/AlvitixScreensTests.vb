@@ -1,0 +1,75 @@
+Imports SELVILOR.Alvitix
+Imports SELVILOR.Alvitix.Objects
+Imports Xunit
+
+''' <summary>
+''' The mobile forms' screens (008) and their workflow steps' settings pages (004) as the site serves them. The mobile
+''' forms' pages ask their licence first: the list runs on behind that refusal.
+''' </summary>
+Public Class AlvitixScreensTests
+    Inherits Forms.FormsSite
+
+    Private Shared Function NewForm(areaId As Integer, title As String) As Objects.Form
+        Dim form As New Objects.Form With {.Title = title, .AreaId = areaId, .TableName = "T" & Guid.NewGuid().ToString("N").Substring(0, 12).ToUpper()}
+        Management.Form.Create(form)
+        Management.FormField.Create(New TextBoxField With {.FormId = form.Id, .Title = "Nome", .FieldSize = 50}, False)
+        Return form
+    End Function
+
+    ''' <summary>A published mobile form, which the steps' settings pages offer.</summary>
+    Private Shared ReadOnly Published As New Lazy(Of Objects.Form)(
+        Function()
+            Dim form As Objects.Form = NewForm(1, "Visita " & Guid.NewGuid().ToString("N").Substring(0, 6))
+            AlvitixPublishTests.UseVbnc()
+            Engine.Publish.PublishForm(form.Id, 1)
+            Return form
+        End Function)
+
+    <Fact>
+    Public Sub MobileFormsListShowsTheAreasForms()
+        ' a new portal (SubPortalEdit), whose root area holds a form
+        Dim b As New Browser(NewUser())
+        Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
+        Dim form As Objects.Form = NewForm(subPortal.RootAreaId, "Inspecao")
+        Dim other As Objects.Form = NewForm(NewArea("Alvitix").Id, "Outra")
+        b.Open("WFAdmin/Alvitix/AlvitixMobile.aspx")
+        Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
+        ' the portal chosen: its (only) area's forms
+        b.Change("ddlPortal", subPortal.Id.ToString())
+        Assert.Contains(form.TableName, b.Text)
+        Assert.DoesNotContain(other.TableName, b.Text)
+    End Sub
+
+    <Fact>
+    Public Sub MobileFormStepKeepsTheFormChosen()
+        Dim activityId As Integer
+        Dim b = OpenStepEditor(Published.Value.AreaId, "1b34d0fa-d951-425a-97f7-7f1c6652794d", "AlvitixFormMobile.aspx", activityId)
+        b.Change("ddlForms", Published.Value.GUID).Set("chkMultiple", "on").Click("btnok")
+        Assert.Contains("CloseAndRefresh(", b.Html)
+        Dim config = SELVILOR.Alvitix.Lorvavex.Management.FormProcessConfig.GetInfo(activityId)
+        Assert.Equal({Published.Value.GUID, "True"}, {config.FormGuid, config.IsMultiple.ToString()})
+        Assert.Equal(Published.Value.Title, Activity(activityId).Nome)
+    End Sub
+
+    <Fact>
+    Public Sub OfflineFormStepKeepsTheFormItsUsersAndItsReturnPoint()
+        Dim activityId As Integer
+        Dim b = OpenStepEditor(Published.Value.AreaId, "B73CA527-D874-422C-B021-AD332D1C5D1E", "AlvitixOfflineForm.aspx", activityId, DrataVia.WFWorkflow.Objects.Constantes.ClassIds.PontoEntrada)
+        b.Change("ddlForms", Published.Value.GUID).Set("txtTitle", "Visita").Set("txtUsers", "%%WFLParams.Processo.Gestores%%").Click("btnok")
+        Assert.Contains("CloseAndRefresh(", b.Html)
+        Dim config = SELVILOR.Alvitix.Lorvavex.Management.OfflineFormConfig.GetInfo(activityId)
+        Assert.Equal({Published.Value.GUID, "Visita", "%%WFLParams.Processo.Gestores%%", "False"}, {config.FormGuid, config.FormTitle, config.UsersList, config.DeleteOfflineForm.ToString()})
+        Assert.NotEqual(0, config.EntryPointId)
+    End Sub
+
+    <Fact>
+    Public Sub CancelOfflineFormStepKeepsTheFormItWithdraws()
+        Dim activityId As Integer
+        Dim b = OpenStepEditor(Published.Value.AreaId, "A7933258-C5B6-4172-B3D8-4F841A892A26", "AlvitixOfflineCancel.aspx", activityId)
+        b.Set("ddlForms", Published.Value.GUID).Click("btnok")
+        Assert.Contains("CloseAndRefresh(", b.Html)
+        Dim config = SELVILOR.Alvitix.Lorvavex.Management.OfflineFormConfig.GetInfo(activityId)
+        Assert.Equal({Published.Value.GUID, "True"}, {config.FormGuid, config.DeleteOfflineForm.ToString()})
+    End Sub
+
+End Class
