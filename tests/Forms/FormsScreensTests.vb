@@ -34,7 +34,7 @@ Namespace Forms
             Assert.Null(b.Answer.Location)
         End Sub
 
-        ''' <summary>What the designer's script sends its Web API (UpdateConfig in wf-forms.js).</summary>
+        ''' <summary>What the designer's script sends its Web API (UpdateConfig in forms-editor.js).</summary>
         Private Shared Function UpdateConfig(b As Browser, action As String, control As String, name As String, value As String) As String
             Return b.Service("api/formconfig/updateconfig/", Newtonsoft.Json.JsonConvert.SerializeObject(New With {action, .formId = b.Field("hidFormId"), .controlName = control, .paramName = name, .paramValue = value}))
         End Function

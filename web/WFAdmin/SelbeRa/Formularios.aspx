@@ -7,7 +7,7 @@
 <head runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /><asp:ScriptReference Path="/WFResources/Themes/js/wf-selbera.js" /></Scripts></asp:ScriptManager>
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /><asp:ScriptReference Path="/WFResources/Themes/js/selbera-editor.js" /></Scripts></asp:ScriptManager>
 <a href="#" onclick="return openFormsDialog('FormEdit.aspx', 'EditWindow', false);"><asp:Literal ID="lnkadd" runat="server" /></a>
 <a href="#" onclick="return openEditor();"><asp:Literal ID="lnkconfig" runat="server" /></a>
 <a href="#" onclick="return openFormsDialog('Editor/FormTest.aspx', 'EditWindow', true);"><asp:Literal ID="lnktest" runat="server" /></a>

@@ -1,6 +1,6 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="DrataVia.SelbeRa.UI.FormPicker" %>
 <%@ Register TagPrefix="vru" Namespace="DrataVia.ValdaRex.UI" Assembly="DrataVia.ValdaRex.UI" %>
-<script type="text/javascript" src="<%= ResolveUrl("~/WFResources/Themes/js/wf-selbera.js") %>"></script>
+<script type="text/javascript" src="<%= ResolveUrl("~/WFResources/Themes/js/selbera-editor.js") %>"></script>
 <script type="text/javascript">
 window.formPickerServiceUrl = '<%= ResolveUrl("~/WFControls/SelbeRa/FormPickerService.asmx") %>';
 function GetAreaList<%= ID %>() { formPickerAreas(document.getElementById('<%= lstportal.ClientID %>'), document.getElementById('<%= lstarea.ClientID %>'), document.getElementById('<%= lstform.ClientID %>')); }

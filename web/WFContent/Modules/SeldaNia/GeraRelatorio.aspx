@@ -3,7 +3,7 @@
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <%@ Register TagPrefix="wfc" Namespace="DrataVia.ValdaRex.Controls.Content" Assembly="DrataVia.ValdaRex.Controls" %>
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
-<asp:ScriptManagerProxy runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-selbera.js" /></Scripts></asp:ScriptManagerProxy>
+<asp:ScriptManagerProxy runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/selbera-editor.js" /></Scripts></asp:ScriptManagerProxy>
 <wf:ExtendedUpdatePanel ID="configpnl" runat="server"><ContentTemplate></ContentTemplate></wf:ExtendedUpdatePanel>
 <wfc:EditorManager ID="EditorManager1" runat="server" />
 <asp:ValidationSummary ID="summary" runat="server" />
