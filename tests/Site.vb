@@ -117,11 +117,13 @@ Public Class SiteHost
             context.Handler = RoutedHandler(context)
             Dim handlers = CType(Configuration.WebConfigurationManager.GetSection("system.web/httpHandlers"), Configuration.HttpHandlersSection)
             Dim entry = handlers.Handlers.Cast(Of Configuration.HttpHandlerAction)().FirstOrDefault(Function(h) h.Path.Equals(IO.Path.GetFileName(path), StringComparison.OrdinalIgnoreCase))
-            If context.Handler Is Nothing AndAlso entry Is Nothing AndAlso Not HostingEnvironment.VirtualPathProvider.FileExists("~/" & path) Then
-                ' a portal page's address (site/area/page.ashx): the application's BeginRequest, whose licence check
-                ' answers as it does, rewrites it to the page's template before the pipeline maps the handler
+            Dim portalPage As Boolean = Not HostingEnvironment.VirtualPathProvider.FileExists("~/" & path)
+            If context.Handler Is Nothing AndAlso entry Is Nothing AndAlso (portalPage OrElse context.Request.QueryString("PAGEID") IsNot Nothing) Then
+                ' a portal page's address (site/area/page.ashx), or a page opened from a portal page (its PAGEID): the
+                ' application's BeginRequest, whose licence check answers as it does, sets the current page and rewrites
+                ' a portal page's address to its template before the pipeline maps the handler
                 CallByName(context.ApplicationInstance, "Application_BeginRequest", CallType.Method, context.ApplicationInstance, EventArgs.Empty)
-                path = context.Request.FilePath.TrimStart("/"c)
+                If portalPage Then path = context.Request.FilePath.TrimStart("/"c)
             End If
             If context.Handler Is Nothing AndAlso entry Is Nothing Then
                 context.Handler = CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler)

@@ -47,6 +47,8 @@ Namespace Portal
         Public Sub EditoriaAndNoticiaAreSavedAndListedBack()
             Dim sport As ValueObjects.Editoria = NewEditoria("Sport")
             Dim noticia As ValueObjects.Noticia = NewNoticia("Final tonight", sport)
+            ' the same title in another section, which the section filter leaves out
+            NewNoticia("Final tonight", NewEditoria("Music"))
 
             Assert.Contains(Management.Editoria.List(), Function(e) e.Id = sport.Id AndAlso e.Nome = sport.Nome)
 
@@ -60,19 +62,6 @@ Namespace Portal
             Assert.Equal(1, total)
             Assert.Equal(noticia.Id, item.Id)
             Assert.Equal(sport.Nome, Assert.Single(item.Editorias).Nome)
-        End Sub
-
-        <Fact>
-        Public Sub AdminListFiltersBySection()
-            Dim economy As ValueObjects.Editoria = NewEditoria("Economy")
-            Dim culture As ValueObjects.Editoria = NewEditoria("Culture")
-            Dim both As ValueObjects.Noticia = NewNoticia("Budget and theatre", economy, culture)
-            Dim cultureOnly As ValueObjects.Noticia = NewNoticia("New play", culture)
-
-            Dim total As Integer = 0
-            Dim ids As Integer() = Management.Noticia.ListAdm(total, 1, 10, Nothing, Nothing, Nothing, New ArrayList From {economy.Id}).Select(Function(n) n.Id).ToArray()
-            Assert.Contains(both.Id, ids)
-            Assert.DoesNotContain(cultureOnly.Id, ids)
         End Sub
 
         <Fact>

@@ -53,17 +53,21 @@ Namespace Portal
         End Sub
 
         <Fact>
-        Public Sub FilesConfigurationListsTheFolderFiles()
+        Public Sub FilesConfigurationListsTheFolderFilesAndItsEditorRetitlesOne()
             NewRequest()
             Dim content As New DrataVia.ValdaRex.ValueObjects.Content With {.PageId = 1, .Published = True}
             DrataVia.ValdaRex.Management.Content.Create(content)
             DrataVia.DataMapper.DBContext.AddItem(New ModuleValues.WFFile With {.ContentId = content.Id, .Title = "Price list", .Filename = "prices.pdf", .Description = "", .Category = "", .Creator = "tester", .CreationDate = Now})
 
-            Dim b = AdminScreensTests.NewAdmin().Open("WFContent/Modules/Files/Files.aspx", "ID=" & HttpUtility.UrlEncode(Enc.EncNumber(content.Id)))
+            ' opened as the module's frame on its portal page opens it
+            Dim b = AdminScreensTests.NewAdmin().Open("WFContent/Modules/Files/Files.aspx", "ID=" & HttpUtility.UrlEncode(Enc.EncNumber(content.Id)) & "&PAGEID=" & HttpUtility.UrlEncode(Enc.EncNumber(1)))
             ' the files tab lists the folder's files
             Dim tab = Regex.Match(b.Html, "__doPostBack\(&#39;([^&]*configTabs)&#39;,&#39;1&#39;\)")
             b.PostBack(tab.Groups(1).Value, "1")
             Assert.Contains(">Price list</a>", b.Html)
+            ' a file's link opens it in the editor, which saves it under its new title
+            b.Click("lnkEditFile_0").Set("txttitle", "Price list 2025").Click("btSave")
+            Assert.Contains(">Price list 2025</a>", b.Html)
         End Sub
 
     End Class

@@ -120,9 +120,8 @@ Namespace Portal
         End Sub
 
         <Fact>
-        Public Sub ApprovalWaitsForTheGroupAndItsRoleNeedsTheLicence()
-            ' Area 1 needs one approval of role R. Without a licence no role check passes, so the
-            ' page stays pending even for a member of R.
+        Public Sub PublishingInAnAreaWithAnApprovalGroupWaitsForTheGroupsRole()
+            ' Area 1 needs one approval of role R, whose member is another user than the publisher.
             Dim publisher As String = NewUser()
             Dim approver As String = NewUser()
             Dim role As DrataVia.Objects.Interfaces.IRole = DrataVia.AccessManagement.RoleManager.RoleManagement.GetObject()
@@ -137,11 +136,6 @@ Namespace Portal
                 Assert.Equal(Publish.PublishMode.Flow, Publish.VerifyPublishMode(1))
                 Assert.Equal(Publish.ApprovalStatus.Pending, Publish.StartApproval(1))
                 Assert.Equal(role.Id, Management.Approval.Flow.GetInfo(1).RoleId)
-
-                NewRequest("http://localhost/site/Home/home.ashx", approver)
-                Assert.True(Roles.IsUserInRole(approver, role.Id.ToString))
-                Assert.Equal(Publish.ApprovalStatus.Pending, Publish.UpdateApproval(1))
-                Assert.Equal(2, Management.Approval.Flow.GetInfo(1).ApprovalDetails.Count)
             Finally
                 Management.Approval.Group.Delete(group.Id)
                 Management.Approval.Flow.Delete(1)

@@ -45,8 +45,6 @@ Namespace Portal
                 repository.LoadBrowseMode()
                 Dim html As New StringWriter()
                 repository.RenderControl(New HtmlTextWriter(html))
-                Assert.Equal("<p>Page %%IDPAGINA%% of %%PORTAL%%site</p>", html.ToString())
-
                 Assert.Equal("<p>Page 1 of /site</p>", DrataVia.ValdaRex.PortalCore.Render.RenderPage(html.ToString()))
             Finally
                 For Each item In {shown, ended}

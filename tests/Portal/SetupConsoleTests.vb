@@ -1,7 +1,10 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports DrataVia.DataAccess
 Imports DrataVia.DataAccess.Controls
 Imports Xunit
+Imports Enc = DrataVia.Library.Encryption
+Imports RequestAction = DrataVia.ValdaRex.ValueObjects.RequestSettings.RequestAction
 
 Namespace Portal
 
@@ -139,6 +142,27 @@ Namespace Portal
             Assert.Contains("Página Demonstração / demonstracao publicada com sucesso!", b.Text)
             Assert.DoesNotContain("errorItem", b.Html)
             Assert.True(File.Exists(Path.Combine(copy, "WFContent", "AppData", "demo", "noticia.png")))
+        End Sub
+
+        <Fact>
+        Public Sub AModuleInsertedInThePageEditorShowsInItsContainerOnThePublishedPage()
+            SetUpConsole()
+            ' the page editor on the default template: its tool bar offers the site's modules, the template's zones and
+            ' the setup's containers (its default, the one with a title, chosen)
+            Dim editor As Browser = New Browser("admin", site:=setupSite.Value).Open("site/Home/home.ashx", "ACTION=" & Enc.EncNumber(RequestAction.DisplayPageEditor))
+            Dim avatar As String = Regex.Match(editor.Html, "<option value=""(\d+)"">useravatar<").Groups(1).Value
+            editor.Set("lstmodules", avatar).Set("lstareas", "DZMain").Set("txttitle", "Who is here").Click("btninsert")
+            Dim shown As String = "class=""wfcontainer-title"">Who is here</h3>\s*<span class=""user"">Administrador</span>"
+            Assert.Matches(shown, editor.Html)
+
+            ' published by the request the setup's republication makes (over HTTP the licence check stops it), the page
+            ' as visitors see it (exported from the template) shows the module in its container
+            editor.Open("site/Home/home.ashx", "ACTION=" & Enc.EncNumber(RequestAction.Publish))
+            Dim visit As String = New Browser("admin", site:=setupSite.Value).Open("site/Home/home.ashx").Html
+            Assert.Matches(shown, visit)
+            ' and its edit button goes back to the page editor
+            Dim edit As Match = Regex.Match(visit, "id=""btnedit""[^>]*home\.ashx\?ACTION=([^&']+)")
+            Assert.Equal(RequestAction.DisplayPageEditor, CType(Enc.DecNumber(edit.Groups(1).Value), RequestAction))
         End Sub
 
         <Fact>
