@@ -92,7 +92,7 @@ Public Class SiteHost
     End Function
 
     ''' <summary>Runs the page (or handler) at path with the query and, for a post, the form; returns what it answered.</summary>
-    Public Function Run(path As String, query As String, form As String, login As String, sessionId As String, Optional contentType As String = Nothing) As SiteAnswer
+    Public Function Run(path As String, query As String, form As String, login As String, sessionId As String, Optional contentType As String = Nothing, Optional handlerType As String = Nothing) As SiteAnswer
         Dim output As New StringWriter()
         Dim context As New HttpContext(New SiteRequest(path, query, form, output, contentType))
         context.ApplicationInstance = CType(Activator.CreateInstance(BuildManager.GetGlobalAsaxType()), HttpApplication)
@@ -112,7 +112,7 @@ Public Class SiteHost
         If globalization.UICulture <> "" Then Threading.Thread.CurrentThread.CurrentUICulture = New System.Globalization.CultureInfo(globalization.UICulture)
         Try
             ' the handler of the request, as the pipeline maps it: a route's, a page's, or web.config's for the path
-            context.Handler = RoutedHandler(context)
+            context.Handler = If(handlerType Is Nothing, RoutedHandler(context), CType(Activator.CreateInstance(Type.GetType(handlerType, True)), IHttpHandler))
             If context.Handler Is Nothing AndAlso HostingEnvironment.VirtualPathProvider.FileExists("~/" & path) Then
                 context.Handler = CType(BuildManager.CreateInstanceFromVirtualPath("~/" & path, GetType(IHttpHandler)), IHttpHandler)
             ElseIf context.Handler Is Nothing Then
@@ -289,6 +289,8 @@ Public Class Browser
     Public Property Path As String
     Public Property Query As String
     Public Property Answer As SiteAnswer
+    ''' <summary>A handler class (assembly-qualified) that serves the path in place of a page of web/: a host of a control.</summary>
+    Public Property Handler As String
 
     Public Sub New(Optional login As String = Nothing, Optional site As SiteHost = Nothing)
         Me.login = login
@@ -370,6 +372,8 @@ Public Class Browser
 
     ''' <summary>Calls a service of the site as a page's script does: a GET, or a POST of the JSON body; returns its answer.</summary>
     Public Function Service(path As String, Optional json As String = Nothing) As String
+        ' the body goes one byte a character (SiteRequest): the JSON's UTF-8 bytes
+        If json IsNot Nothing Then json = System.Text.Encoding.GetEncoding(28591).GetString(System.Text.Encoding.UTF8.GetBytes(json))
         Dim answer As SiteAnswer = SiteHost.Current.Run(path, "", json, login, sessionId, "application/json")
         If answer.Error IsNot Nothing Then Throw New InvalidOperationException(path & " failed: " & answer.Error)
         Return answer.Html
@@ -413,7 +417,7 @@ Public Class Browser
                 files.Clear()
             End If
         End If
-        Answer = If(site, SiteHost.Current).Run(Path, Query, form, login, sessionId, contentType)
+        Answer = If(site, SiteHost.Current).Run(Path, Query, form, login, sessionId, contentType, Handler)
         If Answer.Error IsNot Nothing Then Throw New InvalidOperationException(Path & " failed: " & Answer.Error)
         ReadFields()
         Return Me
@@ -440,7 +444,8 @@ Public Class Browser
             Next
         Next
         For Each area As Match In Regex.Matches(Answer.Html, "(?s)<textarea\b([^>]*)>(.*?)</textarea>", RegexOptions.IgnoreCase)
-            fields.Add(New KeyValuePair(Of String, String)(Attribute(area.Value, "name"), HttpUtility.HtmlDecode(area.Groups(2).Value)))
+            ' a browser drops the line break that opens a text area's content (ASP.NET writes one before it)
+            fields.Add(New KeyValuePair(Of String, String)(Attribute(area.Value, "name"), Regex.Replace(HttpUtility.HtmlDecode(area.Groups(2).Value), "^\r?\n", "")))
         Next
         fields.RemoveAll(Function(f) f.Key Is Nothing)
     End Sub

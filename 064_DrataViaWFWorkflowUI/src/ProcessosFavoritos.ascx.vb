@@ -138,7 +138,7 @@ Public Class ProcessosFavoritos
             ' gives "function RefreshFavoritesfav1(){".
             scripts.AppendFormat("function RefreshFavorites{0}(){{", ID)
             scripts.AppendLine()
-            scripts.AppendFormat("    __doPostBack({0},'');", lnkRefresh.ClientID)
+            scripts.AppendFormat("    __doPostBack('{0}','');", lnkRefresh.UniqueID)
             scripts.AppendLine()
             scripts.AppendLine("}")
             ' The key includes ID, so each widget instance registers its own block.

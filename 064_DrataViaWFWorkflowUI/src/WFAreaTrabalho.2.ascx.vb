@@ -67,9 +67,9 @@ Partial Public Class WFAreaTrabalho
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         Try
-            ' Any action other than -1 shows only the heading. This check comes before the sign-in
-            ' check, so it also applies when no user is signed in.
-            If Settings.Request.Action <> -1 Then
+            ' Any action other than the page view (None) shows only the heading. This check comes
+            ' before the sign-in check, so it also applies when no user is signed in.
+            If Settings.Request.Action <> ValdaRex.ValueObjects.RequestSettings.RequestAction.None Then
                 Me.Controls.Add(New LiteralControl(String.Format("<H2>{0}</H2>", Services.MngGlossary.GetText("zworkspace").ToUpper)))
                 pnlAreaTrabalho.Visible = False
                 pnlBusca.Visible = False

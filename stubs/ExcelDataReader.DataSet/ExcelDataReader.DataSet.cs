@@ -32,7 +32,7 @@ namespace ExcelDataReader
                 while (self.Read())
                 {
                     var values = new object[self.FieldCount];
-                    self.GetValues(values);
+                    for (int i = 0; i < values.Length; i++) values[i] = self.GetValue(i);
                     if (tableConfig.UseHeaderRow && header == null)
                         header = Array.ConvertAll(values, v => v == null || v is DBNull ? null : Convert.ToString(v));
                     else

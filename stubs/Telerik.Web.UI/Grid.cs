@@ -38,7 +38,8 @@ namespace Telerik.Web.UI
         public string HeaderText { get; set; } = "";
         public string HeaderTooltip { get; set; } = "";
         public string FooterText { get; set; } = "";
-        public string SortExpression { get; set; } = "";
+        string sortExpression = "";
+        public string SortExpression { get => sortExpression; set => sortExpression = value ?? ""; }
         public bool Visible { get; set; } = true;
         int orderIndex = -1;
         /// <summary>Index of this column's cell in each row (two structural cells come first).</summary>

@@ -330,9 +330,12 @@ namespace Telerik.Web.UI
     public class DatePickerClientEvents { public string OnDateSelected { get; set; } = ""; }
 
     /// <summary>A date box: shows SelectedDate in DateInput.DateFormat and reads the posted text back within MinDate..MaxDate.</summary>
+    [ValidationProperty("ValidationDate")]
     public class RadDatePicker : WebControl, IPostBackDataHandler
     {
         public RadDatePicker() : base(HtmlTextWriterTag.Span) { }
+        /// <summary>What validators read: the chosen date, or "" without one.</summary>
+        public string ValidationDate => SelectedDate?.ToString("yyyy-MM-dd-HH-mm-ss") ?? "";
         public DateInput DateInput { get; } = new DateInput();
         public DatePickerClientEvents ClientEvents { get; } = new DatePickerClientEvents();
         public RenderMode RenderMode { get; set; }

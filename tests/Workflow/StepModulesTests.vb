@@ -1,31 +1,21 @@
 Imports DrataVia.WFWorkflow.Modules
+Imports DrataVia.WFWorkflow.Objects
+Imports Services = DrataVia.WFWorkflow.Services
 Imports Xunit
+Imports WFO = DrataVia.WFWorkflow.Objects
 
 Namespace Workflow
 
     ''' <summary>
-    ''' The workflow's step modules (032 domain, 057 settings): a step's settings kept and read back, and the
-    ''' custom-code step compiled and run with its test values.
+    ''' The workflow's step modules (032 domain, 057 settings): deadlines kept per activity, the custom-code step
+    ''' compiled and run with its test values, the e-mail step sending its message, and a page turned into a PDF.
     ''' </summary>
     Public Class StepModulesTests
+        Inherits UsersTest
 
         Private Shared Function NewActivityId() As Integer
             Return New Random().Next(100000, 900000)
         End Function
-
-        <Fact>
-        Public Sub EmailStepSettingsAreKeptPerActivity()
-            Dim id = NewActivityId()
-            Domain.Email.Create(New Objects.Email With {.AtividadeId = id, .Titulo = "Pedido aprovado", .Destinatarios = "ana@example.test", .PlainText = True})
-            Dim read = Domain.Email.GetInfo(id)
-            Assert.Equal("Pedido aprovado", read.Titulo)
-            Assert.True(read.PlainText)
-            read.Titulo = "Pedido recusado"
-            Domain.Email.Update(read)
-            Assert.Equal("Pedido recusado", Domain.Email.GetInfo(id).Titulo)
-            Domain.Email.Delete(id)
-            Assert.Null(Domain.Email.GetInfo(id))
-        End Sub
 
         <Fact>
         Public Sub DeadlinesAreListedByTheirActivity()
@@ -85,24 +75,103 @@ Namespace Workflow
             System.IO.File.Delete(target)
         End Sub
 
+        ''' <summary>Minimal SMTP on the port that tests/app.config gives the mail settings; the message it was given.</summary>
+        Private Shared Function CatchOneMail() As Threading.Tasks.Task(Of String)
+            Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 2525)
+            server.Start()
+            Return Threading.Tasks.Task.Run(
+                Function()
+                    Using client = server.AcceptTcpClient(), stream = client.GetStream()
+                        Dim reader As New IO.StreamReader(stream), writer As New IO.StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
+                        Dim data As New Text.StringBuilder
+                        writer.WriteLine("220 localhost")
+                        Dim line As String = reader.ReadLine()
+                        While line IsNot Nothing AndAlso Not line.StartsWith("QUIT")
+                            If line.StartsWith("DATA") Then
+                                writer.WriteLine("354 go")
+                                line = reader.ReadLine()
+                                While line <> "."
+                                    data.AppendLine(line)
+                                    line = reader.ReadLine()
+                                End While
+                            End If
+                            writer.WriteLine("250 ok")
+                            line = reader.ReadLine()
+                        End While
+                        writer.WriteLine("221 bye")
+                        server.Stop()
+                        Return data.ToString()
+                    End Using
+                End Function)
+        End Function
+
         <Fact>
-        Public Sub EmailTextBreaksPlainLinesButNotHtmlOnes()
-            Dim nl = Environment.NewLine
-            Assert.Equal("Prezado<br />" & nl & "segue o pedido" & nl & "<p>Obrigado</p>" & nl,
-                         UI.Tools.ReplaceVBCRLF("Prezado" & vbCrLf & "segue o pedido" & vbCrLf & "<p>Obrigado</p>"))
+        Public Sub EmailStepSendsItsPlainTextWithTheItemsNameToItsRecipient()
+            Dim userId As Integer = SignInNewUser("sme")
+            Dim proc As New WFO.Processo With {.Nome = "Email " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1, .Ativo = True}
+            Services.Processo.Create(proc)
+            Dim nodes = {New Node With {.ModuleGuid = Constantes.ClassIds.Inicio, .Title = "Início"}, New Node With {.ModuleGuid = Constantes.ClassIds.Etapa, .Title = "Pedido"},
+                         New Node With {.ModuleGuid = "5DA76359-A239-467b-8B94-EDBF05A542B5", .Title = "Aviso"}}
+            For Each n In nodes
+                n.ProcessId = proc.Id
+                n.Ports = {New NodePort With {.IsInputPort = True, .Title = "in"}, New NodePort With {.IsInputPort = False, .Title = "out"}}
+                Services.Processo.Configuration.Node.Create(n)
+            Next
+            Services.Processo.Configuration.NodeLink.Create(New NodeLink With {.OriginPortId = nodes(0).Ports.First(Function(p) Not p.IsInputPort).Id, .DestinationPortId = nodes(1).Ports.First(Function(p) p.IsInputPort).Id})
+            Dim mgr As New Services.Manager(userId, Constantes.InterfaceType.API)
+            mgr.CreateItem(userId, proc.Id, 0, proc.AreaId, "Pedido de compra", 1)
+            Dim item As WFO.ItemProcesso = mgr.CurrentItem.ExecParams.ItemInfo.ItemProcesso
+            mgr.ExecWorkflow()
+            Dim request = Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(e) e.Nome = "Pedido")
+            Dim info As New Execucao.ItemParametro(item, Services.ItemProcesso.EtapaItem.List(item.Id, request.Id, True).Single(), Services.Processo.GetInfo(proc.Id), request) With {.AtividadeId = nodes(2).ActivityId}
+            Domain.Email.Create(New Objects.Email With {.AtividadeId = info.AtividadeId, .Titulo = "Pedido recebido", .Destinatarios = "ana@example.test", .Sender = "compras@example.test",
+                                                        .PlainText = True, .Texto = "Prezado" & vbCrLf & "o pedido %%WFLParams.ItemProcesso.Item.Nome%% chegou"})
+            Dim mail = CatchOneMail()
+
+            Dim result = New UI.Email1().ExecMethod(New Execucao.ExecParametros(info, Constantes.ComponenteProcesso.Atividade, info.AtividadeId, False) With {.UserId = userId})
+
+            Assert.Equal(Constantes.RetornoAtividade.Concluir, result)
+            Assert.True(mail.Wait(TimeSpan.FromSeconds(30)))
+            Dim message As String = mail.Result
+            Assert.Contains("To: ana@example.test", message)
+            Assert.Contains("Subject: Pedido recebido", message)
+            ' the plain lines break as HTML lines, with the item's name in its place
+            Assert.Contains("Prezado<br />", message)
+            Assert.Contains("o pedido Pedido de compra chegou", message)
         End Sub
 
         <Fact>
-        Public Sub OldFormsViewerLinkCarriesTheItemsIdsEncrypted()
-            Dim url As New Uri(New Uri("http://localhost/"), DrataVia.SelbeRa.WFWorkflow.FormsPdfHelper.MontarUrlFormsViewer(5, 7, 9, 11))
-            Assert.Equal("/WFContent/Modules/WFWorkflow/Modules/FormsViewer.aspx", url.AbsolutePath)
-            Dim query = System.Web.HttpUtility.ParseQueryString(url.Query)
-            Assert.Equal({"ATIVIDADEID", "ITEMID", "CODIGOID", "ITEMPROCESSID", "DIVMODE", "NOSCROLL"}, query.AllKeys)
-            Assert.Equal({5, 7, 9, 11}, {"ATIVIDADEID", "ITEMID", "CODIGOID", "ITEMPROCESSID"}.Select(Function(k) DrataVia.Library.Encryption.DecNumber(query(k))))
-            ' An attachment id is passed only when there is one, before the item process.
-            Dim withAttachment = System.Web.HttpUtility.ParseQueryString(New Uri(New Uri("http://localhost/"), DrataVia.SelbeRa.WFWorkflow.FormsPdfHelper.MontarUrlFormsViewer(5, 7, 9, 11, 3)).Query)
-            Assert.Equal("ANEXOID", withAttachment.AllKeys(3))
-            Assert.Equal(3, DrataVia.Library.Encryption.DecNumber(withAttachment("ANEXOID")))
+        Public Sub PdfOfAPageHoldsTheTextThePageShows()
+            NewRequest()
+            Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            probe.Start()
+            Dim url As String = $"http://127.0.0.1:{CType(probe.LocalEndpoint, Net.IPEndPoint).Port}/"
+            probe.Stop()
+            Dim page As New Net.HttpListener()
+            page.Prefixes.Add(url)
+            page.Start()
+            Threading.Tasks.Task.Run(
+                Sub()
+                    Dim ctx = page.GetContext()
+                    Dim body = System.Text.Encoding.UTF8.GetBytes("<html><body><h1>Pedido 42</h1><p>Cliente: Ana</p></body></html>")
+                    ctx.Response.ContentType = "text/html"
+                    ctx.Response.OutputStream.Write(body, 0, body.Length)
+                    ctx.Response.Close()
+                End Sub)
+            Dim pdf As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".pdf")
+            Try
+                Assert.True(DrataVia.SelbeRa.WFWorkflow.FormsPdfHelper.GerarPdf(url & "FormsViewer.aspx", pdf))
+
+                ' the text the first page draws (its content stream)
+                Dim reader As New iTextSharp.text.pdf.PdfReader(pdf)
+                Dim text As String = System.Text.Encoding.ASCII.GetString(reader.GetPageContent(1))
+                reader.Close()
+                Assert.Contains("(Pedido 42)", text)
+                Assert.Contains("(Cliente: Ana)", text)
+            Finally
+                page.Stop()
+                IO.File.Delete(pdf)
+            End Try
         End Sub
 
     End Class

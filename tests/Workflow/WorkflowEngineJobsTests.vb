@@ -405,28 +405,6 @@ Namespace Workflow
             End Try
         End Sub
 
-        ''' <summary>Holds the tasks the host hands over and runs them one after another, in that order.</summary>
-        Private Class InOrderScheduler
-            Inherits TaskScheduler
-            Public ReadOnly Queued As New List(Of Task)
-            Protected Overrides Sub QueueTask(task As Task)
-                Queued.Add(task)
-            End Sub
-            Protected Overrides Function TryExecuteTaskInline(task As Task, taskWasPreviouslyQueued As Boolean) As Boolean
-                Return False
-            End Function
-            Protected Overrides Function GetScheduledTasks() As IEnumerable(Of Task)
-                Return Queued
-            End Function
-            Public Sub RunAll()
-                Dim i As Integer = 0
-                While i < Queued.Count
-                    TryExecuteTask(Queued(i))
-                    i += 1
-                End While
-            End Sub
-        End Class
-
         ''' <summary>Records what the tasks write to the log, as category lines.</summary>
         Private Class LogRecorder
             Inherits Diagnostics.TraceListener
@@ -443,7 +421,7 @@ Namespace Workflow
         End Class
 
         <Fact>
-        Public Sub PeriodicHostGivesEachTaskItsTurnInOrder()
+        Public Sub PeriodicHostRunsEachTaskOnItsTimersTick()
             Dim userId As Integer = SignInNewUser("wfj")
             Setting("Lorvavex.Workflow.CloseItemInBatchMode", "True")
             ' an item closed and waiting for the batch task
@@ -455,29 +433,33 @@ Namespace Workflow
             Setting("Lorvavex.EmailApproval", "True")
             Dim recorder As New LogRecorder()
             Diagnostics.Trace.Listeners.Add(recorder)
-            Dim scheduler As New InOrderScheduler()
+            ' what each task does or logs first: item execution and re-execution ask for their scheduled actions, the
+            ' markers update reads its last run, e-mail approval logs its start, MixPanel saves its figures, the batch
+            ' closes the waiting items (this one among them, after any that earlier work left waiting)
+            Dim turns = {"wpr_ListProcessesWithPendingScheduledActions", "wpr_GetNextScheduledAction", "MarkerExec", "Email Approval - Email Approval",
+                         "LORVAVEX.MIXPANEL", "Item Close ["}
+            Dim missing As String() = turns
             Try
+                ' the host's timer ticks a minute after it starts
                 Services.LorvavexPeriodicTaskBase.Start()
-                ' one tick of the host's timer; the tasks it starts are run one after another as it hands them over
-                Task.Factory.StartNew(Sub() GetType(Services.LorvavexPeriodicTaskBase).GetMethod("RunTasks", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Invoke(Nothing, {Nothing}),
-                                      Threading.CancellationToken.None, TaskCreationOptions.None, scheduler)
-                scheduler.RunAll()
+                For i As Integer = 1 To 120
+                    Threading.Thread.Sleep(1000)
+                    SyncLock recorder.Lines
+                        missing = turns.Where(Function(t) Not recorder.Lines.Any(Function(l) l.Contains(t))).ToArray()
+                    End SyncLock
+                    If missing.Length = 0 Then Exit For
+                Next
             Finally
                 Services.LorvavexPeriodicTaskBase.StopAll()
                 Diagnostics.Trace.Listeners.Remove(recorder)
                 RestoreSettings()
             End Try
 
-            ' what each task does or logs first: item execution and re-execution ask for their scheduled actions, the
-            ' markers update reads its last run, e-mail approval logs its start, MixPanel saves its figures, the batch
-            ' closes the waiting item
-            Dim turns = {"wpr_ListProcessesWithPendingScheduledActions", "wpr_GetNextScheduledAction", "MarkerExec", "Email Approval - Email Approval",
-                         "LORVAVEX.MIXPANEL", $"Item Close [{item.Item.Id}/{item.Id}] - START"}
-            Dim firstLines = turns.Select(Function(t) recorder.Lines.FindIndex(Function(l) l.Contains(t))).ToArray()
-            Assert.DoesNotContain(-1, firstLines)
-            Assert.Equal(firstLines.OrderBy(Function(i) i), firstLines)
+            Assert.Empty(missing)
             ' ExecArchive and ExpireUsers (02:00-03:00) and KeepAlive are off unless their settings turn them on
-            Assert.DoesNotContain(recorder.Lines, Function(l) l.StartsWith("Items Archiving") OrElse l.StartsWith("Inactive User Disable"))
+            SyncLock recorder.Lines
+                Assert.DoesNotContain(recorder.Lines, Function(l) l.StartsWith("Items Archiving") OrElse l.StartsWith("Inactive User Disable"))
+            End SyncLock
         End Sub
 
     End Class

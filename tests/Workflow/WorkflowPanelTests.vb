@@ -8,14 +8,14 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The workflow control panel and the pending counters over the database (db/59_workflow_panel.sql): a started
-    ''' item is listed under its process and its step with the SLA the engine gave it, and counted among the
-    ''' pendencies of its owner.
+    ''' The pending counters over the database (db/59_workflow_panel.sql): a started item is counted among the
+    ''' pendencies of its owner in the SLA level the engine gave its step. (The control panel's own lists ask the
+    ''' licence through the process managers' role check, so that job stops at the refusal.)
     ''' </summary>
     Public Class WorkflowPanelTests
         Inherits UsersTest
 
-        ''' <summary>A process "Início" -> "Pedido" without managers with an item started, after an SLA level that marks delay.</summary>
+        ''' <summary>A process "Início" -> "Pedido" with an item started, after an SLA level that marks delay.</summary>
         Private Shared Function StartItem(userId As Integer) As WFO.ItemProcesso
             Services.Processo.Configuration.SLA.Create(New EtapaSla With {.Nome = "Atraso " & Guid.NewGuid().ToString("N").Substring(0, 6),
                                                                           .Cor = "#FF0000", .Ordem = 0, .GeraAtraso = True})
@@ -29,10 +29,6 @@ Namespace Workflow
             Next
             Services.Processo.Configuration.NodeLink.Create(New NodeLink With {.OriginPortId = nodes(0).Ports.First(Function(p) Not p.IsInputPort).Id,
                                                                                .DestinationPortId = nodes(1).Ports.First(Function(p) p.IsInputPort).Id})
-            ' no managers: the panel's manager check (behind the licence in a running site) lets everyone in
-            Dim saved As WFO.Processo = DrataVia.DataMapper.DBContext.GetItem(Of WFO.Processo)(proc.Id)
-            saved.Gestores = String.Empty
-            DrataVia.DataMapper.DBContext.UpdateItem(saved)
             Dim mgr As New Services.Manager(userId, Constantes.InterfaceType.API)
             mgr.CreateItem(userId, proc.Id, 0, proc.AreaId, "Pedido de compra", 1)
             Dim item As WFO.ItemProcesso = mgr.CurrentItem.ExecParams.ItemInfo.ItemProcesso
@@ -41,31 +37,11 @@ Namespace Workflow
         End Function
 
         <Fact>
-        Public Sub ControlPanelListsTheStartedItemUnderItsProcessAndStepWithItsSLA()
-            Dim item As WFO.ItemProcesso = StartItem(SignInNewUser("wfp"))
-            Dim sla As EtapaSla = Services.Processo.Configuration.SLA.GetInfo(Services.ItemProcesso.GetInfo(item.Id).SLAAtual)
-
-            Dim process = Services.Listagens.PainelControle.ListProcessData({item.ProcessoId}, Nothing, True).Single()
-            Assert.Equal(item.ProcessoId, process.ProcessId)
-            Assert.Equal(1, process.ItemsCount)
-            Assert.Equal(1, process.PendenciesCount)
-            Assert.Equal(sla.Nome, process.ProcessSLAName)
-
-            Dim stepRow = Services.Listagens.PainelControle.ListProcessStepData(item.ProcessoId).Single()
-            Assert.Equal("Pedido", stepRow.StepName)
-            Assert.Equal(sla.Id, stepRow.ProcessSLAId)
-            Assert.Equal(1, stepRow.PendenciesCount)
-            ' the SLA bands of the panel count the item in its own band only
-            Dim bands = Services.Listagens.PainelControle.ListProcessSLAData({item.ProcessoId}, Nothing, False)
-            Assert.Equal(1, bands.Single(Function(b) b.ProcessSLAId = sla.Id).ItemsCount)
-            Assert.Equal(1, bands.Sum(Function(b) b.ItemsCount))
-        End Sub
-
-        <Fact>
         Public Sub PendingCountersCountTheOwnersOpenItemInItsSLALevel()
             Dim userId As Integer = SignInNewUser("wfp")
             Dim item As WFO.ItemProcesso = StartItem(userId)
-            Dim stepSLAId As Integer = Services.Listagens.PainelControle.ListProcessStepData(item.ProcessoId).Single().StepSLAId
+            ' the SLA level the engine gave the item's open step
+            Dim stepSLAId As Integer = Services.ItemProcesso.EtapaItem.List(item.Id, -1, True).Single().EtapaSla.Id
 
             ' the step is attached to its creator: one pendency of "mine" in the step's SLA level
             Dim counter = Services.Pendencies.ListBySLA(userId).Single()

@@ -8,15 +8,19 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The periodic tasks' jobs over the database (db/58_workflow_tasks.sql): item execution and re-execution take
-    ''' the scheduled actions that are due and run each once; the markers update keeps the marker results whose
-    ''' executors the work area lists.
+    ''' The periodic tasks' jobs over the database (db/58_workflow_tasks.sql): item execution takes the scheduled
+    ''' actions that are due and runs each once; the markers update keeps the marker results whose executors the work
+    ''' area lists. (Re-execution takes actions in the state FalhaTentarNovamente, which no code of the program
+    ''' writes, so it has no job to try.)
     ''' </summary>
     Public Class WorkflowTasksTests
         Inherits UsersTest
 
-        ''' <summary>A process "Início" -> "Pedido" with an item started; returns the item.</summary>
-        Private Shared Function StartItem(userId As Integer, Optional markerName As String = Nothing) As WFO.ItemProcesso
+        ''' <summary>
+        ''' A process "Início" -> "Pedido" with an item started; returns the item. Deadlines of "Pedido" (each a status the
+        ''' item takes at a date and time, as the deadline editor saves it) are scheduled by the engine as the step starts.
+        ''' </summary>
+        Private Shared Function StartItem(userId As Integer, Optional markerName As String = Nothing, Optional deadlines As Tuple(Of String, Date)() = Nothing) As WFO.ItemProcesso
             Dim proc As New WFO.Processo With {.Nome = "Tasks " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1, .Ativo = True, .Alias = "tasks"}
             Services.Processo.Create(proc)
             Dim nodes = {New Node With {.ProcessId = proc.Id, .ModuleGuid = Constantes.ClassIds.Inicio, .Title = "Início"},
@@ -27,8 +31,13 @@ Namespace Workflow
             Next
             Services.Processo.Configuration.NodeLink.Create(New NodeLink With {.OriginPortId = nodes(0).Ports.First(Function(p) Not p.IsInputPort).Id,
                                                                                .DestinationPortId = nodes(1).Ports.First(Function(p) p.IsInputPort).Id})
+            Dim request = Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = "Pedido")
+            For Each d In If(deadlines, {})
+                Services.Processo.Configuration.Prazo.Create(New WFO.Prazo With {.Etapa = request, .Nome = d.Item1, .PrioridadeId = -1, .Tipo = Constantes.TipoPrazo.Data,
+                                                                                 .Valor = d.Item2.ToString("yyyy-MM-dd HH:mm:ss"), .Acao = Constantes.TipoAcao.Nenhuma,
+                                                                                 .ParamAcao = "", .Intervalo = "", .Status = d.Item1})
+            Next
             If markerName IsNot Nothing Then
-                Dim request = Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = "Pedido")
                 Services.Configuration.Marker.Create(New WFO.Marker With {.NodeId = nodes(1).Id, .Nome = markerName, .Valor = "Em pedido", .ProcessId = proc.Id,
                                                                           .Componente = Constantes.ComponenteProcesso.Etapa, .IdComponente = request.Id})
             End If
@@ -39,42 +48,25 @@ Namespace Workflow
             Return item
         End Function
 
-        ''' <summary>An action of the item that only sets its status, due at the time, in the state given.</summary>
-        Private Shared Function Schedule(item As WFO.ItemProcesso, status As String, due As Date, state As Constantes.StatusAcao) As Integer
-            Dim action As New AcaoItem With {.ItemProcessoId = item.Id, .Execucao = due, .Nome = status, .Tipo = Constantes.TipoAcao.Nenhuma,
-                                             .Parametro = $"<CHSTATUS>{status}</CHSTATUS>", .Status = state}
-            DrataVia.DataMapper.DBContext.AddItem(action)
-            Return action.Id
-        End Function
-
         Private Shared Function StatusOf(item As WFO.ItemProcesso) As String
             Return Services.ItemWorkflow.GetInfo(item.Item.Id).Status
         End Function
 
         <Fact>
         Public Sub ExecutionTaskRunsTheDueActionOnceAndLeavesTheLaterOne()
-            Dim item As WFO.ItemProcesso = StartItem(SignInNewUser("wft"))
-            Dim due As Integer = Schedule(item, "Em análise", Now.AddMinutes(-1), Constantes.StatusAcao.Nova)
-            Dim later As Integer = Schedule(item, "Atrasado", Now.AddHours(1), Constantes.StatusAcao.Nova)
+            Dim dueAt As Date = Now.AddSeconds(10)
+            Dim item As WFO.ItemProcesso = StartItem(SignInNewUser("wft"), Nothing, {Tuple.Create("Em análise", dueAt), Tuple.Create("Atrasado", Now.AddHours(1))})
+            Dim scheduled = Services.ItemProcesso.AcaoItem.List(item.Id).ToArray()
+            Assert.Equal({"Atrasado", "Em análise"}, scheduled.Select(Function(a) a.Nome).OrderBy(Function(n) n))
+            Dim due As Integer = scheduled.Single(Function(a) a.Nome = "Em análise").Id
+            Dim later As Integer = scheduled.Single(Function(a) a.Nome = "Atrasado").Id
+            Threading.Thread.Sleep(dueAt.AddSeconds(1) - Now)
 
             Call New Services.ExecWorkflow().Execute()
 
             Assert.Equal("Em análise", StatusOf(item))
             Assert.Null(DrataVia.DataMapper.DBContext.GetItem(Of AcaoItem)(due))
             Assert.Equal(Constantes.StatusAcao.Nova, DrataVia.DataMapper.DBContext.GetItem(Of AcaoItem)(later).Status)
-        End Sub
-
-        <Fact>
-        Public Sub ReexecutionTaskRunsOnlyTheActionsToRunAgain()
-            Dim item As WFO.ItemProcesso = StartItem(SignInNewUser("wft"))
-            Dim again As Integer = Schedule(item, "Repetida", Now.AddMinutes(-5), Constantes.StatusAcao.FalhaTentarNovamente)
-            Dim failed As Integer = Schedule(item, "Falhou", Now.AddMinutes(-5), Constantes.StatusAcao.Erro)
-
-            Call New Services.ReexecuteTasks().Execute()
-
-            Assert.Equal("Repetida", StatusOf(item))
-            Assert.Null(DrataVia.DataMapper.DBContext.GetItem(Of AcaoItem)(again))
-            Assert.Equal(Constantes.StatusAcao.Erro, DrataVia.DataMapper.DBContext.GetItem(Of AcaoItem)(failed).Status)
         End Sub
 
         <Fact>

@@ -108,7 +108,8 @@ Namespace WFWorkflow.Modules.UI
 
         Private Sub LoadUserAttachments()
             'Popula o grid conforme listagem de anexos presente no sistema.
-            Dim AnexoList = DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.List(Me.ItemParams.ItemProcesso.Item.Id, Me.ItemParams.Processo.Id, True, True)
+            ' An item without attachments lists Nothing.
+            Dim AnexoList = If(DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.List(Me.ItemParams.ItemProcesso.Item.Id, Me.ItemParams.Processo.Id, True, True), New List(Of IWAnexo))
 
             Dim objAnexoInfo As DrataVia.WFWorkflow.Objects.AnexoItem
             Dim arrList As New ArrayList

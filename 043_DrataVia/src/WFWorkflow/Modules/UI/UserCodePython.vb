@@ -26,7 +26,7 @@ Namespace WFWorkflow.Modules.UI
 
         Public ReadOnly Property ModuleGuid As String Implements IWFLModule.ModuleGuid
             Get
-                Return "9E900659-89D6-4134-9C0A-2DBB53166824"
+                Return "9AED8EDD-742F-4058-ADF7-55EB68FA3905"
             End Get
         End Property
 

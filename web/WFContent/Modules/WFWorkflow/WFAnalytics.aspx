@@ -2,12 +2,12 @@
 <%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
 <%@ Register TagPrefix="vrcc" Namespace="DrataVia.ValdaRex.Controls.Content" Assembly="DrataVia.ValdaRex.Controls" %>
 <html>
-<head id="Head1" runat="server"></head>
+<head id="Head1" runat="server"><script type="text/javascript" src="../../../WFResources/Themes/js/wf-admin.js"></script></head>
 <form id="form1" runat="server">
 <asp:ScriptManager ID="ScriptManager1" runat="server" />
 <vrcc:EditorManager ID="EditorManager1" runat="server" />
 <asp:Label ID="lbltitle" runat="server" />
-<telerik:RadTabStrip ID="tbConfig" runat="server" />
+<telerik:RadTabStrip ID="tbConfig" runat="server" MultiPageID="configPages"><Tabs><telerik:RadTab /><telerik:RadTab /><telerik:RadTab /></Tabs></telerik:RadTabStrip>
 <asp:Label ID="lbldelitems" runat="server" />
 <asp:CheckBox ID="chkdelitems" runat="server" />
 <asp:Label ID="lblmanagement" runat="server" />
@@ -27,7 +27,7 @@
 <asp:CheckBox ID="chkBasicSearch" runat="server" />
 <asp:CheckBox ID="chkAdvancedSearch" runat="server" />
 <asp:Button ID="btnok" runat="server" />
-<input type="button" id="btncancel" runat="server" />
+<input type="button" id="btncancel" runat="server" onclick="CancelEdit();" />
 <telerik:RadMultiPage ID="configPages" runat="server"><telerik:RadPageView ID="Listagem" runat="server" /><telerik:RadPageView ID="Agrupamentos" runat="server" /><telerik:RadPageView ID="Filtros" runat="server" /></telerik:RadMultiPage>
 </form>
 </html>
