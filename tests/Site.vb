@@ -115,7 +115,7 @@ Public Class SiteHost
         Try
             ' the handler of the request, as the pipeline maps it: a route's, a page's, or web.config's for the path
             context.Handler = If(handlerType Is Nothing, RoutedHandler(context), CType(Activator.CreateInstance(Type.GetType(handlerType, True)), IHttpHandler))
-            Dim handlers = CType(Configuration.WebConfigurationManager.GetSection("system.web/httpHandlers"), Configuration.HttpHandlersSection)
+            Dim handlers = CType(Configuration.WebConfigurationManager.GetSection("system.web/httpHandlers", "/" & path), Configuration.HttpHandlersSection)
             Dim entry = handlers.Handlers.Cast(Of Configuration.HttpHandlerAction)().FirstOrDefault(Function(h) h.Path.Equals(IO.Path.GetFileName(path), StringComparison.OrdinalIgnoreCase))
             Dim portalPage As Boolean = Not HostingEnvironment.VirtualPathProvider.FileExists("~/" & path)
             If context.Handler Is Nothing AndAlso entry Is Nothing AndAlso (portalPage OrElse context.Request.QueryString("PAGEID") IsNot Nothing) Then

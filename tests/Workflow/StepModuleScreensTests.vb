@@ -81,6 +81,20 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub DownloadFileStepOffersTheProcesssAttachmentsAndKeepsTheOneChosen()
+            Dim node = StepNode("0E91097C-C199-4C77-8727-65B1A6EA8833", "Baixar")
+            ' an activity of the process that makes an attachment, under its alias
+            DrataVia.DataMapper.DBContext.AddItem(New WFO.AtividadeAnexo With {.Atividade = Services.Processo.Configuration.Atividade.GetInfo(node.ActivityId),
+                                                                              .Nome = "Contrato", .FormatoAnexo = "PDF", .AliasAnexo = "contrato", .TipoAnexoNum = 1})
+
+            Dim b = Configure(Admin(), "Modules/DownloadFile.aspx", node)
+            b.Set("lstAttachment", "contrato").Click("btnok")
+
+            AssertSaved(b, node)
+            Assert.Equal("contrato", DrataVia.WFWorkflow.Modules.Domain.DownloadFile.GetInfo(node.ActivityId).AnexoIdentifier)
+        End Sub
+
+        <Fact>
         Public Sub SubProcessStepCallsASubProcessWithItsParameters()
             Dim node = StepNode("1D6755CE-6FDB-423F-9DB4-897662DA1BD5", "Chamar compras")
             ' the sub-process "Compras" of the process, whose start takes an id

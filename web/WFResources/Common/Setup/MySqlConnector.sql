@@ -1597,6 +1597,12 @@ CREATE TABLE IF NOT EXISTS MWMVA_MOVEANEXO (
     MVA_C_ANEXO                  TEXT NULL
 ) ENGINE=InnoDB;
 
+-- DownloadFile: the attachment (by activity id or alias) an activity offers for download.
+CREATE TABLE IF NOT EXISTS MWDFL_DOWNLOADFILE (
+    DFL_N_ATV_N_CODIGO           INT NOT NULL PRIMARY KEY,
+    DFL_C_ANEXOIDENTIFIER        TEXT NULL
+) ENGINE=InnoDB;
+
 -- PDFCreator
 CREATE TABLE IF NOT EXISTS MWPDF_PDFCREATOR (
     PDF_N_ATV_N_CODIGO           INT NOT NULL PRIMARY KEY,
