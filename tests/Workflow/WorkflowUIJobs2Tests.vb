@@ -58,12 +58,6 @@ Namespace Workflow
 
         ''' <summary>Start point leading to the step "Pedido", whose decision "Aprovar" leads to "Aprovação".</summary>
         Private Shared Function DesignProcess(Optional areaId As Integer = 1) As WFO.Processo
-            If Not Services.Processo.Configuration.SLA.List().Any() Then
-                Services.Processo.Configuration.SLA.Create(New WFO.EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
-            End If
-            If Not Services.Configuration.Prioridade.List().Any() Then
-                Services.Configuration.Prioridade.Create(New WFO.Prioridade With {.ProcessoId = 1, .Titulo = "Normal", .Valor = 1})
-            End If
             Dim proc As New WFO.Processo With {.Nome = "Jobs " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = areaId, .Ativo = True, .Alias = "jobs"}
             Services.Processo.Create(proc)
             Dim nodes = {AddNode(proc.Id, Constantes.ClassIds.Inicio, "Início"), AddNode(proc.Id, Constantes.ClassIds.Etapa, "Pedido"),

@@ -17,8 +17,9 @@ Namespace Workflow
 
     ''' <summary>
     ''' The jobs of the workflow UI (064 and the step modules of 043): a process designed through the designer's
-    ''' services, items started and worked through LorvavexControls.asmx, the work area, markers and analytics
-    ''' on them, holidays and working days, SLA levels and priorities, export and import, and step modules run.
+    ''' services, items started and worked through LorvavexControls.asmx or decided by e-mail, the work area, markers
+    ''' and analytics on them, holidays and working days, SLA levels and priorities, export and import, and step modules
+    ''' run.
     ''' </summary>
     Public Class WorkflowUIJobsTests
         Implements IDisposable
@@ -74,13 +75,6 @@ Namespace Workflow
                                                            .Title = If(i = 2, "Aprovado", Nothing)})
             Next
             designer.UnlockProcess(code)
-            ' a step item takes the first SLA level, an item without priority the first common priority
-            If Not Services.Processo.Configuration.SLA.List().Any() Then
-                Services.Processo.Configuration.SLA.Create(New WFO.EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
-            End If
-            If Not Services.Configuration.Prioridade.List().Any() Then
-                Services.Configuration.Prioridade.Create(New WFO.Prioridade With {.ProcessoId = 1, .Titulo = "Normal", .Valor = 1})
-            End If
             Return Services.Processo.GetInfo(proc.Id)
         End Function
 
@@ -178,6 +172,86 @@ Namespace Workflow
             Assert.True(Services.ItemProcesso.GetInfo(item.Id).Finalizado)
         End Sub
 
+        ''' <summary>
+        ''' A mail server of one session on 127.0.0.1 (the port tests/app.config gives the program): greets, then hands each
+        ''' line the client sends to answer, with a reader of the next lines and the writer, until QUIT; returns the lines read.
+        ''' </summary>
+        Private Shared Function MailServer(port As Integer, greeting As String, answer As Action(Of String, Func(Of String), TextWriter)) As Threading.Tasks.Task(Of String)
+            Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, port)
+            server.Start()
+            Return Threading.Tasks.Task.Run(
+                Function()
+                    Try
+                        Using client = server.AcceptTcpClient(), stream = client.GetStream()
+                            Dim reader As New StreamReader(stream), writer As New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
+                            Dim session As New Text.StringBuilder()
+                            Dim read As Func(Of String) = Function()
+                                                              Dim line As String = reader.ReadLine()
+                                                              session.AppendLine(line)
+                                                              Return If(line, "QUIT")
+                                                          End Function
+                            writer.WriteLine(greeting)
+                            Dim command As String = read()
+                            While Not command.StartsWith("QUIT")
+                                answer(command, read, writer)
+                                command = read()
+                            End While
+                            writer.WriteLine(If(greeting.StartsWith("+"), "+OK", "221 bye"))
+                            Return session.ToString()
+                        End Using
+                    Finally
+                        server.Stop()
+                    End Try
+                End Function)
+        End Function
+
+        <Fact>
+        Public Sub ADecisionEmailMovesTheItemOnAndIsAnswered()
+            Dim userId As Integer = SignIn()
+            Dim address As String = UserInfoManager.CurrentUser.Login & "@example.test"
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim item As WFO.ItemProcesso = ItemOf(StartItem(userId, proc))
+            Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+            Dim decision As WFO.Decisao = Services.Processo.Configuration.Decisao.List(request.Id).Single()
+            ' the user's answer to an approval e-mail, as its decision link (LorvavexHTMLEditor) writes the subject, in the
+            ' approval mailbox (POP3)
+            Dim mail As String = String.Join(vbCrLf, "From: " & address, "To: aprovacao@example.test", "Date: " & Now.ToUniversalTime().ToString("r"),
+                $"Subject: Aprovar [lorvavex:{item.IdCrypt}|{DrataVia.Library.Encryption.EncNumber(request.Id)}|{DrataVia.Library.Encryption.EncNumber(decision.Id)}]",
+                "Content-Type: text/plain; charset=utf-8", "", "De acordo.")
+            Dim mailbox = MailServer(2110, "+OK POP3",
+                Sub(line, read, w)
+                    Select Case line.Split(" "c)(0)
+                        Case "CAPA" : w.Write("+OK" & vbCrLf & "USER" & vbCrLf & "." & vbCrLf)
+                        Case "USER", "PASS", "DELE" : w.WriteLine("+OK")
+                        Case "STAT" : w.WriteLine("+OK 1 " & mail.Length)
+                        Case "RETR" : w.Write("+OK" & vbCrLf & mail & vbCrLf & "." & vbCrLf)
+                        Case Else : w.WriteLine("-ERR")
+                    End Select
+                End Sub)
+            ' the answer to the user goes through the program's SMTP settings
+            Dim reply = MailServer(2525, "220 localhost",
+                Sub(line, read, w)
+                    If line.StartsWith("DATA") Then
+                        w.WriteLine("354 go")
+                        While Not {".", "QUIT"}.Contains(read())
+                        End While
+                    End If
+                    w.WriteLine("250 ok")
+                End Sub)
+
+            ' the task as the host's timer runs it, outside any request
+            HttpContext.Current = Nothing
+            Call New Services.EmailApproval().Execute()
+
+            Assert.True(mailbox.Wait(TimeSpan.FromSeconds(30)))
+            Assert.Contains("DELE 1", mailbox.Result)
+            Assert.Single(Services.ItemProcesso.EtapaItem.List(item.Id, StepOf(proc, "Aprovação").Id, True))
+            Assert.Contains(Services.ItemWorkflow.Historico.List(item.Item.Id), Function(h) h.Descricao.StartsWith("Decisão 'Pedido.Aprovar' tomada por e-mail"))
+            Assert.Contains(Services.Listagens.Mensagens.List(userId, item.Id), Function(m) m.Message = "De acordo.")
+            Assert.True(reply.Wait(TimeSpan.FromSeconds(30)))
+            Assert.Contains("Subject: Re: Aprovar [lorvavex:", reply.Result)
+            Assert.Contains("To: " & address, reply.Result)
+        End Sub
 
         <Fact>
         Public Sub WorkAreaTooltipAndMarkerFeedShowTheStartedItem()
@@ -216,8 +290,12 @@ Namespace Workflow
         Public Sub AHolidaySavedOnTheCalendarIsSkippedByCalcDate()
             Dim userId As Integer = SignIn()
             Dim item As WFO.ItemProcesso = ItemOf(StartItem(userId, DesignProcess()))
-            Dim location As Integer = DrataVia.AccessManagement.LocationManager.AddLocation(New DrataVia.Objects.Location With {.Name = "Filial " & Guid.NewGuid().ToString("N").Substring(0, 6)})
-            WorkflowAdmin.AdminItems("/WFAdmin/WFWorkflow/Feriados.aspx")
+            ' a location added on the site's own page (the site lists the locations it keeps in its cache)
+            Dim page As New Browser(UserInfoManager.CurrentUser.Login)
+            Dim name As String = "Filial " & Guid.NewGuid().ToString("N").Substring(0, 6)
+            page.Open("WFAdmin/Registration/LocationEdit.aspx").Set("txtname", name).Set("txttimezone", "-3").Click("btnok")
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Dim location As Integer = DrataVia.AccessManagement.LocationManager.ListLocations().Single(Function(l) l.Name = name).Id
             ' the first Monday of next month
             Dim holiday As Date = New Date(Today.Year, Today.Month, 1).AddMonths(1)
             While holiday.DayOfWeek <> DayOfWeek.Monday
@@ -226,7 +304,6 @@ Namespace Workflow
 
             ' the holidays page: the location chosen, the calendar turned to next month, the day picked, a holiday of
             ' that year added and saved
-            Dim page As New Browser(UserInfoManager.CurrentUser.Login)
             page.Open("WFAdmin/WFWorkflow/Feriados.aspx")
             page.Set("lstlocal", location.ToString()).PostBack("lstlocal")
             page.PostBack("calFeriados$cal", "V" & CalendarDay(New Date(holiday.Year, holiday.Month, 1)))
@@ -246,7 +323,6 @@ Namespace Workflow
         <Fact>
         Public Sub SlaLevelsAndPrioritiesAreSavedByTheirEditPages()
             SignIn()
-            WorkflowAdmin.AdminItems("/WFAdmin/WFWorkflow/EtapaSla.aspx", "/WFAdmin/WFWorkflow/Prioridades.aspx")
             Dim level As String = "Urgente " & Guid.NewGuid().ToString("N").Substring(0, 6)
             Dim page As New Browser(UserInfoManager.CurrentUser.Login)
             page.Open("WFAdmin/WFWorkflow/EtapaSlaEdit.aspx")

@@ -15,9 +15,9 @@ Namespace Workflow
 
     ''' <summary>
     ''' The workflow UI (064) as the site serves it: a process drawn, saved and activated in the designer's page through
-    ''' the services its script calls; the item popup's controls found by the lower-cased paths the popup loads them
-    ''' by; the rules of the designer's services (LorvavexServicesController: a process is locked for its editor, and
-    ''' changed only while that user holds the lock) and of StartItem.
+    ''' the services its script calls; the process list of an area; the item popup's controls found by the lower-cased
+    ''' paths the popup loads them by; the rules of the designer's services (LorvavexServicesController: a process is
+    ''' locked for its editor, and changed only while that user holds the lock) and of StartItem.
     ''' </summary>
     Public Class WorkflowUITests
         Inherits UsersTest
@@ -103,12 +103,6 @@ Namespace Workflow
             Assert.Contains(nodes.Single(Function(n) n.Title = "Início").Ports.Single().Links, Function(l) l.DestinationPortId = PortOf(request, True))
 
             ' an item of the drawn process starts at its step
-            If Not Services.Processo.Configuration.SLA.List().Any() Then
-                Services.Processo.Configuration.SLA.Create(New WFO.EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
-            End If
-            If Not Services.Configuration.Prioridade.List().Any() Then
-                Services.Configuration.Prioridade.Create(New WFO.Prioridade With {.ProcessoId = 1, .Titulo = "Normal", .Valor = 1})
-            End If
             Dim answer = XElement.Parse(New LorvavexControls().IniciaProcesso(userId, proc.Id)).Element("RESULT")
             Assert.True(answer.@ExecResult = "OK", answer.@ExecMessage)
             Dim item = CType(Services.ItemProcesso.List(CInt(answer.@ItemId)).Single(), WFO.ItemProcesso)
@@ -120,8 +114,6 @@ Namespace Workflow
         Public Sub ANodesSettingsDialogSavesItsSettingsAndHasTheDesignerReadTheNodeAgain()
             Dim login As String = NewLogin("wfc")
             CreateUser(login, "Secret#123")
-            NewRequest(login)
-            WorkflowAdmin.AdminItems("/WFAdmin/WFWorkflow/Processos.aspx")
             ' a process drawn in the designer with an activity that closes the item
             Dim designer As New Browser(login)
             Dim code As String = Json(designer.Service("LorvavexServices/Process", Newtonsoft.Json.Linq.JObject.FromObject(New With {
@@ -143,6 +135,27 @@ Namespace Workflow
             DrataVia.Library.CacheManagement.ClearAllCache()
             Assert.True(Services.Processo.Configuration.Node.GetInfo(nodeId).IsConfigured)
             Assert.Equal("Encerrar pedido", Services.Processo.Configuration.Atividade.GetInfo(closing.Value(Of Integer)("ActivityId")).Nome)
+        End Sub
+
+        <Fact>
+        Public Sub TheProcessListShowsTheChosenAreasProcessesBehindItsRefusal()
+            Dim login As String = NewLogin("wfl")
+            CreateUser(login, "Secret#123")
+            ' a new portal (SubPortalEdit), whose root area holds a process
+            Dim b As New Browser(login)
+            Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
+            NewRequest(login)
+            Dim proc As New WFO.Processo With {.Nome = "Listado " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = subPortal.RootAreaId, .Ativo = True}
+            Services.Processo.Create(proc)
+            Dim other As WFO.Processo = NewProcess()
+
+            b.Open("WFAdmin/WFWorkflow/Processos.aspx")
+            ' the list asks the designer's licence first: the refusal is answered, and the list runs on behind it
+            Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
+            ' the portal chosen: its (only) area's processes
+            b.Change("ddlPortal", subPortal.Id.ToString())
+            Assert.Contains(proc.Nome, b.Text)
+            Assert.DoesNotContain(other.Nome, b.Text)
         End Sub
 
         <Fact>
@@ -188,13 +201,6 @@ Namespace Workflow
             controller.SaveNode(code, start)
             controller.SaveNode(code, request)
             controller.SaveLink(code, New NodeLink With {.OriginPortId = start.Ports.First().Id, .DestinationPortId = request.Ports.First(Function(p) p.IsInputPort).Id})
-            If Not Services.Processo.Configuration.SLA.List().Any() Then
-                Services.Processo.Configuration.SLA.Create(New WFO.EtapaSla With {.Nome = "Normal", .Cor = "green", .Ordem = 1, .Ativo = True})
-            End If
-            ' an item started without a priority takes the first one of the common list (process 1)
-            If Not Services.Configuration.Prioridade.List().Any() Then
-                Services.Configuration.Prioridade.Create(New WFO.Prioridade With {.ProcessoId = 1, .Titulo = "Normal", .Valor = 1})
-            End If
 
             Dim result As String = Content(controller.StartItem(New LorvavexItemStart With {
                 .Login = login, .UserPWD = DrataVia.Library.Encryption.Encrypt("Secret#123"), .ProcessId = proc.Id}))

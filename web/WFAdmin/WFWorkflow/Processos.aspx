@@ -15,7 +15,7 @@
 <asp:HyperLink ID="lnkupload" runat="server" />
 <asp:HyperLink ID="lnkRestore" runat="server" />
 <asp:HyperLink ID="lnkdocument" runat="server" />
-<uc:WFPagePicker ID="portalpicker" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
 <asp:Label ID="lblName" runat="server" />
 <asp:TextBox ID="txtName" runat="server" />
 <asp:Button ID="btnbuscar" runat="server" />

@@ -1,5 +1,5 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.WFWorkflow.UI.Filtro" %>
-<%@ Register TagPrefix="dwc" Namespace="DrataVia.WebControls" Assembly="DrataVia.WebControls" %>
+<%@ Register Src="~/WFControls/WebControls/AccessList.ascx" TagPrefix="dwc" TagName="AccessList" %>
 <%@ Register TagPrefix="uc" TagName="WFPagePicker" Src="~/WFControls/WFPagePicker.ascx" %>
 <html>
 <head runat="server"></head>
@@ -11,7 +11,7 @@
 <asp:TextBox ID="txtnome" runat="server" />
 <asp:RequiredFieldValidator ID="obrnome" runat="server" ControlToValidate="txtnome" />
 <asp:Label ID="lblarea" runat="server" />
-<uc:WFPagePicker ID="portalpicker" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
 <asp:Label ID="lblrole" runat="server" />
 <dwc:AccessList ID="listaacesso" runat="server" />
 <asp:Button ID="btnadd" runat="server" />
