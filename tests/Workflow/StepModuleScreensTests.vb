@@ -27,9 +27,8 @@ Namespace Workflow
             Dispose()
         End Sub
 
-        ''' <summary>A user of the workflow's administration, which the admin menu's workflow entry opens.</summary>
+        ''' <summary>A user of the workflow's administration (its pages' access check answers as it does, without a licence).</summary>
         Protected Shared Function Admin() As Browser
-            WorkflowAdmin.AdminItems("/WFAdmin/WFWorkflow/Processos.aspx")
             Dim login As String = NewLogin("sms")
             CreateUser(login, "Secret#123")
             Return New Browser(login)
