@@ -94,7 +94,7 @@ Public Class SiteHost
     End Function
 
     ''' <summary>Runs the page (or handler) at path with the query and, for a post, the form; returns what it answered.</summary>
-    Public Function Run(path As String, query As String, form As String, login As String, sessionId As String, Optional contentType As String = Nothing, Optional referer As String = Nothing, Optional handlerType As String = Nothing) As SiteAnswer
+    Public Function Run(path As String, query As String, form As String, login As String, sessionId As String, Optional contentType As String = Nothing, Optional referer As String = Nothing) As SiteAnswer
         Dim output As New StringWriter()
         Dim context As New HttpContext(New SiteRequest(path, query, form, output, contentType) With {.Referer = referer})
         context.ApplicationInstance = CType(Activator.CreateInstance(BuildManager.GetGlobalAsaxType()), HttpApplication)
@@ -114,7 +114,7 @@ Public Class SiteHost
         If globalization.UICulture <> "" Then Threading.Thread.CurrentThread.CurrentUICulture = New System.Globalization.CultureInfo(globalization.UICulture)
         Try
             ' the handler of the request, as the pipeline maps it: a route's, a page's, or web.config's for the path
-            context.Handler = If(handlerType Is Nothing, RoutedHandler(context), CType(Activator.CreateInstance(Type.GetType(handlerType, True)), IHttpHandler))
+            context.Handler = RoutedHandler(context)
             Dim handlers = CType(Configuration.WebConfigurationManager.GetSection("system.web/httpHandlers", "/" & path), Configuration.HttpHandlersSection)
             Dim entry = handlers.Handlers.Cast(Of Configuration.HttpHandlerAction)().FirstOrDefault(Function(h) h.Path.Equals(IO.Path.GetFileName(path), StringComparison.OrdinalIgnoreCase))
             Dim portalPage As Boolean = Not HostingEnvironment.VirtualPathProvider.FileExists("~/" & path)
@@ -302,8 +302,6 @@ Public Class Browser
     Public Property Path As String
     Public Property Query As String
     Public Property Answer As SiteAnswer
-    ''' <summary>A handler class (assembly-qualified) that serves the path in place of a page of web/: a host of a control.</summary>
-    Public Property Handler As String
 
     Public Sub New(Optional login As String = Nothing, Optional site As SiteHost = Nothing)
         Me.login = login
@@ -431,7 +429,7 @@ Public Class Browser
             End If
         End If
         Dim referer As String = If(form Is Nothing, Nothing, "http://127.0.0.1/" & Path & If(String.IsNullOrEmpty(Query), "", "?" & Query))
-        Answer = If(site, SiteHost.Current).Run(Path, Query, form, login, sessionId, contentType, referer, Handler)
+        Answer = If(site, SiteHost.Current).Run(Path, Query, form, login, sessionId, contentType, referer)
         If Answer.Error IsNot Nothing Then Throw New InvalidOperationException(Path & " failed: " & Answer.Error)
         ReadFields()
         Return Me
