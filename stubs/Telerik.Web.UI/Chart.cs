@@ -44,7 +44,7 @@ namespace Telerik.Web.UI
 
     public class AxisLabelsAppearance { public int RotationAngle { get; set; } public int Step { get; set; } = 1; public string DataFormatString { get; set; } = ""; }
     public class AxisTitleAppearance { public string Text { get; set; } = ""; }
-    public class AxisItem { public AxisItem(string text) { LabelText = text; } public string LabelText { get; set; } }
+    internal class AxisItem { public AxisItem(string text) { LabelText = text; } public string LabelText { get; } }
     public enum AxisType { Category, Date }
     public class ChartAxis
     {
@@ -52,7 +52,7 @@ namespace Telerik.Web.UI
         public AxisTitleAppearance TitleAppearance { get; } = new AxisTitleAppearance();
         public string DataLabelsField { get; set; } = "";
         public AxisType Type { get; set; }
-        public List<AxisItem> Items { get; } = new List<AxisItem>();
+        internal List<AxisItem> Items { get; } = new List<AxisItem>();
     }
     public class PlotArea
     {

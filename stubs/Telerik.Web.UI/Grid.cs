@@ -94,7 +94,7 @@ namespace Telerik.Web.UI
     public class GridItem : TableRow, INamingContainer, IDataItemContainer
     {
         internal GridItem(GridTableView owner, GridItemType type, int itemIndex) { OwnerTableView = owner; ItemType = type; ItemIndex = itemIndex; }
-        public GridTableView OwnerTableView { get; }
+        internal GridTableView OwnerTableView { get; }
         public GridItemType ItemType { get; }
         public int ItemIndex { get; }
         public object DataItem { get; set; }

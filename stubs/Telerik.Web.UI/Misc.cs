@@ -197,9 +197,9 @@ namespace Telerik.Web.UI
     public class ToolTipTargetControl
     {
         public ToolTipTargetControl(string targetControlID, string value, bool isClientID) { TargetControlID = targetControlID; Value = value; IsClientID = isClientID; }
-        public string TargetControlID { get; }
+        internal string TargetControlID { get; }
         public string Value { get; }
-        public bool IsClientID { get; }
+        internal bool IsClientID { get; }
     }
     public class ToolTipTargetControlCollection : List<ToolTipTargetControl>
     {

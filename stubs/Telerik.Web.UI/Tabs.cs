@@ -149,7 +149,7 @@ namespace Telerik.Web.UI
         public RadMultiPage() : base(HtmlTextWriterTag.Div) { }
         public RadPageViewCollection PageViews => new RadPageViewCollection(this);
         public int SelectedIndex { get => (int?)ViewState["SelectedIndex"] ?? 0; set => ViewState["SelectedIndex"] = value; }
-        public RadPageView SelectedPageView { get { var v = PageViews; return SelectedIndex >= 0 && SelectedIndex < v.Count ? v[SelectedIndex] : null; } }
+        internal RadPageView SelectedPageView { get { var v = PageViews; return SelectedIndex >= 0 && SelectedIndex < v.Count ? v[SelectedIndex] : null; } }
 
         protected override void RenderContents(HtmlTextWriter writer)
         {

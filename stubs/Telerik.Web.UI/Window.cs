@@ -35,7 +35,6 @@ namespace Telerik.Web.UI
         public RadWindow() : base(HtmlTextWriterTag.Span) { }
         public string NavigateUrl { get => (string)ViewState["NavigateUrl"] ?? ""; set => ViewState["NavigateUrl"] = value; }
         public string Title { get => (string)ViewState["Title"] ?? ""; set => ViewState["Title"] = value; }
-        public bool VisibleOnPageLoad { get => (bool?)ViewState["VOPL"] ?? false; set => ViewState["VOPL"] = value; }
         public bool Modal { get => (bool?)ViewState["Modal"] ?? false; set => ViewState["Modal"] = value; }
         public bool ReloadOnShow { get => (bool?)ViewState["ROS"] ?? false; set => ViewState["ROS"] = value; }
         public bool KeepInScreenBounds { get => (bool?)ViewState["KISB"] ?? false; set => ViewState["KISB"] = value; }
@@ -71,7 +70,6 @@ namespace Telerik.Web.UI
         {
             if (!Visible) return;
             writer.Write("<script type=\"text/javascript\">" + Script + Config(ID ?? "RadWindow"));
-            if (VisibleOnPageLoad) writer.Write($"(function(){{var go=function(){{RadWin.open(null,{HttpUtility.JavaScriptStringEncode(ID ?? "RadWindow", true)});}};if(document.body)go();else window.addEventListener('load',go);}})();");
             writer.Write("</script>");
         }
     }

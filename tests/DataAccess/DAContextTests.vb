@@ -121,7 +121,7 @@ Namespace DataAccess
         <Fact>
         Public Sub FailingCommandIsRaisedToTheCaller()
             Dim cmd As New DACommand("SELECT * FROM WFDAC_NO_SUCH_TABLE")
-            Assert.ThrowsAny(Of Exception)(Sub() DAContext.ExecuteDataTable(ConnectionAlias, cmd))
+            Assert.Contains("WFDAC_NO_SUCH_TABLE", Assert.ThrowsAny(Of Exception)(Sub() DAContext.ExecuteDataTable(ConnectionAlias, cmd)).Message)
         End Sub
 
     End Class

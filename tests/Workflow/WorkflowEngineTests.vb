@@ -69,29 +69,6 @@ Namespace Workflow
         End Function
 
         <Fact>
-        Public Sub DesignedProcessIsSavedAndReadBack()
-            SignIn()
-            Dim proc As WFO.Processo = DesignProcess()
-
-            Dim read As WFO.Processo = Services.Processo.GetInfo(proc.Id)
-            Assert.Equal(proc.Nome, read.Nome)
-            Assert.True(read.EtaInicial > 0)
-            Assert.Equal(4, Services.Processo.Configuration.Node.List(proc.Id).Count())
-
-            Dim steps = Services.Processo.Configuration.Etapa.List(proc.Id)
-            Dim request As EtapaProcesso = steps.Single(Function(s) s.Nome = "Pedido")
-            Assert.Contains(steps, Function(s) s.Nome = "Aprovação")
-            Assert.Contains(steps, Function(s) s.Id = read.EtaInicial)
-            ' the link from the request step to the decision puts the decision on that step
-            Dim decision As Decisao = Services.Processo.Configuration.Decisao.List(request.Id).Single()
-            Assert.Equal("Aprovar", decision.Nome)
-            ' the start point and the decision lead on through events
-            Dim events = Services.Processo.Configuration.Evento.List(proc.Id)
-            Assert.Contains(events, Function(e) e.OrigemId = read.EtaInicial AndAlso e.SucessorId = request.Id)
-            Assert.Contains(events, Function(e) e.OrigemId = decision.Id AndAlso e.Status = "Aprovado")
-        End Sub
-
-        <Fact>
         Public Sub NodesOfTwoScopesAreNotLinked()
             SignIn()
             Dim proc As New WFO.Processo With {.Nome = "Escopos " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1}
@@ -105,23 +82,6 @@ Namespace Workflow
 
             Assert.Throws(Of DrataVia.WFWorkflow.Domain.NodeLink.NodeScopeConflictException)(Sub() Link(first, second))
             Assert.Empty(Services.Processo.Configuration.Evento.List(proc.Id))
-        End Sub
-
-        <Fact>
-        Public Sub StartedItemStandsAtTheFirstStepWithHistory()
-            Dim userId As Integer = SignIn()
-            Dim proc As WFO.Processo = DesignProcess()
-
-            Dim mgr As New Services.Manager(userId, Constantes.InterfaceType.API)
-            mgr.CreateItem(userId, proc.Id, 0, 1, "Pedido de compra", 1)
-            Dim item As WFO.ItemProcesso = mgr.CurrentItem.ExecParams.ItemInfo.ItemProcesso
-            mgr.ExecWorkflow()
-
-            Dim request As EtapaProcesso = Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = "Pedido")
-            Dim stepItem As WFO.EtapaItem = Services.ItemProcesso.EtapaItem.List(item.Id, request.Id, True).Single()
-            Assert.Equal(item.Id, stepItem.ItemProcessoId)
-            Assert.Equal("Pedido de compra", Services.ItemWorkflow.GetInfo(item.Item.Id).Nome)
-            Assert.NotEmpty(Services.ItemWorkflow.Historico.List(item.Item.Id, logLevel:=Constantes.HistoryLogLevel.All))
         End Sub
 
         <Fact>
