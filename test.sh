@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Builds the solution and runs the tests under Mono; ends with one line "N passed, N failed".
+# Builds the solution and runs the tests under Mono (xunit filters such as -class NAME pass on); ends with one line "N passed, N failed".
 cd "$(dirname "$0")"
 dotnet build DrataVia.sln -nologo -v q -clp:ErrorsOnly || { echo "0 passed, 1 failed"; exit 1; }
 export MONO_IOMAP=all
@@ -10,18 +10,19 @@ export PATH="$PWD/stubs/vbnc:$PATH"
 export MONO_MANAGED_WATCHER=disabled
 # The screen tries host web/ as an ASP.NET application in a domain of its own, which finds the tests' host class here.
 export MONO_PATH="$PWD/tests/host"
-rm -f /tmp/drataVia-tests.xml /tmp/drataVia-tests.out
+rm -f ${TMPDIR:-/tmp}/drataVia-tests.xml ${TMPDIR:-/tmp}/drataVia-tests.out
 # TeamCity progress lines as well as the XML: Mono sometimes aborts while unloading the tests' domain after
 # every test has run, before the runner writes its XML; the count is then read from the progress lines.
-mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Tests.dll -noshadow -parallel none -teamcity -xml /tmp/drataVia-tests.xml | tee /tmp/drataVia-tests.out
+mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Tests.dll -noshadow -parallel none "$@" -teamcity -xml ${TMPDIR:-/tmp}/drataVia-tests.xml | tee ${TMPDIR:-/tmp}/drataVia-tests.out
 python3 - <<'PY'
 import os, re
+t = os.environ.get('TMPDIR', '/tmp')
 import xml.etree.ElementTree as E
-if os.path.exists('/tmp/drataVia-tests.xml'):
-    a = E.parse('/tmp/drataVia-tests.xml').getroot().find('assembly')
+if os.path.exists(t + '/drataVia-tests.xml'):
+    a = E.parse(t + '/drataVia-tests.xml').getroot().find('assembly')
     passed, failed = int(a.get('passed')), int(a.get('failed')) + int(a.get('errors', '0'))
 else:
-    out = open('/tmp/drataVia-tests.out', errors='replace').read()
+    out = open(t + '/drataVia-tests.out', errors='replace').read()
     done = set(re.findall(r"##teamcity\[testFinished .*? name='(.*?)'", out))
     bad = set(re.findall(r"##teamcity\[testFailed .*? name='(.*?)'", out))
     passed, failed = (len(done - bad), len(bad)) if 'Finished:    Tests' in out else (0, 1)
