@@ -10,13 +10,12 @@ Imports System.Web.SessionState
 ''' The site (web/) as ASP.NET hosts it: an application over web/ in a domain of its own (ApplicationHost), so that
 ''' ASP.NET compiles each page and control from its markup with the assemblies of web/bin and web.config. The
 ''' application starts as the site's does, on a first request through HttpRuntime. A page then runs as its
-''' handler, compiled from its virtual path, with a signed-in user and a session: the try begins past the
-''' application's BeginRequest, whose licence check stays in force. Where a page's own check (the admin master's
-''' licence and access check) answers with a redirect, the answer keeps it (Location) and, as a handler run outside
-''' the pipeline does on Mono, the page runs on: the try begins behind that check too. A portal page's address
-''' (site/area/page.ashx) goes through the application's BeginRequest first, as in the pipeline: its licence check
-''' answers as it does, and it rewrites the address to the page's template. test.sh puts this assembly
-''' on MONO_PATH, so that the site's domain finds this class.
+''' handler, compiled from its virtual path, with a signed-in user and a session. A page ends at its
+''' Response.Redirect, as on the site, and the redirect (Location) is the answer: the only check a test begins behind
+''' is the licence, by its own call (Licence.Grant). A portal page's address (site/area/page.ashx), or a page opened
+''' with a PAGEID, goes through the application's BeginRequest first, as in the pipeline: its licence check answers as
+''' it does, and it rewrites the address to the page's template. test.sh puts this assembly on MONO_PATH, so that
+''' the site's domain finds this class.
 ''' </summary>
 Public Class SiteHost
     Inherits MarshalByRefObject
@@ -28,8 +27,7 @@ Public Class SiteHost
     Public Shared ReadOnly Property Current As SiteHost
         Get
             If _current Is Nothing Then
-                Dim web As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web"))
-                _current = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", web), SiteHost)
+                _current = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", WebFolder), SiteHost)
                 _current.Start()
             End If
             Return _current
@@ -42,6 +40,39 @@ Public Class SiteHost
         site.Start()
         Return site
     End Function
+
+    ''' <summary>
+    ''' A copy of web/ (its bin linked) in the temp folder under the name given, made anew, whose web.config is the
+    ''' site's, in setup mode if asked, with its connections on the database given.
+    ''' </summary>
+    Public Shared Function CopyOfWeb(name As String, setupMode As Boolean, database As String) As String
+        Dim copy As String = Path.Combine(Path.GetTempPath(), name)
+        If Directory.Exists(copy) Then Run("rm", "-rf", copy)
+        Directory.CreateDirectory(copy)
+        For Each entry In Directory.GetFileSystemEntries(WebFolder)
+            If Path.GetFileName(entry) = "bin" Then Run("ln", "-s", entry, copy) Else Run("cp", "-a", entry, copy)
+        Next
+        WriteConfig(copy, setupMode, database)
+        Return copy
+    End Function
+
+    ''' <summary>The copy's web.config: the site's, in setup mode if asked, with its connections on the database given.</summary>
+    Public Shared Sub WriteConfig(copy As String, setupMode As Boolean, database As String)
+        Dim config As String = File.ReadAllText(Path.Combine(WebFolder, "web.config")).Replace("Database=dratavia;", "Database=" & database & ";")
+        If setupMode Then config = config.Replace("<appSettings>", "<appSettings><add key=""ValdaRex.SetupMode"" value=""true"" />")
+        File.WriteAllText(Path.Combine(copy, "web.config"), config)
+    End Sub
+
+    ''' <summary>The site's folder, web/.</summary>
+    Public Shared ReadOnly Property WebFolder As String
+        Get
+            Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web"))
+        End Get
+    End Property
+
+    Private Shared Sub Run(command As String, ParamArray args As String())
+        Process.Start(New ProcessStartInfo(command, String.Join(" ", args.Select(Function(a) """" & a & """"))) With {.UseShellExecute = False}).WaitForExit()
+    End Sub
 
     ''' <summary>The local port on which Listen serves this site (0: none).</summary>
     Private Shared port As Integer
@@ -93,6 +124,16 @@ Public Class SiteHost
         Return args
     End Function
 
+    ''' <summary>Hands the site's licence manager a licence in force with the features (Licence.Grant).</summary>
+    Public Sub GrantLicence(features As String())
+        Licence.HandIn(features)
+    End Sub
+
+    ''' <summary>The site's licence manager forgets the licence handed in.</summary>
+    Public Sub ResetLicence()
+        SELVILOR.License.Manager.ResetLicense()
+    End Sub
+
     ''' <summary>Runs the page (or handler) at path with the query and, for a post, the form; returns what it answered.</summary>
     Public Function Run(path As String, query As String, form As String, login As String, sessionId As String, Optional contentType As String = Nothing, Optional referer As String = Nothing) As SiteAnswer
         Dim output As New StringWriter()
@@ -107,6 +148,8 @@ Public Class SiteHost
         SessionStateUtility.AddHttpSessionStateToContext(context, New HttpSessionStateContainer(sessionId, sessions(sessionId), New HttpStaticObjectsCollection(), 20, False, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         Dim answer As New SiteAnswer()
         HttpContext.Current = context
+        ' Response.End (a Response.Redirect's) ends the request, as in the pipeline, which marks its handler's run so
+        GetType(HttpContext).GetMethod("BeginTimeoutPossible", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(context, Nothing)
         ' the request's culture, as the pipeline sets it from web.config's globalization
         Dim globalization = CType(System.Web.Configuration.WebConfigurationManager.GetSection("system.web/globalization"), System.Web.Configuration.GlobalizationSection)
         Dim culture = Threading.Thread.CurrentThread.CurrentCulture, uiCulture = Threading.Thread.CurrentThread.CurrentUICulture

@@ -24,10 +24,11 @@ Namespace Portal
             Return Regex.Matches(b.Html, "<tr class=""rg(Alt)?Row[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match)().Select(Function(m) m.Groups(2).Value).ToArray()
         End Function
 
-        ''' <summary>A browser signed in as a new user, whose id and login are given back.</summary>
+        ''' <summary>A browser signed in as a new user of the site's administrators' role (-1), whose id and login are given back.</summary>
         Friend Shared Function NewAdmin(Optional ByRef userId As Integer = 0, Optional ByRef login As String = Nothing) As Browser
             login = NewLogin("adm")
             userId = CInt(CreateUser(login, "Secret#123").ProviderUserKey)
+            RoleManagement.AppendUsersToRole(-1, New List(Of Integer) From {userId})
             Return New Browser(login)
         End Function
 

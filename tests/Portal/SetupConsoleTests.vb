@@ -18,32 +18,16 @@ Namespace Portal
     Public Class SetupConsoleTests
         Inherits UsersTest
 
-        Private Shared ReadOnly web As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web"))
+        Private Shared ReadOnly web As String = SiteHost.WebFolder
         Private Shared ReadOnly copy As String = Path.Combine(Path.GetTempPath(), "setup-site")
         Private Shared setUpDone As Boolean
 
         Private Shared ReadOnly setupSite As New Lazy(Of SiteHost)(
             Function()
-                If Directory.Exists(copy) Then Run("rm", "-rf", copy)
-                Directory.CreateDirectory(copy)
-                For Each entry In Directory.GetFileSystemEntries(web)
-                    If Path.GetFileName(entry) = "bin" Then Run("ln", "-s", entry, copy) Else Run("cp", "-a", entry, copy)
-                Next
-                SetupMode()
-                Dim site As SiteHost = SiteHost.Over(copy)
+                Dim site As SiteHost = SiteHost.Over(SiteHost.CopyOfWeb("setup-site", True, "dratavia_setuptest"))
                 site.Listen()
                 Return site
             End Function)
-
-        Private Shared Sub Run(command As String, ParamArray args As String())
-            Process.Start(New ProcessStartInfo(command, String.Join(" ", args.Select(Function(a) """" & a & """"))) With {.UseShellExecute = False}).WaitForExit()
-        End Sub
-
-        ''' <summary>The copy's web.config: the site's, in setup mode, on dratavia_setuptest (the setup takes setup mode out).</summary>
-        Private Shared Sub SetupMode()
-            Dim config As String = File.ReadAllText(Path.Combine(web, "web.config")).Replace("Database=dratavia;", "Database=dratavia_setuptest;")
-            File.WriteAllText(Path.Combine(copy, "web.config"), config.Replace("<appSettings>", "<appSettings><add key=""ValdaRex.SetupMode"" value=""true"" />"))
-        End Sub
 
         Private Shared Function Scalar(sql As String) As Object
             Return DAContext.ExecuteScalar("WFFramework", New DACommand With {.CommandText = sql}, "")
@@ -53,7 +37,7 @@ Namespace Portal
         Private Shared Function SetUp(button As String) As Browser
             Dim site As SiteHost = setupSite.Value
             Scalar("DROP DATABASE IF EXISTS dratavia_setuptest; CREATE DATABASE dratavia_setuptest CHARACTER SET utf8mb4")
-            SetupMode()
+            SiteHost.WriteConfig(copy, True, "dratavia_setuptest")
             Dim console As Browser = New Browser(site:=site).Open("Configuration.aspx").Click("btnsetup").Click(button)
             setUpDone = True
             Return console
