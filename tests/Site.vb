@@ -409,7 +409,7 @@ Public Class Browser
         End If
         Dim link As Match = Regex.Match(Answer.Html, "id=""[^""]*" & Regex.Escape(id) & """[^>]*__doPostBack\(&#39;([^&]*)&#39;,&#39;([^&]*)&#39;\)", RegexOptions.IgnoreCase)
         If Not link.Success Then link = Regex.Match(Answer.Html, "id=""[^""]*" & Regex.Escape(id) & """[^>]*__doPostBack\('([^']*)','([^']*)'\)", RegexOptions.IgnoreCase)
-        If Not link.Success Then Throw New InvalidOperationException("No button or link " & id & " on " & Path)
+        If Not link.Success Then Throw New InvalidOperationException("No button or link " & id & " on " & Path & Answered())
         Return PostBack(link.Groups(1).Value, link.Groups(2).Value)
     End Function
 
@@ -439,10 +439,15 @@ Public Class Browser
         Return fields.Where(Function(f) f.Key = name).Select(Function(f) f.Value).FirstOrDefault()
     End Function
 
+    ''' <summary>What the page answered, for a failure's message: a redirect's target.</summary>
+    Private Function Answered() As String
+        Return If(Answer.Location Is Nothing, "", " (redirected to " & Answer.Location & ")")
+    End Function
+
     Private Function FieldName(id As String) As String
         Dim names = Regex.Matches(Answer.Html, "name=""([^""]+)""").Cast(Of Match).Select(Function(m) HttpUtility.HtmlDecode(m.Groups(1).Value))
         Dim name As String = names.FirstOrDefault(Function(n) n = id OrElse n.EndsWith("$" & id))
-        If name Is Nothing Then Throw New InvalidOperationException("No field " & id & " on " & Path)
+        If name Is Nothing Then Throw New InvalidOperationException("No field " & id & " on " & Path & Answered())
         Return name
     End Function
 

@@ -11,13 +11,17 @@ Namespace Portal
 
     ''' <summary>
     ''' The portal's administration screens (053), opened and posted back through their markup as the site compiles
-    ''' it (tests/Site.vb), by a user made through the program's membership. The admin master and several pages ask
-    ''' the licence for their feature and send the request to AccessDenied.htm; the host goes on past that redirect,
-    ''' so what follows is the page's own job. Portals and areas are made through their own screens, so that the
-    ''' site's lists know them.
+    ''' it (tests/Site.vb), by an administrator of the site made through the program's membership and roles, behind
+    ''' the licence of the administration's feature (the test's own call). Portals and areas are made through their own
+    ''' screens, so that the site's lists know them.
     ''' </summary>
     Public Class AdminScreensTests
         Inherits UsersTest
+
+        ''' <summary>The administration runs behind the licence of its feature, by the test's own call.</summary>
+        Public Sub New()
+            Licensed(Features.Administration, Features.PortalAdministration, Features.AccessReports, Features.SubPortals, Features.RssFeeds)
+        End Sub
 
         ''' <summary>The grid's data rows as the page rendered them.</summary>
         Friend Shared Function Rows(b As Browser) As String()
@@ -26,9 +30,7 @@ Namespace Portal
 
         ''' <summary>A browser signed in as a new user of the site's administrators' role (-1), whose id and login are given back.</summary>
         Friend Shared Function NewAdmin(Optional ByRef userId As Integer = 0, Optional ByRef login As String = Nothing) As Browser
-            login = NewLogin("adm")
-            userId = CInt(CreateUser(login, "Secret#123").ProviderUserKey)
-            RoleManagement.AppendUsersToRole(-1, New List(Of Integer) From {userId})
+            login = NewAdministrator("adm", userId)
             Return New Browser(login)
         End Function
 

@@ -23,7 +23,15 @@ Public MustInherit Class UsersTest
         End If
     End Sub
 
+    Private licence As Licence
+
+    ''' <summary>The test begins behind the program's licence check, by its own call: a licence in force with the features until it ends.</summary>
+    Protected Sub Licensed(ParamArray features As String())
+        licence = Licence.Grant(features)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
+        If licence IsNot Nothing Then licence.Dispose()
         HttpContext.Current = Nothing
     End Sub
 
@@ -45,6 +53,14 @@ Public MustInherit Class UsersTest
         HttpContext.Current = New HttpContext(New System.Web.Hosting.SimpleWorkerRequest("default.aspx", "", New StringWriter()))
         HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(login), New String() {})
         Return DrataVia.AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id
+    End Function
+
+    ''' <summary>A new user whose login starts with prefix, in the site's administrators' role (-1) as the site's administrator puts one there; returns the login.</summary>
+    Friend Shared Function NewAdministrator(prefix As String, Optional ByRef userId As Integer = 0) As String
+        Dim login As String = NewLogin(prefix)
+        userId = CInt(CreateUser(login, "Secret#123").ProviderUserKey)
+        RoleManagement.AppendUsersToRole(-1, New List(Of Integer) From {userId})
+        Return login
     End Function
 
     Protected Shared Function NewLogin(prefix As String) As String
