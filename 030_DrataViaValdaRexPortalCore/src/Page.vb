@@ -275,7 +275,7 @@ Public Class Page
 
     Private Sub Page_Unload(sender As Object, e As EventArgs) Handles Me.Unload
         Select Case PortalSettings.Request.Action
-            Case RequestSettings.RequestAction.Publish, RequestSettings.RequestAction.PublishAndExit
+            Case RequestSettings.RequestAction.Publish, RequestSettings.RequestAction.PublishAndExit, RequestSettings.RequestAction.Unpublish
 
                 ' A publish flagged as failed during the request is rolled back, and the
                 ' session reports ERROR.
@@ -284,9 +284,9 @@ Public Class Page
                     Session("PUBLISHRESULT") = "ERROR"
 
                 Else
-                    ' A plain Publish ends awaiting approval and does not call EndPublish.
-                    ' PublishAndExit completes the publish.
-                    If (PortalSettings.Request.Action = RequestSettings.RequestAction.Publish) Then
+                    ' Unpublish (contents kept in files for approval) ends awaiting approval and does not
+                    ' call EndPublish. Publish and PublishAndExit complete the publish.
+                    If (PortalSettings.Request.Action = RequestSettings.RequestAction.Unpublish) Then
                         Session("PUBLISHRESULT") = "ONAPPROVAL"
                     Else
 

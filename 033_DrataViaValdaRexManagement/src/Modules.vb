@@ -209,7 +209,10 @@ Public Class Modules
                 Return
             End If
 
-            Dim moduleInfo As PortalModule = GetByGuid(installInfo.ModuleGUID)
+            ' A module without a Guid (GetByGuid looks up none) is the one registered for its file.
+            Dim moduleInfo As PortalModule = If(String.IsNullOrEmpty(installInfo.ModuleGUID),
+                DBContext.ListItems(Of PortalModule)(Nothing, Filter.CreateFilter(Expressions.CreateFilter("Component", IListFilter.CompareType.Equal, component))).FirstOrDefault(),
+                GetByGuid(installInfo.ModuleGUID))
             If moduleInfo Is Nothing Then moduleInfo = New PortalModule
             With moduleInfo
                 .Guid = installInfo.ModuleGUID

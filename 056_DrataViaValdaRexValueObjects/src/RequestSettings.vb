@@ -8,7 +8,9 @@ Public Class RequestSettings
     ''' <summary>
     ''' Travels encrypted in the ACTION query value, so the numbers must stay as they are. A plain
     ''' page view carries no ACTION and is None; the other names for 0 are the ones modules test
-    ''' for that view. Republishing calls a page with ACTION 10 (Publish).
+    ''' for that view. Republishing calls a page with ACTION 10 (Publish), and so does the page editor's hidden frame
+    ''' (PublishEnd): that request publishes the page's contents and ends the publication. The page list's
+    ''' preview sends 2.
     ''' </summary>
     Public Enum RequestAction As Integer
         None = 0
@@ -26,20 +28,20 @@ Public Class RequestSettings
         ContentSettings = 5
         Configuration = 6
         Conf = Configuration
-        PrintPreview = 7
+        PrintPreview = 2
         ModalEditor = 8
         Review = 9
         Publish = 10
         PublishAndExit = 11
         PublishParts = 12
-        PublishEnd = 13
+        PublishEnd = Publish
         PublishApp = 14
         Unpublish = 15
         Waiting = 16
         Approve = 17
         ApproveEnd = 18
         Refuse = 19
-        PageApproved = 20
+        PageApproved = Publish
         Refresh = 21
         ForceRefresh = 22
         GoOnline = 23

@@ -95,7 +95,7 @@ Namespace Portal
         ''' A published page of a new area, made the area's home page through Pages.aspx (its home-page link), which
         ''' also makes the site read the area's pages anew.
         ''' </summary>
-        Private Shared Function NewPage(b As Browser, [alias] As String, Optional editors As String = "") As ValueObjects.PortalPage
+        Friend Shared Function NewPage(b As Browser, [alias] As String, Optional editors As String = "") As ValueObjects.PortalPage
             Dim page As New ValueObjects.PortalPage With {.Alias = NewLogin([alias]), .Title = [alias], .Area = NewArea(b, NewPortal(b)), .Readers = "", .Editors = editors, .Keywords = "", .MetaTags = "", .Published = True}
             NewRequest()
             Management.PortalPage.Create(page)

@@ -23,7 +23,6 @@
 <input id="btnedit" runat="server" type="button" />
 <asp:HyperLink ID="lnkapprove" runat="server" />
 <input id="btnadmin" runat="server" type="button" />
-<WFC:PageToolBar ID="WFPageToolBar" runat="server" />
 </form>
 </body>
 </html>

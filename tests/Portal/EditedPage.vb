@@ -1,0 +1,84 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+Imports Enc = DrataVia.Library.Encryption
+Imports RequestAction = DrataVia.ValdaRex.ValueObjects.RequestSettings.RequestAction
+Imports Management = DrataVia.ValdaRex.Management
+
+Namespace Portal
+
+    ''' <summary>
+    ''' A new page of a new area, built in the page editor (the page's address with ACTION DisplayPageEditor) by its
+    ''' editor, an administrator of the site: each module inserted from the editor's tool bar, and the page published
+    ''' with its Publish button, whose hidden frame requests the page with the action that publishes and ends the
+    ''' publication, as the editor's browser does. A visitor then opens the page's address. The caller begins behind
+    ''' the licence (Licence.Grant) with the modules' features.
+    ''' </summary>
+    Friend Class EditedPage
+
+        Public ReadOnly Editor As Browser
+        Public ReadOnly Info As DrataVia.ValdaRex.ValueObjects.PortalPage
+        Public ReadOnly UserId As Integer
+        Public ReadOnly Login As String
+        ''' <summary>The page's address, relative to the site's root (portal/area/page.ashx).</summary>
+        Public ReadOnly Path As String
+
+        Public Sub New(title As String)
+            Editor = AdminScreensTests.NewAdmin(UserId, Login)
+            Info = AdminScreensTests.NewPage(Editor, title, "u" & UserId & ";")
+            Path = New Uri(Management.PortalPage.GetURL(Info.Id)).AbsolutePath.TrimStart("/"c)
+            OpenEditor()
+        End Sub
+
+        Public Function OpenEditor() As Browser
+            Return Editor.Open(Path, "ACTION=" & Enc.EncNumber(RequestAction.DisplayPageEditor))
+        End Function
+
+        ''' <summary>Inserts the module (its name in the tool bar's list) into the zone; returns the new content's id.</summary>
+        Public Function Insert(moduleName As String, Optional title As String = "", Optional zone As String = "DZMain") As Integer
+            Dim before = Loaders()
+            Dim entry As Match = Regex.Match(Editor.Html, "<option[^>]*value=""(\d+)"">" & Regex.Escape(moduleName) & "</option>")
+            Assert.True(entry.Success, "the tool bar offers no module " & moduleName)
+            Editor.Set("lstmodules", entry.Groups(1).Value).Set("lstareas", zone).Set("txttitle", title).Click("btninsert")
+            Return Assert.Single(Loaders().Except(before))
+        End Function
+
+        ''' <summary>The contents the editor shows (its LOADER_id blocks).</summary>
+        Private Function Loaders() As IEnumerable(Of Integer)
+            Return Regex.Matches(Editor.Html, "id=""LOADER_(\d+)""").Cast(Of Match).Select(Function(m) CInt(m.Groups(1).Value)).ToList()
+        End Function
+
+        ''' <summary>Clicks Publish and requests the page as the editor's hidden frame asks it.</summary>
+        Public Sub Publish()
+            OpenEditor().Click("btnpublish")
+            Dim frame As Match = Regex.Match(Editor.Html, "<iframe[^>]*src=""[^""?]*" & Regex.Escape(IO.Path.GetFileName(Path)) & "\?ACTION=([^""]+)""")
+            Assert.True(frame.Success, "Publish requests no page")
+            Editor.Open(Path, "ACTION=" & frame.Groups(1).Value)
+        End Sub
+
+        ''' <summary>The published page as a visitor opens it (signed in with the login given, or anonymous).</summary>
+        Public Function Visit(Optional visitor As String = Nothing) As Browser
+            Return New Browser(visitor).Open(Path)
+        End Function
+
+        ''' <summary>Runs a shared member of the site's code in the site's domain (where the page's modules read), as a module's configure page saves its content; gives back the arguments as it left them.</summary>
+        Public Shared Function Save(typeName As String, method As String, ParamArray args As Object()) As Object()
+            Return SiteHost.Current.Call(typeName, method, args)
+        End Function
+
+        ''' <summary>
+        ''' Runs the action with page export on (the site's configuration, WFAdmin/Management/Configuration.aspx), as the
+        ''' setup leaves a new site: a published page is then written as an .aspx that shows its modules (without export
+        ''' the page's zones are parsed by Page.ParseControl, which compiles nothing on Mono); then turns it off again.
+        ''' </summary>
+        Public Shared Sub WithPageExport(admin As Browser, action As Action)
+            admin.Open("WFAdmin/Management/Configuration.aspx").Set("chkexport", "on").Click("btnok")
+            Try
+                action()
+            Finally
+                admin.Open("WFAdmin/Management/Configuration.aspx").Uncheck("chkexport").Click("btnok")
+            End Try
+        End Sub
+
+    End Class
+
+End Namespace
