@@ -1,4 +1,7 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
+Imports System.Web.Security
+Imports DrataVia.AccessManagement.RoleManager
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
@@ -17,6 +20,15 @@ Namespace Portal
     ''' </summary>
     Public Class ContentModulesTests
         Inherits UsersTest
+
+        Private Const BirthdaysModule As String = "94D89985-C340-4820-B2DF-3DC8DDABF826"
+        Private Const PhoneBookModule As String = "7C44DDE3-8893-436f-BBBF-1F88307174CD"
+        Private Const DynamicRolesModule As String = "47689448-FCF2-46D9-91EC-26BD6F9D29DA"
+        Private Const UserAvatarModule As String = "5B5E4308-19B6-4485-8AA8-625FCA0309C6"
+        Private Const EventsModule As String = "22298063-DDCC-42C1-95B3-953B92B85B48"
+        Private Const ClassifiedsModule As String = "5C2DDA58-148B-45D8-90CD-1F75015CC2D8"
+        Private Const FeedbackModule As String = "56C0EF18-CE76-4a8d-A17D-88D88C85F7EB"
+        Private Const PollModule As String = "CC7ED58F-8D8F-46e4-8525-07A395DD9057"
 
         ''' <summary>A visit of the home page (page 1 of db/40_portal.sql).</summary>
         Private Shared Sub NewPageRequest()
@@ -63,117 +75,79 @@ Namespace Portal
                 End Sub)
         End Function
 
-        <Fact>
-        Public Sub HtmlViewShowsItsHtml()
-            NewPageRequest()
-            Dim content As Integer = NewContent()
-            Management.HTMLView.Create(New ValueObjects.HtmlView With {.ContentId = content, .Content = "<p class=""x"">Opening hours</p>"})
-
-            Dim view = Place(Of Modules.HTMLView)(content)
-            PageDriver.Raise(view, "Page_Load")
-            Assert.Contains("<p class=""x"">Opening hours</p>", Render(view))
-        End Sub
-
-        <Fact>
-        Public Sub PollTakesAVoteAndShowsTheCount()
-            NewPageRequest()
-            Dim content As Integer = NewContent()
-            Dim poll As New ValueObjects.Poll With {.AreaId = 1, .Question = "Coffee or tea?", .Published = True, .GraphType = 1, .Image = "", .Message = "", .Voted = ""}
-            poll.Answers = New List(Of ValueObjects.PollAnswer) From {
-                New ValueObjects.PollAnswer With {.Answer = "Coffee", .Poll = poll, .Image = "", .AltText = "", .Message = ""},
-                New ValueObjects.PollAnswer With {.Answer = "Tea", .Poll = poll, .Image = "", .AltText = "", .Message = ""}}
-            Management.Poll.Create(poll)
-            Management.Poll.Reference.Create(New ValueObjects.PollContent With {.ContentId = content, .Poll = poll})
-
-            Dim view = Place(Of Modules.Poll1)(content)
-            PageDriver.Raise(view, "Page_Load")
-            Dim html As String = Render(view)
-            Assert.Contains("Coffee or tea?", html)
-            Assert.Contains(">Tea<", html)
-
-            Dim tea As ValueObjects.PollAnswer = poll.Answers.Single(Function(a) a.Answer = "Tea")
-            CType(PageDriver.Ctl(Of PlaceHolder)(view, "phanswers").FindControl("SEL_" & tea.Id), RadioButton).Checked = True
-            PageDriver.Raise(view, "btnVote_Click")
-            Assert.Equal(1, Management.Poll.GetInfo(poll.Id).Answers.Single(Function(a) a.Id = tea.Id).Votes)
-            Assert.Contains("1 [100%]", Render(view))
-        End Sub
-
-        <Fact>
-        Public Sub EventsListTheirEvents()
-            NewPageRequest()
-            Dim content As Integer = NewContent()
-            Management.Events.Create(New ValueObjects.Events With {.ContentId = content, .Title = "Summer fair", .Description = "Stalls and music", .Local = "Main square", .BeginDate = Now.AddDays(3), .EndDate = Now.AddDays(4), .Image = ""})
-
-            Dim view = Place(Of Modules._Event)(content)
-            Register("Events/List.ascx")
-            PageDriver.Ctl(Of Repeater)(view, "repevent").ItemTemplate = Template(New Image With {.ID = "imgevent"}, New Label With {.ID = "lbltitle"}, New Label With {.ID = "lbltext"}, New Label With {.ID = "lbllocal"})
-            PageDriver.Raise(view, "Page_Load")
-            Dim html As String = Render(view)
-            Assert.Contains("Summer fair", html)
-            Assert.Contains("Main square", html)
-        End Sub
-
-        <Fact>
-        Public Sub ClassifiedsListTheirAds()
-            NewPageRequest()
-            Dim content As Integer = NewContent()
-            Management.Classifieds.Create(New ValueObjects.Classifieds With {.ContentId = content, .Title = "Bicycle", .Description = "Red, 21 gears", .UserName = "Ann", .UserEmail = "ann@example.test", .PublishDate = Now, .Price = 0, .Image = "", .Thumbnail = ""})
-
-            Dim view = Place(Of Modules.Classifieds)(content)
-            Register("Classifieds/Classifieds.ascx")
-            PageDriver.Ctl(Of Repeater)(view, "repclassifieds").ItemTemplate = Template(New Image With {.ID = "imgthumbnail"}, New HyperLink With {.ID = "lnktitle"}, New HyperLink With {.ID = "lnkusername"})
-            PageDriver.Raise(view, "Page_Load")
-            Dim html As String = Render(view)
-            Assert.Contains(">Bicycle<", html)
-            Assert.Contains("mailto:ann@example.test", html)
-        End Sub
-
-        <Fact>
-        Public Sub FeedbackOffersItsSubjects()
-            NewPageRequest()
-            Dim content As Integer = NewContent()
-            Management.Feedback.Create(New ValueObjects.Feedback With {.ContentId = content, .Subject = "Opening hours", .Email = "desk@example.test"})
-
-            Dim view = Place(Of Modules.Feedback)(content)
-            Register("feedback/Feedback.ascx")
-            PageDriver.Raise(view, "Page_Load")
-            Assert.Contains(">Opening hours<", Render(PageDriver.Ctl(Of DropDownList)(view, "lstsubject")))
-        End Sub
-
-        <Fact>
-        Public Sub BirthdaysShowWhoHasABirthdayToday()
-            Dim login As String = NewLogin("bday")
+        ''' <summary>A visitor of the site: a new user with the full name given (and a birthday today).</summary>
+        Private Shared Function NewVisitor(prefix As String, fullName As String, Optional birthday As Boolean = False) As String
+            Dim login As String = NewLogin(prefix)
             CreateUser(login, "Secret#123")
-            NewPageRequest()
             Dim user = DrataVia.AccessManagement.UserManager.GetUser(login)
-            user.FullName = "Birthday " & login
-            user.BirthDate = Today.AddYears(-30)
+            user.FullName = fullName & " " & login
+            If birthday Then user.BirthDate = Today.AddYears(-30)
             DrataVia.AccessManagement.UserManager.UpdateUser(user)
+            Return login
+        End Function
 
-            Dim view = Place(Of Modules.Birthdates)(NewContent())
-            view.MetaValues = New Hashtable From {{"showscroll", True}}
-            PageDriver.Ctl(Of Telerik.Web.UI.RadRotator)(view, "MainRotator").ItemTemplate = Template(New PlaceHolder With {.ID = "phfoto"}, New PlaceHolder With {.ID = "phnome"}, New Label With {.ID = "lblaniversario"}, New Label With {.ID = "lbldiasemana"}, New Label With {.ID = "lblSetor"})
-            PageDriver.Raise(view, "Page_Load")
-            Assert.Contains("Birthday " & login, Render(view))
+        <Fact>
+        Public Sub PeopleModulesShowTheSitesMembersToAVisitor()
+            Licensed(Features.Administration, BirthdaysModule, PhoneBookModule, DynamicRolesModule, UserAvatarModule)
+            Dim visitor As String = NewVisitor("bday", "Birthday", birthday:=True)
+            Dim roles = {NewRole(NewLogin("Choir")), NewRole(NewLogin("Band"))}
+            RoleManagement.AppendRolestoUser(CInt(Membership.GetUser(visitor).ProviderUserKey), roles.Select(Function(r) r.Id).ToList())
+
+            Dim page As New EditedPage("people")
+            page.Insert("birthdates")
+            page.Insert("phonebook")
+            page.Insert("dynamicroles")
+            page.Insert("useravatar")
+            EditedPage.WithPageExport(page.Editor,
+                Sub()
+                    page.Publish()
+                    Dim b As Browser = page.Visit(visitor)
+                    ' today's birthdays, the roles the visitor may act in, the visitor's name
+                    Assert.Contains("<td><span>Birthday " & visitor & "</span></td><td><span id=""CONTAINER_", b.Html)
+                    Assert.Contains(">" & roles(0).Name & "</option>", b.Html)
+                    Assert.Contains(">" & roles(1).Name & "</option>", b.Html)
+                    Assert.Contains("<span class=""user"">Birthday " & visitor & "</span>", b.Html)
+                    ' the phone book finds a member by name
+                    b.Set("txtSearch", visitor).Click("btSearch")
+                    Assert.Matches("class=""popup details name""[^>]*>Birthday " & visitor & "</a>", b.Html)
+                End Sub)
         End Sub
 
         <Fact>
-        Public Sub PhoneBookFindsAMember()
-            Dim login As String = NewLogin("book")
-            CreateUser(login, "Secret#123")
-            NewPageRequest()
-            Dim user = DrataVia.AccessManagement.UserManager.GetUser(login)
-            user.FullName = "Book " & login
-            DrataVia.AccessManagement.UserManager.UpdateUser(user)
-
-            Dim view = Place(Of Modules.UserBook1)(NewContent())
-            Dim list = PageDriver.Ctl(Of Modules.UserList)(view, "usersList")
-            PageDriver.Ctl(Of Repeater)(list, "rptUsers").ItemTemplate = New CompiledTemplateBuilder(Sub(item) item.Controls.Add(PageDriver.Build(Of Modules.UserListItem)().WithId("userItem")))
-            PageDriver.Raise(view, "Page_Load")
-            ' a book of the members lists them when the visitor searches
-            PageDriver.Ctl(Of TextBox)(view, "txtSearch").Text = login
-            PageDriver.Raise(view, "btSearch_Click")
-            Assert.Contains("Book " & login, Render(view))
+        Public Sub ListModulesShowWhatWasSavedForThemToAVisitor()
+            Licensed(Features.Administration, EventsModule, ClassifiedsModule, FeedbackModule, PollModule)
+            Dim page As New EditedPage("lists")
+            Dim events As Integer = page.Insert("event")
+            Dim classifieds As Integer = page.Insert("classifieds")
+            Dim feedback As Integer = page.Insert("feedback")
+            Dim poll As Integer = page.Insert("poll")
+            Management.Events.Create(New ValueObjects.Events With {.ContentId = events, .Title = "Summer fair", .Description = "Stalls and music", .Local = "Main square", .BeginDate = Now.AddDays(3), .EndDate = Now.AddDays(4), .Image = ""})
+            Management.Classifieds.Create(New ValueObjects.Classifieds With {.ContentId = classifieds, .Title = "Bicycle", .Description = "Red, 21 gears", .UserName = "Ann", .UserEmail = "ann@example.test", .PublishDate = Now, .Price = 0, .Image = "", .Thumbnail = ""})
+            Management.Feedback.Create(New ValueObjects.Feedback With {.ContentId = feedback, .Subject = "Opening hours", .Email = "desk@example.test"})
+            Management.Feedback.Create(New ValueObjects.Feedback With {.ContentId = feedback, .Subject = "Lost and found", .Email = "desk@example.test"})
+            Dim question As New ValueObjects.Poll With {.AreaId = page.Info.Area.Id, .Question = "Coffee or tea?", .Published = True, .GraphType = 1, .Image = "", .Message = "", .Voted = ""}
+            question.Answers = New List(Of ValueObjects.PollAnswer) From {
+                New ValueObjects.PollAnswer With {.Answer = "Coffee", .Poll = question, .Image = "", .AltText = "", .Message = ""},
+                New ValueObjects.PollAnswer With {.Answer = "Tea", .Poll = question, .Image = "", .AltText = "", .Message = ""}}
+            Management.Poll.Create(question)
+            Management.Poll.Reference.Create(New ValueObjects.PollContent With {.ContentId = poll, .Poll = question})
+            EditedPage.WithPageExport(page.Editor,
+                Sub()
+                    page.Publish()
+                    Dim b As Browser = page.Visit()
+                    ' the coming events, the ads with their sellers, the subjects to write about, the poll's question
+                    Assert.Matches("(?s)>Summer fair</span>.*>Stalls and music</span>.*>Main square</span>", b.Html)
+                    Assert.Matches("(?s)>Bicycle</a>.*href=""mailto:ann@example.test"">Ann</a>", b.Html)
+                    Dim subjects As String = Regex.Match(b.Html, "(?s)<select name=""[^""]*lstsubject"".*?</select>").Value
+                    Assert.Contains(">Opening hours</option>", subjects)
+                    Assert.Contains(">Lost and found</option>", subjects)
+                    Assert.Matches("(?s)>Coffee or tea\?</span>.*>Coffee</label>.*>Tea</label>", b.Html)
+                    ' a visitor votes and sees the count
+                    Dim tea As ValueObjects.PollAnswer = question.Answers.Single(Function(a) a.Answer = "Tea")
+                    b.Set("PollItem", "SEL_" & tea.Id).Click("btnVote")
+                    Assert.Contains("1 [100%]", b.Html)
+                    Assert.Equal(1, Management.Poll.GetInfo(question.Id).Answers.Single(Function(a) a.Id = tea.Id).Votes)
+                End Sub)
         End Sub
 
         <Fact>

@@ -69,9 +69,11 @@ Namespace Portal
         ''' Runs the action with page export on (the site's configuration, WFAdmin/Management/Configuration.aspx), as the
         ''' setup leaves a new site: a published page is then written as an .aspx that shows its modules (without export
         ''' the page's zones are parsed by Page.ParseControl, which compiles nothing on Mono); then turns it off again.
+        ''' The same screen clears the site's caches first, as its administrator does after contents were saved by the
+        ''' management code outside the site's pages (in the test's domain).
         ''' </summary>
         Public Shared Sub WithPageExport(admin As Browser, action As Action)
-            admin.Open("WFAdmin/Management/Configuration.aspx").Set("chkexport", "on").Click("btnok")
+            admin.Open("WFAdmin/Management/Configuration.aspx").Set("chkexport", "on").Click("btnok").Click("btClearCaches")
             Try
                 action()
             Finally

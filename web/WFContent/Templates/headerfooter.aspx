@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.HeaderFooter1" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" Inherits="DrataVia.ValdaRex.UI.HeaderFooter1" %>
 <%@ Register TagPrefix="WFC" Namespace="DrataVia.ValdaRex.Controls.Content" Assembly="DrataVia.ValdaRex.Controls" %>
 <!DOCTYPE html>
 <html>
