@@ -134,8 +134,9 @@ namespace Telerik.WebControls
         public string SkinsPath { get; set; } = "";
         public string Skin { get; set; } = "";
         public RadDockingZoneCollection DockingZones => new RadDockingZoneCollection(Page == null ? new RadDockingZone[0] : Zones(Page));
+        // the zones of the page, and the zones within a zone's contents (a divider's columns)
         static IEnumerable<RadDockingZone> Zones(Control c) =>
-            c.Controls.Cast<Control>().SelectMany(x => x is RadDockingZone z ? new[] { z } : Zones(x));
+            c.Controls.Cast<Control>().SelectMany(x => x is RadDockingZone z ? new[] { z }.Concat(Zones(z)) : Zones(x));
 
         protected override void OnPreRender(EventArgs e)
         {

@@ -44,7 +44,21 @@ Namespace Portal
 
         ''' <summary>The contents the editor shows (its LOADER_id blocks).</summary>
         Private Function Loaders() As IEnumerable(Of Integer)
-            Return Regex.Matches(Editor.Html, "id=""LOADER_(\d+)""").Cast(Of Match).Select(Function(m) CInt(m.Groups(1).Value)).ToList()
+            Return Regex.Matches(Editor.Html, "id=""[^""]*LOADER_(\d+)""").Cast(Of Match).Select(Function(m) CInt(m.Groups(1).Value)).ToList()
+        End Function
+
+        ''' <summary>The content's settings (WFContent/Modules/ModuleMetaData.aspx), opened as the content's settings button in the editor opens it.</summary>
+        Public Function OpenSettings(content As Integer) As Browser
+            Dim param As Match = Regex.Match(OpenEditor().Html, "id=""LOADER_" & content & """[^>]* URLParam=""([^""]*)""")
+            Assert.True(param.Success, "the editor shows no content " & content)
+            Return Editor.Open("WFContent/Modules/ModuleMetaData.aspx", Net.WebUtility.HtmlDecode(param.Groups(1).Value))
+        End Function
+
+        ''' <summary>The content's configuration page (the module's ConfigPage, under WFContent/Modules), opened as its Configuration button in the editor opens it.</summary>
+        Public Function OpenConfiguration(content As Integer, configPage As String) As Browser
+            Dim param As Match = Regex.Match(OpenEditor().Html, "id=""LOADER_" & content & """[^>]* URLParam=""([^""]*)""")
+            Assert.True(param.Success, "the editor shows no content " & content)
+            Return Editor.Open("WFContent/Modules/" & configPage, Net.WebUtility.HtmlDecode(param.Groups(1).Value))
         End Function
 
         ''' <summary>Clicks Publish and requests the page as the editor's hidden frame asks it.</summary>

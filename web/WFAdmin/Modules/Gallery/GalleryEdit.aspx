@@ -19,7 +19,7 @@
 <asp:Label ID="lblOrdem" runat="server" />
 <asp:TextBox ID="txtOrdem" runat="server" />
 <asp:RequiredFieldValidator ID="obrOrdem" runat="server" ControlToValidate="txtOrdem" ValidationGroup="Item" />
-<asp:RegularExpressionValidator ID="vlOrdem" runat="server" ControlToValidate="txtOrdem" ValidationGroup="Item" />
+<asp:RegularExpressionValidator ID="vlOrdem" runat="server" ControlToValidate="txtOrdem" ValidationGroup="Item" ValidationExpression="\d+" />
 <asp:Label ID="lblTitulo" runat="server" />
 <asp:TextBox ID="txtTitulo" runat="server" />
 <asp:Label ID="lblDescricao" runat="server" />
@@ -38,11 +38,11 @@
 <telerik:GridBoundColumn DataField="Order" />
 <telerik:GridBoundColumn DataField="Title" />
 </Columns></MasterTableView></telerik:RadGrid>
+</telerik:RadPageView>
+</telerik:RadMultiPage>
 <asp:Button ID="btnNextStepImagem" runat="server" ValidationGroup="Galeria" />
 <asp:Button ID="btnBackStepGaleria" runat="server" CausesValidation="false" />
 <asp:Button ID="btnConcluir" runat="server" CausesValidation="false" />
-</telerik:RadPageView>
-</telerik:RadMultiPage>
 <asp:Button ID="btnConfirmar" runat="server" ValidationGroup="Galeria" />
 <asp:Button ID="btnCancelar" runat="server" CausesValidation="false" />
 </asp:Content>
