@@ -6,11 +6,11 @@
 <wf:ImageUpload ID="imgImage1" runat="server" />
 <asp:Label ID="lblname" runat="server" />
 <asp:TextBox ID="txtname" runat="server" />
-<asp:RequiredFieldValidator ID="reqname" runat="server" ControlToValidate="txtname" />
+<asp:RequiredFieldValidator ID="reqname" runat="server" ControlToValidate="txtname" ValidationGroup="registration" />
 <asp:Label ID="lblemail" runat="server" />
 <asp:TextBox ID="txtemail" runat="server" />
-<asp:RequiredFieldValidator ID="reqemail" runat="server" ControlToValidate="txtemail" />
-<asp:RegularExpressionValidator ID="vlemail" runat="server" ControlToValidate="txtemail" />
+<asp:RequiredFieldValidator ID="reqemail" runat="server" ControlToValidate="txtemail" ValidationGroup="registration" />
+<asp:RegularExpressionValidator ID="vlemail" runat="server" ControlToValidate="txtemail" ValidationGroup="registration" ValidationExpression="[^@\s]+@[^@\s]+" />
 <asp:PlaceHolder ID="phcompany" runat="server" />
 <asp:Label ID="lblcompany" runat="server" />
 <asp:TextBox ID="txtcompany" runat="server" />
@@ -20,16 +20,16 @@
 <asp:PlaceHolder ID="phlogin" runat="server" />
 <asp:Label ID="lbllogin" runat="server" />
 <asp:TextBox ID="txtlogin" runat="server" />
-<asp:RequiredFieldValidator ID="reqlogin" runat="server" ControlToValidate="txtlogin" />
+<asp:RequiredFieldValidator ID="reqlogin" runat="server" ControlToValidate="txtlogin" ValidationGroup="registration" />
 <asp:PlaceHolder ID="phPassword" runat="server" />
 <asp:Label ID="lblcurrent" runat="server" />
 <asp:TextBox ID="txtcurr" runat="server" />
 <asp:Label ID="lblpwd" runat="server" />
 <asp:TextBox ID="txtpwd" runat="server" />
-<asp:CompareValidator ID="vlpwdconf2" runat="server" ControlToValidate="txtpwd" ControlToCompare="txtpwdconf" />
+<asp:CompareValidator ID="vlpwdconf2" runat="server" ControlToValidate="txtpwd" ControlToCompare="txtpwdconf" ValidationGroup="registration" />
 <asp:Label ID="lblpwdconf" runat="server" />
 <asp:TextBox ID="txtpwdconf" runat="server" />
-<asp:CompareValidator ID="vlpwdconf" runat="server" ControlToValidate="txtpwdconf" ControlToCompare="txtpwd" />
+<asp:CompareValidator ID="vlpwdconf" runat="server" ControlToValidate="txtpwdconf" ControlToCompare="txtpwd" ValidationGroup="registration" />
 <asp:PlaceHolder ID="phbdate" runat="server" />
 <asp:Label ID="lblbirthdate" runat="server" />
 <wf:DatePicker ID="txtbirthdate" runat="server" />
@@ -76,4 +76,4 @@
 <asp:PlaceHolder ID="phcnpj" runat="server" />
 <asp:Label ID="lblcnpj" runat="server" />
 <asp:TextBox ID="txtcnpj" runat="server" />
-<asp:Button ID="btnok" runat="server" />
+<asp:Button ID="btnok" runat="server" ValidationGroup="registration" />

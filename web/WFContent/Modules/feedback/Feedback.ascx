@@ -15,7 +15,7 @@
 <asp:Label ID="lblemail" runat="server" />
 <asp:TextBox ID="txtemail" runat="server" />
 <asp:RequiredFieldValidator ID="reqemail" runat="server" ControlToValidate="txtemail" />
-<asp:RegularExpressionValidator ID="vlemail" runat="server" ControlToValidate="txtemail" />
+<asp:RegularExpressionValidator ID="vlemail" runat="server" ControlToValidate="txtemail" ValidationExpression="[^@\s]+@[^@\s]+" />
 <wf:ExtendedPanel ID="pnlfree1" runat="server">
 <asp:Label ID="lblfree1" runat="server" />
 <asp:TextBox ID="txtfree1" runat="server" />
