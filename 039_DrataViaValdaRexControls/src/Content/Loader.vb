@@ -80,10 +80,12 @@ Namespace Content
     Public Sub New(ByVal ContentConfig As ContentConfig)
 
       'Initialize Container
-      Dim p As New System.Web.UI.Page()
+      ' Loaded by the page being served, where there is one, since on Mono a loaded control keeps
+      ' the page that loaded it (and the module asks that page for the request).
+      Dim p As System.Web.UI.Page = If(TryCast(System.Web.HttpContext.Current?.Handler, System.Web.UI.Page), New System.Web.UI.Page())
       Dim ci As ValueObjects.Container = Management.Container.GetInfo(ContentConfig.ContainerId)
 
-      ' A separate Page is used only to load the container's user control. Its path is the
+      ' The page loads the container's user control. Its path is the
       ' containers folder plus the file name stored for ContainerId.
       Dim c As Container = CType(p.LoadControl(AppSettings.Paths.Containers & ci.Filename), Container)
       c.ContainerInfo = ci
