@@ -90,6 +90,8 @@ Public Class SiteHost
         free.Stop()
         Dim listener As New Net.HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        ' (the site's own address, as its pages' requests give it: Request.Url's host is the worker request's server name)
+        listener.Prefixes.Add("http://localhost:" & port & "/")
         listener.Start()
         Dim serve As New Threading.Thread(Sub()
                                               Do
@@ -286,6 +288,24 @@ Public Class SiteHost
 
         Public Overrides Function GetHttpVerbName() As String
             Return context.Request.HttpMethod
+        End Function
+
+        ' The whole path is the file's: SimpleWorkerRequest takes what follows a page's first folder as its path info.
+        Public Overrides Function GetUriPath() As String
+            Return context.Request.Url.AbsolutePath
+        End Function
+
+        Public Overrides Function GetFilePath() As String
+            Return context.Request.Url.AbsolutePath
+        End Function
+
+        Public Overrides Function GetPathInfo() As String
+            Return ""
+        End Function
+
+        ' A post's body, read from the listener's request.
+        Public Overrides Function ReadEntityBody(buffer As Byte(), size As Integer) As Integer
+            Return context.Request.InputStream.Read(buffer, 0, size)
         End Function
 
         Public Overrides Function GetKnownRequestHeader(index As Integer) As String

@@ -4,10 +4,15 @@ Imports Xunit
 
 ''' <summary>
 ''' The mobile forms' screens (008) and their workflow steps' settings pages (004) as the site serves them. The mobile
-''' forms' pages ask their licence first: the list runs on behind that refusal.
+''' forms' pages ask their licence first: the test begins behind it by its own call.
 ''' </summary>
 Public Class AlvitixScreensTests
     Inherits Forms.FormsSite
+
+    ''' <summary>Behind the licence of the features its pages ask, by the test's own call.</summary>
+    Public Sub New()
+        Licensed(Features.Administration, Features.MobileForms, Features.SubPortals)
+    End Sub
 
     Private Shared Function NewForm(areaId As Integer, title As String) As Objects.Form
         Dim form As New Objects.Form With {.Title = title, .AreaId = areaId, .TableName = "T" & Guid.NewGuid().ToString("N").Substring(0, 12).ToUpper()}
@@ -33,7 +38,6 @@ Public Class AlvitixScreensTests
         Dim form As Objects.Form = NewForm(subPortal.RootAreaId, "Inspecao")
         Dim other As Objects.Form = NewForm(NewArea("Alvitix").Id, "Outra")
         b.Open("WFAdmin/Alvitix/AlvitixMobile.aspx")
-        Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
         ' the portal chosen: its (only) area's forms
         b.Change("ddlPortal", subPortal.Id.ToString())
         Assert.Contains(form.TableName, b.Text)

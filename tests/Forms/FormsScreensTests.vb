@@ -14,6 +14,11 @@ Namespace Forms
     Public Class FormsScreensTests
         Inherits FormsSite
 
+        ''' <summary>Behind the licence of the features its pages ask, by the test's own call.</summary>
+        Public Sub New()
+            Licensed(Features.Administration, Features.FormsDesigner, Features.SubPortals)
+        End Sub
+
         <Fact>
         Public Sub FormEditCreatesAFormAndOpensItsDesigner()
             Dim areaId As Integer = NewArea("Forms").Id
@@ -45,9 +50,6 @@ Namespace Forms
             Dim login As String = NewUser()
             Dim b As New Browser(login)
             b.Open("WFAdmin/LorvavexForms/Editor/MainEditor.aspx", "id=" & Enc(form.Id))
-            ' the designer asks the forms' licence, which this installation has not: the refusal is answered, and the
-            ' screen runs on behind it
-            Assert.Equal("/AccessDenied.htm", b.Answer.Location)
 
             ' the toolbar's text-box tool puts its block in at the caret (AddHTMLBlock), with the first id the layout
             ' lacks, and the script saves the layout; twice
@@ -106,8 +108,6 @@ Namespace Forms
             Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
             Dim form As FormularioConfig = NewForm(subPortal.RootAreaId, "Nome")
             b.Open("WFAdmin/LorvavexForms/Formularios.aspx")
-            ' the list asks the forms' licence first: the refusal is answered, and the list runs on behind it
-            Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
             ' the portal chosen: its (only) area's forms
             b.Change("ddlPortal", subPortal.Id.ToString())
             Assert.Contains(form.Apelido, b.Text)

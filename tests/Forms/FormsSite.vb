@@ -14,9 +14,9 @@ Namespace Forms
     Public MustInherit Class FormsSite
         Inherits UsersTest
 
-        ''' <summary>A new user, signed in on the forms' screens.</summary>
+        ''' <summary>A new administrator of the site, signed in on the forms' screens.</summary>
         Protected Shared Function NewUser() As String
-            Return CreateUser(NewLogin("frm"), "Secret#123").UserName
+            Return NewAdministrator("frm")
         End Function
 
         Protected Const TextBoxModule As String = "67076D67-CE44-49F4-ADFA-8D36C5C0B779"

@@ -12,6 +12,11 @@ Namespace Forms
     Public Class FormsStepsTests
         Inherits FormsSite
 
+        ''' <summary>The step modules' pages admit the site's administrators, whose roles the access provider reads behind the licence (the test's own call).</summary>
+        Public Sub New()
+            Licensed(Features.Administration)
+        End Sub
+
         ''' <summary>A published form (fields Nome and Cidade) of an area of its own, after the forms' setup.</summary>
         Private Shared ReadOnly Published As New Lazy(Of FormularioConfig)(
             Function()

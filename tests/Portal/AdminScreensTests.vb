@@ -34,6 +34,14 @@ Namespace Portal
             Return New Browser(login)
         End Function
 
+        ''' <summary>LocationEdit.aspx: a new location (time zone -3); its name.</summary>
+        Friend Shared Function NewLocation(b As Browser) As String
+            Dim name As String = NewLogin("Loc")
+            b.Open("WFAdmin/Registration/LocationEdit.aspx").Set("txtname", name).Set("txttimezone", "-3").Click("btnok")
+            Assert.Contains("CloseAndRebind();", b.Html)
+            Return name
+        End Function
+
         ''' <summary>SubPortalEdit.aspx: a new portal with its own administrators' role and root area.</summary>
         Friend Shared Function NewPortal(b As Browser) As ValueObjects.Portal
             Dim name As String = NewLogin("Portal")
@@ -82,10 +90,8 @@ Namespace Portal
 
         <Fact>
         Public Sub LocationEditAddsALocationThatLocationsLists()
-            Dim b = NewAdmin().Open("WFAdmin/Registration/LocationEdit.aspx")
-            Dim name As String = NewLogin("Loc")
-            b.Set("txtname", name).Set("txttimezone", "-3").Click("btnok")
-            Assert.Contains("CloseAndRebind();", b.Html)
+            Dim b = NewAdmin()
+            Dim name As String = NewLocation(b)
 
             b.Open("WFAdmin/Registration/Locations.aspx").Change("PostBackHidden", "REFRESH")
             Assert.Single(Rows(b), Function(r) r.Contains("<td>" & name & "</td><td>-3</td>"))

@@ -15,6 +15,11 @@ Namespace Portal
     Public Class ContentScreensTests
         Inherits UsersTest
 
+        ''' <summary>Behind the licence of the features its pages ask, by the test's own call.</summary>
+        Public Sub New()
+            Licensed(Features.Administration, Features.SubPortals, Features.News, Features.Gallery)
+        End Sub
+
         <Fact>
         Public Sub GalleriesListsTheGalleriesOfTheAreaPicked()
             Dim b = AdminScreensTests.NewAdmin()

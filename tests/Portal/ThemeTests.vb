@@ -41,9 +41,8 @@ Namespace Portal
             Dim link As String = IO.Path.Combine(IO.Path.GetTempPath(), "theme-site")
             Process.Start("ln", "-sfn """ & IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web")) & """ """ & link & """").WaitForExit()
             Dim site As SiteHost = SiteHost.Over(link)
-            Dim b As Browser = New Browser(NewLoginWithPassword(), site).Open("WFAdmin/Pages/ThemeSettings.aspx")
-            ' the administration master's licence refusal, recorded; the page runs on behind it
-            Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
+            Dim licence As Licence = Licence.GrantOn({site}, Features.Administration)
+            Dim b As Browser = New Browser(NewAdministrator("thm"), site).Open("WFAdmin/Pages/ThemeSettings.aspx")
             ' the custom theme, compiled from public.less with the portal's colour, is offered
             Assert.Contains("<option value=""custom.min.css"" style=""background-color:#12364A"">Custom</option>", b.Html)
             Try
@@ -52,6 +51,7 @@ Namespace Portal
                 Assert.Contains(".theme-bg{background-color:#A1B2C3}", FetchText("theme/styles", NewLoginWithPassword(), site))
             Finally
                 b.Set("lstthemes", "").Set("cpkcustomtheme", "#12364A").Click("btnok")
+                licence.Dispose()
             End Try
         End Sub
 

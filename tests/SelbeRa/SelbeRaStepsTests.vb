@@ -12,10 +12,14 @@ Namespace SelbeRa
     Public Class SelbeRaStepsTests
         Inherits UsersTest
 
-        ''' <summary>A browser of a new user on a step editor, for a new process of a new area.</summary>
+        ''' <summary>The step modules' pages admit the site's administrators, whose roles the access provider reads behind the licence (the test's own call).</summary>
+        Public Sub New()
+            Licensed(Features.Administration)
+        End Sub
+
+        ''' <summary>A browser of a new administrator on a step editor, for a new process of a new area.</summary>
         Private Shared Function OpenEditor(page As String) As Browser
-            Dim login As String = NewLogin("sbs")
-            CreateUser(login, "Secret#123")
+            Dim login As String = NewAdministrator("sbs")
             NewRequest(login)
             Dim proc As New DrataVia.WFWorkflow.Objects.Processo With {.Nome = "Formularios " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = NewArea("SelbeRa").Id, .Ativo = True}
             DrataVia.WFWorkflow.Services.Processo.Create(proc)

@@ -11,15 +11,19 @@ Namespace SelbeRa
     ''' The old-generation forms designer (014) through its markup as the site compiles it (tests/Site.vb): a form made
     ''' on its settings screen and designed on its editor (MainEditor), whose field tools paste a field as their client
     ''' command (AddHTMLBlock) does and whose properties panel (ConfigFrame) shows the field chosen, the field dialogs
-    ''' and the data-source dialog of the editor. The editor and the form list ask the licence for their feature; the
-    ''' refusal's redirect is recorded and the page runs on, as ../shared/gaps/README.md says.
+    ''' and the data-source dialog of the editor. The editor and the form list ask the licence for their feature: the
+    ''' test begins behind it by its own call, as an administrator of the site.
     ''' </summary>
     Public Class SelbeRaUITests
         Inherits UsersTest
 
+        ''' <summary>Behind the licence of the features its pages ask, by the test's own call.</summary>
+        Public Sub New()
+            Licensed(Features.Administration, Features.FormsDesigner, Features.SubPortals)
+        End Sub
+
         Private Shared Function NewBrowser(Optional ByRef login As String = Nothing) As Browser
-            login = NewLogin("sbr")
-            CreateUser(login, "Secret#123")
+            login = NewAdministrator("sbr")
             Return New Browser(login)
         End Function
 
@@ -88,8 +92,6 @@ Namespace SelbeRa
             Dim login As String = Nothing
             Dim b = NewBrowser(login)
             Dim form = DesignNewForm(b)
-            ' the editor's licence refusal, recorded; the editor runs on behind it
-            Assert.Equal("/AccessDenied.htm", b.Answer.Location)
             Assert.Contains("Pedido de compra", b.Text)
 
             AddField(b, "TextBox", "TextBox1p1")
@@ -115,7 +117,6 @@ Namespace SelbeRa
             Dim b = NewBrowser()
             Dim form = DesignNewForm(b, area)
             b.Open("WFAdmin/SelbeRa/Formularios.aspx")
-            Assert.Equal("/AccessDenied.htm", b.Answer.Location)
             b.Change("ddlPortal", area.Portal.Id.ToString()).Set("ddlArea", area.Id.ToString()).Click("btnbuscar")
             Dim row As String = Assert.Single(Portal.AdminScreensTests.Rows(b))
             Assert.Contains("<td>" & form.Id & "</td><td>Pedido de compra</td><td>" & form.Apelido & "</td>", row)

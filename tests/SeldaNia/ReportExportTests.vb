@@ -12,11 +12,10 @@ Public Class ReportExportTests
 
     ''' <summary>
     ''' The downloaded file's lines: the page writes it in UTF-16, which the host hands on byte by byte, and ends the
-    ''' response (Response.End), which outside the pipeline lets the page's own markup follow the file.
+    ''' response (Response.End).
     ''' </summary>
     Private Shared Function Lines(b As Browser) As String()
-        Dim file As String = b.Html.Replace(ChrW(0), "")
-        Return file.Substring(0, file.IndexOf("<!DOCTYPE")).Trim(ChrW(&HFFFD), ChrW(&HFEFF)).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Return b.Html.Replace(ChrW(0), "").Trim(ChrW(&HFFFD), ChrW(&HFEFF)).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
     <Fact>

@@ -14,6 +14,11 @@ Namespace Workflow
         Inherits UsersTest
         Implements IDisposable
 
+        ''' <summary>The step modules' pages admit the site's administrators, whose roles the access provider reads behind the licence (the test's own call).</summary>
+        Public Sub New()
+            Licensed(Features.Administration)
+        End Sub
+
         Private Shared ReadOnly webRoot As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web")
         Private ReadOnly processes As New List(Of Integer)
 
@@ -27,11 +32,9 @@ Namespace Workflow
             Dispose()
         End Sub
 
-        ''' <summary>A user of the workflow's administration (its pages' access check answers as it does, without a licence).</summary>
+        ''' <summary>An administrator of the site, whom the step modules' pages admit (the admin menu's process list).</summary>
         Protected Shared Function Admin() As Browser
-            Dim login As String = NewLogin("sms")
-            CreateUser(login, "Secret#123")
-            Return New Browser(login)
+            Return New Browser(NewAdministrator("sms"))
         End Function
 
         ''' <summary>A process "Início" -> "Pedido" beside a step of the module; the step's node as the designer saved it.</summary>

@@ -21,9 +21,10 @@ Namespace Workflow
         Inherits UsersTest
 
         ''' <summary>A new user, signed in on a new request; returns its id.</summary>
-        Private Shared Function SignIn() As Integer
+        ''' <summary>A new user (an administrator of the site if asked), signed in on a new request; its id.</summary>
+        Private Shared Function SignIn(Optional administrator As Boolean = False) As Integer
             Dim login As String = NewLogin("wfapi")
-            CreateUser(login, "Secret#123")
+            If administrator Then login = NewAdministrator("wfapi") Else CreateUser(login, "Secret#123")
             NewRequest(login)
             Return UserInfoManager.CurrentUser.Id
         End Function
@@ -106,7 +107,8 @@ Namespace Workflow
 
         <Fact>
         Public Sub StartItem_PutsTheItemInTheInboxWithItsDetails()
-            Dim userId As Integer = SignIn()
+            ' the steps' editors are the site's administrators (their default access): an administrator's inbox
+            Dim userId As Integer = SignIn(administrator:=True)
             Dim proc = DesignProcess(userId)
             Assert.Contains(Api(New LorvavexItemsController()).ListProcesses(), Function(p) p.Id = proc.Id)
 

@@ -8,8 +8,8 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The pending counters over the database (db/59_workflow_panel.sql): a started item is counted among the
-    ''' pendencies of its owner in the SLA level the engine gave its step. (The control panel's own lists ask the
+    ''' The pending counters over the database (the setup script's wpr_CountPendingBySLA/OverTime): a started item is
+    ''' counted among the pendencies of its step's editors in the SLA level the engine gave its step. (The control panel's own lists ask the
     ''' licence through the process managers' role check, so that job stops at the refusal.)
     ''' </summary>
     Public Class WorkflowPanelTests
@@ -37,22 +37,24 @@ Namespace Workflow
         End Function
 
         <Fact>
-        Public Sub PendingCountersCountTheOwnersOpenItemInItsSLALevel()
+        Public Sub PendingCountersCountTheOpenItemOfItsStepsEditorsInItsSLALevel()
+            ' the step's editors are the site's administrators (its default access), of whom the one made here is the last
+            Dim adminId As Integer
+            NewAdministrator("wfa", adminId)
             Dim userId As Integer = SignInNewUser("wfp")
             Dim item As WFO.ItemProcesso = StartItem(userId)
             ' the SLA level the engine gave the item's open step
             Dim stepSLAId As Integer = Services.ItemProcesso.EtapaItem.List(item.Id, -1, True).Single().EtapaSla.Id
 
-            ' the step is attached to its creator: one pendency of "mine" in the step's SLA level
-            Dim counter = Services.Pendencies.ListBySLA(userId).Single()
-            Assert.Equal("mine", counter.CounterType)
+            ' the step is attached to no one: one pendency of the administrator's group in the step's SLA level
+            Dim counter = Services.Pendencies.ListBySLA(adminId).Single()
+            Assert.Equal("group", counter.CounterType)
             Assert.Equal(stepSLAId, counter.Id)
             Assert.Equal(1, counter.Total)
+            ' the owner, no editor of the step, has no pendency, and one unfinished item of its own
+            Assert.Empty(Services.Pendencies.ListBySLA(userId))
             Assert.Equal(1, Services.Pendencies.CountOverTime(userId).Mine)
-
-            Dim otherId As Integer = SignInNewUser("wfp")
-            Assert.Empty(Services.Pendencies.ListBySLA(otherId))
-            Assert.Equal(0, Services.Pendencies.CountOverTime(otherId).Mine)
+            Assert.Equal(0, Services.Pendencies.CountOverTime(adminId).Mine)
         End Sub
 
     End Class

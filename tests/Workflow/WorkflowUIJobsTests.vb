@@ -290,61 +290,63 @@ Namespace Workflow
         Public Sub AHolidaySavedOnTheCalendarIsSkippedByCalcDate()
             Dim userId As Integer = SignIn()
             Dim item As WFO.ItemProcesso = ItemOf(StartItem(userId, DesignProcess()))
-            ' a location added on the site's own page (the site lists the locations it keeps in its cache)
-            Dim page As New Browser(UserInfoManager.CurrentUser.Login)
-            Dim name As String = "Filial " & Guid.NewGuid().ToString("N").Substring(0, 6)
-            page.Open("WFAdmin/Registration/LocationEdit.aspx").Set("txtname", name).Set("txttimezone", "-3").Click("btnok")
-            DrataVia.Library.CacheManagement.ClearAllCache()
-            Dim location As Integer = DrataVia.AccessManagement.LocationManager.ListLocations().Single(Function(l) l.Name = name).Id
-            ' the first Monday of next month
-            Dim holiday As Date = New Date(Today.Year, Today.Month, 1).AddMonths(1)
-            While holiday.DayOfWeek <> DayOfWeek.Monday
-                holiday = holiday.AddDays(1)
-            End While
+            Using Licence.Grant(Features.Administration)
+                ' a location added on the site's own page by its administrator (the site lists the locations it keeps in its cache)
+                Dim page As Browser = Portal.AdminScreensTests.NewAdmin()
+                Dim name As String = Portal.AdminScreensTests.NewLocation(page)
+                DrataVia.Library.CacheManagement.ClearAllCache()
+                Dim location As Integer = DrataVia.AccessManagement.LocationManager.ListLocations().Single(Function(l) l.Name = name).Id
+                ' the first Monday of next month
+                Dim holiday As Date = New Date(Today.Year, Today.Month, 1).AddMonths(1)
+                While holiday.DayOfWeek <> DayOfWeek.Monday
+                    holiday = holiday.AddDays(1)
+                End While
 
-            ' the holidays page: the location chosen, the calendar turned to next month, the day picked, a holiday of
-            ' that year added and saved
-            page.Open("WFAdmin/WFWorkflow/Feriados.aspx")
-            page.Set("lstlocal", location.ToString()).PostBack("lstlocal")
-            page.PostBack("calFeriados$cal", "V" & CalendarDay(New Date(holiday.Year, holiday.Month, 1)))
-            page.PostBack("calFeriados$cal", CalendarDay(holiday))
-            page.Click("btnCadastrarFeriado")
-            page.Set("txtDescricao", "Carnaval").Set("rdbTipoFeriado", "F").Click("btnSalvar")
+                ' the holidays page: the location chosen, the calendar turned to next month, the day picked, a holiday of
+                ' that year added and saved
+                page.Open("WFAdmin/WFWorkflow/Feriados.aspx")
+                page.Set("lstlocal", location.ToString()).PostBack("lstlocal")
+                page.PostBack("calFeriados$cal", "V" & CalendarDay(New Date(holiday.Year, holiday.Month, 1)))
+                page.PostBack("calFeriados$cal", CalendarDay(holiday))
+                page.Click("btnCadastrarFeriado")
+                page.Set("txtDescricao", "Carnaval").Set("rdbTipoFeriado", "F").Click("btnSalvar")
 
-            DrataVia.Library.CacheManagement.ClearAllCache()
-            Assert.Contains(Services.Configuration.WorkDays.ListHolidays(location, CShort(holiday.Day), CShort(holiday.Month), CShort(holiday.Year)), Function(f) f.Nome = "Carnaval" AndAlso f.Ano = holiday.Year)
-            Assert.Contains("Carnaval", page.Text)
-            ' three working days (one asked for, two of maintenance) from the Friday before: Monday is the holiday
-            Dim friday As Date = holiday.AddDays(-3).AddHours(10)
-            Assert.Equal(friday.AddDays(6), New CalcDate().SumDateLoc(item.Id, friday, "Analise#1", location))
-            Assert.Equal(friday.AddDays(5), New CalcDate().SumDateLoc(item.Id, friday, "Analise#1", location + 100000))
+                DrataVia.Library.CacheManagement.ClearAllCache()
+                Assert.Contains(Services.Configuration.WorkDays.ListHolidays(location, CShort(holiday.Day), CShort(holiday.Month), CShort(holiday.Year)), Function(f) f.Nome = "Carnaval" AndAlso f.Ano = holiday.Year)
+                Assert.Contains("Carnaval", page.Text)
+                ' three working days (one asked for, two of maintenance) from the Friday before: Monday is the holiday
+                Dim friday As Date = holiday.AddDays(-3).AddHours(10)
+                Assert.Equal(friday.AddDays(6), New CalcDate().SumDateLoc(item.Id, friday, "Analise#1", location))
+                Assert.Equal(friday.AddDays(5), New CalcDate().SumDateLoc(item.Id, friday, "Analise#1", location + 100000))
+            End Using
         End Sub
 
         <Fact>
         Public Sub SlaLevelsAndPrioritiesAreSavedByTheirEditPages()
-            SignIn()
-            Dim level As String = "Urgente " & Guid.NewGuid().ToString("N").Substring(0, 6)
-            Dim page As New Browser(UserInfoManager.CurrentUser.Login)
-            page.Open("WFAdmin/WFWorkflow/EtapaSlaEdit.aspx")
-            page.Set("txtNome", level).Set("txtOrdem", "9").Set("cpkCor", "#cc0000").Click("btnok")
-            ' what the site saved, read afresh (this domain keeps its own cache, as another server of the site would)
-            DrataVia.Library.CacheManagement.ClearAllCache()
-            Dim saved = Services.Processo.Configuration.SLA.List().Single(Function(s) s.Nome = level)
-            Assert.Equal(9, saved.Ordem)
-            Assert.Equal("#CC0000", saved.Cor)
-            Assert.Contains("CloseAndRebind();", page.Html)
-            ' the list of levels shows it
-            page.Open("WFAdmin/WFWorkflow/EtapaSla.aspx")
-            Assert.Contains(level, page.Text)
+            Using Licence.Grant(Features.Administration)
+                Dim level As String = "Urgente " & Guid.NewGuid().ToString("N").Substring(0, 6)
+                Dim page As Browser = Portal.AdminScreensTests.NewAdmin()
+                page.Open("WFAdmin/WFWorkflow/EtapaSlaEdit.aspx")
+                page.Set("txtNome", level).Set("txtOrdem", "9").Set("cpkCor", "#cc0000").Click("btnok")
+                ' what the site saved, read afresh (this domain keeps its own cache, as another server of the site would)
+                DrataVia.Library.CacheManagement.ClearAllCache()
+                Dim saved = Services.Processo.Configuration.SLA.List().Single(Function(s) s.Nome = level)
+                Assert.Equal(9, saved.Ordem)
+                Assert.Equal("#CC0000", saved.Cor)
+                Assert.Contains("CloseAndRebind();", page.Html)
+                ' the list of levels shows it
+                page.Open("WFAdmin/WFWorkflow/EtapaSla.aspx")
+                Assert.Contains(level, page.Text)
 
-            Dim priority As String = "Alta " & Guid.NewGuid().ToString("N").Substring(0, 6)
-            page.Open("WFAdmin/WFWorkflow/PrioridadeEdit.aspx")
-            page.Set("txtNome", priority).Set("txtValor", "muito").Click("btnok")
-            DrataVia.Library.CacheManagement.ClearAllCache()
-            Assert.DoesNotContain(Services.Configuration.Prioridade.List(), Function(p) p.Titulo = priority)
-            page.Set("txtValor", "3").Click("btnok")
-            DrataVia.Library.CacheManagement.ClearAllCache()
-            Assert.Equal(3, Services.Configuration.Prioridade.List().Single(Function(p) p.Titulo = priority).Valor)
+                Dim priority As String = "Alta " & Guid.NewGuid().ToString("N").Substring(0, 6)
+                page.Open("WFAdmin/WFWorkflow/PrioridadeEdit.aspx")
+                page.Set("txtNome", priority).Set("txtValor", "muito").Click("btnok")
+                DrataVia.Library.CacheManagement.ClearAllCache()
+                Assert.DoesNotContain(Services.Configuration.Prioridade.List(), Function(p) p.Titulo = priority)
+                page.Set("txtValor", "3").Click("btnok")
+                DrataVia.Library.CacheManagement.ClearAllCache()
+                Assert.Equal(3, Services.Configuration.Prioridade.List().Single(Function(p) p.Titulo = priority).Valor)
+            End Using
         End Sub
 
 

@@ -22,6 +22,11 @@ Namespace Workflow
     Public Class WorkflowUITests
         Inherits UsersTest
 
+        ''' <summary>Behind the licence of the features its pages ask, by the test's own call.</summary>
+        Public Sub New()
+            Licensed(Features.Administration, Features.Processes, Features.SubPortals)
+        End Sub
+
         ''' <summary>A new user, signed in on a new request; returns its login.</summary>
         Private Shared Function SignIn() As String
             Dim login As String = "ui" & Guid.NewGuid().ToString("N").Substring(0, 10)
@@ -62,8 +67,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub AProcessIsDrawnSavedAndActivatedInTheDesignerAndItsItemsStartAtItsStep()
-            Dim login As String = NewLogin("wfd")
-            CreateUser(login, "Secret#123")
+            Dim login As String = NewAdministrator("wfd")
             Dim designer As New Browser(login)
             designer.Open("WFAdmin/WFWorkflow/ProcessoDesign.aspx", "AREAID=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(1)))
             Assert.Contains("Lorvavex.translations", designer.Html)
@@ -112,8 +116,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub ANodesSettingsDialogSavesItsSettingsAndHasTheDesignerReadTheNodeAgain()
-            Dim login As String = NewLogin("wfc")
-            CreateUser(login, "Secret#123")
+            Dim login As String = NewAdministrator("wfc")
             ' a process drawn in the designer with an activity that closes the item
             Dim designer As New Browser(login)
             Dim code As String = Json(designer.Service("LorvavexServices/Process", Newtonsoft.Json.Linq.JObject.FromObject(New With {
@@ -138,9 +141,8 @@ Namespace Workflow
         End Sub
 
         <Fact>
-        Public Sub TheProcessListShowsTheChosenAreasProcessesBehindItsRefusal()
-            Dim login As String = NewLogin("wfl")
-            CreateUser(login, "Secret#123")
+        Public Sub TheProcessListShowsTheChosenAreasProcesses()
+            Dim login As String = NewAdministrator("wfl")
             ' a new portal (SubPortalEdit), whose root area holds a process
             Dim b As New Browser(login)
             Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
@@ -150,8 +152,6 @@ Namespace Workflow
             Dim other As WFO.Processo = NewProcess()
 
             b.Open("WFAdmin/WFWorkflow/Processos.aspx")
-            ' the list asks the designer's licence first: the refusal is answered, and the list runs on behind it
-            Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
             ' the portal chosen: its (only) area's processes
             b.Change("ddlPortal", subPortal.Id.ToString())
             Assert.Contains(proc.Nome, b.Text)
