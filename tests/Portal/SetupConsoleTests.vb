@@ -131,22 +131,26 @@ Namespace Portal
         <Fact>
         Public Sub AModuleInsertedInThePageEditorShowsInItsContainerOnThePublishedPage()
             SetUpConsole()
-            ' the page editor on the default template: its tool bar offers the site's modules, the template's zones and
-            ' the setup's containers (its default, the one with a title, chosen)
-            Dim editor As Browser = New Browser("admin", site:=setupSite.Value).Open("site/Home/home.ashx", "ACTION=" & Enc.EncNumber(RequestAction.DisplayPageEditor))
-            Dim avatar As String = Regex.Match(editor.Html, "<option value=""(\d+)"">useravatar<").Groups(1).Value
-            editor.Set("lstmodules", avatar).Set("lstareas", "DZMain").Set("txttitle", "Who is here").Click("btninsert")
-            Dim shown As String = "class=""wfcontainer-title"">Who is here</h3>\s*<span class=""user"">Administrador</span>"
-            Assert.Matches(shown, editor.Html)
+            ' the site restarted after its setup, as the README tells (the setup took setup mode out of its web.config)
+            Dim site As SiteHost = SiteHost.Over(copy)
+            Using Licence.GrantOn({site}, Features.Administration, Features.Approval)
+                ' the page editor on the default template: its tool bar offers the site's modules, the template's zones and
+                ' the setup's containers (its default, the one with a title, chosen)
+                Dim editor As Browser = New Browser("admin", site:=site).Open("site/Home/home.ashx", "ACTION=" & Enc.EncNumber(RequestAction.DisplayPageEditor))
+                Dim avatar As String = Regex.Match(editor.Html, "<option value=""(\d+)"">useravatar<").Groups(1).Value
+                editor.Set("lstmodules", avatar).Set("lstareas", "DZMain").Set("txttitle", "Who is here").Click("btninsert")
+                Dim shown As String = "class=""wfcontainer-title"">Who is here</h3>\s*<span class=""user"">Administrador</span>"
+                Assert.Matches(shown, editor.Html)
 
-            ' published by the request the setup's republication makes (over HTTP the licence check stops it), the page
-            ' as visitors see it (exported from the template) shows the module in its container
-            editor.Open("site/Home/home.ashx", "ACTION=" & Enc.EncNumber(RequestAction.Publish))
-            Dim visit As String = New Browser("admin", site:=setupSite.Value).Open("site/Home/home.ashx").Html
-            Assert.Matches(shown, visit)
-            ' and its edit button goes back to the page editor
-            Dim edit As Match = Regex.Match(visit, "id=""btnedit""[^>]*home\.ashx\?ACTION=([^&']+)")
-            Assert.Equal(RequestAction.DisplayPageEditor, CType(Enc.DecNumber(edit.Groups(1).Value), RequestAction))
+                ' published by the request the setup's republication makes (over HTTP the licence check stops it), the page
+                ' as visitors see it (exported from the template) shows the module in its container
+                editor.Open("site/Home/home.ashx", "ACTION=" & Enc.EncNumber(RequestAction.Publish))
+                Dim visit As String = New Browser("admin", site:=site).Open("site/Home/home.ashx").Html
+                Assert.Matches(shown, visit)
+                ' and its edit button goes back to the page editor
+                Dim edit As Match = Regex.Match(visit, "id=""btnedit""[^>]*home\.ashx\?ACTION=([^&']+)")
+                Assert.Equal(RequestAction.DisplayPageEditor, CType(Enc.DecNumber(edit.Groups(1).Value), RequestAction))
+            End Using
         End Sub
 
         <Fact>
