@@ -1,5 +1,6 @@
 Imports System.Text.RegularExpressions
 Imports System.Web
+Imports Newtonsoft.Json
 Imports Xunit
 Imports Enc = DrataVia.Library.Encryption
 Imports Modules = DrataVia.ValdaRex.BaseModules.Management
@@ -21,17 +22,17 @@ Namespace Portal
         Inherits UsersTest
 
         ''' <summary>The script with which a configure page closes and reloads the page editor (EditorManager.CloseRefresh).</summary>
-        Private Const CloseRefresh As String = "w.location.href = w.location.href;"
+        Friend Const CloseRefresh As String = "w.location.href = w.location.href;"
 
         ''' <summary>A content's frame in the page editor: its content id, its configure page and the parameters it opens it with.</summary>
-        Private Class Frame
+        Friend Class Frame
             Public ContentId As Integer
             Public ConfigPage As String
             Public Query As String
         End Class
 
         ''' <summary>A new page of the site's Home area whose one editor is a new user of the site; that user's browser.</summary>
-        Private Shared Function NewEditor(ByRef page As PortalValues.PortalPage, Optional ByRef login As String = Nothing) As Browser
+        Friend Shared Function NewEditor(ByRef page As PortalValues.PortalPage, Optional ByRef login As String = Nothing) As Browser
             login = NewLogin("ed")
             Dim userId As Integer = CInt(CreateUser(login, "Secret#123").ProviderUserKey)
             NewRequest()
@@ -41,12 +42,12 @@ Namespace Portal
         End Function
 
         ''' <summary>The page as the given action shows it (the page editor, the publication).</summary>
-        Private Shared Function OpenPage(b As Browser, page As PortalValues.PortalPage, Optional action As RequestAction = RequestAction.DisplayPageEditor) As Browser
+        Friend Shared Function OpenPage(b As Browser, page As PortalValues.PortalPage, Optional action As RequestAction = RequestAction.DisplayPageEditor) As Browser
             Return b.Open("site/Home/home.ashx", "PAGEID=" & HttpUtility.UrlEncode(Enc.EncNumber(page.Id)) & "&ACTION=" & HttpUtility.UrlEncode(Enc.EncNumber(action)))
         End Function
 
         ''' <summary>Inserts the module (by its name in the tool bar's list) in the page's main zone through the page editor; the new content's frame.</summary>
-        Private Shared Function Insert(b As Browser, page As PortalValues.PortalPage, moduleName As String, title As String) As Frame
+        Friend Shared Function Insert(b As Browser, page As PortalValues.PortalPage, moduleName As String, title As String) As Frame
             OpenPage(b, page)
             Dim moduleId As String = Regex.Match(b.Html, "<option value=""(\d+)"">" & Regex.Escape(moduleName) & "<").Groups(1).Value
             b.Set("lstmodules", moduleId).Set("lstareas", "DZMain").Set("txttitle", title).Click("btninsert")
@@ -58,7 +59,7 @@ Namespace Portal
         End Function
 
         ''' <summary>The content's configure page, opened as its frame's configure button opens it.</summary>
-        Private Shared Function Configure(b As Browser, frame As Frame) As Browser
+        Friend Shared Function Configure(b As Browser, frame As Frame) As Browser
             Return b.Open(frame.ConfigPage.TrimStart("/"c), frame.Query)
         End Function
 
@@ -240,6 +241,90 @@ Namespace Portal
                 b.Open("WFContent/Modules/UserBook/UserBookDetails.aspx", "UBID=" & HttpUtility.UrlEncode(Enc.EncNumber(frame.ContentId)) & "&ID=" & HttpUtility.UrlEncode(Enc.EncNumber(user.Id)))
                 Assert.Contains("Member " & login, b.Text)
                 Assert.Contains(login & "@example.test", b.Text)
+            End Using
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' The forms' content modules' configure pages (068), opened at the address their module names (the modules'
+    ''' folder and ConfigPage) with the parameters that the content's frame in the page editor gives. Without the
+    ''' setting that turns the new forms on, the modules hide themselves in the page and their frames offer no
+    ''' configure button; the settings saved are what the modules read (their content's meta value).
+    ''' </summary>
+    Public Class FormModuleConfigPagesTests
+        Inherits Forms.FormsSite
+
+        '''<summary>A published form (fields Nome and Cidade) of the site's Home area, after the forms' setup.</summary>
+        Private Shared ReadOnly Published As New Lazy(Of Lorvavex.Forms.Objects.FormularioConfig)(
+            Function()
+                InstallForms()
+                Dim form = NewForm(1, "Nome", "Cidade")
+                Publish(form)
+                Return form
+            End Function)
+
+        '''<summary>The content's settings as the module reads them: its meta value, JSON.</summary>
+        Private Shared Function Stored(Of T)(contentId As Integer, key As String) As T
+            NewRequest()
+            Dim values = CType(DrataVia.Library.Objects.GetObjectFromString(GetType(Hashtable), System.Configuration.SettingsSerializeAs.Binary, PortalMng.Content.Config.GetInfo(contentId).MetaValues), Hashtable)
+            Return JsonConvert.DeserializeObject(Of T)(CStr(values(key)))
+        End Function
+
+        '''<summary>The start of the names of the report page's row of the form's field.</summary>
+        Private Shared Function FieldRow(b As Browser, [alias] As String) As String
+            Return Regex.Match(b.Html, "name=""(?:[^""]*\$)?(rptFields\$ctl\d+\$)hidAlias""[^>]*value=""" & [alias] & """").Groups(1).Value
+        End Function
+
+        <Fact>
+        Public Sub FormModuleConfigKeepsTheFormAndTheActionsAfterItsSaved()
+            Dim form = Published.Value
+            Using Licence.Grant("351A6EC9-1362-456B-B827-7406D72D0CE8", "502B4428-8C02-4fcf-AC19-A0CC2505BD96")
+                Dim page As PortalValues.PortalPage = Nothing
+                Dim b = ModuleConfigPagesTests.NewEditor(page)
+                Dim frame = ModuleConfigPagesTests.Insert(b, page, "selbera | Form", "Order")
+                b.Open("WFContent/Modules/LorvavexForms/LorvavexForm.aspx", frame.Query).Change("ddlForms", form.Apelido)
+                ' the closing text, set through its own control
+                b.Set("ddlActions", "CLOSETEXT").Click("btnAddAction").Set("edtText", Uri.EscapeDataString("<p>Thank you</p>")).Click("btnSaveAction")
+                Assert.Contains("<td>1</td><td>Close with text</td>", b.Html)
+                b.Click("btnok")
+                Assert.Contains(ModuleConfigPagesTests.CloseRefresh, b.Html)
+
+                Dim config = Stored(Of Lorvavex.Forms.Structs.ContentModuleConfig)(frame.ContentId, "zuriformconfig")
+                Assert.Equal(form.Apelido, config.FormAlias)
+                Dim action = Assert.Single(config.Actions)
+                Assert.Equal({"CLOSETEXT", "<p>Thank you</p>"}, {action.ModuleIdentifier, Text.Encoding.UTF8.GetString(Convert.FromBase64String(action.Configuration))})
+                ' the page opens again with the form and its action
+                b.Open("WFContent/Modules/LorvavexForms/LorvavexForm.aspx", frame.Query)
+                Assert.Equal(form.Apelido, b.Field("ddlForms"))
+                Assert.Contains("<td>Close with text</td>", b.Html)
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub ReportModuleConfigKeepsTheColumnsFiltersSortAndCharts()
+            Dim form = Published.Value
+            Using Licence.Grant("6573ED14-FBF3-4270-AE4F-61FC7212ACF5", "502B4428-8C02-4fcf-AC19-A0CC2505BD96")
+                Dim page As PortalValues.PortalPage = Nothing
+                Dim b = ModuleConfigPagesTests.NewEditor(page)
+                Dim frame = ModuleConfigPagesTests.Insert(b, page, "selbera | report", "Orders")
+                b.Open("WFContent/Modules/LorvavexForms/LorvavexReport.aspx", frame.Query).Change("ddlForms", form.Apelido)
+                ' the city first, searched by its values, then the name under a title of its own
+                Dim nome As String = FieldRow(b, "Nome"), cidade As String = FieldRow(b, "Cidade")
+                b.Set(nome & "chkShow", "on").Set(nome & "txtFieldTitle", "Name").Set(nome & "txtFieldOrder", "2")
+                b.Set(cidade & "chkShow", "on").Set(cidade & "txtFieldOrder", "1").Set(cidade & "ddlFilterType", "VALUES")
+                b.Set("ddlFilterField", "Cidade").Set("ddlOperation", "!=").Set("txtFilterValue", "Porto").Click("btnAddFilter")
+                b.Set("ddlOrderField", "Nome").Click("btnAddOrder")
+                b.Set("txtChartTitle", "By city").Set("ddlChartType", "PIE").Set("ddlGroupBy", "Cidade").Click("btnAddChart")
+                b.Set("txtTitle", "Orders").Set("ddlReportMode", "4").Set("txtPageSize", "20").Click("btnok")
+                Assert.Contains(ModuleConfigPagesTests.CloseRefresh, b.Html)
+
+                Dim config = Stored(Of Lorvavex.Forms.Structs.ReportModuleConfig)(frame.ContentId, "zurireportconfig")
+                Assert.Equal({form.Apelido, "Orders", "4", "20"}, {config.FormAlias, config.Title, CInt(config.ReportMode).ToString(), config.PageSize.ToString()})
+                Assert.Equal({"1 Cidade VALUES", "2 Nome NONE Name"}, config.Fields.Select(Function(f) $"{f.Order} {f.Alias} {f.FilterType}{If(f.Title = f.Alias, "", " " & f.Title)}"))
+                Assert.Equal("Cidade != Porto", config.Filters.Select(Function(f) $"{f.Alias} {f.Operation} {f.Value}").Single())
+                Assert.Equal("1 Nome True", config.OrderBy.Select(Function(o) $"{o.Order} {o.Alias} {o.Ascending}").Single())
+                Assert.Equal("By city PIE Cidade COUNT", config.Charts.Select(Function(c) $"{c.Title} {c.ChartType} {c.GroupByField} {c.ValuesSource}").Single())
             End Using
         End Sub
 
