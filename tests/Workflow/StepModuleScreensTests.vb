@@ -134,10 +134,14 @@ Namespace Workflow
         <Fact>
         Public Sub ProcedureStepLoadsItsParametersIsTestedAndSaved()
             Dim node = StepNode("9B13B80D-2A64-4266-B023-9A9C48E88C54", "Resumo")
+            ' an item of the process, which the procedure's test run reads
+            Dim userId As Integer = DrataVia.AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id
+            Dim mgr As New Services.Manager(userId, Constantes.InterfaceType.API)
+            mgr.CreateItem(userId, node.ProcessId, 0, 1, "Resumo", 1)
             Dim b = Configure(Admin(), "Modules/Procedure.aspx", node)
             b.Set("lstconnection", "WFFramework").Set("txtprocname", "wfj_ItemResumo").Click("btnloadproc")
             Assert.Contains("ITEMID", b.Text)
-            b.Set("txtpartstvalue", "1").Click("btntestproc")
+            b.Set("txtpartstvalue", mgr.CurrentItem.ExecParams.ItemInfo.ItemProcesso.Item.Id.ToString()).Click("btntestproc")
             b.Set("txtAttachmentAlias", "resumo").Click("btnok")
 
             AssertSaved(b, node)
