@@ -48,10 +48,10 @@ Public Class Classifieds
      Public Overridable Property Price() As Double
 
     ''' <summary>
-    ''' Uses the same key as ClassifiedImage.ClassifiedAd. The cascade is DeleteOrphan here,
-    ''' while Gallery.Items uses Inherit.
+    ''' Uses the same key as ClassifiedImage.ClassifiedAd. The images are saved with the ad and
+    ''' deleted when taken from the list (all-delete-orphan), while Gallery.Items uses Inherit.
     ''' </summary>
-    <DMPOneToMany(GetType(ClassifiedImage), "CLI_CLS_N_ID", DMPCascade.DeleteOrphan, False, True)> _
+    <DMPOneToMany(GetType(ClassifiedImage), "CLI_CLS_N_ID", DMPCascade.AllDeleteOrphans, False, True)> _
      Public Overridable Property Images() As IList(Of ClassifiedImage)
 #End Region
 
