@@ -16,8 +16,10 @@ Namespace Portal
     Public Class ModulePagesTests
         Inherits UsersTest
 
-        Private Const AdminFeature As String = "94FE5D41-99B9-44b1-B4C0-3EFE7205913B"
-        Private Const NewsFeature As String = "48B88648-9379-4986-BFBC-313AE5334C12"
+        ' The modules' GUIDs (ModuleGUID): the feature their licence is asked for, and how the portal finds them.
+        Private Const ClassifiedsModule As String = "5C2DDA58-148B-45D8-90CD-1F75015CC2D8"
+        Private Const EventsModule As String = "22298063-DDCC-42C1-95B3-953B92B85B48"
+        Private Const FeedbackModule As String = "56C0EF18-CE76-4a8d-A17D-88D88C85F7EB"
 
         Private Shared Function Q(ParamArray pairs As Object()) As String
             Dim parts As New List(Of String)
@@ -54,7 +56,7 @@ Namespace Portal
 
         <Fact>
         Public Sub EditoriaEditAddsAndRenamesASectionThatEditoriaLists()
-            Using Licence.Grant(AdminFeature, NewsFeature)
+            Using Licence.Grant(Features.Administration, Features.News)
                 Dim b = AdminScreensTests.NewAdmin()
                 Dim name As String = NewLogin("Section")
                 b.Open("WFAdmin/Modules/CentralNoticias/EditoriaEdit.aspx").Set("txtnome", name).Click("btnok")
@@ -74,7 +76,7 @@ Namespace Portal
 
         <Fact>
         Public Sub NoticiaEditAddsANewsItemOfASectionThatNoticiaLists()
-            Using Licence.Grant(AdminFeature, NewsFeature)
+            Using Licence.Grant(Features.Administration, Features.News)
                 Dim b = AdminScreensTests.NewAdmin()
                 Dim sectionName As String = NewLogin("Section")
                 b.Open("WFAdmin/Modules/CentralNoticias/EditoriaEdit.aspx").Set("txtnome", sectionName).Click("btnok")
@@ -107,7 +109,7 @@ Namespace Portal
 
         <Fact>
         Public Sub PollEditMakesAPollWithItsAnswersThatPollLists()
-            Using Licence.Grant(AdminFeature)
+            Using Licence.Grant(Features.Administration)
                 Dim b = AdminScreensTests.NewAdmin()
                 Dim area = AdminScreensTests.NewArea(b, AdminScreensTests.NewPortal(b))
                 Dim question As String = NewLogin("Lunch at noon? ")
@@ -136,8 +138,8 @@ Namespace Portal
 
         <Fact>
         Public Sub ClassifiedsAddsAnAdWithImagesThatClassifiedsDetailShows()
-            Using Licence.Grant(AdminFeature)
-                Dim content As Integer = NewContent("5C2DDA58-148B-45D8-90CD-1F75015CC2D8")
+            Using Licence.Grant(ClassifiedsModule)
+                Dim content As Integer = NewContent(ClassifiedsModule)
                 Dim b = AdminScreensTests.NewAdmin()
                 ' opened as the module's frame on its portal page opens it
                 b.Open("WFContent/Modules/Classifieds/Classifieds.aspx", Q("ID", content, "PAGEID", 1))
@@ -168,8 +170,8 @@ Namespace Portal
 
         <Fact>
         Public Sub EventSavesAnEventThatItsCalendarLinkDownloads()
-            Using Licence.Grant(AdminFeature)
-                Dim content As Integer = NewContent("22298063-DDCC-42C1-95B3-953B92B85B48")
+            Using Licence.Grant(EventsModule)
+                Dim content As Integer = NewContent(EventsModule)
                 Dim b = AdminScreensTests.NewAdmin()
                 Dim begins As New Date(2031, 6, 20, 18, 30, 0), ends As New Date(2031, 6, 20, 22, 0, 0)
                 b.Open("WFContent/Modules/Events/Event.aspx", Q("ID", content, "PAGEID", 1))
@@ -194,8 +196,8 @@ Namespace Portal
 
         <Fact>
         Public Sub FeedbackAddsAndEditsASubjectOfTheModule()
-            Using Licence.Grant(AdminFeature)
-                Dim content As Integer = NewContent("56C0EF18-CE76-4a8d-A17D-88D88C85F7EB")
+            Using Licence.Grant(FeedbackModule)
+                Dim content As Integer = NewContent(FeedbackModule)
                 Dim b = AdminScreensTests.NewAdmin()
                 b.Open("WFContent/Modules/feedback/Feedback.aspx", Q("ID", content, "PAGEID", 1))
                 b.Set("txtsubject", "Opening hours").Set("txtemail", "desk@example.test").Click("btnok")
@@ -215,9 +217,9 @@ Namespace Portal
 
         <Fact>
         Public Sub TheModulesEditPagesAdmitTheContentsEditorsOnly()
-            Using Licence.Grant(AdminFeature)
+            Using Licence.Grant(EventsModule)
                 ' a content that the site's administrators (-1) edit
-                Dim content As Integer = NewContent("22298063-DDCC-42C1-95B3-953B92B85B48", "-1")
+                Dim content As Integer = NewContent(EventsModule, "-1")
                 Dim login As String = NewLogin("member")
                 CreateUser(login, "Secret#123")
                 Dim member As New Browser(login)
