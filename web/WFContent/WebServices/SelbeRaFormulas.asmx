@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" Class="DrataVia.SelbeRa.Toolbox.Web.UI.SelbeRaFormulas" %>
