@@ -153,6 +153,8 @@ namespace Telerik.Web.UI
             var item = value != null ? Items.FindItemByValue(value) : null;
             if (item != null) { SelectedIndex = item.Index; ViewState["PendingValue"] = null; }
             else if (value != null && value.Length == 0) ClearSelection();
+            // an item its client loaded on demand (from its web service), which the server's items don't hold
+            else if (value != null && EnableLoadOnDemand) ViewState["PendingValue"] = value;
             if (text != null && (AllowCustomText || EnableLoadOnDemand) && text != (SelectedItem?.Text ?? "")) ViewState["Text"] = text;
             return Text != oldText || SelectedValue != oldValue;
         }
