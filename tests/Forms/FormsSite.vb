@@ -42,7 +42,8 @@ Namespace Forms
         ''' time) and its controls written, in a request with the application's paths.
         ''' </summary>
         Protected Shared Function Publish(form As FormularioConfig) As Lorvavex.Forms.Objects.PublishedForm
-            Dim columns = JsonConvert.DeserializeObject(Of List(Of ControlConfig))(form.Configuration).Select(Function(f) f.Apelido & " VARCHAR(255)").ToArray()
+            ' (the key fields that a saved configuration holds are CreateTable's own columns)
+            Dim columns = JsonConvert.DeserializeObject(Of List(Of ControlConfig))(form.Configuration).Where(Function(f) Not (f.IsIdField OrElse f.IsGUIDField OrElse f.IsParentGUIDField OrElse f.IsUserIdField)).Select(Function(f) f.Apelido & " VARCHAR(255)").ToArray()
             CreateTable(form, columns)
             AlvitixPublishTests.UseVbnc()
             HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest("default.aspx", "", New IO.StringWriter()))
