@@ -33,6 +33,8 @@ Public Module NodeLink
             ' Saves the EventId that CreateEvent set. An Etapa-to-Decisao link creates no
             ' event, so its EventId stays as it was.
             DBContext.UpdateItem(item)
+            ' The origin port's cached reads (item and lists) carry its links: they are read again.
+            DBContext.ClearItemCache(GetType(Objects.NodePort), item.OriginPortId.ToString())
             Return k
         End If
     End Function
@@ -62,6 +64,7 @@ Public Module NodeLink
             Dim item = DBContext.GetItem(Of Objects.NodeLink)(id)
             If Not item Is Nothing Then
                 DBContext.DeleteItem(item)
+                DBContext.ClearItemCache(GetType(Objects.NodePort), item.OriginPortId.ToString())
                 ' Runs after the delete so the removed link no longer counts as a connection.
                 ' Each end is checked on its own, since the two sides may now be separate
                 ' groups.

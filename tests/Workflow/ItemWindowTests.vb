@@ -1,0 +1,86 @@
+Imports System.Web
+Imports DrataVia.WFWorkflow.Objects
+Imports Newtonsoft.Json.Linq
+Imports Enc = DrataVia.Library.Encryption
+Imports Services = DrataVia.WFWorkflow.Services
+Imports Xunit
+
+Namespace Workflow
+
+    ''' <summary>
+    ''' The process designer (ProcessoDesign.aspx and the services its script calls) and the item's window
+    ''' (LorvavexItem.aspx), behind the workflow runtime's licence by the test's own call: a process drawn in the
+    ''' designer, its item started, its first step's screen filled, decided, and its tabs.
+    ''' </summary>
+    Public Class ItemWindowTests
+        Inherits UsersTest
+        Implements IDisposable
+
+        Private Const Runtime As String = "9F44E6EE-87D0-420f-BDE5-F66F345AE2D3"
+        Private Const Administration As String = "94FE5D41-99B9-44b1-B4C0-3EFE7205913B"
+        Private Const Texto As String = "368BE043-E052-4e8e-A6A8-1B242960EEC8"
+        Private ReadOnly processes As New List(Of Integer)
+
+        ''' <summary>The files the item's window kept for the test's processes (their folders under the area's data) go.</summary>
+        Private Sub RemoveProcessFiles() Implements IDisposable.Dispose
+            For Each id In processes
+                For Each folder In IO.Directory.GetDirectories(IO.Path.Combine(SiteHost.WebFolder, "WFContent"), "*_" & id.ToString("000"), IO.SearchOption.AllDirectories)
+                    IO.Directory.Delete(folder, True)
+                Next
+            Next
+            Dispose()
+        End Sub
+
+        ''' <summary>A new process saved by the designer's service; its code.</summary>
+        Private Function NewProcess(designer As Browser) As String
+            Dim code As String = JObject.Parse(designer.Service("LorvavexServices/Process", JObject.FromObject(New With {
+                .Name = NewLogin("Pedidos"), .AreaId = Enc.EncNumber(1), .IsActive = False}).ToString())).Value(Of String)("Id")
+            processes.Add(Enc.DecNumber(code))
+            Return code
+        End Function
+
+        ''' <summary>A node added as the designer's script adds it: an input but at the start, an output but at the end or where the module's exits give the outputs.</summary>
+        Private Shared Function Draw(designer As Browser, code As String, moduleGuid As String, title As String) As JObject
+            Dim ports As New List(Of Object)
+            If moduleGuid <> Constantes.ClassIds.Inicio Then ports.Add(New With {.IsInputPort = True, .Title = "in"})
+            If moduleGuid <> Constantes.ClassIds.Fim AndAlso moduleGuid <> Texto Then ports.Add(New With {.IsInputPort = False, .Title = "out"})
+            Return JObject.Parse(designer.Service("LorvavexServices/Node/" & code, JObject.FromObject(New With {.ModuleGuid = moduleGuid, .Title = title, .X = 40, .Y = 40, .Ports = ports}).ToString()))
+        End Function
+
+        Private Shared Function PortOf(node As JObject, input As Boolean) As Integer
+            Return node("Ports").Children().First(Function(p) p.Value(Of Boolean)("IsInputPort") = input).Value(Of Integer)("Id")
+        End Function
+
+        Private Shared Function Link(designer As Browser, code As String, origin As JObject, destination As JObject) As Integer
+            Return JObject.Parse(designer.Service("LorvavexServices/Link/" & code, JObject.FromObject(New With {
+                .OriginPortId = PortOf(origin, False), .DestinationPortId = PortOf(destination, True)}).ToString())).Value(Of Integer)("Id")
+        End Function
+
+        ''' <summary>The links the designer draws, as it reads them back with the process: each output port's links.</summary>
+        Private Shared Function DrawnLinks(designer As Browser, code As String) As Integer()
+            Return JObject.Parse(designer.Service("LorvavexServices/Process/" & code))("Items").Children().
+                SelectMany(Function(n) n("Ports").Children()).SelectMany(Function(p) p("Links").Children()).Select(Function(l) l.Value(Of Integer)("Id")).ToArray()
+        End Function
+
+        <Fact>
+        Public Sub TheDesignerReadsALinkBackAsItIsDrawnAndRemovesIt()
+            Dim designer = Portal.AdminScreensTests.NewAdmin()
+            designer.Open("WFAdmin/WFWorkflow/ProcessoDesign.aspx", "AREAID=" & HttpUtility.UrlEncode(Enc.EncNumber(1)))
+            ' the question a user is asked before the process's activation is changed says so
+            Assert.Contains("processActivationMessage: ""Do you want to change the activation of the process?""", designer.Html)
+
+            Dim code As String = NewProcess(designer)
+            Dim start = Draw(designer, code, Constantes.ClassIds.Inicio, "Início")
+            Dim request = Draw(designer, code, Constantes.ClassIds.Etapa, "Pedido")
+            ' the page reads the process again after each change, before and after the link
+            Assert.Empty(DrawnLinks(designer, code))
+            Dim linkId As Integer = Link(designer, code, start, request)
+            Assert.Equal({linkId}, DrawnLinks(designer, code))
+
+            designer.Service("LorvavexServices/RemoveLink/" & code, JObject.FromObject(New With {.id = linkId}).ToString())
+            Assert.Empty(DrawnLinks(designer, code))
+        End Sub
+
+    End Class
+
+End Namespace
