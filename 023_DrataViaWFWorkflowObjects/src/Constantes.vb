@@ -25,7 +25,8 @@ Public Module Constantes
         ' Nomes usados pela interface (064).
         Vinculada = VinculadaExecutor
         Vinculada_Usuario = VinculadaExecutor
-        AutomaticExecution = Normal
+        ' Um tipo próprio: a janela do item executa a etapa em vez de mostrar suas decisões.
+        AutomaticExecution = 6
     End Enum
 
     Public Enum TipoInclusao As Short '(short (int16)

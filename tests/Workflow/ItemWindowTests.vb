@@ -81,6 +81,73 @@ Namespace Workflow
             Assert.Empty(DrawnLinks(designer, code))
         End Sub
 
+        <Fact>
+        Public Sub AnItemOfADesignedProcessIsFilledDecidedAndMovesOnAndItsTabsShowItsHistoryAndAttachments()
+            Using Licence.Grant(Runtime, Administration)
+                ' the process, drawn by an administrator: its start, a message step, the request step with its decision
+                ' and the approval step
+                Dim adminLogin As String = Nothing
+                Dim designer = Portal.AdminScreensTests.NewAdmin(login:=adminLogin)
+                Dim code As String = NewProcess(designer)
+                Dim nodes = {Draw(designer, code, Constantes.ClassIds.Inicio, "Início"), Draw(designer, code, Texto, "Aviso"),
+                             Draw(designer, code, Constantes.ClassIds.Etapa, "Pedido"), Draw(designer, code, Constantes.ClassIds.Decisao, "Aprovar"),
+                             Draw(designer, code, Constantes.ClassIds.Etapa, "Aprovação")}
+                For i As Integer = 0 To nodes.Length - 2
+                    Link(designer, code, nodes(i), nodes(i + 1))
+                Next
+                ' the message step's text, in its settings dialog as the designer opens it
+                Dim aviso = nodes(1)
+                Dim dialog = New Browser(adminLogin).Open("WFAdmin/WFWorkflow/Modules/Texto.aspx", String.Format("ITEMID={0}&PARTID={1}&PROCID={2}",
+                    HttpUtility.UrlEncode(Enc.EncNumber(aviso.Value(Of Integer)("ActivityId"))), HttpUtility.UrlEncode(Enc.EncNumber(aviso.Value(Of Integer)("Id"))),
+                    HttpUtility.UrlEncode(Enc.EncNumber(aviso.Value(Of Integer)("ProcessId")))))
+                dialog.Set("HTMLContent", Uri.EscapeDataString("<p>Pedido %%WFLParams.ItemProcesso.Item.Nome%% recebido</p>")).Click("btnok")
+                Assert.Contains("CloseAndRefresh(", dialog.Html)
+                ' activated, with attachments allowed in its steps (a setting of the process)
+                Dim drawn = JObject.Parse(designer.Service("LorvavexServices/Process/" & code))
+                For Each readOnlyPart In {"Items", "Priorities", "DateCreated", "DateChanged"}
+                    drawn.Remove(readOnlyPart)
+                Next
+                drawn("IsActive") = True
+                drawn("IsActiveButtonClick") = True
+                drawn("AllowStageAttachments") = True
+                designer.Service("LorvavexServices/Process", drawn.ToString())
+
+                ' a user of the site starts an item (the start is open to all) and reads the message step's screen
+                Dim requesterLogin As String = NewLogin("req")
+                CreateUser(requesterLogin, "Secret#123")
+                Dim requester As New Browser(requesterLogin)
+                requester.Open("WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexItem.aspx", "PROCESSOID=" & HttpUtility.UrlEncode(code))
+                Dim itemName As String = System.Text.RegularExpressions.Regex.Match(requester.Text, "Pedido (\S+) recebido").Groups(1).Value
+                Assert.StartsWith("Pedidos", itemName)
+                requester.Click("btnok")
+                Assert.EndsWith("/site/Home/home.ashx", requester.Answer.Location)
+
+                ' the item stands at the request step, whose access the program gives the administrators
+                Dim proc = Services.Processo.GetInfo(Enc.DecNumber(code))
+                Dim stepOf = Function(name As String) Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = name).Id
+                Dim stepItem = Services.ItemProcesso.EtapaItem.List(-1, stepOf("Pedido"), True).Single()
+                Dim approver As New Browser(adminLogin)
+                approver.Open("WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexItem.aspx", "ETAPAITEMID=" & HttpUtility.UrlEncode(Enc.EncNumber(stepItem.Id)))
+                Assert.Contains(itemName, approver.Text)
+
+                ' its history: the message step and the request step
+                approver.PostBack("rptTabs$ctl02$tabLink")
+                Assert.Contains("Aviso", approver.Text)
+                Assert.Contains("Started step Pedido", approver.Text)
+                ' its attachments: a file added on the tab is listed
+                approver.PostBack("rptTabs$ctl03$tabLink").Click("lnkArquivos")
+                approver.Set("txtdescricao", "Orçamento").Upload("uplArquivo", "orcamento.txt", System.Text.Encoding.UTF8.GetBytes("100,00")).Click("btnok")
+                Assert.Contains("orcamento Orçamento", approver.Text)
+
+                ' decided: the item moves on to the approval step
+                approver.PostBack("rptTabs$ctl00$tabLink").Click("btndecisao")
+                Assert.EndsWith("/site/Home/home.ashx", approver.Answer.Location)
+                DrataVia.Library.CacheManagement.ClearAllCache()
+                Assert.Single(Services.ItemProcesso.EtapaItem.List(stepItem.ItemProcessoId, stepOf("Aprovação"), True))
+                Assert.Empty(Services.ItemProcesso.EtapaItem.List(stepItem.ItemProcessoId, stepOf("Pedido"), True))
+            End Using
+        End Sub
+
     End Class
 
 End Namespace

@@ -24,7 +24,7 @@ Public Class AttachmentColumn
                           GetType(AttachmentColumn).Assembly.EscapedCodeBase _
                          ).LocalPath)
 
-                    catalog.Catalogs.Add(New DirectoryCatalog(dllLocation))
+                    catalog.Catalogs.Add(DrataVia.Library.MEFHelper.BinCatalog(dllLocation))
 
                     Dim Providers As New CompositionContainer(catalog)
                     ' Parts are composed into Columns before the catalog is disposed at End Using.

@@ -164,7 +164,8 @@
         if (!m) return alert(text('chooseActivity'));
         var guid = m.Guid.toLowerCase(), p = [];
         if (guid != START) p.push({ IsInputPort: true, Title: 'in' });
-        if (guid != END) p.push({ IsInputPort: false, Title: 'out' });
+        // a module with exits (OutputPortType) gets their ports from the service, one an exit
+        if (guid != END && !m.OutputPortType) p.push({ IsInputPort: false, Title: 'out' });
         saveNode({ ModuleGuid: m.Guid, Title: $('wfdTitle').value || m.Title, X: 30 + 30 * nodes.length, Y: 30 + 30 * nodes.length, Ports: p });
         $('wfdTitle').value = '';
     }

@@ -7,6 +7,7 @@ function CloseWindow() { if (window.opener && !window.opener.closed) { try { win
 function ShowAttachment(url, mode) { if (url) window.open(url, 'Attachment'); }
 </script>
 <form id="form1" runat="server">
+<asp:ScriptManager ID="ScriptManager1" runat="server" />
 <asp:Literal ID="codigolbl" runat="server" />
 <asp:Literal ID="itemidinfo" runat="server" />
 <asp:Literal ID="etapalbl" runat="server" />
