@@ -166,7 +166,7 @@
         if (guid != START) p.push({ IsInputPort: true, Title: 'in' });
         // a module with exits (OutputPortType) gets their ports from the service, one an exit
         if (guid != END && !m.OutputPortType) p.push({ IsInputPort: false, Title: 'out' });
-        saveNode({ ModuleGuid: m.Guid, Title: $('wfdTitle').value || m.Title, X: 30 + 30 * nodes.length, Y: 30 + 30 * nodes.length, Ports: p });
+        saveNode({ ModuleGuid: m.Guid, Title: $('wfdTitle').value || m.Title, X: 30 + 160 * (nodes.length % 6), Y: 30 + 100 * Math.floor(nodes.length / 6), Ports: p });
         $('wfdTitle').value = '';
     }
 
