@@ -16,8 +16,6 @@ Namespace Workflow
         Inherits UsersTest
         Implements IDisposable
 
-        Private Const Runtime As String = "9F44E6EE-87D0-420f-BDE5-F66F345AE2D3"
-        Private Const Administration As String = "94FE5D41-99B9-44b1-B4C0-3EFE7205913B"
         Private Const Texto As String = "368BE043-E052-4e8e-A6A8-1B242960EEC8"
         Private ReadOnly processes As New List(Of Integer)
 
@@ -83,7 +81,7 @@ Namespace Workflow
 
         <Fact>
         Public Sub AnItemOfADesignedProcessIsFilledDecidedAndMovesOnAndItsTabsShowItsHistoryAndAttachments()
-            Using Licence.Grant(Runtime, Administration)
+            Using Licence.Grant(Features.Workflow, Features.Administration)
                 ' the process, drawn by an administrator: its start, a message step, the request step with its decision
                 ' and the approval step
                 Dim adminLogin As String = Nothing

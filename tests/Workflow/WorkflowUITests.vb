@@ -112,8 +112,9 @@ Namespace Workflow
 
         <Fact>
         Public Sub ANodesSettingsDialogSavesItsSettingsAndHasTheDesignerReadTheNodeAgain()
-            Dim login As String = NewLogin("wfc")
-            CreateUser(login, "Secret#123")
+            ' the dialog is a page of the administration: an administrator of the site, behind its licence
+            Licensed(Features.Administration)
+            Dim login As String = NewAdministrator("wfc")
             ' a process drawn in the designer with an activity that closes the item
             Dim designer As New Browser(login)
             Dim code As String = Json(designer.Service("LorvavexServices/Process", Newtonsoft.Json.Linq.JObject.FromObject(New With {
@@ -138,9 +139,9 @@ Namespace Workflow
         End Sub
 
         <Fact>
-        Public Sub TheProcessListShowsTheChosenAreasProcessesBehindItsRefusal()
-            Dim login As String = NewLogin("wfl")
-            CreateUser(login, "Secret#123")
+        Public Sub TheProcessListShowsTheChosenAreasProcessesBehindItsLicence()
+            Licensed(Features.Administration, Features.SubPortals, Features.Processes)
+            Dim login As String = NewAdministrator("wfl")
             ' a new portal (SubPortalEdit), whose root area holds a process
             Dim b As New Browser(login)
             Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
@@ -150,8 +151,6 @@ Namespace Workflow
             Dim other As WFO.Processo = NewProcess()
 
             b.Open("WFAdmin/WFWorkflow/Processos.aspx")
-            ' the list asks the designer's licence first: the refusal is answered, and the list runs on behind it
-            Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
             ' the portal chosen: its (only) area's processes
             b.Change("ddlPortal", subPortal.Id.ToString())
             Assert.Contains(proc.Nome, b.Text)
