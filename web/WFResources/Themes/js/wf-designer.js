@@ -164,7 +164,7 @@
         if (!m) return alert(text('chooseActivity'));
         var guid = m.Guid.toLowerCase(), p = [];
         if (guid != START) p.push({ IsInputPort: true, Title: 'in' });
-        // a module with exits (OutputPortType) gets their ports from the service, one an exit
+        // a module with exits (OutputPortType) has an output port for each exit, which the service makes
         if (guid != END && !m.OutputPortType) p.push({ IsInputPort: false, Title: 'out' });
         saveNode({ ModuleGuid: m.Guid, Title: $('wfdTitle').value || m.Title, X: 30 + 160 * (nodes.length % 6), Y: 30 + 100 * Math.floor(nodes.length / 6), Ports: p });
         $('wfdTitle').value = '';
