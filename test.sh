@@ -11,6 +11,9 @@ export MONO_MANAGED_WATCHER=disabled
 # The screen tries host web/ as an ASP.NET application in a domain of its own, which finds the tests' host class here.
 export MONO_PATH="$PWD/tests/host"
 rm -f ${TMPDIR:-/tmp}/drataVia-tests.xml ${TMPDIR:-/tmp}/drataVia-tests.out
+# ASP.NET's compiled pages and copies of web/bin from an earlier run: with the file watchers off, nothing tells
+# Mono that the build changed them
+rm -rf "${TMPDIR:-/tmp}/$(id -un)-temp-aspnet-0"
 # TeamCity progress lines as well as the XML: Mono sometimes aborts while unloading the tests' domain after
 # every test has run, before the runner writes its XML; the count is then read from the progress lines.
 mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Tests.dll -noshadow -parallel none "$@" -teamcity -xml ${TMPDIR:-/tmp}/drataVia-tests.xml | tee ${TMPDIR:-/tmp}/drataVia-tests.out

@@ -108,8 +108,18 @@ Public Class SiteHost
 
     Private Sub Start()
         Dim request As New SiteRequest("maintenance.htm", "", Nothing, New StringWriter())
-        HttpRuntime.ProcessRequest(request)
+        OnAThreadOfItsOwn(Sub() HttpRuntime.ProcessRequest(request))
         request.Done.WaitOne(TimeSpan.FromMinutes(2))
+    End Sub
+
+    ''' <summary>
+    ''' Runs a request through Mono's pipeline on a thread of its own, which ends with it: the pipeline's timer of the
+    ''' request aborts the thread that ran it once the request's time is up, and the tests run on the runner's thread.
+    ''' </summary>
+    Public Shared Sub OnAThreadOfItsOwn(run As Action)
+        Dim runner As New Threading.Thread(Sub() run()) With {.IsBackground = True}
+        runner.Start()
+        runner.Join()
     End Sub
 
     ''' <summary>

@@ -100,7 +100,7 @@ Public Class AccessControlHandlerTests
         SiteModule.UserName = userName
         Dim output As New StringWriter()
         Dim request As New PickerRequest(pathInfo, "{""context"":{""NumberOfItems"":0,""Text"":""" & text & """}}", output)
-        HttpRuntime.ProcessRequest(request)
+        SiteHost.OnAThreadOfItsOwn(Sub() HttpRuntime.ProcessRequest(request))
         Assert.True(request.Done.WaitOne(30000))
         Return output.ToString()
     End Function
