@@ -6,7 +6,7 @@
 <head runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManager>
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManager>
 <vrc:PageBanner ID="WFPageBanner" runat="server" />
 <img id="imagelogo" runat="server" />
 <img id="imagelogo2" runat="server" />

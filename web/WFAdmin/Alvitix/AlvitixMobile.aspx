@@ -3,7 +3,7 @@
 <%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
-<asp:ScriptManagerProxy runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManagerProxy>
+<asp:ScriptManagerProxy runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManagerProxy>
 <asp:Label ID="lblarea" runat="server" />
 <uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
 <asp:Button ID="btnbuscar" runat="server" />

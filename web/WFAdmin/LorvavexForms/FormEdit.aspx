@@ -6,7 +6,7 @@
 <head runat="server"><title></title><uc:TagHeadAdmin ID="TagHeadAdmin" runat="server" /></head>
 <body>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManager>
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManager>
 <asp:Literal ID="ltTitle" runat="server" />
 <uc:FormSettings ID="FormSettings" runat="server" />
 </form>

@@ -3,7 +3,7 @@
 <%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
-<asp:ScriptManagerProxy runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManagerProxy>
+<asp:ScriptManagerProxy runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManagerProxy>
 <script type="text/javascript">
 function FormsListAction(action) {
     var area = document.getElementById('<%= SelectedAreaId.ClientID %>').value, form = MySelectedItem;

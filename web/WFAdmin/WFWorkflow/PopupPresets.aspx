@@ -4,7 +4,7 @@
 <html>
 <head runat="server"></head>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
 <script type="text/javascript">function ShowNewForm() { window.radopen("PopupPreset.aspx", "EditDialog"); }</script>
 <asp:HyperLink ID="lnkadd" runat="server" />
 <asp:HyperLink ID="lnkedit" runat="server" />

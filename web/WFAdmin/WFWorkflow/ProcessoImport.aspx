@@ -4,7 +4,7 @@
 <html>
 <head runat="server"></head>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
 <asp:Panel ID="pnlStart" runat="server">
 <asp:Label ID="lblareadest" runat="server" />
 <asp:Label ID="lblupload" runat="server" />

@@ -2,7 +2,7 @@
 <html>
 <head runat="server"></head>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
 <asp:UpdatePanel ID="updRestore" runat="server" />
 <asp:Panel ID="pnlStart" runat="server">
 <div id="pointsel" runat="server">

@@ -5,7 +5,7 @@
 <html>
 <head runat="server"></head>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
 <asp:HyperLink ID="lnkadd" runat="server" />
 <asp:HyperLink ID="lnkpreview" runat="server" />
 <asp:HyperLink ID="lnkdelete" runat="server" />

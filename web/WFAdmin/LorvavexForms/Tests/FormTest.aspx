@@ -6,7 +6,7 @@
 <head runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/wf-admin.js" /><asp:ScriptReference Path="~/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManager>
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /><asp:ScriptReference Path="/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManager>
 <uc:FormTestConfig ID="FormTestConfig" runat="server" />
 <asp:Literal ID="lblTitle" runat="server" />
 <asp:PlaceHolder ID="phPendencies" runat="server">

@@ -7,7 +7,7 @@
 <head runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
-<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
+<asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
 <asp:Label ID="lblModuleName" runat="server" />
 <telerik:RadTabStrip ID="tsConfig" runat="server" MultiPageID="mpConfig" SelectedIndex="0"><Tabs><telerik:RadTab ID="tbForm" runat="server" /><telerik:RadTab ID="tbFiller" runat="server" /><telerik:RadTab ID="tbMessage" runat="server" /></Tabs></telerik:RadTabStrip>
 <telerik:RadMultiPage ID="mpConfig" runat="server" SelectedIndex="0">
