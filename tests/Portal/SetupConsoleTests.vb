@@ -163,6 +163,7 @@ Namespace Portal
             Assert.Contains("Mensagens atualizadas com sucesso para 'es'", text)
             Assert.Contains("<globalization culture=""es-ES"" uiCulture=""es-ES"" />", File.ReadAllText(Path.Combine(copy, "web.config")))
             Assert.Equal("Con título", Scalar("SELECT CNT_C_TITLE FROM dratavia_setuptest.WPCNT_CONTAINER WHERE CNT_C_FILENAME = 'titled.ascx'"))
+            Assert.Equal("Usuarios", Scalar("SELECT MEI_C_NAME FROM dratavia_setuptest.WFMEI_MENUITEM WHERE MEI_C_URL = '/WFAdmin/Registration/Users.aspx'"))
         End Sub
 
     End Class

@@ -22,3 +22,43 @@ UPDATE WPPAG_PAGE g LEFT JOIN WPCTT_CONTENT c ON c.CTT_N_PAG_N_ID = g.PAG_N_ID L
 UPDATE WPPAG_PAGE g LEFT JOIN WPCTT_CONTENT c ON c.CTT_N_PAG_N_ID = g.PAG_N_ID LEFT JOIN WPCCF_CONTENT_CONFIG f ON f.CCF_N_CTT_N_ID = c.CTT_N_ID
     SET g.PAG_C_TITLE = 'Demo', f.CCF_C_TITLE = 'Demo' WHERE g.PAG_N_ARE_N_ID = 1 AND g.PAG_C_ALIAS = 'demonstracao';
 GO
+-- The administration's menu (emptycontent.sql): its items' names, in the menu's language.
+UPDATE WFMEN_MENU SET MEN_C_LANGUAGES = 'en' WHERE MEN_C_ALIAS = 'admin';
+UPDATE WFMEI_MENUITEM i JOIN WFMEN_MENU m ON m.MEN_N_ID = i.MEI_N_MEN_N_ID AND m.MEN_C_ALIAS = 'admin' JOIN (
+    SELECT '001' AS HIERARCHY, 'Registration' AS NAME
+    UNION ALL SELECT '001001', 'Users'
+    UNION ALL SELECT '001002', 'Groups'
+    UNION ALL SELECT '001003', 'Profiles'
+    UNION ALL SELECT '001004', 'Locations'
+    UNION ALL SELECT '001005', 'Subportals'
+    UNION ALL SELECT '001006', 'Areas'
+    UNION ALL SELECT '002', 'Portal'
+    UNION ALL SELECT '002001', 'Pages'
+    UNION ALL SELECT '002002', 'Header and footer'
+    UNION ALL SELECT '002003', 'Theme'
+    UNION ALL SELECT '002004', 'Menus'
+    UNION ALL SELECT '002005', 'Settings'
+    UNION ALL SELECT '003', 'Modules'
+    UNION ALL SELECT '003001', 'Sections'
+    UNION ALL SELECT '003002', 'News'
+    UNION ALL SELECT '003003', 'Polls'
+    UNION ALL SELECT '003004', 'Galleries'
+    UNION ALL SELECT '004', 'Workflow'
+    UNION ALL SELECT '004001', 'Processes'
+    UNION ALL SELECT '004002', 'Default process'
+    UNION ALL SELECT '004003', 'SLA levels'
+    UNION ALL SELECT '004004', 'Priorities'
+    UNION ALL SELECT '004005', 'Holidays'
+    UNION ALL SELECT '004006', 'Markers'
+    UNION ALL SELECT '004007', 'Windows'
+    UNION ALL SELECT '005', 'Forms'
+    UNION ALL SELECT '005001', 'Forms'
+    UNION ALL SELECT '005002', 'Forms (SelbeRa)'
+    UNION ALL SELECT '005003', 'Mobile forms'
+    UNION ALL SELECT '006', 'Reports'
+    UNION ALL SELECT '006001', 'Errors'
+    UNION ALL SELECT '006002', 'Messages'
+    UNION ALL SELECT '006003', 'RSS'
+) t ON t.HIERARCHY = i.MEI_C_HIERARCHY
+    SET i.MEI_C_NAME = t.NAME, i.MEI_C_LANGUAGE = 'en';
+GO
