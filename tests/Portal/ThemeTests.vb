@@ -1,4 +1,5 @@
 Imports System.Net
+Imports System.Text.RegularExpressions
 Imports DrataVia.WFWorkflow.Objects
 Imports Xunit
 Imports MobileConfigService = DrataVia.WFWorkflow.Services.MobileConfig
@@ -34,25 +35,31 @@ Namespace Portal
         End Function
 
         <Fact>
-        Public Sub ThemeSettingsSavesTheCustomThemeThatTheStylesServe()
+        Public Sub ThemeSettingsColourShowsInTheStylesThatAPortalPageLinks()
             ' a second application over the site's files (through a link, so that it compiles apart): the styles stay
             ' cached until their files change, which this host's file watchers (switched off) don't tell, and the other
             ' tests serve them first
             Dim link As String = IO.Path.Combine(IO.Path.GetTempPath(), "theme-site")
             Process.Start("ln", "-sfn """ & IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web")) & """ """ & link & """").WaitForExit()
             Dim site As SiteHost = SiteHost.Over(link)
-            Dim b As Browser = New Browser(NewLoginWithPassword(), site).Open("WFAdmin/Pages/ThemeSettings.aspx")
-            ' the administration master's licence refusal, recorded; the page runs on behind it
-            Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
-            ' the custom theme, compiled from public.less with the portal's colour, is offered
-            Assert.Contains("<option value=""custom.min.css"" style=""background-color:#12364A"">Custom</option>", b.Html)
-            Try
-                b.Set("lstthemes", "custom.min.css").Set("cpkcustomtheme", "#A1B2C3").Click("btnok")
-                Assert.Contains(" class=""success""", b.Html)
-                Assert.Contains(".theme-bg{background-color:#A1B2C3}", FetchText("theme/styles", NewLoginWithPassword(), site))
-            Finally
-                b.Set("lstthemes", "").Set("cpkcustomtheme", "#12364A").Click("btnok")
-            End Try
+            Dim login As String = Nothing
+            AdminScreensTests.NewAdmin(login:=login)
+            Using Licence.GrantOn({site}, "94FE5D41-99B9-44b1-B4C0-3EFE7205913B")
+                Dim b As Browser = New Browser(login, site).Open("WFAdmin/Pages/ThemeSettings.aspx")
+                ' the custom theme, compiled from public.less with the portal's colour, is offered
+                Assert.Contains("<option value=""custom.min.css"" style=""background-color:#12364A"">Custom</option>", b.Html)
+                Try
+                    b.Set("lstthemes", "custom.min.css").Set("cpkcustomtheme", "#A1B2C3").Click("btnok")
+                    Assert.Contains(" class=""success""", b.Html)
+                    ' a portal page links the theme's styles, which carry the colour
+                    Dim page As String = New Browser(login, site).Open("site/Home/home.ashx").Html
+                    Dim linked = Regex.Matches(page, "<link rel=""stylesheet"" type=""text/css"" href=""/([^""]+)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+                    Assert.Contains("theme/styles", linked)
+                    Assert.Contains(".theme-bg{background-color:#A1B2C3}", String.Concat(linked.Select(Function(href) FetchText(href, login, site))))
+                Finally
+                    b.Set("lstthemes", "").Set("cpkcustomtheme", "#12364A").Click("btnok")
+                End Try
+            End Using
         End Sub
 
         <Fact>

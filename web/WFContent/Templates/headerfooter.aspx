@@ -2,7 +2,7 @@
 <%@ Register TagPrefix="WFC" Namespace="DrataVia.ValdaRex.Controls.Content" Assembly="DrataVia.ValdaRex.Controls" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"></head>
+<head runat="server"><link rel="stylesheet" type="text/css" href="/theme/styles" /><script type="text/javascript" src="/theme/html5"></script><script type="text/javascript" src="/theme/scripts"></script></head>
 <body>
 <form runat="server">
 <asp:ScriptManager ID="ScriptManager1" runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>

@@ -4,22 +4,20 @@
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"></head>
+<head runat="server"><link rel="stylesheet" type="text/css" href="/theme/styles" /><script type="text/javascript" src="/theme/html5"></script><script type="text/javascript" src="/theme/scripts"></script></head>
 <body>
 <form runat="server">
 <asp:ScriptManager ID="ScriptManager1" runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
 <WFC:Manager ID="WFManager" runat="server" />
 <uc:Tutorial ID="Tutorial" runat="server" />
-<div id="registrationmodal" runat="server"></div>
-<asp:UpdatePanel ID="pnlRegistration" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<WFC:Registration ID="WFRegistration" runat="server" />
+<div id="registrationmodal" runat="server" class="modal"><asp:UpdatePanel ID="pnlRegistration" runat="server"><ContentTemplate><WFC:Registration ID="WFRegistration" runat="server" /></ContentTemplate></asp:UpdatePanel></div>
 <WFC:PageBanner ID="WFPageBanner" runat="server" />
 <img id="imagelogo" runat="server" />
 <img id="imagelogo2" runat="server" />
 <asp:PlaceHolder ID="phUserInfo" runat="server" />
 <img id="imgUser" runat="server" />
 <asp:Label ID="nomedapessoalabel" runat="server" />
-<asp:Label ID="meudadosbutton" runat="server" />
+<a href="javascript:modalController.openModal('registrationmodal')"><asp:Label ID="meudadosbutton" runat="server" /></a>
 <asp:Label ID="logoffbutton" runat="server" />
 <asp:Label ID="portalbuttonlabel" runat="server" />
 <asp:Label ID="studiobuttonlabel" runat="server" />

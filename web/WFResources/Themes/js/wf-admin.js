@@ -57,3 +57,10 @@ function CloseAndRefresh(partId, objectType, processId) {
     if (designer && designer.Lorvavex && designer.Lorvavex.refresh) designer.Lorvavex.refresh(partId, objectType, processId);
     if (dialog) dialog.close(); else window.close();
 }
+
+// The page's modals, which the page renders closed (a div of class modal, e.g. the portal template's "My data",
+// registrationmodal): opened and closed by their id (the template's code closes registrationmodal once saved).
+var modalController = {
+    openModal: function (id) { document.getElementById(id).classList.add('open'); },
+    closeModal: function (id) { document.getElementById(id).classList.remove('open'); }
+};

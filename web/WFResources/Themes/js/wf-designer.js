@@ -215,6 +215,8 @@
     }
 
     function start() {
+        // the theme's script bundle (/theme/scripts) brings this file to every page: it starts where the designer stands
+        if (!$('wfdAdd')) return;
         $('wfdAdd').textContent = text('addActivity');
         $('wfdLink').textContent = text('links');
         $('wfdSave').onclick = function () { save(false); };
