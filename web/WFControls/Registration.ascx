@@ -10,7 +10,7 @@
 <asp:Label ID="lblemail" runat="server" />
 <asp:TextBox ID="txtemail" runat="server" />
 <asp:RequiredFieldValidator ID="reqemail" runat="server" ControlToValidate="txtemail" />
-<asp:RegularExpressionValidator ID="vlemail" runat="server" ControlToValidate="txtemail" />
+<asp:RegularExpressionValidator ID="vlemail" runat="server" ControlToValidate="txtemail" ValidationExpression="[^@\s]+@[^@\s]+" />
 <asp:PlaceHolder ID="phcompany" runat="server" />
 <asp:Label ID="lblcompany" runat="server" />
 <asp:TextBox ID="txtcompany" runat="server" />
