@@ -42,9 +42,8 @@ Namespace Portal
             Dim link As String = IO.Path.Combine(IO.Path.GetTempPath(), "theme-site")
             Process.Start("ln", "-sfn """ & IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web")) & """ """ & link & """").WaitForExit()
             Dim site As SiteHost = SiteHost.Over(link)
-            Dim login As String = Nothing
-            AdminScreensTests.NewAdmin(login:=login)
-            Using Licence.GrantOn({site}, "94FE5D41-99B9-44b1-B4C0-3EFE7205913B")
+            Dim login As String = NewAdministrator("thm")
+            Using Licence.GrantOn({site}, Features.Administration)
                 Dim b As Browser = New Browser(login, site).Open("WFAdmin/Pages/ThemeSettings.aspx")
                 ' the custom theme, compiled from public.less with the portal's colour, is offered
                 Assert.Contains("<option value=""custom.min.css"" style=""background-color:#12364A"">Custom</option>", b.Html)
