@@ -141,6 +141,12 @@ Public Class SiteHost
         Licence.HandIn(features)
     End Sub
 
+    ''' <summary>The licence the site's manager holds, for a failure's message: its status, its features and the copies of its assembly.</summary>
+    Public Function LicenceState() As String
+        Dim info = SELVILOR.License.Manager.GetLicenseInfo()
+        Return $"licence {info.Status}, {If(info.Features Is Nothing, 0, info.Features.Count)} features, {AppDomain.CurrentDomain.GetAssemblies().Count(Function(a) a.GetName().Name = GetType(SELVILOR.License.Manager).Assembly.GetName().Name)} copies"
+    End Function
+
     ''' <summary>The site's licence manager forgets the licence handed in.</summary>
     Public Sub ResetLicence()
         SELVILOR.License.Manager.ResetLicense()
@@ -471,7 +477,7 @@ Public Class Browser
 
     ''' <summary>What the page answered, for a failure's message: a redirect's target.</summary>
     Private Function Answered() As String
-        Return If(Answer.Location Is Nothing, "", " (redirected to " & Answer.Location & ")")
+        Return If(Answer.Location Is Nothing, "", " (redirected to " & Answer.Location & "; the site's " & If(site, SiteHost.Current).LicenceState() & ")")
     End Function
 
     Private Function FieldName(id As String) As String
