@@ -206,7 +206,7 @@ Public Class Atividade
     ''' <summary>
     ''' Lista de anexos
     ''' </summary>
-    <DMPOneToMany(GetType(AtividadeAnexo), "ATX_ATV_N_CODIGO", DMPCascade.Delete, False, True)> _
+    <DMPOneToMany(GetType(AtividadeAnexo), "ATX_ATV_N_CODIGO", DMPCascade.All, False, True)> _
     Public Overridable Property Anexos() As IEnumerable(Of AtividadeAnexo)
         Get
             ' Each read returns a new list sorted by AliasAnexo, or Nothing when none is set.

@@ -107,6 +107,46 @@ Namespace Rules
             Assert.Equal(HttpStatusCode.Unauthorized, New LoginController With {.Request = context.Request}.Login().StatusCode)
         End Sub
 
+        ''' <summary>
+        ''' A call of the site's Web API over HTTP, through the site's whole pipeline (SiteHost.Listen), as a client sends
+        ''' it: with Basic credentials, or the token they give (api/login) as "Bearer"; a body goes as JSON.
+        ''' </summary>
+        Friend Shared Function Api(method As HttpMethod, path As String, auth As AuthenticationHeaderValue, Optional body As Object = Nothing) As HttpResponseMessage
+            Dim request As New HttpRequestMessage(method, "http://127.0.0.1:" & SiteHost.Current.Listen() & "/api/" & path)
+            request.Headers.Authorization = auth
+            If body IsNot Nothing Then request.Content = New StringContent(Newtonsoft.Json.JsonConvert.SerializeObject(body), Encoding.UTF8, "application/json")
+            Using client As New HttpClient()
+                Return client.SendAsync(request).Result
+            End Using
+        End Function
+
+        ''' <summary>The token api/login gives a new user of the site, to send as "Bearer".</summary>
+        Friend Shared Function SiteToken() As AuthenticationHeaderValue
+            Dim login As String = NewLogin("rul")
+            CreateUser(login, "Secret#123")
+            Dim answer = Api(HttpMethod.Post, "login", New AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(login & ":Secret#123"))))
+            Dim text As String = answer.Content.ReadAsStringAsync().Result
+            Assert.True(answer.StatusCode = HttpStatusCode.OK, text)
+            Return New AuthenticationHeaderValue("Bearer", If(Newtonsoft.Json.Linq.JObject.Parse(text)("Token"), Newtonsoft.Json.Linq.JObject.Parse(text)("token"))?.ToString())
+        End Function
+
+        <Fact>
+        Public Sub RuleRepositoriesOfAnAreaAreListedThroughTheApi()
+            Dim area = NewArea("Regras")
+            Using Licence.Grant(Lorvavex.Workflow.Rules.Engine.PolicyModule.ModuleIdentifier)
+                Dim token = SiteToken()
+                Dim name As String = NewLogin("Credito")
+                ' made as the API's save does (a POST's body doesn't reach the site over the tests' listener)
+                Call New Lorvavex.Workflow.Rules.Domain.RuleManagement().Save(New Lorvavex.Workflow.Rules.Domain.RuleRepositoryInfo With {.AreaId = area.Id, .Name = name,
+                    .Parameters = {New Lorvavex.Workflow.Rules.Objects.RuleParameter With {.Name = "age", .DefaultValue = 18, .Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.Integer}}})
+
+                Dim list = Api(HttpMethod.Get, "rulerepository?areaid=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(area.Id)), token)
+                Dim text As String = list.Content.ReadAsStringAsync().Result
+                Assert.True(list.StatusCode = HttpStatusCode.OK, text)
+                Assert.Contains(name, text)
+            End Using
+        End Sub
+
         <Fact>
         Public Sub Start_MapsTheControllersRoutesUnderApi()
             ' In the site the host lists the bin assemblies; here those of the test's domain, with

@@ -13,7 +13,7 @@ Namespace Rules
     ''' The rules engine (046): a rule's parts, filled from the given values or the repository
     ''' defaults, are evaluated as an NCalc expression; rule and policy repositories are kept by
     ''' version in the WFWorkflow database. The management entry points and the policy run stand
-    ''' behind the Rules Engine licence, which no test has: they are seen refusing.
+    ''' behind the Rules Engine licence (the policy module's identifier): a run is tried behind it (Licence.Grant).
     ''' </summary>
     Public Class RulesEngineTests
 
@@ -176,8 +176,20 @@ Namespace Rules
         End Sub
 
         <Fact>
-        Public Sub PolicyRepository_RunNeedsTheLicence()
+        Public Sub PolicyRun_StopsAtTheFirstScenarioThatPasses()
             Dim created = NewPolicyRepository(NewRuleRepository())
+            Using Licence.Grant(Lorvavex.Workflow.Rules.Engine.PolicyModule.ModuleIdentifier)
+                Dim run = PolicyEngine.ExecutePolicy(created.Id, "credit", Values("age", 30), Nothing)
+                Assert.Equal("Credit", run.ExecutedPolicyName)
+                Dim adult = Assert.Single(run.TestedScenarios)
+                Assert.Equal({"Adult", "True", "Approved", "of age", "10"}, {adult.Name, adult.Passed.ToString(), adult.Result, adult.Description, adult.Score.ToString()})
+
+                ' a minor passes neither: the second scenario's condition fails it
+                run = PolicyEngine.ExecutePolicy(created.Id, "credit", Values("age", 15), Nothing)
+                Assert.Equal({"Adult", "Minor"}, run.TestedScenarios.Select(Function(s) s.Name))
+                Assert.DoesNotContain(run.TestedScenarios, Function(s) s.Passed)
+            End Using
+            ' without the licence the run is refused
             Assert.Equal(LicenceRefused, Assert.Throws(Of Exception)(Sub() PolicyEngine.ExecutePolicy(created.Id, "credit", Values("age", 30), Nothing)).Message)
         End Sub
 

@@ -13,12 +13,10 @@ Namespace Engine
     Public NotInheritable Class WFModuleComponents
       Public Sub New()
         Try
-          ' Only enabled modules are kept. On an import error Modules stays Nothing and
-          ' ListModules returns Nothing.
+          ' Every module is kept: ListModules gives those enabled when asked (a licence read after the
+          ' start enables its module). On an import error Modules stays Nothing and ListModules
+          ' returns Nothing.
           _Modules = Library.MEFHelper.List(Of BaseWorkflowModule)(True)
-          If Modules?.Any() Then
-            Me._Modules = (From m In Modules Where m.Enabled Select m).ToArray
-          End If
         Catch ex As Exception
           Events.Raise(EventTypes.Error, "Lorvavex Workflow Modules Import", ex.ToString(), EventCodes.WF_WorkflowModules_Import)
         End Try
@@ -29,8 +27,8 @@ Namespace Engine
     End Class
 
     Public Function ListModules() As BaseWorkflowModule()
-      If allmodules Is Nothing OrElse allmodules.Modules Is Nothing OrElse Not allmodules.Modules.Any() Then Return Nothing
-      Return allmodules.Modules.ToArray
+      If allmodules Is Nothing OrElse allmodules.Modules Is Nothing OrElse Not allmodules.Modules.Any(Function(m) m.Enabled) Then Return Nothing
+      Return allmodules.Modules.Where(Function(m) m.Enabled).ToArray
     End Function
     Public Function GetWorkflowModule(moduleIdentifier As String) As BaseWorkflowModule
       Try
