@@ -28,16 +28,66 @@ Public Class AlvitixScreensTests
     <Fact>
     Public Sub MobileFormsListShowsTheAreasForms()
         ' a new portal (SubPortalEdit), whose root area holds a form
-        Dim b As New Browser(NewUser())
-        Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
-        Dim form As Objects.Form = NewForm(subPortal.RootAreaId, "Inspecao")
-        Dim other As Objects.Form = NewForm(NewArea("Alvitix").Id, "Outra")
-        b.Open("WFAdmin/Alvitix/AlvitixMobile.aspx")
-        Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
-        ' the portal chosen: its (only) area's forms
-        b.Change("ddlPortal", subPortal.Id.ToString())
-        Assert.Contains(form.TableName, b.Text)
-        Assert.DoesNotContain(other.TableName, b.Text)
+        Dim b = Portal.AdminScreensTests.NewAdmin()
+        Using Licence.Grant(AlvitixFeature, AdminFeature)
+            Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
+            Dim form As Objects.Form = NewForm(subPortal.RootAreaId, "Inspecao")
+            Dim other As Objects.Form = NewForm(NewArea("Alvitix").Id, "Outra")
+            ' the portal chosen: its (only) area's forms
+            b.Open("WFAdmin/Alvitix/AlvitixMobile.aspx").Change("ddlPortal", subPortal.Id.ToString())
+            Assert.Contains(form.TableName, b.Text)
+            Assert.DoesNotContain(other.TableName, b.Text)
+        End Using
+    End Sub
+
+    Private Const AlvitixFeature As String = "3E74D746-C5AA-4D97-B7F3-CECD67340A39"
+    Private Const AdminFeature As String = "94FE5D41-99B9-44b1-B4C0-3EFE7205913B"
+
+    <Fact>
+    Public Sub MobileFormDesignerSavesANewFormsSettings()
+        Dim area = NewArea("Alvitix")
+        Dim tableName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 12).ToUpper()
+        Using Licence.Grant(AlvitixFeature)
+            ' the list's "add" opens the designer for the area chosen
+            Dim b = Portal.AdminScreensTests.NewAdmin().Open("WFAdmin/Alvitix/AlvitixMobileEdit.aspx", "AREAID=" & Enc(area.Id))
+            b.Set("txttitulo", "Vistoria").Set("txtapelido", tableName).Click("btnok")
+            Dim form As Objects.Form = Assert.Single(Management.Form.List(area.Id))
+            Assert.Equal({"Vistoria", tableName, "True"}, {form.Title, form.TableName, form.IsEditing.ToString()})
+            ' the designer goes on to the form's fields
+            Assert.Contains("name=""" & Text.RegularExpressions.Regex.Match(b.Html, "name=""([^""]*btnAddControl)""").Groups(1).Value & """", b.Html)
+
+            ' its settings again, from the saved form: a new title
+            b.Click("lnkSettings")
+            Assert.Contains("value=""Vistoria""", b.Html)
+            b.Set("txttitulo", "Vistoria técnica").Click("btnok")
+            Assert.Equal("Vistoria técnica", Management.Form.GetInfo(form.Id).Title)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MobileFormsListExportsAndDeletesAForm()
+        Dim b = Portal.AdminScreensTests.NewAdmin()
+        Using Licence.Grant(AlvitixFeature, AdminFeature)
+            Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
+            Dim form As Objects.Form = NewForm(subPortal.RootAreaId, "Inspecao")
+            b.Open("WFAdmin/Alvitix/AlvitixMobile.aspx").Change("ddlPortal", subPortal.Id.ToString())
+            Assert.Contains(form.TableName, b.Text)
+
+            ' the row chosen (MySelectedItem), then "export": the package is made and the page opens it
+            b.Change("PostBackHidden", "EXPORT" & DrataVia.Library.Encryption.EncNumber(form.Id))
+            Dim package As String = Text.RegularExpressions.Regex.Match(b.Html, "openDownloadForm\('([^']+\.fex)'\)").Groups(1).Value
+            Assert.EndsWith($"/MobileForm{form.Id}.fex", package)
+            Dim packageFile As String = IO.Path.Combine(SiteHost.WebFolder, package.TrimStart("/"c))
+            Assert.True(IO.File.Exists(packageFile), package)
+
+            ' then "delete": the form is gone from the area's list
+            b.Change("PostBackHidden", "DELETE" & DrataVia.Library.Encryption.EncNumber(form.Id))
+            Assert.DoesNotContain(form.TableName, b.Text)
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Assert.Null(Management.Form.GetInfo(form.Id))
+            ' with its folder
+            Assert.False(IO.File.Exists(packageFile))
+        End Using
     End Sub
 
     <Fact>
