@@ -4,8 +4,8 @@ Imports Xunit
 Imports Enc = DrataVia.Library.Encryption
 
 ''' <summary>
-''' The dynamic reports' configuration (042 GeraRelatorio) through its markup. The report module itself asks the
-''' licence for its feature, so a report is not run on a portal page here.
+''' The dynamic reports' configuration (042 GeraRelatorio) through its markup, and the report module on a page, behind
+''' the licence of its feature.
 ''' </summary>
 Public Class ReportScreensTests
     Inherits UsersTest
@@ -32,6 +32,25 @@ Public Class ReportScreensTests
         Finally
             DLReports.DeleteReport(contentId)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub DynamicReportShowsItsProceduresRowsOnAPage()
+        Using Licence.Grant("9427CAD2-4F01-4723-8662-0A5ADF8EDBAA")
+            Dim page As New Forms.ModulePage(Portal.AdminScreensTests.NewAdmin(), "seldania", "Filtros")
+            ' the report's configuration (GeraRelatorio's save): a procedure report, listing the report's own filters
+            Call New DLFiltros().Add(New DrataVia.SeldaNia.Structs.confFiltros With {.RepNCodigo = page.ContentId, .CampoAlias = "NOME", .Operacao = "=", .ValorComparacao = "Ana", .TipoComparacao = "T"})
+            Call New DLReports().Atualiza(New DrataVia.SeldaNia.Structs.confReports With {.MoiNCodigo = page.ContentId, .Tipo = "P", .Titulo = "Filtros",
+                .Procedure = "rep_ListFiltro", .Parametros = page.ContentId.ToString(), .Connection = "SelbeRa"})
+            ' its columns (the fields tab's save): the field and the value of each filter are shown
+            Dim campos As New DLCampos()
+            For Each c In {"FIL_N_CODIGO", "FIL_N_REP_N_CODIGO", "FIL_C_CAM_C_ALIAS=Campo", "FIL_C_OPERACAO", "FIL_C_VALOR_COMPARACAO=Valor", "FIL_C_TIPO_COMPARACAO"}.Select(Function(n, i) New With {.Name = n.Split("="c)(0), .Title = n.Split("="c).Last(), .Visible = n.Contains("="), .Order = i + 1})
+                campos.AtualizaCamposProc(New DrataVia.SeldaNia.Structs.confCampos With {.RepNCodigo = page.ContentId, .cAlias = c.Name, .Apelido = c.Title, .Width = 20, .Visible = If(c.Visible, 1S, 0S), .Ordem = c.Order, .Acesso = ""})
+            Next
+
+            Dim report As String = page.Edit().Html
+            Assert.Matches(">Campo</td><td[^>]*>Valor</td>\s*</tr><tr>\s*<td>NOME</td><td>Ana</td>", report)
+        End Using
     End Sub
 
 End Class

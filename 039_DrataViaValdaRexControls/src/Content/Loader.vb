@@ -80,10 +80,11 @@ Namespace Content
     Public Sub New(ByVal ContentConfig As ContentConfig)
 
       'Initialize Container
-      Dim p As New System.Web.UI.Page()
+      Dim p As System.Web.UI.Page = If(TryCast(System.Web.HttpContext.Current?.Handler, System.Web.UI.Page), New System.Web.UI.Page())
       Dim ci As ValueObjects.Container = Management.Container.GetInfo(ContentConfig.ContainerId)
 
-      ' A separate Page is used only to load the container's user control. Its path is the
+      ' The page being served (else a separate Page) loads the container's user control: on Mono
+      ' a control keeps the page that loaded it, whose form its inputs render in. Its path is the
       ' containers folder plus the file name stored for ContainerId.
       Dim c As Container = CType(p.LoadControl(AppSettings.Paths.Containers & ci.Filename), Container)
       c.ContainerInfo = ci
