@@ -33,7 +33,7 @@ Namespace Forms
             Assert.True(moduleId <> "", "no module " & moduleName & " in the page editor")
             editor.Set("lstmodules", moduleId).Set("lstareas", "DZMain").Set("txttitle", title).Click("btninsert")
             ' the page editor again shows the page's module (the insert's own answer is the editor of another page)
-            ContentId = CInt(Regex.Match(Edit().Html, "CONTAINER_(\d+)").Groups(1).Value)
+            ContentId = CInt(Regex.Match(Edit().Html, "id=""LOADER_(\d+)""").Groups(1).Value)
         End Sub
 
         ''' <summary>The page editor again (after the module's configuration).</summary>
