@@ -90,6 +90,8 @@ Public Class SiteHost
         free.Stop()
         Dim listener As New Net.HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        ' (the site's own address, as its pages' requests give it: Request.Url's host is the worker request's server name)
+        listener.Prefixes.Add("http://localhost:" & port & "/")
         listener.Start()
         Dim serve As New Threading.Thread(Sub()
                                               Do
@@ -288,6 +290,24 @@ Public Class SiteHost
             Return context.Request.HttpMethod
         End Function
 
+        ' The whole path is the file's: SimpleWorkerRequest takes what follows a page's first folder as its path info.
+        Public Overrides Function GetUriPath() As String
+            Return context.Request.Url.AbsolutePath
+        End Function
+
+        Public Overrides Function GetFilePath() As String
+            Return context.Request.Url.AbsolutePath
+        End Function
+
+        Public Overrides Function GetPathInfo() As String
+            Return ""
+        End Function
+
+        ' A post's body, read from the listener's request.
+        Public Overrides Function ReadEntityBody(buffer As Byte(), size As Integer) As Integer
+            Return context.Request.InputStream.Read(buffer, 0, size)
+        End Function
+
         Public Overrides Function GetKnownRequestHeader(index As Integer) As String
             Return context.Request.Headers(GetKnownRequestHeaderName(index))
         End Function
@@ -409,7 +429,7 @@ Public Class Browser
         End If
         Dim link As Match = Regex.Match(Answer.Html, "id=""[^""]*" & Regex.Escape(id) & """[^>]*__doPostBack\(&#39;([^&]*)&#39;,&#39;([^&]*)&#39;\)", RegexOptions.IgnoreCase)
         If Not link.Success Then link = Regex.Match(Answer.Html, "id=""[^""]*" & Regex.Escape(id) & """[^>]*__doPostBack\('([^']*)','([^']*)'\)", RegexOptions.IgnoreCase)
-        If Not link.Success Then Throw New InvalidOperationException("No button or link " & id & " on " & Path)
+        If Not link.Success Then Throw New InvalidOperationException("No button or link " & id & " on " & Path & Answered())
         Return PostBack(link.Groups(1).Value, link.Groups(2).Value)
     End Function
 
@@ -439,10 +459,15 @@ Public Class Browser
         Return fields.Where(Function(f) f.Key = name).Select(Function(f) f.Value).FirstOrDefault()
     End Function
 
+    ''' <summary>What the page answered, for a failure's message: a redirect's target.</summary>
+    Private Function Answered() As String
+        Return If(Answer.Location Is Nothing, "", " (redirected to " & Answer.Location & ")")
+    End Function
+
     Private Function FieldName(id As String) As String
         Dim names = Regex.Matches(Answer.Html, "name=""([^""]+)""").Cast(Of Match).Select(Function(m) HttpUtility.HtmlDecode(m.Groups(1).Value))
         Dim name As String = names.FirstOrDefault(Function(n) n = id OrElse n.EndsWith("$" & id))
-        If name Is Nothing Then Throw New InvalidOperationException("No field " & id & " on " & Path)
+        If name Is Nothing Then Throw New InvalidOperationException("No field " & id & " on " & Path & Answered())
         Return name
     End Function
 

@@ -11,13 +11,17 @@ Namespace Portal
 
     ''' <summary>
     ''' The portal's administration screens (053), opened and posted back through their markup as the site compiles
-    ''' it (tests/Site.vb), by a user made through the program's membership. The admin master and several pages ask
-    ''' the licence for their feature and send the request to AccessDenied.htm; the host goes on past that redirect,
-    ''' so what follows is the page's own job. Portals and areas are made through their own screens, so that the
-    ''' site's lists know them.
+    ''' it (tests/Site.vb), by an administrator of the site made through the program's membership and roles, behind
+    ''' the licence of the administration's feature (the test's own call). Portals and areas are made through their own
+    ''' screens, so that the site's lists know them.
     ''' </summary>
     Public Class AdminScreensTests
         Inherits UsersTest
+
+        ''' <summary>The administration runs behind the licence of its feature, by the test's own call.</summary>
+        Public Sub New()
+            Licensed(Features.Administration, Features.PortalAdministration, Features.AccessReports, Features.SubPortals, Features.RssFeeds)
+        End Sub
 
         ''' <summary>The grid's data rows as the page rendered them.</summary>
         Friend Shared Function Rows(b As Browser) As String()
@@ -26,10 +30,16 @@ Namespace Portal
 
         ''' <summary>A browser signed in as a new user of the site's administrators' role (-1), whose id and login are given back.</summary>
         Friend Shared Function NewAdmin(Optional ByRef userId As Integer = 0, Optional ByRef login As String = Nothing) As Browser
-            login = NewLogin("adm")
-            userId = CInt(CreateUser(login, "Secret#123").ProviderUserKey)
-            RoleManagement.AppendUsersToRole(-1, New List(Of Integer) From {userId})
+            login = NewAdministrator("adm", userId)
             Return New Browser(login)
+        End Function
+
+        ''' <summary>LocationEdit.aspx: a new location (time zone -3); its name.</summary>
+        Friend Shared Function NewLocation(b As Browser) As String
+            Dim name As String = NewLogin("Loc")
+            b.Open("WFAdmin/Registration/LocationEdit.aspx").Set("txtname", name).Set("txttimezone", "-3").Click("btnok")
+            Assert.Contains("CloseAndRebind();", b.Html)
+            Return name
         End Function
 
         ''' <summary>SubPortalEdit.aspx: a new portal with its own administrators' role and root area.</summary>
@@ -80,10 +90,8 @@ Namespace Portal
 
         <Fact>
         Public Sub LocationEditAddsALocationThatLocationsLists()
-            Dim b = NewAdmin().Open("WFAdmin/Registration/LocationEdit.aspx")
-            Dim name As String = NewLogin("Loc")
-            b.Set("txtname", name).Set("txttimezone", "-3").Click("btnok")
-            Assert.Contains("CloseAndRebind();", b.Html)
+            Dim b = NewAdmin()
+            Dim name As String = NewLocation(b)
 
             b.Open("WFAdmin/Registration/Locations.aspx").Change("PostBackHidden", "REFRESH")
             Assert.Single(Rows(b), Function(r) r.Contains("<td>" & name & "</td><td>-3</td>"))
