@@ -32,7 +32,7 @@ Namespace Forms
             Dim moduleId As String = Regex.Match(editor.Html, "<option value=""(\d+)"">" & Regex.Escape(moduleName) & "<").Groups(1).Value
             Assert.True(moduleId <> "", "no module " & moduleName & " in the page editor")
             editor.Set("lstmodules", moduleId).Set("lstareas", "DZMain").Set("txttitle", title).Click("btninsert")
-            ' the page editor again shows the page's module (the insert's own answer is the editor of another page)
+            ' the page editor, opened again, shows the page's module
             ContentId = CInt(Regex.Match(Edit().Html, "id=""LOADER_(\d+)""").Groups(1).Value)
         End Sub
 

@@ -131,14 +131,15 @@ Namespace Rules
         End Function
 
         <Fact>
-        Public Sub RuleRepositoriesOfAnAreaAreListedThroughTheApi()
+        Public Sub RuleRepositoryMadeThroughTheApiIsListedForItsArea()
             Dim area = NewArea("Regras")
             Using Licence.Grant(Lorvavex.Workflow.Rules.Engine.PolicyModule.ModuleIdentifier)
                 Dim token = SiteToken()
                 Dim name As String = NewLogin("Credito")
-                ' made as the API's save does (a POST's body doesn't reach the site over the tests' listener)
-                Call New Lorvavex.Workflow.Rules.Domain.RuleManagement().Save(New Lorvavex.Workflow.Rules.Domain.RuleRepositoryInfo With {.AreaId = area.Id, .Name = name,
-                    .Parameters = {New Lorvavex.Workflow.Rules.Objects.RuleParameter With {.Name = "age", .DefaultValue = 18, .Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.Integer}}})
+                ' the rules screen's save (POST api/rulerepository)
+                Dim made = Api(HttpMethod.Post, "rulerepository", token, New With {.AreaId = area.Id, .Name = name,
+                    .Parameters = {New With {.Name = "age", .DefaultValue = 18, .Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.Integer}}})
+                Assert.True(made.StatusCode = HttpStatusCode.Created, made.Content.ReadAsStringAsync().Result)
 
                 Dim list = Api(HttpMethod.Get, "rulerepository?areaid=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(area.Id)), token)
                 Dim text As String = list.Content.ReadAsStringAsync().Result

@@ -36,7 +36,7 @@ Public Class ReportScreensTests
 
     <Fact>
     Public Sub DynamicReportShowsItsProceduresRowsOnAPage()
-        Using Licence.Grant("9427CAD2-4F01-4723-8662-0A5ADF8EDBAA")
+        Using Licence.Grant(Features.DynamicReports)
             Dim page As New Forms.ModulePage(Portal.AdminScreensTests.NewAdmin(), "seldania", "Filtros")
             ' the report's configuration (GeraRelatorio's save): a procedure report, listing the report's own filters
             Call New DLFiltros().Add(New DrataVia.SeldaNia.Structs.confFiltros With {.RepNCodigo = page.ContentId, .CampoAlias = "NOME", .Operacao = "=", .ValorComparacao = "Ana", .TipoComparacao = "T"})
