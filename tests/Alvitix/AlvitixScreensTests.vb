@@ -69,7 +69,9 @@ Public Class AlvitixScreensTests
         Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
         Dim form As Objects.Form = NewForm(subPortal.RootAreaId, "Inspecao")
         b.Open("WFAdmin/Alvitix/AlvitixMobile.aspx").Change("ddlPortal", subPortal.Id.ToString())
-        Assert.Contains(form.TableName, b.Text)
+        ' its row: the list's six columns
+        Dim row As String = Assert.Single(Portal.AdminScreensTests.Rows(b), Function(r) r.Contains(form.TableName))
+        Assert.Equal(6, Text.RegularExpressions.Regex.Matches(row, "<td").Count)
 
         ' the row chosen (MySelectedItem), then "export": the package is made and the page opens it
         b.Change("PostBackHidden", "EXPORT" & DrataVia.Library.Encryption.EncNumber(form.Id))

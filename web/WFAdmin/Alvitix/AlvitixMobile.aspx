@@ -14,8 +14,8 @@
 <asp:HyperLink ID="lnkdownload" runat="server" />
 <asp:HyperLink ID="lnkupload" runat="server" />
 <asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
-<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<telerik:RadGrid ID="grdFormulario" runat="server"><MasterTableView><Columns>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
+<telerik:RadGrid ID="grdFormulario" runat="server" AutoGenerateColumns="false"><MasterTableView><Columns>
 <telerik:GridTemplateColumn UniqueName="PUBLISHED"><ItemTemplate><asp:Image ID="imgPublished" runat="server" /><asp:Image ID="imgEdicao" runat="server" /></ItemTemplate></telerik:GridTemplateColumn>
 <telerik:GridBoundColumn UniqueName="ID" DataField="Id" />
 <telerik:GridBoundColumn UniqueName="NAME" DataField="Title" />
@@ -25,6 +25,7 @@
 </Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedAreaId" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="ImportDialog" runat="server" />
 <telerik:RadWindow ID="ExportDialog" runat="server" />
