@@ -108,8 +108,18 @@ Public Class SiteHost
 
     Private Sub Start()
         Dim request As New SiteRequest("maintenance.htm", "", Nothing, New StringWriter())
-        HttpRuntime.ProcessRequest(request)
+        OnAThreadOfItsOwn(Sub() HttpRuntime.ProcessRequest(request))
         request.Done.WaitOne(TimeSpan.FromMinutes(2))
+    End Sub
+
+    ''' <summary>
+    ''' Runs a request through Mono's pipeline on a thread of its own, which ends with it: the pipeline's timer of the
+    ''' request aborts the thread that ran it once the request's time is up, and the tests run on the runner's thread.
+    ''' </summary>
+    Public Shared Sub OnAThreadOfItsOwn(run As Action)
+        Dim runner As New Threading.Thread(Sub() run()) With {.IsBackground = True}
+        runner.Start()
+        runner.Join()
     End Sub
 
     ''' <summary>
@@ -130,6 +140,12 @@ Public Class SiteHost
     Public Sub GrantLicence(features As String())
         Licence.HandIn(features)
     End Sub
+
+    ''' <summary>The licence the site's manager holds, for a failure's message: its status, its features and the copies of its assembly.</summary>
+    Public Function LicenceState() As String
+        Dim info = SELVILOR.License.Manager.GetLicenseInfo()
+        Return $"licence {info.Status}, {If(info.Features Is Nothing, 0, info.Features.Count)} features, {AppDomain.CurrentDomain.GetAssemblies().Count(Function(a) a.GetName().Name = GetType(SELVILOR.License.Manager).Assembly.GetName().Name)} copies"
+    End Function
 
     ''' <summary>The site's licence manager forgets the licence handed in.</summary>
     Public Sub ResetLicence()
@@ -461,7 +477,7 @@ Public Class Browser
 
     ''' <summary>What the page answered, for a failure's message: a redirect's target.</summary>
     Private Function Answered() As String
-        Return If(Answer.Location Is Nothing, "", " (redirected to " & Answer.Location & ")")
+        Return If(Answer.Location Is Nothing, "", " (redirected to " & Answer.Location & "; the site's " & If(site, SiteHost.Current).LicenceState() & ")")
     End Function
 
     Private Function FieldName(id As String) As String

@@ -3,7 +3,7 @@
 <%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
-<asp:ScriptManagerProxy runat="server"><Scripts><asp:ScriptReference Path="~/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManagerProxy>
+<asp:ScriptManagerProxy runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManagerProxy>
 <asp:Label ID="lblarea" runat="server" />
 <uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
 <asp:Button ID="btnbuscar" runat="server" />
@@ -14,8 +14,8 @@
 <asp:HyperLink ID="lnkdownload" runat="server" />
 <asp:HyperLink ID="lnkupload" runat="server" />
 <asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
-<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-<telerik:RadGrid ID="grdFormulario" runat="server"><MasterTableView><Columns>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
+<telerik:RadGrid ID="grdFormulario" runat="server" AutoGenerateColumns="false"><MasterTableView><Columns>
 <telerik:GridTemplateColumn UniqueName="PUBLISHED"><ItemTemplate><asp:Image ID="imgPublished" runat="server" /><asp:Image ID="imgEdicao" runat="server" /></ItemTemplate></telerik:GridTemplateColumn>
 <telerik:GridBoundColumn UniqueName="ID" DataField="Id" />
 <telerik:GridBoundColumn UniqueName="NAME" DataField="Title" />
@@ -25,6 +25,7 @@
 </Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedAreaId" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="ImportDialog" runat="server" />
 <telerik:RadWindow ID="ExportDialog" runat="server" />
