@@ -34,6 +34,14 @@ Namespace Portal
             Return New Browser(login)
         End Function
 
+        ''' <summary>
+        ''' The site's caches cleared through its cache-sync handler (wfsynccache.axd), as the servers of a farm tell each
+        ''' other that data changed: what the test's own domain wrote (logs, messages) reaches the site's lists.
+        ''' </summary>
+        Friend Shared Sub SyncCache()
+            New Browser().Open("wfsynccache.axd", "methodname=" & HttpUtility.UrlEncode(Enc.EncQueryStr("ClearPattern")) & "&methodparam=" & HttpUtility.UrlEncode(Enc.EncQueryStr("CLEARALL")))
+        End Sub
+
         ''' <summary>LocationEdit.aspx: a new location (time zone -3); its name.</summary>
         Friend Shared Function NewLocation(b As Browser) As String
             Dim name As String = NewLogin("Loc")
@@ -200,6 +208,7 @@ Namespace Portal
         Public Sub LogsFindsTheErrorsOfACategory()
             Dim category As String = NewLogin("Cat")
             DrataVia.Logs.Log.AddLog(New DrataVia.Objects.LogMessage With {.EventCategory = category, .EventMessage = "Disk full", .EventTimeStamp = Now, .EventType = 3, .UserName = "tester", .Url = "", .UserAddress = "", .UserAuthType = "", .ServerName = ""})
+            SyncCache()
 
             Dim b = NewAdmin().Open("WFAdmin/Reports/Logs.aspx").Set("lstcategory", category).Click("btnbuscar")
             Assert.Contains("<td>Disk full</td><td>tester</td>", Assert.Single(Rows(b)))
@@ -209,6 +218,7 @@ Namespace Portal
         Public Sub LogsAuditFindsTheAuditOfACategory()
             Dim category As String = NewLogin("Aud")
             DrataVia.DataMapper.DBContext.AddItem(New DrataVia.Objects.AuditMessage With {.EventCategory = category, .EventMessage = "Role changed", .EventTimeStamp = Now, .EventType = 1, .UserName = "tester", .Url = "", .UserAddress = "", .UserAuthType = "", .ServerName = ""})
+            SyncCache()
 
             Dim b = NewAdmin().Open("WFAdmin/Reports/LogsAudit.aspx").Set("lstcategory", category).Click("btnbuscar")
             Assert.Contains("<td>Role changed</td><td>tester</td>", Assert.Single(Rows(b)))
@@ -218,6 +228,7 @@ Namespace Portal
         Public Sub MessagesListsTheMessagesOfACategory()
             Dim category As String = NewLogin("Msg")
             DrataVia.Logs.Message.AddMessage(New DrataVia.Objects.WFMessage With {.Category = category, .Title = "Notice", .Link = "", .Message = "Server restarts tonight", .PublishDate = Now, .Readers = ""})
+            SyncCache()
 
             Dim b = NewAdmin().Open("WFAdmin/Reports/Messages.aspx").Set("lstcategory", category).Click("btnbuscar")
             Assert.Contains("<td>Server restarts tonight</td>", Assert.Single(Rows(b)))
