@@ -596,6 +596,12 @@ Public Module Node
                     End If
                     'Observador criado
                     Return entidade.Id
+                Case ClassIds.FiltroOrigem
+                    Dim entidade As New Objects.Filtro With {.Nome = node.Title, .PartId = node.Id, .ProcessoId = node.ProcessId}
+                    entidade.Id = DrataVia.WFWorkflow.Domain.Filtro.Create(entidade)
+                    If entidade.Id < 1 Then Throw New Exception
+                    'Filtro criado
+                    Return entidade.Id
                 Case ClassIds.PontoEntrada
                     Dim et As New Objects.EtapaProcesso
                     With et
@@ -705,6 +711,8 @@ Public Module Node
                 EtapaProcesso.Delete(item.ActivityId)
             Case Constantes.ComponenteProcesso.Observador
                 Observador.Delete(item.ActivityId)
+            Case Constantes.ComponenteProcesso.FiltroOrigem
+                Filtro.Delete(item.ActivityId)
             Case Constantes.ComponenteProcesso.PontoDeEntrada
                 Dim pt As Objects.PontoEntrada = PontoEntrada.GetInfo(item.ActivityId)
                 ' If the entry point cannot be found, neither it nor its stage is removed.
@@ -795,6 +803,11 @@ Public Module Node
                 Dim observer As Objects.Observador = Observador.GetInfo(item.ActivityId)
                 If observer IsNot Nothing Then
                     item.Title = observer.Nome
+                End If
+            Case ClassIds.FiltroOrigem
+                Dim filterInfo As Objects.Filtro = Filtro.GetInfo(item.ActivityId)
+                If filterInfo IsNot Nothing Then
+                    item.Title = filterInfo.Nome
                 End If
             ' These types have no linked record with a name, so the node keeps its own title.
             Case ClassIds.Comentarios, ClassIds.Condensador, ClassIds.Fim, ClassIds.Distribuidor, ClassIds.PontoSemVolta
