@@ -151,6 +151,8 @@ namespace Telerik.Web.UI
             string value = postCollection[UniqueID], text = postCollection[UniqueID + "$Input"];
             if (value == null && text == null) return false;
             var item = value != null ? Items.FindItemByValue(value) : null;
+            // Load on demand: an item the client was sent (by the web service) and chose, which the list doesn't hold yet.
+            if (item == null && !string.IsNullOrEmpty(value) && EnableLoadOnDemand) { Items.Add(new RadComboBoxItem(text ?? value, value)); item = Items[Items.Count - 1]; }
             if (item != null) { SelectedIndex = item.Index; ViewState["PendingValue"] = null; }
             else if (value != null && value.Length == 0) ClearSelection();
             if (text != null && (AllowCustomText || EnableLoadOnDemand) && text != (SelectedItem?.Text ?? "")) ViewState["Text"] = text;
