@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/WFContent/Modules/WFWorkflow/PWA.Master" %>
