@@ -1,0 +1,174 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports System.Web
+Imports DrataVia.WFWorkflow.Objects
+Imports Services = DrataVia.WFWorkflow.Services
+Imports Xunit
+Imports WFO = DrataVia.WFWorkflow.Objects
+
+Namespace Workflow
+
+    ''' <summary>
+    ''' The workflow's pages that the process list and the designer open (064): a process exported as its package and
+    ''' imported back, its documentation, the priorities' list, the filter node's dialog; and the mobile app's start
+    ''' page on its master. Processes are drawn through the designer's services, as its script does, by a user of the
+    ''' site's administrators, behind the licence of the administration's feature (the test's own call).
+    ''' </summary>
+    Public Class WorkflowPagesTests
+        Inherits UsersTest
+
+        Private Shared Function Json(text As String) As Newtonsoft.Json.Linq.JObject
+            Return Newtonsoft.Json.Linq.JObject.Parse(text)
+        End Function
+
+        Private Shared Function Enc(id As Integer) As String
+            Return HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(id))
+        End Function
+
+        ''' <summary>A new process of area 1 saved in the designer (its code), with a node of each module given, titled as given.</summary>
+        Private Shared Function DrawProcess(designer As Browser, name As String, ParamArray nodes As String()) As String
+            Dim code As String = Json(designer.Service("LorvavexServices/Process", Newtonsoft.Json.Linq.JObject.FromObject(New With {
+                .Name = name, .AreaId = DrataVia.Library.Encryption.EncNumber(1), .IsActive = False}).ToString())).Value(Of String)("Id")
+            For i As Integer = 0 To nodes.Length - 1 Step 2
+                designer.Service("LorvavexServices/Node/" & code, Newtonsoft.Json.Linq.JObject.FromObject(New With {.ModuleGuid = nodes(i), .Title = nodes(i + 1), .X = 40 + 160 * i, .Y = 40,
+                    .Ports = {New With {.IsInputPort = True, .Title = "in"}, New With {.IsInputPort = False, .Title = "out"}}}).ToString())
+            Next
+            Return code
+        End Function
+
+        <Fact>
+        Public Sub AProcessExportedThroughItsDialogImportsBackAsANewProcess()
+            Licensed(Features.Administration)
+            Dim login As String = Nothing
+            Dim b = Portal.AdminScreensTests.NewAdmin(login:=login)
+            ' the site's default process (1), which no export takes, saved first, so that the drawn one is another
+            b.Open("WFAdmin/WFWorkflow/ProcessoPadrao.aspx").Click("btnok")
+            Dim name As String = NewLogin("Exp")
+            Dim code As String = DrawProcess(b, name, Constantes.ClassIds.Etapa, "Pedido")
+
+            ' the dialog exports the package and hands the list its download link
+            b.Open("WFAdmin/WFWorkflow/ProcessoExport.aspx", "AREAID=" & Enc(1) & "&Id=" & HttpUtility.UrlEncode(code))
+            Dim link As String = Regex.Match(b.Html, "Close\('([^']+)'\);").Groups(1).Value
+            Assert.StartsWith("/downloadfile.aspx?params=", link)
+            Dim params As String = link.Substring(link.IndexOf("="c) + 1)
+            Dim download As New Browser(login)
+            download.Open("downloadfile.aspx", "params=" & params)
+            Assert.Null(download.Answer.Location)
+            Assert.StartsWith("PK", download.Html)
+            ' the package the link names (the host hands the download on as text)
+            Dim package As String = DrataVia.Library.Encryption.DecQueryStr(params).Split(DrataVia.ValdaRex.ValueObjects.Constants.DummyChar)(0)
+            Dim bytes As Byte() = File.ReadAllBytes(Path.Combine(SiteHost.WebFolder, package.TrimStart("/"c)))
+
+            ' imported back through the import dialog as a new process
+            b.Open("WFAdmin/WFWorkflow/ProcessoImport.aspx", "AREAID=" & Enc(1))
+            b.Upload("fuarquivo", Path.GetFileName(package), bytes).Click("btnUploadOk")
+            b.Set("lstProcesses", "0").Click("btnokUpdate")
+            b.Click("btnConfirmOk")
+            b.Set("txtName", name & " B").Click("btnOKImport")
+
+            NewRequest(login)
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Dim imported = Services.Processo.List(1, False).Cast(Of WFO.Processo)().Single(Function(p) p.Nome = name & " B")
+            Assert.NotEqual(DrataVia.Library.Encryption.DecNumber(code), imported.Id)
+            Assert.Contains(Services.Processo.Configuration.Etapa.List(imported.Id), Function(s) s.Nome = "Pedido")
+        End Sub
+
+        <Fact>
+        Public Sub TheDocumentationWindowShowsTheProcessAndItsSteps()
+            Licensed(Features.Administration)
+            Dim b = Portal.AdminScreensTests.NewAdmin()
+            Dim name As String = NewLogin("Doc")
+            Dim code As String = DrawProcess(b, name, Constantes.ClassIds.Etapa, "Aprovação")
+            ' the SLA level that makes a step late, whose deadline the documentation reads for each step
+            b.Open("WFAdmin/WFWorkflow/EtapaSlaEdit.aspx").Set("txtNome", NewLogin("Atraso")).Set("chkAtraso", "on").Set("txtOrdem", "1").Set("cpkCor", "#cc0000").Click("btnok")
+            Assert.Contains("CloseAndRebind();", b.Html)
+
+            b.Open("WFAdmin/WFWorkflow/ProcessDocument.aspx", "ID=" & HttpUtility.UrlEncode(code))
+            Assert.Contains(name & " - [" & DrataVia.Library.Encryption.DecNumber(code) & "]", b.Text)
+            Assert.Contains("Aprovação", b.Text)
+        End Sub
+
+        <Fact>
+        Public Sub APriorityAddedThroughItsDialogIsListedAndDeletedThere()
+            Licensed(Features.Administration)
+            Dim b = Portal.AdminScreensTests.NewAdmin()
+            Dim title As String = NewLogin("Pri")
+            b.Open("WFAdmin/WFWorkflow/PrioridadeEdit.aspx").Set("txtNome", title).Set("txtValor", "90").Click("btnok")
+            Assert.Contains("CloseAndRebind();", b.Html)
+
+            ' the list, as the dialog's CloseAndRebind has it refresh (refreshGrid), shows the priority
+            b.Open("WFAdmin/WFWorkflow/Prioridades.aspx")
+            Dim refresh As Match = Regex.Match(b.Html, "function refreshGrid\(\)\{postBackHiddenField\('([^']+)'\);\}")
+            Assert.True(refresh.Success)
+            b.Change(refresh.Groups(1).Value, "REFRESH")
+            Dim rows = Regex.Matches(b.Html, "<tr class=""rg(?:Alt)?Row"" onclick=""javascript:MySelectedItem = &#39;([^&]+)&#39;;[^>]*>((?:(?!</tr>).)*)</tr>", RegexOptions.Singleline).Cast(Of Match)()
+            Dim listed As Match = Assert.Single(rows, Function(r) r.Groups(2).Value.Contains("<td>" & title & "</td><td>90</td>"))
+
+            ' the row chosen and deleted (CheckDelete's postBackDelete)
+            b.Change(refresh.Groups(1).Value, "DELETE" & listed.Groups(1).Value)
+            Assert.DoesNotContain(title, b.Text)
+            NewRequest()
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Assert.DoesNotContain(Services.Configuration.Prioridade.List(), Function(p) p.Titulo = title)
+        End Sub
+
+        <Fact>
+        Public Sub AFilterNodeSavedInTheDesignerOpensInItsDialogAndKeepsItsOrigins()
+            Licensed(Features.Administration)
+            Dim b = Portal.AdminScreensTests.NewAdmin()
+            Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
+            Dim role = NewRole(NewLogin("Origem"))
+            Dim code As String = DrawProcess(b, NewLogin("Fil"), Constantes.ClassIds.FiltroOrigem, "Origem")
+
+            ' the node's settings page, as the designer reads it from the node
+            Dim node = Newtonsoft.Json.Linq.JArray.Parse(b.Service("api/lorvavex/procs/" & HttpUtility.UrlEncode(code) & "/nodes")).Single()
+            Dim page As New Uri(node("configuration").Value(Of String)("url"))
+            Assert.Equal("/WFAdmin/WFWorkflow/Components/Filtro.aspx", page.AbsolutePath)
+            b.Open(page.AbsolutePath.TrimStart("/"c), page.Query.TrimStart("?"c))
+            Assert.Equal("Origem", b.Field("txtnome"))
+
+            ' an origin: the portal (with the area the picker offers, if any) and the role its items come from, as
+            ' the access list's picker posts it
+            b.Change("ddlPortal", subPortal.Id.ToString())
+            Dim areaId As Integer = If(String.IsNullOrEmpty(b.Field("ddlArea")), 0, CInt(b.Field("ddlArea")))
+            b.Set("selectRole$Input", role.Name).Change("selectRole", role.Id.ToString())
+            b.Click("btnadd")
+            Dim listed As String = HttpUtility.HtmlDecode(Regex.Match(b.Html, "id=""lstfiltros_ctl00_lblitem_0"">([^<]*)<").Groups(1).Value)
+            Assert.StartsWith(subPortal.Name, listed)
+            Assert.EndsWith(" - " & role.Name, listed)
+            b.Set("txtnome", "Origem externa").Click("btnok")
+            Assert.Contains("CloseAndRefresh(", b.Html)
+
+            NewRequest()
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Dim drawn = Services.Processo.Configuration.Node.List(DrataVia.Library.Encryption.DecNumber(code)).Single()
+            Dim filter = Services.Processo.Configuration.Filtro.GetInfo(drawn.ActivityId, New List(Of String) From {"Itens(0).PortalId"})
+            Assert.Equal("Origem externa", filter.Nome)
+            Dim origin = Assert.Single(filter.Itens)
+            Assert.Equal({subPortal.Id, areaId}, {origin.PortalId, origin.AreaId})
+            Assert.Equal(role.Id.ToString(), origin.Restricao.Trim(";"c))
+            ' the node is titled as its filter
+            Assert.Equal("Origem externa", drawn.Title)
+        End Sub
+
+        <Fact>
+        Public Sub TheMobileAppSignsInShowsItsMenuAndSignsOut()
+            Dim login As String = NewLogin("pwa")
+            CreateUser(login, "Secret#123")
+            Dim visitor As New Browser()
+            visitor.Open("mobile/default.aspx")
+            visitor.Set("txtLogin", login).Set("txtpwd", "Secret#123").Click("btnOk")
+            ' signed in, the page is asked again
+            Assert.EndsWith("/mobile/default.aspx", visitor.Answer.Location)
+
+            Dim member As New Browser(login)
+            member.Open("mobile/default.aspx")
+            Assert.DoesNotContain("txtLogin", member.Html)
+            Assert.Contains("class=""app-menu""", member.Html)
+            member.Click("lnkLogoff")
+            Assert.Equal("/mobile/", member.Answer.Location)
+        End Sub
+
+    End Class
+
+End Namespace
