@@ -114,6 +114,10 @@ Public Class Global_asax
         )
 
 
+        ' The mobile app's start page (the manifest's start_url, the service worker's scope): a content page on
+        ' PWA.Master.
+        routes.MapPageRoute("mobile", "mobile", "~/WFContent/Modules/WFWorkflow/PWA.aspx")
+
         ' Routes are tried in order. This catch-all must stay last, or it would capture the
         ' LorvavexServices paths above.
         routes.MapRoute( _

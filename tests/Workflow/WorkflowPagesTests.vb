@@ -156,13 +156,13 @@ Namespace Workflow
             Dim login As String = NewLogin("pwa")
             CreateUser(login, "Secret#123")
             Dim visitor As New Browser()
-            visitor.Open("mobile/default.aspx")
+            visitor.Open("mobile/")
             visitor.Set("txtLogin", login).Set("txtpwd", "Secret#123").Click("btnOk")
             ' signed in, the page is asked again
-            Assert.EndsWith("/mobile/default.aspx", visitor.Answer.Location)
+            Assert.EndsWith("/mobile/", visitor.Answer.Location)
 
             Dim member As New Browser(login)
-            member.Open("mobile/default.aspx")
+            member.Open("mobile/")
             Assert.DoesNotContain("txtLogin", member.Html)
             Assert.Contains("class=""app-menu""", member.Html)
             member.Click("lnkLogoff")
