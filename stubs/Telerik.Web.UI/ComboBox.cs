@@ -155,6 +155,8 @@ namespace Telerik.Web.UI
             if (item == null && !string.IsNullOrEmpty(value) && EnableLoadOnDemand) { Items.Add(new RadComboBoxItem(text ?? value, value)); item = Items[Items.Count - 1]; }
             if (item != null) { SelectedIndex = item.Index; ViewState["PendingValue"] = null; }
             else if (value != null && value.Length == 0) ClearSelection();
+            // an item its client loaded on demand (from its web service), which the server's items don't hold
+            else if (value != null && EnableLoadOnDemand) ViewState["PendingValue"] = value;
             if (text != null && (AllowCustomText || EnableLoadOnDemand) && text != (SelectedItem?.Text ?? "")) ViewState["Text"] = text;
             return Text != oldText || SelectedValue != oldValue;
         }

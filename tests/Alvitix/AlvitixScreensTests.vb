@@ -4,10 +4,15 @@ Imports Xunit
 
 ''' <summary>
 ''' The mobile forms' screens (008) and their workflow steps' settings pages (004) as the site serves them. The mobile
-''' forms' pages ask their licence first: the list runs on behind that refusal.
+''' forms' pages ask their licence first: the test begins behind it by its own call.
 ''' </summary>
 Public Class AlvitixScreensTests
     Inherits Forms.FormsSite
+
+    ''' <summary>Behind the licence of the features its pages ask, by the test's own call.</summary>
+    Public Sub New()
+        Licensed(Features.Administration, Features.MobileForms, Features.SubPortals)
+    End Sub
 
     Private Shared Function NewForm(areaId As Integer, title As String) As Objects.Form
         Dim form As New Objects.Form With {.Title = title, .AreaId = areaId, .TableName = "T" & Guid.NewGuid().ToString("N").Substring(0, 12).ToUpper()}
@@ -33,11 +38,55 @@ Public Class AlvitixScreensTests
         Dim form As Objects.Form = NewForm(subPortal.RootAreaId, "Inspecao")
         Dim other As Objects.Form = NewForm(NewArea("Alvitix").Id, "Outra")
         b.Open("WFAdmin/Alvitix/AlvitixMobile.aspx")
-        Assert.StartsWith("/AccessDenied.htm", b.Answer.Location)
         ' the portal chosen: its (only) area's forms
         b.Change("ddlPortal", subPortal.Id.ToString())
         Assert.Contains(form.TableName, b.Text)
         Assert.DoesNotContain(other.TableName, b.Text)
+    End Sub
+
+    <Fact>
+    Public Sub MobileFormDesignerSavesANewFormsSettings()
+        Dim area = NewArea("Alvitix")
+        Dim tableName As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 12).ToUpper()
+        ' the list's "add" opens the designer for the area chosen
+        Dim b = Portal.AdminScreensTests.NewAdmin().Open("WFAdmin/Alvitix/AlvitixMobileEdit.aspx", "AREAID=" & Enc(area.Id))
+        b.Set("txttitulo", "Vistoria").Set("txtapelido", tableName).Click("btnok")
+        Dim form As Objects.Form = Assert.Single(Management.Form.List(area.Id))
+        Assert.Equal({"Vistoria", tableName, "True"}, {form.Title, form.TableName, form.IsEditing.ToString()})
+        ' the designer goes on to the form's fields
+        Assert.Contains("name=""" & Text.RegularExpressions.Regex.Match(b.Html, "name=""([^""]*btnAddControl)""").Groups(1).Value & """", b.Html)
+
+        ' its settings again, from the saved form: a new title
+        b.Click("lnkSettings")
+        Assert.Contains("value=""Vistoria""", b.Html)
+        b.Set("txttitulo", "Vistoria técnica").Click("btnok")
+        Assert.Equal("Vistoria técnica", Management.Form.GetInfo(form.Id).Title)
+    End Sub
+
+    <Fact>
+    Public Sub MobileFormsListExportsAndDeletesAForm()
+        Dim b = Portal.AdminScreensTests.NewAdmin()
+        Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
+        Dim form As Objects.Form = NewForm(subPortal.RootAreaId, "Inspecao")
+        b.Open("WFAdmin/Alvitix/AlvitixMobile.aspx").Change("ddlPortal", subPortal.Id.ToString())
+        ' its row: the list's six columns
+        Dim row As String = Assert.Single(Portal.AdminScreensTests.Rows(b), Function(r) r.Contains(form.TableName))
+        Assert.Equal(6, Text.RegularExpressions.Regex.Matches(row, "<td").Count)
+
+        ' the row chosen (MySelectedItem), then "export": the package is made and the page opens it
+        b.Change("PostBackHidden", "EXPORT" & DrataVia.Library.Encryption.EncNumber(form.Id))
+        Dim package As String = Text.RegularExpressions.Regex.Match(b.Html, "openDownloadForm\('([^']+\.fex)'\)").Groups(1).Value
+        Assert.EndsWith($"/MobileForm{form.Id}.fex", package)
+        Dim packageFile As String = IO.Path.Combine(SiteHost.WebFolder, package.TrimStart("/"c))
+        Assert.True(IO.File.Exists(packageFile), package)
+
+        ' then "delete": the form is gone from the area's list
+        b.Change("PostBackHidden", "DELETE" & DrataVia.Library.Encryption.EncNumber(form.Id))
+        Assert.DoesNotContain(form.TableName, b.Text)
+        DrataVia.Library.CacheManagement.ClearAllCache()
+        Assert.Null(Management.Form.GetInfo(form.Id))
+        ' with its folder
+        Assert.False(IO.File.Exists(packageFile))
     End Sub
 
     <Fact>

@@ -14,6 +14,11 @@ Namespace Workflow
         Inherits UsersTest
         Implements IDisposable
 
+        ''' <summary>The step modules' pages admit the site's administrators, whose roles the access provider reads behind the licence (the test's own call).</summary>
+        Public Sub New()
+            Licensed(Features.Administration)
+        End Sub
+
         Private Shared ReadOnly webRoot As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "web")
         Private ReadOnly processes As New List(Of Integer)
 
@@ -27,11 +32,9 @@ Namespace Workflow
             Dispose()
         End Sub
 
-        ''' <summary>A user of the workflow's administration (its pages' access check answers as it does, without a licence).</summary>
+        ''' <summary>An administrator of the site, whom the step modules' pages admit (the admin menu's process list).</summary>
         Protected Shared Function Admin() As Browser
-            Dim login As String = NewLogin("sms")
-            CreateUser(login, "Secret#123")
-            Return New Browser(login)
+            Return New Browser(NewAdministrator("sms"))
         End Function
 
         ''' <summary>A process "Início" -> "Pedido" beside a step of the module; the step's node as the designer saved it.</summary>
@@ -131,10 +134,14 @@ Namespace Workflow
         <Fact>
         Public Sub ProcedureStepLoadsItsParametersIsTestedAndSaved()
             Dim node = StepNode("9B13B80D-2A64-4266-B023-9A9C48E88C54", "Resumo")
+            ' an item of the process, which the procedure's test run reads
+            Dim userId As Integer = DrataVia.AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id
+            Dim mgr As New Services.Manager(userId, Constantes.InterfaceType.API)
+            mgr.CreateItem(userId, node.ProcessId, 0, 1, "Resumo", 1)
             Dim b = Configure(Admin(), "Modules/Procedure.aspx", node)
             b.Set("lstconnection", "WFFramework").Set("txtprocname", "wfj_ItemResumo").Click("btnloadproc")
             Assert.Contains("ITEMID", b.Text)
-            b.Set("txtpartstvalue", "1").Click("btntestproc")
+            b.Set("txtpartstvalue", mgr.CurrentItem.ExecParams.ItemInfo.ItemProcesso.Item.Id.ToString()).Click("btntestproc")
             b.Set("txtAttachmentAlias", "resumo").Click("btnok")
 
             AssertSaved(b, node)
