@@ -39,7 +39,7 @@ Namespace Portal
         ''' other that data changed: what the test's own domain wrote (logs, messages) reaches the site's lists.
         ''' </summary>
         Friend Shared Sub SyncCache()
-            New Browser().Open("wfsynccache.axd", "methodname=" & HttpUtility.UrlEncode(Enc.EncQueryStr("ClearPattern")) & "&methodparam=" & HttpUtility.UrlEncode(Enc.EncQueryStr("CLEARALL")))
+            Call New Browser().Open("wfsynccache.axd", "methodname=" & HttpUtility.UrlEncode(Enc.EncQueryStr("ClearPattern")) & "&methodparam=" & HttpUtility.UrlEncode(Enc.EncQueryStr("CLEARALL")))
         End Sub
 
         ''' <summary>LocationEdit.aspx: a new location (time zone -3); its name.</summary>
