@@ -90,6 +90,8 @@ Public Class SiteHost
         free.Stop()
         Dim listener As New Net.HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        ' (the site's own address, as its pages' requests give it: Request.Url's host is the worker request's server name)
+        listener.Prefixes.Add("http://localhost:" & port & "/")
         listener.Start()
         Dim serve As New Threading.Thread(Sub()
                                               Do
@@ -106,8 +108,18 @@ Public Class SiteHost
 
     Private Sub Start()
         Dim request As New SiteRequest("maintenance.htm", "", Nothing, New StringWriter())
-        HttpRuntime.ProcessRequest(request)
+        OnAThreadOfItsOwn(Sub() HttpRuntime.ProcessRequest(request))
         request.Done.WaitOne(TimeSpan.FromMinutes(2))
+    End Sub
+
+    ''' <summary>
+    ''' Runs a request through Mono's pipeline on a thread of its own, which ends with it: the pipeline's timer of the
+    ''' request aborts the thread that ran it once the request's time is up, and the tests run on the runner's thread.
+    ''' </summary>
+    Public Shared Sub OnAThreadOfItsOwn(run As Action)
+        Dim runner As New Threading.Thread(Sub() run()) With {.IsBackground = True}
+        runner.Start()
+        runner.Join()
     End Sub
 
     ''' <summary>
@@ -128,6 +140,12 @@ Public Class SiteHost
     Public Sub GrantLicence(features As String())
         Licence.HandIn(features)
     End Sub
+
+    ''' <summary>The licence the site's manager holds, for a failure's message: its status, its features and the copies of its assembly.</summary>
+    Public Function LicenceState() As String
+        Dim info = SELVILOR.License.Manager.GetLicenseInfo()
+        Return $"licence {info.Status}, {If(info.Features Is Nothing, 0, info.Features.Count)} features, {AppDomain.CurrentDomain.GetAssemblies().Count(Function(a) a.GetName().Name = GetType(SELVILOR.License.Manager).Assembly.GetName().Name)} copies"
+    End Function
 
     ''' <summary>The site's licence manager forgets the licence handed in.</summary>
     Public Sub ResetLicence()
@@ -288,6 +306,24 @@ Public Class SiteHost
             Return context.Request.HttpMethod
         End Function
 
+        ' The whole path is the file's: SimpleWorkerRequest takes what follows a page's first folder as its path info.
+        Public Overrides Function GetUriPath() As String
+            Return context.Request.Url.AbsolutePath
+        End Function
+
+        Public Overrides Function GetFilePath() As String
+            Return context.Request.Url.AbsolutePath
+        End Function
+
+        Public Overrides Function GetPathInfo() As String
+            Return ""
+        End Function
+
+        ' A post's body, read from the listener's request.
+        Public Overrides Function ReadEntityBody(buffer As Byte(), size As Integer) As Integer
+            Return context.Request.InputStream.Read(buffer, 0, size)
+        End Function
+
         Public Overrides Function GetKnownRequestHeader(index As Integer) As String
             Return context.Request.Headers(GetKnownRequestHeaderName(index))
         End Function
@@ -441,7 +477,7 @@ Public Class Browser
 
     ''' <summary>What the page answered, for a failure's message: a redirect's target.</summary>
     Private Function Answered() As String
-        Return If(Answer.Location Is Nothing, "", " (redirected to " & Answer.Location & ")")
+        Return If(Answer.Location Is Nothing, "", " (redirected to " & Answer.Location & "; the site's " & If(site, SiteHost.Current).LicenceState() & ")")
     End Function
 
     Private Function FieldName(id As String) As String

@@ -1,0 +1,60 @@
+Imports System.IO
+Imports Xunit
+
+Namespace Portal
+
+    ''' <summary>
+    ''' The Studio (the administration) of the installed site, through its pages' markup: the setup's menu of the
+    ''' administration (alias admin, emptycontent.sql), whose items admit their readers, the site's administrators, to
+    ''' each administration page (030 User.HasAdminAccess, User.CheckAdminItemAccess), and which the admin master's
+    ''' navigation lists (059's menu control).
+    ''' </summary>
+    Public Class StudioTests
+        Inherits UsersTest
+
+        ''' <summary>The administration and the features that the menu's pages ask (IsFeatureLicensed), by the test's own call.</summary>
+        Public Sub New()
+            Licensed(Features.Administration, Features.PortalAdministration, Features.SubPortals, Features.News, Features.Processes,
+                     Features.FormsDesigner, Features.MobileForms, Features.RssFeeds)
+        End Sub
+
+        ''' <summary>
+        ''' The pages of the admin menu as the program's menus (049) read it, those that stand in web/ (the menu's
+        ''' Prioridades.aspx, which PrioridadeEdit's check names, stands nowhere).
+        ''' </summary>
+        Private Shared Function AdminPages() As String()
+            NewRequest()
+            Return DrataVia.Menu.Management.MenuConfig.GetInfobyAlias("admin").Items.Select(Function(i) i.Url).
+                Where(Function(url) Not String.IsNullOrEmpty(url) AndAlso File.Exists(Path.Combine(SiteHost.WebFolder, url.TrimStart("/"c)))).ToArray()
+        End Function
+
+        <Fact>
+        Public Sub AnAdministratorOpensEachPageOfTheAdminMenuWhichTheStudiosNavigationLists()
+            Dim pages As String() = AdminPages()
+            Assert.Contains("/WFAdmin/Management/Configuration.aspx", pages)
+            Dim b As New Browser(NewAdministrator("adm"))
+            For Each page In pages
+                b.Open(page.TrimStart("/"c))
+                Assert.True(b.Answer.Location Is Nothing, page & " sent the administrator to " & b.Answer.Location)
+            Next
+            ' the admin master's navigation links each page of the menu
+            Dim html As String = b.Open("WFAdmin/Registration/Users.aspx").Html
+            Dim navigation As String = html.Substring(html.IndexOf("divNavigation"), html.IndexOf("portalbuttonlabel") - html.IndexOf("divNavigation"))
+            For Each page In pages
+                Assert.Contains("<a href=""" & page & """", navigation)
+            Next
+        End Sub
+
+        <Fact>
+        Public Sub AUserNotInTheAdministratorsRoleIsTurnedAwayFromEachPage()
+            Dim login As String = NewLogin("usr")
+            CreateUser(login, "Secret#123")
+            Dim b As New Browser(login)
+            For Each page In AdminPages()
+                Assert.Equal("/AccessDenied.htm", b.Open(page.TrimStart("/"c)).Answer.Location)
+            Next
+        End Sub
+
+    End Class
+
+End Namespace
