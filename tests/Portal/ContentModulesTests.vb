@@ -166,15 +166,17 @@ Namespace Portal
             Management.Windows.Create(New ValueObjects.Window With {.ContentId = window, .Url = "http://example.test/map", .Description = "Map", .Width = "400", .Height = "300", .UserName = "", .UserLogin = "", .UserEmail = ""})
             Management.Popup.Create(New ValueObjects.Popup With {.ContentId = popup, .Url = "http://example.test/notice", .Width = "320", .Height = "200"})
             ' the divider's column is a zone of the editor that takes a module of its own
-            EditedPage.Save("DrataVia.ValdaRex.BaseModules.Management.Divider, DrataVia.ValdaRex.BaseModules.Management", "Create", New ValueObjects.Divider With {.ContentId = divider, .Name = "column", .Width = "50%", .Order = 1, .HasContent = True})
+            Management.Divider.Create(New ValueObjects.Divider With {.ContentId = divider, .Name = "column", .Width = "50%", .Order = 1, .HasContent = True})
+            AdminScreensTests.SyncCache()
             page.OpenEditor()
             Dim inColumn As Integer = page.Insert("htmlview", zone:="DZcolumn_" & divider)
             Management.HTMLView.Create(New ValueObjects.HtmlView With {.ContentId = inColumn, .Content = "<p class=""column"">In the column</p>"})
             ' the menu module shows the menu its settings name
             Dim menuAlias As String = NewLogin("mnu")
             Dim links As New DrataVia.Objects.Menu With {.MenuAlias = menuAlias, .Readers = "", .Editors = "", .Languages = ""}
-            links = CType(EditedPage.Save("DrataVia.Menu.Management.MenuConfig, DrataVia.Menu", "Add", links)(0), DrataVia.Objects.Menu)
-            EditedPage.Save("DrataVia.Menu.Management.MenuItem, DrataVia.Menu", "Add", New DrataVia.Objects.MenuItem With {.ParentMenu = links, .Hierarchy = "001", .Name = "Timetable", .Url = "/site/Home/timetable.ashx", .Readers = ""})
+            links.Id = DrataVia.Menu.Management.MenuConfig.Add(links)
+            DrataVia.Menu.Management.MenuItem.Add(New DrataVia.Objects.MenuItem With {.ParentMenu = links, .Hierarchy = "001", .Name = "Timetable", .Url = "/site/Home/timetable.ashx", .Readers = ""})
+            AdminScreensTests.SyncCache()
             page.OpenSettings(menu).Set("META_menualias", menuAlias).Click("btnok")
             EditedPage.WithPageExport(page.Editor,
                 Sub()

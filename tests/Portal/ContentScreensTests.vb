@@ -50,6 +50,7 @@ Namespace Portal
             Dim title As String = NewLogin("Headline")
             Modules.Noticia.Save(New ModuleValues.Noticia With {.Titulo = title, .Subtitulo = "", .OlhoNoticia = "", .Fonte = "", .Conteudo = "Body", .ImgOlho = "", .ImgBanner = "", .Criacao = Now, .Readers = "", .Editorias = New List(Of ModuleValues.Editoria) From {section}})
 
+            AdminScreensTests.SyncCache()
             Dim b = AdminScreensTests.NewAdmin().Open("WFAdmin/Modules/CentralNoticias/Editoria.aspx")
             Assert.Single(AdminScreensTests.Rows(b), Function(r) r.Contains(">" & section.Nome & "<"))
 

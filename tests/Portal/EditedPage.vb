@@ -74,20 +74,16 @@ Namespace Portal
             Return New Browser(visitor).Open(Path)
         End Function
 
-        ''' <summary>Runs a shared member of the site's code in the site's domain (where the page's modules read), as a module's configure page saves its content; gives back the arguments as it left them.</summary>
-        Public Shared Function Save(typeName As String, method As String, ParamArray args As Object()) As Object()
-            Return SiteHost.Current.Call(typeName, method, args)
-        End Function
-
         ''' <summary>
         ''' Runs the action with page export on (the site's configuration, WFAdmin/Management/Configuration.aspx), as the
         ''' setup leaves a new site: a published page is then written as an .aspx that shows its modules (without export
         ''' the page's zones are parsed by Page.ParseControl, which compiles nothing on Mono); then turns it off again.
-        ''' The same screen clears the site's caches first, as its administrator does after contents were saved by the
-        ''' management code outside the site's pages (in the test's domain).
+        ''' The site's caches are cleared first (AdminScreensTests.SyncCache), so that what the test's domain saved through
+        ''' the management code reaches the page's modules.
         ''' </summary>
         Public Shared Sub WithPageExport(admin As Browser, action As Action)
-            admin.Open("WFAdmin/Management/Configuration.aspx").Set("chkexport", "on").Click("btnok").Click("btClearCaches")
+            admin.Open("WFAdmin/Management/Configuration.aspx").Set("chkexport", "on").Click("btnok")
+            AdminScreensTests.SyncCache()
             Try
                 action()
             Finally

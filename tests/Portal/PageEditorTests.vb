@@ -20,7 +20,8 @@ Namespace Portal
             ' one tool bar, the page banner's, which the editor fills
             Assert.Single(Regex.Matches(page.Editor.Html, "name=""[^""]*\$lstmodules"""))
             Dim content As Integer = page.Insert("htmlview", "Opening hours")
-            EditedPage.Save("DrataVia.ValdaRex.BaseModules.Management.HTMLView, DrataVia.ValdaRex.BaseModules.Management", "Create", New ModuleValues.HtmlView With {.ContentId = content, .Content = "<p class=""hours"">Open 9 to 5</p>"})
+            DrataVia.ValdaRex.BaseModules.Management.HTMLView.Create(New ModuleValues.HtmlView With {.ContentId = content, .Content = "<p class=""hours"">Open 9 to 5</p>"})
+            AdminScreensTests.SyncCache()
             ' the editor shows the module with its content in the zone chosen
             Assert.Matches("(?s)id=""DZMain"".*id=""LOADER_" & content & """.*<p class=""hours"">Open 9 to 5</p>", page.OpenEditor().Html)
 
