@@ -37,19 +37,20 @@ Namespace Workflow
             Return code
         End Function
 
-        ''' <summary>A node added as the designer's script adds it: an input but at the start, an output but at the end or where the module's exits give the outputs.</summary>
-        Private Shared Function Draw(designer As Browser, code As String, moduleGuid As String, title As String) As JObject
+        ''' <summary>A node added as the designer's script adds it: an input but at the start, an output but at the end or where the module's exits (its OutputPortType in the designer's module list) give the outputs.</summary>
+        Friend Shared Function Draw(designer As Browser, code As String, moduleGuid As String, title As String) As JObject
             Dim ports As New List(Of Object)
+            Dim exits As Integer = JArray.Parse(designer.Service("LorvavexServices/Modules")).Children(Of JObject)().First(Function(m As JObject) m.Value(Of String)("Guid").Equals(moduleGuid, StringComparison.OrdinalIgnoreCase)).Value(Of Integer)("OutputPortType")
             If moduleGuid <> Constantes.ClassIds.Inicio Then ports.Add(New With {.IsInputPort = True, .Title = "in"})
-            If moduleGuid <> Constantes.ClassIds.Fim AndAlso moduleGuid <> Texto Then ports.Add(New With {.IsInputPort = False, .Title = "out"})
+            If moduleGuid <> Constantes.ClassIds.Fim AndAlso exits = 0 Then ports.Add(New With {.IsInputPort = False, .Title = "out"})
             Return JObject.Parse(designer.Service("LorvavexServices/Node/" & code, JObject.FromObject(New With {.ModuleGuid = moduleGuid, .Title = title, .X = 40, .Y = 40, .Ports = ports}).ToString()))
         End Function
 
-        Private Shared Function PortOf(node As JObject, input As Boolean) As Integer
+        Friend Shared Function PortOf(node As JObject, input As Boolean) As Integer
             Return node("Ports").Children().First(Function(p) p.Value(Of Boolean)("IsInputPort") = input).Value(Of Integer)("Id")
         End Function
 
-        Private Shared Function Link(designer As Browser, code As String, origin As JObject, destination As JObject) As Integer
+        Friend Shared Function Link(designer As Browser, code As String, origin As JObject, destination As JObject) As Integer
             Return JObject.Parse(designer.Service("LorvavexServices/Link/" & code, JObject.FromObject(New With {
                 .OriginPortId = PortOf(origin, False), .DestinationPortId = PortOf(destination, True)}).ToString())).Value(Of Integer)("Id")
         End Function
@@ -59,6 +60,18 @@ Namespace Workflow
             Return JObject.Parse(designer.Service("LorvavexServices/Process/" & code))("Items").Children().
                 SelectMany(Function(n) n("Ports").Children()).SelectMany(Function(p) p("Links").Children()).Select(Function(l) l.Value(Of Integer)("Id")).ToArray()
         End Function
+
+        ''' <summary>The process activated by the designer's save, as its activation button saves it.</summary>
+        Friend Shared Sub Activate(designer As Browser, code As String, Optional allowStageAttachments As Boolean = False)
+            Dim drawn = JObject.Parse(designer.Service("LorvavexServices/Process/" & code))
+            For Each readOnlyPart In {"Items", "Priorities", "DateCreated", "DateChanged"}
+                drawn.Remove(readOnlyPart)
+            Next
+            drawn("IsActive") = True
+            drawn("IsActiveButtonClick") = True
+            If allowStageAttachments Then drawn("AllowStageAttachments") = True
+            designer.Service("LorvavexServices/Process", drawn.ToString())
+        End Sub
 
         <Fact>
         Public Sub TheDesignerReadsALinkBackAsItIsDrawnAndRemovesIt()
@@ -101,14 +114,7 @@ Namespace Workflow
                 dialog.Set("HTMLContent", Uri.EscapeDataString("<p>Pedido %%WFLParams.ItemProcesso.Item.Nome%% recebido</p>")).Click("btnok")
                 Assert.Contains("CloseAndRefresh(", dialog.Html)
                 ' activated, with attachments allowed in its steps (a setting of the process)
-                Dim drawn = JObject.Parse(designer.Service("LorvavexServices/Process/" & code))
-                For Each readOnlyPart In {"Items", "Priorities", "DateCreated", "DateChanged"}
-                    drawn.Remove(readOnlyPart)
-                Next
-                drawn("IsActive") = True
-                drawn("IsActiveButtonClick") = True
-                drawn("AllowStageAttachments") = True
-                designer.Service("LorvavexServices/Process", drawn.ToString())
+                Activate(designer, code, allowStageAttachments:=True)
 
                 ' a user of the site starts an item (the start is open to all) and reads the message step's screen
                 Dim requesterLogin As String = NewLogin("req")
