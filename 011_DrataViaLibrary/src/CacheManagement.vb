@@ -34,7 +34,6 @@ Public NotInheritable Class CacheManagement
         FullObject = Standard
         CloneOnRead = Standard
         DataCache = Standard
-        Sql = Standard
         SessionCache = Standard
         PerRequest = Standard
         RequestCache = Standard
@@ -48,6 +47,8 @@ Public NotInheritable Class CacheManagement
         Undefined = NoCache
         OnlyNew = NoCache
         Renew = NoCache
+        ' Kept while the database's rows stand (the inbox's reads): no dependency on the rows is kept here, so it is read anew.
+        Sql = NoCache
         ' Kept a fixed time: absolute expiry of WFFramework.Cache.Static minutes (30).
         [Static] = 2
         StaticServer = [Static]

@@ -18,9 +18,13 @@ Public MustInherit Class ModuleFactory
             Return "Workflow"
         End Get
     End Property
+    ''' <summary>
+    ''' The workflow modules show each user's own items and post back, and outside the page view (a publication)
+    ''' they show their heading only: a published page loads them live (Repository's DynamicLoader).
+    ''' </summary>
     Public Overridable ReadOnly Property Interactive As Boolean Implements IAutoInstall.Interactive
         Get
-            Return False
+            Return True
         End Get
     End Property
     Public Overridable ReadOnly Property LocalOnly As Boolean Implements IAutoInstall.LocalOnly

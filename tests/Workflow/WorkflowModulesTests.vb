@@ -1,0 +1,131 @@
+Imports System.Text.RegularExpressions
+Imports System.Web
+Imports DrataVia.WFWorkflow.Objects
+Imports Newtonsoft.Json.Linq
+Imports Xunit
+Imports Enc = DrataVia.Library.Encryption
+Imports RequestAction = DrataVia.ValdaRex.ValueObjects.RequestSettings.RequestAction
+Imports Services = DrataVia.WFWorkflow.Services
+Imports WFO = DrataVia.WFWorkflow.Objects
+
+Namespace Workflow
+
+    ''' <summary>
+    ''' The workflow's portal modules on a page of the site, as a site's editor puts them there (inserted in the page
+    ''' editor and published), and as a user of the site then sees them, behind the licence of the workflow runtime and
+    ''' of the modules (their ModuleGUIDs), by the test's own call.
+    ''' </summary>
+    Public Class WorkflowModulesTests
+        Inherits UsersTest
+
+        Private Const WorkArea As String = "17876C8B-9924-4DC0-A6CE-AF28AB250CFE"
+        Private Const ItemInfoModule As String = "C54FD91E-6D86-488E-B448-F2BEED66537D"
+
+        ''' <summary>
+        ''' A new page of the home area with the module inserted in the page editor (the page's address with ACTION
+        ''' DisplayPageEditor) by an administrator of the site, and published with its Publish button, whose hidden frame
+        ''' requests the page with the action that publishes it; with page export on (the site's configuration), as the setup
+        ''' leaves a new site, until Dispose: a published page is then written as an .aspx that loads its modules (without
+        ''' export the zones are parsed by Page.ParseControl, which compiles nothing on Mono).
+        ''' </summary>
+        Private Class ModulePage
+            Implements IDisposable
+
+            Private ReadOnly editor As Browser
+            Private ReadOnly path As String
+            ''' <summary>The inserted module's content, whose id is the module control's ID.</summary>
+            Public ReadOnly ContentId As Integer
+
+            Public Sub New(editor As Browser, moduleName As String)
+                Me.editor = editor
+                Dim page As New DrataVia.ValdaRex.ValueObjects.PortalPage With {.Alias = NewLogin("p"), .Title = moduleName,
+                    .Area = DrataVia.ValdaRex.Management.Area.GetInfo(1), .Readers = "", .Editors = "", .Keywords = "", .MetaTags = "", .Published = True}
+                NewRequest()
+                DrataVia.ValdaRex.Management.PortalPage.Create(page)
+                path = "site/Home/" & page.Alias & ".ashx"
+                Dim entry As Match = Regex.Match(Edit().Html, "<option[^>]*value=""(\d+)"">" & Regex.Escape(moduleName) & "</option>")
+                Assert.True(entry.Success, "the tool bar offers no module " & moduleName)
+                editor.Set("lstmodules", entry.Groups(1).Value).Set("lstareas", "DZMain").Set("txttitle", moduleName).Click("btninsert")
+                ContentId = CInt(Regex.Match(Edit().Html, "id=""LOADER_(\d+)""").Groups(1).Value)
+                editor.Open("WFAdmin/Management/Configuration.aspx").Set("chkexport", "on").Click("btnok")
+                Edit().Click("btnpublish")
+                Dim frame As Match = Regex.Match(editor.Html, "<iframe[^>]*src=""[^""?]*" & Regex.Escape(IO.Path.GetFileName(path)) & "\?ACTION=([^""]+)""")
+                Assert.True(frame.Success, "Publish requests no page")
+                editor.Open(path, "ACTION=" & frame.Groups(1).Value)
+            End Sub
+
+            Private Function Edit() As Browser
+                Return editor.Open(path, "ACTION=" & Enc.EncNumber(RequestAction.DisplayPageEditor))
+            End Function
+
+            ''' <summary>The page as a user of the site (by login) opens it.</summary>
+            Public Function Visit(login As String) As Browser
+                Return New Browser(login).Open(path)
+            End Function
+
+            Public Sub Dispose() Implements IDisposable.Dispose
+                editor.Open("WFAdmin/Management/Configuration.aspx").Uncheck("chkexport").Click("btnok")
+            End Sub
+        End Class
+
+        ''' <summary>
+        ''' A process of area 1 drawn in the designer by the administrator and activated: "Início" -> "Nome" (the item-data
+        ''' step, which names the item) -> "Pedido" (a step of the site's administrators) -> its decision "Aprovar" -> "Revisão"; its id.
+        ''' </summary>
+        Private Shared Function NewProcess(designer As Browser, itemName As String) As Integer
+            Dim code As String = JObject.Parse(designer.Service("LorvavexServices/Process", JObject.FromObject(New With {
+                .Name = NewLogin("Pedidos"), .AreaId = Enc.EncNumber(1), .IsActive = False}).ToString())).Value(Of String)("Id")
+            Dim nodes = {ItemWindowTests.Draw(designer, code, Constantes.ClassIds.Inicio, "Início"), ItemWindowTests.Draw(designer, code, ItemInfoModule, "Nome"),
+                         ItemWindowTests.Draw(designer, code, Constantes.ClassIds.Etapa, "Pedido"), ItemWindowTests.Draw(designer, code, Constantes.ClassIds.Decisao, "Aprovar"),
+                         ItemWindowTests.Draw(designer, code, Constantes.ClassIds.Etapa, "Revisão")}
+            For i As Integer = 0 To nodes.Length - 2
+                ItemWindowTests.Link(designer, code, nodes(i), nodes(i + 1))
+            Next
+            ' the item's name, in the step's settings dialog as the designer opens it
+            Dim naming = nodes(1)
+            designer.Open("WFAdmin/WFWorkflow/Components/ItemInfo.aspx", String.Format("ITEMID={0}&PARTID={1}&PROCID={2}",
+                HttpUtility.UrlEncode(Enc.EncNumber(naming.Value(Of Integer)("ActivityId"))), HttpUtility.UrlEncode(Enc.EncNumber(naming.Value(Of Integer)("Id"))),
+                HttpUtility.UrlEncode(Enc.EncNumber(naming.Value(Of Integer)("ProcessId")))))
+            designer.Set("txtNomeItem", itemName).Click("btnok")
+            Assert.Contains("CloseAndRefresh(", designer.Html)
+            ItemWindowTests.Activate(designer, code)
+            Return Enc.DecNumber(code)
+        End Function
+
+        <Fact>
+        Public Sub WorkAreaListsTheUsersPendingItemAndOpensItInTheItemsWindow()
+            Using Licence.Grant(Features.Workflow, Features.Administration, WorkArea)
+                Dim adminLogin As String = Nothing
+                Dim admin = Portal.AdminScreensTests.NewAdmin(login:=adminLogin)
+                Dim itemName As String = NewLogin("Urgent ")
+                Dim procId As Integer = NewProcess(admin, itemName)
+                ' a user of the site starts an item, which the item-data step names and sends on to the request step
+                Dim requesterLogin As String = NewLogin("req")
+                Dim requesterId As Integer = CInt(CreateUser(requesterLogin, "Secret#123").ProviderUserKey)
+                Dim mgr As New Services.Manager(requesterId, Constantes.InterfaceType.API)
+                mgr.CreateItem(requesterId, procId, 0, 1, "Pedido", 1)
+                mgr.ExecWorkflow()
+
+                Using page As New ModulePage(admin, "zworkspace")
+                    ' the administrator's inbox: the item at the request step, whose editors the site's administrators are
+                    Dim inbox As Browser = page.Visit(adminLogin)
+                    Dim link As Match = Regex.Match(inbox.Html, "href=""javascript:ProcessItem\(&#39;([^&]+)&#39;,&#39;([^&]+)&#39;\);"">" & Regex.Escape(itemName) & "</a>")
+                    Assert.True(link.Success, "the inbox lists no " & itemName)
+                    ' opened as the module's script opens it: the item's number and step, and its decision
+                    Dim window = New Browser(adminLogin).Open("WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexItem.aspx", "ETAPAITEMID=" & link.Groups(1).Value & "&CFGID=" & link.Groups(2).Value)
+                    Assert.Matches(Regex.Escape(itemName) & " No\. \d+ Step: Pedido ", window.Text)
+                    window.Click("btndecisao")
+                    ' decided: the inbox lists it at the review step
+                    Dim after = page.Visit(adminLogin).Html
+                    Assert.Matches(">" & Regex.Escape(itemName) & "</a>.*?<td class=""etapa"">" & HttpUtility.HtmlEncode("Revisão") & "</td>", after)
+
+                    ' the requester's own items
+                    Dim mine = page.Visit(requesterLogin).Click("lnkMyItems")
+                    Assert.Contains(">" & itemName & "</a>", mine.Html)
+                End Using
+            End Using
+        End Sub
+
+    End Class
+
+End Namespace
