@@ -19,10 +19,12 @@ Namespace Workflow
         Inherits UsersTest
 
         Private Const WorkArea As String = "17876C8B-9924-4DC0-A6CE-AF28AB250CFE"
+        Private Const Pendencies As String = "CD4A0224-5B4C-4567-9E6E-85E0ED415DB1"
+        Private Const PendenciesOverTime As String = "9EC13EE0-6B6F-4A97-8921-0B3833C11257"
         Private Const ItemInfoModule As String = "C54FD91E-6D86-488E-B448-F2BEED66537D"
 
         ''' <summary>
-        ''' A new page of the home area with the module inserted in the page editor (the page's address with ACTION
+        ''' A new page of the home area with the modules inserted in the page editor (the page's address with ACTION
         ''' DisplayPageEditor) by an administrator of the site, and published with its Publish button, whose hidden frame
         ''' requests the page with the action that publishes it; with page export on (the site's configuration), as the setup
         ''' leaves a new site, until Dispose: a published page is then written as an .aspx that loads its modules (without
@@ -33,19 +35,21 @@ Namespace Workflow
 
             Private ReadOnly editor As Browser
             Private ReadOnly path As String
-            ''' <summary>The inserted module's content, whose id is the module control's ID.</summary>
+            ''' <summary>The first module's content, whose id is the module control's ID.</summary>
             Public ReadOnly ContentId As Integer
 
-            Public Sub New(editor As Browser, moduleName As String)
+            Public Sub New(editor As Browser, ParamArray moduleNames As String())
                 Me.editor = editor
-                Dim page As New DrataVia.ValdaRex.ValueObjects.PortalPage With {.Alias = NewLogin("p"), .Title = moduleName,
+                Dim page As New DrataVia.ValdaRex.ValueObjects.PortalPage With {.Alias = NewLogin("p"), .Title = moduleNames(0),
                     .Area = DrataVia.ValdaRex.Management.Area.GetInfo(1), .Readers = "", .Editors = "", .Keywords = "", .MetaTags = "", .Published = True}
                 NewRequest()
                 DrataVia.ValdaRex.Management.PortalPage.Create(page)
                 path = "site/Home/" & page.Alias & ".ashx"
-                Dim entry As Match = Regex.Match(Edit().Html, "<option[^>]*value=""(\d+)"">" & Regex.Escape(moduleName) & "</option>")
-                Assert.True(entry.Success, "the tool bar offers no module " & moduleName)
-                editor.Set("lstmodules", entry.Groups(1).Value).Set("lstareas", "DZMain").Set("txttitle", moduleName).Click("btninsert")
+                For Each moduleName In moduleNames
+                    Dim entry As Match = Regex.Match(Edit().Html, "<option[^>]*value=""(\d+)"">" & Regex.Escape(moduleName) & "</option>")
+                    Assert.True(entry.Success, "the tool bar offers no module " & moduleName)
+                    editor.Set("lstmodules", entry.Groups(1).Value).Set("lstareas", "DZMain").Set("txttitle", moduleName).Click("btninsert")
+                Next
                 ContentId = CInt(Regex.Match(Edit().Html, "id=""LOADER_(\d+)""").Groups(1).Value)
                 editor.Open("WFAdmin/Management/Configuration.aspx").Set("chkexport", "on").Click("btnok")
                 Edit().Click("btnpublish")
@@ -122,6 +126,35 @@ Namespace Workflow
                     ' the requester's own items
                     Dim mine = page.Visit(requesterLogin).Click("lnkMyItems")
                     Assert.Contains(">" & itemName & "</a>", mine.Html)
+                End Using
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub PendenciesCountTheUsersItemsBySLALevelAndOverTime()
+            Using Licence.Grant(Features.Workflow, Features.Administration, Pendencies, PendenciesOverTime)
+                Dim adminLogin As String = Nothing
+                Dim admin = Portal.AdminScreensTests.NewAdmin(login:=adminLogin)
+                ' an SLA level, which the engine gives the item's step
+                Dim level As String = NewLogin("Late ")
+                Services.Processo.Configuration.SLA.Create(New EtapaSla With {.Nome = level, .Cor = "#FF0000", .Ordem = 0, .GeraAtraso = True})
+                Dim procId As Integer = NewProcess(admin, NewLogin("Order "))
+                Dim requesterLogin As String = NewLogin("req")
+                Dim requesterId As Integer = CInt(CreateUser(requesterLogin, "Secret#123").ProviderUserKey)
+                Dim mgr As New Services.Manager(requesterId, Constantes.InterfaceType.API)
+                mgr.CreateItem(requesterId, procId, 0, 1, "Pedido", 1)
+                mgr.ExecWorkflow()
+
+                Using page As New ModulePage(admin, "zpendencies", "zpendenciesovertime")
+                    ' the requester: one request of its own, and no pendency
+                    Dim requester As String = page.Visit(requesterLogin).Text
+                    Assert.Contains("1 My requests 1 Access", requester)
+                    Assert.Contains("0 My pendencies", requester)
+                    Assert.Contains("0 My group pendencies", requester)
+                    ' the administrator, an editor of the step: the item among its group's pendencies, in the step's SLA level
+                    Dim pending As String = page.Visit(adminLogin).Html
+                    Assert.Matches("title=""" & Regex.Escape(level) & ": \d+""", pending)
+                    Assert.Contains("0 My requests 0 Access", page.Visit(adminLogin).Text)
                 End Using
             End Using
         End Sub
