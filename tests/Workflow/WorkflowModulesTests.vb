@@ -21,6 +21,9 @@ Namespace Workflow
         Private Const WorkArea As String = "17876C8B-9924-4DC0-A6CE-AF28AB250CFE"
         Private Const Pendencies As String = "CD4A0224-5B4C-4567-9E6E-85E0ED415DB1"
         Private Const PendenciesOverTime As String = "9EC13EE0-6B6F-4A97-8921-0B3833C11257"
+        Private Const Analytics As String = "31B11AD9-7BCA-411B-BB74-692D85C93D02"
+        Private Const Statistics As String = "387D501A-CA69-4165-A8F3-AC443D4F313B"
+        Private Const ControlPanel As String = "CE408435-14CB-4aa3-A3C0-BF3C7803D3FD"
         Private Const ItemInfoModule As String = "C54FD91E-6D86-488E-B448-F2BEED66537D"
 
         ''' <summary>
@@ -74,14 +77,14 @@ Namespace Workflow
 
         ''' <summary>
         ''' A process of area 1 drawn in the designer by the administrator and activated: "Início" -> "Nome" (the item-data
-        ''' step, which names the item) -> "Pedido" (a step of the site's administrators) -> its decision "Aprovar" -> "Revisão"; its id.
+        ''' step, which names the item) -> "Pedido" (a step of the site's administrators) -> its decision "Aprovar" -> "Revisão", or the end; its id.
         ''' </summary>
-        Private Shared Function NewProcess(designer As Browser, itemName As String) As Integer
+        Private Shared Function NewProcess(designer As Browser, itemName As String, Optional ends As Boolean = False) As Integer
             Dim code As String = JObject.Parse(designer.Service("LorvavexServices/Process", JObject.FromObject(New With {
                 .Name = NewLogin("Pedidos"), .AreaId = Enc.EncNumber(1), .IsActive = False}).ToString())).Value(Of String)("Id")
             Dim nodes = {ItemWindowTests.Draw(designer, code, Constantes.ClassIds.Inicio, "Início"), ItemWindowTests.Draw(designer, code, ItemInfoModule, "Nome"),
                          ItemWindowTests.Draw(designer, code, Constantes.ClassIds.Etapa, "Pedido"), ItemWindowTests.Draw(designer, code, Constantes.ClassIds.Decisao, "Aprovar"),
-                         ItemWindowTests.Draw(designer, code, Constantes.ClassIds.Etapa, "Revisão")}
+                         If(ends, ItemWindowTests.Draw(designer, code, Constantes.ClassIds.Fim, "Fim"), ItemWindowTests.Draw(designer, code, Constantes.ClassIds.Etapa, "Revisão"))}
             For i As Integer = 0 To nodes.Length - 2
                 ItemWindowTests.Link(designer, code, nodes(i), nodes(i + 1))
             Next
@@ -155,6 +158,42 @@ Namespace Workflow
                     Dim pending As String = page.Visit(adminLogin).Html
                     Assert.Matches("title=""" & Regex.Escape(level) & ": \d+""", pending)
                     Assert.Contains("0 My requests 0 Access", page.Visit(adminLogin).Text)
+                End Using
+            End Using
+        End Sub
+
+        ''' <summary>The texts of the page's module containers, in the order the modules were inserted.</summary>
+        Private Shared Function Containers(page As Browser) As String()
+            Return Regex.Split(page.Html, "<!-- wfcontainer").Skip(1).Select(Function(c) Regex.Replace(HttpUtility.HtmlDecode(Regex.Replace(Regex.Replace(c, "(?s)<script.*?</script>", ""), "<[^>]+>", " ")), "\s+", " ")).ToArray()
+        End Function
+
+        <Fact>
+        Public Sub AnalyticsStatisticsAndTheControlPanelShowTheManagersProcessItsOpenAndClosedItems()
+            Using Licence.Grant(Features.Workflow, Features.Administration, Analytics, Statistics, ControlPanel)
+                ' the process, which its designer manages; two items, the first decided in its window, so that it ends
+                Dim adminLogin As String = Nothing
+                Dim admin = Portal.AdminScreensTests.NewAdmin(login:=adminLogin)
+                Dim procId As Integer = NewProcess(admin, NewLogin("Order "), ends:=True)
+                Dim procName As String = Services.Processo.GetInfo(procId).Nome
+                Dim requesterId As Integer = CInt(CreateUser(NewLogin("req"), "Secret#123").ProviderUserKey)
+                For i As Integer = 1 To 2
+                    Dim mgr As New Services.Manager(requesterId, Constantes.InterfaceType.API)
+                    mgr.CreateItem(requesterId, procId, 0, 1, "Pedido", 1)
+                    mgr.ExecWorkflow()
+                Next
+                Dim stepItem = Services.ItemProcesso.EtapaItem.List(-1, Services.Processo.Configuration.Etapa.List(procId).Single(Function(s) s.Nome = "Pedido").Id, True).First()
+                Call New Browser(adminLogin).Open("WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexItem.aspx", "ETAPAITEMID=" & HttpUtility.UrlEncode(Enc.EncNumber(stepItem.Id))).Click("btndecisao")
+
+                Using page As New ModulePage(admin, "analytics", "stats", "ctrlpanel")
+                    Dim visit = page.Visit(adminLogin)
+                    Dim shown = Containers(visit)
+                    ' the statistics of the ended items: the process with its one item
+                    Assert.Contains("Process " & procName & " (1 items) Items: 1 ", shown(1))
+                    ' the control panel: the processes the user manages, with the open item and its pendency
+                    Assert.Contains("Processes (1) Process " & procName & " 1 items 1 pendencies ", shown(2))
+                    ' the analytics: its processes, the open item counted
+                    visit.Click("lnkProcess")
+                    Assert.Matches(">" & Regex.Escape(procName) & "</a></td><td><span[^>]*>[^<]*</span></td><td>1</td>", visit.Html)
                 End Using
             End Using
         End Sub

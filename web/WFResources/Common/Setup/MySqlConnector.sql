@@ -3867,9 +3867,11 @@ UPDATE WMOD_MODULO SET MOD_C_ASPXADM = 'Components/SubProcess.aspx', MOD_N_POPAD
 UPDATE WMOD_MODULO SET MOD_C_ASPXADM = 'Components/SubProcessStart.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800 WHERE MOD_C_ITEMID = 'E673CA71-CA02-48F4-9FAF-701B880E39E2' AND MOD_C_ASPXADM IS NULL;
 
 -- A default SLA level and priority: a step item takes the first active SLA level (035 EtapaSla.GetDefault) and an item
--- started without a priority the first common priority (process 1, 035 Prioridade.List).
+-- started without a priority the first common priority (process 1, 035 Prioridade.List). A level's colour is an HTML
+-- colour code, as the SLA level's screen (its colour picker) keeps it and the analytics read it (ColorTranslator.FromHtml).
 INSERT INTO WETS_ETAPA_SLA (ETS_C_NOME, ETS_C_COR, ETS_N_ORDEM, ETS_N_ATRASO, ETS_B_ACTIVE)
-SELECT 'Normal', 'green', 0, 0, 1 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM WETS_ETAPA_SLA WHERE ETS_B_ACTIVE = 1);
+SELECT 'Normal', '#008000', 0, 0, 1 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM WETS_ETAPA_SLA WHERE ETS_B_ACTIVE = 1);
+UPDATE WETS_ETAPA_SLA SET ETS_C_COR = '#008000' WHERE ETS_C_COR = 'green';
 INSERT INTO WPRI_PRIORIDADE (PRI_N_PRO_N_CODIGO, PRI_C_TITULO, PRI_N_VALOR)
 SELECT 1, 'Normal', 1 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM WPRI_PRIORIDADE WHERE PRI_N_PRO_N_CODIGO = 1);
 GO
