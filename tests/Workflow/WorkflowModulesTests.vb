@@ -24,6 +24,9 @@ Namespace Workflow
         Private Const Analytics As String = "31B11AD9-7BCA-411B-BB74-692D85C93D02"
         Private Const Statistics As String = "387D501A-CA69-4165-A8F3-AC443D4F313B"
         Private Const ControlPanel As String = "CE408435-14CB-4aa3-A3C0-BF3C7803D3FD"
+        Private Const StartProcessList As String = "AD3C73BA-2701-4352-B2C8-AA8A6F6A97B3"
+        Private Const StartProcess As String = "55E7B439-901F-4c1b-B0EB-2D7DC502CC4C"
+        Private Const Favourites As String = "028667e9-abfa-40b9-a6c0-60b7afa26aec"
         Private Const ItemInfoModule As String = "C54FD91E-6D86-488E-B448-F2BEED66537D"
 
         ''' <summary>
@@ -38,8 +41,9 @@ Namespace Workflow
 
             Private ReadOnly editor As Browser
             Private ReadOnly path As String
-            ''' <summary>The first module's content, whose id is the module control's ID.</summary>
-            Public ReadOnly ContentId As Integer
+            Private ReadOnly pageId As Integer
+            ''' <summary>The modules' contents, in the order inserted (a content's id is its module control's ID).</summary>
+            Public ReadOnly ContentIds As New List(Of Integer)
 
             Public Sub New(editor As Browser, ParamArray moduleNames As String())
                 Me.editor = editor
@@ -48,22 +52,32 @@ Namespace Workflow
                 NewRequest()
                 DrataVia.ValdaRex.Management.PortalPage.Create(page)
                 path = "site/Home/" & page.Alias & ".ashx"
+                pageId = page.Id
                 For Each moduleName In moduleNames
                     Dim entry As Match = Regex.Match(Edit().Html, "<option[^>]*value=""(\d+)"">" & Regex.Escape(moduleName) & "</option>")
                     Assert.True(entry.Success, "the tool bar offers no module " & moduleName)
                     editor.Set("lstmodules", entry.Groups(1).Value).Set("lstareas", "DZMain").Set("txttitle", moduleName).Click("btninsert")
+                    ContentIds.Add(Regex.Matches(Edit().Html, "id=""LOADER_(\d+)""").Cast(Of Match).Select(Function(m) CInt(m.Groups(1).Value)).Except(ContentIds).Single())
                 Next
-                ContentId = CInt(Regex.Match(Edit().Html, "id=""LOADER_(\d+)""").Groups(1).Value)
+            End Sub
+
+            Private Function Edit() As Browser
+                Return editor.Open(path, "ACTION=" & Enc.EncNumber(RequestAction.DisplayPageEditor))
+            End Function
+
+            ''' <summary>A content's settings dialog (its module's metadata), as the page editor opens it.</summary>
+            Public Function Settings(contentId As Integer) As Browser
+                Return editor.Open("WFContent/Modules/ModuleMetaData.aspx", "ID=" & HttpUtility.UrlEncode(Enc.EncNumber(contentId)) & "&PAGEID=" & HttpUtility.UrlEncode(Enc.EncNumber(pageId)) &
+                                   "&ACTION=" & HttpUtility.UrlEncode(Enc.EncNumber(RequestAction.DisplayPageEditor)))
+            End Function
+
+            Public Sub Publish()
                 editor.Open("WFAdmin/Management/Configuration.aspx").Set("chkexport", "on").Click("btnok")
                 Edit().Click("btnpublish")
                 Dim frame As Match = Regex.Match(editor.Html, "<iframe[^>]*src=""[^""?]*" & Regex.Escape(IO.Path.GetFileName(path)) & "\?ACTION=([^""]+)""")
                 Assert.True(frame.Success, "Publish requests no page")
                 editor.Open(path, "ACTION=" & frame.Groups(1).Value)
             End Sub
-
-            Private Function Edit() As Browser
-                Return editor.Open(path, "ACTION=" & Enc.EncNumber(RequestAction.DisplayPageEditor))
-            End Function
 
             ''' <summary>The page as a user of the site (by login) opens it.</summary>
             Public Function Visit(login As String) As Browser
@@ -114,6 +128,7 @@ Namespace Workflow
                 mgr.ExecWorkflow()
 
                 Using page As New ModulePage(admin, "zworkspace")
+                    page.Publish()
                     ' the administrator's inbox: the item at the request step, whose editors the site's administrators are
                     Dim inbox As Browser = page.Visit(adminLogin)
                     Dim link As Match = Regex.Match(inbox.Html, "href=""javascript:ProcessItem\(&#39;([^&]+)&#39;,&#39;([^&]+)&#39;\);"">" & Regex.Escape(itemName) & "</a>")
@@ -149,6 +164,7 @@ Namespace Workflow
                 mgr.ExecWorkflow()
 
                 Using page As New ModulePage(admin, "zpendencies", "zpendenciesovertime")
+                    page.Publish()
                     ' the requester: one request of its own, and no pendency
                     Dim requester As String = page.Visit(requesterLogin).Text
                     Assert.Contains("1 My requests 1 Access", requester)
@@ -185,6 +201,7 @@ Namespace Workflow
                 Call New Browser(adminLogin).Open("WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexItem.aspx", "ETAPAITEMID=" & HttpUtility.UrlEncode(Enc.EncNumber(stepItem.Id))).Click("btndecisao")
 
                 Using page As New ModulePage(admin, "analytics", "stats", "ctrlpanel")
+                    page.Publish()
                     Dim visit = page.Visit(adminLogin)
                     Dim shown = Containers(visit)
                     ' the statistics of the ended items: the process with its one item
@@ -194,6 +211,48 @@ Namespace Workflow
                     ' the analytics: its processes, the open item counted
                     visit.Click("lnkProcess")
                     Assert.Matches(">" & Regex.Escape(procName) & "</a></td><td><span[^>]*>[^<]*</span></td><td>1</td>", visit.Html)
+                End Using
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub StartProcessModulesOfferAUserTheProcessAndItsItemStartsThere()
+            Using Licence.Grant(Features.Workflow, Features.Administration, StartProcessList, StartProcess, Favourites)
+                Dim adminLogin As String = Nothing
+                Dim admin = Portal.AdminScreensTests.NewAdmin(login:=adminLogin)
+                Dim procId As Integer = NewProcess(admin, NewLogin("Order "))
+                Dim procName As String = Services.Processo.GetInfo(procId).Nome
+                Dim userLogin As String = NewLogin("usr")
+                CreateUser(userLogin, "Secret#123")
+
+                Using page As New ModulePage(admin, "wfprocs", "wfiniproc", "wfprfav")
+                    ' the start-process module's process and item window (a preset made on its administration page), chosen in
+                    ' its settings
+                    Dim preset As String = NewLogin("Window")
+                    admin.Open("WFAdmin/WFWorkflow/PopupPreset.aspx").Set("txtNome", preset).Click("btnok")
+                    Assert.Contains("CloseAndRebind();", admin.Html)
+                    Dim settings = page.Settings(page.ContentIds(1))
+                    Dim presetId As String = Regex.Match(settings.Html, "<option value=""(\d+)"">" & preset & "</option>").Groups(1).Value
+                    Assert.True(presetId <> "", "the settings offer no preset " & preset)
+                    settings.Set("META_process", procId.ToString()).Set("META_popupalias", presetId).Click("btnok")
+                    page.Publish()
+                    Dim visit = page.Visit(userLogin)
+                    Dim shown = Containers(visit)
+                    ' the processes the user may start, each with its start link
+                    Assert.Contains(" " & procName & " Start ", shown(0))
+                    ' the chosen process with its start link, which opens the item's window and starts an item there
+                    Assert.Contains(" " & procName & " Click start ", shown(1))
+                    Dim start As Match = Regex.Match(visit.Html, "href=""javascript:CreateItem\(&#39;([^&]+)&#39;,&#39;([^&]+)&#39;\);"">Click start<")
+                    Dim area As String = Regex.Match(visit.Html, "&AREAID=([^']+)'").Groups(1).Value
+                    Dim window = New Browser(userLogin).Open("WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexItem.aspx", "PROCESSOID=" & start.Groups(1).Value & "&AREAID=" & area & "&CFGID=" & start.Groups(2).Value)
+                    DrataVia.Library.CacheManagement.ClearAllCache()
+                    Assert.Single(Services.ItemProcesso.EtapaItem.List(-1, Services.Processo.Configuration.Etapa.List(procId).Single(Function(s) s.Nome = "Pedido").Id, True))
+                    ' favourites chosen in the module's dialog, listed once it refreshes
+                    Dim favs = New Browser(userLogin).Open("WFContent/Modules/WFWorkflow/ProcessosFavoritos.aspx")
+                    Dim row = Regex.Match(favs.Html, "name=""([^""]*)hdfID"" [^>]*value=""" & procId & """")
+                    favs.Set(row.Groups(1).Value & "chkFavorito", "on").Click("btnsalvar")
+                    visit.Click("lnkRefresh")
+                    Assert.Contains(procName & " Start", Containers(visit)(2))
                 End Using
             End Using
         End Sub
