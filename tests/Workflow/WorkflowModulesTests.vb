@@ -27,6 +27,7 @@ Namespace Workflow
         Private Const StartProcessList As String = "AD3C73BA-2701-4352-B2C8-AA8A6F6A97B3"
         Private Const StartProcess As String = "55E7B439-901F-4c1b-B0EB-2D7DC502CC4C"
         Private Const Favourites As String = "028667e9-abfa-40b9-a6c0-60b7afa26aec"
+        Private Const ItemControl As String = "3FCA43CF-052A-47B7-A0B6-31C341E6F184"
         Private Const ItemInfoModule As String = "C54FD91E-6D86-488E-B448-F2BEED66537D"
 
         ''' <summary>
@@ -254,6 +255,38 @@ Namespace Workflow
                     visit.Click("lnkRefresh")
                     Assert.Contains(procName & " Start", Containers(visit)(2))
                 End Using
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub ItemControlRestartsAnEndedItemOfTheManagersProcessAtAStep()
+            Using Licence.Grant(Features.Workflow, Features.Administration, ItemControl)
+                Dim adminLogin As String = Nothing
+                Dim admin = Portal.AdminScreensTests.NewAdmin(login:=adminLogin)
+                Dim itemName As String = NewLogin("Order ")
+                Dim procId As Integer = NewProcess(admin, itemName, ends:=True)
+                Dim requestStep As Integer = Services.Processo.Configuration.Etapa.List(procId).Single(Function(s) s.Nome = "Pedido").Id
+                Dim requesterId As Integer = CInt(CreateUser(NewLogin("req"), "Secret#123").ProviderUserKey)
+                Dim mgr As New Services.Manager(requesterId, Constantes.InterfaceType.API)
+                mgr.CreateItem(requesterId, procId, 0, 1, "Pedido", 1)
+                Dim itemId As Integer = mgr.CurrentItem.ExecParams.ItemInfo.ItemProcesso.Item.Id
+                mgr.ExecWorkflow()
+                ' decided in its window: it ends
+                Dim stepItem = Services.ItemProcesso.EtapaItem.List(-1, requestStep, True).Single()
+                Call New Browser(adminLogin).Open("WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexItem.aspx", "ETAPAITEMID=" & HttpUtility.UrlEncode(Enc.EncNumber(stepItem.Id))).Click("btndecisao")
+
+                Using page As New ModulePage(admin, "wfitemcontrol")
+                    ' the restart of items, chosen in the module's settings
+                    page.Settings(page.ContentIds(0)).Set("META_restartitem", "True").Click("btnok")
+                    page.Publish()
+                    Dim control = page.Visit(adminLogin)
+                    control.Set("ddlRstProcess", procId.ToString()).Set("txtItemId", itemId.ToString()).Click("btnSearch")
+                    Assert.Contains("Item " & itemName & " of " & Services.Processo.GetInfo(procId).Nome & " finished on ", control.Text)
+                    control.Set("ddlSteps", requestStep.ToString()).Click("btnRestart")
+                    Assert.Contains("alert('Item " & itemName & " was restarted.');", control.Html)
+                End Using
+                DrataVia.Library.CacheManagement.ClearAllCache()
+                Assert.Single(Services.ItemProcesso.EtapaItem.List(-1, requestStep, True))
             End Using
         End Sub
 
