@@ -125,9 +125,9 @@ Public Class Tools
             BaseControl.Controls.Add(New LiteralControl(html))
             ContentModuleName = IIf(Configuration.Title = "", "Module " & [Configuration].ContentInfo.ModuleId, Configuration.Title)
             DrataVia.Library.Trace.Write("ValdaRex", String.Format("Init {0} loading [{1}]", ContentModuleName, Configuration.ContentId))
-            ' The page being served (else a throwaway Page) loads the container: on Mono a control keeps
-            ' the page that loaded it, where its modules find the page's ScriptManager and form.
-            Dim Obj As Page = If(TryCast(System.Web.HttpContext.Current?.Handler, Page), New Page())
+            ' The page being served, where there is one, hosts LoadControl, since on Mono a loaded control
+            ' keeps the page that loaded it (and that page's ScriptManager).
+            Dim Obj As Page = If(TryCast(System.Web.HttpContext.Current?.Handler, Page), New Page)
             Dim cInfo As DrataVia.ValdaRex.ValueObjects.Container = DrataVia.ValdaRex.Management.Container.GetInfo(Configuration.ContainerId)
             Dim wControl As Container = Obj.LoadControl(DrataVia.ValdaRex.Management.Settings.AppSettings.Paths.Containers & cInfo.Filename)
             wControl.ContainerInfo = cInfo
