@@ -17,6 +17,7 @@ Namespace Workflow
     ''' </summary>
     Public Class WorkflowModulesTests
         Inherits UsersTest
+        Implements IDisposable
 
         Private Const WorkArea As String = "17876C8B-9924-4DC0-A6CE-AF28AB250CFE"
         Private Const Pendencies As String = "CD4A0224-5B4C-4567-9E6E-85E0ED415DB1"
@@ -154,15 +155,14 @@ Namespace Workflow
             Using Licence.Grant(Features.Workflow, Features.Administration, Pendencies, PendenciesOverTime)
                 Dim adminLogin As String = Nothing
                 Dim admin = Portal.AdminScreensTests.NewAdmin(login:=adminLogin)
-                ' an SLA level, which the engine gives the item's step
-                Dim level As String = NewLogin("Late ")
-                Services.Processo.Configuration.SLA.Create(New EtapaSla With {.Nome = level, .Cor = "#FF0000", .Ordem = 0, .GeraAtraso = True})
                 Dim procId As Integer = NewProcess(admin, NewLogin("Order "))
                 Dim requesterLogin As String = NewLogin("req")
                 Dim requesterId As Integer = CInt(CreateUser(requesterLogin, "Secret#123").ProviderUserKey)
                 Dim mgr As New Services.Manager(requesterId, Constantes.InterfaceType.API)
                 mgr.CreateItem(requesterId, procId, 0, 1, "Pedido", 1)
                 mgr.ExecWorkflow()
+                ' the SLA level the engine gave the item's step
+                Dim level As String = Services.ItemProcesso.EtapaItem.List(-1, Services.Processo.Configuration.Etapa.List(procId).Single(Function(s) s.Nome = "Pedido").Id, True).Single().EtapaSla.Nome
 
                 Using page As New ModulePage(admin, "zpendencies", "zpendenciesovertime")
                     page.Publish()
@@ -216,6 +216,14 @@ Namespace Workflow
             End Using
         End Sub
 
+        ''' <summary>The item-window preset a test made (0: none), removed when it ends, in the site's domain where the presets are cached.</summary>
+        Private presetMade As Integer
+
+        Private Sub RemovePreset() Implements IDisposable.Dispose
+            If presetMade <> 0 Then SiteHost.Current.Call("DrataVia.WFWorkflow.Services.Configuration.AreaDeTrabalho+PopUpConfig, DrataVia.WFWorkflow.Services", "DeleteInfo", presetMade, "")
+            Dispose()
+        End Sub
+
         <Fact>
         Public Sub StartProcessModulesOfferAUserTheProcessAndItsItemStartsThere()
             Using Licence.Grant(Features.Workflow, Features.Administration, StartProcessList, StartProcess, Favourites)
@@ -233,8 +241,10 @@ Namespace Workflow
                     admin.Open("WFAdmin/WFWorkflow/PopupPreset.aspx").Set("txtNome", preset).Click("btnok")
                     Assert.Contains("CloseAndRebind();", admin.Html)
                     Dim settings = page.Settings(page.ContentIds(1))
-                    Dim presetId As String = Regex.Match(settings.Html, "<option value=""(\d+)"">" & preset & "</option>").Groups(1).Value
+                    Dim presetId As String = Regex.Match(settings.Html, "<option[^>]*value=""(\d+)""[^>]*>" & preset & "</option>").Groups(1).Value
                     Assert.True(presetId <> "", "the settings offer no preset " & preset)
+                    ' (the site's first preset becomes its item window's default; it goes when the test ends)
+                    presetMade = Integer.Parse(presetId)
                     settings.Set("META_process", procId.ToString()).Set("META_popupalias", presetId).Click("btnok")
                     page.Publish()
                     Dim visit = page.Visit(userLogin)
