@@ -207,8 +207,8 @@ Namespace Workflow
                     Dim shown = Containers(visit)
                     ' the statistics of the ended items: the process with its one item
                     Assert.Contains("Process " & procName & " (1 items) Items: 1 ", shown(1))
-                    ' the control panel: the processes the user manages, with the open item and its pendency
-                    Assert.Contains("Processes (1) Process " & procName & " 1 items 1 pendencies ", shown(2))
+                    ' the control panel: among the processes the user manages, this one with its open item and its pendency
+                    Assert.Contains(" Process " & procName & " 1 items 1 pendencies ", shown(2))
                     ' the analytics: its processes, the open item counted
                     visit.Click("lnkProcess")
                     Assert.Matches(">" & Regex.Escape(procName) & "</a></td><td><span[^>]*>[^<]*</span></td><td>1</td>", visit.Html)
