@@ -38,6 +38,7 @@ Namespace Portal
             Dim area = AdminScreensTests.NewArea(b, AdminScreensTests.NewPortal(b))
             Dim poll As New ModuleValues.Poll With {.AreaId = area.Id, .Question = "Coffee or tea?", .Published = True, .GraphType = 1, .Image = "", .Message = "", .Voted = "", .Answers = New List(Of ModuleValues.PollAnswer)}
             Modules.Poll.Create(poll)
+            AdminScreensTests.SyncCache()
 
             b.Open("WFAdmin/Modules/Poll/Poll.aspx").Change("ddlPortal", area.Portal.Id.ToString()).Click("btnbuscar")
             Assert.Contains("Coffee or tea?", Assert.Single(AdminScreensTests.Rows(b)))

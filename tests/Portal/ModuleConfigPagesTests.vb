@@ -279,6 +279,8 @@ Namespace Portal
         <Fact>
         Public Sub FormModuleConfigKeepsTheFormAndTheActionsAfterItsSaved()
             Dim form = Published.Value
+            ' the form published by the test's domain reaches the site's lists through its cache-sync handler
+            AdminScreensTests.SyncCache()
             Using Licence.Grant("351A6EC9-1362-456B-B827-7406D72D0CE8", "502B4428-8C02-4fcf-AC19-A0CC2505BD96")
                 Dim page As PortalValues.PortalPage = Nothing
                 Dim b = ModuleConfigPagesTests.NewEditor(page)
@@ -304,6 +306,8 @@ Namespace Portal
         <Fact>
         Public Sub ReportModuleConfigKeepsTheColumnsFiltersSortAndCharts()
             Dim form = Published.Value
+            ' the form published by the test's domain reaches the site's lists through its cache-sync handler
+            AdminScreensTests.SyncCache()
             Using Licence.Grant("6573ED14-FBF3-4270-AE4F-61FC7212ACF5", "502B4428-8C02-4fcf-AC19-A0CC2505BD96")
                 Dim page As PortalValues.PortalPage = Nothing
                 Dim b = ModuleConfigPagesTests.NewEditor(page)

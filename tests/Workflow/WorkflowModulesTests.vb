@@ -200,6 +200,8 @@ Namespace Workflow
                 Next
                 Dim stepItem = Services.ItemProcesso.EtapaItem.List(-1, Services.Processo.Configuration.Etapa.List(procId).Single(Function(s) s.Nome = "Pedido").Id, True).First()
                 Call New Browser(adminLogin).Open("WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexItem.aspx", "ETAPAITEMID=" & HttpUtility.UrlEncode(Enc.EncNumber(stepItem.Id))).Click("btndecisao")
+                ' the items started by the test's domain reach the site's lists through its cache-sync handler
+                Portal.AdminScreensTests.SyncCache()
 
                 Using page As New ModulePage(admin, "analytics", "stats", "ctrlpanel")
                     page.Publish()
