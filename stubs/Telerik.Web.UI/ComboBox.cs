@@ -2,6 +2,10 @@
 // a data-bound drop-down built on System.Web's DataBoundControl. It holds its items in view state,
 // renders a <select> (with a text box where custom text is allowed), takes the posted choice back,
 // raises SelectedIndexChanged when it changed, and asks ItemsRequested for load-on-demand items.
+// Where its items load on demand from a web service (WebServiceSettings: Path and Method), its client script
+// posts {"context":{"Text":...,"NumberOfItems":...}} to Path/Method as the user types in its box (or opens it), lists
+// the items of the answer ({"d":{"Items":[{"Text","Value","Enabled"}],"EndOfItems","Message"}}), asks the next ones
+// from its "more results" box or when its list is scrolled to the end, and a chosen item posts as its value and text.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -70,6 +74,20 @@ namespace Telerik.Web.UI
 
     public class RadComboBox : DataBoundControl, IPostBackDataHandler, INamingContainer
     {
+        // The client side of load on demand from a web service: RadComboBoxAsk(box, more) asks the service for the items
+        // that match the box's text (more: the next ones, after those listed), RadComboBoxScroll(list) asks the next ones
+        // when the list is scrolled to its end, RadComboBoxPick(list) puts the chosen item's text in the box.
+        const string ServiceScript =
+            "function RadComboBoxAsk(b,more){var t=b.querySelector('input'),l=b.querySelector('select'),m=b.querySelector('.rcbMoreResults'),x=new XMLHttpRequest(),n;" +
+            "if(more&&(b.ended||b.asking))return;n=b.asked=(b.asked||0)+1;b.asking=true;if(!more){l.options.length=0;l.add(new Option('',''));}" +
+            "x.open('POST',b.getAttribute('data-service'));x.setRequestHeader('Content-Type','application/json; charset=utf-8');" +
+            "x.onload=function(){if(n!==b.asked)return;b.asking=false;var d=x.responseText?JSON.parse(x.responseText).d:null;if(!d)return;" +
+            "(d.Items||[]).forEach(function(i){var o=new Option(i.Text,i.Value);o.disabled=i.Enabled===false;l.add(o);});" +
+            "b.ended=d.EndOfItems;l.size=Math.max(2,Math.min(l.options.length,10));if(m)m.textContent=d.Message||'';};" +
+            "x.send(JSON.stringify({context:{Text:t.value,NumberOfItems:more?l.options.length-1:0}}));}" +
+            "function RadComboBoxScroll(l){if(l.scrollTop+l.clientHeight>=l.scrollHeight-2)RadComboBoxAsk(l.parentNode,true);}" +
+            "function RadComboBoxPick(l){var b=l.parentNode,o=l.options[l.selectedIndex];if(o&&o.value!==''){b.querySelector('input').value=o.text;l.size=1;}}";
+
         static readonly object EvChanged = new object(), EvRequested = new object();
         public RadComboBox() { Items = new RadComboBoxItemCollection(this); }
 
@@ -169,6 +187,12 @@ namespace Telerik.Web.UI
             // Load on demand: the items are asked for here, for the text the box holds.
             if (EnableLoadOnDemand && Items.Count == 0 && Events[EvRequested] is RadComboBoxItemsRequestedEventHandler h)
                 h(this, new RadComboBoxItemsRequestedEventArgs { Text = (string)ViewState["Text"] ?? "" });
+            // registered through the page's script manager where it has one, so that a combo an update panel brings has it too
+            if (AsksService && Page != null)
+            {
+                if (ScriptManager.GetCurrent(Page) != null) ScriptManager.RegisterClientScriptBlock(this, typeof(RadComboBox), "RadComboBoxAsk", ServiceScript, true);
+                else Page.ClientScript.RegisterClientScriptBlock(typeof(RadComboBox), "RadComboBoxAsk", ServiceScript, true);
+            }
         }
 
         protected override HtmlTextWriterTag TagKey => HtmlTextWriterTag.Span;
@@ -176,7 +200,12 @@ namespace Telerik.Web.UI
         {
             writer.AddAttribute(HtmlTextWriterAttribute.Id, ClientID);
             writer.AddAttribute(HtmlTextWriterAttribute.Class, ("RadComboBox " + CssClass).Trim());
+            if (AsksService) writer.AddAttribute("data-service", WebServiceSettings.Path.TrimEnd('/') + "/" + WebServiceSettings.Method.TrimStart('/'));
         }
+
+        /// <summary>Whether its items load on demand from the web service its settings name (path and method).</summary>
+        bool AsksService => EnableLoadOnDemand && WebServiceSettings.Path.Length > 0 && WebServiceSettings.Method.Length > 0;
+
         protected override void RenderContents(HtmlTextWriter writer)
         {
             if (AllowCustomText || EnableLoadOnDemand)
@@ -187,12 +216,18 @@ namespace Telerik.Web.UI
                 if (EmptyMessage.Length > 0) writer.AddAttribute("placeholder", EmptyMessage);
                 if (MaxLength > 0) writer.AddAttribute(HtmlTextWriterAttribute.Maxlength, MaxLength.ToString());
                 if (OnClientTextChange.Length > 0) writer.AddAttribute(HtmlTextWriterAttribute.Onchange, $"if(window['{OnClientTextChange}'])window['{OnClientTextChange}'](this,{{}});");
+                if (AsksService) { writer.AddAttribute("oninput", "RadComboBoxAsk(this.parentNode)"); writer.AddAttribute("onfocus", "if(!this.parentNode.querySelector('select').value)RadComboBoxAsk(this.parentNode)"); writer.AddAttribute("autocomplete", "off"); }
                 writer.RenderBeginTag(HtmlTextWriterTag.Input);
                 writer.RenderEndTag();
             }
             writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID);
             if (!Enabled) writer.AddAttribute(HtmlTextWriterAttribute.Disabled, "disabled");
             string change = OnClientSelectedIndexChanged.Length > 0 ? $"if(window['{OnClientSelectedIndexChanged}'])window['{OnClientSelectedIndexChanged}'](this,{{}});" : "";
+            if (AsksService)
+            {
+                change = "RadComboBoxPick(this);" + change;
+                if (EnableVirtualScrolling) writer.AddAttribute("onscroll", "RadComboBoxScroll(this)");
+            }
             if (AutoPostBack && Page != null) change += Page.ClientScript.GetPostBackEventReference(this, "");
             if (change.Length > 0) writer.AddAttribute(HtmlTextWriterAttribute.Onchange, change);
             writer.RenderBeginTag(HtmlTextWriterTag.Select);
@@ -200,6 +235,8 @@ namespace Telerik.Web.UI
             foreach (var item in Items)
                 writer.Write($"<option value=\"{HttpUtility.HtmlAttributeEncode(item.Value)}\"{(item.Selected ? " selected=\"selected\"" : "")}{(item.Enabled ? "" : " disabled=\"disabled\"")}>{HttpUtility.HtmlEncode(item.Text)}</option>");
             writer.RenderEndTag();
+            // the "more results" box: the service's message, and a click asks the next items
+            if (AsksService && ShowMoreResultsBox) writer.Write("<a href=\"#\" class=\"rcbMoreResults\" onclick=\"RadComboBoxAsk(this.parentNode,true);return false;\"></a>");
         }
     }
 }
