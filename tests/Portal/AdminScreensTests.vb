@@ -351,6 +351,44 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub RoleEditKeepsTheMemberPickedInItsUsersList()
+            Dim login As String = NewLogin("mbr")
+            Dim userId As Integer = CInt(CreateUser(login, "Secret#123").ProviderUserKey)
+            Dim name As String = NewLogin("Role")
+            Dim b = NewAdmin().Open("WFAdmin/Registration/RoleEdit.aspx", "PORTALID=" & HttpUtility.UrlEncode(Enc.EncNumber(-1)))
+            ' the members' list picks users (its picker's client loads them from the access control handler)
+            b.Set("selectUser$Input", login).Set("selectUser", userId.ToString())
+            b.Set("txtname", name).Set("chkEnabled", "on").Click("btnok")
+            Assert.Contains("CloseAndRebind();", b.Html)
+            NewRequest()
+            Assert.Contains(name, RoleManagement.ListUserRoles(login).Select(Function(r) r.Name))
+        End Sub
+
+        <Fact>
+        Public Sub RoleGroupEditKeepsTheRolesPickedOneAfterAnotherAndItsMember()
+            Dim first As IRole = NewRole(NewLogin("Revisores"))
+            Dim second As IRole = NewRole(NewLogin("Auditores"))
+            Dim login As String = NewLogin("mbr")
+            Dim userId As Integer = CInt(CreateUser(login, "Secret#123").ProviderUserKey)
+            Dim b = NewAdmin().Open("WFAdmin/Registration/RoleGroupEdit.aspx", "PORTALID=" & HttpUtility.UrlEncode(Enc.EncNumber(-1)))
+            ' a role chosen in the roles' picker posts back and joins the list; the picker is then free for the next
+            Assert.Matches("<select name=""[^""]*\$roles\$ACL_roles\$selectRole""[^>]* onchange=""[^""]*__doPostBack", b.Html)
+            For Each role In {first, second}
+                b.Set("selectRole$Input", role.Name).Change("selectRole", role.Id.ToString())
+                Assert.Contains(role.Name, b.Text)
+            Next
+            b.Set("selectUser$Input", login).Set("selectUser", userId.ToString())
+            Dim name As String = NewLogin("Group")
+            b.Set("txtname", name).Set("chkEnabled", "on").Click("btnok")
+            Assert.Contains("CloseAndRebind();", b.Html)
+
+            NewRequest()
+            Dim group As IRoleGroup = RoleGroupManagement.FindRoleGroup("Name", name, New List(Of String) From {"Users(0).Id", "Roles(0).Id"})
+            Assert.Equal({first.Id, second.Id}.OrderBy(Function(i) i), group.Roles.Select(Function(r) r.Id).OrderBy(Function(i) i))
+            Assert.Equal(userId, Assert.Single(group.Users).Id)
+        End Sub
+
+        <Fact>
         Public Sub ConfigurationSavesTheLoginTextThatItShowsAgain()
             Dim b = NewAdmin().Open("WFAdmin/Management/Configuration.aspx")
             Dim before As String = b.Field("txtlogintext")

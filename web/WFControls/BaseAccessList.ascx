@@ -4,9 +4,9 @@
 <asp:UpdatePanel ID="pnlSearch" runat="server">
     <ContentTemplate>
         <asp:RadioButtonList ID="itemType" runat="server" AutoPostBack="true" />
-        <wf:UserPicker ID="selectUser" runat="server" />
-        <wf:RolePicker ID="selectRole" runat="server" />
-        <wf:RoleGroupPicker ID="selectRoleGroup" runat="server" />
+        <wf:UserPicker ID="selectUser" runat="server" AutoPostBack="true" />
+        <wf:RolePicker ID="selectRole" runat="server" AutoPostBack="true" />
+        <wf:RoleGroupPicker ID="selectRoleGroup" runat="server" AutoPostBack="true" />
         <div id="itemsContainer" runat="server">
             <asp:Repeater ID="rptAccessList" runat="server">
                 <ItemTemplate>

@@ -8,7 +8,7 @@
 <asp:RequiredFieldValidator ID="reqname" runat="server" ControlToValidate="txtname" />
 <asp:CheckBox ID="chkEnabled" runat="server" />
 <asp:Label ID="lblusers" runat="server" />
-<wf:AccessList ID="users" runat="server" />
+<wf:AccessList ID="users" runat="server" EnableUser="true" />
 <asp:Button ID="btnok" runat="server" />
 <input id="btncancel" runat="server" type="button" />
 </asp:Content>

@@ -10,7 +10,7 @@
 <asp:Label ID="lblroles" runat="server" />
 <wf:AccessList ID="roles" runat="server" />
 <asp:Label ID="lblusers" runat="server" />
-<wf:AccessList ID="users" runat="server" />
+<wf:AccessList ID="users" runat="server" EnableUser="true" />
 <asp:Button ID="btnok" runat="server" />
 <input id="btncancel" runat="server" type="button" />
 </asp:Content>
