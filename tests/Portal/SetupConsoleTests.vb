@@ -154,6 +154,13 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub ModulesRegistersTheSitesModulesAgainWithoutAnError()
+            Dim text As String = SetUpConsole().Click("btnmodules").Text
+            Assert.Contains("Nenhum módulo novo encontrado!", text)
+            Assert.DoesNotContain("ERRO", text)
+        End Sub
+
+        <Fact>
         Public Sub ModulesRemovesAModuleWhoseFileIsGone()
             Dim b As Browser = SetUpConsole()
             Directory.Delete(Path.Combine(copy, "WFContent", "Modules", "Redirect"), True)

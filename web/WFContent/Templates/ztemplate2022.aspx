@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.newtemplate" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" Inherits="DrataVia.ValdaRex.UI.newtemplate" %>
 <%@ Register Src="~/WFControls/Tutorial.ascx" TagPrefix="uc" TagName="Tutorial" %>
 <%@ Register TagPrefix="WFC" Namespace="DrataVia.ValdaRex.Controls.Content" Assembly="DrataVia.ValdaRex.Controls" %>
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
@@ -33,7 +33,6 @@
 <input id="btnedit" runat="server" type="button" />
 <asp:HyperLink ID="lnkapprove" runat="server" />
 <input id="btnadmin" runat="server" type="button" />
-<WFC:PageToolBar ID="WFPageToolBar" runat="server" />
 </form>
 </body>
 </html>
