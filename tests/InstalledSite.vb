@@ -22,6 +22,9 @@ Public Class InstalledSite
 
     Protected Overrides Function CreateExecutor(assemblyName As AssemblyName) As ITestFrameworkExecutor
         If Not IsInstalled() Then
+            ' a new install has no exported pages: those of an earlier database (PAGE<id>.aspx) would stand for this one's
+            Dim pages As String = Path.Combine(SiteHost.WebFolder, "WFContent", "Pages")
+            If Directory.Exists(pages) Then Array.ForEach(Directory.GetFiles(pages, "PAGE*.aspx"), AddressOf File.Delete)
             Dim site As SiteHost = SiteHost.Over(SiteHost.CopyOfWeb("installed-site", True, "dratavia"))
             site.Listen()
             Dim console As Browser = New Browser(site:=site).Open("Configuration.aspx").Click("btnsetup").Click("btnEmpty")

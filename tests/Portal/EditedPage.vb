@@ -84,6 +84,7 @@ Namespace Portal
         Public Shared Sub WithPageExport(admin As Browser, action As Action)
             admin.Open("WFAdmin/Management/Configuration.aspx").Set("chkexport", "on").Click("btnok")
             AdminScreensTests.SyncCache()
+            Assert.Equal("on", admin.Open("WFAdmin/Management/Configuration.aspx").Field("chkexport"))
             Try
                 action()
             Finally
