@@ -24,11 +24,14 @@ import xml.etree.ElementTree as E
 if os.path.exists(t + '/drataVia-tests.xml'):
     a = E.parse(t + '/drataVia-tests.xml').getroot().find('assembly')
     passed, failed = int(a.get('passed')), int(a.get('failed')) + int(a.get('errors', '0'))
+    bad = [t.get('name') for t in a.iter('test') if t.get('result') == 'Fail']
 else:
     out = open(t + '/drataVia-tests.out', errors='replace').read()
     done = set(re.findall(r"##teamcity\[testFinished .*? name='(.*?)'", out))
     bad = set(re.findall(r"##teamcity\[testFailed .*? name='(.*?)'", out))
     passed, failed = (len(done - bad), len(bad)) if 'Finished:    Tests' in out else (0, 1)
+for name in bad:
+    print("failed: " + name)
 print(f"{passed} passed, {failed} failed")
 raise SystemExit(1 if failed else 0)
 PY

@@ -210,7 +210,7 @@ Namespace Workflow
                     ' the statistics of the ended items: the process with its one item
                     Assert.Contains("Process " & procName & " (1 items) Items: 1 ", shown(1))
                     ' the control panel: among the processes the user manages, this one with its open item and its pendency
-                    Assert.Contains(" Process " & procName & " 1 items 1 pendencies ", shown(2))
+                    Assert.True(shown(2).Contains(" Process " & procName & " 1 items 1 pendencies "), "the control panel shows: " & shown(2))
                     ' the analytics: its processes, the open item counted
                     visit.Click("lnkProcess")
                     Assert.Matches(">" & Regex.Escape(procName) & "</a></td><td><span[^>]*>[^<]*</span></td><td>1</td>", visit.Html)

@@ -1,18 +1,21 @@
 // The client functions that the administration screens' code writes calls to: a list's refresh, delete and
 // home-page links (through the page's hidden post-back field, whose value the page's code reads), and the
 // dialogs' cancel and close (the dialog is a window of the Telerik stand-in, reached from its frame).
+// A page's own function of the same name (ShowNewForm, postBackHiddenField, postBackDelete: the script its code
+// writes, which stands before or after this file, included by the head's /theme/scripts and by the ScriptManager)
+// wins: these stand only where the page has none.
 var MySelectedItem = window.MySelectedItem || 0;
 
 // Posts the page back with the hidden field set: any value rebinds the list; DELETE<id> and HP<id> act on the row.
-function postBackHiddenField(id, value) {
+window.postBackHiddenField = window.postBackHiddenField || function (id, value) {
     var field = document.getElementById(id);
     field.value = value || 'REFRESH';
     if (window.__doPostBack) __doPostBack(field.name, ''); else field.form.submit();
-}
+};
 
-function postBackDelete(id) {
+window.postBackDelete = window.postBackDelete || function (id) {
     postBackHiddenField(id, 'DELETE' + MySelectedItem);
-}
+};
 
 function postBackHP(id) {
     postBackHiddenField(id, 'HP' + MySelectedItem);
@@ -44,11 +47,11 @@ function Close(url) {
 }
 
 // Opens the edit dialog: at url (a module's edit page), or with no url at the page the EditDialog window names.
-function ShowNewForm(url, height, width) {
+window.ShowNewForm = window.ShowNewForm || function (url, height, width) {
     var dialog = radopen(url || null, 'EditDialog');
     if (height && width) dialog.setSize(width, height);
     return false;
-}
+};
 
 // Closes a settings dialog of the process designer (wf-designer.js) and has the designer read the process again,
 // with the configured state of the node (partId, objectType, processId: what the dialog set up).
