@@ -16,12 +16,24 @@ rm -f ${TMPDIR:-/tmp}/drataVia-tests.xml ${TMPDIR:-/tmp}/drataVia-tests.out
 rm -rf "${TMPDIR:-/tmp}/$(id -un)-temp-aspnet-0"
 # TeamCity progress lines as well as the XML: Mono sometimes aborts while unloading the tests' domain after
 # every test has run, before the runner writes its XML; the count is then read from the progress lines.
-mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Tests.dll -noshadow -parallel none "$@" -teamcity -xml ${TMPDIR:-/tmp}/drataVia-tests.xml | tee ${TMPDIR:-/tmp}/drataVia-tests.out
+out=${TMPDIR:-/tmp}/drataVia-tests.out
+run() {
+  mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Tests.dll -noshadow -parallel none "$@" -teamcity -xml ${TMPDIR:-/tmp}/drataVia-tests.xml | tee -a $out
+}
+run "$@"
+# Now and then Mono aborts the runner itself in the middle of the run (an assertion while it unloads the tests'
+# domain): that is no test's result, so the tests it didn't finish run in a new runner, and each is counted once.
+if [ ! -f ${TMPDIR:-/tmp}/drataVia-tests.xml ] && ! grep -q 'Finished:    Tests' $out; then
+  echo "the runner stopped before the end of the run: the tests it didn't finish run in a new runner" | tee -a $out
+  finished=()
+  while read -r name; do finished+=(-nomethod "$name"); done < <(grep -a -o "##teamcity\[testFinished .* name='[^']*'" $out | sed "s/.* name='//; s/'$//")
+  run "$@" "${finished[@]}"
+fi
 python3 - <<'PY'
 import os, re
 t = os.environ.get('TMPDIR', '/tmp')
 import xml.etree.ElementTree as E
-if os.path.exists(t + '/drataVia-tests.xml'):
+if os.path.exists(t + '/drataVia-tests.xml') and 'the runner stopped before the end' not in open(t + '/drataVia-tests.out', errors='replace').read():
     a = E.parse(t + '/drataVia-tests.xml').getroot().find('assembly')
     passed, failed = int(a.get('passed')), int(a.get('failed')) + int(a.get('errors', '0'))
     bad = [t.get('name') for t in a.iter('test') if t.get('result') == 'Fail']

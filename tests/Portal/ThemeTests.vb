@@ -72,7 +72,7 @@ Namespace Portal
         Public Sub ThemeScriptsBundleJQueryAndTheSitesScripts()
             Dim scripts As String = FetchText("theme/scripts", NewLoginWithPassword())
             Assert.StartsWith("/*! jQuery v3", scripts)
-            Assert.Contains("function postBackHiddenField", scripts)
+            Assert.Contains("window.postBackHiddenField = ", scripts)
         End Sub
 
         <Fact>
