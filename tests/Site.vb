@@ -449,8 +449,17 @@ Public Class Browser
         Return PostBack(link.Groups(1).Value, link.Groups(2).Value)
     End Function
 
-    ''' <summary>Sets a field and posts back with it as the target, as a list with AutoPostBack (or the admin script's postBackHiddenField) does.</summary>
+    ''' <summary>
+    ''' Sets a field and posts back with it as the target, as a list with AutoPostBack (or the admin script's
+    ''' postBackHiddenField) does. A list's change fires only when its value changes: an option the list already shows
+    ''' chosen is chosen after another of its options, as a user does.
+    ''' </summary>
     Public Function Change(id As String, value As String) As Browser
+        If Field(id) = value Then
+            Dim list As Match = Regex.Match(Answer.Html, "<select[^>]*name=""" & Regex.Escape(FieldName(id)) & """[^>]*>(.*?)</select>", RegexOptions.Singleline)
+            Dim other As String = Regex.Matches(list.Groups(1).Value, "<option[^>]*value=""([^""]*)""").Cast(Of Match).Select(Function(m) HttpUtility.HtmlDecode(m.Groups(1).Value)).FirstOrDefault(Function(v) v <> value)
+            If other IsNot Nothing Then [Set](id, other).PostBack(FieldName(id))
+        End If
         [Set](id, value)
         Return PostBack(FieldName(id))
     End Function
