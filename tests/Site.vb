@@ -455,13 +455,14 @@ Public Class Browser
     ''' chosen is chosen after another of its options, as a user does.
     ''' </summary>
     Public Function Change(id As String, value As String) As Browser
+        Dim name As String = FieldName(id)
         If Field(id) = value Then
-            Dim list As Match = Regex.Match(Answer.Html, "<select[^>]*name=""" & Regex.Escape(FieldName(id)) & """[^>]*>(.*?)</select>", RegexOptions.Singleline)
+            Dim list As Match = Regex.Match(Answer.Html, "<select[^>]*name=""" & Regex.Escape(name) & """[^>]*>(.*?)</select>", RegexOptions.Singleline)
             Dim other As String = Regex.Matches(list.Groups(1).Value, "<option[^>]*value=""([^""]*)""").Cast(Of Match).Select(Function(m) HttpUtility.HtmlDecode(m.Groups(1).Value)).FirstOrDefault(Function(v) v <> value)
-            If other IsNot Nothing Then [Set](id, other).PostBack(FieldName(id))
+            If other IsNot Nothing Then [Set](id, other).PostBack(name)
         End If
         [Set](id, value)
-        Return PostBack(FieldName(id))
+        Return PostBack(name)
     End Function
 
     ''' <summary>Posts back with __EVENTTARGET and __EVENTARGUMENT, as a control's client script does.</summary>
