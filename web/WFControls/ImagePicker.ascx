@@ -2,4 +2,4 @@
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <asp:DropDownList ID="lstImages" runat="server" />
 <wf:ImageUpload ID="ImageUploader" runat="server" />
-<asp:RegularExpressionValidator ID="vlimage" runat="server" ControlToValidate="ImageUploader" />
+<asp:RegularExpressionValidator ID="vlimage" runat="server" ControlToValidate="ImageUploader" ValidationExpression=".*\.([Gg][Ii][Ff]|[Jj][Pp][Gg]|[Pp][Nn][Gg])" />

@@ -11,7 +11,7 @@
 <asp:Label ID="lblalias" runat="server" />
 <asp:TextBox ID="txtalias" runat="server" />
 <asp:RequiredFieldValidator ID="reqalias" runat="server" ControlToValidate="txtalias" />
-<asp:RegularExpressionValidator ID="vlalias" runat="server" ControlToValidate="txtalias" />
+<asp:RegularExpressionValidator ID="vlalias" runat="server" ControlToValidate="txtalias" ValidationExpression="[A-Za-z0-9_-]+" />
 <asp:Label ID="lbleditors" runat="server" />
 <wf:AccessList ID="lsteditors" runat="server" />
 <asp:Label ID="lblreaders" runat="server" />

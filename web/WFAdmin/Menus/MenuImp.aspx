@@ -3,7 +3,7 @@
 <asp:Label ID="lblalias" runat="server" />
 <asp:TextBox ID="txtalias" runat="server" />
 <asp:RequiredFieldValidator ID="reqalias" runat="server" ControlToValidate="txtalias" />
-<asp:RegularExpressionValidator ID="vlalias" runat="server" ControlToValidate="txtalias" />
+<asp:RegularExpressionValidator ID="vlalias" runat="server" ControlToValidate="txtalias" ValidationExpression="[A-Za-z0-9_-]+" />
 <asp:Label ID="lblfile" runat="server" />
 <asp:FileUpload ID="uploadfile" runat="server" />
 <asp:RequiredFieldValidator ID="reqfile" runat="server" ControlToValidate="uploadfile" />

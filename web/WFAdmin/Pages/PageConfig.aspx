@@ -5,7 +5,7 @@
 <asp:Label ID="lblalias" runat="server" />
 <asp:TextBox ID="txtalias" runat="server" />
 <asp:RequiredFieldValidator ID="reqalias" runat="server" ControlToValidate="txtalias" />
-<asp:RegularExpressionValidator ID="vlalias" runat="server" ControlToValidate="txtalias" />
+<asp:RegularExpressionValidator ID="vlalias" runat="server" ControlToValidate="txtalias" ValidationExpression="[A-Za-z0-9_-]+" />
 <asp:Label ID="lbltitle" runat="server" />
 <asp:TextBox ID="txttitle" runat="server" />
 <asp:RequiredFieldValidator ID="reqtitle" runat="server" ControlToValidate="txttitle" />

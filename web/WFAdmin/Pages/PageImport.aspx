@@ -23,7 +23,7 @@
 <asp:Label ID="lblAlias" runat="server" />
 <asp:TextBox ID="txtAlias" runat="server" />
 <asp:RequiredFieldValidator ID="reqAlias" runat="server" ControlToValidate="txtAlias" />
-<asp:RegularExpressionValidator ID="vlAlias" runat="server" ControlToValidate="txtAlias" />
+<asp:RegularExpressionValidator ID="vlAlias" runat="server" ControlToValidate="txtAlias" ValidationExpression="[A-Za-z0-9_-]+" />
 <asp:Label ID="lblTitle" runat="server" />
 <asp:TextBox ID="txTtitle" runat="server" />
 <asp:RequiredFieldValidator ID="reqTitle" runat="server" ControlToValidate="txTtitle" />

@@ -9,7 +9,7 @@
 <asp:RequiredFieldValidator ID="reqname" runat="server" ControlToValidate="txtname" />
 <asp:Label ID="lblfolder" runat="server" />
 <asp:TextBox ID="txtfolder" runat="server" />
-<asp:RegularExpressionValidator ID="valfolder" runat="server" ControlToValidate="txtfolder" />
+<asp:RegularExpressionValidator ID="valfolder" runat="server" ControlToValidate="txtfolder" ValidationExpression="[A-Za-z0-9_-]+/?" />
 <asp:Label ID="lbladmin" runat="server" />
 <wf:GroupPicker ID="grpadmin" runat="server" />
 <asp:Label ID="lblreaders" runat="server" />

@@ -5,7 +5,7 @@
 <asp:RequiredFieldValidator ID="reqname" runat="server" ControlToValidate="txtname" />
 <asp:Label ID="lbltimezone" runat="server" />
 <asp:TextBox ID="txttimezone" runat="server" />
-<asp:RegularExpressionValidator ID="valtimezone" runat="server" ControlToValidate="txttimezone" />
+<asp:RegularExpressionValidator ID="valtimezone" runat="server" ControlToValidate="txttimezone" ValidationExpression="[+-]?\d{1,2}" />
 <asp:RequiredFieldValidator ID="reqtimezone" runat="server" ControlToValidate="txttimezone" />
 <asp:Button ID="btnok" runat="server" />
 <input id="btncancel" runat="server" type="button" />

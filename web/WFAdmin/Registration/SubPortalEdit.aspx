@@ -8,7 +8,7 @@
 <asp:Label ID="lblfolder" runat="server" />
 <asp:TextBox ID="txtfolder" runat="server" />
 <asp:RequiredFieldValidator ID="reqfolder" runat="server" ControlToValidate="txtfolder" />
-<asp:RegularExpressionValidator ID="valfolder" runat="server" ControlToValidate="txtfolder" />
+<asp:RegularExpressionValidator ID="valfolder" runat="server" ControlToValidate="txtfolder" ValidationExpression="[A-Za-z0-9_-]+/?" />
 <asp:Label ID="lbladmin" runat="server" />
 <wf:GroupPicker ID="grpadmin" runat="server" />
 <asp:Label ID="lblreaders" runat="server" />

@@ -17,13 +17,13 @@
 <asp:Label ID="lblemail" runat="server" />
 <asp:TextBox ID="txtemail" runat="server" />
 <asp:RequiredFieldValidator ID="reqemail" runat="server" ControlToValidate="txtemail" />
-<asp:RegularExpressionValidator ID="vlemail" runat="server" ControlToValidate="txtemail" />
+<asp:RegularExpressionValidator ID="vlemail" runat="server" ControlToValidate="txtemail" ValidationExpression="[^@\s]+@[^@\s]+" />
 <asp:Label ID="lbllogin" runat="server" />
 <asp:TextBox ID="txtlogin" runat="server" />
-<asp:RegularExpressionValidator ID="vlLogin" runat="server" ControlToValidate="txtlogin" />
+<asp:RegularExpressionValidator ID="vlLogin" runat="server" ControlToValidate="txtlogin" ValidationExpression="[A-Za-z0-9._@-]+" />
 <asp:Label ID="lblwinlogon" runat="server" />
 <asp:TextBox ID="txtwinlogon" runat="server" />
-<asp:RegularExpressionValidator ID="vlwinlogon" runat="server" ControlToValidate="txtwinlogon" />
+<asp:RegularExpressionValidator ID="vlwinlogon" runat="server" ControlToValidate="txtwinlogon" ValidationExpression="([A-Za-z0-9._-]+\\)?[A-Za-z0-9._@-]+" />
 <asp:UpdatePanel ID="pnlPassword" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <asp:CheckBox ID="chkPWD" runat="server" />
 <asp:PlaceHolder ID="phPWD" runat="server" />

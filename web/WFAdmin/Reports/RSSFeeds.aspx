@@ -6,7 +6,7 @@
 <asp:DropDownList ID="lstcategory" runat="server" />
 <asp:Label ID="lblrecords" runat="server" />
 <asp:TextBox ID="txtcounter" runat="server" />
-<asp:RegularExpressionValidator ID="valrecords" runat="server" ControlToValidate="txtcounter" />
+<asp:RegularExpressionValidator ID="valrecords" runat="server" ControlToValidate="txtcounter" ValidationExpression="\d+" Text="*" />
 <asp:Label ID="lbluser" runat="server" />
 <wf:UserPicker ID="userpicker" runat="server" />
 <asp:Label ID="lblobs" runat="server" />

@@ -25,8 +25,8 @@
 <asp:TextBox ID="txtdomingoini" runat="server" />
 <asp:Label ID="lbla3" runat="server" />
 <asp:TextBox ID="txtdomingofim" runat="server" />
-<asp:RegularExpressionValidator ID="vldomingoini" runat="server" ControlToValidate="txtdomingoini" />
-<asp:RegularExpressionValidator ID="vldomingofim" runat="server" ControlToValidate="txtdomingofim" />
+<asp:RegularExpressionValidator ID="vldomingoini" runat="server" ControlToValidate="txtdomingoini" ValidationExpression="([01]?\d|2[0-3]):[0-5]\d" />
+<asp:RegularExpressionValidator ID="vldomingofim" runat="server" ControlToValidate="txtdomingofim" ValidationExpression="([01]?\d|2[0-3]):[0-5]\d" />
 <asp:Button ID="btnok" runat="server" />
 </form>
 </html>

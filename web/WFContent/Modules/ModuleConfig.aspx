@@ -15,11 +15,11 @@
 <asp:Label ID="lblstart" runat="server" />
 <wf:DatePicker ID="dpkstart" runat="server" />
 <asp:TextBox ID="txtstarttime" runat="server" />
-<asp:RegularExpressionValidator ID="vlstarttime" runat="server" ControlToValidate="txtstarttime" />
+<asp:RegularExpressionValidator ID="vlstarttime" runat="server" ControlToValidate="txtstarttime" ValidationExpression="([01]?\d|2[0-3]):[0-5]\d( ?[AaPp][Mm])?" />
 <asp:Label ID="lblend" runat="server" />
 <wf:DatePicker ID="dpkend" runat="server" />
 <asp:TextBox ID="txtendtime" runat="server" />
-<asp:RegularExpressionValidator ID="vlendtime" runat="server" ControlToValidate="txtendtime" />
+<asp:RegularExpressionValidator ID="vlendtime" runat="server" ControlToValidate="txtendtime" ValidationExpression="([01]?\d|2[0-3]):[0-5]\d( ?[AaPp][Mm])?" />
 <asp:Label ID="lblcontainer" runat="server" />
 <asp:DropDownList ID="lstcontainer" runat="server" />
 <asp:PlaceHolder ID="indexcontrol" runat="server" />
