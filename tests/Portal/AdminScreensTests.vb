@@ -332,6 +332,24 @@ Namespace Portal
             Assert.True(System.Web.Security.Membership.ValidateUser(login, "Secret#123"))
         End Sub
 
+        ''' <summary>
+        ''' The message of a validator that the page shows (its span not hidden), found by the end of its ID; Nothing where it
+        ''' is hidden. A post-back's validation runs the expression that the browser's script runs before it posts.
+        ''' </summary>
+        Friend Shared Function Shown(b As Browser, validator As String) As String
+            Dim span As Match = Regex.Match(b.Html, "<span id=""[^""]*_" & validator & """([^>]*)>([^<]*)</span>")
+            Return If(span.Success AndAlso Not span.Groups(1).Value.Contains("visibility:hidden"), span.Groups(2).Value, Nothing)
+        End Function
+
+        <Fact>
+        Public Sub UserEditRefusesAnEmailWithoutAtWithItsMessage()
+            Dim login As String = NewLogin("usr")
+            Dim b = NewAdmin().Open("WFAdmin/Registration/UserEdit.aspx", "PORTALID=" & HttpUtility.UrlEncode(Enc.EncNumber(-1)))
+            b.Set("txtname", "User " & login).Set("txtlogin", login).Set("txtemail", login & ".example.test").Set("txtpwd", "Secret#123").Set("txtpwdconf", "Secret#123").Click("btnok")
+            Assert.Equal("The format is not valid.", Shown(b, "vlemail"))
+            Assert.Null(Shown(b, "vlLogin"))
+        End Sub
+
         <Fact>
         Public Sub RoleEditAddsARoleThatRolesListsAndRoleGroupEditWantsTwoRoles()
             Dim name As String = NewLogin("Role")

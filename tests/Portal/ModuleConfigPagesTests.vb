@@ -80,6 +80,37 @@ Namespace Portal
             End Using
         End Sub
 
+        ''' <summary>
+        ''' ModuleConfig.aspx, the frame's edit button: the content's start and end, a date and a time "HH:MM" each. An hour
+        ''' past the day is refused with its message; the page shows a saved time as the site's culture writes it (en-US:
+        ''' "8:00 AM"), which it saves again as it is.
+        ''' </summary>
+        <Fact>
+        Public Sub ModuleConfigSavesTheContentsStartAndEndTimesAndRefusesAnHourPastTheDay()
+            Using Licence.Grant("B05473C3-6DE0-4d81-9E81-F4E90E947E26")
+                Dim page As PortalValues.PortalPage = Nothing
+                Dim b = NewEditor(page)
+                Dim frame = Insert(b, page, "htmlview", "Hours")
+                b.Open("WFContent/Modules/ModuleConfig.aspx", frame.Query).Set("dpkstart", "6/10/2030").Set("txtstarttime", "25:99")
+                b.Set("dpkend", "6/20/2030").Set("txtendtime", "18:30").Click("btnok")
+                Assert.Equal("HH:MM", AdminScreensTests.Shown(b, "vlstarttime"))
+                Assert.Null(AdminScreensTests.Shown(b, "vlendtime"))
+
+                b.Set("txtstarttime", "08:00").Click("btnok")
+                Assert.Contains(CloseRefresh, b.Html)
+                Dim config = PortalMng.Content.Config.GetInfo(frame.ContentId)
+                Assert.Equal(New Date(2030, 6, 10, 8, 0, 0), config.StartDate.Value)
+                Assert.Equal(New Date(2030, 6, 20, 18, 30, 0), config.EndDate.Value)
+
+                b.Open("WFContent/Modules/ModuleConfig.aspx", frame.Query)
+                Assert.Equal("8:00 AM", b.Field("txtstarttime"))
+                b.Click("btnok")
+                Assert.Null(AdminScreensTests.Shown(b, "vlstarttime"))
+                Assert.Contains(CloseRefresh, b.Html)
+                Assert.Equal(New Date(2030, 6, 10, 8, 0, 0), PortalMng.Content.Config.GetInfo(frame.ContentId).StartDate.Value)
+            End Using
+        End Sub
+
         <Fact>
         Public Sub AConfigurePageTurnsAwayAUserWhoDoesNotEditTheContent()
             Using Licence.Grant("B05473C3-6DE0-4d81-9E81-F4E90E947E26")

@@ -45,6 +45,24 @@ Namespace Portal
             Next
         End Sub
 
+        ''' <summary>
+        ''' A pattern validator with no expression fails every filled value in the browser (its script's pattern then matches
+        ''' an empty value only): each one that the site's markup shows carries its expression.
+        ''' </summary>
+        <Fact>
+        Public Sub EachPatternValidatorOfTheSitesMarkupCarriesItsExpression()
+            Dim missing As New List(Of String)
+            For Each page In Directory.GetFiles(SiteHost.WebFolder, "*", SearchOption.AllDirectories).
+                    Where(Function(f) {".aspx", ".ascx", ".master"}.Contains(Path.GetExtension(f).ToLower()))
+                For Each tag As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(File.ReadAllText(page), "<asp:RegularExpressionValidator\b[^>]*>", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    If Not System.Text.RegularExpressions.Regex.IsMatch(tag.Value, "\b(ValidationExpression=""[^""]+""|Visible=""false"")", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
+                        missing.Add(page.Substring(SiteHost.WebFolder.Length) & ": " & tag.Value)
+                    End If
+                Next
+            Next
+            Assert.Empty(missing)
+        End Sub
+
         <Fact>
         Public Sub AUserNotInTheAdministratorsRoleIsTurnedAwayFromEachPage()
             Dim login As String = NewLogin("usr")
