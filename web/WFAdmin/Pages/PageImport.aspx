@@ -7,7 +7,7 @@
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
 <asp:Panel ID="pnlUpload" runat="server">
 <asp:Label ID="lblArea" runat="server" />
-<uc:WFPagePicker ID="portalPicker" runat="server" ShowArea="true" />
+<uc:WFPagePicker ID="portalPicker" runat="server" ShowArea="true" AddSelect="true" />
 <asp:Label ID="lblUpload" runat="server" />
 <telerik:RadAsyncUpload ID="fuArquivo" runat="server" />
 <asp:Button ID="btnOk" runat="server" Text="OK" />

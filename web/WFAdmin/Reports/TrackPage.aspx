@@ -3,7 +3,7 @@
 <%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
-<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" ShowPage="true" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" AddSelect="true" ShowPage="true" />
 <asp:Label ID="lbldatefrom" runat="server" />
 <wf:DatePicker ID="datefrom" runat="server" />
 <asp:Label ID="lbldateto" runat="server" />

@@ -9,7 +9,7 @@
 <asp:ScriptManager runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/wf-admin.js" /></Scripts></asp:ScriptManager>
 <asp:Panel ID="pnlselecao" runat="server">
 <p><asp:Label ID="lbldestino" runat="server" /> <asp:Label ID="lblarea" runat="server" /></p>
-<p><asp:Label ID="lblorigem" runat="server" /> <uc:WFPagePicker ID="areaorigem" runat="server" ShowArea="true" /> <asp:Button ID="btnBuscar" runat="server" CausesValidation="false" /></p>
+<p><asp:Label ID="lblorigem" runat="server" /> <uc:WFPagePicker ID="areaorigem" runat="server" ShowArea="true" AddSelect="true" /> <asp:Button ID="btnBuscar" runat="server" CausesValidation="false" /></p>
 <p><asp:Label ID="lblarquivos" runat="server" /> <asp:DropDownList ID="lstarquivos" runat="server" Visible="false" /></p>
 <p><asp:Label ID="lblcarregue" runat="server" /> <asp:FileUpload ID="fupFormFile" runat="server" /></p>
 <p><asp:Button ID="btnImportar" runat="server" CausesValidation="false" /> <input type="button" id="btncancelimp" runat="server" /></p>

@@ -8,7 +8,7 @@
 <asp:HyperLink ID="lnkdelete" runat="server" />
 <asp:HyperLink ID="lnkrefresh" runat="server" />
 <asp:LinkButton ID="lnkExport" runat="server" />
-<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" AddSelect="true" />
 <asp:Button ID="btnbuscar" runat="server" />
 <asp:UpdatePanel ID="updateform" runat="server" />
 <telerik:RadGrid ID="grdGalleries" runat="server" AutoGenerateColumns="false"><MasterTableView><Columns>

@@ -8,7 +8,7 @@
 <asp:HyperLink ID="lnkdelete" runat="server" />
 <asp:HyperLink ID="lnkrefresh" runat="server" />
 <asp:LinkButton ID="lnkExport" runat="server" />
-<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" AddSelect="true" />
 <asp:Button ID="btnbuscar" runat="server" />
 <asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
 <asp:UpdatePanel ID="updateform" runat="server" />

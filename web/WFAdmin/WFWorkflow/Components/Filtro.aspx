@@ -11,7 +11,7 @@
 <asp:TextBox ID="txtnome" runat="server" />
 <asp:RequiredFieldValidator ID="obrnome" runat="server" ControlToValidate="txtnome" />
 <asp:Label ID="lblarea" runat="server" />
-<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" AddSelect="true" />
 <asp:Label ID="lblrole" runat="server" />
 <dwc:AccessList ID="listaacesso" runat="server" />
 <asp:Button ID="btnadd" runat="server" />
