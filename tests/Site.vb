@@ -451,16 +451,12 @@ Public Class Browser
 
     ''' <summary>
     ''' Sets a field and posts back with it as the target, as a list with AutoPostBack (or the admin script's
-    ''' postBackHiddenField) does. A list's change fires only when its value changes: an option the list already shows
-    ''' chosen is chosen after another of its options, as a user does.
+    ''' postBackHiddenField) does. A list's change fires only when its value changes: choosing the option a list
+    ''' already shows chosen sends nothing, as in a browser.
     ''' </summary>
     Public Function Change(id As String, value As String) As Browser
         Dim name As String = FieldName(id)
-        If Field(id) = value Then
-            Dim list As Match = Regex.Match(Answer.Html, "<select[^>]*name=""" & Regex.Escape(name) & """[^>]*>(.*?)</select>", RegexOptions.Singleline)
-            Dim other As String = Regex.Matches(list.Groups(1).Value, "<option[^>]*value=""([^""]*)""").Cast(Of Match).Select(Function(m) HttpUtility.HtmlDecode(m.Groups(1).Value)).FirstOrDefault(Function(v) v <> value)
-            If other IsNot Nothing Then [Set](id, other).PostBack(name)
-        End If
+        If Field(id) = value AndAlso Regex.IsMatch(Answer.Html, "<select[^>]*name=""" & Regex.Escape(name) & """") Then Return Me
         [Set](id, value)
         Return PostBack(name)
     End Function

@@ -67,6 +67,24 @@ Namespace Portal
             Return Management.Area.GetAreabyAlias(portal.Id, DrataVia.Library.Text.ClearString(name))
         End Function
 
+        ''' <summary>
+        ''' A page's picker (053 WFPagePicker) as the user of a site with one portal meets it: the first portal it offers
+        ''' (that site's only one) chosen, then the first area of the list it then shows, which is given back.
+        ''' </summary>
+        Friend Shared Function PickAreaOfTheFirstPortal(b As Browser) As Integer
+            b.Change("ddlPortal", Options(b, "ddlPortal").First())
+            Dim area As String = Options(b, "ddlArea").FirstOrDefault()
+            Assert.True(area IsNot Nothing, "the picker offers no area")
+            b.Set("ddlArea", area)
+            Return CInt(area)
+        End Function
+
+        ''' <summary>The values of a list's options as the page shows them, but for its placeholder (Select..., 0).</summary>
+        Private Shared Function Options(b As Browser, id As String) As String()
+            Dim list As String = Regex.Match(b.Html, "<select[^>]*name=""[^""]*\$" & id & """[^>]*>(.*?)</select>", RegexOptions.Singleline).Groups(1).Value
+            Return Regex.Matches(list, "<option[^>]*value=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).Where(Function(v) v <> "0").ToArray()
+        End Function
+
         <Fact>
         Public Sub SubPortalEditAndAreaEditMakeWhatSubPortalsAndAreasList()
             Dim b = NewAdmin()
@@ -278,9 +296,9 @@ Namespace Portal
             b.Open(path)
             If levels = 1 Then b.Set("ddlPortal", page.Area.Portal.Id.ToString())
             If levels > 1 Then b.Change("ddlPortal", page.Area.Portal.Id.ToString())
-            ' the area list starts at the new area, and its pages are listed once an area is picked
-            If levels > 2 Then b.Change("ddlArea", page.Area.Portal.RootAreaId.ToString()).Change("ddlArea", page.Area.Id.ToString())
-            If levels > 2 Then b.Set("ddlPage", page.Id.ToString())
+            ' the area list posts back only where its pages are listed
+            If levels = 2 Then b.Set("ddlArea", page.Area.Id.ToString())
+            If levels > 2 Then b.Change("ddlArea", page.Area.Id.ToString()).Set("ddlPage", page.Id.ToString())
             b.Click("btnbuscar")
             Dim row As String = Assert.Single(Rows(b))
             Assert.Contains(">" & DrataVia.Library.DateTime.ToShortDate(Now) & "</span>", row)
@@ -296,8 +314,13 @@ Namespace Portal
 
         <Fact>
         Public Sub PageExportAndPageImportCarryAPageToANewOne()
-            Dim b = NewAdmin()
-            Dim page = NewPage(b, "exported")
+            Dim login As String = Nothing
+            Dim b = NewAdmin(login:=login)
+            ' Pages' import dialog offers the area of a site with one portal; a page of that area is exported
+            Dim import As Browser = New Browser(login).Open("WFAdmin/Pages/PageImport.aspx")
+            Dim page As New ValueObjects.PortalPage With {.Alias = NewLogin("exported"), .Title = "exported", .Area = Management.Area.GetInfo(PickAreaOfTheFirstPortal(import)), .Readers = "", .Editors = "", .Keywords = "", .MetaTags = "", .Published = True}
+            NewRequest()
+            Management.PortalPage.Create(page)
             Dim exportQuery As String = "AreaId=" & HttpUtility.UrlEncode(Enc.EncNumber(page.Area.Id)) & "&ExportId=" & HttpUtility.UrlEncode(Enc.EncNumber(page.Id))
 
             ' PageExport writes the .page file and hands a download link that expires in 5 minutes
@@ -306,15 +329,14 @@ Namespace Portal
             Assert.Contains(page.Alias, Text.Encoding.UTF8.GetString(Convert.FromBase64String(exported)))
 
             ' PageImport reads the uploaded file back; its alias is taken in the area, so it is imported as a new page
-            b.Open("WFAdmin/Pages/PageImport.aspx").Change("ddlPortal", page.Area.Portal.Id.ToString())
-            b.Upload("fuArquivo", page.Alias & ".page", Text.Encoding.ASCII.GetBytes(exported)).Click("btnOk")
-            Assert.Contains(">" & page.Alias & "</option>", b.Html)
-            b.Set("lstPages", "0").Click("btnOkUpdate")
-            Assert.Equal(page.Alias, b.Field("txtAlias"))
-            b.Click("btnImport")
-            Assert.DoesNotContain("OpenPreview", b.Html)
-            b.Set("txtAlias", page.Alias & "b").Click("btnImport")
-            Assert.Contains("window.open(", b.Html)
+            import.Upload("fuArquivo", page.Alias & ".page", Text.Encoding.ASCII.GetBytes(exported)).Click("btnOk")
+            Assert.Contains(">" & page.Alias & "</option>", import.Html)
+            import.Set("lstPages", "0").Click("btnOkUpdate")
+            Assert.Equal(page.Alias, import.Field("txtAlias"))
+            import.Click("btnImport")
+            Assert.DoesNotContain("OpenPreview", import.Html)
+            import.Set("txtAlias", page.Alias & "b").Click("btnImport")
+            Assert.Contains("window.open(", import.Html)
             Dim imported As ValueObjects.PortalPage = Management.PortalPage.GetPagebyAlias(page.Area.Id, page.Alias & "b")
             Assert.Equal(page.Title, imported.Title)
         End Sub

@@ -21,15 +21,20 @@ Namespace Portal
         End Sub
 
         <Fact>
-        Public Sub GalleriesListsTheGalleriesOfTheAreaPicked()
-            Dim b = AdminScreensTests.NewAdmin()
-            Dim area = AdminScreensTests.NewArea(b, AdminScreensTests.NewPortal(b))
-            Dim gallery As New ModuleValues.Gallery With {.AreaId = area.Id, .Description = "Trip", .Path = "trip"}
-            Modules.Gallery.Create(gallery)
+        Public Sub GalleriesAddsAGalleryThatItListsInTheAreaPicked()
+            Dim login As String = Nothing
+            Dim b = AdminScreensTests.NewAdmin(login:=login).Open("WFAdmin/Modules/Gallery/Galleries.aspx")
+            ' the area as a site with one portal offers it; Add (ShowNewForm) opens the dialog on the area searched
+            AdminScreensTests.PickAreaOfTheFirstPortal(b)
+            b.Click("btnbuscar")
+            Dim name As String = NewLogin("Trip")
+            Dim dialog = New Browser(login).Open("WFAdmin/Modules/Gallery/GalleryEdit.aspx", "AREAID=" & b.Field("AreaId"))
+            dialog.Set("txtGaleria", name).Set("txtGalleryPath", name.ToLower()).Click("btnNextStepImagem").Click("btnConcluir")
+            Assert.Contains("CloseAndRebind();", dialog.Html)
 
-            ' the portal's areas are listed by name, the new one first
-            b.Open("WFAdmin/Modules/Gallery/Galleries.aspx").Change("ddlPortal", area.Portal.Id.ToString()).Click("btnbuscar")
-            Assert.Contains(">Trip<", Assert.Single(AdminScreensTests.Rows(b)))
+            ' the dialog's close has the list rebind (refreshGrid)
+            b.Change("PostBackHidden", "1")
+            Assert.Single(AdminScreensTests.Rows(b), Function(r) r.Contains(">" & name & "<"))
         End Sub
 
         <Fact>
@@ -40,7 +45,7 @@ Namespace Portal
             Modules.Poll.Create(poll)
             AdminScreensTests.SyncCache()
 
-            b.Open("WFAdmin/Modules/Poll/Poll.aspx").Change("ddlPortal", area.Portal.Id.ToString()).Click("btnbuscar")
+            b.Open("WFAdmin/Modules/Poll/Poll.aspx").Change("ddlPortal", area.Portal.Id.ToString()).Set("ddlArea", area.Id.ToString()).Click("btnbuscar")
             Assert.Contains("Coffee or tea?", Assert.Single(AdminScreensTests.Rows(b)))
         End Sub
 
