@@ -15,7 +15,10 @@ Imports System.Web.Security
 ''' header, checked by the membership provider) or Token (the JWT of the login API, sent as
 ''' "Authorization: Bearer ..."). None lets everyone in; without an argument any of the three
 ''' ways is accepted. A Basic or Token user becomes the request's user, so
-''' UserInfoManager.CurrentUser finds it. Any other request is answered 401.
+''' UserInfoManager.CurrentUser finds it. Any other request is answered 401, with a Basic challenge
+''' (WWW-Authenticate) only where the filter names Basic: the no-argument form guards what a page's
+''' own links ask for (the theme, the workflow's services), where a browser is never made to ask for
+''' a login.
 ''' </summary>
 <AttributeUsage(AttributeTargets.Class Or AttributeTargets.Method, AllowMultiple:=False, Inherited:=True)>
 Public Class ApiAuthenticationFilterAttribute
@@ -23,6 +26,7 @@ Public Class ApiAuthenticationFilterAttribute
 
     Public Sub New()
         Me.New(ApiAuthenticationType.Web Or ApiAuthenticationType.Basic Or ApiAuthenticationType.Token)
+        Challenge = False
     End Sub
 
     Public Sub New(authenticationType As ApiAuthenticationType)
@@ -30,6 +34,8 @@ Public Class ApiAuthenticationFilterAttribute
     End Sub
 
     Public ReadOnly Property AuthenticationType As ApiAuthenticationType
+
+    Private ReadOnly Challenge As Boolean = True
 
     Public Overrides Sub OnAuthorization(actionContext As HttpActionContext)
         If AuthenticationType = ApiAuthenticationType.None Then Return
@@ -64,7 +70,7 @@ Public Class ApiAuthenticationFilterAttribute
         End If
 
         actionContext.Response = actionContext.Request.CreateResponse(HttpStatusCode.Unauthorized, "Authentication Failed!")
-        If AuthenticationType.HasFlag(ApiAuthenticationType.Basic) Then
+        If Challenge AndAlso AuthenticationType.HasFlag(ApiAuthenticationType.Basic) Then
             actionContext.Response.Headers.WwwAuthenticate.Add(New AuthenticationHeaderValue("Basic"))
         End If
     End Sub

@@ -62,6 +62,29 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub AVisitorsPageLinksTheThemeWhichRefusesItWithoutALoginChallenge()
+            Dim page As String
+            Using Licence.Grant(Features.Administration)
+                page = New Browser().Open("site/Home/home.ashx").Html
+            End Using
+            Dim linked = Regex.Matches(page, "(?:href|src)=""/(theme/[^""]+)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+            Assert.Equal({"theme/styles", "theme/html5", "theme/scripts"}, linked)
+            ' refused to a visitor, and the browser is not made to ask for a login
+            For Each href In linked
+                Assert.Null(Refused(href).Headers(HttpResponseHeader.WwwAuthenticate))
+            Next
+            ' the Web API's Basic login keeps its challenge
+            Assert.Equal("Basic", Refused("api/auth").Headers(HttpResponseHeader.WwwAuthenticate))
+        End Sub
+
+        ''' <summary>The site's answer to a request without credentials, which it refuses (401).</summary>
+        Private Shared Function Refused(path As String) As HttpWebResponse
+            Dim answer As HttpWebResponse = CType(Assert.Throws(Of WebException)(Sub() Fetch(path)).Response, HttpWebResponse)
+            Assert.Equal(HttpStatusCode.Unauthorized, answer.StatusCode)
+            Return answer
+        End Function
+
+        <Fact>
         Public Sub ThemeStylesServeThePortalsTheme()
             Dim styles As String = FetchText("theme/styles", NewLoginWithPassword())
             Assert.StartsWith("body{margin:0;", styles)
