@@ -1,10 +1,13 @@
+Imports System.Text.RegularExpressions
 Imports Xunit
+Imports Enc = DrataVia.Library.Encryption
+Imports Management = DrataVia.ValdaRex.Management
 
 Namespace Portal
 
     ''' <summary>
-    ''' The portal's own pages at the site's root (login.aspx, logoff.aspx, default.aspx), opened and posted back
-    ''' through their markup as the site compiles it (tests/Site.vb).
+    ''' The portal's own pages at the site's root (login.aspx, logoff.aspx, default.aspx) and a portal page's header,
+    ''' opened and posted back through their markup as the site compiles it (tests/Site.vb).
     ''' </summary>
     Public Class PortalScreensTests
         Inherits UsersTest
@@ -30,6 +33,40 @@ Namespace Portal
             member.Open("logoff.aspx").Click("btlogoff")
             Assert.Equal("/login.aspx", member.Answer.Location)
         End Sub
+
+        <Fact>
+        Public Sub ThePageHeaderGivesAVisitorItsLoginAndAnAdministratorSignOutEditAndAdmin()
+            Licensed(Features.Administration)
+            ' the template the setup makes the site's default: the page banner's controls, which the Manager configures,
+            ' and the signed-in user's block
+            Dim template As String = "WFContent/Templates/ztemplate2022.aspx"
+            Dim page As String = "PAGEID=" & Enc.EncNumber(Management.Settings.AppSettings.HomePageId)
+            Dim visitor As Browser = New Browser().Open(template, page)
+            ' a visitor: one Login, to the sign-in page with the page to return to
+            Assert.Equal({"btnlogin"}, HeaderControls(visitor))
+            Assert.Matches("value=""Login"" onClick=""javascript:window.location='/login.aspx\?ReturnUrl=http://[^/']+/site/Home/home\.ashx';""", Net.WebUtility.HtmlDecode(visitor.Html))
+
+            Dim admin As Browser = AdminScreensTests.NewAdmin().Open(template, page)
+            Assert.Equal({"btlogoff", "btnedit", "btnadmin"}, HeaderControls(admin))
+            ' the user's Sign out and Edit portal are the captions of the banner's Sign out and Edit
+            Assert.Matches("<label for=""WFPageBanner_CTWFPageBanner_btlogoff""><span id=""logoffbutton"">", admin.Html)
+            Assert.Matches("<label for=""WFPageBanner_CTWFPageBanner_btnedit""><span id=""editarportallabel"">", admin.Html)
+            ' Edit opens the page editor (its tool bar), Admin the administration's start page
+            Assert.Matches("id=""WFPageBanner_CTWFPageBanner_btnadmin""[^>]* value=""Admin"" onClick=""javascript:window.location='/WFAdmin/adminpage\.aspx';""", Net.WebUtility.HtmlDecode(admin.Html))
+            Dim edit As Match = Regex.Match(Net.WebUtility.HtmlDecode(admin.Html), "id=""WFPageBanner_CTWFPageBanner_btnedit""[^>]*window.location='http://[^/]+/([^?]+)\?([^']+)'")
+            Assert.Contains("$lstmodules""", admin.Open(edit.Groups(1).Value, edit.Groups(2).Value).Html)
+            admin.Open("WFAdmin/adminpage.aspx")
+            Assert.Null(admin.Answer.Location)
+            Assert.Contains("_MainContent_lbluser""", admin.Html)
+            ' Sign out ends the session
+            Assert.Equal("/login.aspx", admin.Open(template, page).Click("btlogoff").Answer.Location)
+        End Sub
+
+        ''' <summary>The page banner's controls the page shows (ids, in their order); the template has no others.</summary>
+        Private Shared Function HeaderControls(b As Browser) As String()
+            Assert.DoesNotMatch("id=""(btnlogin|btlogoff|btnedit|lnkapprove|btnadmin)""", b.Html)
+            Return Regex.Matches(b.Html, "id=""WFPageBanner_CTWFPageBanner_(\w+)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+        End Function
 
         <Fact>
         Public Sub RegistrationKeepsTheMembersOwnData()

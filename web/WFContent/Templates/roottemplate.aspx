@@ -18,11 +18,6 @@
 <WFC:Repository ID="Bottom" runat="server" />
 <telerik:RadWindow ID="BaseWindow" runat="server" />
 <wf:Menu ID="MainMenu" runat="server" />
-<input id="btnlogin" runat="server" type="button" />
-<asp:Button ID="btlogoff" runat="server" />
-<input id="btnedit" runat="server" type="button" />
-<asp:HyperLink ID="lnkapprove" runat="server" />
-<input id="btnadmin" runat="server" type="button" />
 </form>
 </body>
 </html>

@@ -18,21 +18,16 @@
 <img id="imgUser" runat="server" />
 <asp:Label ID="nomedapessoalabel" runat="server" />
 <a href="javascript:modalController.openModal('registrationmodal')"><asp:Label ID="meudadosbutton" runat="server" /></a>
-<asp:Label ID="logoffbutton" runat="server" />
-<asp:Label ID="portalbuttonlabel" runat="server" />
-<asp:Label ID="studiobuttonlabel" runat="server" />
-<asp:Label ID="editarportallabel" runat="server" />
+<label for="WFPageBanner_CTWFPageBanner_btlogoff"><asp:Label ID="logoffbutton" runat="server" /></label>
+<a href="/"><asp:Label ID="portalbuttonlabel" runat="server" /></a>
+<a href="/WFAdmin/adminpage.aspx"><asp:Label ID="studiobuttonlabel" runat="server" /></a>
+<label for="WFPageBanner_CTWFPageBanner_btnedit"><asp:Label ID="editarportallabel" runat="server" /></label>
 <WFC:Repository ID="Top" runat="server" />
 <WFC:Repository ID="Left" runat="server" />
 <WFC:Repository ID="Main" runat="server" />
 <WFC:Repository ID="Bottom" runat="server" />
 <asp:PlaceHolder ID="phWorkflow" runat="server" />
 <wf:Menu ID="MainMenu" runat="server" />
-<input id="btnlogin" runat="server" type="button" />
-<asp:Button ID="btlogoff" runat="server" />
-<input id="btnedit" runat="server" type="button" />
-<asp:HyperLink ID="lnkapprove" runat="server" />
-<input id="btnadmin" runat="server" type="button" />
 </form>
 </body>
 </html>
