@@ -42,9 +42,10 @@ Namespace Portal
             Dim template As String = "WFContent/Templates/ztemplate2022.aspx"
             Dim page As String = "PAGEID=" & Enc.EncNumber(Management.Settings.AppSettings.HomePageId)
             Dim visitor As Browser = New Browser().Open(template, page)
-            ' a visitor: one Login, to the sign-in page with the page to return to
+            ' a visitor: one Login, to the sign-in page with the page to return to; no user's block
             Assert.Equal({"btnlogin"}, HeaderControls(visitor))
             Assert.Matches("value=""Login"" onClick=""javascript:window.location='/login.aspx\?ReturnUrl=http://[^/']+/site/Home/home\.ashx';""", Net.WebUtility.HtmlDecode(visitor.Html))
+            Assert.DoesNotContain("id=""logoffbutton""", visitor.Html)
 
             Dim admin As Browser = AdminScreensTests.NewAdmin().Open(template, page)
             Assert.Equal({"btlogoff", "btnedit", "btnadmin"}, HeaderControls(admin))

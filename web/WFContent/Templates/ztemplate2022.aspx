@@ -14,7 +14,7 @@
 <WFC:PageBanner ID="WFPageBanner" runat="server" />
 <img id="imagelogo" runat="server" />
 <img id="imagelogo2" runat="server" />
-<asp:PlaceHolder ID="phUserInfo" runat="server" />
+<asp:PlaceHolder ID="phUserInfo" runat="server">
 <img id="imgUser" runat="server" />
 <asp:Label ID="nomedapessoalabel" runat="server" />
 <a href="javascript:modalController.openModal('registrationmodal')"><asp:Label ID="meudadosbutton" runat="server" /></a>
@@ -22,6 +22,7 @@
 <a href="/"><asp:Label ID="portalbuttonlabel" runat="server" /></a>
 <a href="/WFAdmin/adminpage.aspx"><asp:Label ID="studiobuttonlabel" runat="server" /></a>
 <label for="WFPageBanner_CTWFPageBanner_btnedit"><asp:Label ID="editarportallabel" runat="server" /></label>
+</asp:PlaceHolder>
 <WFC:Repository ID="Top" runat="server" />
 <WFC:Repository ID="Left" runat="server" />
 <WFC:Repository ID="Main" runat="server" />
