@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DrataVia.ValdaRex.UI.LoginPage" %>
 <%@ Register TagPrefix="WFC" Namespace="DrataVia.ValdaRex.Controls.Content" Assembly="DrataVia.ValdaRex.Controls" %>
 <!DOCTYPE html>
 <html>

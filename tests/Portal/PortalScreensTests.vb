@@ -46,6 +46,12 @@ Namespace Portal
             Assert.Equal({"btnlogin"}, HeaderControls(visitor))
             Assert.Matches("value=""Login"" onClick=""javascript:window.location='/login.aspx\?ReturnUrl=http://[^/']+/site/Home/home\.ashx';""", Net.WebUtility.HtmlDecode(visitor.Html))
             Assert.DoesNotContain("id=""logoffbutton""", visitor.Html)
+            ' its Login leads to the sign-in page, and the sign-in back to the page
+            Dim returnUrl As String = Regex.Match(Net.WebUtility.HtmlDecode(visitor.Html), "login\.aspx\?ReturnUrl=([^']+)'").Groups(1).Value
+            Dim login As String = NewLogin("back")
+            CreateUser(login, "Secret#123")
+            visitor.Open("login.aspx", "ReturnUrl=" & returnUrl).Set("signonlogin", login).Set("signonsenha", "Secret#123").Click("btlogin")
+            Assert.Equal(returnUrl, visitor.Answer.Location)
 
             Dim admin As Browser = AdminScreensTests.NewAdmin().Open(template, page)
             Assert.Equal({"btlogoff", "btnedit", "btnadmin"}, HeaderControls(admin))
