@@ -80,8 +80,7 @@
                 marker.onclick = function () { open(s.markers); return false; };
                 d.appendChild(marker);
             }
-            d.onmousedown = drag(n, d);
-            d.ondblclick = function () { if (s && s.configuration) open(s.configuration); };
+            d.onmousedown = drag(n, d, s);
             drawing.appendChild(d);
         });
         lines.innerHTML = '';
@@ -105,14 +104,15 @@
         fillPorts($('wfdTo'), true);
     }
 
-    // a node is moved by dragging it (then saved), and selected by a click
-    function drag(n, d) {
+    // a node is moved by dragging it (then saved), selected by a click, and its settings page opened by a double click (the
+    // second click: the first one's redraw leaves the browser no node to send a dblclick to)
+    function drag(n, d, s) {
         return function (e) {
             var x = e.clientX, y = e.clientY, moved = false;
             document.onmousemove = function (m) { moved = true; d.style.left = (n.X + m.clientX - x) + 'px'; d.style.top = (n.Y + m.clientY - y) + 'px'; };
             document.onmouseup = function (u) {
                 document.onmousemove = document.onmouseup = null;
-                if (!moved) return toggle('n' + n.Id);
+                if (!moved) return u.detail > 1 && s && s.configuration ? open(s.configuration) : toggle('n' + n.Id);
                 if (!editable) return draw();
                 n.X = Math.max(0, n.X + u.clientX - x);
                 n.Y = Math.max(0, n.Y + u.clientY - y);
