@@ -2087,18 +2087,15 @@ SELECT ETA.ETA_N_CODIGO, ETA.ETA_N_PRO_N_CODIGO, ETA.ETA_C_NOME, NOD.NOD_C_SCOPE
 
 -- The basic design components (owner ClassIds.ModulosBasicos): start, step, decision and end are modules of the
 -- designer as the step modules are; the GPS image of an item (drawn into its package when it is archived) shows only
--- nodes whose module is registered.
-INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGORIA, MOD_N_USODESENHO)
-    SELECT '3CFC8AF3-C07E-4F14-B398-4A8917D97C92', G.ID, G.TITULO, 'Workflow', 1
-      FROM (SELECT '36D24F1D-15DE-47F8-9300-F85057D28737' AS ID, 'Início' AS TITULO
-            UNION ALL SELECT 'CA4F303D-F89E-4B92-9D4B-D8071358C57F', 'Etapa'
-            UNION ALL SELECT 'BBBC9B8A-85BE-4046-AF9B-E5FEAE6912C3', 'Decisão'
-            UNION ALL SELECT 'EA6FDB27-E80F-47B0-BE22-C9D8036D8764', 'Fim') G
+-- nodes whose module is registered. The designer opens a node's editor (064 Inicio, Etapa, Decisao) where its module
+-- names one with a size.
+INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGORIA, MOD_C_ASPXADM, MOD_N_POPADM_HEIGHT, MOD_N_POPADM_WIDTH, MOD_N_USODESENHO)
+    SELECT '3CFC8AF3-C07E-4F14-B398-4A8917D97C92', G.ID, G.TITULO, 'Workflow', G.ASPX, G.H, G.W, 1
+      FROM (SELECT '36D24F1D-15DE-47F8-9300-F85057D28737' AS ID, 'Início' AS TITULO, 'Components/Inicio.aspx' AS ASPX, 600 AS H, 800 AS W
+            UNION ALL SELECT 'CA4F303D-F89E-4B92-9D4B-D8071358C57F', 'Etapa', 'Components/Etapa.aspx', 600, 800
+            UNION ALL SELECT 'BBBC9B8A-85BE-4046-AF9B-E5FEAE6912C3', 'Decisão', 'Components/Decisao.aspx', 600, 800
+            UNION ALL SELECT 'EA6FDB27-E80F-47B0-BE22-C9D8036D8764', 'Fim', NULL, 0, 0) G
      WHERE NOT EXISTS (SELECT 1 FROM WMOD_MODULO M WHERE M.MOD_C_ITEMID = G.ID);
--- Their editors (064 Inicio, Etapa, Decisao): the designer opens a node's page where its module names one with a size.
-UPDATE WMOD_MODULO SET MOD_C_ASPXADM = 'Components/Inicio.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800 WHERE MOD_C_ITEMID = '36D24F1D-15DE-47F8-9300-F85057D28737';
-UPDATE WMOD_MODULO SET MOD_C_ASPXADM = 'Components/Etapa.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800 WHERE MOD_C_ITEMID = 'CA4F303D-F89E-4B92-9D4B-D8071358C57F';
-UPDATE WMOD_MODULO SET MOD_C_ASPXADM = 'Components/Decisao.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800 WHERE MOD_C_ITEMID = 'BBBC9B8A-85BE-4046-AF9B-E5FEAE6912C3';
 -- The filter by origin (Node.ClassIds.FiltroOrigem), a basic component with its settings page (its portals and areas).
 INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGORIA, MOD_C_ASPXADM, MOD_N_POPADM_HEIGHT, MOD_N_POPADM_WIDTH, MOD_N_USODESENHO)
     SELECT '3CFC8AF3-C07E-4F14-B398-4A8917D97C92', '9F766967-CA15-42D6-8A42-6BE0C89B301F', 'Filtro', 'Workflow', 'Components/Filtro.aspx', 600, 800, 1 FROM DUAL
