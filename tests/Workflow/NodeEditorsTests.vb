@@ -50,7 +50,8 @@ Namespace Workflow
                 ItemWindowTests.Link(designer, code, start, review)
                 ItemWindowTests.Link(designer, code, review, approve)
 
-                Assert.Contains("chkautoexec", OpenEditor(adminLogin, designer, code, start).Html)
+                ' the start's editor shows its access, the registered users (a new start's)
+                Assert.Contains("Registered users", OpenEditor(adminLogin, designer, code, start).Text)
                 ' the step's editor shows its name and its access (the administrators, as the designer made it); saved, it is configured
                 Dim stepEditor = OpenEditor(adminLogin, designer, code, review)
                 Assert.Equal("Review", stepEditor.Field("txtNome"))

@@ -1,6 +1,7 @@
 -- The texts that the setup's scripts (emptycontent.sql, basiccontent.sql, DemoData.sql, the containers) keep in the
 -- database in one language, in the language that the setup console switches to (Configurator.ChangeLanguage runs language-<xx>.sql).
 UPDATE WFROL_ROLE SET ROL_C_NAME = 'Administrators' WHERE ROL_N_ID = -1;
+UPDATE WFROL_ROLE SET ROL_C_NAME = 'Registered users' WHERE ROL_N_ID = -2;
 UPDATE WPCNT_CONTAINER SET CNT_C_TITLE = 'Plain' WHERE CNT_C_FILENAME = 'plain.ascx';
 UPDATE WPCNT_CONTAINER SET CNT_C_TITLE = 'With title' WHERE CNT_C_FILENAME = 'titled.ascx';
 UPDATE WPPAG_PAGE g LEFT JOIN WPCTT_CONTENT c ON c.CTT_N_PAG_N_ID = g.PAG_N_ID LEFT JOIN WPCCF_CONTENT_CONFIG f ON f.CCF_N_CTT_N_ID = c.CTT_N_ID
