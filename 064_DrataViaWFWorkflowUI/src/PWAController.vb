@@ -223,7 +223,7 @@ Public Class PWAController
                     ' prefix stripped: jsSaveError becomes SaveError.
                     If (p.PropertyType = GetType(String) AndAlso p.Name.StartsWith("js", StringComparison.InvariantCultureIgnoreCase)) Then
                         If (json.Length > 0) Then json.AppendFormat(",{0}", vbCrLf)
-                        json.AppendFormat("{0}: ""{1}""", p.Name.Substring(2, p.Name.Length - 2), p.GetValue(Nothing))
+                        json.AppendFormat("{0}: {1}", p.Name.Substring(2, p.Name.Length - 2), System.Web.HttpUtility.JavaScriptStringEncode(p.GetValue(Nothing), True))
                     End If
                 Next
 

@@ -73,7 +73,7 @@ Public Class ProcessDesigner
                     If translationKeys.Length > 0 Then
                         translationKeys.AppendFormat(",{0}", vbCrLf) ' add NEWLINE just to easy debugging! 
                     End If
-                    translationKeys.AppendFormat("{0}: ""{1}""", prop.Name.Substring(2, prop.Name.Length - 2), prop.GetValue(Nothing, Nothing))
+                    translationKeys.AppendFormat("{0}: {1}", prop.Name.Substring(2, prop.Name.Length - 2), System.Web.HttpUtility.JavaScriptStringEncode(prop.GetValue(Nothing, Nothing), True))
                 End If
             Next
 

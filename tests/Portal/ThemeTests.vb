@@ -92,6 +92,21 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub MobileScriptsHoldTheAboutTextAsAJavaScriptString()
+            Dim scripts As String = FetchText("mobile/scripts")
+            Dim texts As String = scripts.Substring(scripts.IndexOf("LorvavexLight.translations = {"))
+            Dim key As Match = Regex.Match(texts, "[{,]\s*about: ")
+            Assert.True(key.Success)
+            ' the string literal after the key, read as a script reads it: its value, and the entry ends where it does
+            Using reader As New Newtonsoft.Json.JsonTextReader(New IO.StringReader(texts.Substring(key.Index + key.Length)))
+                Assert.True(reader.Read())
+                Assert.Equal(Newtonsoft.Json.JsonToken.String, reader.TokenType)
+                Assert.Equal("About ""Lorvavex""", reader.Value)
+                Assert.Contains(texts(key.Index + key.Length + reader.LinePosition).ToString(), ",}")
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub MobileIconIsThePng()
             Dim contentType As String = Nothing
             Dim icon As Byte() = Fetch("mobile/icon/192", contentType:=contentType)
