@@ -56,6 +56,7 @@ namespace Telerik.Web.UI
             "'<iframe name=\"'+name+'\" style=\"width:100%;height:calc(100% - 28px);border:0\"></iframe>';document.body.appendChild(d);var f=d.getElementsByTagName('iframe')[0];" +
             "o={BrowserWindow:window,argument:null,get_contentFrame:function(){return f;},setUrl:function(u){f.src=u;},show:function(){d.style.display='';}," +
             "set_title:function(t){d.getElementsByTagName('span')[0].innerHTML=t;},setSize:function(a,b){d.style.width=a+'px';d.style.height=b+'px';}," +
+            "Maximize:function(){d.style.top=d.style.left=d.style.marginLeft='0';d.style.width=d.style.height='100%';d.style.boxSizing='border-box';}," +
             "close:function(a){d.style.display='none';f.src='about:blank';var h=c.close||m.close;if(h&&window[h])window[h](o,{get_argument:function(){return a;}});}};" +
             "o.Close=o.close;f.radWindow=o;d.getElementsByTagName('a')[0].onclick=function(){o.close();return false;};RadWin.objs[name]=o;}" +
             "o.set_title(c.title||m.title||'');o.setUrl(url||c.url||'about:blank');o.show();return o;}};" +

@@ -21,14 +21,10 @@ Namespace Workflow
             Return Newtonsoft.Json.Linq.JObject.Parse(text)
         End Function
 
-        Private Shared Function Enc(id As Integer) As String
-            Return HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(id))
-        End Function
-
-        ''' <summary>A new process of area 1 saved in the designer (its code), with a node of each module given, titled as given.</summary>
-        Private Shared Function DrawProcess(designer As Browser, name As String, ParamArray nodes As String()) As String
+        ''' <summary>A new process of the area (its code, as the designer's AREAID) saved in the designer (its code), with a node of each module given, titled as given.</summary>
+        Private Shared Function DrawProcess(designer As Browser, area As String, name As String, ParamArray nodes As String()) As String
             Dim code As String = Json(designer.Service("LorvavexServices/Process", Newtonsoft.Json.Linq.JObject.FromObject(New With {
-                .Name = name, .AreaId = DrataVia.Library.Encryption.EncNumber(1), .IsActive = False}).ToString())).Value(Of String)("Id")
+                .Name = name, .AreaId = area, .IsActive = False}).ToString())).Value(Of String)("Id")
             For i As Integer = 0 To nodes.Length - 1 Step 2
                 designer.Service("LorvavexServices/Node/" & code, Newtonsoft.Json.Linq.JObject.FromObject(New With {.ModuleGuid = nodes(i), .Title = nodes(i + 1), .X = 40 + 160 * i, .Y = 40,
                     .Ports = {New With {.IsInputPort = True, .Title = "in"}, New With {.IsInputPort = False, .Title = "out"}}}).ToString())
@@ -38,16 +34,25 @@ Namespace Workflow
 
         <Fact>
         Public Sub AProcessExportedThroughItsDialogImportsBackAsANewProcess()
-            Licensed(Features.Administration)
+            Licensed(Features.Administration, Features.Processes)
             Dim login As String = Nothing
             Dim b = Portal.AdminScreensTests.NewAdmin(login:=login)
             ' the site's default process (1), which no export takes, saved first, so that the drawn one is another
             b.Open("WFAdmin/WFWorkflow/ProcessoPadrao.aspx").Click("btnok")
+            ' a process drawn in the area the list opens on (its Add opens the designer with the list's area)
             Dim name As String = NewLogin("Exp")
-            Dim code As String = DrawProcess(b, name, Constantes.ClassIds.Etapa, "Pedido")
+            Dim area As String = b.Open("WFAdmin/WFWorkflow/Processos.aspx").Field("SelectedAreaId")
+            Dim code As String = DrawProcess(b, area, name, Constantes.ClassIds.Etapa, "Pedido")
 
+            ' the list, the process's row chosen: Export opens the dialog at the address its script makes of the area's
+            ' field and the row, on the window radopen gives, which has what the script calls on it
+            b.Open("WFAdmin/WFWorkflow/Processos.aspx")
+            Dim row As String = Regex.Match(HttpUtility.HtmlDecode(b.Html), "MySelectedItem = '([^']+)';(?:(?!</tr>).)*>" & Regex.Escape(name) & "<", RegexOptions.Singleline).Groups(1).Value
+            Dim export As Match = Regex.Match(b.Html, "function ShowExportForm\(\)\{.*?radopen\(""([^""?]+)\?AREAID="" \+ hiddenField\.value \+ ""&Id="" \+ MySelectedItem, ""ExportDialog"",800,600\);oWnd\.(\w+)\(\);")
+            Assert.True(export.Success)
+            Assert.Contains(export.Groups(2).Value & ":function(", b.Html)
             ' the dialog exports the package and hands the list its download link
-            b.Open("WFAdmin/WFWorkflow/ProcessoExport.aspx", "AREAID=" & Enc(1) & "&Id=" & HttpUtility.UrlEncode(code))
+            b.Open("WFAdmin/WFWorkflow/" & export.Groups(1).Value, "AREAID=" & b.Field("SelectedAreaId") & "&Id=" & row)
             Dim link As String = Regex.Match(b.Html, "Close\('([^']+)'\);").Groups(1).Value
             Assert.StartsWith("/downloadfile.aspx?params=", link)
             Dim params As String = link.Substring(link.IndexOf("="c) + 1)
@@ -59,8 +64,8 @@ Namespace Workflow
             Dim package As String = DrataVia.Library.Encryption.DecQueryStr(params).Split(DrataVia.ValdaRex.ValueObjects.Constants.DummyChar)(0)
             Dim bytes As Byte() = File.ReadAllBytes(Path.Combine(SiteHost.WebFolder, package.TrimStart("/"c)))
 
-            ' imported back through the import dialog as a new process
-            b.Open("WFAdmin/WFWorkflow/ProcessoImport.aspx", "AREAID=" & Enc(1))
+            ' imported back through the list's import dialog (its area) as a new process
+            b.Open("WFAdmin/WFWorkflow/ProcessoImport.aspx", "AREAID=" & HttpUtility.UrlEncode(area))
             b.Upload("fuarquivo", Path.GetFileName(package), bytes).Click("btnUploadOk")
             b.Set("lstProcesses", "0").Click("btnokUpdate")
             b.Click("btnConfirmOk")
@@ -68,7 +73,7 @@ Namespace Workflow
 
             NewRequest(login)
             DrataVia.Library.CacheManagement.ClearAllCache()
-            Dim imported = Services.Processo.List(1, False).Cast(Of WFO.Processo)().Single(Function(p) p.Nome = name & " B")
+            Dim imported = Services.Processo.List(DrataVia.Library.Encryption.DecNumber(area), False).Cast(Of WFO.Processo)().Single(Function(p) p.Nome = name & " B")
             Assert.NotEqual(DrataVia.Library.Encryption.DecNumber(code), imported.Id)
             Assert.Contains(Services.Processo.Configuration.Etapa.List(imported.Id), Function(s) s.Nome = "Pedido")
         End Sub
@@ -78,7 +83,7 @@ Namespace Workflow
             Licensed(Features.Administration)
             Dim b = Portal.AdminScreensTests.NewAdmin()
             Dim name As String = NewLogin("Doc")
-            Dim code As String = DrawProcess(b, name, Constantes.ClassIds.Etapa, "Aprovação")
+            Dim code As String = DrawProcess(b, DrataVia.Library.Encryption.EncNumber(1), name, Constantes.ClassIds.Etapa, "Aprovação")
             ' the SLA level that makes a step late, whose deadline the documentation reads for each step
             b.Open("WFAdmin/WFWorkflow/EtapaSlaEdit.aspx").Set("txtNome", NewLogin("Atraso")).Set("chkAtraso", "on").Set("txtOrdem", "1").Set("cpkCor", "#cc0000").Click("btnok")
             Assert.Contains("CloseAndRebind();", b.Html)
@@ -118,7 +123,7 @@ Namespace Workflow
             Dim b = Portal.AdminScreensTests.NewAdmin()
             Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
             Dim role = NewRole(NewLogin("Origem"))
-            Dim code As String = DrawProcess(b, NewLogin("Fil"), Constantes.ClassIds.FiltroOrigem, "Origem")
+            Dim code As String = DrawProcess(b, DrataVia.Library.Encryption.EncNumber(1), NewLogin("Fil"), Constantes.ClassIds.FiltroOrigem, "Origem")
 
             ' the node's settings page, as the designer reads it from the node
             Dim node = Newtonsoft.Json.Linq.JArray.Parse(b.Service("api/lorvavex/procs/" & HttpUtility.UrlEncode(code) & "/nodes")).Single()
