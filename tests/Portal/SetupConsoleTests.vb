@@ -125,7 +125,12 @@ Namespace Portal
             Assert.Contains("Formulário Contato / contato republicado com sucesso!", b.Text)
             Assert.Contains("Página Demonstração / demonstracao publicada com sucesso!", b.Text)
             Assert.DoesNotContain("errorItem", b.Html)
-            Assert.True(File.Exists(Path.Combine(copy, "WFContent", "AppData", "demo", "noticia.png")))
+            ' the demo's news item as the news handler gives it: its image stands where the item's folder holds it
+            Using Licence.GrantOn({setupSite.Value}, Features.News)
+                Dim news As String = New Browser(site:=setupSite.Value).Open("WFContent/Modules/CentralNoticias/NewsHandler.ashx").Html
+                Dim image As String = Regex.Match(news, "<imagem><!\[CDATA\[[^\]]*?(/WFContent/[^\]]+)\]\]>").Groups(1).Value
+                Assert.True(File.Exists(Path.Combine(copy, image.TrimStart("/"c))), news)
+            End Using
         End Sub
 
         <Fact>

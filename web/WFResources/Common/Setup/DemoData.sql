@@ -1,5 +1,6 @@
 -- The demo content (Configurator.CreateDemoContent, after DemoTables.sql): a page "Demonstração" of the root area
--- Home holding the news list, with a news item whose picture democontent.zip brings (WFContent/AppData/demo/), and
+-- Home holding the news list, with a news item whose picture democontent.zip brings, named as the news dialog saves
+-- one: the file's name, in the item's folder (AppData/CentralNoticias/ITEM_001/, the first item of a new install), and
 -- the demo SelbeRa form "Contato", published, with two records. Runs again on a database that holds them.
 INSERT INTO WPPAG_PAGE (PAG_C_TITLE, PAG_C_ALIAS, PAG_N_STATUS, PAG_C_READERS, PAG_C_EDITORS, PAG_D_CREATION, PAG_C_CREATOR, PAG_N_PUBLISHED, PAG_N_LOCALONLY, PAG_N_SYSTEMPAGE, PAG_N_ARE_N_ID)
     SELECT 'Demonstração', 'demonstracao', 5, '', '', NOW(), 'admin', 1, 0, 0, 1 FROM DUAL
@@ -18,7 +19,7 @@ INSERT INTO WCEDT_EDITORIA (EDT_C_NOME, EDT_C_READERS, EDT_C_EDITORS)
     SELECT 'Geral', '', '' FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM WCEDT_EDITORIA WHERE EDT_C_NOME = 'Geral');
 INSERT INTO WCNOT_NOTICIA (NOT_C_TITULO, NOT_C_SUBTITULO, NOT_C_OLHO, NOT_C_FONTE, NOT_C_CONTEUDO, NOT_C_IMGOLHO, NOT_C_IMGBANNER, NOT_D_CRIACAO, NOT_N_CRIADOR, NOT_D_INICIO, NOT_N_DESTAQUE, NOT_N_PAG_N_ID, NOT_C_READERS)
     SELECT 'Bem-vindo ao portal', 'Conteúdo de demonstração', 'O portal está no ar.', 'Setup', '<p>Esta notícia vem com o conteúdo de demonstração.</p>',
-           '/WFContent/AppData/demo/noticia.png', '/WFContent/AppData/demo/noticia.png', NOW(), 1, NOW(), 1, g.PAG_N_ID, ''
+           'noticia.png', 'noticia.png', NOW(), 1, NOW(), 1, g.PAG_N_ID, ''
     FROM WPPAG_PAGE g WHERE g.PAG_C_ALIAS = 'demonstracao' AND g.PAG_N_ARE_N_ID = 1
       AND NOT EXISTS (SELECT 1 FROM WCNOT_NOTICIA WHERE NOT_C_TITULO = 'Bem-vindo ao portal');
 INSERT IGNORE INTO WCNED_NOTICIA_EDITORIA (NED_N_NOT_N_ID, NED_N_EDT_N_ID)
