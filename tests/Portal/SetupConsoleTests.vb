@@ -153,7 +153,7 @@ Namespace Portal
                 Dim visit As String = New Browser("admin", site:=site).Open("site/Home/home.ashx").Html
                 Assert.Matches(shown, visit)
                 ' and its edit button goes back to the page editor
-                Dim edit As Match = Regex.Match(visit, "id=""btnedit""[^>]*home\.ashx\?ACTION=([^&']+)")
+                Dim edit As Match = Regex.Match(visit, "id=""[^""]*btnedit""[^>]*home\.ashx\?ACTION=([^&']+)")
                 Assert.Equal(RequestAction.DisplayPageEditor, CType(Enc.DecNumber(edit.Groups(1).Value), RequestAction))
             End Using
         End Sub

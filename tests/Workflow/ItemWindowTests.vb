@@ -117,6 +117,8 @@ Namespace Workflow
                 Activate(designer, code, allowStageAttachments:=True)
 
                 ' a user of the site starts an item (the start is open to all) and reads the message step's screen
+                ' (the site's cache of the administrators' role learns of its new member, as a farm's servers are told)
+                Portal.AdminScreensTests.SyncCache()
                 Dim requesterLogin As String = NewLogin("req")
                 CreateUser(requesterLogin, "Secret#123")
                 Dim requester As New Browser(requesterLogin)

@@ -95,6 +95,8 @@ Namespace Workflow
                 ItemWindowTests.Activate(designer, code)
 
                 ' another user starts an item: it stops at Review, whose access is the administrators'
+                ' (the site's cache of the administrators' role learns of its new member, as a farm's servers are told)
+                Portal.AdminScreensTests.SyncCache()
                 Dim requesterLogin As String = NewLogin("clerk")
                 CreateUser(requesterLogin, "Secret#123")
                 Call New Browser(requesterLogin).Open("WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexItem.aspx", "PROCESSOID=" & HttpUtility.UrlEncode(code)).Click("btnok")
