@@ -33,12 +33,21 @@ Namespace Workflow
         End Function
 
         <Fact>
+        Public Sub TheDefaultProcessOfANewInstallOpensAndSaves()
+            Licensed(Features.Administration, Features.Processes)
+            ' the setup's default process (1): its page shows its step's working hours and saves them as they stand
+            Dim b = Portal.AdminScreensTests.NewAdmin().Open("WFAdmin/WFWorkflow/ProcessoPadrao.aspx")
+            Assert.Equal("24:00", b.Field("txtsegsexfim"))
+            b.Click("btnok")
+            Assert.Contains("alert('" & String.Format(DrataVia.Globalization.Glossary.GetText("msgupdateokm", Nothing), Services.MngGlossary.GetText("defaultprocess")) & "');", b.Html)
+            Assert.Equal("Default Values", Services.Processo.GetInfo(1).Nome)
+        End Sub
+
+        <Fact>
         Public Sub AProcessExportedThroughItsDialogImportsBackAsANewProcess()
             Licensed(Features.Administration, Features.Processes)
             Dim login As String = Nothing
             Dim b = Portal.AdminScreensTests.NewAdmin(login:=login)
-            ' the site's default process (1), which no export takes, saved first, so that the drawn one is another
-            b.Open("WFAdmin/WFWorkflow/ProcessoPadrao.aspx").Click("btnok")
             ' a process drawn in the area the list opens on (its Add opens the designer with the list's area)
             Dim name As String = NewLogin("Exp")
             Dim area As String = b.Open("WFAdmin/WFWorkflow/Processos.aspx").Field("SelectedAreaId")

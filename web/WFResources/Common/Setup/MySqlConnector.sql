@@ -1803,6 +1803,15 @@ UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/AtribuiUsu
 UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/Desviar.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800, MOD_N_INTERATIVO = 0, MOD_N_USOPRAZO = 1 WHERE MOD_C_ITEMID = 'B190949D-2519-4A59-BE72-3DD0F1033810';
 UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/FinalizaItem.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800, MOD_N_INTERATIVO = 0, MOD_N_USOPRAZO = 1 WHERE MOD_C_ITEMID = 'D7841B5B-FDFE-40B8-9A4B-2B01935236C6';
 UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/ItemSLA.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800, MOD_N_INTERATIVO = 0, MOD_N_USOPRAZO = 0 WHERE MOD_C_ITEMID = 'C4BBBE8E-E24A-473E-8B7B-692FDF939F6C';
+-- The default process 1 and its step 1, as 064 ProcessoPadrao saves them (managed by the administrator, user 1),
+-- which the lists leave out and the archiving reads; the default working hours (step 1's) are those the deadlines
+-- take without any (CalcPrazo): Monday to Friday, the whole day.
+INSERT IGNORE INTO WPRO_PROCESSO (PRO_N_CODIGO, PRO_C_NOME, PRO_C_DESCRICAO, PRO_C_GESTORES, PRO_N_ARE_N_CODIGO, PRO_D_CRIACAO, PRO_N_USU_CRIADOR, PRO_D_ALTERACAO, PRO_N_USU_ALTERADOR, PRO_N_ETA_INICIAL, PRO_C_TITULOITEM)
+    VALUES (1, 'Default Values', 'Default Values', 'u1;', 1, NOW(), 1, NOW(), 1, 1, '');
+INSERT IGNORE INTO WETA_ETAPA_PROCESSO (ETA_N_CODIGO, ETA_N_PART_ID, ETA_N_PRO_N_CODIGO, ETA_C_NOME, ETA_C_GRUPOPERFIL, ETA_C_GESTORES, ETA_N_TIPOETAPA)
+    VALUES (1, 1, 1, 'Default step', '', 'u1;', 1);
+INSERT IGNORE INTO WWKD_WORKDAYS (WKD_N_CODIGO, WKD_N_PRO_N_CODIGO, WKD_N_ETA_N_CODIGO, WKD_C_SEG_SEX_INI, WKD_C_SEG_SEX_FIM, WKD_C_SABADO_INI, WKD_C_SABADO_FIM, WKD_C_DOMINGO_INI, WKD_C_DOMINGO_FIM)
+    VALUES (1, 1, 1, '00:00', '24:00', '', '', '', '');
 GO
 -- Puts a process's design in order before it is exported (Export.FixProcessData): drops the links of its
 -- nodes whose other port no longer exists.
