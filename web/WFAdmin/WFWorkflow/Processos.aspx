@@ -15,11 +15,11 @@
 <asp:HyperLink ID="lnkupload" runat="server" />
 <asp:HyperLink ID="lnkRestore" runat="server" />
 <asp:HyperLink ID="lnkdocument" runat="server" />
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
 <uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
 <asp:Label ID="lblName" runat="server" />
 <asp:TextBox ID="txtName" runat="server" />
 <asp:Button ID="btnbuscar" runat="server" />
-<asp:UpdatePanel ID="updateform" runat="server" />
 <telerik:RadGrid ID="grdProcesso" runat="server" AutoGenerateColumns="false">
 <MasterTableView>
 <Columns>
@@ -36,6 +36,7 @@
 </telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedAreaId" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="ImportDialog" runat="server" />
 <telerik:RadWindow ID="ExportDialog" runat="server" />
