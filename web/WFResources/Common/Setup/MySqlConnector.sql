@@ -3207,21 +3207,22 @@ BEGIN
      ORDER BY MOD_C_CATEGORIA, MOD_C_TITULO;
 END
 GO
--- The toolbox controls the editor offers (054's controls, with the templates of WFContent/SelbeRa/Template).
+-- The toolbox controls the editor offers (054's controls, with the templates of WFContent/SelbeRa/Template); a control's
+-- preview is its image in FormsWeb/Tools, where 014 MainEditor moves an older form's (textbox.gif: textbox.png, ...).
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
-    SELECT 'CB36B7FA-D054-4793-AC06-CDDE84E82134', 'Text box', 'TextBox', 'DrataVia.SelbeRa.Toolbox.Web.UI.TextBox', 'TextBox.gif', 'TextBox.gif' FROM DUAL
+    SELECT 'CB36B7FA-D054-4793-AC06-CDDE84E82134', 'Text box', 'TextBox', 'DrataVia.SelbeRa.Toolbox.Web.UI.TextBox', 'TextBox.gif', 'textbox.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'TextBox');
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
-    SELECT '47515450-11F7-46E5-936F-355EC40D8154', 'List', 'Combo', 'DrataVia.SelbeRa.Toolbox.Web.UI.DropDownList', 'Combo.gif', 'Combo.gif' FROM DUAL
+    SELECT '47515450-11F7-46E5-936F-355EC40D8154', 'List', 'Combo', 'DrataVia.SelbeRa.Toolbox.Web.UI.DropDownList', 'Combo.gif', 'dropdown.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'Combo');
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
-    SELECT '53C927AF-60B5-4CE6-B6AD-8602709A3A8C', 'Options', 'Radio', 'DrataVia.SelbeRa.Toolbox.Web.UI.RadioButtonList', 'Radio.gif', 'Radio.gif' FROM DUAL
+    SELECT '53C927AF-60B5-4CE6-B6AD-8602709A3A8C', 'Options', 'Radio', 'DrataVia.SelbeRa.Toolbox.Web.UI.RadioButtonList', 'Radio.gif', 'radio.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'Radio');
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
-    SELECT '9975FBD6-EE9B-415B-AD3B-DCB376586720', 'Check boxes', 'CheckBox', 'DrataVia.SelbeRa.Toolbox.Web.UI.CheckBoxList', 'CheckBox.gif', 'CheckBox.gif' FROM DUAL
+    SELECT '9975FBD6-EE9B-415B-AD3B-DCB376586720', 'Check boxes', 'CheckBox', 'DrataVia.SelbeRa.Toolbox.Web.UI.CheckBoxList', 'CheckBox.gif', 'checkbox.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'CheckBox');
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
-    SELECT '6405F65E-E5E9-419E-AA60-765BD2BEC987', 'Label', 'Label', 'DrataVia.SelbeRa.Toolbox.Web.UI.Label', 'Label.gif', 'Label.gif' FROM DUAL
+    SELECT '6405F65E-E5E9-419E-AA60-765BD2BEC987', 'Label', 'Label', 'DrataVia.SelbeRa.Toolbox.Web.UI.Label', 'Label.gif', 'label.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'Label');
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
     SELECT 'E2853C2B-94B6-4DF3-A38E-6B70CD74876F', 'Panel', 'DIV', 'DrataVia.SelbeRa.Toolbox.Web.UI.DIV', 'DIV.gif', 'DIV.gif' FROM DUAL
