@@ -1803,6 +1803,15 @@ UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/AtribuiUsu
 UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/Desviar.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800, MOD_N_INTERATIVO = 0, MOD_N_USOPRAZO = 1 WHERE MOD_C_ITEMID = 'B190949D-2519-4A59-BE72-3DD0F1033810';
 UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/FinalizaItem.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800, MOD_N_INTERATIVO = 0, MOD_N_USOPRAZO = 1 WHERE MOD_C_ITEMID = 'D7841B5B-FDFE-40B8-9A4B-2B01935236C6';
 UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/ItemSLA.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800, MOD_N_INTERATIVO = 0, MOD_N_USOPRAZO = 0 WHERE MOD_C_ITEMID = 'C4BBBE8E-E24A-473E-8B7B-692FDF939F6C';
+-- The default process 1 and its step 1, as 064 ProcessoPadrao saves them (managed by the administrator, user 1),
+-- which the lists leave out and the archiving reads; the default working hours (step 1's) are those the deadlines
+-- take without any (CalcPrazo): Monday to Friday, the whole day.
+INSERT IGNORE INTO WPRO_PROCESSO (PRO_N_CODIGO, PRO_C_NOME, PRO_C_DESCRICAO, PRO_C_GESTORES, PRO_N_ARE_N_CODIGO, PRO_D_CRIACAO, PRO_N_USU_CRIADOR, PRO_D_ALTERACAO, PRO_N_USU_ALTERADOR, PRO_N_ETA_INICIAL, PRO_C_TITULOITEM)
+    VALUES (1, 'Default Values', 'Default Values', 'u1;', 1, NOW(), 1, NOW(), 1, 1, '');
+INSERT IGNORE INTO WETA_ETAPA_PROCESSO (ETA_N_CODIGO, ETA_N_PART_ID, ETA_N_PRO_N_CODIGO, ETA_C_NOME, ETA_C_GRUPOPERFIL, ETA_C_GESTORES, ETA_N_TIPOETAPA)
+    VALUES (1, 1, 1, 'Default step', '', 'u1;', 1);
+INSERT IGNORE INTO WWKD_WORKDAYS (WKD_N_CODIGO, WKD_N_PRO_N_CODIGO, WKD_N_ETA_N_CODIGO, WKD_C_SEG_SEX_INI, WKD_C_SEG_SEX_FIM, WKD_C_SABADO_INI, WKD_C_SABADO_FIM, WKD_C_DOMINGO_INI, WKD_C_DOMINGO_FIM)
+    VALUES (1, 1, 1, '00:00', '24:00', '', '', '', '');
 GO
 -- Puts a process's design in order before it is exported (Export.FixProcessData): drops the links of its
 -- nodes whose other port no longer exists.
@@ -3198,21 +3207,22 @@ BEGIN
      ORDER BY MOD_C_CATEGORIA, MOD_C_TITULO;
 END
 GO
--- The toolbox controls the editor offers (054's controls, with the templates of WFContent/SelbeRa/Template).
+-- The toolbox controls the editor offers (054's controls, with the templates of WFContent/SelbeRa/Template); a control's
+-- preview is its image in FormsWeb/Tools, where 014 MainEditor moves an older form's (textbox.gif: textbox.png, ...).
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
-    SELECT 'CB36B7FA-D054-4793-AC06-CDDE84E82134', 'Text box', 'TextBox', 'DrataVia.SelbeRa.Toolbox.Web.UI.TextBox', 'TextBox.gif', 'TextBox.gif' FROM DUAL
+    SELECT 'CB36B7FA-D054-4793-AC06-CDDE84E82134', 'Text box', 'TextBox', 'DrataVia.SelbeRa.Toolbox.Web.UI.TextBox', 'TextBox.gif', 'textbox.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'TextBox');
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
-    SELECT '47515450-11F7-46E5-936F-355EC40D8154', 'List', 'Combo', 'DrataVia.SelbeRa.Toolbox.Web.UI.DropDownList', 'Combo.gif', 'Combo.gif' FROM DUAL
+    SELECT '47515450-11F7-46E5-936F-355EC40D8154', 'List', 'Combo', 'DrataVia.SelbeRa.Toolbox.Web.UI.DropDownList', 'Combo.gif', 'dropdown.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'Combo');
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
-    SELECT '53C927AF-60B5-4CE6-B6AD-8602709A3A8C', 'Options', 'Radio', 'DrataVia.SelbeRa.Toolbox.Web.UI.RadioButtonList', 'Radio.gif', 'Radio.gif' FROM DUAL
+    SELECT '53C927AF-60B5-4CE6-B6AD-8602709A3A8C', 'Options', 'Radio', 'DrataVia.SelbeRa.Toolbox.Web.UI.RadioButtonList', 'Radio.gif', 'radio.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'Radio');
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
-    SELECT '9975FBD6-EE9B-415B-AD3B-DCB376586720', 'Check boxes', 'CheckBox', 'DrataVia.SelbeRa.Toolbox.Web.UI.CheckBoxList', 'CheckBox.gif', 'CheckBox.gif' FROM DUAL
+    SELECT '9975FBD6-EE9B-415B-AD3B-DCB376586720', 'Check boxes', 'CheckBox', 'DrataVia.SelbeRa.Toolbox.Web.UI.CheckBoxList', 'CheckBox.gif', 'checkbox.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'CheckBox');
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
-    SELECT '6405F65E-E5E9-419E-AA60-765BD2BEC987', 'Label', 'Label', 'DrataVia.SelbeRa.Toolbox.Web.UI.Label', 'Label.gif', 'Label.gif' FROM DUAL
+    SELECT '6405F65E-E5E9-419E-AA60-765BD2BEC987', 'Label', 'Label', 'DrataVia.SelbeRa.Toolbox.Web.UI.Label', 'Label.gif', 'label.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'Label');
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
     SELECT 'E2853C2B-94B6-4DF3-A38E-6B70CD74876F', 'Panel', 'DIV', 'DrataVia.SelbeRa.Toolbox.Web.UI.DIV', 'DIV.gif', 'DIV.gif' FROM DUAL
