@@ -25,9 +25,12 @@ Namespace Portal
             Assert.Contains(refused, visitor.Html)
             Assert.Null(visitor.Answer.Location)
             visitor.Open("login.aspx").Set("signonlogin", login).Set("signonsenha", "Secret#123").Click("btlogin")
-            ' signed in, the member stays on the page the sign-in was made on
-            Assert.EndsWith("/login.aspx", visitor.Answer.Location)
+            ' signed in on the bare sign-in page, the member goes to the site's default page,
+            Assert.EndsWith("/default.ashx", visitor.Answer.Location)
             Assert.DoesNotContain(refused, visitor.Html)
+            ' which greets the member (the portal's pages run behind the licence check: the test's own call)
+            Licensed()
+            Assert.Contains("id=""WFPageBanner_CTWFPageBanner_btlogoff""", New Browser(login).Open("default.ashx").Html)
 
             Dim member As New Browser(login)
             member.Open("logoff.aspx").Click("btlogoff")
