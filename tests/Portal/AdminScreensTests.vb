@@ -343,6 +343,7 @@ Namespace Portal
 
         <Fact>
         Public Sub UserEditAddsAUserThatUsersFindsAndWhoSignsIn()
+            ' on a new install, whose setup made the one location that the user's list offers
             Dim login As String = NewLogin("usr")
             Dim b = NewAdmin().Open("WFAdmin/Registration/UserEdit.aspx", "PORTALID=" & HttpUtility.UrlEncode(Enc.EncNumber(-1)))
             b.Set("txtname", "User " & login).Set("txtlogin", login).Set("txtemail", login & "@example.test").Set("txtpwd", "Secret#123").Set("txtpwdconf", "Secret#123").Click("btnok")

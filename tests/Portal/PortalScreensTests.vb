@@ -80,10 +80,7 @@ Namespace Portal
 
         <Fact>
         Public Sub RegistrationKeepsTheMembersOwnData()
-            ' the member's location is one of the site's, which its administrator adds
-            Using Licence.Grant(Features.Administration)
-                AdminScreensTests.NewLocation(AdminScreensTests.NewAdmin())
-            End Using
+            ' the member's location is one of the site's: a new install has one
             Dim login As String = NewLogin("mine")
             CreateUser(login, "Secret#123")
             Dim member As New Browser(login)
