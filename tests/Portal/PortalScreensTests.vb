@@ -72,6 +72,16 @@ Namespace Portal
             Assert.Equal("/login.aspx", admin.Open(template, page).Click("btlogoff").Answer.Location)
         End Sub
 
+        <Fact>
+        Public Sub AMemberInNoGroupIsNoEditorOfTheNewInstallsHomePage()
+            Licensed(Features.Administration)
+            Dim page As String = "PAGEID=" & Enc.EncNumber(Management.Settings.AppSettings.HomePageId)
+            Dim login As String = NewLogin("member")
+            CreateUser(login, "Secret#123")
+            ' the setup's home page names its editors, the administrators: a member's header has Sign out only
+            Assert.Equal({"btlogoff"}, HeaderControls(New Browser(login).Open("WFContent/Templates/ztemplate2022.aspx", page)))
+        End Sub
+
         ''' <summary>The page banner's controls the page shows (ids, in their order); the template has no others.</summary>
         Private Shared Function HeaderControls(b As Browser) As String()
             Assert.DoesNotMatch("id=""(btnlogin|btlogoff|btnedit|lnkapprove|btnadmin)""", b.Html)

@@ -3,7 +3,7 @@
 -- one: the file's name, in the item's folder (AppData/CentralNoticias/ITEM_001/, the first item of a new install), and
 -- the demo SelbeRa form "Contato", published, with two records. Runs again on a database that holds them.
 INSERT INTO WPPAG_PAGE (PAG_C_TITLE, PAG_C_ALIAS, PAG_N_STATUS, PAG_C_READERS, PAG_C_EDITORS, PAG_D_CREATION, PAG_C_CREATOR, PAG_N_PUBLISHED, PAG_N_LOCALONLY, PAG_N_SYSTEMPAGE, PAG_N_ARE_N_ID)
-    SELECT 'Demonstração', 'demonstracao', 5, '', '', NOW(), 'admin', 1, 0, 0, 1 FROM DUAL
+    SELECT 'Demonstração', 'demonstracao', 5, '', '-1', NOW(), 'admin', 1, 0, 0, 1 FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM WPPAG_PAGE WHERE PAG_C_ALIAS = 'demonstracao' AND PAG_N_ARE_N_ID = 1);
 INSERT INTO WPCTT_CONTENT (CTT_N_MOD_N_ID, CTT_N_PAG_N_ID, CTT_N_PUBLISHED)
     SELECT MIN(m.MOD_N_ID), g.PAG_N_ID, 0 FROM WPPAG_PAGE g JOIN WPMOD_MODULE m ON m.MOD_C_COMPONENT = 'CentralNoticias/NewsList.ascx'

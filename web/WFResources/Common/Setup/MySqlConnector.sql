@@ -458,13 +458,14 @@ CREATE TABLE IF NOT EXISTS WFMEI_MENUITEM (
     KEY IX_MEI_MEN (MEI_N_MEN_N_ID)
 ) ENGINE=InnoDB;
 
--- The main site: portal -1 (its files under the folder site/) with its root area 1 ("Home") and that area's home page 1.
+-- The main site: portal -1 (its files under the folder site/) with its root area 1 ("Home") and that area's home page 1,
+-- which the administrators' role (-1) edits, as it does the administration's menu.
 INSERT IGNORE INTO WPPOR_PORTAL (POR_N_ID, POR_C_NAME, POR_C_ALIAS, POR_C_FOLDER, POR_N_ADMROLE, POR_N_ROOTAREA, POR_C_READERS, POR_N_SYSTEMPORTAL, POR_N_LOCALONLY, POR_C_LANGUAGE)
     VALUES (-1, 'Site', 'site', 'site/', -1, 1, '', 1, 0, NULL);
 INSERT IGNORE INTO WPARE_AREA (ARE_N_ID, ARE_C_NAME, ARE_C_ALIAS, ARE_N_ADMROLE, ARE_C_FOLDER, ARE_N_HOMEPAGE_ID, ARE_C_READERS, ARE_N_SYSTEMAREA, ARE_C_TEMPLATEFILE, ARE_N_MEN_N_ID, ARE_N_POR_N_ID)
     VALUES (1, 'Home', 'Home', -1, '', 1, '', 1, '', 0, -1);
 INSERT IGNORE INTO WPPAG_PAGE (PAG_N_ID, PAG_C_TITLE, PAG_C_ALIAS, PAG_N_STATUS, PAG_C_READERS, PAG_C_EDITORS, PAG_D_CREATION, PAG_C_CREATOR, PAG_N_PUBLISHED, PAG_N_LOCALONLY, PAG_N_SYSTEMPAGE, PAG_N_ARE_N_ID)
-    VALUES (1, 'Home', 'home', 5, '', '', NOW(), '', 1, 0, 0, 1);
+    VALUES (1, 'Home', 'home', 5, '', '-1', NOW(), '', 1, 0, 0, 1);
 
 DROP PROCEDURE IF EXISTS por_ListPortalAccess;
 DROP PROCEDURE IF EXISTS por_TrackPortalAccess;
