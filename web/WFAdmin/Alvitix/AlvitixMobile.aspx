@@ -4,9 +4,6 @@
 <%@ Register TagPrefix="wf" Namespace="DrataVia.ServerControls" Assembly="DrataVia.ServerControls" %>
 <asp:Content ContentPlaceHolderID="MainContent" runat="server">
 <asp:ScriptManagerProxy runat="server"><Scripts><asp:ScriptReference Path="/WFResources/Themes/js/forms-editor.js" /></Scripts></asp:ScriptManagerProxy>
-<asp:Label ID="lblarea" runat="server" />
-<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
-<asp:Button ID="btnbuscar" runat="server" />
 <asp:HyperLink ID="lnkadd" runat="server" />
 <asp:HyperLink ID="lnkpreview" runat="server" />
 <asp:HyperLink ID="lnkdelete" runat="server" />
@@ -15,6 +12,9 @@
 <asp:HyperLink ID="lnkupload" runat="server" />
 <asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
 <asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
+<asp:Label ID="lblarea" runat="server" />
+<uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
+<asp:Button ID="btnbuscar" runat="server" />
 <telerik:RadGrid ID="grdFormulario" runat="server" AutoGenerateColumns="false"><MasterTableView><Columns>
 <telerik:GridTemplateColumn UniqueName="PUBLISHED"><ItemTemplate><asp:Image ID="imgPublished" runat="server" /><asp:Image ID="imgEdicao" runat="server" /></ItemTemplate></telerik:GridTemplateColumn>
 <telerik:GridBoundColumn UniqueName="ID" DataField="Id" />
