@@ -61,13 +61,14 @@ Namespace Portal
             Return Editor.Open("WFContent/Modules/" & configPage, Net.WebUtility.HtmlDecode(param.Groups(1).Value))
         End Function
 
-        ''' <summary>Clicks Publish and requests the page as the editor's hidden frame asks it.</summary>
-        Public Sub Publish()
-            OpenEditor().Click("btnpublish")
+        ''' <summary>Clicks Publish and requests the page as the editor's hidden frame asks it; returns the editor's text as Publish answered it.</summary>
+        Public Function Publish() As String
+            Dim answer As String = OpenEditor().Click("btnpublish").Text
             Dim frame As Match = Regex.Match(Editor.Html, "<iframe[^>]*src=""[^""?]*" & Regex.Escape(IO.Path.GetFileName(Path)) & "\?ACTION=([^""]+)""")
             Assert.True(frame.Success, "Publish requests no page")
             Editor.Open(Path, "ACTION=" & frame.Groups(1).Value)
-        End Sub
+            Return answer
+        End Function
 
         ''' <summary>The published page as a visitor opens it (signed in with the login given, or anonymous).</summary>
         Public Function Visit(Optional visitor As String = Nothing) As Browser

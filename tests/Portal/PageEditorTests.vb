@@ -12,6 +12,7 @@ Namespace Portal
         Inherits UsersTest
 
         Private Const HtmlView As String = "B05473C3-6DE0-4d81-9E81-F4E90E947E26"
+        Private Const LoginModule As String = "BE635139-7383-4ba1-AF27-1FC018543B4A"
 
         <Fact>
         Public Sub AnHtmlViewInsertedAndPublishedInTheEditorShowsItsHtmlToAVisitor()
@@ -33,6 +34,20 @@ Namespace Portal
             ' and the publication ended: the page list shows when it was published
             Dim b As Browser = page.Editor.Open("WFAdmin/Pages/Pages.aspx").Change("ddlPortal", page.Info.Area.Portal.Id.ToString()).Change("ddlArea", page.Info.Area.Id.ToString())
             Assert.Contains("<td>" & Today.ToString("d", New Globalization.CultureInfo("en-US")) & " ", Assert.Single(AdminScreensTests.Rows(b)))
+        End Sub
+
+        <Fact>
+        Public Sub APageHoldingTheLoginModulePublishes()
+            Licensed(Features.Administration, LoginModule)
+            Dim page As New EditedPage("signin")
+            page.Insert("Login")
+            EditedPage.WithPageExport(page.Editor,
+                Sub()
+                    ' Publish checks none of the module's fields (a browser's Publish stopped at its "Required")
+                    Assert.DoesNotContain("Required", page.Publish())
+                    ' the module's own OK does, on the published page
+                    Assert.Contains("Required", page.Visit().Click("btnok").Text)
+                End Sub)
         End Sub
 
     End Class

@@ -4,7 +4,7 @@
 <asp:Panel ID="pnEdit" runat="server" />
 <asp:Label ID="lbltitle" runat="server" />
 <asp:TextBox ID="txttitle" runat="server" />
-<asp:RequiredFieldValidator ID="reqtitle" runat="server" ControlToValidate="txttitle" />
+<asp:RequiredFieldValidator ID="reqtitle" runat="server" ControlToValidate="txttitle" ValidationGroup="FileEdit" />
 <div id="trdescription" runat="server"></div>
 <asp:Label ID="lbldescription" runat="server" />
 <wf:TextArea ID="txtdescription" runat="server" />
@@ -14,6 +14,6 @@
 <div id="trcategory" runat="server"></div>
 <asp:Label ID="lblcategory" runat="server" />
 <asp:TextBox ID="txtcategory" runat="server" />
-<asp:Button ID="btSave" runat="server" />
+<asp:Button ID="btSave" runat="server" ValidationGroup="FileEdit" />
 <asp:Button ID="btDelete" runat="server" />
 <asp:Button ID="btCancel" runat="server" />
