@@ -435,13 +435,16 @@ Public Class Browser
         Return Me
     End Function
 
-    ''' <summary>Clicks a button, an image button or a link that posts back, found by the end of its ID.</summary>
-    Public Function Click(id As String) As Browser
+    ''' <summary>
+    ''' Clicks a button, an image button or a link that posts back, found by the end of its ID; a button within an
+    ''' update panel (the panel's ID given) as the page's script manager posts it back (Within).
+    ''' </summary>
+    Public Function Click(id As String, Optional within As String = Nothing) As Browser
         Dim button As Match = Regex.Match(Answer.Html, "<input[^>]*name=""([^""]*" & Regex.Escape(id) & ")""[^>]*>", RegexOptions.IgnoreCase)
         If button.Success Then
             Dim name As String = HttpUtility.HtmlDecode(button.Groups(1).Value)
             If button.Value.Contains("type=""image""") Then Return Send({"__EVENTTARGET=", name & ".x=1", name & ".y=1"})
-            Return Send({"__EVENTTARGET=", name & "=" & Attribute(button.Value, "value")})
+            Return Send({"__EVENTTARGET=", name & "=" & Attribute(button.Value, "value")}.Concat(Me.Within(within, name)).ToArray())
         End If
         Dim link As Match = Regex.Match(Answer.Html, "id=""[^""]*" & Regex.Escape(id) & """[^>]*__doPostBack\(&#39;([^&]*)&#39;,&#39;([^&]*)&#39;\)", RegexOptions.IgnoreCase)
         If Not link.Success Then link = Regex.Match(Answer.Html, "id=""[^""]*" & Regex.Escape(id) & """[^>]*__doPostBack\('([^']*)','([^']*)'\)", RegexOptions.IgnoreCase)
@@ -459,6 +462,34 @@ Public Class Browser
         If Field(id) = value AndAlso Regex.IsMatch(Answer.Html, "<select[^>]*name=""" & Regex.Escape(name) & """") Then Return Me
         [Set](id, value)
         Return PostBack(name)
+    End Function
+
+    ''' <summary>
+    ''' The fields with which the page's script manager posts a control back within an update panel (found by the end
+    ''' of its ID), as its PageRequestManager does: the manager's own field naming the panel and the control, which is
+    ''' what Mono's script manager takes for an async postback, and __ASYNCPOST. None where no panel is given.
+    ''' </summary>
+    Private Function Within(panel As String, control As String) As String()
+        If panel Is Nothing Then Return {}
+        Dim manager As String = Regex.Match(Answer.Html, "PageRequestManager\._initialize\('([^']*)'").Groups(1).Value
+        Dim panelId As String = Regex.Match(Answer.Html, "'[tf]([^']*\$" & Regex.Escape(panel) & ")'").Groups(1).Value
+        If manager = "" OrElse panelId = "" Then Throw New InvalidOperationException("No update panel " & panel & " on " & Path & Answered())
+        Return {manager & "=" & panelId & "|" & control, "__ASYNCPOST=true"}
+    End Function
+
+    ''' <summary>
+    ''' What an async postback's answer (its entries length|type|id|content|) gives an update panel, found by the end
+    ''' of its client ID, to show; Nothing where it gives that panel nothing (a whole page, or other panels only).
+    ''' </summary>
+    Public Function Panel(id As String) As String
+        Dim at As Integer = 0
+        Do
+            Dim entry As Match = Regex.Match(Answer.Html.Substring(at), "^(\d+)\|([^|]*)\|([^|]*)\|")
+            If Not entry.Success Then Return Nothing
+            Dim content As String = Answer.Html.Substring(at + entry.Length, CInt(entry.Groups(1).Value))
+            If entry.Groups(2).Value = "updatePanel" AndAlso entry.Groups(3).Value.EndsWith("_" & id) Then Return content
+            at += entry.Length + content.Length + 1
+        Loop
     End Function
 
     ''' <summary>Posts back with __EVENTTARGET and __EVENTARGUMENT, as a control's client script does.</summary>

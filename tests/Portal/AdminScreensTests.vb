@@ -355,6 +355,21 @@ Namespace Portal
             Assert.True(System.Web.Security.Membership.ValidateUser(login, "Secret#123"))
         End Sub
 
+        <Fact>
+        Public Sub UsersSearchPostsBackWithinItsUpdatePanelAndTheAnswerHoldsTheList()
+            ' the list comes back in its panel, so that the page's functions (Edit, Delete, Add), written on its first load only, stay
+            Dim login As String = Nothing
+            Dim b = NewAdmin(login:=login)
+            NewRequest()
+            Dim user = DrataVia.AccessManagement.UserManager.GetUser(login)
+            user.FullName = "Admin " & login
+            DrataVia.AccessManagement.UserManager.UpdateUser(user)
+            b.Open("WFAdmin/Registration/Users.aspx").Set("ddlPortal", "-1").Set("txtusername", login).Click("btnbuscar", within:="updateform")
+            Dim list As String = b.Panel("updateform")
+            Assert.True(list IsNot Nothing, "no update of the panel updateform: " & b.Html.Substring(0, Math.Min(300, b.Html.Length)))
+            Assert.Contains("<td>Admin " & login & "</td>", Assert.Single(Regex.Matches(list, "<tr class=""rg(Alt)?Row[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match)()).Groups(2).Value)
+        End Sub
+
         ''' <summary>
         ''' The message of a validator that the page shows (its span not hidden), found by the end of its ID; Nothing where it
         ''' is hidden. A post-back's validation runs the expression that the browser's script runs before it posts.

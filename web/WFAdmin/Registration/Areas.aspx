@@ -8,6 +8,7 @@
 <asp:HyperLink ID="lnkdelete" runat="server" />
 <asp:HyperLink ID="lnkrefresh" runat="server" />
 <asp:LinkButton ID="lnkExport" runat="server" />
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
 <uc:WFPagePicker ID="portalpicker" runat="server" />
 <asp:Button ID="btnbuscar" runat="server" />
 <asp:ObjectDataSource ID="AreaODS" runat="server" TypeName="DrataVia.ValdaRex.Management.ObjectDataSources.Area, DrataVia.ValdaRex.Management" SelectMethod="GetItems" SelectCountMethod="CountItems" SortParameterName="Column" EnablePaging="true" MaximumRowsParameterName="MaximumRows" StartRowIndexParameterName="StartRowIndex">
@@ -15,10 +16,10 @@
 <asp:ControlParameter Name="PortalId" Type="Int32" ControlID="portalpicker" PropertyName="CurrentPortal" />
 </SelectParameters>
 </asp:ObjectDataSource>
-<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <telerik:RadGrid ID="grdArea" runat="server" AutoGenerateColumns="false" DataSourceID="AreaODS"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="Name" /><telerik:GridBoundColumn DataField="Folder" /><telerik:GridBoundColumn DataField="TemplateFile" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedPortalId" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="EditDialog" runat="server" />
 </asp:Content>

@@ -9,9 +9,10 @@
 <asp:LinkButton ID="lnkExport" runat="server" />
 <asp:ObjectDataSource ID="LocationODS" runat="server" TypeName="DrataVia.ValdaRex.Management.ObjectDataSources.Location, DrataVia.ValdaRex.Management" SelectMethod="GetItems" SelectCountMethod="CountItems" SortParameterName="Column" EnablePaging="true" MaximumRowsParameterName="MaximumRows" StartRowIndexParameterName="StartRowIndex"></asp:ObjectDataSource>
 <asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
-<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
 <telerik:RadGrid ID="grdLocation" runat="server" AutoGenerateColumns="false" DataSourceID="LocationODS"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="Name" /><telerik:GridBoundColumn DataField="TimeZone" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="EditDialog" runat="server" NavigateUrl="LocationEdit.aspx" />
 </asp:Content>

@@ -8,6 +8,8 @@
 <asp:HyperLink ID="lnkdelete" runat="server" />
 <asp:HyperLink ID="lnkrefresh" runat="server" />
 <asp:LinkButton ID="lnkExport" runat="server" />
+<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
 <asp:Label ID="lblname" runat="server" />
 <asp:TextBox ID="txtname" runat="server" />
 <uc:WFPagePicker ID="portalpicker" runat="server" />
@@ -18,11 +20,10 @@
 <asp:ControlParameter Name="PortalId" Type="Int32" ControlID="portalpicker" PropertyName="CurrentPortal" />
 </SelectParameters>
 </asp:ObjectDataSource>
-<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
-<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <telerik:RadGrid ID="grdRole" runat="server" AutoGenerateColumns="false" DataSourceID="RoleODS"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="Guid" /><telerik:GridBoundColumn DataField="Name" /><telerik:GridBoundColumn DataField="Enabled" /><telerik:GridBoundColumn DataField="SystemRole" /><telerik:GridBoundColumn DataField="WinRole" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedPortalId" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="EditDialog" runat="server" />
 </asp:Content>

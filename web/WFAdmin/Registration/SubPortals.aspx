@@ -9,9 +9,10 @@
 <asp:LinkButton ID="lnkExport" runat="server" />
 <asp:ObjectDataSource ID="SubportalODS" runat="server" TypeName="DrataVia.ValdaRex.Management.ObjectDataSources.SubPortal, DrataVia.ValdaRex.Management" SelectMethod="GetItems" SelectCountMethod="CountItems" SortParameterName="Column" EnablePaging="true" MaximumRowsParameterName="MaximumRows" StartRowIndexParameterName="StartRowIndex"></asp:ObjectDataSource>
 <asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
-<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
 <telerik:RadGrid ID="grdPortal" runat="server" AutoGenerateColumns="false" DataSourceID="SubportalODS"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="Name" /><telerik:GridBoundColumn DataField="Folder" /><telerik:GridBoundColumn DataField="Language" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="EditDialog" runat="server" NavigateUrl="SubPortalEdit.aspx" />
 </asp:Content>

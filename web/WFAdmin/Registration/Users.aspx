@@ -10,6 +10,8 @@
 <asp:LinkButton ID="lnkExport" runat="server" />
 <asp:HyperLink ID="lnkClone" runat="server" />
 <asp:PlaceHolder ID="phportal" runat="server" />
+<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
 <uc:WFPagePicker ID="portalpicker" runat="server" />
 <asp:Label ID="lblname" runat="server" />
 <asp:TextBox ID="txtusername" runat="server" />
@@ -29,11 +31,10 @@
 <asp:ControlParameter Name="UserStatus" Type="String" ControlID="ddlStatus" PropertyName="SelectedValue" />
 </SelectParameters>
 </asp:ObjectDataSource>
-<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
-<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <telerik:RadGrid ID="grdUser" runat="server" AutoGenerateColumns="false"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="Guid" /><telerik:GridBoundColumn DataField="FullName" /><telerik:GridBoundColumn DataField="Email" /><telerik:GridBoundColumn DataField="Login" /><telerik:GridBoundColumn DataField="WinLogon" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedPortalId" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="EditDialog" runat="server" />
 </asp:Content>
