@@ -368,6 +368,10 @@ Namespace Portal
             Dim list As String = b.Panel("updateform")
             Assert.True(list IsNot Nothing, "no update of the panel updateform: " & b.Html.Substring(0, Math.Min(300, b.Html.Length)))
             Assert.Contains("<td>Admin " & login & "</td>", Assert.Single(Regex.Matches(list, "<tr class=""rg(Alt)?Row[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match)()).Groups(2).Value)
+            ' with the headings the page gives its columns on its first load, the Guid's column hidden
+            Dim headings As String() = Regex.Matches(list, "<th[^>]*>(.*?)</th>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+            Assert.Equal(5, headings.Length)
+            Assert.DoesNotContain("", headings)
         End Sub
 
         ''' <summary>
