@@ -7,10 +7,11 @@
 <asp:HyperLink ID="lnkdelete" runat="server" />
 <asp:HyperLink ID="lnkrefresh" runat="server" />
 <asp:LinkButton ID="lnkExport" runat="server" />
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
 <asp:ObjectDataSource ID="TranslationODS" runat="server" TypeName="DrataVia.ValdaRex.Management.ObjectDataSources.Translation, DrataVia.ValdaRex.Management" SelectMethod="GetItems" SelectCountMethod="CountItems" SortParameterName="Column" EnablePaging="true" MaximumRowsParameterName="MaximumRows" StartRowIndexParameterName="StartRowIndex" />
-<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <telerik:RadGrid ID="grdTranslation" runat="server" AutoGenerateColumns="false" DataSourceID="TranslationODS"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridBoundColumn DataField="Language" /><telerik:GridBoundColumn DataField="NameKey" /><telerik:GridBoundColumn DataField="Message" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="EditDialog" runat="server" NavigateUrl="TranslationEdit.aspx" />
 </asp:Content>

@@ -14,6 +14,8 @@
 <asp:HyperLink ID="lnkcopy" runat="server" />
 <asp:HyperLink ID="lnkTheme" runat="server" />
 <asp:LinkButton ID="lnkExport" runat="server" />
+<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
 <uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" />
 <asp:Label ID="lblstatus" runat="server" />
 <asp:DropDownList ID="lststatus" runat="server" />
@@ -27,11 +29,10 @@
 <asp:ControlParameter Name="PageAlias" Type="String" ControlID="txtalias" PropertyName="Text" />
 </SelectParameters>
 </asp:ObjectDataSource>
-<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
-<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
 <telerik:RadGrid ID="grdPage" runat="server" AutoGenerateColumns="false" DataSourceID="PageODS"><MasterTableView><Columns><telerik:GridBoundColumn DataField="Id" /><telerik:GridTemplateColumn><ItemTemplate><asp:Label ID="lblHome" runat="server" /></ItemTemplate></telerik:GridTemplateColumn><telerik:GridTemplateColumn><ItemTemplate><asp:Label ID="lblPublished" runat="server" /></ItemTemplate></telerik:GridTemplateColumn><telerik:GridBoundColumn DataField="Alias" Visible="false" /><telerik:GridBoundColumn DataField="Title" /><telerik:GridBoundColumn DataField="StatusStr" /><telerik:GridBoundColumn DataField="LastPublish" /><telerik:GridBoundColumn DataField="LastPublisher" /></Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="SelectedAreaId" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="EditDialog" runat="server" />
 <telerik:RadWindow ID="ImportDialog" runat="server" />

@@ -8,15 +8,16 @@
 <asp:HyperLink ID="lnkdelete" runat="server" />
 <asp:HyperLink ID="lnkrefresh" runat="server" />
 <asp:LinkButton ID="lnkExport" runat="server" />
+<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
+<asp:UpdatePanel ID="updateform" runat="server"><ContentTemplate>
 <uc:WFPagePicker ID="portalpicker" runat="server" ShowArea="true" AddSelect="true" />
 <asp:Button ID="btnbuscar" runat="server" />
-<asp:UpdateProgress ID="UpdateProgress1" runat="server"><ProgressTemplate></ProgressTemplate></asp:UpdateProgress>
-<asp:UpdatePanel ID="updateform" runat="server" />
 <telerik:RadGrid ID="grdPoll" runat="server" AutoGenerateColumns="false"><MasterTableView><Columns>
 <telerik:GridBoundColumn DataField="Question" />
 </Columns></MasterTableView></telerik:RadGrid>
 <asp:HiddenField ID="PostBackHidden" runat="server" />
 <asp:HiddenField ID="AreaId" runat="server" />
+</ContentTemplate></asp:UpdatePanel>
 <wf:WindowManager ID="EditWindow" runat="server" />
 <telerik:RadWindow ID="EditDialog" runat="server" />
 </asp:Content>
