@@ -385,18 +385,20 @@ namespace Telerik.Web.UI
         }
 
         // Rows made before the saved layout was known are made again from it; the columns get back the headings and
-        // visibility the page gave them (a page sets them on its first load only).
+        // visibility the page gave them, the table its text for no rows (a page sets them on its first load only).
         protected override void LoadViewState(object savedState)
         {
             base.LoadViewState(savedState);
             if (ViewState["Layout"] != null && master.Rows.Count == 0) ChildControlsCreated = false;
             if (ViewState["Cols"] is string[] cols)
                 for (int i = 0; i < Math.Min(cols.Length, Columns.Count); i++) { Columns[i].Visible = cols[i][0] == '1'; Columns[i].HeaderText = cols[i].Substring(1); }
+            if (ViewState["NoRecText"] is string none) master.NoMasterRecordsText = none;
         }
 
         protected override object SaveViewState()
         {
             ViewState["Cols"] = Columns.Cast<GridColumn>().Select(c => (c.Visible ? "1" : "0") + c.HeaderText).ToArray();
+            ViewState["NoRecText"] = master.NoMasterRecordsText;
             return base.SaveViewState();
         }
 
