@@ -6,6 +6,7 @@ using System.Security.Claims;
 using System.Security.Principal;
 using System.Text;
 using System.Web;
+using System.Web.Configuration;
 using Microsoft.IdentityModel.Tokens;
 using DrataVia.Objects.Interfaces;
 
@@ -30,7 +31,7 @@ namespace Lorvavex.AccessManagement
 
     public static class JWTToken
     {
-        private static readonly string mySecret = "REPLACE_WITH_YOUR_JWT_SIGNING_SECRET_OF_AT_LEAST_32_CHARS";
+        private static readonly string mySecret = WebConfigurationManager.AppSettings["JwtSigningSecret"];
 
         public static string GenerateToken(IUserInfo user, IEnumerable<IRole> roles)
         {
