@@ -68,10 +68,9 @@ namespace DrataVia.ValdaRex.Controls.Content {
             }
             else {
                 System.Text.StringBuilder cachename = new System.Text.StringBuilder();
-                // The key combines menu id, level classes and UI culture, so each combination is
-                // cached separately. BaseCSS and ImagesPath are not in the key, so two controls on
-                // the same menu that differ only in these share one entry.
-                cachename.AppendFormat("MNURDRULLI_{0}_{1}_{2}", Management.Settings.Request.CurrentPage.Area.MenuId, _CSSClasses, System.Threading.Thread.CurrentThread.CurrentUICulture.Name);
+                // The key combines menu id, level classes, base class, images path and UI culture,
+                // so each combination is cached separately.
+                cachename.AppendFormat("MNURDRULLI_{0}_{1}_{2}_{3}_{4}", Management.Settings.Request.CurrentPage.Area.MenuId, _CSSClasses, System.Threading.Thread.CurrentThread.CurrentUICulture.Name, _BaseCSS, _ImagesPath);
                 // Signed-in users get their own entry, keyed by name, so per-user menu output is
                 // not shared; everyone else shares "_ANONYMOUS".
                 if (HttpContext.Current.User != null && HttpContext.Current.User.Identity != null && !string.IsNullOrEmpty(HttpContext.Current.User.Identity.Name)) {
