@@ -70,11 +70,11 @@ namespace DrataVia.ValdaRex.Controls.Content {
                     System.String scripts = "";
                     // Inject Script
                     if (!HttpContext.Current.Items.Contains("WFMenuScriptOK")) {
-                        // A leading slash becomes "~//..." here and is then kept as
+                        // A leading slash becomes "~/..." here and is then kept as
                         // application-relative; for example "/WFResources/Menu" gives
-                        // "~//WFResources/Menu/".
+                        // "~/WFResources/Menu/".
                         if (scriptspath.StartsWith("/")) {
-                            scriptspath = "~/" + scriptspath;
+                            scriptspath = "~" + scriptspath;
                         }
                         if (!scriptspath.StartsWith("~/")) {
                             scriptspath = "~/" + scriptspath;
