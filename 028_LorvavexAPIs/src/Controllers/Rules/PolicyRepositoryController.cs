@@ -184,7 +184,7 @@ namespace Lorvavex.APIs.Controllers.Rules
 			{
 				var updatedRepository = service.Save(request, repository);
 
-				if (repository != null)
+				if (updatedRepository != null)
 				{
 					return this.ResponseMessage(HttpStatusCode.OK, updatedRepository);
 				}
@@ -248,7 +248,7 @@ namespace Lorvavex.APIs.Controllers.Rules
 			{
 				var policy = service.SavePolicy(request, repository);
 
-				if (repository != null)
+				if (policy != null)
 				{
 					return this.ResponseMessage(HttpStatusCode.OK, policy);
 				}
@@ -271,7 +271,7 @@ namespace Lorvavex.APIs.Controllers.Rules
 			{
 				var policy = service.SavePolicy(request, repository);
 
-				if (repository != null)
+				if (policy != null)
 				{
 					return this.ResponseMessage(HttpStatusCode.OK, policy);
 				}
