@@ -43,7 +43,7 @@ namespace Lorvavex.APIs.Controllers.ToolBox
 
                 var newURL = Settings.BaseAppUrl + "/WFContent/Modules/WFWorkflow/ItemProcesso/LorvavexItem.aspx?ETAPAITEMID=" + Encryption.EncNumber(stepItem.Id);
               
-                var response = Request.CreateResponse(HttpStatusCode.MovedPermanently);
+                var response = Request.CreateResponse(HttpStatusCode.Found);
                 
                 response.Headers.Location = new Uri(newURL);
 
