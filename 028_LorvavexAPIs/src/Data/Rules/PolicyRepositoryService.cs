@@ -285,8 +285,8 @@ namespace Lorvavex.APIs.Data.Rules {
                     policies = repository.Policies.ToList();
                     Policy policytoremove = null;
                     var notexists = true;
-                    // With an empty alias nothing matches, so the request is always added as a new
-                    // policy, even when Delete is set.
+                    // With an empty alias nothing matches, so the request is added as a new policy
+                    // unless Delete is set.
                     if (!string.IsNullOrEmpty(info.Alias)) {
                         foreach (Policy p in policies) {
                             if (p.Alias.ToUpper().Equals(info.Alias.ToUpper()) && !info.Delete) {
@@ -301,9 +301,8 @@ namespace Lorvavex.APIs.Data.Rules {
                             }
                         }
                     }
-                    // A delete request whose alias matches nothing also lands here and adds a
-                    // policy.
-                    if (notexists) {
+                    // A delete request whose alias matches nothing adds no policy.
+                    if (notexists && !info.Delete) {
                         this.AddPolicytoList(policies, ref info);
                     }
                     if (policytoremove != null) {
@@ -312,7 +311,7 @@ namespace Lorvavex.APIs.Data.Rules {
                         policies.Remove(policytoremove);
                     }
                 }
-                else { this.AddPolicytoList(policies, ref info); }
+                else if (!info.Delete) { this.AddPolicytoList(policies, ref info); }
             }
 
             return new PolicyRepositoryRequest() {
