@@ -149,6 +149,33 @@ Namespace Rules
         End Sub
 
         <Fact>
+        Public Sub RuleAddedAfterADeleteTakesAnIdNoOtherRuleHolds()
+            Dim area = NewArea("Regras")
+            Using Licence.Grant(Lorvavex.Workflow.Rules.Engine.PolicyModule.ModuleIdentifier)
+                Dim token = SiteToken()
+                Dim made = Api(HttpMethod.Post, "rulerepository", token, New With {.AreaId = area.Id, .Name = NewLogin("Credito"),
+                    .Parameters = {New With {.Name = "age", .DefaultValue = 18, .Type = DrataVia.WFWorkflow.Objects.Schema.SchemaPropertyType.Integer}}})
+                Dim rules As String = "rulerepository/" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(CInt(Field(made, "Id")))) & "/rule"
+                Dim adult = New With {.Content = {New With {.Order = 1, .OperatorAlias = ">=", .Variable = "{age}", .Param1 = "18"}}}
+                For i As Integer = 1 To 3
+                    Api(HttpMethod.Post, rules, token, adult)
+                Next
+                ' the rules screen's delete of the first rule, then a new rule
+                Assert.Equal(HttpStatusCode.NoContent, Api(HttpMethod.Delete, rules & "/" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(1)), token).StatusCode)
+                Assert.Equal(4, CInt(Field(Api(HttpMethod.Post, rules, token, adult), "Id")))
+
+                Dim list As String = Api(HttpMethod.Get, rules & "s", token).Content.ReadAsStringAsync().Result
+                Assert.Equal({2, 3, 4}, Newtonsoft.Json.Linq.JArray.Parse(list).Select(Function(r) CInt(DirectCast(r, Newtonsoft.Json.Linq.JObject).GetValue("Id", StringComparison.OrdinalIgnoreCase))))
+            End Using
+        End Sub
+
+        Private Shared Function Field(answer As HttpResponseMessage, name As String) As Newtonsoft.Json.Linq.JToken
+            Dim text As String = answer.Content.ReadAsStringAsync().Result
+            Assert.True(answer.IsSuccessStatusCode, text)
+            Return Newtonsoft.Json.Linq.JObject.Parse(text).GetValue(name, StringComparison.OrdinalIgnoreCase)
+        End Function
+
+        <Fact>
         Public Sub Start_MapsTheControllersRoutesUnderApi()
             ' In the site the host lists the bin assemblies; here those of the test's domain, with
             ' SELVILOR.License among them, whose health-monitoring events Mono can't load.

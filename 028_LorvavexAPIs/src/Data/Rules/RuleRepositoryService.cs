@@ -192,8 +192,8 @@ namespace Lorvavex.APIs.Data.Rules
 
             if (ruleid == 0)
             {
-                // For a new rule, the request model gives it an Id of the current rule count plus
-                // one. The highest Id after saving is therefore taken as the rule just added.
+                // For a new rule, the request model gives it an Id one above the highest existing
+                // Id. The highest Id after saving is therefore taken as the rule just added.
                 return model.Rules.OrderByDescending(r => r.Id).Select(r => SetRuleModel(r)).FirstOrDefault();
             }
             else if (ruleid > 0)
@@ -502,9 +502,9 @@ namespace Lorvavex.APIs.Data.Rules
                 int ordernum = info.Id;
                 if (ordernum <= 0)
                 {
-                    // The new Id is the position after the last rule. With three existing rules
-                    // the new one gets Id 4.
-                    ordernum = list.Count + 1;
+                    // The new Id is one above the highest existing Id. With rules 1, 2 and 4
+                    // the new one gets Id 5.
+                    ordernum = list.Select(r => r.Id).DefaultIfEmpty(0).Max() + 1;
                     list.Add(new Rule
                     {
                         Id = ordernum,
