@@ -8,10 +8,12 @@ namespace Lorvavex.APIs.Data
 {
     /// <summary>
     /// Holds a process-wide sample list shared by every request; List&lt;T&gt; is not synchronized,
-    /// so concurrent adds, updates or removes can interfere.
+    /// so adds, updates and removes are serialized with a lock.
     /// </summary>
     internal static class TestService
     {
+        private static readonly object syncRoot = new object();
+
         private static readonly List<Test> tests = new List<Test>
                                                    {
             new Test("alex", 11),
@@ -34,7 +36,7 @@ namespace Lorvavex.APIs.Data
             {
                 // A missing item leaves the list unchanged without throwing, so this still reports
                 // true.
-                tests.Remove(test);
+                lock (syncRoot) tests.Remove(test);
                 return true;
             }
             catch
@@ -46,25 +48,28 @@ namespace Lorvavex.APIs.Data
         internal static Test Add(ITest item)
         {
             var newitem = Convert(item);
-            tests.Add(newitem);
+            lock (syncRoot) tests.Add(newitem);
             return newitem;
         }
 
         internal static bool Update(int id, ITest item)
         {
-            var currItem = tests.Where(l => l.Id == id).FirstOrDefault();
-            var newitem = Convert(item);
+            lock (syncRoot)
+            {
+                var currItem = tests.Where(l => l.Id == id).FirstOrDefault();
+                var newitem = Convert(item);
 
-            // When no Id matches, currItem is null and IndexOf gives -1, which is how a missing id
-            // yields false.
-            var index = tests.IndexOf(currItem);
-            if (index == -1)
-                return false;
+                // When no Id matches, currItem is null and IndexOf gives -1, which is how a missing id
+                // yields false.
+                var index = tests.IndexOf(currItem);
+                if (index == -1)
+                    return false;
 
-            // Replaces the record in place, so its position in the list is kept even if the new Id
-            // differs from id.
-            tests[index] = newitem;
-            return true;
+                // Replaces the record in place, so its position in the list is kept even if the new Id
+                // differs from id.
+                tests[index] = newitem;
+                return true;
+            }
         }
 
         internal static Test Convert(ITest test)
