@@ -159,8 +159,7 @@ namespace Lorvavex.Workflow.Rules.Domain
         }
 
         /// <summary>
-        /// With no alias, the parameters for every policy are collected, but the rules set's full
-        /// parameter list is returned instead of the collected list.
+        /// With no alias, the parameters for every policy are collected and returned.
         /// </summary>
         public IEnumerable<RuleParameter> ListPolicyParams(int repositoryId, string policyAlias = null)
         {
@@ -178,7 +177,7 @@ namespace Lorvavex.Workflow.Rules.Domain
                 foreach (var pol in polInfo.Policies)
                     AppendPolicy(rulesRep, pol, ref returnList);
 
-                return rulesRep.Parameters;
+                return returnList;
             }
             else
             {
