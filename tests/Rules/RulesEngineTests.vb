@@ -139,6 +139,8 @@ Namespace Rules
             Assert.Equal(2, edit.Version)
             Assert.Null(edit.PublishDate)
             Assert.Equal(0, edit.Publisher)
+            ' the published version stays the active one while its draft is edited
+            Assert.Equal(created.Id, New RuleManagement().GetCurrentActive(created.FamilyIdentifier).Id)
         End Sub
 
         Private Shared Function NewPolicyRepository(rules As RuleRepository) As PolicyRepository

@@ -17,9 +17,9 @@ namespace Lorvavex.Workflow.Rules.Managers
         public Lorvavex.Workflow.Rules.Objects.RuleRepository GetCurrentActive(string familyidentifier)
         {
             var filter1 = DrataVia.DataMapper.Filter.CreateFilter(DrataVia.DataMapper.Expressions.CreateFilter("FamilyIdentifier", DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Equal, familyidentifier));
-            // "Active" here means the highest version whose PublishDate is null, so an unpublished
-            // draft counts as current.
-            var filter2 = DrataVia.DataMapper.Filter.CreateFilter(DrataVia.DataMapper.Expressions.CreateFilter("PublishDate", DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.Null, null));
+            // "Active" here means the highest version whose PublishDate is set, so an unpublished
+            // draft is never current.
+            var filter2 = DrataVia.DataMapper.Filter.CreateFilter(DrataVia.DataMapper.Expressions.CreateFilter("PublishDate", DrataVia.DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.NotNull, null));
             filter1.AndFilter.Add(filter2);
             return DrataVia.DataMapper.DBContext.ListItems<Lorvavex.Workflow.Rules.Objects.RuleRepository>(DrataVia.DataMapper.Sort.CreateSortList("Version", false), filter1).FirstOrDefault();
         }
