@@ -50,15 +50,14 @@ namespace Lorvavex.Workflow.Rules.Domain
         /// </summary>
         public void ClearEmptyRules()
         {
-            // Rule.Content is dereferenced with no null check here, so a rule whose Content is
-            // null throws instead of being removed.
-            if (Rules != null  && Rules.Any() &&  Rules.Any(r => string.IsNullOrEmpty(r.Content.ToString())))
+            // A rule whose Content is null is treated as empty and is removed.
+            if (Rules != null  && Rules.Any() &&  Rules.Any(r => string.IsNullOrEmpty(r.Content?.ToString())))
             {
                 var  rules= Rules.ToList();
                 // The loop reads the original array and removes from the copy, so the collection
                 // being enumerated is never changed. The filtered rules are the ones with empty
                 // Content.ToString().
-                foreach (var rule in Rules.Where(r => string.IsNullOrEmpty(r.Content.ToString())))
+                foreach (var rule in Rules.Where(r => string.IsNullOrEmpty(r.Content?.ToString())))
                 {
                     rules.Remove(rule);
                 }
@@ -70,9 +69,8 @@ namespace Lorvavex.Workflow.Rules.Domain
         {
             if (Rules != null && Rules.Any())
             {
-                // Duplicates are only checked among rules whose content renders as null or empty;
-                // two rules with content that share an Id pass without error.
-                var ruleIds = Rules.Where(r => string.IsNullOrEmpty(r.Content?.ToString())).Select(r => r.Id).Distinct();
+                // Duplicates are checked among all rules, whatever their content.
+                var ruleIds = Rules.Select(r => r.Id).Distinct();
                 foreach (var ruleId in ruleIds)
                 {
                     if (Rules.Count(r => r.Id == ruleId )  > 1)
@@ -225,9 +223,8 @@ namespace Lorvavex.Workflow.Rules.Domain
         {
             if (!string.IsNullOrWhiteSpace(name))
             {
-                // Parameters is read without a null check, so a non-blank name throws when the
-                // repository has no parameters.
-                var result = Parameters.Where(p => ("{"+p.Name+"}").Equals(name, StringComparison.InvariantCultureIgnoreCase)).FirstOrDefault();
+                // When the repository has no parameters the name resolves to NotDefined.
+                var result = Parameters?.Where(p => ("{"+p.Name+"}").Equals(name, StringComparison.InvariantCultureIgnoreCase)).FirstOrDefault();
                 if (result != null && result.Type != SchemaPropertyType.Object)
                     return result.Type;
             }
