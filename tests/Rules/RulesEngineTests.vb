@@ -196,6 +196,27 @@ Namespace Rules
         End Sub
 
         <Fact>
+        Public Sub PolicyRun_AFailedConditionThatCausesScenarioFailureFailsTheScenario()
+            Dim rules = NewRuleRepository()
+            Dim anyAge = OnePart(">=", "{age}", "0", SchemaPropertyType.Integer)
+            anyAge.Id = 2
+            rules.Rules = {AdultRule(), anyAge}
+            Call New Managers.RuleRepository().Update(rules)
+            Dim created = New Managers.PolicyRepository().CreateNew(New PolicyRepository With {
+                .Identifier = Guid.NewGuid().ToString(), .FamilyIdentifier = Guid.NewGuid().ToString(),
+                .Name = "Adults only", .Version = 1, .AreaId = 1, .RulesRepositoryId = rules.Id, .Type = PolicyType.Analysis,
+                .Policies = {New Policy With {.Name = "Adults", .Alias = "adults", .Scenarios = {
+                    New Scenario With {.Name = "Adult", .Order = 1, .Result = "Approved", .MinValidConditions = 1, .Conditions = {
+                        New Condition With {.RuleId = 1, .Order = 1, .CausesScenarioFailure = True},
+                        New Condition With {.RuleId = 2, .Order = 2}}}}}}})
+            Using Licence.Grant(Lorvavex.Workflow.Rules.Engine.PolicyModule.ModuleIdentifier)
+                ' one passing condition meets the minimum, but the failed one that causes failure fails the scenario
+                Assert.False(PolicyEngine.ExecutePolicy(created.Id, "adults", Values("age", 15), Nothing).TestedScenarios.Single().Passed)
+                Assert.True(PolicyEngine.ExecutePolicy(created.Id, "adults", Values("age", 30), Nothing).TestedScenarios.Single().Passed)
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub PolicyModule_ReturnsItsErrorInsteadOfThrowing()
             Dim activity As New DrataVia.WFWorkflow.Objects.Atividade With {.Id = 1}
             Dim module1 As New Lorvavex.Workflow.Rules.Engine.PolicyModule()

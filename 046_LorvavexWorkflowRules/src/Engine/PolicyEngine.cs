@@ -86,6 +86,7 @@ namespace Lorvavex.Workflow.Rules.Engine
 					scResult.Score = 0;
 					var conditionsOk = 0;
 					var conditionPos = 0;
+					var failedByCondition = false;
 					// Conditions marked CausesScenarioFailure are evaluated first, then the
 					// others, each group in its own Order.
 					int c = scenario.Conditions.Where(s => s.CausesScenarioFailure).Count();
@@ -96,7 +97,7 @@ namespace Lorvavex.Workflow.Rules.Engine
 					// evaluate every condition so the score is complete. For example, with 5
 					// conditions and a minimum of 3, a pass/fail scenario stops after its third
 					// passing condition.
-					while (conditionPos < scenario.Conditions.Count() && (conditionsOk < scenario.MinValidConditions || polRep.Type == PolicyType.Scoring) )
+					while (conditionPos < scenario.Conditions.Count() && !failedByCondition && (conditionPos < c || conditionsOk < scenario.MinValidConditions || polRep.Type == PolicyType.Scoring) )
 					{
 						Condition tc;
 						if (conditionPos < c)
@@ -129,13 +130,14 @@ namespace Lorvavex.Workflow.Rules.Engine
 						{
 							scResult.Score += tc.FailScoringValue;
 							scResult.AddConditionResult(r.Text, false);
+							if (tc.CausesScenarioFailure) { failedByCondition = polRep.Type != PolicyType.Scoring; }
 						}
 						conditionPos++;
 					}
 					
 					// In a scoring policy with a single scenario, that scenario always passes, so
 					// its score is always reported.
-					if (conditionsOk >= scenario.MinValidConditions || (polRep.Type == PolicyType.Scoring && policy.Scenarios.Count() == 1))
+					if ((conditionsOk >= scenario.MinValidConditions && !failedByCondition) || (polRep.Type == PolicyType.Scoring && policy.Scenarios.Count() == 1))
 					{
 						// A passed scenario carries the Result that PolicyModule turns into an
 						// exit alias.
