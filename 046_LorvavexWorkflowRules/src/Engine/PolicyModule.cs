@@ -227,7 +227,7 @@ namespace Lorvavex.Workflow.Rules.Engine
 			PolicyModuleConfig conf = Lorvavex.Workflow.Rules.Domain.PolicyModule.GetConfiguration(activity);
 			// The keys are copied to an array first because the dictionary is changed while
 			// looping.
-			foreach (string key in conf.ParameterValues.Keys.ToArray())
+			foreach (string key in (conf.ParameterValues?.Keys.ToArray() ?? new string[0]))
 			{
 				conf.ParameterValues[key] = Import.ReplaceActivityIds(conf.ParameterValues[key], ItemMapping);
 			}
