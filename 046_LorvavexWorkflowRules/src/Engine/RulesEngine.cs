@@ -125,12 +125,12 @@ namespace Lorvavex.Workflow.Rules.Engine
                                         .Select(p => p.Value.ToString()).FirstOrDefault();
 
                 // A default set to an empty string is still applied, unlike in ReplaceParams. When
-                // there is no default at all, every brace in the text is stripped, so a leftover
+                // there is no default at all, the braces of that placeholder are stripped, so a leftover
                 // "{x}" becomes the bare token "x".
                 if (value != null)
                     expression = expression.Replace(param.Value, value);
                 else
-                    expression = expression.Replace("{", string.Empty).Replace("}", string.Empty);
+                    expression = expression.Replace(param.Value, param.Groups[1].Value);
             }
 
             return expression;
