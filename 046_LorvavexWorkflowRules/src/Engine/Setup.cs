@@ -123,9 +123,14 @@ namespace Lorvavex.Workflow.Rules.Engine
             // Without a "processos" entry, the submenu goes into slot "999".
             if (processosItem == null)
                 return "999";
-            // The new entry takes the slot right after "processos". For "004" this gives "005". A
-            // non-numeric code makes int.Parse throw.
-            return (int.Parse(processosItem.Hierarchy.Substring(0, 3)) + 1).ToString("000");
+            // The new entry takes the first free slot after "processos". For "004" with "005" free
+            // this gives "005". A non-numeric code makes int.Parse throw.
+            var used = MenuItem.List(null, Filter.CreateFilter(Expressions.CreateFilter("ParentMenu.Id", IListFilter.CompareType.Equal, menuId, true)), 0, 0, null)
+                .Where(m => m.Hierarchy.Length == 3).Select(m => m.Hierarchy).ToList();
+            var next = int.Parse(processosItem.Hierarchy.Substring(0, 3)) + 1;
+            while (used.Contains(next.ToString("000")))
+                next++;
+            return next.ToString("000");
         }
     }
 }
