@@ -27,12 +27,12 @@ namespace Lorvavex.Workflow.Rules.Objects
         }
 
         /// <summary>
-        /// The hash is case-sensitive while Equals is not, so "A" and "a" compare equal but can
-        /// hash differently.
+        /// The hash ignores case, as Equals does, so "A" and "a" compare equal and
+        /// hash the same.
         /// </summary>
         public override int GetHashCode()
         {
-            return Name.GetHashCode();
+            return StringComparer.OrdinalIgnoreCase.GetHashCode(Name);
         }
     }
 }
