@@ -91,7 +91,7 @@ namespace Lorvavex.Workflow.Rules.Objects
 
         public override int GetHashCode()
         {
-            return ToString().GetHashCode();
+            return StringComparer.InvariantCultureIgnoreCase.GetHashCode(ToString());
         }
     }
 }
