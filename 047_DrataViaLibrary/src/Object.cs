@@ -46,7 +46,8 @@ namespace DrataVia.Library
                             //don't go deeper (but don't instantiate either)
                             DAOShallowRead ShallowReadAttribute = (DAOShallowRead)System.Attribute.GetCustomAttribute(thisProperty, typeof(DAOShallowRead));
                             //fetch the value from the source object
-                            object Value = thisProperty.GetValue(Source, null);
+                            PropertyInfo sourceProperty = Source.GetType().GetProperty(thisProperty.Name);
+                            object Value = (sourceProperty ?? thisProperty).GetValue(Source, null);
                             //if it has an object relationship, but it's a shallowread
                             //don't instantiate
                             if (Value != null && RelationshipAttribute != null && (RelationshipAttribute.Relationship == DAORelationships.many_to_one | RelationshipAttribute.Relationship == DAORelationships.no_relationship))
