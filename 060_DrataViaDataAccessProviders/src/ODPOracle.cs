@@ -105,10 +105,10 @@ namespace DrataVia.DataAccess.Providers
 				// An unknown DATypes value throws here, part way through the loop, so no command
 				// is returned.
 				objParm.OracleDbType = ConvertDbTypeToOracleDbType(command.Parameters[i].DbType);
-                // always set the type, but for blobs and clobs
+                // always set the type, but for non-input blobs and clobs
                 // dont set the value
-				if (command.Parameters[i].Value != null && objParm.OracleDbType != OracleDbType.Blob 
-					&& objParm.OracleDbType != OracleDbType.Clob)
+				if (command.Parameters[i].Value != null && (objParm.Direction == ParameterDirection.Input
+					|| (objParm.OracleDbType != OracleDbType.Blob && objParm.OracleDbType != OracleDbType.Clob)))
 				{
 					objParm.Value = command.Parameters[i].Value;
 					// this is pretty darn confusing/stupid, but,
