@@ -68,9 +68,9 @@ Imports Oracle.ManagedDataAccess.Client
 
             NewParam.OracleDbType = ConvertDbTypeToOracleDbType(Command.Parameters.Item(CountParameters).DbType)
 
-            ' Blob and Clob parameters are always sent as DBNull, whatever value the caller
-            ' set. So are parameters whose value is Nothing.
-            If Not Command.Parameters.Item(CountParameters).Value Is Nothing AndAlso NewParam.OracleDbType <> Oracle.ManagedDataAccess.Client.OracleDbType.Blob AndAlso NewParam.OracleDbType <> OracleDbType.Clob Then
+            ' Blob and Clob parameters that are not input are sent as DBNull, whatever value the
+            ' caller set. So are parameters whose value is Nothing.
+            If Not Command.Parameters.Item(CountParameters).Value Is Nothing AndAlso (NewParam.Direction = ParameterDirection.Input OrElse (NewParam.OracleDbType <> Oracle.ManagedDataAccess.Client.OracleDbType.Blob AndAlso NewParam.OracleDbType <> OracleDbType.Clob)) Then
                 NewParam.Value = Command.Parameters.Item(CountParameters).Value
                 ' A text parameter with no size takes the length of its value; for example
                 ' "abc" gives Size 3. Output parameters sized this way can return no more than

@@ -210,10 +210,10 @@ Public Class Oracle
 
             NewData.OracleType = ConvertDbTypeToOracleDbType(Command.Parameters(i).DbType)
 
-            ' Blob and Clob parameters are always bound as DBNull here, as are null values, and
-            ' never take the caller's value.
-            If Command.Parameters(i).Value IsNot Nothing AndAlso NewData.OracleType <> OracleType.Blob AndAlso _
-             NewData.OracleType <> OracleType.Clob Then
+            ' Blob and Clob parameters that are not input are bound as DBNull here, as are null
+            ' values, and never take the caller's value.
+            If Command.Parameters(i).Value IsNot Nothing AndAlso (NewData.Direction = ParameterDirection.Input OrElse _
+             (NewData.OracleType <> OracleType.Blob AndAlso NewData.OracleType <> OracleType.Clob)) Then
                 NewData.Value = Command.Parameters(i).Value
             Else
                 NewData.Value = DBNull.Value
