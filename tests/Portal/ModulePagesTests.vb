@@ -8,7 +8,7 @@ Imports PortalMng = DrataVia.ValdaRex.Management
 Namespace Portal
 
     ''' <summary>
-    ''' The base modules' editing pages that the lists and modules of 062 open (issue 30): the news sections and
+    ''' The base modules' editing pages that the lists and modules of 062 open: the news sections and
     ''' items, polls, classified ads, events and feedback subjects, added and edited through their markup as the site
     ''' compiles it (tests/Site.vb), behind the licence by the test's own call, by a user of the site's
     ''' administrators; what they saved is then shown by the list, window or file that reads it.
