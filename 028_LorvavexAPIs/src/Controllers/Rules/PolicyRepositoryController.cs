@@ -297,7 +297,7 @@ namespace Lorvavex.APIs.Controllers.Rules
 				// route value alone.
 				var request = new PolicyRequest();
 				request.Alias = alias;
-				service.DetelePolicy(request, repository);
+				service.DeletePolicy(request, repository);
 
 				if (repository != null)
 				{

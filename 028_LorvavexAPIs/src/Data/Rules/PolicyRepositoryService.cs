@@ -137,7 +137,7 @@ namespace Lorvavex.APIs.Data.Rules {
         /// Deletion goes through SavePolicy with Delete set, so the whole repository is saved again
         /// without the matching policy. A null alias does nothing.
         /// </summary>
-        public void DetelePolicy(PolicyRequest info, PolicyRepository repository) {
+        public void DeletePolicy(PolicyRequest info, PolicyRepository repository) {
             if (info.Alias != null) {
                 info.Delete = true;
                 this.SavePolicy(info, repository);
