@@ -1,7 +1,7 @@
 using System;
 
 // The old data layer's mapping attributes (namespace DrataVia.Data.DAOAttributes). They stand here,
-// not in DrataVia.Data (005), because DrataVia.Data calls DrataVia.Library.Object (this part), which
+// not in DrataVia.Data, because DrataVia.Data calls DrataVia.Library.Object (this part), which
 // reads them: this is the lowest part that uses them.
 namespace DrataVia.Data.DAOAttributes
 {

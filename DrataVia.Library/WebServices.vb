@@ -53,7 +53,7 @@ Public Class WebServices
         Basic
         WindowsAuthentication
         WSSE
-        ' The names the SelbeRa designer (014) offers: WSE 3.0 is WS-Security; Digest answers the
+        ' The names the SelbeRa designer (DrataVia.SelbeRa.UI) offers: WSE 3.0 is WS-Security; Digest answers the
         ' service's Digest challenge with the user and password.
         Digest
         WSE3 = WSSE

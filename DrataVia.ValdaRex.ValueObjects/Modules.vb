@@ -108,7 +108,7 @@ Public Class Modules
             SmallNumber = Numeric
             CheckBox = YesNo
             ListBox = DropDownList
-            ' ... and the names the base modules (062) use.
+            ' ... and the names the base modules (DrataVia.ValdaRex.BaseModules.UI) use.
             [Boolean] = YesNo
             BooleanType = YesNo
             TrueFalse = YesNo
@@ -131,7 +131,7 @@ Public Class Modules
             PageListInput = PagePicker
             URL = URLPicker
             Link = URLPicker
-            ' ... and the names the workflow modules (064) use.
+            ' ... and the names the workflow modules (DrataVia.WFWorkflow.UI) use.
             Check = YesNo
             ddl = DropDownList
             Options = RadioButtonList

@@ -1,3 +1,3 @@
-' The workflow services facade (051) forwards to the domain's Friend modules and members (Markers.Configuration,
+' The workflow services facade (DrataVia.WFWorkflow.Services) forwards to the domain's Friend modules and members (Markers.Configuration,
 ' ItemReaders, Engine.GPS, Engine.SLAExec, Context.AttachmentData, Pendencies, Social, ...).
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("DrataVia.WFWorkflow.Services")>

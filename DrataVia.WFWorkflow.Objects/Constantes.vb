@@ -22,7 +22,7 @@ Public Module Constantes
         Historico = OriginadorAcao
         PontoEntrada = 5
 
-        ' Nomes usados pela interface (064).
+        ' Nomes usados pela interface (DrataVia.WFWorkflow.UI).
         Vinculada = VinculadaExecutor
         Vinculada_Usuario = VinculadaExecutor
         ' Um tipo próprio: a janela do item executa a etapa em vez de mostrar suas decisões.
@@ -128,7 +128,7 @@ Public Module Constantes
         Pending
         Late
 
-        ' Nomes usados pela interface (064); Closed (itens encerrados) não tem correspondente acima.
+        ' Nomes usados pela interface (DrataVia.WFWorkflow.UI); Closed (itens encerrados) não tem correspondente acima.
         ' Na área de trabalho (WFAreaTrabalho.GetFilterParams) NoShow/STAFF são os itens vinculados ao
         ' usuário e Unknow/TEAM os não vinculados, Overdue vence hoje, LateStart já venceu, MyFiles são os
         ' itens do usuário e MyFilesToday os pendentes há mais de uma semana.
@@ -180,7 +180,7 @@ Public Module Constantes
         PendingProcess = MyItems
         ItensObservando = Observers
 
-        ' Nomes usados pela interface (064).
+        ' Nomes usados pela interface (DrataVia.WFWorkflow.UI).
         PROCESS = Inbox
         Tasks = Inbox
         OUTLOOK = Inbox
@@ -238,7 +238,7 @@ Public Module Constantes
         Groups
         Users
 
-        ' Nomes usados pela interface (064).
+        ' Nomes usados pela interface (DrataVia.WFWorkflow.UI).
         None = NotDefined
         Process = Processes
         ' Listas pedidas por link (WFAnalytics.LoadItemConfig), cada uma com o seu ramo.
@@ -275,7 +275,7 @@ Public Module Constantes
         DelegaItem = 18
         SaidaEtapa = 22
 
-        ' O início de um subprocesso que o motor executa (064 SubProcess, SubProcessStart) é uma atividade:
+        ' O início de um subprocesso que o motor executa (SubProcess, SubProcessStart de DrataVia.WFWorkflow.UI) é uma atividade:
         ' Engine.Execucao.ProcessaComponentes a executa e segue as suas saídas como as de uma atividade.
         SubProcesso = Atividade
 
@@ -351,7 +351,7 @@ Public Module Constantes
         FimSubprocesso = 24
         SECAO = Atividade
 
-        ' Nomes usados pela interface (064) e pelos módulos (043): origens de execução, tipos de histórico e elementos dos marcadores (ConfigMarker).
+        ' Nomes usados pela interface (DrataVia.WFWorkflow.UI) e pelos módulos (DrataVia): origens de execução, tipos de histórico e elementos dos marcadores (ConfigMarker).
         NaoIdentificado = Qualquer
         NONE = Qualquer
         Subprocess = SubProcesso
@@ -379,7 +379,7 @@ Public Module Constantes
         elWorkflow = PontodeParada
         elArea = Atividade
 
-        ' O anexo como origem de uma entrada de histórico (012).
+        ' O anexo como origem de uma entrada de histórico (DrataVia.SelbeRa.WFWorkflow).
         Anexo = 30
     End Enum
 
@@ -415,7 +415,7 @@ Public Module Constantes
         ExecuteSLA = SLA
         ProcessActionExec = SLA
 
-        ' Nomes usados pelos módulos (043) e pela interface (064).
+        ' Nomes usados pelos módulos (DrataVia) e pela interface (DrataVia.WFWorkflow.UI).
         ModuloAsync = Atividade
         SubProcess = Atividade
         DecoratorPrazo = Atividade
@@ -441,7 +441,7 @@ Public Module Constantes
         Segundos = HorasCorridas
         Form_Submission = ItensAreaTrabalho
 
-        ' Nomes usados pela configuração de prazos (064 PrazoConfig).
+        ' Nomes usados pela configuração de prazos (PrazoConfig de DrataVia.WFWorkflow.UI).
         DataHora = Data
         DiaUtil = DiasUteis
         Dias = DiasCorridos
@@ -481,7 +481,7 @@ Public Module Constantes
         RunAndEndLogs = All
         AlwaysLogged = Essential
 
-        ' Nomes usados pelos módulos (043) e pela interface (064).
+        ' Nomes usados pelos módulos (DrataVia) e pela interface (DrataVia.WFWorkflow.UI).
         Detail = Information
         UserActivity = Information
         Debug = Basic
@@ -502,7 +502,7 @@ Public Module Constantes
         Success = Information
         TextOperator = Detailed
 
-        ' Linha de mensagem do histórico (012).
+        ' Linha de mensagem do histórico (DrataVia.SelbeRa.WFWorkflow).
         message = Information
     End Enum
 
@@ -553,7 +553,7 @@ Public Module Constantes
         Gerado = Dados
         ExecTag = Dados
 
-        ' Nomes usados pelos módulos (043, 012, 004) e pela interface (064).
+        ' Nomes usados pelos módulos (DrataVia, DrataVia.SelbeRa.WFWorkflow, SELVILOR.Alvitix.Lorvavex) e pela interface (DrataVia.WFWorkflow.UI).
         File = Arquivo
         ARQUIVO_DISCO = Arquivo
         Anexado = Arquivo
@@ -619,7 +619,7 @@ Public Module Constantes
         Aguardando = PausarProcessamento
         LockError = Erro
 
-        ' Nomes usados pelos módulos de etapa (043, 012, 004) e pela interface (064).
+        ' Nomes usados pelos módulos de etapa (DrataVia, DrataVia.SelbeRa.WFWorkflow, SELVILOR.Alvitix.Lorvavex) e pela interface (DrataVia.WFWorkflow.UI).
         Sucesso = OK
         ConcluidoSucesso = OK
         Concluida = OK
@@ -638,7 +638,7 @@ Public Module Constantes
         Paralisar = PausarProcessamento
         NaoConcluido = PausarProcessamento
         Redirect = PausarProcessamento
-        ' O subprocesso (064 SubProcess) deixa em ExecParams.Atividades a atividade que o inicia, e o motor
+        ' O subprocesso (SubProcess de DrataVia.WFWorkflow.UI) deixa em ExecParams.Atividades a atividade que o inicia, e o motor
         ' a executa como atividade encadeada; a etapa aguarda o encerramento do subprocesso.
         Aguarde_Encerramento = EncadearAtividade
         Programada = PausarProcessamento

@@ -39,7 +39,7 @@ Public Class ItemReassignResult
         ''' </summary>
         [Error]
 
-        ' Nomes lidos pela reatribuição de observadores (064 ControlItem).
+        ' Nomes lidos pela reatribuição de observadores (ControlItem de DrataVia.WFWorkflow.UI).
         CompleteSuccess = Completed
         ReassignError = [Error]
     End Enum

@@ -24,7 +24,7 @@
         Subtitle = 7
         Link = 8
 
-        ' Nomes usados pelo menu do aplicativo (064 PWA.Master).
+        ' Nomes usados pelo menu do aplicativo (PWA.Master de DrataVia.WFWorkflow.UI).
         Inbox = Items
         Library = Processes
         Links = Link

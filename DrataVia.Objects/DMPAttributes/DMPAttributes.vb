@@ -1,5 +1,5 @@
-' The mapping attributes of the DataMapper (029). They stand here, in the lowest part whose classes
-' carry them, because 029 builds on 019 and 001, which build on this part.
+' The mapping attributes of the DataMapper (DrataVia.DataMapper). They stand here, in the lowest part whose classes
+' carry them, because DrataVia.DataMapper builds on DrataVia.ConnectionString and DrataVia.Providers, which build on this part.
 Namespace Global.DrataVia.DataMapper.DMPAttributes
 
     Public Enum DMPMappingType
@@ -333,7 +333,7 @@ Namespace Global.DrataVia.DataMapper.DMPAttributes
 
 End Namespace
 
-' The entity description read by the generic list and editor pages (used by 046's rule
+' The entity description read by the generic list and editor pages (used by Lorvavex.Workflow.Rules' rule
 ' repository); the DataMapper itself maps only the attributes above.
 Namespace Global.DrataVia.DataMapper.DMPAttributes
 

@@ -1,5 +1,5 @@
-' The filter and sort contracts of the DataMapper (029): its Expressions and Sort modules build
-' them, and DBContext and the providers of 001 take them. The old data layer (005) has the same
+' The filter and sort contracts of the DataMapper (DrataVia.DataMapper): its Expressions and Sort modules build
+' them, and DBContext and the providers of DrataVia.Providers take them. The old data layer (DrataVia.Data) has the same
 ' contracts, with setters, as DrataVia.Data.IFilter and friends; the compare types carry the same
 ' numbers there.
 Namespace Global.DrataVia.DataMapper.DMPAttributes.Interfaces

@@ -103,7 +103,7 @@ Namespace Analytics
         MontarGrupos = 2
         MontarUsuarios = 3
 
-        ' Nomes usados pela área de trabalho e pelo Analytics (064); as listas de itens não montam nada aqui.
+        ' Nomes usados pela área de trabalho e pelo Analytics (DrataVia.WFWorkflow.UI); as listas de itens não montam nada aqui.
         ' Consultar (um filtro aberto por link) abre a lista de processos, onde o filtro se aplica.
         ExibirProcessos = MontarProcessos
         Processo = MontarProcessos
@@ -144,7 +144,7 @@ Namespace AreadeTrabalho
         MontarMeusItens = 2
         MontarObservadores = 3
 
-        ' Nomes usados pela área de trabalho e pelo Analytics (064); as escolhas de processos, grupos e
+        ' Nomes usados pela área de trabalho e pelo Analytics (DrataVia.WFWorkflow.UI); as escolhas de processos, grupos e
         ' usuários não montam nenhuma lista aqui. Tarefas e Ambos abrem a caixa de entrada, Historico
         ' (itens encerrados, solicitações) os itens do usuário.
         ListaCaixaEntrada = MontarCaixaEntrada

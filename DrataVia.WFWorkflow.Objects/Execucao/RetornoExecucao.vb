@@ -52,7 +52,7 @@ Public Class RetornoExecucao
         ObjetoCancelado = CancelarProcessamento
         ObjetoComErro = Erro
 
-        ' Nomes lidos pela decisão executada como serviço (064 Decision).
+        ' Nomes lidos pela decisão executada como serviço (Decision de DrataVia.WFWorkflow.UI).
         PendenciaExecAtividade = AcoesPendentes
         ChainedError = EncadearAtividade
     End Enum

@@ -16,7 +16,7 @@ Namespace MarkerList
         SEM_AGRUPAMENTO = Nenhum
         Conta = Contador
 
-        ' Nomes usados pela interface dos marcadores (064).
+        ' Nomes usados pela interface dos marcadores (DrataVia.WFWorkflow.UI).
         None = Nenhum
         Count = Contador
         Sum = Soma

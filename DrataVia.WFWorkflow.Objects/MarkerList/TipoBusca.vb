@@ -19,7 +19,7 @@ Namespace MarkerList
         SelectOptional = Selecao
         SelectMandatory = Selecao
 
-        ' Nomes usados pela interface dos marcadores (064).
+        ' Nomes usados pela interface dos marcadores (DrataVia.WFWorkflow.UI).
         None = Nenhuma
         [Select] = Selecao
         Text = Texto

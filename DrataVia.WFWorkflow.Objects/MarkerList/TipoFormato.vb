@@ -31,7 +31,7 @@ Namespace MarkerList
         Numerico = Numero
         Porcentual = Numero
 
-        ' Nomes usados pela interface dos marcadores (064).
+        ' Nomes usados pela interface dos marcadores (DrataVia.WFWorkflow.UI).
         None = Nenhum
         Texto = Nenhum
         Int32 = Inteiro

@@ -11,7 +11,7 @@ Namespace MarkerList
         Coluna = 2
         Barra = 3
 
-        ' Nomes usados pela interface dos marcadores (064).
+        ' Nomes usados pela interface dos marcadores (DrataVia.WFWorkflow.UI).
         None = Nenhum
         Pieset = Pizza
         Column = Coluna

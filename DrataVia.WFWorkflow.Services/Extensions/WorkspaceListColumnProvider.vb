@@ -57,7 +57,7 @@ Namespace Extensions
             ''' Any is Inbox Or MyItems Or Observed, 1 + 2 + 4 = 7; extend it when a mode is added.
             ''' </summary>
             Any = &H7
-            ' Nome usado pela área de trabalho (064) para a lista dos itens observados.
+            ' Nome usado pela área de trabalho (DrataVia.WFWorkflow.UI) para a lista dos itens observados.
             Observers = Observed
         End Enum
 

@@ -210,7 +210,7 @@ Namespace Structs
         End Sub
 
         Private Function GetWritableProperty(propertyName As String) As Reflection.PropertyInfo
-            ' The old forms' names of these settings, as the migration of old forms (067 XMLFiles) sets them.
+            ' The old forms' names of these settings, as the migration of old forms (Lorvavex.Forms.Engine's XMLFiles) sets them.
             Select Case propertyName.ToUpperInvariant()
                 Case "MODITEMID" : propertyName = "ModuleIdentifier"
                 Case "TIPO" : propertyName = "ModuleName"

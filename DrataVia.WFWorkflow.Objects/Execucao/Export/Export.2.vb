@@ -21,7 +21,7 @@ Namespace Execucao.Export
         WrongRelease = 1
         OK = 2
 
-        ' Nomes lidos pela importação de processos (064 ProcessoImport).
+        ' Nomes lidos pela importação de processos (ProcessoImport de DrataVia.WFWorkflow.UI).
         InvalidImportFile = [Error]
         InvalidImportRelease = WrongRelease
     End Enum
