@@ -1,6 +1,6 @@
 // Stands in for AjaxControlToolkit's CascadingDropDown helpers (the name/value pairs that the cascading-list
 // web services return, and the parsing of the "key:value;key:value;" string the client sends them) and for
-// the AutoCompleteExtender type that 014's DatePicker keeps a slot for.
+// the AutoCompleteExtender type that DrataVia.SelbeRa.UI's DatePicker keeps a slot for.
 using System;
 using System.Collections.Specialized;
 using System.Web.UI;

@@ -1,5 +1,5 @@
 // Stand-in for Aspose.Slides, a paid library that cannot be had here. It holds only what the
-// gallery's PowerPoint import (062 GalleryEdit.aspx.vb) calls: License.SetLicense, Presentation /
+// gallery's PowerPoint import (DrataVia.ValdaRex.BaseModules.UI's GalleryEdit.aspx.vb) calls: License.SetLicense, Presentation /
 // Pptx.PresentationEx opened from a stream, their Slides and Slide(Ex).GetThumbnail.
 // Nothing here can read or render a PowerPoint file, so opening a presentation throws a
 // NotSupportedException that says so; the upload then fails with that message instead of adding

@@ -1,5 +1,5 @@
 // Stand-in for AttributeRouting.WebApi (namespace AttributeRouting.Web.Http), which no package
-// registry here serves. It holds only what the project's API controllers (028) use: the
+// registry here serves. It holds only what the project's API controllers (Lorvavex.APIs) use: the
 // [GET("...")], [POST("...")], [PUT("...")] and [DELETE("...")] route attributes on actions.
 // They are mapped onto Web API 2's own attribute routing: each attribute is a Web API 2
 // IDirectRouteFactory (one route for its template, inline constraints such as {id:int} included,

@@ -1,6 +1,6 @@
 // Stand-in for Oracle.ManagedDataAccess.Client (ODP.NET, managed driver for .NET Framework). Its
 // .NET Framework build is served by no registry here, and no Oracle server can be had. It holds
-// only what the Oracle data access providers (060 ODPOracle.cs, 009 ODPProvider.vb) use: the
+// only what the Oracle data access providers (DrataVia.DataAccess.Oracle's ODPOracle.cs, DrataVia.DataAccessProviders.OracleODP's ODPProvider.vb) use: the
 // connection, command, parameter (with its collection) and data adapter, on ADO.NET's own
 // System.Data.Common base classes, and the OracleDbType values they name. Commands and parameters
 // are built and held as the providers set them; opening the connection, or running a command,

@@ -1,6 +1,6 @@
 // Stand-in for Oracle.ManagedDataAccess.Types (ODP.NET's Oracle value types), which no registry
-// here serves for .NET Framework. It holds only what the Oracle data access providers (060
-// ODPOracle.cs, 009 ODPProvider.vb) read when they unwrap output values: IsNull (IsEmpty for a
+// here serves for .NET Framework. It holds only what the Oracle data access providers (DrataVia.DataAccess.Oracle's
+// ODPOracle.cs, DrataVia.DataAccessProviders.OracleODP's ODPProvider.vb) read when they unwrap output values: IsNull (IsEmpty for a
 // blob) and Value. No driver here ever returns one (the stand-in connection never opens), so each
 // is null; reading Value then throws, as for a nullable.
 using System;

@@ -1,5 +1,5 @@
 // Stands in for dotless (dotless.Core), the LESS compiler: Less.Parse(source[, DotlessConfiguration]), what the
-// theme (053 ThemeController) and the mobile app's styles (064 PWAController) call. Plainly: @import is read through
+// theme (DrataVia.ValdaRex.UI's ThemeController) and the mobile app's styles (DrataVia.WFWorkflow.UI's PWAController) call. Plainly: @import is read through
 // the configured file reader (DotlessConfiguration.LessSource, an Input.IFileReader) and put in its place; lines
 // that are // comments go; "@name: value;" declarations are taken out, the last one of a name winning, and each use
 // of @name (or @{name}) is replaced by its value; the rest passes through as CSS, with /* comments */ and runs of
