@@ -1,4 +1,4 @@
--- Refreshes the procedures of the new forms (run before the forms are migrated, 067 Compatibility/FormsMigration).
+-- Refreshes the procedures of the new forms (run before the forms are migrated, Lorvavex.Forms.Engine/Compatibility/FormsMigration).
 -- Statements are separated by GO lines. MariaDB.
 DROP PROCEDURE IF EXISTS frm_ExisteTabela;
 GO

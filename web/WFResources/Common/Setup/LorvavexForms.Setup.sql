@@ -1,5 +1,5 @@
--- Setup of the new forms (Lorvavex Forms), run by the forms' setup page (067 Compatibility/FormsInstall) on the
--- "WFFramework" connection; statements are separated by GO lines (061 DataTools.ExecuteSQLFile). MariaDB.
+-- Setup of the new forms (Lorvavex Forms), run by the forms' setup page (Lorvavex.Forms.Engine/Compatibility/FormsInstall) on the
+-- "WFFramework" connection; statements are separated by GO lines (Lorvavex.Forms.Management's DataTools.ExecuteSQLFile). MariaDB.
 CREATE TABLE IF NOT EXISTS FFXI_FORM_ITEMWORKFLOW (
     FXI_N_ID             INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
     FXI_IWF_N_ID         INT NOT NULL DEFAULT 0,
@@ -87,7 +87,7 @@ BEGIN
 END;
 GO
 
--- The workflow activities of the new forms (068), registered once each.
+-- The workflow activities of the new forms (Lorvavex.Forms.UI), registered once each.
 INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_ASCX, MOD_C_ASPXADM, MOD_N_POPADM_HEIGHT, MOD_N_POPADM_WIDTH, MOD_C_GUIDSUCESSOR, MOD_C_GUIDANTECESSOR, MOD_C_CATEGORIA, MOD_N_INTERATIVO, MOD_C_ASSEMBLYINFO, MOD_N_USODESENHO)
 SELECT '9F34542D-C55B-4E52-8239-135B5C27B88E', '08C0F195-D685-49D3-94BA-0FFAB06E2C1A', 'Lorvavex Forms - Fill in form', 'LorvavexForms/LorvavexFormFill.ascx', 'Modules/LorvavexForms/LorvavexFormFill.aspx', 600, 800, '', '', 'LorvavexForms', 1, 'Lorvavex.Forms.UI.dll|Lorvavex.Forms.UI.LorvavexFormFill', 1
   FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM WMOD_MODULO WHERE MOD_C_ITEMID = '08C0F195-D685-49D3-94BA-0FFAB06E2C1A');

@@ -1,7 +1,7 @@
 -- The program's database on MySQL/MariaDB (the MySqlConnector provider): the tables, views and procedures that its
 -- code maps and calls. The setup console (Configuration.aspx) runs this file on an empty database, batch by batch
 -- (a batch ends at a line GO); db/load.sh loads it the same way.
--- DataMapper (029 DBContext over NHibernate): tables of the 021 entities, as their DMP attributes
+-- DataMapper (DrataVia.DataMapper's DBContext over NHibernate): tables of the DrataVia.Objects entities, as their DMP attributes
 -- map them. A generated key (DMPIdProperty without AssignedId) is an AUTO_INCREMENT column; a
 -- Boolean is TINYINT(1); a string without size is TEXT.
 
@@ -53,8 +53,8 @@ CREATE TABLE IF NOT EXISTS WFMBR_MEMBERSHIP (
 ) ENGINE=InnoDB;
 GO
 
--- Users, roles, access control, glossary and logs (016 providers, 052 access management,
--- 017 glossary, 018 logs): the tables of the 021 entities they keep through DBContext, as the
+-- Users, roles, access control, glossary and logs (DrataVia.BaseProviders, DrataVia.AccessManagement,
+-- DrataVia.Globalization's glossary, DrataVia.Logs): the tables of the DrataVia.Objects entities they keep through DBContext, as the
 -- entities' DMP attributes map them, and the log tables Log/LogAudit delete from with their own
 -- SQL. WFUSR_USER, WFMBR_MEMBERSHIP and WFLOC_LOCATION come with 20_datamapper.sql.
 -- A generated key is an AUTO_INCREMENT column; a Boolean is TINYINT(1); a string without size is TEXT.
@@ -186,7 +186,7 @@ CREATE TABLE IF NOT EXISTS WFMSG_MESSAGE (
 ) ENGINE=InnoDB;
 GO
 
--- Portal (033 ValdaRex management, 056 value objects, 049 menu management): the tables of the
+-- Portal (DrataVia.ValdaRex.Management, DrataVia.ValdaRex.ValueObjects, DrataVia.Menu): the tables of the
 -- entities they keep through DBContext, as the DMP attributes map them, and the por_* procedures
 -- that AccessLogs, ApprovalComment and Tags run. A generated key is an AUTO_INCREMENT column;
 -- a Boolean is TINYINT(1). Visits come from WPTRK_TRACKING (Tracking, written by PortalCore's
@@ -428,7 +428,7 @@ CREATE TABLE IF NOT EXISTS WPTRK_TRACKING (
     KEY IX_TRK_TIMESTAMP (TRK_D_TIMESTAMP)
 ) ENGINE=InnoDB;
 
--- Menus and their items (021 Menu / MenuItem, kept by DrataVia.Menu.Management in 049).
+-- Menus and their items (DrataVia.Objects' Menu / MenuItem, kept by DrataVia.Menu.Management in DrataVia.Menu).
 CREATE TABLE IF NOT EXISTS WFMEN_MENU (
     MEN_N_ID         INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
     MEN_C_ALIAS      VARCHAR(50) NULL,
@@ -599,7 +599,7 @@ CREATE TABLE IF NOT EXISTS WFTHB_THUMBNAILS (
 ) ENGINE=InnoDB;
 GO
 
--- Base modules (007 value objects, 020 management): the news centre (sections, news items and
+-- Base modules (DrataVia.ValdaRex.BaseModules.ValueObjects, DrataVia.ValdaRex.BaseModules.Management): the news centre (sections, news items and
 -- their view), polls and galleries, as their DMP attributes map them. A generated key is an
 -- AUTO_INCREMENT column; a Boolean is TINYINT(1); a string without size is TEXT.
 
@@ -704,7 +704,7 @@ CREATE TABLE IF NOT EXISTS GLITM_GALLERY_ITEM (
 ) ENGINE=InnoDB;
 GO
 
--- More base modules (007 value objects, 020 management): events, classifieds, feedback, HTML view,
+-- More base modules (DrataVia.ValdaRex.BaseModules.ValueObjects, DrataVia.ValdaRex.BaseModules.Management): events, classifieds, feedback, HTML view,
 -- heir, popup, window, divider, files, phone book, and the birthdays view, as their DMP attributes map
 -- them (see db/45_basemodules.sql for the news centre, polls and galleries). A generated key is an
 -- AUTO_INCREMENT column; a key that is the content's id is not; a Boolean is TINYINT(1); a string
@@ -860,7 +860,7 @@ SELECT u.USR_N_ID, u.USR_C_FULLNAME, u.USR_D_BIRTHDATE, u.USR_C_IMAGE1, c.UCP_C_
 INSERT IGNORE INTO WFOWN_OWNER (OWN_N_ID, OWN_C_NAME) VALUES (-1, 'Site');
 GO
 
--- Workflow (023 objects, 035 domain, 051 services): the tables a process design (process, nodes,
+-- Workflow (DrataVia.WFWorkflow.Objects, DrataVia.WFWorkflow.Domain, DrataVia.WFWorkflow.Services): the tables a process design (process, nodes,
 -- ports and links, and the steps, decisions, entry points and events they stand for) and a started
 -- item (item, its process instance, step items, pending events, history, access and users, and the
 -- execution records, statistics and analytics rows the engine writes on the way) are kept in, as their
@@ -1505,7 +1505,7 @@ BEGIN
 END
 GO
 
--- Step modules' settings (057 objects, read and written by 032's modules through the DataMapper): one table per
+-- Step modules' settings (DrataVia.WFWorkflow.Modules.Objects, read and written by DrataVia.WFWorkflow.Modules.Domain's modules through the DataMapper): one table per
 -- object, as its DMP attributes map it. A key the program assigns (AssignedId) is a plain primary key, a generated
 -- one AUTO_INCREMENT; a Boolean is TINYINT(1); a string without size is TEXT.
 
@@ -1652,7 +1652,7 @@ CREATE TABLE IF NOT EXISTS MWWEB_WEBSERVICE (
 ) ENGINE=InnoDB;
 GO
 
--- Workflow jobs (064 work area/item pages, 043 step modules): item messages and their readers, the finished-item
+-- Workflow jobs (DrataVia.WFWorkflow.UI's work area/item pages, DrataVia's step modules): item messages and their readers, the finished-item
 -- tables (same columns as the active ones), and what the step modules' jobs call.
 
 -- Mensagens
@@ -1688,7 +1688,7 @@ CREATE TABLE IF NOT EXISTS WISP_ITEM_SUBPROCESS_FINALIZADO LIKE WISP_ITEM_SUBPRO
 CREATE TABLE IF NOT EXISTS WIMG_ITEM_MESSAGE_FINALIZADO LIKE WIMG_ITEM_MESSAGE;
 CREATE TABLE IF NOT EXISTS WIMR_ITEM_MSG_RDRS_FIM LIKE WIMR_ITEM_MESSAGE_READERS;
 
--- Step modules of 064 and 043 (Modulo): the designer and the engine find them by their GUID.
+-- Step modules of DrataVia.WFWorkflow.UI and DrataVia (Modulo): the designer and the engine find them by their GUID.
 INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGORIA, MOD_C_ASSEMBLYINFO, MOD_N_USODESENHO)
     SELECT '8ECC73F0-6953-4eba-88C2-C58672900DC8', '9B13B80D-2A64-4266-B023-9A9C48E88C54', 'Procedure', 'Workflow', 'DrataVia.dll|DrataVia.WFWorkflow.Modules.UI.Procedure1', 1 FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM WMOD_MODULO WHERE MOD_C_ITEMID = '9B13B80D-2A64-4266-B023-9A9C48E88C54');
@@ -1716,7 +1716,7 @@ INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGO
 INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGORIA, MOD_C_ASSEMBLYINFO, MOD_N_USODESENHO)
     SELECT '8ECC73F0-6953-4eba-88C2-C58672900DC8', 'C4BBBE8E-E24A-473E-8B7B-692FDF939F6C', 'SLA do item', 'Workflow', 'DrataVia.WFWorkflow.UI.dll|DrataVia.WFWorkflow.UI.ItemSLA1', 1 FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM WMOD_MODULO WHERE MOD_C_ITEMID = 'C4BBBE8E-E24A-473E-8B7B-692FDF939F6C');
--- The other step modules of 043 and 064, each with its class (MOD_C_ASSEMBLYINFO), its screen in the item popup
+-- The other step modules of DrataVia and DrataVia.WFWorkflow.UI, each with its class (MOD_C_ASSEMBLYINFO), its screen in the item popup
 -- (MOD_C_ASCX, under WFContent/Modules/WFWorkflow/Modules/, where its class has one) and its configuration page
 -- (MOD_C_ASPXADM, under WFAdmin/WFWorkflow/); a module that runs on a due date (IWFLDueExec) is a timed activity.
 INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGORIA, MOD_C_ASSEMBLYINFO, MOD_C_ASCX, MOD_C_ASPXADM, MOD_N_POPADM_HEIGHT, MOD_N_POPADM_WIDTH, MOD_N_INTERATIVO, MOD_N_USOPRAZO, MOD_N_USODESENHO)
@@ -1788,8 +1788,8 @@ INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGO
 INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGORIA, MOD_C_ASSEMBLYINFO, MOD_C_ASCX, MOD_C_ASPXADM, MOD_N_POPADM_HEIGHT, MOD_N_POPADM_WIDTH, MOD_N_INTERATIVO, MOD_N_USOPRAZO, MOD_N_USODESENHO)
     SELECT '8ECC73F0-6953-4eba-88C2-C58672900DC8', 'CEB0220E-D344-46BE-BBD2-1A982751EBBA', 'Fim do subprocesso', 'Workflow', 'DrataVia.WFWorkflow.UI.dll|DrataVia.WFWorkflow.UI.SubProcessEnd', NULL, NULL, 600, 800, 0, 0, 1 FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM WMOD_MODULO WHERE MOD_C_ITEMID = 'CEB0220E-D344-46BE-BBD2-1A982751EBBA');
--- The Excel import step (043 ExcelImporter1's module): its configuration page keeps the workbook's layout, and the
--- item's attachments tab (064 Anexos) reads the workbook attached to it; no class runs it.
+-- The Excel import step (ExcelImporter1's module in DrataVia): its configuration page keeps the workbook's layout, and the
+-- item's attachments tab (DrataVia.WFWorkflow.UI's Anexos) reads the workbook attached to it; no class runs it.
 INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGORIA, MOD_C_ASPXADM, MOD_N_POPADM_HEIGHT, MOD_N_POPADM_WIDTH, MOD_N_USODESENHO)
     SELECT '8ECC73F0-6953-4eba-88C2-C58672900DC8', 'BA01C413-589D-44D0-BF47-981A85BBC389', 'Importacao de Excel', 'Workflow', 'Modules/ExcelImporter.aspx', 600, 800, 1 FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM WMOD_MODULO WHERE MOD_C_ITEMID = 'BA01C413-589D-44D0-BF47-981A85BBC389');
@@ -1804,7 +1804,7 @@ UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/AtribuiUsu
 UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/Desviar.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800, MOD_N_INTERATIVO = 0, MOD_N_USOPRAZO = 1 WHERE MOD_C_ITEMID = 'B190949D-2519-4A59-BE72-3DD0F1033810';
 UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/FinalizaItem.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800, MOD_N_INTERATIVO = 0, MOD_N_USOPRAZO = 1 WHERE MOD_C_ITEMID = 'D7841B5B-FDFE-40B8-9A4B-2B01935236C6';
 UPDATE WMOD_MODULO SET MOD_C_ASCX = NULL, MOD_C_ASPXADM = 'Components/ItemSLA.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800, MOD_N_INTERATIVO = 0, MOD_N_USOPRAZO = 0 WHERE MOD_C_ITEMID = 'C4BBBE8E-E24A-473E-8B7B-692FDF939F6C';
--- The default process 1 and its step 1, as 064 ProcessoPadrao saves them (managed by the administrator, user 1),
+-- The default process 1 and its step 1, as DrataVia.WFWorkflow.UI's ProcessoPadrao saves them (managed by the administrator, user 1),
 -- which the lists leave out and the archiving reads; the default working hours (step 1's) are those the deadlines
 -- take without any (CalcPrazo): Monday to Friday, the whole day.
 INSERT IGNORE INTO WPRO_PROCESSO (PRO_N_CODIGO, PRO_C_NOME, PRO_C_DESCRICAO, PRO_C_GESTORES, PRO_N_ARE_N_CODIGO, PRO_D_CRIACAO, PRO_N_USU_CRIADOR, PRO_D_ALTERACAO, PRO_N_USU_ALTERADOR, PRO_N_ETA_INICIAL, PRO_C_TITULOITEM)
@@ -1826,8 +1826,8 @@ BEGIN
 END
 GO
 
--- Workflow Web API (051 LorvavexItemsController, api/lorvavex/items/inbox/): the inbox that the work-area lists read
--- (023 Listagem.CaixadeEntrada, through Domain.Listagens.WorkArea): one row per open step item of an unfinished item
+-- Workflow Web API (DrataVia.WFWorkflow.Services' LorvavexItemsController, api/lorvavex/items/inbox/): the inbox that the work-area lists read
+-- (DrataVia.WFWorkflow.Objects' Listagem.CaixadeEntrada, through Domain.Listagens.WorkArea): one row per open step item of an unfinished item
 -- and per user who may work it (the step item's editors).
 
 CREATE OR REPLACE VIEW CaixaEntrada AS
@@ -1873,7 +1873,7 @@ SELECT CAST(ETI.ETI_N_CODIGO AS CHAR)     AS ETIID,
   LEFT JOIN WISP_ITEM_SUBPROCESS ISP ON ISP.ISP_N_ID = ETI.ETI_ISP_N_ID
  WHERE IPR.IPR_N_FINALIZADO = 0 AND ETI.ETI_N_ENABLED = 1;
 
--- The runs (sub-processes) of an item's scopes (023 ItemSubprocessStatus; api/lorvavex/items/{id}/scope-executions/{scope}
+-- The runs (sub-processes) of an item's scopes (DrataVia.WFWorkflow.Objects' ItemSubprocessStatus; api/lorvavex/items/{id}/scope-executions/{scope}
 -- and the scope areas of the GPS): a run is finished when no open step item of it is left, and every run of a finished
 -- item is.
 CREATE OR REPLACE VIEW SubprocessStatus AS
@@ -1885,8 +1885,8 @@ SELECT ISF.ISP_N_ID, ISF.ISP_N_IPR_N_CODIGO, ISF.ISP_C_TITLE, ISF.ISP_NOD_C_SCOP
   FROM WISP_ITEM_SUBPROCESS_FINALIZADO ISF;
 GO
 
--- Workflow markers (023 Listagem.BaseMarkers and its subclasses; read by 035 Domain.Markers for the marker lists of
--- 051 Services.Listagens.Markers, the control panel and WFMarkerHandler.aspx). A marker (WMKR_MARKER) names a step or
+-- Workflow markers (DrataVia.WFWorkflow.Objects' Listagem.BaseMarkers and its subclasses; read by DrataVia.WFWorkflow.Domain's Domain.Markers for the marker lists of
+-- DrataVia.WFWorkflow.Services' Services.Listagens.Markers, the control panel and WFMarkerHandler.aspx). A marker (WMKR_MARKER) names a step or
 -- decision of a process with a name and value; an item "hits" it when its history records that step or decision
 -- (HIS_N_TIPOACAO = MKR_N_ITEMTYPE, HIS_N_ACAOID = MKR_N_ITEMID): one hit per step item, the first history row of it.
 -- Every view has the columns of BaseMarkers; ID is the item process. _A/_F: hits of active/finished items, the plain
@@ -2006,8 +2006,8 @@ CREATE OR REPLACE VIEW LorvavexMarkersListLastCount AS SELECT * FROM LorvavexMar
 CREATE OR REPLACE VIEW LorvavexMarkersListLastSteps AS SELECT * FROM LorvavexMarkersListLast;
 CREATE OR REPLACE VIEW LorvavexMarkersListLastCountSteps AS SELECT * FROM LorvavexMarkersListLast;
 
--- Closing and archiving items (035 Engine.ControleItem, Engine.Arquivamento; the periodic tasks MoveFinishedItems and
--- ExecArchive of 051): a closed item process, then its item workflow when no process of it is left open, move with
+-- Closing and archiving items (DrataVia.WFWorkflow.Domain's Engine.ControleItem, Engine.Arquivamento; the periodic tasks MoveFinishedItems and
+-- ExecArchive of DrataVia.WFWorkflow.Services): a closed item process, then its item workflow when no process of it is left open, move with
 -- their sub-processes, messages, readers, history and attachments to the finished tables; an archived item leaves its record in WITA_ITEM_ARQUIVADO.
 -- ItemArquivado
 CREATE TABLE IF NOT EXISTS WITA_ITEM_ARQUIVADO (
@@ -2097,7 +2097,7 @@ SELECT ETA.ETA_N_CODIGO, ETA.ETA_N_PRO_N_CODIGO, ETA.ETA_C_NOME, NOD.NOD_C_SCOPE
 
 -- The basic design components (owner ClassIds.ModulosBasicos): start, step, decision and end are modules of the
 -- designer as the step modules are; the GPS image of an item (drawn into its package when it is archived) shows only
--- nodes whose module is registered. The designer opens a node's editor (064 Inicio, Etapa, Decisao) where its module
+-- nodes whose module is registered. The designer opens a node's editor (DrataVia.WFWorkflow.UI's Inicio, Etapa, Decisao) where its module
 -- names one with a size.
 INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGORIA, MOD_C_ASPXADM, MOD_N_POPADM_HEIGHT, MOD_N_POPADM_WIDTH, MOD_N_USODESENHO)
     SELECT '3CFC8AF3-C07E-4F14-B398-4A8917D97C92', G.ID, G.TITULO, 'Workflow', G.ASPX, G.H, G.W, 1
@@ -2156,10 +2156,10 @@ BEGIN
 END
 GO
 
--- Workflow periodic tasks (051 LorvavexPeriodicTaskBase: ExecWorkflow, ReexecuteTasks, MarkersUpdate) and the marker
--- results of the work area (023 Listagem.MarkerResult*, read by 035 Markers.Collection/CollectionLoading).
--- Scheduled actions (WACI_ACAO_ITEM, 50_workflow.sql): ACI_B_EXECUTING holds 023 Constantes.StatusAcao
--- (0 pending, 1 running, 2 failed, 3 failed and to be run again); 035 Engine.Acao runs one runner per process with
+-- Workflow periodic tasks (DrataVia.WFWorkflow.Services' LorvavexPeriodicTaskBase: ExecWorkflow, ReexecuteTasks, MarkersUpdate) and the marker
+-- results of the work area (DrataVia.WFWorkflow.Objects' Listagem.MarkerResult*, read by DrataVia.WFWorkflow.Domain's Markers.Collection/CollectionLoading).
+-- Scheduled actions (WACI_ACAO_ITEM, 50_workflow.sql): ACI_B_EXECUTING holds DrataVia.WFWorkflow.Objects' Constantes.StatusAcao
+-- (0 pending, 1 running, 2 failed, 3 failed and to be run again); DrataVia.WFWorkflow.Domain's Engine.Acao runs one runner per process with
 -- pending actions, and one runner (process 0) for the actions to run again.
 -- Marker results: one row per hit of a marker on an item (see LorvavexMarkersHits, 58_workflow_markers.sql), kept
 -- per marker name by the MarkersUpdate task; active items' rows in WMRS_MARKER_RESULT, finished ones' in
@@ -2206,7 +2206,7 @@ SELECT M.* FROM WMRS_MARKER_RESULT_FINISHED M
                     WHERE N.MRS_IPR_N_CODIGO = M.MRS_IPR_N_CODIGO AND N.MRS_MKR_C_NAME = M.MRS_MKR_C_NAME
                       AND (N.MRS_D_EXEC_DATE > M.MRS_D_EXEC_DATE OR (N.MRS_D_EXEC_DATE = M.MRS_D_EXEC_DATE AND N.MRS_N_CODIGO > M.MRS_N_CODIGO)));
 
--- Work area lists (035 MeusProcessos, Observadores, AreadeTrabalho.Agrupadores; columns of 023 WorkAreaListFactory, as the
+-- Work area lists (DrataVia.WFWorkflow.Domain's MeusProcessos, Observadores, AreadeTrabalho.Agrupadores; columns of DrataVia.WFWorkflow.Objects' WorkAreaListFactory, as the
 -- inbox view CaixaEntrada of 57_workflow_api.sql): an active item process with each of its step items (or one row
 -- with ETIID '0' when it has none), and a finished item process (ETIID '0'), with FINALIZADO.
 CREATE OR REPLACE VIEW LorvavexWorkAreaActive AS
@@ -2269,7 +2269,7 @@ SELECT W.*, O.USERID, O.LISTAACESSO FROM LorvavexWorkAreaActive W JOIN LorvavexP
 UNION ALL
 SELECT W.*, O.USERID, O.LISTAACESSO FROM LorvavexWorkAreaFinished W JOIN LorvavexProcessObservers O ON O.PROCESSOID = W.PROCESSOID;
 
--- ItemProcessoObservadores (035 ItemReaders): each item process, active or finished, of a process with observers, and
+-- ItemProcessoObservadores (DrataVia.WFWorkflow.Domain's ItemReaders): each item process, active or finished, of a process with observers, and
 -- their access lists joined
 CREATE OR REPLACE VIEW ItemProcessoObservadores AS
 SELECT IPR.IPR_N_CODIGO AS ITEMID, IPR.IPR_N_CODIGO, IPR.IPR_N_PRO_N_CODIGO, IPR.IPR_N_FINALIZADO, O.OBS_C_LISTAACESSO
@@ -2434,7 +2434,7 @@ BEGIN
 END
 GO
 -- The hits of the marker name on the item workflow ITEMID (of the process PROCESSID, any when 0), active or finished,
--- each with its step item (035 Markers.Collection.ListGPSMarkerValues, the item's GPS).
+-- each with its step item (DrataVia.WFWorkflow.Domain's Markers.Collection.ListGPSMarkerValues, the item's GPS).
 CREATE PROCEDURE wpr_GetItemMarkerValues(IN MARKERNAME VARCHAR(250), IN ITEMID INT, IN PROCESSID INT)
 BEGIN
     SELECT HIS.GRAVACAO AS EXECDATE, HIS.USR AS USERID, H.MKR_N_CODIGO AS MARKERID, IPR.ITEMPROCESSID, H.IWF AS ITEMWORKFLOWID,
@@ -2623,11 +2623,11 @@ BEGIN
 END
 GO
 
--- Workflow control panel (064 WFPainel*, 035 Listagens.PainelControle/PainelControleOld, 051 Services.Listagens.PainelControle),
+-- Workflow control panel (DrataVia.WFWorkflow.UI's WFPainel*, DrataVia.WFWorkflow.Domain's Listagens.PainelControle/PainelControleOld, DrataVia.WFWorkflow.Services' Services.Listagens.PainelControle),
 -- the pending counters (Pendencies.ListBySLA/CountOverTime), the social counters and what the engine calls to restart a
 -- finished item and to go back on a step. A pending step item is an enabled step item of an unfinished item (as in
 -- CaixaEntrada); an unfinished item without one is "stopped" and the process views show it under the negated process id.
--- The columns carry the names that the 023 classes map (Objects.Listagem.*, Pendencies.*, Social.*).
+-- The columns carry the names that the DrataVia.WFWorkflow.Objects classes map (Objects.Listagem.*, Pendencies.*, Social.*).
 -- One row per unfinished item with its count of pending step items.
 CREATE OR REPLACE VIEW PainelControleItem AS
 SELECT IPR.IPR_N_CODIGO, IPR.IPR_N_PRO_N_CODIGO, IPR.IPR_N_CURRENTSLA, IPR.IPR_D_DATAINICIO,
@@ -2954,7 +2954,7 @@ BEGIN
 END
 GO
 
--- Forms (new generation: 066 objects, 061 management): a form's definition (FFOR_FORMULARIO, read
+-- Forms (new generation: Lorvavex.Forms' objects, Lorvavex.Forms.Management): a form's definition (FFOR_FORMULARIO, read
 -- by Formulario for its header and by FormularioConfig with layout, data sources, fields and run
 -- settings) and its published versions (FPFR_PUBLISHED_FORM), as their DMP attributes map them
 -- (connection alias "SelbeRa"). A generated key is an AUTO_INCREMENT column; a Boolean is
@@ -2997,9 +2997,9 @@ CREATE TABLE IF NOT EXISTS FPFR_PUBLISHED_FORM (
 ) ENGINE=InnoDB;
 GO
 
--- Forms engine (067) and its UI (068): the tables of a form's workflow links (066's FormularioItemWorkflow,
+-- Forms engine (Lorvavex.Forms.Engine) and its UI (Lorvavex.Forms.UI): the tables of a form's workflow links (Lorvavex.Forms' FormularioItemWorkflow,
 -- FormWorkflow, FormularioWorkflowConfig and FormChildControl, connection alias "SelbeRa") and the frm_*
--- procedures that 061's FormItems and FormManagement call for the new forms. The same statements make up
+-- procedures that Lorvavex.Forms.Management's FormItems and FormManagement call for the new forms. The same statements make up
 -- web/WFResources/Common/Setup/LorvavexForms.Setup.sql, which the forms' setup page runs.
 
 CREATE TABLE IF NOT EXISTS FFXI_FORM_ITEMWORKFLOW (
@@ -3077,7 +3077,7 @@ BEGIN
 END
 GO
 
--- Forms, old generation (SelbeRa: 025 management, DLFormulario): the frm_* procedures over the form
+-- Forms, old generation (SelbeRa: DrataVia.SelbeRa.Management, DLFormulario): the frm_* procedures over the form
 -- table FFOR_FORMULARIO (created by 60_forms.sql), run on connection alias "SelbeRa". Ids of -1 or
 -- NULL mean "no filter". Exists-checks return a count.
 
@@ -3142,8 +3142,8 @@ BEGIN
      WHERE FOR_C_TITULO = IN_C_TITULO AND (IN_N_FORMID IS NULL OR FOR_N_CODIGO <> IN_N_FORMID);
 END
 GO
--- An alias is taken by a database object of that name, a table or view (a form's data table) or a routine (061
--- ExisteDBObject; a form of that alias is looked up apart, 061 ExisteApelido). 025's ExisteApelido calls it too.
+-- An alias is taken by a database object of that name, a table or view (a form's data table) or a routine (Lorvavex.Forms.Management's
+-- ExisteDBObject; a form of that alias is looked up apart, Lorvavex.Forms.Management's ExisteApelido). DrataVia.SelbeRa.Management's ExisteApelido calls it too.
 CREATE PROCEDURE frm_ExisteApelido(IN IN_C_APELIDO VARCHAR(100))
 BEGIN
     SELECT (SELECT COUNT(*) FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = IN_C_APELIDO)
@@ -3170,7 +3170,7 @@ BEGIN
 END
 GO
 
--- Forms, old generation (SelbeRa), the designer (014 MainEditor, 026 CollectionModule, 025 DLModulo):
+-- Forms, old generation (SelbeRa), the designer (DrataVia.SelbeRa.UI's MainEditor, DrataVia.SelbeRa.Engine's CollectionModule, DrataVia.SelbeRa.Management's DLModulo):
 -- the toolbox modules the editor offers (FMOD_MODULO) and the frm_*Modulo procedures, on connection
 -- alias "SelbeRa". A new module gets its item id (the editor's moditemid) here.
 
@@ -3208,8 +3208,8 @@ BEGIN
      ORDER BY MOD_C_CATEGORIA, MOD_C_TITULO;
 END
 GO
--- The toolbox controls the editor offers (054's controls, with the templates of WFContent/SelbeRa/Template); a control's
--- preview is its image in FormsWeb/Tools, where 014 MainEditor moves an older form's (textbox.gif: textbox.png, ...).
+-- The toolbox controls the editor offers (DrataVia.SelbeRa.Toolbox.Web.UI's controls, with the templates of WFContent/SelbeRa/Template); a control's
+-- preview is its image in FormsWeb/Tools, where DrataVia.SelbeRa.UI's MainEditor moves an older form's (textbox.gif: textbox.png, ...).
 INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_TIPO_CONTROLE, MOD_C_ICONE, MOD_C_IMAGEM_CONTROLE)
     SELECT 'CB36B7FA-D054-4793-AC06-CDDE84E82134', 'Text box', 'TextBox', 'DrataVia.SelbeRa.Toolbox.Web.UI.TextBox', 'TextBox.gif', 'textbox.png' FROM DUAL
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'TextBox');
@@ -3230,11 +3230,11 @@ INSERT INTO FMOD_MODULO (MOD_C_ITEMID, MOD_C_TITULO, MOD_C_NOME_CONTROLE, MOD_C_
     WHERE NOT EXISTS (SELECT 1 FROM FMOD_MODULO WHERE MOD_C_NOME_CONTROLE = 'DIV');
 GO
 
--- Mobile forms (Alvitix: 048 objects, 063 management): the tables of the design-time entities, as
+-- Mobile forms (Alvitix: SELVILOR.Alvitix.Objects, SELVILOR.Alvitix.Management): the tables of the design-time entities, as
 -- their DMP attributes map them (connection alias "AlvitixMobile"). A generated key is an
 -- AUTO_INCREMENT column; a Boolean is TINYINT(1); an enum is INT; a string without size is TEXT,
 -- the configuration and generated source LONGTEXT. The data tables of the forms themselves are
--- made when a form is published (065 DatabaseCreation).
+-- made when a form is published (SELVILOR.Alvitix.Engine's DatabaseCreation).
 
 -- Form: one mobile form.
 CREATE TABLE IF NOT EXISTS NFOR_FORM (
@@ -3313,7 +3313,7 @@ CREATE TABLE IF NOT EXISTS NFXC_FORM_CONTENT (
 ) ENGINE=InnoDB;
 GO
 
--- Mobile forms in the workflow (Alvitix with Lorvavex, 004): the forms an activity shows or hands out
+-- Mobile forms in the workflow (Alvitix with Lorvavex, SELVILOR.Alvitix.Lorvavex): the forms an activity shows or hands out
 -- offline, as their DMP attributes map them (connection alias "AlvitixMobile"). A generated key is an
 -- AUTO_INCREMENT column; an activity key is assigned; the settings stand in the metadata as JSON.
 
@@ -3364,11 +3364,11 @@ CREATE TABLE IF NOT EXISTS NOFU_OFFLINE_FORM_USER (
 ) ENGINE=InnoDB;
 GO
 
--- Dynamic reports (041 SeldaNia management): a report definition per portal content (RREP_REPORTS,
+-- Dynamic reports (DrataVia.SeldaNia.Management): a report definition per portal content (RREP_REPORTS,
 -- keyed by the content id REP_N_MOI_N_CODIGO), its columns (RCAM_CAMPOS), the fixed filters of a
 -- form report (RFIL_FILTROS) and the saved parameters of a procedure report (RFIP_FILTROSPROCEDURE),
 -- with the rep_* procedures that DLReports, DLCampos, DLFiltros and DLFiltrosProcedure run. Columns
--- and tables as 066's Compatibility classes map them. The reports live in the forms database
+-- and tables as Lorvavex.Forms' Compatibility classes map them. The reports live in the forms database
 -- (connection alias "SelbeRa").
 
 CREATE TABLE IF NOT EXISTS RREP_REPORTS (
@@ -3676,7 +3676,7 @@ BEGIN
 END
 GO
 
--- Rules engine (046): rule repositories (ZWRRP_RULE_REPOSITORY: parameters and rules kept as JSON)
+-- Rules engine (Lorvavex.Workflow.Rules): rule repositories (ZWRRP_RULE_REPOSITORY: parameters and rules kept as JSON)
 -- and policy repositories (ZWPRP_POLICY_REPOSITORY: policies with their scenarios and conditions
 -- kept as JSON, over one rule repository), as their DMP attributes map them (connection alias
 -- "WFWorkflow"). Each version of a repository is one row; the versions of one repository share
@@ -3717,12 +3717,12 @@ CREATE TABLE IF NOT EXISTS ZWPRP_POLICY_REPOSITORY (
 ) ENGINE=InnoDB;
 GO
 
--- Workflow objects that the engine, the marker lists and the analytics reach (023/035): the sub-process an
+-- Workflow objects that the engine, the marker lists and the analytics reach (DrataVia.WFWorkflow.Objects, DrataVia.WFWorkflow.Domain): the sub-process an
 -- activity starts (MWSUB_SUBPROCESS), the e-mail of a deadline (WEML_EMAIL, keyed by the deadline), the step items
 -- with their item (EtapasItem, the marker lists' step filters), the cached data values of finished items
 -- (WIVC_ITEMVALUECACHE_FINISHED), and the analytics rows of finished item processes (the _CLOSED tables, filled by
 -- wpr_MoveClosedStats, which closing an item process calls). ZZ_STATSCALC is the queue of the statistics rebuild
--- (035 Analytics.Import), whose own T-SQL creates it on SQL Server.
+-- (DrataVia.WFWorkflow.Domain's Analytics.Import), whose own T-SQL creates it on SQL Server.
 
 CREATE TABLE IF NOT EXISTS MWSUB_SUBPROCESS (
     SUB_N_ATV_N_CODIGO       INT NOT NULL PRIMARY KEY,
@@ -3764,7 +3764,7 @@ CREATE TABLE IF NOT EXISTS ZZ_STATSCALC (
     PROCESSED                INT NOT NULL
 ) ENGINE=InnoDB;
 
--- Analytics views (023 Analytics): a step's statistics row with its process row and names (ItemDetails), with each of
+-- Analytics views (DrataVia.WFWorkflow.Objects' Analytics): a step's statistics row with its process row and names (ItemDetails), with each of
 -- its access rows (StepAccess; ASA_N_RELTYPE 0 a role, 1 a user), the role rows with their role (Roles), the users of
 -- the role rows (RoleUsers), and every user who may act on the step: the user rows (ROL_N_ID 0) and the members of
 -- the role rows (Users). The ...Closed views read the finished item processes' rows.
@@ -3846,7 +3846,7 @@ SELECT A.*, U.ROL_N_ID, ROL.ROL_C_NAME, U.USR_N_ID, USR.USR_C_FULLNAME, COALESCE
   LEFT JOIN WFROL_ROLE ROL ON ROL.ROL_N_ID = U.ROL_N_ID
   LEFT JOIN WFMBR_MEMBERSHIP MBR ON MBR.MBR_N_USR_N_ID = U.USR_N_ID;
 
--- Old forms in a workflow (SelbeRa 025/012): the records of a form linked to a workflow item (FFXI_FORMULARIO_ITEMPROCESSO,
+-- Old forms in a workflow (SelbeRa: DrataVia.SelbeRa.Management, DrataVia.SelbeRa.WFWorkflow): the records of a form linked to a workflow item (FFXI_FORMULARIO_ITEMPROCESSO,
 -- one row per record: item, record id, form alias, record GUID, sub-process); the form of an information module
 -- (FFXM_FORM_MODULOINFO); the child-form activity's attachment alias, parent control and access list (FFCW_FORMCHILDWORKFLOW).
 CREATE TABLE IF NOT EXISTS FFXI_FORMULARIO_ITEMPROCESSO (
@@ -3868,7 +3868,7 @@ ALTER TABLE FFCW_FORMCHILDWORKFLOW ADD COLUMN IF NOT EXISTS FCW_C_ATTACHALIAS LO
                                    ADD COLUMN IF NOT EXISTS FCW_C_PARENTCONTROL LONGTEXT NULL,
                                    ADD COLUMN IF NOT EXISTS FCW_C_ACCESSLIST LONGTEXT NULL;
 
--- The sub-process step modules of 064: the call of a sub-process (SubProcess, which a deadline may also run) and its
+-- The sub-process step modules of DrataVia.WFWorkflow.UI: the call of a sub-process (SubProcess, which a deadline may also run) and its
 -- start (SubProcessStart), which leads on through its one exit (TipoSaida 1, the exit Domain.Node creates with it).
 INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_CATEGORIA, MOD_C_ASSEMBLYINFO, MOD_N_USODESENHO, MOD_N_USOPRAZO)
     SELECT '8ECC73F0-6953-4eba-88C2-C58672900DC8', '1D6755CE-6FDB-423F-9DB4-897662DA1BD5', 'Subprocesso', 'Workflow', 'DrataVia.WFWorkflow.UI.dll|DrataVia.WFWorkflow.UI.SubProcess', 1, 1 FROM DUAL
@@ -3882,12 +3882,12 @@ UPDATE WMOD_MODULO SET MOD_N_USOPRAZO = 1 WHERE MOD_C_ITEMID = '1D6755CE-6FDB-42
 UPDATE WMOD_MODULO SET MOD_C_ASPXADM = 'Components/SubProcess.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800 WHERE MOD_C_ITEMID = '1D6755CE-6FDB-423F-9DB4-897662DA1BD5' AND MOD_C_ASPXADM IS NULL;
 UPDATE WMOD_MODULO SET MOD_C_ASPXADM = 'Components/SubProcessStart.aspx', MOD_N_POPADM_HEIGHT = 600, MOD_N_POPADM_WIDTH = 800 WHERE MOD_C_ITEMID = 'E673CA71-CA02-48F4-9FAF-701B880E39E2' AND MOD_C_ASPXADM IS NULL;
 
--- A default SLA level and priority: a step item takes the first active SLA level (035 EtapaSla.GetDefault) and an item
--- started without a priority the first common priority (process 1, 035 Prioridade.List). A level's colour is an HTML
+-- A default SLA level and priority: a step item takes the first active SLA level (DrataVia.WFWorkflow.Domain's EtapaSla.GetDefault) and an item
+-- started without a priority the first common priority (process 1, DrataVia.WFWorkflow.Domain's Prioridade.List). A level's colour is an HTML
 -- colour code, as the SLA level's screen (its colour picker) keeps it and the analytics read it (ColorTranslator.FromHtml).
 INSERT INTO WETS_ETAPA_SLA (ETS_C_NOME, ETS_C_COR, ETS_N_ORDEM, ETS_N_ATRASO, ETS_B_ACTIVE)
 SELECT 'Normal', '#008000', 0, 0, 1 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM WETS_ETAPA_SLA WHERE ETS_B_ACTIVE = 1);
--- and a level that counts as late, the control panel's threshold of late items (035 PainelControle.GetDelaySLAValue)
+-- and a level that counts as late, the control panel's threshold of late items (DrataVia.WFWorkflow.Domain's PainelControle.GetDelaySLAValue)
 INSERT INTO WETS_ETAPA_SLA (ETS_C_NOME, ETS_C_COR, ETS_N_ORDEM, ETS_N_ATRASO, ETS_B_ACTIVE)
 SELECT 'Atraso', '#FF0000', 1, 1, 1 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM WETS_ETAPA_SLA WHERE ETS_N_ATRASO = 1 AND ETS_B_ACTIVE = 1);
 UPDATE WETS_ETAPA_SLA SET ETS_C_COR = '#008000' WHERE ETS_C_COR = 'green';
@@ -3897,7 +3897,7 @@ GO
 -- The cached data values (WIVC_ITEMVALUECACHE, and ..._FINISHED for finished items, as LOADACTIVE/LOADFINISHED say) of the
 -- data field FIELDNAME ("|12|Total") that meet one comparison (COMPARISON: the filter's comparison type as the code
 -- names it, or BETWEEN FIELDVALUE and FIELDVALUE2), compared as numbers, dates or text (TYPE NUM, DATE, TEXT); a
--- comparison it does not know ends in an error, so that the caller (035 ItemCache.List) reads the tables itself.
+-- comparison it does not know ends in an error, so that the caller (DrataVia.WFWorkflow.Domain's ItemCache.List) reads the tables itself.
 CREATE OR REPLACE PROCEDURE wpr_PreFilterItems(IN FIELDNAME VARCHAR(250), IN LOADACTIVE VARCHAR(10), IN LOADFINISHED VARCHAR(10),
                                                IN `TYPE` VARCHAR(10), IN FIELDVALUE TEXT, IN FIELDVALUE2 TEXT, IN COMPARISON VARCHAR(50))
 BEGIN
@@ -3978,7 +3978,7 @@ BEGIN
     DELETE ANP FROM ZAANP_ANALYTICS_PROCESS ANP JOIN WIPR_ITEM_PROCESSO_FINALIZADO IPR ON IPR.IPR_N_CODIGO = ANP.ANP_IPR_N_CODIGO;
 END
 GO
--- The usage figures (035 MixPanel.PrepareData): the active and finished item counts, then the items started in the last
+-- The usage figures (DrataVia.WFWorkflow.Domain's MixPanel.PrepareData): the active and finished item counts, then the items started in the last
 -- 30 days by origin process, active and finished.
 CREATE OR REPLACE PROCEDURE wpr_MixPanelInfo()
 BEGIN
@@ -3989,7 +3989,7 @@ BEGIN
      WHERE IWF_D_DATAINICIO >= NOW() - INTERVAL 30 DAY GROUP BY IWF_N_PRO_ORIGEM;
 END
 GO
--- The form of an old-form activity (025 DLFormularioWorkFlow): saved (one row per activity), read and removed.
+-- The form of an old-form activity (DrataVia.SelbeRa.Management's DLFormularioWorkFlow): saved (one row per activity), read and removed.
 CREATE OR REPLACE PROCEDURE wfm_AddWFFormulario(IN IN_FXW_N_NODE_ID INT, IN IN_FXW_C_FOR_C_APELIDO VARCHAR(100), IN IN_FXW_N_MULTIPLO INT,
                                                 IN IN_FXW_C_ACESSO_ANEXO LONGTEXT, IN IN_FXW_C_DADOS LONGTEXT, IN IN_FXW_C_DIV LONGTEXT,
                                                 IN IN_FXW_C_DIVEDIT LONGTEXT)
@@ -4009,7 +4009,7 @@ BEGIN
     DELETE FROM FFXW_FORMULARIO_WORKFLOW WHERE FXW_N_NODE_ID = IN_FXW_N_NODE_ID;
 END
 GO
--- A form record linked to a workflow item (025 DLFormularioItemProcesso), and the links that match the given values
+-- A form record linked to a workflow item (DrataVia.SelbeRa.Management's DLFormularioItemProcesso), and the links that match the given values
 -- (a value left out matches any).
 CREATE OR REPLACE PROCEDURE frm_AddFormItemProcesso(IN IN_FXI_N_ITE_N_CODIGO INT, IN IN_FXI_N_FOR_N_CODAUTOMATICO INT,
                                                     IN IN_FXI_C_FOR_C_APELIDO VARCHAR(100), IN IN_FXI_C_FOR_C_GUID VARCHAR(36), IN IN_FXI_ISP_N_ID INT)
@@ -4053,13 +4053,13 @@ BEGIN
     DEALLOCATE PREPARE frm_stmt;
 END
 GO
--- The form of an information module (025 DLFormModuloInfo).
+-- The form of an information module (DrataVia.SelbeRa.Management's DLFormModuloInfo).
 CREATE OR REPLACE PROCEDURE frm_GetFormModuloInfo(IN IN_FXM_N_MOI_N_CODIGO INT)
 BEGIN
     SELECT FXM_N_FOR_N_CODIGO FROM FFXM_FORM_MODULOINFO WHERE FXM_N_MOI_N_CODIGO = IN_FXM_N_MOI_N_CODIGO;
 END
 GO
--- Migrating a process to the new forms (067 FormsWorkflowMigration.RunUpdateScript): the old-form records linked to the
+-- Migrating a process to the new forms (Lorvavex.Forms.Engine's FormsWorkflowMigration.RunUpdateScript): the old-form records linked to the
 -- process's items become links of the new forms (FFXI_FORM_ITEMWORKFLOW), at the form's last published version.
 CREATE OR REPLACE PROCEDURE frm_MigrateLorvavexForms(IN IN_PROCESSID INT)
 BEGIN
@@ -4073,7 +4073,7 @@ BEGIN
                           AND N.FXI_FRM_N_ITEMID = O.FXI_N_FOR_N_CODAUTOMATICO AND N.FXI_PFR_C_APELIDO = O.FXI_C_FOR_C_APELIDO);
 END
 GO
--- Step modules of the mobile forms (004): the mobile form, the offline form and its cancelling, each with its settings
+-- Step modules of the mobile forms (SELVILOR.Alvitix.Lorvavex): the mobile form, the offline form and its cancelling, each with its settings
 -- page (Modules/...aspx) and, for the offline ones, the step's control (...ascx) and class.
 INSERT INTO WMOD_MODULO (MOD_C_OWNERID, MOD_C_ITEMID, MOD_C_TITULO, MOD_C_ASCX, MOD_C_ASPXADM, MOD_N_POPADM_HEIGHT, MOD_N_POPADM_WIDTH, MOD_C_GUIDSUCESSOR, MOD_C_GUIDANTECESSOR, MOD_C_CATEGORIA, MOD_N_INTERATIVO, MOD_C_ASSEMBLYINFO, MOD_N_USODESENHO)
     SELECT '9F34542D-C55B-4E52-8239-135B5C27B88E', '1b34d0fa-d951-425a-97f7-7f1c6652794d', 'Alvitix - Mobile form', '-', 'Modules/AlvitixFormMobile.aspx', 600, 800, '', '', 'Alvitix', 0, 'SELVILOR.Alvitix.Lorvavex.dll|SELVILOR.Alvitix.Lorvavex.AlvitixFormMobile1', 1 FROM DUAL

@@ -4,7 +4,7 @@
 -- reads membership 1 and decrypts its password: the membership provider's "ENC" form of admin123), in the role of
 -- the site's administrators (SpecialRoles.SuperUser, -1), and the registered users' role (SpecialRoles.Authenticated, -2:
 -- every signed-in user, the default access of a process's start), which an access list names as it names the others,
--- and the site's first location, which the users' pages (053 UserEdit, Registration) choose a user's from.
+-- and the site's first location, which the users' pages (DrataVia.ValdaRex.UI's UserEdit, Registration) choose a user's from.
 -- Runs again on a database that holds them.
 INSERT IGNORE INTO WFROL_ROLE (ROL_N_ID, ROL_C_GUID, ROL_C_NAME, ROL_B_ENABLED, ROL_B_SYSTEMROLE, ROL_B_WINROLE, ROL_N_OWNER)
     VALUES (-1, UUID(), 'Administradores', 1, 1, 0, -1), (-2, UUID(), 'Usuários registrados', 1, 1, 0, -1);
@@ -16,7 +16,7 @@ INSERT INTO WFRUS_ROLE_USERS (RUS_N_ROL_N_ID, RUS_N_USR_N_ID)
     SELECT -1, 1 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM WFRUS_ROLE_USERS WHERE RUS_N_ROL_N_ID = -1 AND RUS_N_USR_N_ID = 1);
 INSERT INTO WFLOC_LOCATION (LOC_C_NAME) SELECT 'Sede' FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM WFLOC_LOCATION);
 GO
--- The administration's menu (alias admin), readable by the site's administrators (-1): 030 User.HasAdminAccess
+-- The administration's menu (alias admin), readable by the site's administrators (-1): DrataVia.ValdaRex.PortalCore's User.HasAdminAccess
 -- reads its readers, and User.CheckAdminItemAccess(path) admits the readers of its item whose URL is the page's path,
 -- one item for each administration page that the code checks, under a heading for each part of the Studio (each
 -- level of the hierarchy three characters); the admin master's navigation lists it. The names are the pages' titles,

@@ -1,4 +1,4 @@
-// The client functions that the old forms' screens (SelbeRa, 014) and the dynamic reports' screens (SeldaNia, 042)
+// The client functions that the old forms' screens (SelbeRa, DrataVia.SelbeRa.UI) and the dynamic reports' screens (SeldaNia, DrataVia.SeldaNia.UI)
 // write calls to, beside the shared ones of wf-admin.js.
 
 // The old forms list: a row's editor (MySelectedItem holds the encrypted id of the row clicked last).

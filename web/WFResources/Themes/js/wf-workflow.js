@@ -1,6 +1,6 @@
 // The workflow's portal modules: client functions that their code writes calls to.
 
-// A work-area row's click (064 WFAreaTrabalho): a touch screen, which has no double click, opens the item with a tap on
+// A work-area row's click (DrataVia.WFWorkflow.UI's WFAreaTrabalho): a touch screen, which has no double click, opens the item with a tap on
 // the row; a tap on one of the row's inputs or links does what that control does.
 function mobileClickAvoidInputs(e, open) {
     var target = e.target || e.srcElement;
