@@ -1,7 +1,7 @@
 Imports SELVILOR.License
 
 ''' <summary>
-''' How a test begins behind the program's licence check, by its own call: 038's licence manager is handed a licence
+''' How a test begins behind the program's licence check, by its own call: SELVILOR.License's licence manager is handed a licence
 ''' in force with the features the job asks (the GUIDs the code passes to IsFeatureLicensed and GetLicensedFeatureInfo,
 ''' the modules' ModuleGUIDs), through reflection on its private shared field, in the test's domain and in the hosted
 ''' site's; Dispose forgets it again (ResetLicense), so the program reads its licence file as before. No file, key or

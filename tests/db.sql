@@ -1,7 +1,7 @@
 -- The tests' own tables and procedures (not the program's): loaded after db/load.sh by .ci/run.
 USE dratavia;
 
--- Data access (045 DAContext): a table and two stored procedures with input and output
+-- Data access (DrataVia.DataAccess's DAContext): a table and two stored procedures with input and output
 -- parameters, run through DAContext.ExecuteNonQuery / ExecuteDataTable and ControlTransaction.
 
 CREATE TABLE IF NOT EXISTS WFDAC_CHECKITEM (
@@ -40,7 +40,7 @@ END //
 DELIMITER ;
 
 -- Forms jobs (tests/Forms/FormsJobsTests): a procedure that a form's PROCEDURE data source calls through
--- 061's DataTools.ExecuteProcedure (a list of the forms of an area, for a drop-down of a form).
+-- Lorvavex.Forms.Management's DataTools.ExecuteProcedure (a list of the forms of an area, for a drop-down of a form).
 
 DROP PROCEDURE IF EXISTS frm_ListFormsByArea;
 

@@ -13,7 +13,7 @@ Imports NZ = SELVILOR.Alvitix.Lorvavex
 Imports Xunit
 
 ''' <summary>
-''' The jobs of the mobile forms (Alvitix, 008/063/065/004): design a form, feed its fields from data
+''' The jobs of the mobile forms (Alvitix, SELVILOR.Alvitix.UI, SELVILOR.Alvitix.Management, SELVILOR.Alvitix.Engine, SELVILOR.Alvitix.Lorvavex): design a form, feed its fields from data
 ''' sources, publish it, export it, and use it in the workflow and through its Web API.
 ''' </summary>
 Public Class AlvitixJobsTests

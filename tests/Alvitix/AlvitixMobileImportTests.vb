@@ -6,7 +6,7 @@ Imports SELVILOR.Alvitix.Objects
 Imports Xunit
 
 ''' <summary>
-''' The mobile forms' import dialog (008 AlvitixMobileImport.aspx), which the forms' list opens for its area: a form
+''' The mobile forms' import dialog (SELVILOR.Alvitix.UI's AlvitixMobileImport.aspx), which the forms' list opens for its area: a form
 ''' exported from the list imports as a new form of the area. The list and the dialog ask the mobile forms' licence,
 ''' and the administration's rights rest on the licence's administration feature.
 ''' </summary>

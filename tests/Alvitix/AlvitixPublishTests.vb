@@ -5,7 +5,7 @@ Imports DrataVia.Library.CacheManagement
 Imports Xunit
 
 ''' <summary>
-''' Publishing a mobile form (065): its table is created in the database from the DDL templates, its
+''' Publishing a mobile form (SELVILOR.Alvitix.Engine): its table is created in the database from the DDL templates, its
 ''' classes are generated from the code templates, compiled (VBCodeProvider, through the vbnc stand-in
 ''' in stubs/vbnc) and loaded by name, and a record is filled through them.
 ''' </summary>

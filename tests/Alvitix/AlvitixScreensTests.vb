@@ -3,7 +3,7 @@ Imports SELVILOR.Alvitix.Objects
 Imports Xunit
 
 ''' <summary>
-''' The mobile forms' screens (008) and their workflow steps' settings pages (004) as the site serves them. The mobile
+''' The mobile forms' screens (SELVILOR.Alvitix.UI) and their workflow steps' settings pages (SELVILOR.Alvitix.Lorvavex) as the site serves them. The mobile
 ''' forms' pages ask their licence first: the test begins behind it by its own call.
 ''' </summary>
 Public Class AlvitixScreensTests

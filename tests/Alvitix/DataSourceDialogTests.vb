@@ -5,7 +5,7 @@ Imports DrataVia.SeldaNia.Structs
 Imports Xunit
 
 ''' <summary>
-''' The mobile form designer's data source dialog (008, DataSourceConfig.aspx) as the site serves it: a procedure
+''' The mobile form designer's data source dialog (SELVILOR.Alvitix.UI, DataSourceConfig.aspx) as the site serves it: a procedure
 ''' source reads the procedure's parameters from the database, a test run lists the columns it returns, and OK
 ''' keeps the source with the form. The rows come from the reports' filter table (procedure rep_ListFiltro).
 ''' </summary>

@@ -4,7 +4,7 @@ Imports DrataVia.Library.CacheManagement
 Imports Xunit
 
 ''' <summary>
-''' Mobile form definitions kept by the Alvitix management (063) in the database.
+''' Mobile form definitions kept by the Alvitix management (SELVILOR.Alvitix.Management) in the database.
 ''' </summary>
 Public Class FormManagementTests
 

@@ -2,7 +2,7 @@ Imports SELVILOR.Alvitix.Lorvavex
 Imports Xunit
 
 ''' <summary>
-''' Offline mobile forms of the workflow (004): the forms a workflow step hands out to users for an
+''' Offline mobile forms of the workflow (SELVILOR.Alvitix.Lorvavex): the forms a workflow step hands out to users for an
 ''' item, kept in db/75_alvitix_ui.sql.
 ''' </summary>
 Public Class OfflineFormTests

@@ -9,7 +9,7 @@ Imports Xunit
 Namespace Data
 
     ''' <summary>
-    ''' Connection (019) resolving aliases of app.config's connectionStrings through the configured
+    ''' Connection (DrataVia.ConnectionString) resolving aliases of app.config's connectionStrings through the configured
     ''' ConnectionStringProvider.
     ''' </summary>
     Public Class ConnectionStringTests

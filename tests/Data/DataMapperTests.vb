@@ -8,8 +8,8 @@ Imports Xunit
 Namespace Data
 
     ''' <summary>
-    ''' DBContext (029) over NHibernate against the WFFramework database (MariaDB), with the
-    ''' entities of 021 as their DMP attributes map them.
+    ''' DBContext (DrataVia.DataMapper) over NHibernate against the WFFramework database (MariaDB), with the
+    ''' entities of DrataVia.Objects as their DMP attributes map them.
     ''' </summary>
     Public Class DataMapperTests
 

@@ -7,7 +7,7 @@ Imports Xunit
 Namespace DataAccess
 
     ''' <summary>
-    ''' Starts the remoting service (050) under mono-service, as the README does, and stops it
+    ''' Starts the remoting service (WFRemotingService) under mono-service, as the README does, and stops it
     ''' after the tests of the class.
     ''' </summary>
     Public Class RemotingServiceFixture

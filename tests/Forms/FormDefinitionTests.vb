@@ -8,7 +8,7 @@ Imports Xunit
 Namespace Forms
 
     ''' <summary>
-    ''' Definitions of the new-generation forms kept by 061's management (FormConfigManager,
+    ''' Definitions of the new-generation forms kept by Lorvavex.Forms.Management's management (FormConfigManager,
     ''' PublishedForm) in the forms database.
     ''' </summary>
     Public Class FormDefinitionTests

@@ -9,9 +9,9 @@ Imports Xunit
 Namespace Forms
 
     ''' <summary>
-    ''' The dialogs that the new forms' field properties panel (068 ConfigFrame) opens for a field's access lists and
+    ''' The dialogs that the new forms' field properties panel (Lorvavex.Forms.UI's ConfigFrame) opens for a field's access lists and
     ''' validation (Popups/AccessControl.aspx, Popups/ControlValidation.aspx), and the formula service that the forms'
-    ''' formula data sources call (054 SelbeRaFormulas.asmx), as the site serves them (tests/Site.vb).
+    ''' formula data sources call (DrataVia.SelbeRa.Toolbox.Web.UI's SelbeRaFormulas.asmx), as the site serves them (tests/Site.vb).
     ''' </summary>
     Public Class FormsDialogsTests
         Inherits FormsSite

@@ -15,7 +15,7 @@ Imports Xunit
 Namespace Forms
 
     ''' <summary>
-    ''' The forms engine (067) and the editor's Web API (068): formulas, data sources run by the engine's
+    ''' The forms engine (Lorvavex.Forms.Engine) and the editor's Web API (Lorvavex.Forms.UI): formulas, data sources run by the engine's
     ''' DataSourceManager, the editor's config updates and the .fex export/import of a form.
     ''' </summary>
     Public Class FormsEngineTests

@@ -16,7 +16,7 @@ Imports Xunit
 Namespace Forms
 
     ''' <summary>
-    ''' The jobs of the new forms (066/061/067/068) behind their screens: data sources run by the engine (a
+    ''' The jobs of the new forms (Lorvavex.Forms, Lorvavex.Forms.Management, Lorvavex.Forms.Engine, Lorvavex.Forms.UI) behind their screens: data sources run by the engine (a
     ''' MariaDB procedure, REST and SOAP services on a local HTTP service), the after-save actions of a published
     ''' form, and the setup providers. VB code compiled at run time goes through the vbnc stand-in (stubs/vbnc).
     ''' The screens themselves: FormsScreensTests.
@@ -266,7 +266,7 @@ Namespace Forms
             ' (then it registers the page modules by loading their .ascx, which only the site's ASP.NET compiles: the
             ' test's domain is no web host, so that part answers its error here)
 
-            ' an old-generation form (025's management) with the files its designer wrote: the fields
+            ' an old-generation form (DrataVia.SelbeRa.Management's management) with the files its designer wrote: the fields
             ' (XMLConfig.xml) and the pages (XMLLayout.xml)
             Dim areaId As Integer = NewArea("Jobs").Id
             Dim old As New DrataVia.SelbeRa.Structs.confFormulario With {.PortalID = 1, .AreaID = areaId, .Titulo = "Antigo", .Apelido = "zo" & Guid.NewGuid().ToString("N").Substring(0, 10)}

@@ -7,7 +7,7 @@ Imports Xunit
 Namespace Forms
 
     ''' <summary>
-    ''' The new forms' admin screens (068) as the site serves them (tests/Site.vb): a form made on FormEdit, designed
+    ''' The new forms' admin screens (Lorvavex.Forms.UI) as the site serves them (tests/Site.vb): a form made on FormEdit, designed
     ''' on the designer's screen (fields, data sources, formulas) and its dialogs, published, listed, exported and
     ''' imported. The designer and the forms list ask the forms' licence first: the tries begin behind that refusal.
     ''' </summary>

@@ -5,7 +5,7 @@ Imports Xunit
 Namespace Forms
 
     ''' <summary>
-    ''' The new forms' workflow steps (068): each step's settings page, opened for a step of a process as the process
+    ''' The new forms' workflow steps (Lorvavex.Forms.UI): each step's settings page, opened for a step of a process as the process
     ''' designer opens it, keeps its settings with the step. The forms they offer are the published forms of the
     ''' process's area.
     ''' </summary>

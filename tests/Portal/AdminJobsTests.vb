@@ -7,7 +7,7 @@ Imports UI = DrataVia.ValdaRex.UI
 Namespace Portal
 
     ''' <summary>
-    ''' The portal's administration services (053) that no screen's markup carries: the tags web service
+    ''' The portal's administration services (DrataVia.ValdaRex.UI) that no screen's markup carries: the tags web service
     ''' (WFTags.asmx) that the tag box asks for suggestions. The screens themselves are tried through the site
     ''' (AdminScreensTests).
     ''' </summary>

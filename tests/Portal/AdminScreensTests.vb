@@ -10,7 +10,7 @@ Imports ValueObjects = DrataVia.ValdaRex.ValueObjects
 Namespace Portal
 
     ''' <summary>
-    ''' The portal's administration screens (053), opened and posted back through their markup as the site compiles
+    ''' The portal's administration screens (DrataVia.ValdaRex.UI), opened and posted back through their markup as the site compiles
     ''' it (tests/Site.vb), by an administrator of the site made through the program's membership and roles, behind
     ''' the licence of the administration's feature (the test's own call). Portals and areas are made through their own
     ''' screens, so that the site's lists know them.
@@ -68,7 +68,7 @@ Namespace Portal
         End Function
 
         ''' <summary>
-        ''' A page's picker (053 WFPagePicker) as the user of a site with one portal meets it: the first portal it offers
+        ''' A page's picker (DrataVia.ValdaRex.UI's WFPagePicker) as the user of a site with one portal meets it: the first portal it offers
         ''' (that site's only one) chosen, then the first area of the list it then shows, which is given back.
         ''' </summary>
         Friend Shared Function PickAreaOfTheFirstPortal(b As Browser) As Integer

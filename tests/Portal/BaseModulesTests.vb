@@ -7,7 +7,7 @@ Imports ValueObjects = DrataVia.ValdaRex.BaseModules.ValueObjects
 Namespace Portal
 
     ''' <summary>
-    ''' The base modules' management (020) on their tables (db/45_basemodules.sql): news sections and
+    ''' The base modules' management (DrataVia.ValdaRex.BaseModules.Management) on their tables (db/45_basemodules.sql): news sections and
     ''' news items of the news centre, polls and galleries.
     ''' </summary>
     Public Class BaseModulesTests

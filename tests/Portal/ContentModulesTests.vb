@@ -9,7 +9,7 @@ Imports ValueObjects = DrataVia.ValdaRex.BaseModules.ValueObjects
 Namespace Portal
 
     ''' <summary>
-    ''' The content modules of 062 on a portal page, as a visitor sees them: each inserted into a new page in the page
+    ''' The content modules of DrataVia.ValdaRex.BaseModules.UI on a portal page, as a visitor sees them: each inserted into a new page in the page
     ''' editor (EditedPage) behind the licence of its module (and feature), its content saved by the management code
     ''' (as its configure page saves it) or through its own configuration and settings screens, the page published and
     ''' visited. Related modules share a page; each module's content is asserted.

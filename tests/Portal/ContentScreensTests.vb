@@ -8,7 +8,7 @@ Imports ModuleValues = DrataVia.ValdaRex.BaseModules.ValueObjects
 Namespace Portal
 
     ''' <summary>
-    ''' The content modules' administration screens (062 under WFAdmin/Modules), opened and posted back through
+    ''' The content modules' administration screens (DrataVia.ValdaRex.BaseModules.UI under WFAdmin/Modules), opened and posted back through
     ''' their markup as the site compiles it (tests/Site.vb). Areas are made through their own screen, so that
     ''' the site's pickers know them.
     ''' </summary>

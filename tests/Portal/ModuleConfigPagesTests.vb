@@ -12,10 +12,10 @@ Imports RequestAction = DrataVia.ValdaRex.ValueObjects.RequestSettings.RequestAc
 Namespace Portal
 
     ''' <summary>
-    ''' The content modules' configure pages (062), tried through their markup as the page editor opens them: a
+    ''' The content modules' configure pages (DrataVia.ValdaRex.BaseModules.UI), tried through their markup as the page editor opens them: a
     ''' user who edits a page of the site's Home area inserts the module through the editor's tool bar, opens the
     ''' configure page at the address and with the parameters that the content's frame gives its configure button
-    ''' (039 Loader), saves, and the editor then shows the module as configured. Each test begins behind the
+    ''' (DrataVia.ValdaRex.Controls' Loader), saves, and the editor then shows the module as configured. Each test begins behind the
     ''' licence of the module it tries.
     ''' </summary>
     Public Class ModuleConfigPagesTests
@@ -278,7 +278,7 @@ Namespace Portal
     End Class
 
     ''' <summary>
-    ''' The forms' content modules' configure pages (068), opened at the address their module names (the modules'
+    ''' The forms' content modules' configure pages (Lorvavex.Forms.UI), opened at the address their module names (the modules'
     ''' folder and ConfigPage) with the parameters that the content's frame in the page editor gives. Without the
     ''' setting that turns the new forms on, the modules hide themselves in the page and their frames offer no
     ''' configure button; the settings saved are what the modules read (their content's meta value).

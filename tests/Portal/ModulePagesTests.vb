@@ -8,7 +8,7 @@ Imports PortalMng = DrataVia.ValdaRex.Management
 Namespace Portal
 
     ''' <summary>
-    ''' The base modules' editing pages that the lists and modules of 062 open: the news sections and
+    ''' The base modules' editing pages that the lists and modules of DrataVia.ValdaRex.BaseModules.UI open: the news sections and
     ''' items, polls, classified ads, events and feedback subjects, added and edited through their markup as the site
     ''' compiles it (tests/Site.vb), behind the licence by the test's own call, by a user of the site's
     ''' administrators; what they saved is then shown by the list, window or file that reads it.
@@ -30,7 +30,7 @@ Namespace Portal
         End Function
 
         ''' <summary>
-        ''' A new content of the module on the home page (page 1), as the page editor adds one (039 Container.AddContent):
+        ''' A new content of the module on the home page (page 1), as the page editor adds one (DrataVia.ValdaRex.Controls' Container.AddContent):
         ''' the content and its configuration, with its own editors (none: the page's).
         ''' </summary>
         Private Shared Function NewContent(moduleGuid As String, Optional editors As String = "") As Integer

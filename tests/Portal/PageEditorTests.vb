@@ -5,7 +5,7 @@ Imports ModuleValues = DrataVia.ValdaRex.BaseModules.ValueObjects
 Namespace Portal
 
     ''' <summary>
-    ''' The page editor (039's Manager and Repository on the page's template, 030's Page), as the page's editor uses
+    ''' The page editor (DrataVia.ValdaRex.Controls' Manager and Repository on the page's template, DrataVia.ValdaRex.PortalCore's Page), as the page's editor uses
     ''' it through the markup, behind the licence of the administration and the modules it inserts.
     ''' </summary>
     Public Class PageEditorTests

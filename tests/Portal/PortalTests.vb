@@ -11,7 +11,7 @@ Imports ValueObjects = DrataVia.ValdaRex.ValueObjects
 Namespace Portal
 
     ''' <summary>
-    ''' The portal core (030) the way the site runs it: one request at a time, against the WFFramework
+    ''' The portal core (DrataVia.ValdaRex.PortalCore) the way the site runs it: one request at a time, against the WFFramework
     ''' database (db/40_portal.sql: portal "site", area "Home", page 1 "home"). Without a licence file
     ''' the site stops every page request at PageRequest.BeginRequest; the other tests call the code
     ''' that runs after that check.

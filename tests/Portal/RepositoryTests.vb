@@ -8,8 +8,8 @@ Imports ValueObjects = DrataVia.ValdaRex.ValueObjects
 Namespace Portal
 
     ''' <summary>
-    ''' A page's content area (039 Content.Repository) shows its published contents, and the page's
-    ''' final rendering (030 Render.RenderPage) fills their placeholders.
+    ''' A page's content area (DrataVia.ValdaRex.Controls' Content.Repository) shows its published contents, and the page's
+    ''' final rendering (DrataVia.ValdaRex.PortalCore's Render.RenderPage) fills their placeholders.
     ''' </summary>
     Public Class RepositoryTests
         Implements IDisposable

@@ -9,7 +9,7 @@ Imports RequestAction = DrataVia.ValdaRex.ValueObjects.RequestSettings.RequestAc
 Namespace Portal
 
     ''' <summary>
-    ''' The setup console (Configuration.aspx, 053 Configuration2 and Configurator), which the site lets through before
+    ''' The setup console (Configuration.aspx, DrataVia.ValdaRex.UI's Configuration2 and Configurator), which the site lets through before
     ''' the licence check, tried through its markup. Outside setup mode (the site's web.config) it opens with the
     ''' configuration password. Its setup jobs run on a copy of web/ in setup mode whose connections point at a database
     ''' of its own, dratavia_setuptest, made anew and empty for each setup; that site also answers over HTTP, since the

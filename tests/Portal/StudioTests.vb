@@ -6,8 +6,8 @@ Namespace Portal
     ''' <summary>
     ''' The Studio (the administration) of the installed site, through its pages' markup: the setup's menu of the
     ''' administration (alias admin, emptycontent.sql), whose items admit their readers, the site's administrators, to
-    ''' each administration page (030 User.HasAdminAccess, User.CheckAdminItemAccess), and which the admin master's
-    ''' navigation lists (059's menu control).
+    ''' each administration page (DrataVia.ValdaRex.PortalCore's User.HasAdminAccess, User.CheckAdminItemAccess), and which the admin master's
+    ''' navigation lists (DrataVia.ServerControls' menu control).
     ''' </summary>
     Public Class StudioTests
         Inherits UsersTest
@@ -19,7 +19,7 @@ Namespace Portal
         End Sub
 
         ''' <summary>
-        ''' The pages of the admin menu as the program's menus (049) read it, those that stand in web/ (the menu's
+        ''' The pages of the admin menu as the program's menus (DrataVia.Menu) read it, those that stand in web/ (the menu's
         ''' Prioridades.aspx, which PrioridadeEdit's check names, stands nowhere).
         ''' </summary>
         Private Shared Function AdminPages() As String()

@@ -7,7 +7,7 @@ Imports MobileConfigService = DrataVia.WFWorkflow.Services.MobileConfig
 Namespace Portal
 
     ''' <summary>
-    ''' The theme's and the mobile app's bundles (053 ThemeController, 064 PWAController, on the dotless stand-in), as the
+    ''' The theme's and the mobile app's bundles (DrataVia.ValdaRex.UI's ThemeController, DrataVia.WFWorkflow.UI's PWAController, on the dotless stand-in), as the
     ''' site serves them over HTTP (tests/Site.vb's Listen), and the Theme Settings page through its markup.
     ''' </summary>
     Public Class ThemeTests

@@ -8,8 +8,8 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Rules
 
     ''' <summary>
-    ''' The rules step (046's policy module) in a workflow item: registered by the setup's workflow-module install
-    ''' (037 ModuleInstall), configured on its activity as the designer's policy panel saves it (api/policymodule), it
+    ''' The rules step (Lorvavex.Workflow.Rules' policy module) in a workflow item: registered by the setup's workflow-module install
+    ''' (Lorvavex.Workflow's ModuleInstall), configured on its activity as the designer's policy panel saves it (api/policymodule), it
     ''' runs its policy when the item reaches it and sends the item on by the exit of the passing scenario's result.
     ''' The module, like the rules engine, stands behind the Rules Engine licence (its identifier): tried behind it.
     ''' </summary>

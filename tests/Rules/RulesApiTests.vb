@@ -15,8 +15,8 @@ Imports Xunit
 Namespace Rules
 
     ''' <summary>
-    ''' The API (028): api/login answers a user who passes the Basic filter with a JWT, and the
-    ''' Token filter then lets that token in (ApiAuthenticationFilter, 040), refusing anything else;
+    ''' The API (Lorvavex.APIs): api/login answers a user who passes the Basic filter with a JWT, and the
+    ''' Token filter then lets that token in (ApiAuthenticationFilter, DrataVia.Api), refusing anything else;
     ''' AttributeRoutingHttpConfig.Start maps the controllers' routes.
     ''' </summary>
     Public Class RulesApiTests

@@ -10,7 +10,7 @@ Imports Managers = Lorvavex.Workflow.Rules.Managers
 Namespace Rules
 
     ''' <summary>
-    ''' The rules engine (046): a rule's parts, filled from the given values or the repository
+    ''' The rules engine (Lorvavex.Workflow.Rules): a rule's parts, filled from the given values or the repository
     ''' defaults, are evaluated as an NCalc expression; rule and policy repositories are kept by
     ''' version in the WFWorkflow database. The management entry points and the policy run stand
     ''' behind the Rules Engine licence (the policy module's identifier): a run is tried behind it (Licence.Grant).

@@ -6,7 +6,7 @@ Imports Enc = DrataVia.Library.Encryption
 Namespace SelbeRa
 
     ''' <summary>
-    ''' The workflow steps of the old forms (012): their editors opened for a step of a process, through their markup.
+    ''' The workflow steps of the old forms (DrataVia.SelbeRa.WFWorkflow): their editors opened for a step of a process, through their markup.
     ''' The forms they offer are the generated ones, and generation stops on MariaDB at the generator's table script.
     ''' </summary>
     Public Class SelbeRaStepsTests

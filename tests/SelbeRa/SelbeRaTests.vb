@@ -8,8 +8,8 @@ Imports Xunit
 Namespace SelbeRa
 
     ''' <summary>
-    ''' Old-generation forms (SelbeRa): forms kept by 025's management (DLFormulario) through the
-    ''' frm_* procedures of db/65_selbera.sql, and the classes 026's generator writes for them
+    ''' Old-generation forms (SelbeRa): forms kept by DrataVia.SelbeRa.Management's management (DLFormulario) through the
+    ''' frm_* procedures of db/65_selbera.sql, and the classes DrataVia.SelbeRa.Engine's generator writes for them
     ''' from the templates in web/WFContent/SelbeRa/Template.
     ''' </summary>
     Public Class SelbeRaTests

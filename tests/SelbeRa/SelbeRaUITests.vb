@@ -8,7 +8,7 @@ Imports Enc = DrataVia.Library.Encryption
 Namespace SelbeRa
 
     ''' <summary>
-    ''' The old-generation forms designer (014) through its markup as the site compiles it (tests/Site.vb): a form made
+    ''' The old-generation forms designer (DrataVia.SelbeRa.UI) through its markup as the site compiles it (tests/Site.vb): a form made
     ''' on its settings screen and designed on its editor (MainEditor), whose field tools paste a field as their client
     ''' command (AddHTMLBlock) does and whose properties panel (ConfigFrame) shows the field chosen, the field dialogs
     ''' and the data-source dialog of the editor. The editor and the form list ask the licence for their feature: the

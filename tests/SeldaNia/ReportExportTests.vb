@@ -3,8 +3,8 @@ Imports DrataVia.SeldaNia.Structs
 Imports Xunit
 
 ''' <summary>
-''' Dynamic reports' export (042 Download.aspx, through its markup): a procedure report with a filter, run through
-''' 041, exported as CSV and TXT from the result the report module leaves in the session before it sends the
+''' Dynamic reports' export (DrataVia.SeldaNia.UI's Download.aspx, through its markup): a procedure report with a filter, run through
+''' DrataVia.SeldaNia.Management, exported as CSV and TXT from the result the report module leaves in the session before it sends the
 ''' browser to the download page.
 ''' </summary>
 Public Class ReportExportTests

@@ -4,7 +4,7 @@ Imports Xunit
 Imports Enc = DrataVia.Library.Encryption
 
 ''' <summary>
-''' The dynamic reports' configuration (042 GeraRelatorio) through its markup, and the report module on a page, behind
+''' The dynamic reports' configuration (DrataVia.SeldaNia.UI's GeraRelatorio) through its markup, and the report module on a page, behind
 ''' the licence of its feature.
 ''' </summary>
 Public Class ReportScreensTests

@@ -3,7 +3,7 @@ Imports DrataVia.SeldaNia.Structs
 Imports Xunit
 
 ''' <summary>
-''' Dynamic reports (041) against the MariaDB database of db/ (connection alias "SelbeRa", which
+''' Dynamic reports (DrataVia.SeldaNia.Management) against the MariaDB database of db/ (connection alias "SelbeRa", which
 ''' falls back to "ConnectionString"). Each test works on a report of its own negative content id.
 ''' </summary>
 Public Class ReportTests

@@ -8,7 +8,7 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The lists the work area and the analytics open on, which their modules' code-behind (064 WFAreaTrabalho,
+    ''' The lists the work area and the analytics open on, which their modules' code-behind (DrataVia.WFWorkflow.UI's WFAreaTrabalho,
     ''' WFAnalytics) picks from the stored start list and the link's list and filter values: tried here at the
     ''' configuration and the services those screens call, their markup being another area's. The analytics'
     ''' steps, roles and users of a process. An old form's list filled from a SOAP service called with the source's
@@ -205,7 +205,7 @@ Namespace Workflow
                     End Try
                 End Sub)
             Try
-                ' a REST source as a mobile form (065 FormExecution.LoadDataSources) runs it, with a field's value
+                ' a REST source as a mobile form (SELVILOR.Alvitix.Engine's FormExecution.LoadDataSources) runs it, with a field's value
                 Dim source As New SELVILOR.Alvitix.Objects.RestDS With {.Title = "Cidades", .EndPointUrl = $"http://127.0.0.1:{port}/cities"}
                 Dim table = source.ExecuteDataSource(New List(Of SELVILOR.Alvitix.Objects.DataSource.Parameter) From {
                     New SELVILOR.Alvitix.Objects.DataSource.Parameter With {.Name = "country", .ExecValue = "PT"}})

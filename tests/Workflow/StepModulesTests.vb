@@ -7,7 +7,7 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The workflow's step modules (032 domain, 057 settings): deadlines kept per activity, the custom-code step
+    ''' The workflow's step modules (DrataVia.WFWorkflow.Modules.Domain, DrataVia.WFWorkflow.Modules.Objects' settings): deadlines kept per activity, the custom-code step
     ''' compiled and run with its test values, the e-mail step sending its message, and a page turned into a PDF.
     ''' </summary>
     Public Class StepModulesTests

@@ -14,7 +14,7 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The workflow Web API (051, routes of LorvavexAppLoader): modules, processes, starting an item,
+    ''' The workflow Web API (DrataVia.WFWorkflow.Services, routes of LorvavexAppLoader): modules, processes, starting an item,
     ''' the inbox and an item's details, through the controllers' actions.
     ''' </summary>
     Public Class WorkflowApiTests

@@ -11,7 +11,7 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' Jobs of the workflow engine through its Services facade (051): the inbox of a step's role, export of a
+    ''' Jobs of the workflow engine through its Services facade (DrataVia.WFWorkflow.Services): the inbox of a step's role, export of a
     ''' process to a .wex package and its import, archiving of finished items and the periodic task host,
     ''' markers on items, and SLA deadlines over working days and holidays.
     ''' </summary>
@@ -86,7 +86,7 @@ Namespace Workflow
             Return item
         End Function
 
-        ''' <summary>A deadline on the step as the deadline editor (064 PrazoConfig) saves it; returns it.</summary>
+        ''' <summary>A deadline on the step as the deadline editor (DrataVia.WFWorkflow.UI's PrazoConfig) saves it; returns it.</summary>
         Private Shared Function Deadline(stepInfo As EtapaProcesso, tipo As Constantes.TipoPrazo, valor As String, acao As Constantes.TipoAcao, Optional paramAcao As String = "") As WFO.Prazo
             Dim item As New WFO.Prazo With {.Etapa = stepInfo, .Nome = "Prazo " & Guid.NewGuid().ToString("N").Substring(0, 6), .PrioridadeId = -1,
                                             .Tipo = tipo, .Valor = valor, .Acao = acao, .ParamAcao = paramAcao, .Intervalo = ""}

@@ -11,7 +11,7 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The workflow engine through its Services facade (051): a process designed as nodes and links,
+    ''' The workflow engine through its Services facade (DrataVia.WFWorkflow.Services): a process designed as nodes and links,
     ''' read back, and an item started on it.
     ''' </summary>
     Public Class WorkflowEngineTests

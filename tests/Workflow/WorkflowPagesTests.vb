@@ -9,7 +9,7 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The workflow's pages that the process list and the designer open (064): a process exported as its package and
+    ''' The workflow's pages that the process list and the designer open (DrataVia.WFWorkflow.UI): a process exported as its package and
     ''' imported back, its documentation, the priorities' list, the filter node's dialog; and the mobile app's start
     ''' page on its master. Processes are drawn through the designer's services, as its script does, by a user of the
     ''' site's administrators, behind the licence of the administration's feature (the test's own call).

@@ -14,7 +14,7 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' More jobs of the workflow UI (064): a process exported and imported back through the import page, and
+    ''' More jobs of the workflow UI (DrataVia.WFWorkflow.UI): a process exported and imported back through the import page, and
     ''' restored from a restore point (made by its activation in the designer) through the restore page, as the
     ''' site serves them; the process map drawn as an image, and the marker map's settings control served from the services
     ''' assembly; a marker's values listed through the remoting service; a message posted on an item and listed in the social

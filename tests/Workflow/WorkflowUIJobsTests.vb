@@ -16,7 +16,7 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The jobs of the workflow UI (064 and the step modules of 043): a process designed through the designer's
+    ''' The jobs of the workflow UI (DrataVia.WFWorkflow.UI and the step modules of DrataVia): a process designed through the designer's
     ''' services, items started and worked through LorvavexControls.asmx or decided by e-mail, the work area, markers
     ''' and analytics on them, holidays and working days, SLA levels and priorities, export and import, and step modules
     ''' run.

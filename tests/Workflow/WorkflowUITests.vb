@@ -14,7 +14,7 @@ Imports WFO = DrataVia.WFWorkflow.Objects
 Namespace Workflow
 
     ''' <summary>
-    ''' The workflow UI (064) as the site serves it: a process drawn, saved and activated in the designer's page through
+    ''' The workflow UI (DrataVia.WFWorkflow.UI) as the site serves it: a process drawn, saved and activated in the designer's page through
     ''' the services its script calls; the process list of an area; the item popup's controls found by the lower-cased
     ''' paths the popup loads them by; the rules of the designer's services (LorvavexServicesController: a process is
     ''' locked for its editor, and changed only while that user holds the lock) and of StartItem.
