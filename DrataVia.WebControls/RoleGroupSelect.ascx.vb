@@ -40,7 +40,7 @@ Public Class RoleGroupSelect
             ' Nothing.
             myRoleGroupPicker.Items.Clear()
             If value.Contains("[") Then
-                Dim Name = value.Split("[")(0)
+                Dim Name = value.Split("[")(0).TrimEnd()
                 Dim Id = Encryption.DecNumber(value.Split("[")(1).Replace("]", String.Empty))
                 myRoleGroupPicker.Items.Add(New RadComboBoxItem With {
                         .Text = Name,
