@@ -39,7 +39,7 @@ Public Class UserSelect
             ' Nothing.
             myUserPicker.Items.Clear()
             If value.Contains("[") Then
-                Dim Name = value.Split("[")(0)
+                Dim Name = value.Split("[")(0).TrimEnd()
                 Dim Id = Encryption.DecNumber(value.Split("[")(1).Replace("]", String.Empty))
                 myUserPicker.Items.Add(New RadComboBoxItem With {
                         .Text = Name,
