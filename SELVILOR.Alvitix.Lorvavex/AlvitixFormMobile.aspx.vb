@@ -73,6 +73,7 @@ Public Class AlvitixFormMobile1
 
             If activity Is Nothing OrElse activity.Id < 1 Then
                 Me.CancelWindow()
+                Return
             End If
             'Atualiza nome da atividade e alias da atividade que será o template de nomeclatura do hyperlink de anexos
             activity.Nome = form.Title
