@@ -97,6 +97,7 @@ Partial Public Class AlvitixOfflineCancel1
 
             If AtividadeInfo Is Nothing OrElse AtividadeInfo.Id < 1 Then
                 Me.CancelWindow()
+                Exit Sub
             End If
 
             ' The step is renamed only after its setting has been saved.
