@@ -163,6 +163,20 @@ Public Class AlvitixOfflineForm
                 [OF].Title = $"{ExecParams.ItemInfo.ItemProcesso.Item.Nome} [{FormInfo.Title}]"
             End If
 
+            ' UsersList can contain dynamic fields, which are resolved against the current
+            ' item before user ids are extracted.
+            Dim AllUsers As String = Tools.TrataCamposDinamicos(ConfigInfo.UsersList, ExecParams.ItemInfo)
+
+            WriteTrace("PROCESSED USERS INFO  : " & ConfigInfo.UsersList & "/" & AllUsers)
+
+            Dim UsersArray As List(Of Integer) = Tools.GetAllUserIds(AllUsers)
+
+            ' This check runs before the offline form record is created, so this throw
+            ' ends in RetornoNegativo without leaving a record behind.
+            If UsersArray Is Nothing OrElse UsersArray.Count = 0 Then
+                Throw New Exception($"Cannot find users to execute the form {ConfigInfo.UsersList}[{ExecParams.ItemInfo.AtividadeId}]!")
+            End If
+
             ' Must run before building DefItem, because [OF].Id goes into the exec URL and
             ' DependencyId.
             Management.OfflineForm.Create([OF])
@@ -193,20 +207,6 @@ Public Class AlvitixOfflineForm
 
             ' Second write that stores the serialized DefItem on the record created above.
             Management.OfflineForm.Update([OF])
-
-            ' UsersList can contain dynamic fields, which are resolved against the current
-            ' item before user ids are extracted.
-            Dim AllUsers As String = Tools.TrataCamposDinamicos(ConfigInfo.UsersList, ExecParams.ItemInfo)
-
-            WriteTrace("PROCESSED USERS INFO  : " & ConfigInfo.UsersList & "/" & AllUsers)
-
-            Dim UsersArray As List(Of Integer) = Tools.GetAllUserIds(AllUsers)
-
-            ' By this point the offline form record already exists. This throw ends in
-            ' RetornoNegativo and does not remove that record.
-            If UsersArray Is Nothing OrElse UsersArray.Count = 0 Then
-                Throw New Exception($"Cannot find users to execute the form {ConfigInfo.UsersList}[{ExecParams.ItemInfo.AtividadeId}]!")
-            End If
 
             For i As Integer = 0 To UsersArray.Count - 1
                 ' A zero id is skipped, so it never gets an assignment.
