@@ -160,7 +160,7 @@ Public Class AlvitixOfflineForm1
 
             'recupera atividade
             Dim oAct As Atividade = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(Me.ItemId)
-            If oAct Is Nothing OrElse oAct.Id < 1 Then CancelWindow()
+            If oAct Is Nothing OrElse oAct.Id < 1 Then CancelWindow() : Exit Sub
             ' The step is renamed to the published form title, not to txtTitle.
             oAct.Nome = info.Title
             oAct.AliasAnexo = LorvavexForm.GetActivityAlias(info)
