@@ -37,7 +37,7 @@ Namespace Management
 
 			Dim filters As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("ItemWorkflowId", DMPAttributes.Interfaces.IListFilter.CompareType.equal, ItemWorkflowId, True))
 
-			If Not String.IsNullOrWhiteSpace(FormAlias) Then
+			If FormPkId > 0 Then
 				filters.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("FormPkId", DMPAttributes.Interfaces.IListFilter.CompareType.equal, FormPkId, True)))
 			End If
 
