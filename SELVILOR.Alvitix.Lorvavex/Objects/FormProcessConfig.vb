@@ -56,7 +56,7 @@ Public Class FormProcessConfig
     Public Overrides Function Equals(obj As Object) As Boolean
         ' Exact type match: a derived instance never equals this type even with the same
         ' ActivityId.
-        If obj.GetType IsNot GetType(FormProcessConfig) Then
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(FormProcessConfig) Then
             Return False
         End If
         If ActivityId = CType(obj, FormProcessConfig).ActivityId Then
