@@ -77,7 +77,7 @@ Public Class OfflineForm
 #Region " Equals and GetHashCode (uses ID)"
     Public Overrides Function Equals(obj As Object) As Boolean
         ' Exact type match: derived instances never compare equal to this type.
-        If obj.GetType IsNot GetType(OfflineForm) Then
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(OfflineForm) Then
             Return False
         End If
         If Id = CType(obj, OfflineForm).Id Then
