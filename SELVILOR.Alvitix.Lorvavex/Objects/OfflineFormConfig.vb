@@ -101,7 +101,7 @@ Public Class OfflineFormConfig
     Public Overrides Function Equals(obj As Object) As Boolean
         ' Exact type match: an instance of a derived type never equals one of this type, even with
         ' the same ActivityId.
-        If obj.GetType IsNot GetType(OfflineFormConfig) Then
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(OfflineFormConfig) Then
             Return False
         End If
         If ActivityId = CType(obj, OfflineFormConfig).ActivityId Then
