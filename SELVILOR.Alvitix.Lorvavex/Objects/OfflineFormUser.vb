@@ -21,7 +21,8 @@ Public Class OfflineFormUser
     Public Overrides Function Equals(obj As Object) As Boolean
         ' Equality uses Id alone, so rows with the same Id are equal whatever their OfflineFormId
         ' or UserId.
-        If Me.Id = CType(obj, OfflineFormUser).Id Then
+        Dim other As OfflineFormUser = TryCast(obj, OfflineFormUser)
+        If other IsNot Nothing AndAlso Me.Id = other.Id Then
             Return True
         Else
             Return False
