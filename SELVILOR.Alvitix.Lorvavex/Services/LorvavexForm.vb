@@ -24,7 +24,7 @@ Imports WFServices = DrataVia.WFWorkflow.Services
 
 Namespace Services
 ''' <summary>
-''' Module-level state, shared by every call in the process rather than held per request.
+''' Module-level state; the run flag below is held per thread rather than shared by every call.
 ''' </summary>
 Public Module LorvavexForm
     Private Class AlvitixFileUploadInfo
@@ -39,6 +39,7 @@ Public Module LorvavexForm
     ''' Reset before each offline workflow run and set only by ProcessamentoFinalizado, which
     ''' reports whether the run succeeded.
     ''' </summary>
+    <ThreadStatic>
     Private _execCompleteOK As Boolean
 
     Public Function GetActivityAlias(formInfo As SELVILOR.Alvitix.Objects.Form) As String
@@ -147,7 +148,7 @@ Public Module LorvavexForm
                         If ds.Tables.Count = 1 Then
                             'first column content
                             result.Add(source.DataSourceId, ds.Tables(0))
-                        Else
+                        ElseIf ds.Tables.Count > 1 Then
                             ' When the XML yields more than one table, the second one is used.
                             result.Add(source.DataSourceId, ds.Tables(1))
                         End If
@@ -373,9 +374,10 @@ Public Module LorvavexForm
                         Catch ex As JsonSerializationException
                             attachment_name = fileUploaded.ToString
                         Catch ex As Exception
+                            Throw
                         End Try
-                        ' Any other failure, a blank name or content, or an unreadable file leaves
-                        ' this Nothing, and the field is removed from the submitted data.
+                        ' A blank name or content, or an unreadable file leaves this Nothing, and
+                        ' the field is removed from the submitted data.
                         If attachment_name Is Nothing Then
                             DirectCast(execData("data"), JObject).Remove(field.Name)
                         Else
@@ -394,7 +396,7 @@ Public Module LorvavexForm
             ' character outside the class is dropped. For example,
             ' "data:image/png;base64,iVBOR..." yields "iVBOR...". The characters '.', '_' and '-'
             ' pass the pattern, but FromBase64String throws on them, and the caller's general
-            ' catch then drops the field.
+            ' catch then rethrows the error.
             Dim b64Regex As New System.Text.RegularExpressions.Regex("(?i)[a-z0-9/+._-]+={0,3}$")
             Dim content As System.Text.RegularExpressions.Match = b64Regex.Match(info.Content)
             If content.Success Then
