@@ -61,12 +61,17 @@ Public Module CreatedSessions
                 If _sessionInfo.ContainsKey(sessionID) Then
                     ' Flushed before Close so pending changes reach the database; with
                     ' FlushMode.Commit set they are otherwise written only at commit.
-                    _sessionInfo.Item(sessionID).Flush()
-                    _sessionInfo.Item(sessionID).Close()
-                    _sessionInfo.Item(sessionID).Dispose()
-
-                    ' Remove it from the collection
-                    _sessionInfo.Remove(sessionID)
+                    Try
+                        _sessionInfo.Item(sessionID).Flush()
+                    Finally
+                        Try
+                            _sessionInfo.Item(sessionID).Close()
+                            _sessionInfo.Item(sessionID).Dispose()
+                        Finally
+                            ' Remove it from the collection
+                            _sessionInfo.Remove(sessionID)
+                        End Try
+                    End Try
                 Else
                     ' Empty or whitespace ids are skipped without this warning.
                     Monitoring.Events.Raise(Monitoring.EventTypes.Warning, _
