@@ -11,6 +11,7 @@ Imports System.Collections
 Public Class DataMapping
 
     Private Shared _ORMProxy As ORMProxy
+    Private Shared ReadOnly _InitLock As New Object()
 
     ''' <summary>
     ''' Builds the one shared proxy on first use, and every public member calls this first.
@@ -18,11 +19,13 @@ Public Class DataMapping
     ''' that configuration. Once set, the proxy lasts for the life of the AppDomain.
     ''' </summary>
     Private Shared Sub Initialize()
-        If _ORMProxy Is Nothing Then
-            Dim cfg As New DrataVia.Remoting.Config("DrataVia/Remoting")
-            cfg.ConfigRemotingClient(GetType(ORMProxy)) '<-- if DAL was centralized remove this line
-            _ORMProxy = New ORMProxy()
-        End If
+        SyncLock _InitLock
+            If _ORMProxy Is Nothing Then
+                Dim cfg As New DrataVia.Remoting.Config("DrataVia/Remoting")
+                cfg.ConfigRemotingClient(GetType(ORMProxy)) '<-- if DAL was centralized remove this line
+                _ORMProxy = New ORMProxy()
+            End If
+        End SyncLock
     End Sub
 
     <Obsolete("This method is deprecated, use DrataVia.DataMapper instead.")>
@@ -156,7 +159,7 @@ Public Class DataMapping
         Initialize()
         WriteLog("ORM DeleteItembyKey Start" & PersistentClass.FullName)
         _ORMProxy.DeleteItem(PersistentClass, PrimaryKeyValue, SessionId)
-        WriteLog("ORM DeleteItembyKey Start " & PersistentClass.FullName)
+        WriteLog("ORM DeleteItembyKey End " & PersistentClass.FullName)
     End Sub
 
     <Obsolete("This method is deprecated, use DrataVia.DataMapper instead.")>
