@@ -37,17 +37,21 @@ Public Class HibernateAdapter
     Private Shared _LoadedFactories As New Dictionary(Of String, ISessionFactory)
 
     Public Shared Sub AddConnStringMapping(ByVal ClassName As String, ByVal ConnectionStringAlias As String)
-        If _ConnStringDynMappings.ContainsKey(ClassName) Then
-            _ConnStringDynMappings(ClassName) = ConnectionStringAlias
-        Else
-            _ConnStringDynMappings.Add(ClassName, ConnectionStringAlias)
-        End If
+        SyncLock _WorkClasses
+            If _ConnStringDynMappings.ContainsKey(ClassName) Then
+                _ConnStringDynMappings(ClassName) = ConnectionStringAlias
+            Else
+                _ConnStringDynMappings.Add(ClassName, ConnectionStringAlias)
+            End If
+        End SyncLock
     End Sub
 
     Public Shared Sub RemoveConnStringMapping(ByVal ClassName As String)
-        If _ConnStringDynMappings.ContainsKey(ClassName) Then
-            _ConnStringDynMappings.Remove(ClassName)
-        End If
+        SyncLock _WorkClasses
+            If _ConnStringDynMappings.ContainsKey(ClassName) Then
+                _ConnStringDynMappings.Remove(ClassName)
+            End If
+        End SyncLock
 
     End Sub
 
@@ -90,7 +94,7 @@ Public Class HibernateAdapter
 
             it = Attribute.GetCustomAttribute(PersistentClass, GetType(DrataVia.Data.DAOAttributes.DAOClass))
             If it Is Nothing Then
-                Events.Raise(EventTypes.ERROR, "CreateSessionFactory", "Class Attributes not found for persistent Object " & PersistentClass.GetType.FullName, EventCodes.FAILED_DB_CONNECTION, PersistentClass)
+                Events.Raise(EventTypes.ERROR, "CreateSessionFactory", "Class Attributes not found for persistent Object " & PersistentClass.FullName, EventCodes.FAILED_DB_CONNECTION, PersistentClass)
                 Return
             End If
 
@@ -124,6 +128,7 @@ Public Class HibernateAdapter
                 ' False means the mapping goes into the cached configuration, but no factory is
                 ' built or registered yet.
                 CreateNewSessionFactory(PersistentClass, False)
+                If Not _HibernateConfigurations.ContainsKey(ConnectionStringAlias) Then Return
             End If
             Trace.Write("Ended CreateSessionFactory factory for class " & PersistentClasses.Item(index).ToString)
         Next
@@ -282,6 +287,7 @@ Public Class HibernateAdapter
 
         ' CreateConfiguration returns Nothing for an undetected or unsupported provider type.
         Dim config As Cfg.Configuration = CreateConfiguration(ConnectionStringAlias)
+        If config Is Nothing Then Return Nothing
         AddClasstoConfig(HibernateSessionFactory, config, PersistentClass, BuildSessionFactory)
 
         ' Dictionary.Add throws if the alias already has a factory. Callers reach this only when
