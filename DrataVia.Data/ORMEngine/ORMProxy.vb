@@ -74,7 +74,7 @@ Public Class ORMProxy
         Try
             Session = CreatedSessions.Add(GetSession(PersistentClass))
         Catch exADO As NHibernate.ADOException
-            LogError(String.Format("CreateSession ({0})", PersistentClass.GetType().ToString()), exADO)
+            LogError(String.Format("CreateSession ({0})", PersistentClass.ToString()), exADO)
             Session = ""
         Catch ex As Exception
             Events.Raise(EventTypes.ApplicationError, "CreateSession (" & PersistentClass.GetType().ToString() & ")", ex.Message, EventCodes.ApplicationError, ex)
@@ -190,8 +190,10 @@ Public Class ORMProxy
     ''' Nothing when no row has the key.
     ''' </summary>
     Private Sub GetItemRetry(ByRef PersistentObject As Object, ByVal PrimaryKey As Object, ByVal SessionId As String, ByVal FullLoad As Boolean, ByVal KeepBaseTypes As Boolean, ByVal retryCounter As Integer)
+        Dim HibernateSession As NHibernate.ISession = Nothing
+
         Try
-            Dim HibernateSession As NHibernate.ISession = GetSession(PersistentObject.GetType(), SessionId)
+            HibernateSession = GetSession(PersistentObject.GetType(), SessionId)
             Dim BaseObject As Object = Nothing
 
             ' The blank instance must be created before Get, because after Get the reference may
@@ -211,11 +213,6 @@ Public Class ORMProxy
                     PersistentObject = BaseObject
                 End If
             End If
-
-            If SessionId.Trim = "" Then
-                HibernateSession.Close()
-                HibernateSession.Dispose()
-            End If
         Catch exAdo As NHibernate.ADOException
             If exAdo.ToString().ToLower().IndexOf("deadlock") <> -1 And retryCounter < 20 Then
                 System.Threading.Thread.Sleep(retryCounter * 300)
@@ -232,6 +229,11 @@ Public Class ORMProxy
             If _ThrowExceptions Then
                 Throw
             End If
+        Finally
+            If Not HibernateSession Is Nothing AndAlso SessionId.Trim = "" Then
+                HibernateSession.Close()
+                HibernateSession.Dispose()
+            End If
         End Try
     End Sub
 
@@ -240,8 +242,10 @@ Public Class ORMProxy
     End Sub
 
     Private Sub DeleteItemRetry(ByVal PersistentObject As Object, ByVal SessionId As String, ByVal retryCounter As Integer)
+        Dim HibernateSession As NHibernate.ISession = Nothing
+
         Try
-            Dim HibernateSession As NHibernate.ISession = GetSession(PersistentObject.GetType(), SessionId)
+            HibernateSession = GetSession(PersistentObject.GetType(), SessionId)
 
             HibernateSession.Delete(PersistentObject)
 
@@ -249,8 +253,6 @@ Public Class ORMProxy
             ' On a caller-owned session the delete waits for the flush or commit.
             If SessionId.Trim = "" Then
                 HibernateSession.Flush()
-                HibernateSession.Close()
-                HibernateSession.Dispose()
             End If
         Catch exADO As NHibernate.ADOException
             If exADO.ToString().ToLower().IndexOf("deadlock") <> -1 And retryCounter < 20 Then
@@ -269,6 +271,11 @@ Public Class ORMProxy
 
             If _ThrowExceptions Then
                 Throw ex
+            End If
+        Finally
+            If Not HibernateSession Is Nothing AndAlso SessionId.Trim = "" Then
+                HibernateSession.Close()
+                HibernateSession.Dispose()
             End If
         End Try
 
@@ -309,7 +316,7 @@ Public Class ORMProxy
                 System.Threading.Thread.Sleep(retryCounter * 300)
                 DeleteItemRetry(PersistentClass, PrimaryKeyValue, SessionId, retryCounter + 1)
             Else
-                LogError(String.Format("DeleteItem ({0})", PersistentClass.GetType().ToString()), exAdo)
+                LogError(String.Format("DeleteItem ({0})", PersistentClass.ToString()), exAdo)
 
                 If _ThrowExceptions Then
                     Throw
@@ -361,8 +368,10 @@ Public Class ORMProxy
     End Sub
 
     Private Sub UpdateItemRetry(ByRef PersistentObject As Object, ByVal SessionId As String, ByVal retryCounter As Integer)
+        Dim HibernateSession As NHibernate.ISession = Nothing
+
         Try
-            Dim HibernateSession As NHibernate.ISession = GetSession(PersistentObject.GetType(), SessionId)
+            HibernateSession = GetSession(PersistentObject.GetType(), SessionId)
 
             HibernateSession.Update(PersistentObject)
 
@@ -370,8 +379,6 @@ Public Class ORMProxy
             ' is written before the session closes.
             If SessionId.Trim = "" Then
                 HibernateSession.Flush()
-                HibernateSession.Close()
-                HibernateSession.Dispose()
             End If
         Catch exADO As NHibernate.ADOException
             If exADO.ToString().ToLower().IndexOf("deadlock") <> -1 And retryCounter < 20 Then
@@ -388,6 +395,11 @@ Public Class ORMProxy
             Events.Raise(EventTypes.ApplicationError, "UpdateItem (" & PersistentObject.GetType().ToString() & ")", ex.Message, EventCodes.ApplicationError, ex)
             If _ThrowExceptions Then
                 Throw ex
+            End If
+        Finally
+            If Not HibernateSession Is Nothing AndAlso SessionId.Trim = "" Then
+                HibernateSession.Close()
+                HibernateSession.Dispose()
             End If
         End Try
 
@@ -539,8 +551,9 @@ Public Class ORMProxy
     ''' property.
     ''' </summary>
     Public Sub FindItemRetry(ByRef PersistentObject As Object, ByVal Properties As Generic.Dictionary(Of String, String), ByVal SessionId As String, ByVal FullLoad As Boolean, ByVal KeepBaseTypes As Boolean, ByVal retryCounter As Integer)
+        Dim GeneratedSession As String = SessionId
+
         Try
-            Dim GeneratedSession As String = SessionId
 
             If SessionId.Trim = "" Then
                 GeneratedSession = CreateSession(PersistentObject.GetType())
@@ -555,7 +568,7 @@ Public Class ORMProxy
 
             Dim objList As IList = ListItems(PersistentObject.GetType(), GeneratedSession, False, Nothing, FilterList, Nothing, 1, 0)
 
-            If objList.Count = 0 Then
+            If objList Is Nothing OrElse objList.Count = 0 Then
                 If SessionId.Trim = "" Then
                     DestroySession(GeneratedSession)
                 End If
@@ -579,6 +592,10 @@ Public Class ORMProxy
                 DestroySession(GeneratedSession)
             End If
         Catch DbEx As NHibernate.ADOException
+            If SessionId.Trim = "" Then
+                DestroySession(GeneratedSession)
+            End If
+
             If DbEx.ToString().ToLower().IndexOf("deadlock") <> -1 And retryCounter < 20 Then
                 System.Threading.Thread.Sleep(retryCounter * 300)
                 FindItemRetry(PersistentObject, Properties, SessionId, FullLoad, KeepBaseTypes, retryCounter + 1)
@@ -591,6 +608,10 @@ Public Class ORMProxy
             End If
 
         Catch ex As Exception
+            If SessionId.Trim = "" Then
+                DestroySession(GeneratedSession)
+            End If
+
             Events.Raise(EventTypes.ApplicationError, "FindItem (" & PersistentObject.GetType().ToString() & ")", ex.Message, EventCodes.ApplicationError, ex)
             If _ThrowExceptions Then
                 Throw ex
@@ -610,8 +631,10 @@ Public Class ORMProxy
     ''' Caching only takes effect if the NHibernate query cache is enabled for the factory.
     ''' </summary>
     Private Function ListAllItems(ByVal PersistentClass As Type, ByVal SessionId As String, ByVal CacheResults As Boolean, ByVal SortProperty As ISortCriteria, ByVal MaximumRows As Integer, ByVal StartRowIndex As Integer, ByVal retryCounter As Integer) As System.Collections.IList
+        Dim HibernateSession As NHibernate.ISession = Nothing
+
         Try
-            Dim HibernateSession As NHibernate.ISession = GetSession(PersistentClass, SessionId)
+            HibernateSession = GetSession(PersistentClass, SessionId)
             Dim ListCriteria As ICriteria = HibernateSession.CreateCriteria(PersistentClass)
             Dim resultList As IList
 
@@ -631,18 +654,13 @@ Public Class ORMProxy
 
             resultList = ListCriteria.List()
 
-            If SessionId.Trim = "" Then
-                HibernateSession.Close()
-                HibernateSession.Dispose()
-            End If
-
             Return resultList
         Catch exAdo As NHibernate.ADOException
             If exAdo.ToString().ToLower().IndexOf("deadlock") <> -1 And retryCounter < 20 Then
                 System.Threading.Thread.Sleep(retryCounter * 300)
                 Return ListAllItems(PersistentClass, SessionId, CacheResults, SortProperty, MaximumRows, StartRowIndex, retryCounter + 1)
             Else
-                LogError(String.Format("ListAllItems ({0})", PersistentClass.GetType().ToString()), exAdo)
+                LogError(String.Format("ListAllItems ({0})", PersistentClass.ToString()), exAdo)
 
                 If _ThrowExceptions Then
                     Throw exAdo
@@ -658,6 +676,11 @@ Public Class ORMProxy
             Else
                 Return Nothing
             End If
+        Finally
+            If Not HibernateSession Is Nothing AndAlso SessionId.Trim = "" Then
+                HibernateSession.Close()
+                HibernateSession.Dispose()
+            End If
         End Try
     End Function
 
@@ -671,8 +694,10 @@ Public Class ORMProxy
     End Function
 
     Private Function ListItems(ByVal PersistentClass As Type, ByVal SessionId As String, ByVal CacheResults As Boolean, ByVal SortFields As Generic.List(Of ISortCriteria), ByVal ListFilters As Generic.List(Of IFilter), ByVal SubFilters As Generic.List(Of ISubFilter), ByVal MaximumRows As Integer, ByVal StartRowIndex As Integer, ByVal retryCounter As Integer) As IList
+        Dim HibernateSession As NHibernate.ISession = Nothing
+
         Try
-            Dim HibernateSession As NHibernate.ISession = GetSession(PersistentClass, SessionId)
+            HibernateSession = GetSession(PersistentClass, SessionId)
             Dim ListCriteria As ICriteria = HibernateSession.CreateCriteria(PersistentClass)
             Dim resultList As IList
 
@@ -726,18 +751,13 @@ Public Class ORMProxy
 
             resultList = ListCriteria.List()
 
-            If SessionId.Trim = "" Then
-                HibernateSession.Close()
-                HibernateSession.Dispose()
-            End If
-
             Return resultList
         Catch exAdo As NHibernate.ADOException
             If exAdo.ToString().ToLower().IndexOf("deadlock") <> -1 And retryCounter < 20 Then
                 System.Threading.Thread.Sleep(retryCounter * 300)
                 Return ListItems(PersistentClass, SessionId, CacheResults, SortFields, ListFilters, SubFilters, MaximumRows, StartRowIndex, retryCounter + 1)
             Else
-                LogError(String.Format("ListItems ({0})", PersistentClass.GetType().ToString()), exAdo)
+                LogError(String.Format("ListItems ({0})", PersistentClass.ToString()), exAdo)
 
                 If _ThrowExceptions Then
                     Throw exAdo
@@ -752,6 +772,11 @@ Public Class ORMProxy
                 Throw ex
             Else
                 Return Nothing
+            End If
+        Finally
+            If Not HibernateSession Is Nothing AndAlso SessionId.Trim = "" Then
+                HibernateSession.Close()
+                HibernateSession.Dispose()
             End If
         End Try
 
