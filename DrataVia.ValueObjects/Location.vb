@@ -28,11 +28,11 @@ Public Class Location
 
     ''' <summary>
     ''' Equality is by Id alone, so two unsaved records that both have Id 0 compare equal.
-    ''' Nothing or a non-Location argument throws instead of returning False.
+    ''' Nothing or a non-Location argument returns False.
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        Dim l As Location = CType(obj, Location)
-        If l.Id = intId Then
+        Dim l As Location = TryCast(obj, Location)
+        If l IsNot Nothing AndAlso l.Id = intId Then
             Return True
         Else
             Return False
