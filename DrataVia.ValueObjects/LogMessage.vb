@@ -22,12 +22,11 @@ Public Class LogMessage
 
 
     ''' <summary>
-    ''' Equality is by Id alone; Nothing or a non-LogMessage argument throws rather than
-    ''' returning False.
+    ''' Equality is by Id alone; Nothing or a non-LogMessage argument returns False.
     ''' </summary>
     Public Overrides Function Equals(ByVal Obj As Object) As Boolean
-        Dim l As LogMessage = CType(Obj, LogMessage)
-        If l.Id = intId Then
+        Dim l As LogMessage = TryCast(Obj, LogMessage)
+        If l IsNot Nothing AndAlso l.Id = intId Then
             Return True
         Else
             Return False
