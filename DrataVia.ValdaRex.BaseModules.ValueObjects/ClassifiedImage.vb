@@ -25,13 +25,14 @@ Public Class ClassifiedImage
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         ' Two images are equal when their Ids match or when their image names match ignoring
         ' case. So two entries with different Ids but the same file name count as one.
-        If Me.Id = CType(obj, ClassifiedImage).Id OrElse Me.Image.ToLower = CType(obj, ClassifiedImage).Image.ToLower Then
+        If Me.Id = CType(obj, ClassifiedImage).Id OrElse (Me.Image IsNot Nothing AndAlso CType(obj, ClassifiedImage).Image IsNot Nothing AndAlso Me.Image.ToLower = CType(obj, ClassifiedImage).Image.ToLower) Then
             Return True
         Else
             Return False
         End If
     End Function
     Public Overrides Function GetHashCode() As Integer
-        Return Me.Id
+        ' Equality may hold by Id or by image name, so only a shared value stays consistent with Equals.
+        Return 0
     End Function
 End Class
