@@ -57,7 +57,9 @@ Public Class Classifieds
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         ' Compares Id only, with no exact-type check first, unlike Divider and Events.
-        Return (Me.Id = CType(obj, Classifieds).Id)
+        Dim other As Classifieds = TryCast(obj, Classifieds)
+        If other Is Nothing Then Return False
+        Return (Me.Id = other.Id)
     End Function
     Public Overrides Function GetHashCode() As Integer
         Return Me.Id
