@@ -36,9 +36,9 @@ Partial Public Class AlvitixMobile
             Response.Redirect(AppSettings.Paths.Root & "AccessDenied.htm")
             Exit Sub
         End If
+        'Check Permission On a Admin Item 
+        DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Alvitix/AlvitixMobile.aspx")
         If Not IsPostBack Then
-            'Check Permission On a Admin Item 
-            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Alvitix/AlvitixMobile.aspx")
             LoadGlobalization()
             InitScripts()
         End If
@@ -168,12 +168,13 @@ Partial Public Class AlvitixMobile
                     LabelPublisher.Text = "N/A"
                 End If
                 'Double Click
-                If CheckUserEdit(processoInfo, userinfo) Then
+                Dim editorinfo As IUserInfo = UserInfoManager.GetUser(processoInfo.EditorId)
+                If CheckUserEdit(processoInfo, editorinfo) Then
                     e.Item.Attributes.Add("onDblClick", "return OpenFormEditor();")
                 Else
-                    ' CheckUserEdit returns False only when userinfo is not Nothing, so FullName
+                    ' CheckUserEdit returns False only when editorinfo is not Nothing, so FullName
                     ' can be read here.
-                    Dim NotAllowedScript As String = String.Format(MngGlossary.GetText("userediting"), processoInfo.Title, userinfo.FullName)
+                    Dim NotAllowedScript As String = String.Format(MngGlossary.GetText("userediting"), processoInfo.Title, editorinfo.FullName)
                     ' The title and name are encoded because a quote in either would end the alert
                     ' string literal.
                     e.Item.Attributes.Add("onDblClick", String.Format("alert('{0}');", System.Web.HttpUtility.JavaScriptStringEncode(NotAllowedScript)))
@@ -258,5 +259,6 @@ Partial Public Class AlvitixMobile
         'Generate Package
         Dim PackagePath As String = SELVILOR.Alvitix.Services.Management.FormInfo.GetFormsExportPackage(itemId)
         ScriptManager.RegisterStartupScript(updateform, updateform.GetType(), "OPENDOWNLOAD", String.Format("openDownloadForm('{0}');", PackagePath), True)
+        PostBackHidden.Value = String.Empty
     End Sub
 End Class
