@@ -128,7 +128,7 @@ Partial Class AlvitixSettings
     End Sub
 
     Protected Sub btnok_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnok.Click
-        If Not String.IsNullOrWhiteSpace(txtapelido.Text) Then
+        If Page.IsValid AndAlso Not String.IsNullOrWhiteSpace(txtapelido.Text) Then
             Dim frm As Objects.Form = Management.Form.GetInfo(FormId)
             If frm Is Nothing Then frm = New Objects.Form
             With frm
