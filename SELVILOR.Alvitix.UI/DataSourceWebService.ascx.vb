@@ -134,6 +134,9 @@ Partial Public Class DataSourceWebService
                     Next
                 End If
                 ws.Parameters = lstParams
+            ElseIf wsMethodParameters IsNot Nothing Then
+                ' Nothing means the method's parameters could not be read; the saved ones are kept.
+                ws.Parameters = Nothing
             End If
             DataSourceInfo = ws
             ConfigForm.LoadParams(lstParams)
