@@ -18,7 +18,8 @@ Public Class XMLTools
             objNode = ""
             ' The declaration's name is "xml" and it has no children, so without this skip
             ' "xml" would be listed as a path.
-            If node.NodeType <> Xml.XmlNodeType.XmlDeclaration Then
+            ' Comments are skipped as well, since they are not part of any element path.
+            If node.NodeType <> Xml.XmlNodeType.XmlDeclaration AndAlso node.NodeType <> Xml.XmlNodeType.Comment Then
                 ' A node with no children is a leaf; for text and CDATA nodes MakeXPath leaves
                 ' out their own name, so "<a><b>x</b></a>" yields "a/b".
                 If node.ChildNodes.Count < 1 Then
