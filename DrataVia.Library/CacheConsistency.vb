@@ -82,7 +82,10 @@ Module CacheConsistency
             requestURI = New Uri(serverName)
             Dim request = WebRequest.Create(requestURI)
             request.Timeout = 1000
-            Dim stream = request.GetResponse().GetResponseStream()
+            Using response = request.GetResponse()
+                Using stream = response.GetResponseStream()
+                End Using
+            End Using
 
         Catch ex As Exception
 
