@@ -7,7 +7,7 @@ Imports System.ComponentModel
 Public Class CacheRemoteEngine
   Implements ICache
 
-  Private syncObj As New Object
+  Private Shared syncObj As New Object
   ''' <summary>
   ''' Both engines are shared by all instances. Replacing myRemoteEngine affects every instance.
   ''' </summary>
@@ -57,9 +57,9 @@ Public Class CacheRemoteEngine
   End Sub
 
   Public Sub RemoveFromCache(cacheKey As String) Implements ICache.RemoveFromCache
-    ' If the remote call throws, the local remove never runs.
-    RemoteEngine.RemoveFromCache(cacheKey)
+    ' The local remove runs first, so a remote failure leaves no local copy behind.
     LocalEngine.RemoveFromCache(cacheKey)
+    RemoteEngine.RemoveFromCache(cacheKey)
   End Sub
 
   Public Sub ClearAllCache(keyPattern As String) Implements ICache.ClearAllCache
