@@ -90,11 +90,13 @@ Public Class Context
 
     Else
 
-      If ContextsDictionary.ContainsKey(ContextProperty) Then
-        ContextsDictionary(ContextProperty) = ContextValue
-      Else
-        ContextsDictionary.Add(ContextProperty, ContextValue)
-      End If
+      SyncLock ContextsDictionary
+        If ContextsDictionary.ContainsKey(ContextProperty) Then
+          ContextsDictionary(ContextProperty) = ContextValue
+        Else
+          ContextsDictionary.Add(ContextProperty, ContextValue)
+        End If
+      End SyncLock
 
     End If
 
@@ -106,9 +108,10 @@ Public Class Context
     ' request are not visible here.
     If Web.HttpContext.Current IsNot Nothing Then
       Return Web.HttpContext.Current.Items(ContextProperty)
-    ElseIf ContextsDictionary.ContainsKey(ContextProperty) Then
-      Return ContextsDictionary(ContextProperty)
     Else
+      SyncLock ContextsDictionary
+        If ContextsDictionary.ContainsKey(ContextProperty) Then Return ContextsDictionary(ContextProperty)
+      End SyncLock
       Return Nothing
     End If
 
