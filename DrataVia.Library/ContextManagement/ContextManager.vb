@@ -18,6 +18,7 @@ Public Module ContextManager
   Public Sub SaveToContext(ByVal name As String, ByVal value As Object)
     name = ClearName(name)
     If Not TrySaveToContext(name, value) Then
+      SyncLock ThreadDictionaries
       Dim threadDictionary As New Dictionary(Of String, Object)
       If ThreadDictionaries.ContainsKey(Environment.CurrentManagedThreadId) Then
         threadDictionary = ThreadDictionaries.Item(Environment.CurrentManagedThreadId)
@@ -32,6 +33,7 @@ Public Module ContextManager
       Else
         ThreadDictionaries.Add(Environment.CurrentManagedThreadId, threadDictionary)
       End If
+      End SyncLock
     End If
   End Sub
   Public Function GetFromContext(ByVal name As String) As Object
@@ -42,6 +44,7 @@ Public Module ContextManager
     If coi IsNot Nothing Then
       Return coi
     Else
+      SyncLock ThreadDictionaries
       Dim threadDictionary As Dictionary(Of String, Object) = Nothing
       If ThreadDictionaries.ContainsKey(Environment.CurrentManagedThreadId) Then
         threadDictionary = ThreadDictionaries.Item(Environment.CurrentManagedThreadId)
@@ -50,6 +53,7 @@ Public Module ContextManager
         End If
       End If
       Return Nothing
+      End SyncLock
     End If
   End Function
   Private Function ClearName(ByVal name As String) As String
