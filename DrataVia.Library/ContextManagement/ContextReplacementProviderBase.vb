@@ -36,8 +36,8 @@ Namespace ContextManagement
             Dim other = TryCast(obj, ContextVariable)
             If other IsNot Nothing Then
                 ' Equality depends only on Path, compared case-insensitively. A Nothing Path on
-                ' the other object is treated as an empty string.
-                Return If(other.Path, String.Empty).Equals(Path, StringComparison.OrdinalIgnoreCase)
+                ' either object is treated as an empty string.
+                Return String.Equals(If(other.Path, String.Empty), If(Path, String.Empty), StringComparison.OrdinalIgnoreCase)
             End If
             Return False
         End Function
@@ -45,7 +45,7 @@ Namespace ContextManagement
         Public Overloads Overrides Function GetHashCode() As Integer
             ' This uses the same case-insensitive comparer as Equals, so variables that compare
             ' equal also hash alike in sets and dictionaries.
-            Return StringComparer.OrdinalIgnoreCase.GetHashCode(Path)
+            Return StringComparer.OrdinalIgnoreCase.GetHashCode(If(Path, String.Empty))
         End Function
     End Class
 End Namespace
