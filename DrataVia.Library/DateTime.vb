@@ -62,8 +62,8 @@ Public Class DateTime
     Public Shared Function isDateReg(ByVal dateString As String, ByVal dateFormat As String) As Boolean
         Dim d As Short, m As Short, a As Short
         If String.IsNullOrWhiteSpace(dateString) Then Return False
-        ' Only "/" counts as a separator here. Dashes and dots are accepted only after
-        ' validation, in cDateReg.
+        ' Dashes and dots count as separators, the same as "/", as in cDateReg.
+        dateString = dateString.Replace("-", "/").Replace(".", "/")
         If dateString.LastIndexOf("/") = -1 Then Return False
 
         Try
@@ -98,14 +98,15 @@ Public Class DateTime
 
     ''' <summary>
     ''' The parameter order is month, day, year. Years before 1754 are rejected, and a month
-    ''' outside 1 to 12 falls through and returns False. Any year divisible by 4 is treated as a
-    ''' leap year.
+    ''' outside 1 to 12 falls through and returns False. A day below 1 returns False, and leap
+    ''' years follow the Gregorian calendar rules.
     ''' </summary>
     Private Shared Function CheckMonth(ByVal mes As Short, ByVal dia As Short, ByVal ano As Short) As Boolean
         Select Case ano
             Case Is < 1754
                 Return False
         End Select
+        If dia < 1 Then Return False
 
         Select Case mes
             Case 1, 3, 5, 7, 8, 10, 12
@@ -113,7 +114,7 @@ Public Class DateTime
             Case 4, 6, 9, 11
                 If dia < 31 Then Return True Else Return False
             Case 2
-                If ano Mod 4 = 0 Then 'SE TRATAR-SE DE CONTAR FEV E O ANO FOR BISEXTO PODE SER NORMAL
+                If Date.IsLeapYear(ano) Then 'SE TRATAR-SE DE CONTAR FEV E O ANO FOR BISEXTO PODE SER NORMAL
                     If dia < 30 Then Return True Else Return False
                 Else                  'MES DE FEVEREIRO SEM DIA BISEXTO ANTES DO 29 DIAS
                     If dia < 29 Then Return True Else Return False
