@@ -30,6 +30,10 @@ Public Class Email
                 myMail.ReplyToList.Add(New MailAddress(ReplyToAddr.Trim))
             End If
 
+            If AttachImages Then
+                Email.AttachImages(myMail)
+            End If
+
             Return SendEmail(myMail)
 
         Catch ex As Exception
@@ -72,7 +76,7 @@ Public Class Email
             index = body.ToLower().IndexOf("<img", index)
             index = body.ToLower().IndexOf("src=", index) + 5
             Dim filePath = body.Substring(index, body.IndexOf("""", index) - index)
-            If (Not filePath.StartsWith("cid", StringComparison.InvariantCultureIgnoreCase)) Then
+            If (Not filePath.StartsWith("cid", StringComparison.InvariantCultureIgnoreCase) AndAlso Not filePath.StartsWith("http", StringComparison.InvariantCultureIgnoreCase)) Then
                 Dim attach As Attachment = Nothing
                 If (filePath.StartsWith("data", StringComparison.InvariantCultureIgnoreCase)) Then
                     Dim matchInfo = System.Text.RegularExpressions.Regex.Match(filePath, "data:(?<ct>\s*\w+/\w+\s*);(?<base>\s*\w+\s*),(?<img>\s*[\w\W]*\s*)")
@@ -153,8 +157,9 @@ Public Class Email
     End Sub
 
     Private Shared Function SendMailSMTP(ByVal message As MailMessage) As Boolean
+        Dim SmtpMail As System.Net.Mail.SmtpClient = Nothing
         Try
-            Dim SmtpMail As System.Net.Mail.SmtpClient = New SmtpClient
+            SmtpMail = New SmtpClient
 
             'encrypted format: host:{0};uid:{1};pwd:{2}
             If Not String.IsNullOrWhiteSpace(Settings.GetSetting("Lorvavex.EncriptedMailSetting", "")) Then
@@ -175,6 +180,7 @@ Public Class Email
                    AndAlso Not String.IsNullOrWhiteSpace(mailPwd)
                    ) Then
 
+                    SmtpMail.Dispose()
                     SmtpMail = New SmtpClient(mailHost)
                     If mailuser.Contains("\") Then
                         Dim domain = mailuser.Split("\"c)(0)
@@ -192,6 +198,8 @@ Public Class Email
         Catch ex As Exception
             Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Errors, "Send Email", ex.ToString(), DrataVia.Monitoring.EventCodes.DefaultFrameworkCategory, Nothing)
             Return False
+        Finally
+            If SmtpMail IsNot Nothing Then SmtpMail.Dispose()
         End Try
     End Function
 End Class
