@@ -46,7 +46,7 @@ Public Class Folders
 
     End Function
     Public Shared Function Create(ByVal FolderName As String, Optional ByVal ErrInfo As String = Nothing) As Boolean
-        Dim _UserCtx As String
+        Dim _UserCtx As String = String.Empty
         Try
             ' An empty id means no impersonation took place. Only a non-empty id is passed to
             ' EndImpersonation below.
@@ -59,14 +59,14 @@ Public Class Folders
                 System.IO.Directory.CreateDirectory(FolderName)
 
             End If
-            If Not String.IsNullOrWhiteSpace(_UserCtx) Then Impersonation.EndImpersonation(_UserCtx)
-
             'Folder created successfully
             ErrInfo = String.Empty
         Catch ex As Exception
             ErrInfo = ex.Message
             Return False
 
+        Finally
+            If Not String.IsNullOrWhiteSpace(_UserCtx) Then Impersonation.EndImpersonation(_UserCtx)
         End Try
         Return True
 
@@ -76,7 +76,7 @@ Public Class Folders
 
     End Function
     Public Shared Function Delete(ByVal FolderName As String, Optional ByVal ErrInfo As String = Nothing) As Boolean
-        Dim _UserCtx As String
+        Dim _UserCtx As String = String.Empty
         Try
             _UserCtx = Impersonation.StartImpersonation(Settings.GetSetting(Of String)("WFFramework.Security.Credentials", String.Empty))
 
@@ -88,20 +88,20 @@ Public Class Folders
 
             End If
 
-            If Not String.IsNullOrWhiteSpace(_UserCtx) Then Impersonation.EndImpersonation(_UserCtx)
-
             'Folder deleted successfully
             ErrInfo = String.Empty
         Catch ex As Exception
             ErrInfo = ex.Message
             Return False
 
+        Finally
+            If Not String.IsNullOrWhiteSpace(_UserCtx) Then Impersonation.EndImpersonation(_UserCtx)
         End Try
         Return True
 
     End Function
     Public Shared Function Move(ByVal OriginPath As String, ByVal DestinationPath As String, Optional ByVal ErrInfo As String = Nothing) As Boolean
-        Dim _UserCtx As String
+        Dim _UserCtx As String = String.Empty
         Try
             _UserCtx = Impersonation.StartImpersonation(Settings.GetSetting(Of String)("WFFramework.Security.Credentials", String.Empty))
 
@@ -112,26 +112,24 @@ Public Class Folders
 
             End If
 
-            If Not String.IsNullOrWhiteSpace(_UserCtx) Then Impersonation.EndImpersonation(_UserCtx)
-
             'Folder moved successfully
             ErrInfo = String.Empty
         Catch ex As Exception
             ErrInfo = ex.Message
             Return False
 
+        Finally
+            If Not String.IsNullOrWhiteSpace(_UserCtx) Then Impersonation.EndImpersonation(_UserCtx)
         End Try
         Return True
 
     End Function
     Public Shared Function Copy(ByVal OriginPath As String, ByVal DestinationPath As String, Optional ByVal Recursive As Boolean = False, Optional ByVal ErrInfo As String = Nothing) As Boolean
-        Dim _UserCtx As String
+        Dim _UserCtx As String = String.Empty
         Try
             _UserCtx = Impersonation.StartImpersonation(Settings.GetSetting(Of String)("WFFramework.Security.Credentials", String.Empty))
 
             RecursiveCopy(OriginPath, DestinationPath, Recursive, ErrInfo)
-
-            If Not String.IsNullOrWhiteSpace(_UserCtx) Then Impersonation.EndImpersonation(_UserCtx)
 
             'Folder copied successfully
             ErrInfo = String.Empty
@@ -139,6 +137,8 @@ Public Class Folders
             ErrInfo = ex.Message
             Return False
 
+        Finally
+            If Not String.IsNullOrWhiteSpace(_UserCtx) Then Impersonation.EndImpersonation(_UserCtx)
         End Try
         Return True
 
@@ -160,6 +160,7 @@ Public Class Folders
         If Not DestinationPath.EndsWith(Path.DirectorySeparatorChar.ToString()) Then
             DestinationPath = DestinationPath & System.IO.Path.DirectorySeparatorChar
         End If
+        System.IO.Directory.CreateDirectory(DestinationPath)
 
         'If call is recursive, loop through each possible directory
         If Recursive Then
