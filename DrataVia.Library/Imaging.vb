@@ -81,18 +81,24 @@ Public Class Imaging
         ' MaxSize is compared directly with the JPEG stream length in bytes. If the first
         ' default-quality save already fits, that encoding is returned. Otherwise qualities
         ' 90, 80 … 10 are tried (nine attempts). If none fits, the quality-10 result is
-        ' returned anyway. Each attempt is measured by re-saving at the encoder's default
+        ' returned anyway. Each attempt is measured by re-saving at that attempt's
         ' quality.
         Dim CompressionTest As New Bitmap(OriginalImage)
         Dim CompressionTestStream As New MemoryStream
         CompressionTest.Save(CompressionTestStream, ImageFormat.Jpeg)
+        CompressionTest.Dispose()
         Dim CompressionTestValue As Integer = 90 '90% Quality as a start
         'check the memory stream length
         While CompressionTestStream.Length > MaxSize
             Dim changeQualityResult As Bitmap = ChangeImageQuality(OriginalImage, CompressionTestValue)
-            CompressionTestValue -= 10
+            CompressionTestStream.Dispose()
             CompressionTestStream = New MemoryStream
-            changeQualityResult.Save(CompressionTestStream, ImageFormat.Jpeg)
+            Dim qualityParameters As New EncoderParameters(1)
+            qualityParameters.Param(0) = New EncoderParameter(System.Drawing.Imaging.Encoder.Quality, CLng(CompressionTestValue))
+            changeQualityResult.Save(CompressionTestStream, GetEncoderInfo(ImageFormat.Jpeg), qualityParameters)
+            qualityParameters.Dispose()
+            changeQualityResult.Dispose()
+            CompressionTestValue -= 10
             If CompressionTestValue < 1 Then
                 Exit While
 
@@ -100,7 +106,9 @@ Public Class Imaging
 
         End While
 
-        Dim newImage As New Bitmap(CompressionTestStream)
+        Dim loadedImage As New Bitmap(CompressionTestStream)
+        Dim newImage As New Bitmap(loadedImage)
+        loadedImage.Dispose()
         CompressionTestStream.Dispose()
 
         Return newImage
@@ -167,6 +175,7 @@ Public Class Imaging
                 _NavWidth = NavigatorWidth
                 _NavHeight = NavigatorHeight
                 _MaxFileSize = MaxFileSize
+                _ReturnImage = Nothing
                 ReadImageThumbNail()
                 ' If rendering throws, CompletedLoad stores a blank Width x Height bitmap, so
                 ' True can still mean an empty image.
@@ -239,17 +248,25 @@ Public Class Imaging
             If Not _URLReturned Then
                 _URLReturned = True
                 Dim imgOriginal As New Bitmap(_NavWidth, _NavHeight)
-                _Browser.Stop()
 
                 'Wait for everything to display
-                If _LoadDelay > 0 Then Thread.Sleep(_LoadDelay * 1000)
+                If _LoadDelay > 0 Then
+                    Dim delayEnd As Date = Now.AddSeconds(_LoadDelay)
+                    Do While Now < delayEnd
+                        Application.DoEvents()
+                        Thread.Yield()
+                    Loop
+                End If
+                _Browser.Stop()
                 Try
                     _Browser.DrawToBitmap(imgOriginal, New Rectangle(0, 0, _NavWidth, _NavHeight))
 
                     ' Width and Height are bounds, not exact sizes. An 800x600 capture into
                     ' 200x220 becomes 200x150.
-                    imgOriginal = ResizeImage(imgOriginal, _Width, _Height, InterpolationMode.HighQualityBicubic, PixelOffsetMode.HighQuality)
-                    imgOriginal = ReduceImageToSize(imgOriginal, _MaxFileSize)
+                    Dim imgResized As Bitmap = ResizeImage(imgOriginal, _Width, _Height, InterpolationMode.HighQualityBicubic, PixelOffsetMode.HighQuality)
+                    imgOriginal.Dispose()
+                    imgOriginal = ReduceImageToSize(imgResized, _MaxFileSize)
+                    imgResized.Dispose()
                     ' A copy is kept so imgOriginal can be disposed below.
                     _ReturnImage = New Bitmap(imgOriginal)
                     If Not String.IsNullOrWhiteSpace(_ImageName) Then _ReturnImage.Save(_ImageName, System.Drawing.Imaging.ImageFormat.Jpeg)
