@@ -68,6 +68,7 @@ Public Class Impersonation
 
         Catch ex As Exception
             'handle exception.
+            Events.Raise(Monitoring.EventTypes.Warning, "Impersonation", String.Format("Cannot create an impersonation context: {0}", ex.Message), EventCodes.General, Nothing)
             Return Nothing
 
         End Try
@@ -155,7 +156,9 @@ Public Class Impersonation
         ' collide.
         ContextId = System.Guid.NewGuid.ToString
 
-        ImpersonateSessions.Add(ContextId, DuplicateContext)
+        SyncLock ImpersonateSessions
+            ImpersonateSessions.Add(ContextId, DuplicateContext)
+        End SyncLock
         Return ContextId
 
     End Function
@@ -166,14 +169,19 @@ Public Class Impersonation
     ''' </summary>
     Public Shared Sub EndImpersonation(ByVal ContextId As String)
 
-        If ImpersonateSessions.ContainsKey(ContextId) Then
-            Dim Ctx As WindowsImpersonationContext = ImpersonateSessions(ContextId)
-            If Ctx IsNot Nothing Then
-                Ctx.Undo()
+        Dim Ctx As WindowsImpersonationContext = Nothing
+        SyncLock ImpersonateSessions
+            If ImpersonateSessions.ContainsKey(ContextId) Then
+                Ctx = ImpersonateSessions(ContextId)
+                ImpersonateSessions.Remove(ContextId)
+            Else
+                Exit Sub
 
             End If
-        Else
-            Exit Sub
+        End SyncLock
+        If Ctx IsNot Nothing Then
+            Ctx.Undo()
+            Ctx.Dispose()
 
         End If
 
