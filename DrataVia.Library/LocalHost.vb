@@ -66,6 +66,6 @@ Public Module LocalHost
     End If
 
     ' Check local IP addresses. (May causes reverse DNS?)
-    Return IsLocalIpAddress(host)
+    Return (name <> String.Empty AndAlso IsLocalIpAddress(name)) OrElse IsLocalIpAddress(host)
   End Function
 End Module
