@@ -44,7 +44,7 @@ Public Class Objects
                 outputString.AppendLine("<DEFINITION>")
                 outputString.AppendLine(String.Format("<{0}>", ListNodeName))
                 Dim castedObject = DirectCast(objectInfo, List(Of Dictionary(Of String, Object)))
-                For Each propertyItem In castedObject.FirstOrDefault()
+                For Each propertyItem In If(castedObject.FirstOrDefault(), New Dictionary(Of String, Object))
                     outputString.AppendLine(String.Format("<{0}><![CDATA[{1}]]></{2}>", propertyItem.Key, _
                                                           Convert.GetTypeCode(propertyItem.Value), _
                                                           propertyItem.Key))
@@ -131,7 +131,7 @@ Public Class Objects
                 If (Not baseList.ContainsKey(name)) Then
                     baseList.Add(name, prop.PropertyType)
                 Else
-                    Dim searchValues = (From pname In baseList.Keys Where pname.Equals(name)).Select(Function(k) k)
+                    Dim searchValues = (From pname In baseList.Keys Where pname.Equals(name) OrElse pname.StartsWith(name & "[", StringComparison.Ordinal)).Select(Function(k) k)
                     Dim ord = searchValues.Count() + 1
                     baseList.Add(String.Format("{0}[{1}]", name, ord), prop.PropertyType)
                 End If
@@ -188,7 +188,7 @@ Public Class Objects
                             Else
                                 Dim originalValue As Object
                                 Try
-                                    originalValue = [property].GetValue(SourceObject, Nothing)
+                                    originalValue = SourceObject.GetType.GetProperty([property].Name).GetValue(SourceObject, Nothing)
                                 Catch ex As Exception
                                     Continue For
                                 End Try
@@ -197,7 +197,7 @@ Public Class Objects
                         Else
                             Dim originalValue As Object
                             Try
-                                originalValue = [property].GetValue(SourceObject, Nothing)
+                                originalValue = SourceObject.GetType.GetProperty([property].Name).GetValue(SourceObject, Nothing)
                             Catch ex As Exception
                                 Continue For
                             End Try
@@ -222,7 +222,7 @@ Public Class Objects
     Private Shared Function LoadArrayItems(ByVal SourceObject As Object, ByVal RecursiveCount As Integer, ByVal LoadedTypes As List(Of String), ByVal ListType As Type) As Object
         Try
             Dim ReturnArray As Object = GetObjectFromType(ListType)
-            If (SourceObject.Count > 0) Then
+            If (Objects.GetArrayType(SourceObject.GetType) = Objects.ArrayTypeDef.GenericList AndAlso SourceObject.Count > 0) Then
                 If LoadedTypes.Contains(SourceObject.GetType.GetGenericArguments()(0).FullName) Then
                     Return Nothing
                 End If
@@ -240,17 +240,22 @@ Public Class Objects
                         ReturnArray.Add(RValue)
                     Next
                 Case Objects.ArrayTypeDef.DataTable, Objects.ArrayTypeDef.None
-                    Call DirectCast(SourceObject, DataTable).Clone()
+                    ReturnArray = DirectCast(SourceObject, DataTable).Copy()
 
                 Case Objects.ArrayTypeDef.Array
+                    ReturnArray = Array.CreateInstance(ListType.GetElementType, SourceObject.Length)
                     For i As Integer = 0 To UBound(SourceObject)
+                        If SourceObject(i) Is Nothing OrElse Convert.GetTypeCode(SourceObject(i)) <> TypeCode.Object Then
+                            ReturnArray(i) = SourceObject(i)
+                            Continue For
+                        End If
                         Dim RValue As Object = GetObjectFromType(SourceObject(i).GetType)
                         Dim RListValues As New List(Of String)
                         For Each item In LoadedTypes
                             RListValues.Add(item)
                         Next
                         CloneObjectMember(RValue, SourceObject(i), RecursiveCount + 1, RListValues)
-                        ReturnArray.Add(RValue)
+                        ReturnArray(i) = RValue
                     Next
             End Select
             Return ReturnArray
@@ -267,6 +272,7 @@ Public Class Objects
     Private Shared Function GetXMLCode(ByVal SourceObject As Object, ByVal RecursiveCount As Integer, ByVal BaseListName As String, ByRef LoadedTypes As System.Collections.Generic.Dictionary(Of String, Integer), ByVal DefinitionOnly As Boolean) As String
         Dim returnValue As New System.Text.StringBuilder()
         If RecursiveCount > 10 Then Return String.Empty
+        If SourceObject Is Nothing Then Return String.Empty
         If Convert.GetTypeCode(SourceObject) = TypeCode.Object Then
             If Objects.IsArray(SourceObject.GetType) Then
                 returnValue.AppendLine(GetArrayXML(SourceObject, RecursiveCount, BaseListName, Text.ClearString(SourceObject.GetType.Name), LoadedTypes, DefinitionOnly))
@@ -329,16 +335,16 @@ Public Class Objects
         Try
             Select Case Objects.GetArrayType(SourceObject.GetType)
                 Case Objects.ArrayTypeDef.GenericList
-                    If LoadedTypes.ContainsKey(SourceObject.item(0).GetType.FullName) AndAlso RecursiveCount > LoadedTypes(SourceObject.item(0).GetType.FullName) Then Return String.Empty
+                    If SourceObject.Count > 0 AndAlso SourceObject.item(0) IsNot Nothing AndAlso LoadedTypes.ContainsKey(SourceObject.item(0).GetType.FullName) AndAlso RecursiveCount > LoadedTypes(SourceObject.item(0).GetType.FullName) Then Return String.Empty
                     If SourceObject.Count > 0 Then
                         For i As Integer = 0 To SourceObject.Count - 1
                             Dim tmp = GetXMLCode(SourceObject.item(i), RecursiveCount + 1, String.Empty, LoadedTypes, DefinitionOnly)
                             If (tmp IsNot Nothing) Then
                                 If DefinitionOnly Then
-                                    returnValue.AppendFormat("<{0}><![CDATA[", itemName)
+                                    returnValue.AppendFormat("<{0}>", itemName)
                                     returnValue.AppendLine()
                                     returnValue.Append(tmp)
-                                    returnValue.AppendFormat("]]></{0}>", itemName)
+                                    returnValue.AppendFormat("</{0}>", itemName)
                                     returnValue.AppendLine()
                                     'because it's a definition, only need one entry...
                                     Exit For
@@ -538,7 +544,11 @@ Public Class Objects
         If SourceObject Is Nothing Then Return String.Empty
 
         If SourceObject.GetType.FullName.ToLower.IndexOf("dictionary") <> -1 Then
-            Return ConvertNameValueToString(CType(SourceObject, Dictionary(Of String, Object)), BaseListName)
+            Dim nameValues As New Dictionary(Of String, Object)
+            For Each entry As DictionaryEntry In DirectCast(SourceObject, IDictionary)
+                nameValues.Add(entry.Key.ToString, entry.Value)
+            Next
+            Return ConvertNameValueToString(nameValues, BaseListName)
         End If
 
         If (Convert.GetTypeCode(SourceObject) <> TypeCode.Object) Then
@@ -559,7 +569,10 @@ Public Class Objects
                 End If
                 BaseListName = tmpListName
             End If
+            Dim wrapRoot As Boolean = Not Objects.IsArray(SourceObject.GetType)
+            If wrapRoot Then returnValue.AppendFormat("<{0}>", BaseListName).AppendLine()
             returnValue.AppendLine(GetXMLCode(SourceObject, 1, BaseListName, New Dictionary(Of String, Integer), False))
+            If wrapRoot Then returnValue.AppendFormat("</{0}>", BaseListName).AppendLine()
             Return returnValue.ToString
         End If
     End Function
@@ -570,7 +583,7 @@ Public Class Objects
         Dim nodes As New StringBuilder
         nodes.AppendFormat("<{0}>", RootName)
         For Each key As String In Values.Keys
-            nodes.AppendFormat("<{0}>{1}</{2}>", key, ReplaceTags(Values.Item(key).ToString), key)
+            nodes.AppendFormat("<{0}>{1}</{2}>", key, ReplaceTags(Convert.ToString(Values.Item(key)).Replace("&", "&amp;")), key)
         Next
         nodes.AppendFormat("</{0}>", RootName)
         returnValue = nodes.ToString
@@ -583,7 +596,7 @@ Public Class Objects
             Return
         End If
 
-        If (Not IsObjectType(DestinationObject.GetType())) Then
+        If (Not IsObjectType(DestinationObject.GetType())) AndAlso Not (TypeOf DestinationObject Is String AndAlso XMLValues IsNot Nothing AndAlso XMLValues.StartsWith("<VALUE>", StringComparison.Ordinal)) Then
             Try
                 DestinationObject = Convert.ChangeType(XMLValues, DestinationObject.GetType(), CultureInfo.InvariantCulture)
                 Exit Sub
@@ -655,7 +668,11 @@ Public Class Objects
                     Dim tmp As Object = PropertyType
                     If (Convert.GetTypeCode(PropertyType) <> TypeCode.Object) Then
                         If (Not String.IsNullOrWhiteSpace(values.ChildNodes.Item(i).InnerText)) Then
-                            tmp = Convert.ChangeType(values.ChildNodes.Item(i).InnerText, tmp.GetType, CultureInfo.InvariantCulture)
+                            If tmp.GetType.IsEnum Then
+                                tmp = [Enum].Parse(tmp.GetType, values.ChildNodes.Item(i).InnerText)
+                            Else
+                                tmp = Convert.ChangeType(values.ChildNodes.Item(i).InnerText, tmp.GetType, CultureInfo.InvariantCulture)
+                            End If
                         End If
                     Else
                         If ((values.ChildNodes.Item(i).ChildNodes.Count = 1) AndAlso (Not property1.PropertyType.FullName.ToUpper.Contains("SYSTEM.COLLECTIONS"))) Then
@@ -771,6 +788,8 @@ Public Class Objects
                                 returnValue.AppendFormat("{0};", originalValue)
                             End If
                         End If
+                    Else
+                        returnValue.AppendFormat("{0};", If(HeadersOnly, PropertyPrefix & Prop.Name, String.Empty))
                     End If
                 End If
             Next
