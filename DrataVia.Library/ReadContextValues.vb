@@ -57,7 +57,8 @@ Public Class ReadContextValues
 
                             s = contextValueName.Split(".")(i).Split("(")
                             s(1) = s(1).Replace(")", String.Empty)
-                            prefixValue = prefixValue?.GetType()?.InvokeMember(s(0), BindingFlags.GetProperty, Nothing, prefixValue, Nothing)(s(1))
+                            prefixValue = prefixValue?.GetType()?.InvokeMember(s(0), BindingFlags.GetProperty, Nothing, prefixValue, Nothing)
+                            If prefixValue IsNot Nothing Then prefixValue = prefixValue(s(1))
                         Else
                             Try
                                 ' If a plain property is missing or fails, the whole lookup
@@ -77,7 +78,11 @@ Public Class ReadContextValues
                 ' This matches any type whose full name contains "date", such as
                 ' System.DateTime. A midnight value then shows only its date part.
                 If prefixValue.GetType().ToString().ToLower().IndexOf("date") <> -1 Then
-                    strValue = Replace(strValue, "00:00:00", String.Empty).Trim()
+                    If TypeOf prefixValue Is Date AndAlso DirectCast(prefixValue, Date).TimeOfDay = TimeSpan.Zero Then
+                        strValue = DirectCast(prefixValue, Date).ToShortDateString()
+                    Else
+                        strValue = Replace(strValue, "00:00:00", String.Empty).Trim()
+                    End If
                 End If
                 Return strValue
 
