@@ -77,7 +77,10 @@ Public Module Security
                     Return False
                 End If
 
-                result = HttpContext.Current.Cache(encryptedPath) IsNot Nothing
+                ' The cookie is checked in AuthenticateRequest, before the session exists, so the
+                ' address the ticket was issued to (after the last "|") is compared with the caller's.
+                Dim issuedAddress As String = encryptedPath.Substring(encryptedPath.LastIndexOf("|"c) + 1)
+                result = String.Equals(issuedAddress, HttpContext.Current.Request.ServerVariables("REMOTE_ADDR"), StringComparison.Ordinal) AndAlso HttpContext.Current.Cache(encryptedPath) IsNot Nothing
             End If
             Return result
         Finally
