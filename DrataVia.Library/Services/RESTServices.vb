@@ -83,7 +83,7 @@ Public Class RESTServices
     For Each item In regexSearch.Matches(endpointData)
      Dim paramName = item.ToString.Replace("{", String.Empty).Replace("}", String.Empty)
      If paramList.ContainsKey(paramName) Then
-      endpointData = endpointData.Replace($"{{{paramName}}}", paramList(paramName))
+      endpointData = endpointData.Replace($"{{{paramName}}}", Uri.EscapeDataString(If(paramList(paramName), String.Empty)))
       paramValuesReplaced.Add(paramName)
      End If
     Next
@@ -140,7 +140,7 @@ Public Class RESTServices
 
    If Not String.IsNullOrWhiteSpace(_Configuration.AcceptedReturnFormat) AndAlso Not request.Headers.Contains("Accept") Then
     For Each itm In _Configuration.AcceptedReturnFormat.Split(","c)
-     request.Headers.Accept.Add(New MediaTypeWithQualityHeaderValue(itm))
+     request.Headers.Accept.Add(New MediaTypeWithQualityHeaderValue(itm.Trim()))
     Next
    End If
 
@@ -251,6 +251,8 @@ Public Class RESTServices
      If Not returnValue.StartsWith("{""item"":") Then
       returnValue = $"{{""item"":{returnValue}}}"
       nextJson = JObject.Parse(returnValue)
+     Else
+      Throw
      End If
     End Try
 
@@ -308,8 +310,8 @@ Public Class RESTServices
      AddProperties(arrayChild, propList, nextPrefix, count + 1)
     Else
      If value.Value?.Any Then
-      Dim x = value.Value.ToArray.First
-      propList.Add($"[{prefix}{value.Name}]", CType(x, JValue).Value.[GetType]())
+      Dim x = TryCast(value.Value.ToArray.First, JValue)
+      If x IsNot Nothing Then propList.Add($"[{prefix}{value.Name}]", If(x.Value IsNot Nothing, x.Value.[GetType](), GetType(String)))
      End If
     End If
    End If
@@ -398,7 +400,7 @@ Public MustInherit Class ServiceConfigurationBase
  Public ReadOnly Property UserPWD As String
   Get
    If String.IsNullOrWhiteSpace(Me.Credentials) Then Return Nothing
-   Return Encoding.UTF8.GetString(Convert.FromBase64String(Me.Credentials)).Split(":"c)(1)
+   Return Encoding.UTF8.GetString(Convert.FromBase64String(Me.Credentials)).Split({":"c}, 2)(1)
   End Get
  End Property
 
