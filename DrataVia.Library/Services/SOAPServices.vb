@@ -105,16 +105,20 @@ Public Class SOAPServices
             'this is especially important to deal with the multithreading issues. We first synchronize
             'the calls by lock flag and then we double check whether it was not previously created by the
             'another thread.
-            If _CurrentConfig.Instance Is Nothing OrElse
-               _CurrentConfig.MethodAssemblies Is Nothing OrElse
-               Not _CurrentConfig.MethodAssemblies.ContainsKey(_Configuration.MethodName.ToUpper) Then
-                LoadServiceInstance()
-            End If
+            Dim serviceInstance As Object
+            Dim execMethod As MethodInfo
+            SyncLock _LoadLock
+                If _CurrentConfig.Instance Is Nothing OrElse
+                   _CurrentConfig.MethodAssemblies Is Nothing OrElse
+                   Not _CurrentConfig.MethodAssemblies.ContainsKey(_Configuration.MethodName.ToUpper) Then
+                    LoadServiceInstance()
+                End If
 
-            'if the current parameter expects an object add all its properties to signature and load its values
-            'in case the parameter value is a single value, simply pass the value to the parameter.
-            Dim serviceInstance = _CurrentConfig.Instance
-            Dim execMethod = _CurrentConfig.MethodAssemblies(_Configuration.MethodName.ToUpper)
+                'if the current parameter expects an object add all its properties to signature and load its values
+                'in case the parameter value is a single value, simply pass the value to the parameter.
+                serviceInstance = _CurrentConfig.Instance
+                execMethod = _CurrentConfig.MethodAssemblies(_Configuration.MethodName.ToUpper)
+            End SyncLock
 
             If _Configuration.UseMock AndAlso
                Not String.IsNullOrWhiteSpace(_Configuration.MockReturn) AndAlso
@@ -160,7 +164,8 @@ Public Class SOAPServices
             Dim execParamList = GetExecParameters(execMethod.GetParameters, runInTestMode)
 
 
-            Dim returnProxy As SoapHttpClientProtocol = serviceInstance
+            Dim returnProxy As SoapHttpClientProtocol = CType(Activator.CreateInstance(serviceInstance.GetType), SoapHttpClientProtocol)
+            returnProxy.Timeout = CType(serviceInstance, SoapHttpClientProtocol).Timeout
             If Not String.IsNullOrWhiteSpace(_Configuration.UserAgent) Then returnProxy.UserAgent = _Configuration.UserAgent
             InitializeServiceManager()
 
@@ -330,7 +335,7 @@ Public Class SOAPServices
                         retValue = Convert.ChangeType(paramValue, objProperty.PropertyType)
                     End If
                 Else
-                    retValue = Activator.CreateInstance(objProperty.PropertyType)
+                    retValue = If(objProperty.PropertyType Is GetType(String), String.Empty, Activator.CreateInstance(objProperty.PropertyType))
                 End If
             End If
             If retValue IsNot Nothing Then objValue.GetType.GetProperty(objProperty.Name).SetValue(objValue, retValue)
@@ -413,7 +418,7 @@ Public Class SOAPServices
         ServicePointManager.ServerCertificateValidationCallback = AddressOf SSLResult
 
         If Settings.GetSetting(Of Boolean)("Lorvavex.Services.DisableTLS1.0", False) Then
-            System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Ssl3
+            System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls11 Or System.Net.SecurityProtocolType.Tls12
         End If
 
         If Settings.GetSetting(Of Boolean)("Lorvavex.Services.EnableTLS11", False) Then
@@ -438,7 +443,9 @@ Public Class SOAPServices
                 If wsdlStream Is Nothing Then wsdlStream = GetURLStream(serviceURL, False)
             End If
 
-            LoadServiceStream(wsdlStream, serviceURL)
+            Using wsdlStream
+                LoadServiceStream(wsdlStream, serviceURL)
+            End Using
         Catch ex As Exception
             Events.Raise(EventTypes.Error, $"Library.WebServices.LoadService ({serviceURL})",
                          ex.ToString, EventCodes.WS_Execution)
@@ -659,7 +666,7 @@ Public Class SOAPServices
         End If
         returnXMLDocument.LoadXml(returnString)
 
-        Dim returnNode = returnXMLDocument.FirstChild.LastChild
+        Dim returnNode = returnXMLDocument.DocumentElement.LastChild
 
         'once we get the return XML we need to process it and create a view list.
         Dim returnList As New List(Of Dictionary(Of String, Object))
@@ -859,7 +866,7 @@ Public Class SOAPServices
     Function ProcessXml(ByVal node As XmlNode) As List(Of Dictionary(Of String, Object))
         Dim retList As New List(Of Dictionary(Of String, Object))()
         Try
-            If node IsNot Nothing Then
+            If node IsNot Nothing AndAlso node.HasChildNodes Then
                 Dim currChildNodes = node.ChildNodes
                 _nodeName = currChildNodes(0).LocalName
                 For Each currNode As XmlNode In currChildNodes
@@ -874,7 +881,7 @@ Public Class SOAPServices
                 Next
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return retList
@@ -904,7 +911,7 @@ Public Class SOAPServices
                 retList.Add(currRow)
             Next
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return retList
