@@ -33,6 +33,8 @@ Partial Public Class Settings
         ' further down only from version 7. Any IE at version 5 or higher returns IE5, which
         ' leaves IE for older versions. The major version is the part before the first dot of
         ' Browser.Version, e.g. "11.0" gives 11.
+        If HttpContext.Current.Request.UserAgent Is Nothing Then Return BrowserType.Other
+
         If HttpContext.Current.Request.UserAgent.ToLower.Contains("msie") AndAlso _
             Not HttpContext.Current.Request.UserAgent.ToLower.Contains("opera") AndAlso _
             CInt(HttpContext.Current.Request.Browser.Version.Split("."c)(0)) >= 5 Then
@@ -127,7 +129,7 @@ Partial Public Class Settings
 
             ' The first value read, default included, is cached in Application state for the life
             ' of the application. A later call with a different default gets the cached result.
-            HttpContext.Current.Application.Add(key, ret)
+            HttpContext.Current.Application.Item(key) = ret
         End If
 
         Return ret
