@@ -181,7 +181,7 @@ Public Class Text
     Public Shared Function Tabs(Quantity As Short) As String
         Dim ret As String = String.Empty
 
-        For i As Short = 0 To Quantity
+        For i As Short = 1 To Quantity
             ret += vbTab
         Next
 
@@ -196,7 +196,7 @@ Public Class Text
     Public Shared Function Spaces(Quantity As Short) As String
         Dim ret As String = String.Empty
 
-        For i As Short = 0 To Quantity
+        For i As Short = 1 To Quantity
             ret += " "
         Next
 
