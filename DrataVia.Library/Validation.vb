@@ -15,7 +15,7 @@ Public Class Validation
         Select Case strCPF
             ' Repeated-digit numbers pass the check-digit arithmetic, so they are rejected up
             ' front.
-            Case "11111111111", "22222222222", "33333333333", "44444444444", "55555555555", _
+            Case "00000000000", "11111111111", "22222222222", "33333333333", "44444444444", "55555555555", _
                      "66666666666", "77777777777", "88888888888", "99999999999"
                 Return False
         End Select
