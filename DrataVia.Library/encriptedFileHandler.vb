@@ -58,7 +58,7 @@ Public Class EncriptedFileHandler
                 _contentTypes = New Hashtable From {
                     {"html", "text/html"},
                     {"htm", "text/html"},
-                    {"txt", "text/html"},
+                    {"txt", "text/plain"},
                     {"jpg", "image/jpg"},
                     {"jpeg", "image/jpg"},
                     {"png", "image/png"},
