@@ -44,18 +44,24 @@ Public Class AlvitixComparatorModule
 
             Dim attachs As IEnumerable(Of IWAnexo) = DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.List(ItemId, ProcessoId, False, True)
 
+            Dim newAttachContent As String
+
             If attachs Is Nothing OrElse Not attachs.Any() Then
-                Me.CompareAttachs(curAtividade.FormatoAnexo, Nothing, Nothing, Nothing)
+                newAttachContent = Me.CompareAttachs(curAtividade.FormatoAnexo, Nothing, Nothing, Nothing)
+            Else
+                ' Alias match ignores case and skips blank contents. Newest first, so index 0 is
+                ' the latest and index 1 the older attachment.
+                attachs = attachs.Where(Function(l) l.AliasAtiv.ToUpperInvariant().Equals(alvitixAlias.ToUpperInvariant()) AndAlso Not String.IsNullOrWhiteSpace(l.Content)).OrderByDescending(Function(l) l.Inclusao).Take(2).Select(Function(l) l)
+                If attachs Is Nothing OrElse attachs.Count() < 2 Then
+                    newAttachContent = Me.CompareAttachs(curAtividade.FormatoAnexo, Nothing, Nothing, Nothing)
+                Else
+                    newAttachContent = Me.CompareAttachs(curAtividade.FormatoAnexo, attachs(0).Content, attachs(1).Content, alvitixAlias.ToUpperInvariant())
+                End If
             End If
 
-            ' Alias match ignores case and skips blank contents. Newest first, so index 0 is
-            ' the latest and index 1 the older attachment.
-            attachs = attachs.Where(Function(l) l.AliasAtiv.ToUpperInvariant().Equals(alvitixAlias.ToUpperInvariant()) AndAlso Not String.IsNullOrWhiteSpace(l.Content)).OrderByDescending(Function(l) l.Inclusao).Take(2).Select(Function(l) l)
-            If attachs Is Nothing OrElse attachs.Count() < 2 Then
-                Me.CompareAttachs(curAtividade.FormatoAnexo, Nothing, Nothing, Nothing)
+            If newAttachContent Is Nothing Then
+                Return False
             End If
-
-            Dim newAttachContent As String = Me.CompareAttachs(curAtividade.FormatoAnexo, attachs(0).Content, attachs(1).Content, alvitixAlias.ToUpperInvariant())
 
             Dim compareAttach As New AnexoItem()
             With compareAttach
@@ -104,11 +110,6 @@ Public Class AlvitixComparatorModule
             Dim NewItem As New XElement(Modelo.Name.ToString())
             NewItem.Add(New XElement("Item"))
 
-            Dim xmlLatest As New XmlDocument
-            xmlLatest.LoadXml(latestData)
-            Dim xmlOlder As New XmlDocument
-            xmlOlder.LoadXml(olderData)
-
             ' With no latest data, every template child is written empty under Item, keeping
             ' its template name.
             If String.IsNullOrWhiteSpace(latestData) Then
@@ -118,6 +119,11 @@ Public Class AlvitixComparatorModule
 
                 Return retXMLDeclare & NewItem.ToString
             End If
+
+            Dim xmlLatest As New XmlDocument
+            xmlLatest.LoadXml(latestData)
+            Dim xmlOlder As New XmlDocument
+            xmlOlder.LoadXml(olderData)
 
             Dim processedFields As New List(Of String)()
 
