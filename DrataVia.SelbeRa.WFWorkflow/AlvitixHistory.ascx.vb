@@ -45,8 +45,9 @@ Public Class AlvitixHistory
         End If
 
         Dim atividades = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.List(MyBase.ProcessId, ddlSelect.SelectedValue, "3AAA48DC-9426-4270-9B3B-407C8C094769", Nothing)
-        If atividades IsNot Nothing Then
-            atividades.Any()
+        If atividades Is Nothing OrElse Not atividades.Any() Then
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "alert", String.Format("alert('{0}')", MngGlossary.GetText("emptyselect")), True)
+            Exit Sub
         End If
 
         Dim atividade = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(MyBase.ItemId)
@@ -165,7 +166,7 @@ Public Class AlvitixHistory
         End If
 
         If rblLastExec.Items.FindByValue(atividade.LeConfiguracao(Of String)("RecordModification", "All")) IsNot Nothing Then
-            rblLastExec.Items.FindByValue(atividade.LeConfiguracao(Of String)("RecordModification", "Latest")).Selected = True
+            rblLastExec.Items.FindByValue(atividade.LeConfiguracao(Of String)("RecordModification", "All")).Selected = True
         End If
 
     End Sub
