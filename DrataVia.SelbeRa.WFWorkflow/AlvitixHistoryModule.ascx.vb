@@ -142,7 +142,7 @@ Partial Public Class AlvitixHistoryModule
             Dim attDoc As New XmlDocument()
             attDoc.LoadXml(atividade.FormatoAnexo)
 
-            Dim fields() As String = String.Empty.Split(","c)
+            Dim fields() As String = New String() {}
 
             ' The field list is the comma-separated fields attribute of the attachment format.
             ' Entries are used exactly as written, without trimming, so "a, b" gives a field
