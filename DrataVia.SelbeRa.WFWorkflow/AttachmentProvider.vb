@@ -86,13 +86,13 @@ Public Class AttachmentProvider
 
 
     Public Function AddDataToForm(ByVal formAlias As String, ByVal userId As Integer, ByVal parentGUID As String, ByVal content As IEnumerable(Of DrataVia.WFWorkflow.Objects.ViewModels.ParamDetail)) As AddedResult
+        Dim itemGUID As String = Guid.NewGuid().ToString()
+        Dim itemId As Integer = 0
         Try
 
             Dim procName As String = String.Format("fd_Save_{0}", formAlias)
             Dim params = DrataVia.DataAccess.DAContext.GetProcedureParams(DrataVia.SelbeRa.Structs.Constantes.GetConnectionAlias(), procName)
             Dim iCommand As New DataAccess.Controls.DACommand(procName)
-            Dim itemGUID As String = Guid.NewGuid().ToString()
-            Dim itemId As Integer = 0
 
             iCommand.CommandType = System.Data.CommandType.StoredProcedure
 
@@ -187,7 +187,7 @@ Public Class AttachmentProvider
             Return New AddedResult With {.Id = itemId, .GUID = itemGUID}
         Catch ex As Exception
             Events.Raise(EventTypes.Sys_Error, "Forms.AttachmentProvider.GetItemIdByGUID", ex.ToString, EventCodes.Forms, Nothing)
-            Return New AddedResult With {.Id = 0, .GUID = String.Empty}
+            Return New AddedResult With {.Id = itemId, .GUID = If(itemId = 0, String.Empty, itemGUID)}
         End Try
     End Function
 
@@ -242,10 +242,12 @@ Public Class AttachmentProvider
 
         For Each file In files
 
+            If String.IsNullOrWhiteSpace(file.FieldValue) Then Continue For
+
             Dim binContent = Convert.FromBase64String(file.Base64)
 
             ' A bad Base64 string throws here. When called from AddDataToForm, that lands in
-            ' its catch, which returns Id 0 after the main row was already written. A file
+            ' its catch, which returns the id of the main row already written. A file
             ' with the same cleaned name is overwritten.
             IO.File.WriteAllBytes(IO.Path.Combine(formDataPhysicalPath, ClearFileName(file.FieldValue)), binContent)
 
