@@ -179,19 +179,26 @@ Public Class FormFiller1
                 Dim serviceHandler As New HttpClientHandler
                 serviceHandler.Credentials = CredentialCache.DefaultCredentials
 
+                serviceClient.Dispose()
                 serviceClient = New HttpClient(serviceHandler)
             End If
 
-            Dim requestMessage As New HttpRequestMessage()
-            requestMessage.Content = New StringContent(jsonExec, System.Text.Encoding.UTF8, "application/json")
-            requestMessage.Method = HttpMethod.Post
-            requestMessage.RequestUri = serviceUri
+            Try
+                Using requestMessage As New HttpRequestMessage()
+                    requestMessage.Content = New StringContent(jsonExec, System.Text.Encoding.UTF8, "application/json")
+                    requestMessage.Method = HttpMethod.Post
+                    requestMessage.RequestUri = serviceUri
 
-            Dim executeResult As HttpResponseMessage = serviceClient.SendAsync(requestMessage).Result
+                    Using executeResult As HttpResponseMessage = serviceClient.SendAsync(requestMessage).Result
 
-            If Not executeResult.IsSuccessStatusCode Then
-                Throw New ApplicationException(String.Format("Falha ao executar FormFiller via serviço. Status: {0}, url: {1}", executeResult.StatusCode, serviceUri.ToString))
-            End If
+                        If Not executeResult.IsSuccessStatusCode Then
+                            Throw New ApplicationException(String.Format("Falha ao executar FormFiller via serviço. Status: {0}, url: {1}", executeResult.StatusCode, serviceUri.ToString))
+                        End If
+                    End Using
+                End Using
+            Finally
+                serviceClient.Dispose()
+            End Try
         Else
             Throw New ApplicationException("Falha ao executar FormFiller via serviço. É necessário definir a chave 'WFFramework.SiteURL' no arquivo de configuração do serviço.")
         End If
@@ -206,8 +213,8 @@ Public Class FormFiller1
             Me.Item = New SerialItemParametro(itemParam)
         End Sub
 
-        Public ReadOnly FormExec As FormExecParams
-        Public ReadOnly Item As SerialItemParametro
+        <JsonProperty()> Public ReadOnly FormExec As FormExecParams
+        <JsonProperty()> Public ReadOnly Item As SerialItemParametro
     End Structure
 
     <Serializable()> Friend Class SerialItemParametro
