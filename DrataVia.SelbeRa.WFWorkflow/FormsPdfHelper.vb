@@ -59,8 +59,11 @@ Public Module FormsPdfHelper
             ' Converte
             Dim doc As SelectPdf.PdfDocument
             doc = converter.ConvertUrl(htmlUrl)
-            doc.Save(outputPath)
-            doc.Close()
+            Try
+                doc.Save(outputPath)
+            Finally
+                doc.Close()
+            End Try
 
             ' Retorna
             Return True
