@@ -166,6 +166,7 @@ Public Class FormsTools
             GravaAnexosFormPai(formXmlAttachments, formHTML, e.ValueObject)
             GravaDadosForm(formXmlAttachments)
             GravaFormAnexo(formHTML)
+            Return True
 
         Catch ex As Exception
             Monitoring.Events.Raise(Monitoring.EventTypes.Errors, "GravaAnexosForm", ex.ToString, Monitoring.EventCodes.CoreOperations, Nothing)
