@@ -108,6 +108,7 @@ Public Class RepublishPagesProvider
         ' Each later generator runs only while the previous step returned blank text.
         If String.IsNullOrWhiteSpace(result) Then result = codeGenerator.GenerateValueObjectFacade()
         If String.IsNullOrWhiteSpace(result) Then result = codeGenerator.GenerateASCX()
+        If Not String.IsNullOrWhiteSpace(result) Then Throw New Exception(result)
 
         Dim sw As IO.StreamWriter = Nothing
 
