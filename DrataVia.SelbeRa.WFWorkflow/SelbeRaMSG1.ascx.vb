@@ -27,11 +27,11 @@ Public Class SelbeRaMSG1
     Private _MessageConfig As String
 
     ''' <summary>
-    ''' Shared, so this value is kept across all instances and requests in the application domain.
-    ''' The context keys are only rewritten when the attachment id differs from the last one any
+    ''' Per instance, so this value starts at zero for every request.
+    ''' The context keys are only rewritten when the attachment id differs from the last one this
     ''' instance stored.
     ''' </summary>
-    Private Shared loadAttachmentId As Integer = 0
+    Private loadAttachmentId As Integer = 0
 
     Public Overrides Property MessageConfig As String
         Get
@@ -108,11 +108,19 @@ Public Class SelbeRaMSG1
             End If
 
             ' The markers must match exactly, CDATA wrapper included. The automatic code must be
-            ' numeric, because the CType conversion below throws outside any Try.
+            ' numeric; otherwise the error is reported and the form is not loaded.
             Dim codAuto As String = Library.Text.GetEnclosedContent(aValue.Content, "<CodigoAutomatico><![CDATA[", "]]></CodigoAutomatico>", 0, False)
             Dim formGuid As String = Library.Text.GetEnclosedContent(aValue.Content, "<GUID><![CDATA[", "]]></GUID>", 0, False)
 
-            InicializaForm(apelido, CType(codAuto, Integer), formGuid, itemParams)
+            Dim codigo As Integer
+            Try
+                codigo = CType(codAuto, Integer)
+            Catch ex As Exception
+                Monitoring.Events.Raise(EventTypes.Error, "SelbeRaWorkflow.Initialize", ex.ToString, EventCodes.SelbeRaWF_MSGFIL001, Nothing)
+                Return
+            End Try
+
+            InicializaForm(apelido, codigo, formGuid, itemParams)
         Else
             ' No Data to Load
 
@@ -166,7 +174,7 @@ Public Class SelbeRaMSG1
                 objFormControl.GUID = formGuid
 
                 Context.Items.Remove("Lorvavex.Forms.LoadAttachmentId")
-                Context.Items.Remove("Lorvavex.Forms.LoadAttachmentId")
+                Context.Items.Remove("Lorvavex.Forms.LoadItemId")
 
                 ' When a control with this alias is already in the placeholder, it is reused.
                 ' Otherwise the placeholder is cleared so only one form is ever hosted.
@@ -183,6 +191,7 @@ Public Class SelbeRaMSG1
                     plhForm.Controls.Add(uccFormulario)
                 Else
                     uccFormulario = DirectCast(c, UserControl)
+                    objFormControl = DirectCast(c, IFormsModel)
                 End If
 
                 SelbeRaMSGItemParams = itemParams
@@ -393,7 +402,9 @@ Public Class SelbeRaMSG1
     End Sub
 
     Private Sub SelbeRaMSG1_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
-        InicializaDIVs()
+        If objConfFormulario IsNot Nothing Then
+            InicializaDIVs()
+        End If
     End Sub
 
     Private Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
