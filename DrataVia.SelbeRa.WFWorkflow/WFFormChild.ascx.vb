@@ -245,10 +245,14 @@ Partial Public Class WFFormChild
                     ' The full combo value becomes the XML root element name, so it must be a
                     ' valid XML name. Otherwise the format comes back empty.
                     Dim AttFormatoAnexo As String = Me.GetFormatoAnexo(FormInfo, ddlChild.SelectedValue)
+                    If String.IsNullOrEmpty(AttFormatoAnexo) Then
+                        Return
+                    End If
 
                     Dim inf As Atividade = ActivityConfiguration.Atividade.GetInfo(Me.ItemId)
                     If inf Is Nothing OrElse inf.Id < 1 Then
                         MyBase.CancelWindow()
+                        Return
                     End If
                     inf.GravaConfiguracao("CodigoAutomatico", codigoAutomatico)
                     inf.AliasAnexo = info.AttachAlias
@@ -276,7 +280,8 @@ Partial Public Class WFFormChild
                             End If
                         Next
                     End If
-                    ' The window closes only when the child form is found with Id of 1 or more.
+                    ' The window closes only when the child form is found with Id of 1 or more
+                    ' and its attachment format is built.
                     ' Otherwise it stays open with no message.
                     MyBase.CloseAndRefresh()
                 End If
@@ -574,6 +579,7 @@ Partial Public Class WFFormChild
                 ' A config node whose name starts with "UPLOAD" marks a file field.
                 If actualNode IsNot Nothing AndAlso actualNode.Name.ToUpper.StartsWith("UPLOAD") Then
                     ControlSrcType = "FILEUPLOAD"
+                    ValueType = "A"
                 ElseIf pInfo.Name.ToUpper.Equals("PARENTGUID") Then
                     ValueType = "A"
                 Else
