@@ -80,9 +80,10 @@ Public Class WFFormChildModule
         currentId = configuration.Id
         configuration.Id = atividadeId
         activity = DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(atividadeId)
-        ' The activity name carries the source id as text, so it is swapped by plain substring
-        ' replace. For example, "Anexo 15" imported as activity 42 becomes "Anexo 42".
-        activity.Nome = activity.Nome.Replace(CStr(currentId), CStr(atividadeId))
+        ' The activity name carries the source id as text, so each occurrence of it that is not
+        ' part of a longer number is swapped. For example, "Anexo 15" imported as activity 42
+        ' becomes "Anexo 42".
+        activity.Nome = System.Text.RegularExpressions.Regex.Replace(activity.Nome, String.Format("(?<!\d){0}(?!\d)", currentId), CStr(atividadeId))
 
         If configuration.IsParentMultiple Then
             Dim currentActivityId As Integer = configuration.ParentFormActivity
@@ -328,11 +329,11 @@ Public Class WFFormChildModule
                 ' "a.b" as the base. The "{0}" slot is placed before the extension so both names
                 ' can be formatted from one template.
                 If fileName.LastIndexOf(".") > -1 Then
-                    Dim Ext As String = fileName.Substring(fileName.LastIndexOf("."))
-                    fileName = String.Format("{0}_{1}_", attachAlias, fileName.Substring(0, fileName.LastIndexOf(".")))
+                    Dim Ext As String = fileName.Substring(fileName.LastIndexOf(".")).Replace("{", "{{").Replace("}", "}}")
+                    fileName = String.Format("{0}_{1}_", attachAlias, fileName.Substring(0, fileName.LastIndexOf(".")).Replace("{", "{{").Replace("}", "}}"))
                     fileName = fileName & "{0}" & Ext
                 Else
-                    fileName = String.Format("{0}_{1}_", attachAlias, fileName)
+                    fileName = String.Format("{0}_{1}_", attachAlias, fileName.Replace("{", "{{").Replace("}", "}}"))
                     fileName = fileName & "{0}"
                 End If
 
@@ -341,7 +342,7 @@ Public Class WFFormChildModule
                     .AtividadeId = activityId
                     .Ativo = True
                     .Content = String.Empty
-                    .Descricao = String.Format("Arquivo {0} carregado através da atividade {1}", fileName, attachAlias)
+                    .Descricao = String.Format("Arquivo {0} carregado através da atividade {1}", temp, attachAlias)
                     .Inclusao = DateTime.Now
                     .Item = itemInfo.ItemProcesso.Item
                     .ListaAcesso = String.Empty
