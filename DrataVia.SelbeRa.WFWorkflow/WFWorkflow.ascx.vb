@@ -345,7 +345,8 @@ Public Class SelbeRaModule
                 If Not String.IsNullOrWhiteSpace(ActivityParamStr) Then
                     If ActivityParamStr.Contains("%%") Then ActivityParamStr = Services.Tools.TrataCamposDinamicos(ActivityParamStr, ItemParams)
                     If IsNumeric(ActivityParamStr) Then
-                        intFormId = CheckFormExistence(CInt(ActivityParamStr), ApelidoForm)
+                        Dim relatedForm As KeyValuePair(Of Integer, String) = CheckFormExistence(CInt(ActivityParamStr), ApelidoForm)
+                        If relatedForm.Key <> 0 Then intFormId = relatedForm
                     End If
                 End If
 
@@ -357,7 +358,8 @@ Public Class SelbeRaModule
                     If Not String.IsNullOrWhiteSpace(ActivityParamStr) Then
                         If ActivityParamStr.Contains("%%") Then ActivityParamStr = Services.Tools.TrataCamposDinamicos(ActivityParamStr, ItemParams)
                         If IsNumeric(ActivityParamStr) Then
-                            intFormId = CheckFormExistence(CInt(ActivityParamStr), ApelidoForm, False)
+                            Dim relatedForm As KeyValuePair(Of Integer, String) = CheckFormExistence(CInt(ActivityParamStr), ApelidoForm, False)
+                            If relatedForm.Key <> 0 Then intFormId = relatedForm
                         End If
                     End If
                 End If
@@ -1414,7 +1416,7 @@ Public Class SelbeRaModule
                     ' "pedido_15_abc_007.htm" the remainder "15_abc_007.htm" gives
                     ' CodigoAutomatico 15 and GUID "abc". Only .htm copies are considered, so
                     ' an entry stored only as PDF is not found here.
-                    result.CodigoAutomatico = CInt(Split(arquivoMatch, "_")(0))
+                    If Not Integer.TryParse(Split(arquivoMatch, "_")(0), result.CodigoAutomatico) Then Continue For
                     result.GUID = Split(Split(arquivoMatch, "_")(1), ".htm")(0)
                     Return result
                 End If
