@@ -445,7 +445,7 @@ Public Class SelbeRaWorkflow
         activity.GravaConfiguracao("RelatedItemId", relatedItemId)
 
         Dim relatedCodigoAutomatico = ddlContextCodigoAutomatico.GetSelectedValue()
-        If relatedCodigoAutomatico.Equals(MngGlossary.GetText("selitemid"), StringComparison.InvariantCultureIgnoreCase) Then
+        If relatedCodigoAutomatico.Equals(MngGlossary.GetText("selcodigoautomatico"), StringComparison.InvariantCultureIgnoreCase) Then
             relatedCodigoAutomatico = String.Empty
         End If
 
@@ -624,8 +624,8 @@ Public Class SelbeRaWorkflow
             ' só grava os anexos não nulos
             If cboAtividade IsNot Nothing AndAlso lblXml IsNot Nothing AndAlso cboAtividade.SelectedIndex > 0 Then
                 vblXML.Append("<DADO>")
-                vblXML.Append("<CAMINHO>" & strPathName & lblXml.Text & "</CAMINHO>")
-                vblXML.Append("<ATIVIDADE>" & cboAtividade.SelectedValue & "</ATIVIDADE>")
+                vblXML.Append("<CAMINHO>" & Global.System.Security.SecurityElement.Escape(strPathName & lblXml.Text) & "</CAMINHO>")
+                vblXML.Append("<ATIVIDADE>" & Global.System.Security.SecurityElement.Escape(cboAtividade.SelectedValue) & "</ATIVIDADE>")
                 vblXML.Append("</DADO>")
             End If
         Next
