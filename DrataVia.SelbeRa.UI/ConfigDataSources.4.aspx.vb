@@ -83,6 +83,7 @@ Partial Public Class ConfigDataSources
 
             xField = xmlResult.FirstChild.ChildNodes(1)
             lblCampos.Text = String.Empty
+            lblResultFormat.Text = String.Empty
 
 
             If xmlResult.FirstChild.ChildNodes(0).InnerText = "NORETURN" Then
@@ -111,7 +112,7 @@ Partial Public Class ConfigDataSources
                             For Each y As Object In x.ChildNodes(0).ChildNodes
 
                                 lblCampos.Text &= String.Format("<tr><td>{0}__{1}</td></tr>", System.Web.HttpUtility.HtmlEncode(objTypeName), System.Web.HttpUtility.HtmlEncode(CStr(y.Name)))
-                                lblResultFormat.Text &= String.Format("<RETURNVALUE NAME=""{0}__{1}"" OWNER=""{2} ""/>", objTypeName, y.Name, lstMethods.SelectedItem)
+                                lblResultFormat.Text &= String.Format("<RETURNVALUE NAME=""{0}__{1}"" OWNER=""{2}""/>", objTypeName, y.Name, lstMethods.SelectedItem)
                             Next
 
                         End If
@@ -135,7 +136,7 @@ Partial Public Class ConfigDataSources
 
             Res = True
             btnOK.Visible = True
-        ElseIf String.IsNullOrWhiteSpace(wsResult) Then
+        ElseIf wsResult IsNot Nothing AndAlso String.IsNullOrWhiteSpace(wsResult) Then
             lblCampos.Text = String.Format("<tr><td>{0}</td></tr>", MngGlossary.GetText("T10"))
             lblResultFormat.Text = String.Format("<RETURNVALUE NAME=""{0}"" OWNER=""{1}""/>", "String", lstMethods.SelectedItem.ToString)
             WebRetValues = lblResultFormat.Text
@@ -197,7 +198,7 @@ Partial Public Class ConfigDataSources
                         Else
                             objList(i) = CDate(parametersWeb(i))
                         End If
-                    ElseIf param(1).Contains("Byte") Then
+                    ElseIf param(1).Contains("Byte") AndAlso Not param(1).Contains("SByte") Then
                         Dim result As Byte
                         If Not Byte.TryParse(parametersWeb(i), result) Then
                             objList(i) = 0
