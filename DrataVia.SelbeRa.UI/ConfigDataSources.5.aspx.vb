@@ -108,13 +108,13 @@ Namespace DrataVia.SelbeRa.UI
 
             If _fParams IsNot Nothing Then
                 ReDim Values(_fParams.Count - 1)
-            End If
 
             For j As Integer = 0 To _fParams.Count - 1 Step 1
                 ' Each test value is converted by its declared type and passed in repeater order,
                 ' which must match the method's parameter order.
                 Values(j) = GetValueAsObject(_fParams.ElementAt(j).ParamValueTest, _fParams.ElementAt(j).ParamType)
             Next
+            End If
 
             Dim result As String = Me.FormulaWS.GetMethodResultDefinition(Me.ddlFormulaMetodos.SelectedValue, Values, WebServices.WebServiceAuthenticationType.None)
 
