@@ -484,7 +484,7 @@ Partial Public Class ConfigDataSources
         Dim xmlContent As New StringBuilder
 
         If Not lstFields Is Nothing Then
-            xmlContent.AppendLine("<?xml version=""1.0"" encoding=""ISO-8859-1""?>")
+            xmlContent.AppendLine("<?xml version=""1.0"" encoding=""UTF-8""?>")
             xmlContent.AppendLine(String.Format("<{0}><Item>", formAlias))
 
             For i As Integer = 0 To lstFields.Count - 1
@@ -540,8 +540,7 @@ Partial Public Class ConfigDataSources
         End Try
 
 
-        SalvaDadosXML(filePath)
-        Return True
+        Return SalvaDadosXML(filePath)
     End Function
 
     ''' <summary>
