@@ -1110,8 +1110,8 @@ Partial Class ConfigFrame
         ' LoadTemplates skips the default files, so the default template and container appear
         ' exactly once, at index 0. With nothing selected, they are what shows. Their values match
         ' the DetailsTemplate default that GeraNodeControle writes.
-        ddlTemplateMsgBoard.Items.Insert(0, New ListItem(MngGlossary.GetText("defaulttemplate"), "DefaultMsgBoardTemplate.html"))
-        ddlTemplateMsgBoardCont.Items.Insert(0, New ListItem(MngGlossary.GetText("defaultcontainer"), "DefaultMsgBoardContainer.html"))
+        If ddlTemplateMsgBoard.Items.FindByValue("DefaultMsgBoardTemplate.html") Is Nothing Then ddlTemplateMsgBoard.Items.Insert(0, New ListItem(MngGlossary.GetText("defaulttemplate"), "DefaultMsgBoardTemplate.html"))
+        If ddlTemplateMsgBoardCont.Items.FindByValue("DefaultMsgBoardContainer.html") Is Nothing Then ddlTemplateMsgBoardCont.Items.Insert(0, New ListItem(MngGlossary.GetText("defaultcontainer"), "DefaultMsgBoardContainer.html"))
 
         'Grid
         lblCanInsert.Text = MngGlossary.GetText("insert")
