@@ -19,7 +19,7 @@ Partial Public Class ConfigDataSources : Inherits System.Web.UI.Page
                 service = New Library.WebServices(txtUrlWeb.Text, "")
             End If
             Dim parms As Dictionary(Of String, System.Type) = Nothing
-            If lstMethodsWeb.SelectedItem.ToString <> MngGlossary.GetText("T140") OrElse Not String.IsNullOrWhiteSpace(lstMethodsWeb.SelectedItem.ToString()) Then
+            If lstMethodsWeb.SelectedItem.ToString <> MngGlossary.GetText("T140") AndAlso Not String.IsNullOrWhiteSpace(lstMethodsWeb.SelectedItem.ToString()) Then
                 parms = service.GetParameters(lstMethodsWeb.SelectedItem.ToString)
             End If
             WebParams = String.Empty
@@ -157,7 +157,7 @@ Partial Public Class ConfigDataSources : Inherits System.Web.UI.Page
                 rdlTipoAutenticacao.SelectedValue = xml.Attributes("AUTHENTICATIONMODE").Value
                 If xml.Attributes("AUTHENTICATIONMODE").Value = "1" OrElse xml.Attributes("AUTHENTICATIONMODE").Value = "3" Then
                     Dim byteStringDecode As Byte() = Convert.FromBase64String(xml.Attributes("CREDENTIAL").Value)
-                    Dim usuarioSenha() As String = System.Text.Encoding.UTF8.GetString(byteStringDecode).Split(":"c)
+                    Dim usuarioSenha() As String = System.Text.Encoding.UTF8.GetString(byteStringDecode).Split(New Char() {":"c}, 2)
                     txtUsuario.Text = usuarioSenha(0)
                     txtSenha.Text = usuarioSenha(1)
                     pnlAuthentication.Visible = True
@@ -398,8 +398,8 @@ Partial Public Class ConfigDataSources : Inherits System.Web.UI.Page
 
     Protected Sub ddlFormulaMetodos_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddlFormulaMetodos.SelectedIndexChanged
         If ddlFormulaMetodos.SelectedIndex = 0 Then
-            btntest.Enabled = False
-            btnok.Enabled = False
+            btnFormulaTest.Enabled = False
+            btnFormulaOK.Enabled = False
             rptFormulaParams.Visible = False
         Else
             LoadFormulaParams()
