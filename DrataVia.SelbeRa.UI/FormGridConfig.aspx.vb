@@ -66,10 +66,9 @@ Public Class FormGridConfig
 
     Private Sub ddlForm_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddlForm.SelectedIndexChanged
         Dim config = FormGrid.ReadFormGridSettings(FormId, ControlName)
-        ' The grid is rebuilt only when errors are showing or the chosen form differs from the
-        ' saved child form. Reselecting the saved form with no errors leaves the rows and their
-        ' edits as they are.
-        If SelectedFormId() > 0 AndAlso (String.IsNullOrWhiteSpace(msg.Text) = False OrElse config.ChildFormId <> SelectedFormId) Then
+        ' The grid is rebuilt whenever a form is chosen, so the rows always belong to the
+        ' selected form.
+        If SelectedFormId() > 0 Then
             ' Saved field choices are reused only for the saved child form. Any other form starts
             ' with none.
             Dim childFields = If(config.ChildFormId = SelectedFormId, config.Fields, Nothing)
@@ -217,7 +216,7 @@ Public Class FormGridConfig
             realizedDraggedItems.Insert(0, items(index))
             items.RemoveAt(index)
 
-            If index <= destIndex Then
+            If index < destIndex Then
                 destIndex -= 1
             End If
         Next
