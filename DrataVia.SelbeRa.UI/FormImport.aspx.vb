@@ -195,11 +195,12 @@ Partial Public Class FormImport
 
         If AreaId >= 1 Then
             Dim formMapping = New List(Of ValorMapeamento)()
+            EmptyChildConfig = ""
             TempPath = DrataVia.ValdaRex.Management.Area.GetDataPhysicalPath(AreaId) & "Formulario\Temp" & DataTools.CurrentUserId & "\"
             Library.Folders.Create(TempPath, Nothing)
 
             If fupFormFile.PostedFile.FileName <> "" Then
-                FileName = fupFormFile.PostedFile.FileName.Substring(fupFormFile.PostedFile.FileName.LastIndexOf("\") + 1)
+                FileName = Path.GetFileName(fupFormFile.PostedFile.FileName.Replace("/", "\"))
                 FileName = TempPath & FileName
                 fupFormFile.PostedFile.SaveAs(FileName)
             Else
@@ -248,7 +249,7 @@ Partial Public Class FormImport
                             Exit For
                         End If
 
-                        If tmpNode.SelectSingleNode("FormId") IsNot Nothing Then
+                        If tmpNode.SelectSingleNode("FormId") IsNot Nothing AndAlso tmpNode.SelectSingleNode("Facade") IsNot Nothing Then
 
                             Dim objFormInfo = objDL.GetInfo_Apelido(tmpNode.SelectSingleNode("Facade").InnerText, Management.DataTools.CurrentUserId)
 
@@ -360,7 +361,7 @@ Partial Public Class FormImport
                     txtNome.Text = objConfFormulario.Titulo
                     txtApelido.Text = objConfFormulario.Apelido
                     pnlUpdate.Visible = True
-                    lblupdate.Text = $"O formulário {objConfFormulario.Apelido} já existe, deseja atualizá-lo?"
+                    lblupdate.Text = $"O formulário {Server.HtmlEncode(objConfFormulario.Apelido)} já existe, deseja atualizá-lo?"
                 Else
                     txtNome.Text = objConfFormulario.Titulo
                     txtApelido.Text = objConfFormulario.Apelido
@@ -551,6 +552,8 @@ Partial Public Class FormImport
                         Page.ClientScript.RegisterStartupScript(GetType(String), "Filho", "alert('" & MngGlossary.GetText("E34") & "');", True)
                         intFormId = -10
                     Else
+                        xmlDoc.Save(TempPath & "XMLConfig.xml")
+
                         'Salva os arquivos na pasta do portal
                         For Each strArchive As String In Directory.GetFiles(TempPath)
                             If strArchive.IndexOf(".fex") <= 0 AndAlso strArchive.ToLower.IndexOf("formstruct.xml") = -1 Then
@@ -560,8 +563,6 @@ Partial Public Class FormImport
                             End If
                         Next
                         intFormId = objDL.Add(objConfFormulario, DataTools.CurrentUserId)
-
-                        xmlDoc.Save(TempPath & "XMLConfig.xml")
 
                         strXMLLayout = Toolbox.File.Read(TempPath & "XMLLayout.xml", DataTools.CurrentUserId)
                         strXMLLayout = WriteLayoutId(intOldFormId, intFormId, strXMLLayout)
@@ -633,7 +634,7 @@ Partial Public Class FormImport
             Page.ClientScript.RegisterStartupScript(
                     Page.GetType(),
                     "Filho",
-                    $"alert('{String.Format(MngGlossary.GetText("E41"), EmptyChildConfig)}');GetRadWindow().Close();GetRadWindow().BrowserWindow.refreshGrid();",
+                    $"alert('{System.Web.HttpUtility.JavaScriptStringEncode(String.Format(MngGlossary.GetText("E41"), EmptyChildConfig))}');GetRadWindow().Close();GetRadWindow().BrowserWindow.refreshGrid();",
                     True)
         ElseIf intFormId > 0 Then
             pnlFinalizar.Visible = True
@@ -654,8 +655,11 @@ Partial Public Class FormImport
 
         ' extrai o ConfFormulário do xml 
         Dim serializer As New XmlSerializer(objConfForm.GetType)
-        objConfForm = CType(serializer.Deserialize(srr), confFormulario)
-        srr.Close()
+        Try
+            objConfForm = CType(serializer.Deserialize(srr), confFormulario)
+        Finally
+            srr.Close()
+        End Try
 
         objConfForm.AreaID = AreaId
         objConfForm.PortalID = PortalId
