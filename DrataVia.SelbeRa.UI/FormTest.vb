@@ -169,6 +169,7 @@ Public Class FormTest
         sender.IsFormsContext = False
 
         Dim CampoChave As String = Settings.GetSetting("SelbeRa.CampoChave", "CodigoAutomatico")
+        Me.ViewState("CodigoAut") = e.ValueObject.GetProperty(CampoChave)
         ' For "Form1.ascx" the first two arguments are "FORM1" and "Form1". The key property name
         ' defaults to "CodigoAutomatico".
         Dim xmlresult As String = sender.GetToXml(FileNameModule.Replace(".ascx", "").ToUpper, FileNameModule.Replace(".ascx", ""), e.ValueObject.GetProperty(CampoChave))
