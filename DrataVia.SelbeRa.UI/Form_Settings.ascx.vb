@@ -92,6 +92,7 @@ Partial Class FormSettings
 
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
         ' With an empty alias or no area set, the click saves nothing and shows no message.
+        If Not Page.IsValid Then Exit Sub
         If Not String.IsNullOrWhiteSpace(txtapelido.Text) Then
             Dim clean As String = txtapelido.Text.Trim()
             If AreaId <> 0 Then
@@ -99,8 +100,8 @@ Partial Class FormSettings
                 Dim FormInfo As Formulario
                 If FormId = 0 Then
                     FormInfo = New Formulario
-                    ' The alias is checked for uniqueness only when creating; edits keep their
-                    ' existing alias.
+                    ' The alias is checked for uniqueness when creating and when an edit may
+                    ' still change it.
                     Dim finfo As Formulario = ORMForm.GetInfobyAlias(clean)
                     If finfo IsNot Nothing AndAlso finfo.Id > 0 Then
                         ' The alias is user input, so it is JavaScript-encoded before going into
@@ -110,13 +111,18 @@ Partial Class FormSettings
                     End If
                 Else
                     FormInfo = ORMForm.GetInfo(FormId)
+                    Dim efinfo As Formulario = ORMForm.GetInfobyAlias(clean)
+                    If efinfo IsNot Nothing AndAlso efinfo.Id > 0 AndAlso efinfo.Id <> FormId Then
+                        Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", $"alert('{HttpUtility.JavaScriptStringEncode(String.Format(MngGlossary.GetText("erraliasinuse"), clean))}');", True)
+                        Exit Sub
+                    End If
                 End If
 
                 With FormInfo
                     .PortalId = areaInfo.Portal.Id
                     .AreaId = AreaId
                     .Titulo = txttitulo.Text
-                    .Apelido = txtapelido.Text
+                    .Apelido = clean
                     If FormId > 0 Then
                         If Not ORMForm.Update(FormInfo) Then
                             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & String.Format(Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("T92")) & "');", True)
