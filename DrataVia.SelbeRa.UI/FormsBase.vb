@@ -373,9 +373,9 @@ Public Class FormsBase
             Next
             DrataVia.Library.Trace.Write("SaveForms", "MakeXml End")
         Catch ex As Exception
-            ' Errors are logged and swallowed. GetToXml then returns whatever was built so far, at
-            ' minimum the empty Root/Item skeleton.
+            ' Errors are logged and then rethrown, so GetToXml does not return a partial document.
             DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Error, "SelbeRa.UI.FormsBase.MakeXml", ex.ToString)
+            Throw
         End Try
     End Sub
 
