@@ -573,9 +573,10 @@ Partial Public Class FormsChild
 
                     Dim strURIChild As String
                     strURIChild = $"{Me.ChildURI}&RecordID={Encryption.EncQueryStr(CType(e.Item.DataItem, IValueObject).GetProperty("CodigoAutomatico"))}&RecordGUID={CType(e.Item.DataItem, IValueObject).GetProperty("GUID")}"
-                    If Not LorvavexContext Is Nothing Then
+                    If Not LorvavexContext Is Nothing AndAlso Not Me.ChildURI.Contains(LorvavexContext.AddicionalQueryString) Then
                         strURIChild &= LorvavexContext.AddicionalQueryString
                     End If
+                    Dim strURIView As String = strURIChild
 
                     Dim strJavascriptNull As String = If(OpenChildInline = False, "null",
                                                          $"'{If(Me.pnInlineChildForm?.ClientID, Me.btnInsert?.ClientID)}'")
@@ -619,10 +620,9 @@ Partial Public Class FormsChild
                     'Verifica se tem permissão para ler
                     If Toolbox.Web.UI.ControlPermission.AccessVerify(CType(Me, Object)) Then
                         ' The edit link has already copied the URL with Mode ED, so it is
-                        ' unaffected. The view link extends that same string, so when both
-                        ' permissions hold, the view URL carries Mode ED followed by Mode RO and
-                        ' the FormsContainer flag.
-                        strURIChild &= $"&Mode={Encryption.EncQueryStr("RO")}"
+                        ' unaffected. The view link starts again from the URL before Mode ED was
+                        ' added, so it carries only Mode RO and the FormsContainer flag.
+                        strURIChild = $"{strURIView}&Mode={Encryption.EncQueryStr("RO")}"
                         If objSaveParent Is Nothing Then
                             objSaveParent = New TableCell
                         End If
@@ -769,8 +769,11 @@ Partial Public Class FormsChild
                         ' the cell text. If combining or MapPath throws, the physical path stays
                         ' empty and no link is made.
                         Try
+                            Dim strFormPhysicalPath As String = IO.Path.GetFullPath(Page.Server.MapPath(strDiretorio)).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
                             strDiretorio = IO.Path.Combine(strDiretorio, CType(e.Item.DataItem, IValueObject).GetProperty("GUID"), e.Item.Cells(i).Text)
-                            strFilePhysicalPath = Page.Server.MapPath(strDiretorio)
+                            If IO.Path.GetFullPath(Page.Server.MapPath(strDiretorio)).StartsWith(strFormPhysicalPath, StringComparison.OrdinalIgnoreCase) Then
+                                strFilePhysicalPath = Page.Server.MapPath(strDiretorio)
+                            End If
                         Catch ex As Exception
 
                         End Try
@@ -818,6 +821,8 @@ Partial Public Class FormsChild
 
                         e.Item.Cells(i).Text = String.Empty
                         e.Item.Cells(i).Controls.Add(lnkV)
+                    ElseIf e.Item.Cells(i).Text <> "&nbsp;" Then
+                        e.Item.Cells(i).Text = HttpUtility.HtmlAttributeEncode(e.Item.Cells(i).Text).Replace("&lt;br />", "<br />")
                     End If
                 End If
             Next
@@ -1191,6 +1196,11 @@ Partial Public Class FormsChild
                     Dim boundCol As BoundColumn = CType(ListChild.Columns.Item(i), BoundColumn)
                     If reflector_type.GetProperty(boundCol.DataField) Is Nothing Then
                         ListChild.Columns.RemoveAt(i)
+                        Dim intRemovedIndex As Integer = i
+                        _ColumnsProperties.RemoveAll(Function(x) x.Index = intRemovedIndex)
+                        For Each objProp As ColumnFooterProperties In _ColumnsProperties.Where(Function(x) x.Index > intRemovedIndex)
+                            objProp.Index -= 1
+                        Next
                     End If
                 Next
             End If
@@ -1294,7 +1304,7 @@ Partial Public Class FormsChild
             txtValidatorField.Text = CStr(1)
 
             If Me.SaveData() Then
-                If Not Me.LorvavexContext Is Nothing Then
+                If Not Me.LorvavexContext Is Nothing AndAlso Not Me.ChildURI.Contains(Me.LorvavexContext.AddicionalQueryString) Then
                     Me.ChildURI &= Me.LorvavexContext.AddicionalQueryString
                 End If
 
