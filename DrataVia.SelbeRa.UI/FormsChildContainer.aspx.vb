@@ -72,7 +72,7 @@ Public Class FormsChildContainer
                 Int32.TryParse(Library.Encryption.DecQueryStr(Request("ETIID")), intETIID)
             End If
             If Not String.IsNullOrWhiteSpace(Request("ETAID")) Then
-                Int32.TryParse(Library.Encryption.DecQueryStr(Request("ETAID")), intETIID)
+                Int32.TryParse(Library.Encryption.DecQueryStr(Request("ETAID")), intSPID)
             End If
             If Not String.IsNullOrWhiteSpace(Request("ISPID")) Then
                 Int32.TryParse(Library.Encryption.DecQueryStr(Request("ISPID")), intISPID)
@@ -84,7 +84,7 @@ Public Class FormsChildContainer
 
             If intETIID > 0 Then etapaItem = DrataVia.WFWorkflow.Services.ItemProcesso.EtapaItem.GetInfo(intETIID, Nothing)
 
-            If intSPID > 0 Then etapaProcesso = DrataVia.WFWorkflow.Services.Processo.Configuration.Etapa.GetInfo(etapaItem.EtapaId)
+            If intSPID > 0 Then etapaProcesso = DrataVia.WFWorkflow.Services.Processo.Configuration.Etapa.GetInfo(intSPID)
 
             Dim objItemParametro As New WFWorkflow.Objects.Execucao.ItemParametro(itemProcesso, etapaItem, processo, etapaProcesso)
 
