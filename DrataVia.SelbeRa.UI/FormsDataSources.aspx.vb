@@ -412,7 +412,7 @@ Partial Class FormsDataSources
                                 End If
 
 
-                                For Each xmlNoNi In procs(intCont).ChildNodes
+                                For Each xmlNoNi In procs(0).ChildNodes
                                     Select Case xmlNoNi.Name
                                         Case "ParametroSaidaText"
                                             If dplParamSaidaText.Items.Count > 0 Then
@@ -531,7 +531,7 @@ Partial Class FormsDataSources
     ''' </summary>
     Private Function SalvarDataSource() As Boolean
         'Verifica se e vazio
-        If dplNomeProc.SelectedIndex = 0 Then
+        If dplNomeProc.SelectedIndex <= 0 Then
             ' Index 0 is the placeholder, so the data source is cleared. ItemsTextDistinct and
             ' ItemsValueDistinct are not in this list and stay in the file.
             RemoveNodeProc("NomeProcedure;ParametroSaidaText;ParametroSaidaValue")
@@ -539,12 +539,12 @@ Partial Class FormsDataSources
         End If
 
         ' Both output fields are required once a procedure is chosen.
-        If dplParamSaidaText.SelectedIndex = 0 Then
+        If dplParamSaidaText.SelectedIndex <= 0 Then
             lblErro.Text = MngGlossary.GetText("T127")
             lblErro.Visible = True
             Return False
         End If
-        If dplParamSaidaValue.SelectedIndex = 0 Then
+        If dplParamSaidaValue.SelectedIndex <= 0 Then
             lblErro.Text = MngGlossary.GetText("T128")
             lblErro.Visible = True
             Return False
