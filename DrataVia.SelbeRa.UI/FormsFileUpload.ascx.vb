@@ -473,7 +473,7 @@ Public Class FormsFileUpload
             If Not String.IsNullOrWhiteSpace(Me.FileName) Then
 
                 'Retirar os Acentos, caracteres especiais e subistituir os espaços em branco dos anexos - comportamento para os anexo
-                Dim extensao As String = e.File.FileName.Substring(e.File.FileName.LastIndexOf("."))
+                Dim extensao As String = If(e.File.FileName.Contains("."), e.File.FileName.Substring(e.File.FileName.LastIndexOf(".")), String.Empty)
                 Dim lCount = Me.FileName
                 If Me.FileName.Contains(".") Then
                     lCount = Me.FileName.Substring(0, Me.FileName.LastIndexOf("."))
@@ -494,8 +494,7 @@ Public Class FormsFileUpload
             fileRename = Me.Server.MapPath(fileURL)
 
             ' An existing file with the same name is first renamed to .bkp. If saving the upload
-            ' fails, the backup is renamed back and the error is swallowed, so LoadFileInfo below
-            ' shows the earlier file again.
+            ' fails, the backup is renamed back and the error is raised again.
             If Files.FileExists(fileRename) Then
                 Files.RenameFile(fileRename, fileRename + ".bkp")
 
@@ -504,6 +503,7 @@ Public Class FormsFileUpload
                     Files.DeleteFile(fileRename + ".bkp", Nothing)
                 Catch ex As Exception
                     Library.Files.RenameFile(fileRename + ".bkp", fileRename)
+                    Throw
                 End Try
 
             Else
