@@ -294,7 +294,7 @@ Public Class FormsListaAcessa
 
     Private Function HasValue() As Boolean
         If phDynamic.Visible Then
-            Return Not String.IsNullOrWhiteSpace(dplProcSel.SelectedValue) AndAlso Not String.IsNullOrWhiteSpace(dplParamSel.SelectedValue)
+            Return dplProcSel.SelectedIndex > 0 AndAlso dplParamSel.SelectedIndex > 0 AndAlso Not String.IsNullOrWhiteSpace(dplProcSel.SelectedValue) AndAlso Not String.IsNullOrWhiteSpace(dplParamSel.SelectedValue)
         ElseIf Not String.IsNullOrWhiteSpace(listaacesso.SelectedValues) Then
             Return Not String.IsNullOrWhiteSpace(listaacesso.SelectedValues)
         Else
