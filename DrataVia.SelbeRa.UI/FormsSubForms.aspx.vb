@@ -154,6 +154,7 @@ Partial Class FormsSubForms
     End Sub
 
     Private Sub ClearDataGrid()
+        ChildID = 0
         dtgFormChild.DataSource = Nothing
         dtgFormChild.DataBind()
     End Sub
