@@ -15,8 +15,8 @@ Partial Class Formularios
             Response.Redirect(ValdaRex.Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm")
         End If
 
+        ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/SelbeRa/Formularios.aspx")
         If Not IsPostBack Then
-            ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/SelbeRa/Formularios.aspx")
             TrataRegionalization()
         End If
         ' A hidden value starting with the DELETE marker and followed by an encrypted id requests
