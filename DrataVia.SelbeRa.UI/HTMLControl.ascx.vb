@@ -195,7 +195,7 @@ Public Class HTMLControl
                 'Dnn736
             End If
             If Me.HTMLContent.Visible AndAlso Me.HTMLContent.Enabled AndAlso Library.Settings.GetSetting(Of Boolean)("SelbeRa.EnableJavascriptControlValidation", False) Then
-                If Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/Obrigatorio") IsNot Nothing AndAlso CBool(Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/Obrigatorio").InnerText) AndAlso Not Me.divControl.Attributes("class").Contains("wfRequiredHtm") Then
+                If Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/Obrigatorio") IsNot Nothing AndAlso CBool(Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/Obrigatorio").InnerText) AndAlso Not If(Me.divControl.Attributes("class"), String.Empty).Contains("wfRequiredHtm") Then
                     Me.divControl.Attributes("class") = "wfRequiredHtm " & Me.divControl.Attributes("class")
                     Dim strReqText As String = String.Empty
                     If Not (Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/ObrigatorioMsg") Is Nothing) AndAlso Not String.IsNullOrWhiteSpace(Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/ObrigatorioMsg").InnerText) Then
