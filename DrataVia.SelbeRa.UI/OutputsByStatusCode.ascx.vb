@@ -60,7 +60,7 @@ Namespace DrataVia.SelbeRa.UI
         Private Property ErrorOutputs As IList(Of ServiceExeptionOutputConfiguration)
         Public Sub LoadConfig(config As IServiceWithExceptionOutputsActivity)
             Me.ErrorOutputs = config?.ErrorOutputs
-            Me.chkAttachErrorResponse.Checked = config.AttachErrorResponse
+            Me.chkAttachErrorResponse.Checked = config IsNot Nothing AndAlso config.AttachErrorResponse
             BindList()
         End Sub
 
@@ -143,14 +143,15 @@ Namespace DrataVia.SelbeRa.UI
                     End If
 
             End Select
-            ' The overlap check runs only when adding a new output; in edit mode (hdEditKey set)
-            ' it is skipped. Exception outputs carry codes 0 to 0, so a second exception output
+            ' The overlap check runs for every output; in edit mode (hdEditKey set) the output
+            ' being edited is left out. Exception outputs carry codes 0 to 0, so a second exception output
             ' counts as overlapping. A 0~0 output never clashes with 404~404, while a new 450~460
             ' is rejected against an existing 400~499.
-            If item IsNot Nothing And String.IsNullOrWhiteSpace(Me.hdEditKey.Value) Then
-                Dim output = Me.ErrorOutputs?.Any(Function(o) o.InitialStatusCode <= item.InitialStatusCode AndAlso o.FinalStatusCode >= item.InitialStatusCode OrElse
+            If item IsNot Nothing Then
+                Dim output = Me.ErrorOutputs?.Any(Function(o) (String.IsNullOrWhiteSpace(Me.hdEditKey.Value) OrElse o.Value <> Me.hdEditKey.Value) AndAlso
+                                        (o.InitialStatusCode <= item.InitialStatusCode AndAlso o.FinalStatusCode >= item.InitialStatusCode OrElse
                                         o.InitialStatusCode <= item.FinalStatusCode AndAlso Not o.FinalStatusCode < item.FinalStatusCode OrElse
-                                        item.InitialStatusCode <= o.InitialStatusCode AndAlso item.FinalStatusCode >= o.InitialStatusCode)
+                                        item.InitialStatusCode <= o.InitialStatusCode AndAlso item.FinalStatusCode >= o.InitialStatusCode))
                 If output Then
                     Me.ValAddOutput.Text = MngGlossary.GetText("outputDup")
                     Me.ValAddOutput.IsValid = False
