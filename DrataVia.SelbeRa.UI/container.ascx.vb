@@ -273,6 +273,8 @@ Public Class FormContainer
             ' Because this is inside the Try, a mail failure skips the redirect and the closing
             ' message.
             RedirectForm()
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
             Raise(EventTypes.Error, "SelbeRa.UI.FormContainer.SendEmailAfterSave", ex.ToString)
         End Try
