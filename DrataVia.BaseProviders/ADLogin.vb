@@ -45,18 +45,19 @@ Public Module ADLogin
                 Return Nothing
             End If
 
-            _LDAPPaths = New Dictionary(Of String, String)
+            Dim paths = New Dictionary(Of String, String)
 
             'Loop through all paths and create the items on the location settings
             Dim sPaths As String() = LDAPDefs.Split(";"c)
 
             For Each strPath In sPaths
-                If String.IsNullOrWhiteSpace(strPath) OrElse Not strPath.Contains("|") OrElse _LDAPPaths.ContainsKey(strPath.Split("|"c)(0).ToLower) = True Then Continue For
+                If String.IsNullOrWhiteSpace(strPath) OrElse Not strPath.Contains("|") OrElse paths.ContainsKey(strPath.Split("|"c)(0).ToLower) = True Then Continue For
 
-                _LDAPPaths.Add(strPath.Split("|"c)(0).ToLower, strPath.Split("|"c)(1))
+                paths.Add(strPath.Split("|"c)(0).ToLower, strPath.Split("|"c)(1))
             Next
 
-            Return _LDAPPaths
+            _LDAPPaths = paths
+            Return paths
         End Get
     End Property
 
@@ -125,11 +126,12 @@ Public Module ADLogin
             End If
 
             'Try a LDAP login with the given username and password
-            Dim dirRoot = New DirectoryEntry(LDAPPaths(userDomain.ToLower()), userName, userPassword, AuthenticationTypes.Secure)
+            Using dirRoot = New DirectoryEntry(LDAPPaths(userDomain.ToLower()), userName, userPassword, AuthenticationTypes.Secure)
 
-            'Return activator
-            Return (dirRoot IsNot Nothing AndAlso
-                    Not String.IsNullOrWhiteSpace(dirRoot.Name))
+                'Return activator
+                Return (dirRoot IsNot Nothing AndAlso
+                        Not String.IsNullOrWhiteSpace(dirRoot.Name))
+            End Using
         Catch ex As Exception
             ' DirectoryEntry binds only when a property is read. Reading Name above forces the
             ' bind with the given credentials, so rejected credentials throw and end here as
