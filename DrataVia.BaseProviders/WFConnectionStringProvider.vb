@@ -76,7 +76,9 @@ Public Class WFConnectionStringProvider
 
             ' Substring tests run in order and the first match wins. "oracleodp" must be
             ' tested before "oracle", which it contains.
-            If oConnectionString.ProviderName.ToLower().Contains("sqlclient") OrElse oConnectionString.ProviderName.ToLower().Contains("sqlserver") Then
+            If oConnectionString Is Nothing Then
+                ' No settings entry: leave the type undetermined so the default below applies.
+            ElseIf oConnectionString.ProviderName.ToLower().Contains("sqlclient") OrElse oConnectionString.ProviderName.ToLower().Contains("sqlserver") Then
                 _ProviderType = ProviderTypes.SqlServer
             ElseIf oConnectionString.ProviderName.ToLower().Contains("oledb") Then
                 _ProviderType = ProviderTypes.Oledb
