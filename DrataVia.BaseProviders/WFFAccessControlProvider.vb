@@ -57,12 +57,14 @@ Public Class WFFAccessControlProvider
         End If
 
         Dim Roles As String() = RoleList.Split(Delimiter)
+        Dim currentUser As String = String.Empty
+        If HttpContext.Current IsNot Nothing AndAlso HttpContext.Current.User IsNot Nothing AndAlso HttpContext.Current.User.Identity IsNot Nothing Then currentUser = If(HttpContext.Current.User.Identity.Name, String.Empty)
 
         For i As Integer = 0 To UBound(Roles)
             If Not String.IsNullOrWhiteSpace(Roles(i)) Then
-                ' This overload passes an empty user name, so the outcome follows the
-                ' TestUserAccess rules for a blank name.
-                If TestUserAccess(Roles(i)) = False Then
+                ' This overload passes the current user name, which is empty when no user
+                ' is signed in, so the TestUserAccess rules for a blank name then apply.
+                If TestUserAccess(currentUser, Roles(i)) = False Then
                     Return False
                 End If
             End If
@@ -297,7 +299,7 @@ Public Class WFFAccessControlProvider
             ElseIf RoleName.ToLower().StartsWith("p") Then
                 Dim additionalFields As New List(Of String) From {"Users(0).Id", "Roles(0).Id"}
                 Dim rg As IRoleGroup = RoleManager.RoleGroupManagement.GetRoleGroup(CInt(RoleName.ToLower().Replace("p", String.Empty)), additionalFields)
-                If rg Is Nothing Then Return True
+                If rg Is Nothing Then Return False
                 ' Direct group membership is checked before the roles of the group.
                 If rg.Users.Contains(u) Then Return True
 
