@@ -109,11 +109,12 @@ Partial Public Class WFMembershipProvider
 			If String.IsNullOrWhiteSpace(Settings.GetSetting(Of String)("WFFramework.LDAPPaths", String.Empty)) Then Return Nothing
 			Dim spaths() As String = Settings.GetSetting(Of String)("WFFramework.LDAPPaths", String.Empty).Split(";"c)
 			If spaths Is Nothing Then Return Nothing
-			_ldapPaths = New Dictionary(Of String, String)
+			Dim paths As New Dictionary(Of String, String)
 			For i As Integer = 0 To UBound(spaths)
-				If Not String.IsNullOrWhiteSpace(spaths(i)) Then _ldapPaths.Add(spaths(i).Split("|"c)(0), spaths(i).Split("|"c)(1))
+				If Not String.IsNullOrWhiteSpace(spaths(i)) Then paths.Add(spaths(i).Split("|"c)(0), spaths(i).Split("|"c)(1))
 			Next
-			Return _ldapPaths
+			_ldapPaths = paths
+			Return paths
 		End Get
 	End Property
 
@@ -164,17 +165,18 @@ Partial Public Class WFMembershipProvider
 			Dim domain As String = username.Substring(0, username.IndexOf("\"))
 			username = username.Replace(domain, String.Empty).Replace("\", String.Empty)
 
-			If LDAPPaths.Keys.Contains(domain) Then
-				Dim Entry As New DirectoryEntry(LDAPPaths(domain), username, password)
+			If LDAPPaths.Keys.Contains(domain) AndAlso Not String.IsNullOrEmpty(password) Then
+				Using Entry As New DirectoryEntry(LDAPPaths(domain), username, password)
 				Dim nativeObject As [Object] = Entry.NativeObject
-				Dim Searcher As New DirectorySearcher(Entry)
+				Using Searcher As New DirectorySearcher(Entry)
 				'https://support.microsoft.com/en-us/help/315072/how-to-use-directorysearcher-filters-in-visual-c
 				Dim safeName As String = username.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29").Replace(ChrW(0), "\00")
 				Searcher.Filter = $"(SAMAccountName={safeName})"
 				Searcher.PropertiesToLoad.Add("cn")
 				Dim result As SearchResult = Searcher.FindOne()
 				If result IsNot Nothing Then toReturn = True 'you can refine auth here as well instead of the search filter
-
+				End Using
+				End Using
 			End If
 		Catch ex As Exception
 			Events.Raise(EventTypes.Warning, "Authentication", ex.ToString, EventCodes.General, Nothing)
@@ -807,6 +809,7 @@ Partial Public Class WFMembershipProvider
 		Try
 			Dim membersOnly As IEnumerable(Of Membership) = DBContext.ListAllItems(Of Membership)(Nothing, False, Nothing, pageSize, pageSize * pageIndex, Nothing, True, CacheManagement.CacheType.Default)
 			toReturn = GetMembersFromVO(membersOnly)
+			totalRecords = DBContext.ListAllItems(Of Membership)(Nothing, False, Nothing, 0, 0, Nothing, True, CacheManagement.CacheType.Default).Count()
 		Catch ex As Exception
 			Events.Raise(EventTypes.Error, "WFMembershipProvider", ex.ToString, EventCodes.MembershipProvider, Nothing)
 			Throw New ProviderException(ProviderMessages.GetText("errormessage", Nothing))
@@ -863,7 +866,7 @@ Partial Public Class WFMembershipProvider
 				Throw New MembershipPasswordException(ProviderMessages.GetText("locked", Nothing))
 			End If
 			If RequiresQuestionAndAnswer Then
-				If Not CheckPassword(username, answer, Info.PwdAnswer, "ENC") Then
+				If Decrypt(Info.PwdAnswer) <> answer Then
 					UpdateFailureCount(username, True)
 					Throw New MembershipPasswordException(ProviderMessages.GetText("erranswer", Nothing))
 				End If
@@ -872,6 +875,8 @@ Partial Public Class WFMembershipProvider
 			Return RetrievePassword(Info.Password, Info.PwdType)
 		Catch nex As CustomException
 			Throw New ProviderException(ProviderMessages.GetText("notfound", Nothing))
+		Catch mpex As MembershipPasswordException
+			Throw
 		Catch ex As Exception
 			Events.Raise(EventTypes.Error, "WFMembershipProvider", ex.ToString, EventCodes.MembershipProvider, Nothing)
 			Throw New ProviderException(ProviderMessages.GetText("errormessage", Nothing))
@@ -955,6 +960,8 @@ Partial Public Class WFMembershipProvider
 			If Info Is Nothing OrElse Info.UserId = 0 Then Return True
 
 			Info.IsLockedout = False
+			Info.FailedPwdCount = 0
+			Info.FailedAnswerCount = 0
 			Info.LastLockedOutDate = Now()
 			UpdateMembership(Info)
 			Return True
@@ -1014,7 +1021,7 @@ Partial Public Class WFMembershipProvider
 			Throw New MembershipPasswordException(ProviderMessages.GetText("lockedout", Nothing))
 		End If
 		If RequiresQuestionAndAnswer Then
-			If Not CheckPassword(username, answer, Info.PwdAnswer, "ENC") Then
+			If Decrypt(Info.PwdAnswer) <> answer Then
 				UpdateFailureCount(username, True)
 				Throw New MembershipPasswordException(ProviderMessages.GetText("erranswer", Nothing))
 			End If
@@ -1055,7 +1062,7 @@ Partial Public Class WFMembershipProvider
 				.LastLoginDate = user.LastLoginDate
 				.LastPwdChange = user.LastPasswordChangedDate
 				.PwdQuestion = user.PasswordQuestion
-				OffsetPasswordExpiration(Info)
+				If Not .PasswordExpiration.HasValue Then OffsetPasswordExpiration(Info)
 				UpdateMembership(Info)
 			End With
 
