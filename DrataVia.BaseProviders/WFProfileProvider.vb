@@ -94,6 +94,14 @@ Public Class WFProfileProvider
 
     End Sub
 
+    Private Function GetDefaultPropertyValues(collection As SettingsPropertyCollection) As SettingsPropertyValueCollection
+        Dim defaultValues As New SettingsPropertyValueCollection
+        For Each Setting As SettingsProperty In collection
+            defaultValues.Add(New SettingsPropertyValue(Setting))
+        Next
+        Return defaultValues
+    End Function
+
     Private Function GetProfilesFromVO(ValueObjectCollection As IEnumerable(Of WFObjects.Profile)) As ProfileInfoCollection
         Try
             Dim newProfileCollection As New ProfileInfoCollection()
@@ -182,6 +190,10 @@ Public Class WFProfileProvider
                         End If
 
                     End If
+                Else
+                    'No user matches the pattern, so no profile matches
+                    totalRecords = 0
+                    Return newProfileCollection
                 End If
 
             End If
@@ -189,8 +201,8 @@ Public Class WFProfileProvider
             ' The last two arguments before the flags are the page size and the offset. For
             ' example, pageIndex 2 with pageSize 25 starts at row 50.
             Dim profileCollection As IEnumerable(Of WFObjects.Profile) = DBContext.ListItems(Of WFObjects.Profile)(Nothing, f, Nothing, pageSize, pageSize * pageIndex, Nothing, True, CacheType.Application)
-            ' totalRecords is the count of what ListItems returned for these arguments.
-            totalRecords = profileCollection.Count()
+            ' totalRecords is the count of all profiles matching the filter, not only this page.
+            totalRecords = DBContext.ListItems(Of WFObjects.Profile)(Nothing, f, Nothing, 0, 0, Nothing, True, CacheType.Application).Count()
 
 
             If totalRecords <= 0 Then
@@ -255,8 +267,11 @@ Public Class WFProfileProvider
     ''' <remarks></remarks>
     Public Overrides Function DeleteInactiveProfiles(authenticationOption As ProfileAuthenticationOption, userInactiveSinceDate As Date) As Integer
         Try
-            ' Only LastUpdate is filtered. Every profile older than userInactiveSinceDate is
-            ' deleted, whatever authenticationOption is.
+            ' Profiles from this store are never anonymous, so an anonymous-only request
+            ' deletes none. Otherwise only LastUpdate is filtered.
+            If (authenticationOption = ProfileAuthenticationOption.Anonymous) Then
+                Return 0
+            End If
             Dim filter As New FilterItem(Expressions.CreateFilter("LastUpdate", IListFilter.CompareType.is_less_than, userInactiveSinceDate, True))
 
             Dim uvc As IEnumerable(Of WFObjects.Profile) = DBContext.ListItems(Of WFObjects.Profile)(Nothing, filter, Nothing, 0, 0, Nothing, True, CacheType.Application)
@@ -360,11 +375,11 @@ Public Class WFProfileProvider
     Public Overrides Function GetPropertyValues(context As SettingsContext, collection As SettingsPropertyCollection) As SettingsPropertyValueCollection
         Try
             Dim UserName As String = CType(context(UsernameField), String)
-            ' Unauthenticated requests get Nothing and nothing is loaded.
-            If Not CType(context("IsAuthenticated"), Boolean) Then Return Nothing
+            ' Unauthenticated requests get default values and nothing is loaded.
+            If Not CType(context("IsAuthenticated"), Boolean) Then Return GetDefaultPropertyValues(collection)
             Dim ProfileInfo As WFObjects.Profile = LoadProfile(UserName)
             If ProfileInfo.UserId = 0 Then
-                Return Nothing
+                Return GetDefaultPropertyValues(collection)
             End If
             ' Names and values are matched by position, so the two strings must split into the
             ' same number of parts. SetPropertyValues ends every name and every value with
