@@ -182,6 +182,7 @@ Public Class WFRoleManagerProvider
             propertyList.Add("RoleGroups(0).Name")
             Dim foundUser As IUserBase = UserBaseManager.GetUser(UserId.ToString, propertyList)
 
+            If foundUser Is Nothing Then Return False
             If foundUser.RoleGroups Is Nothing Then
                 foundUser.RoleGroups = New List(Of IRoleGroup)
             End If
@@ -216,6 +217,7 @@ Public Class WFRoleManagerProvider
             ' existing members.
             Dim foundRoleGroup As RoleGroup = DBContext.GetItem(Of RoleGroup)(RoleGroupId, Nothing, propertyList)
 
+            If foundRoleGroup Is Nothing Then Return False
             If foundRoleGroup.Roles Is Nothing Then
                 foundRoleGroup.Roles = New List(Of IRole)
             End If
@@ -332,6 +334,7 @@ Public Class WFRoleManagerProvider
             ' members.
             Dim LinkedRoleGroup As RoleGroup = DBContext.GetItem(Of RoleGroup)(RoleGroupId, Nothing, propertyList)
 
+            If LinkedRoleGroup Is Nothing Then Return False
             If LinkedRoleGroup.Users Is Nothing Then
                 LinkedRoleGroup.Users = New List(Of IUserBase)
             End If
@@ -479,7 +482,7 @@ Public Class WFRoleManagerProvider
             If (foundRole Is Nothing) Then Return False
             ' With no users attached there is nothing to remove, so True is returned without
             ' saving.
-            If foundRole.Users.Count = 0 Then Return True
+            If foundRole.Users Is Nothing OrElse foundRole.Users.Count = 0 Then Return True
             Dim addeditem As IUserBase
 
             For i As Integer = 0 To UserIds.Count - 1
@@ -514,7 +517,7 @@ Public Class WFRoleManagerProvider
             ' A missing group returns False, while an empty one returns True below. Callers
             ' can tell the two cases apart.
             If foundRoleGroup Is Nothing Then Return False
-            If foundRoleGroup.Users.Count = 0 Then Return True
+            If foundRoleGroup.Users Is Nothing OrElse foundRoleGroup.Users.Count = 0 Then Return True
 
             Dim addeditem As IUserBase
 
@@ -634,10 +637,11 @@ Public Class WFRoleManagerProvider
             ' An unknown user gives Nothing rather than an empty list.
             If foundUser Is Nothing Then Return Nothing
 
-            ' Group roles are appended to the list object returned by foundUser.Roles. No
-            ' separate list is built.
+            ' Group roles are appended to the list object returned by foundUser.Roles, or to a
+            ' new list when it is Nothing.
             Dim combinedRoles As IList(Of IRole) = foundUser.Roles
             If IncludeRoleGroupMembers And foundUser.RoleGroups IsNot Nothing Then
+                If combinedRoles Is Nothing Then combinedRoles = New List(Of IRole)
                 For i As Integer = 0 To foundUser.RoleGroups.Count - 1
                     For j As Integer = 0 To foundUser.RoleGroups(i).Roles.Count - 1
                         ' A role held directly and through a group, or through two groups, is
