@@ -16,27 +16,27 @@ Public Module GlossaryMngr
 
     Public Function GetDBText(language As String, key As String) As String
 
-        If Not LanguageDictionaries.ContainsKey(language) Then
+        Dim terms As Generic.Dictionary(Of String, String)
 
-            SyncLock (LanguageDictionaries)
+        SyncLock (LanguageDictionaries)
 
-                ' Checked again under the lock so that two threads missing the same language load
-                ' it once and Add never meets a duplicate key.
-                If Not LanguageDictionaries.ContainsKey(language) Then
+            ' Checked under the lock so that two threads missing the same language load it once
+            ' and Add never meets a duplicate key.
+            If Not LanguageDictionaries.ContainsKey(language) Then
 
-                    ' An empty table is stored too, so a language with no entries is queried only
-                    ' once.
-                    LanguageDictionaries.Add(language, GetTerms(language))
+                ' An empty table is stored too, so a language with no entries is queried only
+                ' once.
+                LanguageDictionaries.Add(language, GetTerms(language))
 
-                End If
+            End If
 
-            End SyncLock
+            terms = LanguageDictionaries(language)
 
-        End If
+        End SyncLock
 
-        If LanguageDictionaries(language).ContainsKey(key) Then
+        If terms.ContainsKey(key) Then
 
-            Return LanguageDictionaries(language)(key)
+            Return terms(key)
 
         End If
 
@@ -278,12 +278,12 @@ Public MustInherit Class GlossaryFactory
         resourceSet = readerMgr.GetResourceSet(CultureInfo.InvariantCulture, True, False)
 
 
-        AllElements = resourceSet.GetEnumerator()
+        If resourceSet IsNot Nothing Then AllElements = resourceSet.GetEnumerator()
         Dim oTable As New DataTable
         Dim oRow As DataRow
         oTable.Columns.Add(New DataColumn("KEYNAME", GetType(String)))
         oTable.Columns.Add(New DataColumn("KEYVALUE", GetType(String)))
-        Do While AllElements.MoveNext
+        Do While AllElements IsNot Nothing AndAlso AllElements.MoveNext
             oRow = oTable.NewRow
             oRow("KEYNAME") = CStr(AllElements.Key)
             oRow("KEYVALUE") = CStr(AllElements.Value)
@@ -313,12 +313,12 @@ Public MustInherit Class GlossaryFactory
         ' acquire the resource set        
         resourceSet = readerMgr.GetResourceSet(CultureInfo.InvariantCulture, True, False)
 
-        AllElements = resourceSet.GetEnumerator()
+        If resourceSet IsNot Nothing Then AllElements = resourceSet.GetEnumerator()
         Dim oTable As New DataTable
         Dim oRow As DataRow
         oTable.Columns.Add(New DataColumn("KEYNAME", GetType(String)))
         oTable.Columns.Add(New DataColumn("KEYVALUE", GetType(String)))
-        Do While AllElements.MoveNext
+        Do While AllElements IsNot Nothing AndAlso AllElements.MoveNext
             oRow = oTable.NewRow
             oRow("KEYNAME") = CStr(AllElements.Key)
             oRow("KEYVALUE") = CStr(AllElements.Value)
