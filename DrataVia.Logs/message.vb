@@ -137,7 +137,7 @@ Public Class Message
                     ' Line breaks become "<br>" so that the breaks still show when a reader
                     ' renders the description as HTML.
                     rssDoc &= "<description><![CDATA[" & msg.Message.Replace(vbNewLine, "<br>" & vbNewLine) & "]]></description>" & vbNewLine
-                    rssDoc &= "<pubDate>" & msg.PublishDate.ToLongDateString & " " & msg.PublishDate.ToLongTimeString & "</pubDate>" & vbNewLine
+                    rssDoc &= "<pubDate>" & msg.PublishDate.ToUniversalTime().ToString("r", System.Globalization.CultureInfo.InvariantCulture) & "</pubDate>" & vbNewLine
                     rssDoc &= "</item>" & vbNewLine
                 End If
             Next
