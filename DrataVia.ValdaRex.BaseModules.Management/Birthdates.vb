@@ -43,7 +43,7 @@ Public Class Birthdates
                         yeanCrossingFilter.OrFilter.Add(firstFilter)
                         yeanCrossingFilter.OrFilter.Add(secondFilter)
 
-                        incrementsFilter = Filter.CreateFilter(Expressions.CreateRangeFilter("Month", startDate.Month, EndDate.Month))
+                        incrementsFilter = Filter.CreateFilter(Expressions.CreateRangeFilter("Month", Math.Min(startDate.Month, EndDate.Month), Math.Max(startDate.Month, EndDate.Month)))
                         incrementsFilter.AndFilter.Add(yeanCrossingFilter)
                     End If
 
