@@ -48,7 +48,7 @@ Public Module Tools
 
             If HttpContext.Current.Cache(cacheKey) IsNot Nothing Then
                 If Not HttpContext.Current.Cache(cacheKey).Equals(itemValue) Then
-                    HttpContext.Current.Cache(cacheKey) = itemValue
+                    HttpContext.Current.Cache.Insert(cacheKey, itemValue, cacheDependency, Now.AddMinutes(cacheDurationInMinutes), TimeSpan.Zero, CacheItemPriority.Normal, Nothing)
                 End If
             Else
                 HttpContext.Current.Cache.Add(cacheKey, itemValue, cacheDependency, Now.AddMinutes(cacheDurationInMinutes), TimeSpan.Zero, CacheItemPriority.Normal, Nothing)
