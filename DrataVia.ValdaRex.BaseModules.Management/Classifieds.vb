@@ -47,8 +47,8 @@ Public Class Classifieds
             If Not classInfo Is Nothing Then
                 ' The ContentId must be read from the loaded item, because the cache keys are
                 ' built per page and not per item.
-                ClearCache(classInfo.ContentId)    'we need to clear cache for this content Id 
                 DBContext.DeleteItem(Of DrataVia.ValdaRex.BaseModules.ValueObjects.Classifieds)(classInfo, Nothing, False) 'delete needs object
+                ClearCache(classInfo.ContentId)    'we need to clear cache for this content Id 
             End If
             ' A missing item also returns True, so deleting twice is not reported as a failure.
             Return True
