@@ -20,7 +20,7 @@ Public Class Events
     End Function
 
     ''' <summary>
-    ''' Unlike Classifieds.DeleteAll, no count cache is cleared here.
+    ''' Like Classifieds.DeleteAll, the count cache is cleared here.
     ''' </summary>
     Public Shared Function DeleteAll(ByVal ContentId As Integer) As Boolean
         Try
@@ -30,6 +30,7 @@ Public Class Events
             For i As Short = 0 To CShort(contFilter.Count - 1)
                 DBContext.DeleteItem(contFilter(i), Nothing, False)
             Next
+            RemoveFromCache("EVENTCOUNT_" & ContentId)
             Return True
         Catch ex As Exception
             DrataVia.Monitoring.Events.Raise(EventTypes.ErrorEvent, "Management.Event.DeleteAll", ex.ToString, EventCodes.BaseModules_Management, ex)
