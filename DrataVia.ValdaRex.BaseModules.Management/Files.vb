@@ -130,6 +130,7 @@ Public Class Files
                     Dim imp As String = Library.Impersonation.StartImpersonation(Library.Settings.GetSetting("WFFramework.Security.Credentials", ""))
                     ' File.Create fails when the directory does not exist, so the directory is
                     ' created first.
+                    Try
                     Library.Folders.Create(IO.Path.GetDirectoryName(fullname), Nothing)
                     Using fout As IO.FileStream = IO.File.Create(fullname)
                         ' Rewinding means a stream that has already been read is still copied
@@ -137,7 +138,9 @@ Public Class Files
                         content.Seek(0, IO.SeekOrigin.Begin)
                         content.CopyTo(fout)
                     End Using
+                    Finally
                     Library.Impersonation.EndImpersonation(imp)
+                    End Try
                 Else
                     Throw New NotSupportedException(MngGlossary.GetText("illegalfile"))
                 End If
@@ -150,8 +153,11 @@ Public Class Files
         Protected Sub DeleteFile(fullname As String)
             If String.IsNullOrWhiteSpace(fullname) OrElse Not IO.File.Exists(fullname) Then Return
             Dim imp As String = Library.Impersonation.StartImpersonation(Library.Settings.GetSetting("WFFramework.Security.Credentials", ""))
+            Try
             IO.File.Delete(fullname)
+            Finally
             Library.Impersonation.EndImpersonation(imp)
+            End Try
         End Sub
 
         ''' <summary>
