@@ -127,7 +127,7 @@ Public Class AuditMessage
             Return _AuthType.ReturnValue
         End Get
         Set(ByVal value As String)
-            _AuthType = value.GetMaxLengthValue(20)
+            _AuthType = value.GetMaxLengthValue(50)
         End Set
     End Property
 
