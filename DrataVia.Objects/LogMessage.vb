@@ -129,7 +129,7 @@ Public Class LogMessage
       Return _AuthType.ReturnValue
     End Get
     Set(ByVal value As String)
-      _AuthType = value.GetMaxLengthValue(20)
+      _AuthType = value.GetMaxLengthValue(50)
     End Set
   End Property
   Private _ServerName As String
