@@ -43,13 +43,13 @@ Public Class RestApi
         Public Overrides Function Equals(obj As Object) As Boolean
             Dim other = TryCast(obj, ParamInfo)
             If Not other Is Nothing Then
-                Return (If(other.Key, String.Empty)).Equals(Me.Key, StringComparison.OrdinalIgnoreCase)
+                Return String.Equals(If(other.Key, String.Empty), If(Me.Key, String.Empty), StringComparison.OrdinalIgnoreCase)
             End If
             Return (False)
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Return (If(Me.Key, String.Empty)).GetHashCode()
+            Return StringComparer.OrdinalIgnoreCase.GetHashCode(If(Me.Key, String.Empty))
         End Function
     End Class
 
