@@ -117,10 +117,11 @@ Imports DrataVia.Objects.Interfaces
        End Sub
 	''' <summary>
 	''' Equality and hash use Id only, so new roles still at Id 0 all compare equal even though
-	''' their Guids differ. The argument is cast to Role, so it must be one.
+	''' their Guids differ. Anything that is not a Role, including Nothing, compares unequal.
 	''' </summary>
 	Public Overrides Function Equals(ByVal obj As Object) As Boolean Implements IRole.Equals
-		Return (Me.Id = CType(obj, DrataVia.Objects.Role).Id)
+		Dim other As DrataVia.Objects.Role = TryCast(obj, DrataVia.Objects.Role)
+		Return (other IsNot Nothing AndAlso Me.Id = other.Id)
 	End Function
 	Public Overrides Function GetHashCode() As Integer
 		Return Me.Id
