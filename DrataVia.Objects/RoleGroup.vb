@@ -97,12 +97,12 @@ Imports DrataVia.Objects.Interfaces
            Me.Guid = System.Guid.NewGuid.ToString()
        End Sub
        ''' <summary>
-       ''' Compares Id only and casts the argument to RoleGroup, so groups still at Id 0 compare
-       ''' equal despite distinct Guids. Changing Id while the group is in a hash-based collection
-       ''' breaks lookups.
+       ''' Compares Id only, so groups still at Id 0 compare equal despite distinct Guids. Anything
+       ''' that is not a RoleGroup, including Nothing, compares unequal. Changing Id while the
+       ''' group is in a hash-based collection breaks lookups.
        ''' </summary>
        Public Overrides Function Equals(ByVal obj As Object) As Boolean Implements IRoleGroup.Equals
-           Return (Me.Id = CType(obj, DrataVia.Objects.RoleGroup).Id)
+           Return TypeOf obj Is DrataVia.Objects.RoleGroup AndAlso (Me.Id = CType(obj, DrataVia.Objects.RoleGroup).Id)
        End Function
        Public Overrides Function GetHashCode() As Integer
            Return Me.Id
