@@ -55,7 +55,7 @@ Public Class Thumbnails
     ''' Equality and hash use Id only, as in AuditMessage; unsaved rows with Id 0 compare equal.
     ''' </summary>
     Public Overloads Overrides Function Equals(ByVal obj As Object) As Boolean
-        If (Id = CType(obj, Thumbnails).Id) Then
+        If (TypeOf obj Is Thumbnails AndAlso Id = CType(obj, Thumbnails).Id) Then
             Return (True)
         Else
             Return (False)
