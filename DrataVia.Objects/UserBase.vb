@@ -166,11 +166,12 @@ Public Class UserBase
 
   ''' <summary>
   ''' Because this also implements IUserBase.Equals, calls made through the interface get the same
-  ''' Id comparison. The argument is cast to UserBase.
+  ''' Id comparison. Anything that is not a UserBase, including Nothing, compares unequal.
   ''' </summary>
   Public Overrides Function Equals(ByVal obj As Object) As Boolean Implements IUserBase.Equals
 
-    If Me.Id = CType(obj, UserBase).Id Then
+    Dim other As UserBase = TryCast(obj, UserBase)
+    If other IsNot Nothing AndAlso Me.Id = other.Id Then
       Return True
     Else
       Return False
