@@ -198,7 +198,21 @@ Public Class Configuration
         End Function
 
         Public Function GetMenuConfig(Id As Integer, Optional StyleId As Integer = Nothing) As ValueObjects.Menu
-            Return GetMenuFromCache(Id, StyleId)
+            If StyleId = 0 Then Return GetMenuFromCache(Id, "")
+            Dim Menu As ValueObjects.Menu = GetMenuFromDatabase(Id, "")
+            If Menu IsNot Nothing AndAlso Menu.Id > 0 Then
+                Dim Style As New ValueObjects.MenuStyle
+                Data.DataMapping.GetItem(Style, StyleId)
+                If Style.Id > 0 Then
+                    Menu.DefaultStyle = Style
+                Else
+                    Monitoring.Events.Raise(Monitoring.EventTypes.Warning,
+                                            "Menu Management",
+                                            $"Style {StyleId} not found found menu {Menu.MenuAlias}",
+                                            Monitoring.EventCodes.WFCollateral)
+                End If
+            End If
+            Return Menu
         End Function
 
         Public Function GetMenuConfigbyAlias(MenuAlias As String, Optional StyleAlias As String = "", Optional UseCache As Boolean = True) As ValueObjects.Menu
