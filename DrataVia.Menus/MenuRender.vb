@@ -912,21 +912,21 @@ Public Class MenuRender
                 End If
                 sItem.Append(Library.Text.Tabs(current))
                 sItem.Append("<siteMapNode title=""")
-                sItem.Append(GetMenuText(item.Name, item.NameKey, item.Language, Culture))
+                sItem.Append(HttpUtility.HtmlAttributeEncode(GetMenuText(item.Name, item.NameKey, item.Language, Culture)))
                 sItem.Append(""" url=""")
-                sItem.Append(item.Url)
+                sItem.Append(HttpUtility.HtmlAttributeEncode(item.Url))
                 If AddRoles Then
                     sItem.Append(""" roles=""")
-                    sItem.Append(item.Readers)
+                    sItem.Append(HttpUtility.HtmlAttributeEncode(item.Readers))
                 End If
                 sItem.Append(""" ")
                 sItem.Append(" description=""")
-                sItem.Append(item.Statusbar)
+                sItem.Append(HttpUtility.HtmlAttributeEncode(item.Statusbar))
                 sItem.Append(""">")
                 last = current
             Next
             ' Closes every node still open, from the last depth down to 1.
-            For i As Short = current To 1 Step -1
+            For i As Short = last To 1 Step -1
                 sItem.Append(Library.Text.Tabs(i))
                 sItem.Append("</siteMapNode>")
                 sItem.Append(vbCrLf)
