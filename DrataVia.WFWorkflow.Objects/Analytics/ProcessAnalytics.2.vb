@@ -360,7 +360,7 @@ End Class
 Public Class AnalyticsItemDetailsClosed
     Inherits AnalyticsItemDetailsBase
     Public Overrides Function Equals(obj As Object) As Boolean
-        Dim stats As AnalyticsItemDetailsBase = TryCast(obj, AnalyticsItemDetailsBase)
+        Dim stats As AnalyticsItemDetailsClosed = TryCast(obj, AnalyticsItemDetailsClosed)
 
         If (stats IsNot Nothing) Then
             If (stats.StatId = Me.StatId) Then
