@@ -90,11 +90,12 @@ Public Class AnexoFinalizado
 
 #Region "Overrides"
     ''' <summary>
-    ''' Id-only equality, matching GetHashCode. obj must be an AnexoFinalizado, so comparing against
-    ''' an AnexoItem throws even when the Id is the same.
+    ''' Id-only equality, matching GetHashCode. Nothing or an object that is not an AnexoFinalizado,
+    ''' such as an AnexoItem, is never equal, even when the Id is the same.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Me.Id = DirectCast(obj, AnexoFinalizado).Id Then
+        Dim outro As AnexoFinalizado = TryCast(obj, AnexoFinalizado)
+        If outro IsNot Nothing AndAlso Me.Id = outro.Id Then
             Return True
         Else
             Return False
