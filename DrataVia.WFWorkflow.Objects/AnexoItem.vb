@@ -116,11 +116,12 @@ Public Class AnexoItem
 
 #Region "Overrides"
     ''' <summary>
-    ''' Id-only equality. obj must be an AnexoItem, so a Nothing argument or an AnexoFinalizado
-    ''' throws.
+    ''' Id-only equality. A Nothing argument or an object that is not an AnexoItem, such as an
+    ''' AnexoFinalizado, returns False.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Me.Id = DirectCast(obj, AnexoItem).Id Then
+        Dim other As AnexoItem = TryCast(obj, AnexoItem)
+        If other IsNot Nothing AndAlso Me.Id = other.Id Then
             Return True
         Else
             Return False
