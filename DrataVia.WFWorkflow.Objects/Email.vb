@@ -98,7 +98,8 @@ Public Class Email
     End Property
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        If PrazoId = CType(obj, Email).PrazoId Then
+        Dim other As Email = TryCast(obj, Email)
+        If other IsNot Nothing AndAlso PrazoId = other.PrazoId Then
             Return True
         Else
             Return False
