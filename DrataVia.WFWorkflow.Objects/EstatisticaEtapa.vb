@@ -174,7 +174,8 @@ Public Class EstatisticaEtapa
     ''' collections.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Id = CType(obj, EstatisticaEtapa).Id Then
+        Dim other As EstatisticaEtapa = TryCast(obj, EstatisticaEtapa)
+        If other IsNot Nothing AndAlso Id = other.Id Then
             Return True
         Else
             Return False
