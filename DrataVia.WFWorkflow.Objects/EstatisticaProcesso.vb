@@ -136,7 +136,8 @@ Public Class EstatisticaProcesso
     ''' Equality and hash use only Id, so unsaved rows (Id 0) all compare equal.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Id = CType(obj, EstatisticaProcesso).Id Then
+        Dim outro As EstatisticaProcesso = TryCast(obj, EstatisticaProcesso)
+        If outro IsNot Nothing AndAlso Id = outro.Id Then
             Return True
         Else
             Return False
