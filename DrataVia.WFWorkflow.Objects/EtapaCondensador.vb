@@ -24,9 +24,11 @@ Public Class EtapaCondensador
         End Get
         Set(ByVal value As Node)
             _Condensador = value
-            ' Setting Condensador also copies the node's Id into NodeId so the two stay
+            ' Setting Condensador to a node also copies the node's Id into NodeId so the two stay
             ' aligned. A later direct NodeId assignment can make them differ.
-            _NodeId = value.Id
+            If value IsNot Nothing Then
+                _NodeId = value.Id
+            End If
         End Set
     End Property
 
@@ -72,7 +74,8 @@ Public Class EtapaCondensador
     ''' Equality compares Id only, so two unsaved records, both with Id 0, count as equal.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Id = CType(obj, EtapaCondensador).Id Then
+        Dim other As EtapaCondensador = TryCast(obj, EtapaCondensador)
+        If other IsNot Nothing AndAlso Id = other.Id Then
             Return True
         Else
             Return False
