@@ -224,7 +224,7 @@ Public Class EtapaItemBase
     ''' other EtapaItemBase subclasses never compare equal.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        Return obj IsNot Nothing AndAlso TypeOf obj Is EtapaItem AndAlso CType(obj, EtapaItem).Id = Id
+        Return obj IsNot Nothing AndAlso TypeOf Me Is EtapaItem AndAlso TypeOf obj Is EtapaItem AndAlso CType(obj, EtapaItem).Id = Id
     End Function
 
     ''' <summary>
