@@ -63,7 +63,8 @@ Public Class EtapaItemEditors
     End Function
 
     Public Overrides Function GetHashCode() As Integer
-        Return Id
+        Dim itemId As Integer = If(_EtapaItem Is Nothing, 0, _EtapaItem.Id)
+        Return Tuple.Create(itemId, UserId).GetHashCode()
     End Function
 
 End Class
