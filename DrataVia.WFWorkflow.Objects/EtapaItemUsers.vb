@@ -31,11 +31,14 @@ Public Class EtapaItemUsers
 
 
     ''' <summary>
-    ''' Equal only to an EtapaItem with the same Id; Nothing or any other type gives False.
+    ''' Equal only to an EtapaItem or EtapaItemUsers with the same Id; Nothing or any other type gives False.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
         If obj IsNot Nothing AndAlso TypeOf (obj) Is EtapaItem Then
             Return DirectCast(obj, EtapaItem).Id = Id
+        End If
+        If obj IsNot Nothing AndAlso TypeOf (obj) Is EtapaItemUsers Then
+            Return DirectCast(obj, EtapaItemUsers).Id = Id
         End If
         Return False
     End Function
