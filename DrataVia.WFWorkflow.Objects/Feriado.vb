@@ -85,7 +85,8 @@ Public Class Feriado
     End Property
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Id = DirectCast(obj, Feriado).Id Then
+        Dim outro As Feriado = TryCast(obj, Feriado)
+        If outro IsNot Nothing AndAlso Id = outro.Id Then
             Return True
         Else
             Return False
