@@ -255,10 +255,9 @@ Public MustInherit Class ItemProcessoBase
     ''' <param name="obj">Objeto para ser comparado.</param>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         ' The cast is to IWItemProcesso, not to this class, so any implementation of the
-        ' interface with the same Id counts as equal. Passing Nothing throws
-        ' NullReferenceException. An object that does not implement the interface throws
-        ' InvalidCastException.
-        If Me.Id = DirectCast(obj, IWItemProcesso).Id Then
+        ' interface with the same Id counts as equal. Passing Nothing, or an object that
+        ' does not implement the interface, returns False.
+        If TypeOf obj Is IWItemProcesso AndAlso Me.Id = DirectCast(obj, IWItemProcesso).Id Then
             Return True
         Else
             Return False
