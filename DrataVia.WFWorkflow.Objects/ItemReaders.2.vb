@@ -40,10 +40,10 @@ Public Class ItemReaders
     ''' </summary>
     ''' <param name="obj">Objeto para ser comparado.</param>
     Public Overrides Function Equals(obj As Object) As Boolean
-        ' The cast is to ItemReaders, not to IWItemReaders, so an ItemReadersFinalizado passed
-        ' in throws InvalidCastException even though both implement the same interface.
-        ' Passing Nothing throws NullReferenceException.
-        If Me.Id = DirectCast(obj, ItemReaders).Id Then
+        ' Only an ItemReaders is compared by Id; another implementation of IWItemReaders,
+        ' such as ItemReadersFinalizado, is not equal.
+        ' Passing Nothing returns False.
+        If TypeOf obj Is ItemReaders AndAlso Me.Id = DirectCast(obj, ItemReaders).Id Then
             Return True
         Else
             Return False
