@@ -37,10 +37,11 @@ Namespace Listagem
 
     ''' <summary>
     ''' Only Id is compared, so any two instances sharing an Id count as equal whatever their other
-    ''' fields hold. obj must be an Anexo.
+    ''' fields hold. Returns False when obj is not an Anexo.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Me.Id = CType(obj, Anexo).Id Then
+        Dim outro As Anexo = TryCast(obj, Anexo)
+        If outro IsNot Nothing AndAlso Me.Id = outro.Id Then
             Return True
         Else
             Return False
