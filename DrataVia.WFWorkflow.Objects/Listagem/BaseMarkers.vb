@@ -228,7 +228,9 @@ Namespace Listagem
     ''' still hold the default Id 0 therefore all compare equal to each other.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        Return Me.Id = CType(obj, BaseMarkers).Id
+        Dim other As BaseMarkers = TryCast(obj, BaseMarkers)
+        If other Is Nothing Then Return False
+        Return Me.Id = other.Id
     End Function
 
 
