@@ -49,7 +49,7 @@ Public Class CaixadeEntrada
 
     Overloads Overrides Function Equals(ByVal obj As Object) As Boolean
 
-        If Not obj.GetType Is GetType(WorkAreaListFactory) Then Return False
+        If Not TypeOf obj Is WorkAreaListFactory Then Return False
 
         If Me.EtapaItemId = CType(obj, WorkAreaListFactory).EtapaItemId Then
             Return True
