@@ -76,7 +76,7 @@ Public Class Observadores
 
     Overloads Overrides Function Equals(ByVal obj As Object) As Boolean
 
-        If Not obj.GetType Is GetType(WorkAreaListFactory) Then Return False
+        If Not TypeOf obj Is WorkAreaListFactory Then Return False
 
         If Me.EtapaItemId = CType(obj, WorkAreaListFactory).EtapaItemId AndAlso Me.ItemProcessoId = CType(obj, WorkAreaListFactory).ItemProcessoId Then
             Return True
