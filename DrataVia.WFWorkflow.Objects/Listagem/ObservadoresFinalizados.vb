@@ -64,7 +64,7 @@ Public Class ObservadoresFinalizados
 
     Overloads Overrides Function Equals(ByVal obj As Object) As Boolean
 
-        If Not obj.GetType Is GetType(WorkAreaListFactory) Then Return False
+        If Not TypeOf obj Is WorkAreaListFactory Then Return False
 
         ' Both parts of the key must match. The same step item under a different process item is a
         ' different row.
