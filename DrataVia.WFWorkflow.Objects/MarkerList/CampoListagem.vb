@@ -73,7 +73,7 @@ Public Class CampoMarcador
         End If
     End Function
     Public Overrides Function GetHashCode() As Integer
-        Return Me.Nome.GetHashCode
+        Return Me.Nome.ToLower.GetHashCode
     End Function
 End Class
 
