@@ -72,7 +72,7 @@ Public Class UpdateConfig
     End Function
 
     Public Overrides Function GetHashCode() As Integer
-        Return Me.MarkerName.GetHashCode
+        Return Me.MarkerName.ToLower.Trim.GetHashCode
     End Function
 
 End Class
