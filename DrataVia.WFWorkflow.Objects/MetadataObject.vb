@@ -35,8 +35,8 @@ Imports System.Xml
             For Each metaNode As XmlNode In metaXml.ChildNodes(0).ChildNodes
                 If metaNode.Name = MetaName Then
                     ' The text is converted to the runtime type of DefaultValue. With a Nothing
-                    ' default this throws, and the catch returns Nothing.
-                    Return DrataVia.Library.Objects.GetObjectFromString(DefaultValue.GetType, Configuration.SettingsSerializeAs.String, metaNode.InnerText)
+                    ' default it is read as a String.
+                    Return DrataVia.Library.Objects.GetObjectFromString(If(DefaultValue Is Nothing, GetType(String), DefaultValue.GetType), Configuration.SettingsSerializeAs.String, metaNode.InnerText)
                 End If
             Next
             Return DefaultValue
