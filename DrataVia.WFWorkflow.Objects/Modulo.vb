@@ -117,9 +117,9 @@ Imports DrataVia.DataMapper.DMPAttributes
     End Property
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        ' obj must be a non-null Modulo. Any other type throws InvalidCastException, and Nothing
-        ' throws NullReferenceException.
-        If Me.Id = DirectCast(obj, Modulo).Id Then
+        ' Nothing or an object that is not a Modulo is never equal.
+        Dim other As Modulo = TryCast(obj, Modulo)
+        If other IsNot Nothing AndAlso Me.Id = other.Id Then
             Return True
         Else
             Return False
