@@ -28,7 +28,7 @@ Public Class NodeDependency
     Public Overrides Function Equals(obj As Object) As Boolean
         ' Requires the exact runtime type, so an instance of a subclass never equals a
         ' NodeDependency.
-        If Not obj.GetType() Is GetType(NodeDependency) Then Return False
+        If obj Is Nothing OrElse Not obj.GetType() Is GetType(NodeDependency) Then Return False
         If Id = DirectCast(obj, NodeDependency).Id Then Return True
         Return False
     End Function
