@@ -94,9 +94,9 @@ Public Class ProcessoDependencias
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
 
-        ' The argument is converted with CType before Id is read. The comparison assumes obj
-        ' is a ProcessoDependencias.
-        If Id = CType(obj, ProcessoDependencias).Id Then
+        ' The argument is converted with CType before Id is read. An obj that is not a
+        ' ProcessoDependencias is never equal.
+        If TypeOf obj Is ProcessoDependencias AndAlso Id = CType(obj, ProcessoDependencias).Id Then
             Return True
         Else
             Return False
@@ -162,7 +162,7 @@ Public Class PushNotificationMessage
 
         ' GetType compares exact runtime types. An instance of a class derived from
         ' PushNotificationMessage therefore never equals one, even with the same Id.
-        If obj.GetType IsNot GetType(PushNotificationMessage) Then
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(PushNotificationMessage) Then
             Return False
         End If
 
@@ -241,7 +241,7 @@ Public Class SubProcess
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
 
-        If AtividadeId = CType(obj, SubProcess).AtividadeId Then
+        If TypeOf obj Is SubProcess AndAlso AtividadeId = CType(obj, SubProcess).AtividadeId Then
             Return True
         Else
             Return False
@@ -369,9 +369,9 @@ Public Class Workdays
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
 
-        ' The argument is converted with CType to Workdays before Id is read. The comparison
-        ' assumes obj is a Workdays.
-        If Id = CType(obj, Workdays).Id Then
+        ' The argument is converted with CType to Workdays before Id is read. An obj that is
+        ' not a Workdays is never equal.
+        If TypeOf obj Is Workdays AndAlso Id = CType(obj, Workdays).Id Then
             Return True
         Else
             Return False
@@ -463,7 +463,7 @@ Namespace Processamento
         Public Overrides Function Equals(obj As Object) As Boolean
             ' Items are the same when their GUID strings match, whatever their status or execution
             ' parameters. The string comparison follows the file's Option Compare setting.
-            If _Guid = CType(obj, ItemProcessamento).ProcessingId Then
+            If TypeOf obj Is ItemProcessamento AndAlso _Guid = CType(obj, ItemProcessamento).ProcessingId Then
                 Return True
             Else
                 Return False
