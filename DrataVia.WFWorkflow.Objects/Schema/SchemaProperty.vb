@@ -17,8 +17,8 @@ Namespace Schema
         ''' ignored.
         ''' </summary>
         Public Overrides Function Equals(obj As Object) As Boolean
-            ' A non-SchemaProperty argument gives Nothing from TryCast, which If treats as false.
-            If TryCast(obj, SchemaProperty)?.Name.Equals(Name, StringComparison.InvariantCultureIgnoreCase) Then
+            ' A non-SchemaProperty argument gives Nothing from TryCast and is never equal.
+            If TryCast(obj, SchemaProperty) IsNot Nothing AndAlso String.Equals(DirectCast(obj, SchemaProperty).Name, Name, StringComparison.InvariantCultureIgnoreCase) Then
                 Return True
             Else
                 Return False
@@ -26,7 +26,7 @@ Namespace Schema
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Return Name.GetHashCode()
+            Return If(Name Is Nothing, 0, StringComparer.InvariantCultureIgnoreCase.GetHashCode(Name))
         End Function
     End Class
 End Namespace
