@@ -48,10 +48,11 @@ Namespace Schema
                 Case SchemaPropertyType.Time
                     Dim r As TimeSpan
                     Return TimeSpan.TryParse(defaultValue.ToString(), r)
-                ' Both numeric types parse as Double, so Integer also accepts text such as "2.5".
+                ' Both numeric types parse as Double; Integer also requires a whole number.
                 Case SchemaPropertyType.Integer, SchemaPropertyType.Decimal
                     Dim r As Double
-                    Return Double.TryParse(defaultValue.ToString(), r)
+                    If Not Double.TryParse(defaultValue.ToString(), r) Then Return False
+                    Return sProperty <> SchemaPropertyType.Integer OrElse r = Math.Truncate(r)
                 ' These types accept any default value without checking.
                 Case SchemaPropertyType.String, SchemaPropertyType.FileName, SchemaPropertyType.Object, SchemaPropertyType.[Enumerable]
                     Return True
