@@ -186,10 +186,11 @@ Imports DrataVia.WFWorkflow.Objects.Interfaces
 
     ''' <summary>
     ''' Two rows are equal when ItemProcessoId and EtapaItemId both match, whatever their other
-    ''' columns hold. The argument is cast with DirectCast, so it is expected to be a
-    ''' WorkAreaListFactory.
+    ''' columns hold. The argument is cast with DirectCast once it is known to be a
+    ''' WorkAreaListFactory; Nothing or any other type is not equal.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
+        If Not TypeOf obj Is WorkAreaListFactory Then Return False
         If Me.ItemProcessoId = DirectCast(obj, WorkAreaListFactory).ItemProcessoId AndAlso
            Me.EtapaItemId = DirectCast(obj, WorkAreaListFactory).EtapaItemId Then
             Return True
