@@ -36,9 +36,10 @@ Public Class DLFormModuloInfo
             objDataAccess.Dispose()
         End Try
 
-        ' This is raised after the Finally, so the Info event is logged even when the insert
-        ' failed.
-        DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Info, objCommand.CommandText, "FormID=" & confFormModuloInfo.FormId, 105000)
+        ' This is raised after the Finally, and only when the insert succeeded.
+        If result Then
+            DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Info, objCommand.CommandText, "FormID=" & confFormModuloInfo.FormId, 105000)
+        End If
 
         Return result
     End Function
