@@ -389,9 +389,9 @@ Public Class DLFormulario
         Try
             ' Returns the affected row count. It stays 0 when the call throws.
             intResult = objDataAccess.ExecuteNonQuery(objCommand, strSession)
-            ' Runs only if the update did not throw. The id entry and the entry for the alias
-            ' being saved are removed.
-            ClearCache(confFormulario.Id, confFormulario.Apelido)
+            ' Runs only if the update did not throw. The id entry and every alias entry are
+            ' removed, since the previous alias may differ from the one being saved.
+            ClearCache(confFormulario.Id, String.Empty)
         Catch ex As Exception
             Events.Raise(EventTypes.Application, objCommand.CommandText, ex.ToString, EventCodes.EC_DB_FAILURE, Nothing)
             Events.Raise(EventTypes.Application, objCommand.CommandText, "FormName: " & confFormulario.Titulo, EventCodes.EC_DB_FAILURE, Nothing)
