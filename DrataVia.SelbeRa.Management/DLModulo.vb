@@ -309,7 +309,7 @@ Public Class DLModulo
         Try
             objDA.ExecuteNonQuery(objDB, NewConnectedID)
             If Not IsDBNull(objDB.Parameters("@OUT_MOD_N_CODIGO").Value) Then
-                retorno.ID = Convert.ToInt16(objDB.Parameters("@OUT_MOD_N_CODIGO").Value)
+                retorno.ID = Convert.ToInt32(objDB.Parameters("@OUT_MOD_N_CODIGO").Value)
             End If
             If Not IsDBNull(objDB.Parameters("@OUT_MOD_C_OWNERID").Value) Then
                 retorno.OwnerID = objDB.Parameters("@OUT_MOD_C_OWNERID").Value.ToString
