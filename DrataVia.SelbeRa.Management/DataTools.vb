@@ -247,7 +247,8 @@ Public Class DataTools
                 End If
 
                 '' Gets property of collection type
-                Dim orlist As IEnumerable(Of Object) = DirectCast([property].GetValue(source, Nothing), IEnumerable(Of Object))
+                Dim orlistRaw As IEnumerable = DirectCast([property].GetValue(source, Nothing), IEnumerable)
+                Dim orlist As IEnumerable(Of Object) = If(orlistRaw Is Nothing, Nothing, orlistRaw.Cast(Of Object)())
                 '' Add table in dataset
                 If orlist IsNot Nothing AndAlso orlist.Any Then
                     Dim singleDt = ds.Tables.Add([property].Name)
@@ -471,7 +472,12 @@ Public Class DataTools
                     Select Case typeParam
                         Case DATypes.nvarchar, DATypes.text, DATypes.binary, DATypes.char, DATypes.blob
 
-                        Case DATypes.float, DATypes.smallint, DATypes.decimal, DATypes.bit, DATypes.bigint, DATypes.datetime
+                        Case DATypes.datetime
+                            If Not (IsDate(valValor) Or valValor.StartsWith("%%")) Then
+                                valValor = "NULL"
+                            End If
+
+                        Case DATypes.float, DATypes.smallint, DATypes.decimal, DATypes.bit, DATypes.bigint
                             ' Values starting with "%%" are context placeholders that are
                             ' resolved later, so they pass even though they are not numeric
                             ' yet.
@@ -479,10 +485,10 @@ Public Class DataTools
                                 valValor = "NULL"
                             End If
 
-                        ' Integer values outside -1 to 1 are turned into NULL here, so the
+                        ' Non-numeric integer values are turned into NULL here, so the
                         ' parameter is then left off the command; "%%" values skip this check.
                         Case DATypes.integer
-                            If Not valValor.StartsWith("%%") AndAlso (CDbl(valValor) < -1 Or CDbl(valValor) > 1) Then
+                            If Not (IsNumeric(valValor) Or valValor.StartsWith("%%")) Then
                                 valValor = "NULL"
                             End If
 
