@@ -142,9 +142,9 @@ Public Class Diretorios
                 ' only when subdir is True.
                 Temp = Dir(diretorio & "\" & stipos, FileAttribute.Directory)
                 Do While Temp <> ""
-                    ' Slot 0 starts empty, so the first match fills it. Later matches grow the
-                    ' array by one.
-                    If DirArray(0) <> "" Then ReDim Preserve DirArray(DirArray.Length)
+                    ' Slot 0 starts empty, so the first match fills it. Later matches that are
+                    ' kept grow the array by one.
+                    If DirArray(0) <> "" AndAlso (subdir OrElse (GetAttr(diretorio & "\" & Temp) And FileAttribute.Directory) <> FileAttribute.Directory) Then ReDim Preserve DirArray(DirArray.Length)
                     If (GetAttr(diretorio & "\" & Temp) And FileAttribute.Directory) = FileAttribute.Directory Then
                         If subdir Then DirArray(DirArray.GetUpperBound(0)) = "\" + Temp
                     Else
