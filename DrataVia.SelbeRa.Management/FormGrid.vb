@@ -375,6 +375,7 @@ Friend Module FormGrid
             For Each row In rows
                 Dim command As DACommand = Nothing
                 Dim fields As IEnumerable(Of IFormField) = Nothing
+                Dim rowfiles As New List(Of String)
 
                 ' Deleted rows send only the key fields to the delete procedure. Added and
                 ' modified rows send every field plus @GUID and @ParentGUID to the save
@@ -408,7 +409,7 @@ Friend Module FormGrid
                             ' the file and replaces the row value with the final path.
                             For Each column In row.ItemArray
                                 If column.ToString.StartsWith("##") Then
-                                    tempfiles.Add(column.ToString)
+                                    rowfiles.Add(column.ToString)
                                 End If
                             Next
 
@@ -420,11 +421,12 @@ Friend Module FormGrid
 
                         DAContext.ExecuteNonQuery(Structs.Constantes.GetConnectionAlias, command, "")
                         row.AcceptChanges()
+                        tempfiles.AddRange(rowfiles)
                     End If
                 Catch unexpected As Exception
                     ' A failing row is logged and keeps its pending row state, and the
-                    ' remaining rows are still sent. A temporary path already collected for
-                    ' that row is still passed to ClearItemFolder.
+                    ' remaining rows are still sent. Temporary paths collected for that row
+                    ' are not passed to ClearItemFolder.
                     Monitoring.Events.Raise(EventTypes.ApplicationError, "FormGrid.ApplyChanges()", unexpected.ToString, EventCodes.UnexpectedError, Nothing)
                 End Try
             Next
@@ -657,6 +659,8 @@ Friend Module FormGrid
                         valor = Library.Context.ReplaceContextStrs(rawValue)
                     ElseIf rawValue.Equals("##PARENTGUID##", StringComparison.OrdinalIgnoreCase) Then
                         valor = If(parent IsNot Nothing, parent.ParentGUID, Nothing)
+                    ElseIf Not rawValue.StartsWith("##") Then
+                        valor = rawValue
                     End If
 
                     ' The id is compared with its % and # marks removed, so both
@@ -1821,6 +1825,7 @@ Friend Module FormGrid
         Protected Function ReadValue(item As DataGridItem) As String
 
             Dim options As ListControl = TryCast(item.FindControl(Me.Name), ListControl)
+            If options Is Nothing Then Return Nothing
             ' Items 1 and 3 checked give "1þ3"; empty values, such as the placeholder, are
             ' excluded.
             Dim selecteditems = options.Items.Cast(Of Object).Where(Function(litem) CType(litem, ListItem).Selected AndAlso Not String.IsNullOrWhiteSpace(CType(litem, ListItem).Value)).Select(Function(litem) CType(litem, ListItem).Value)?.ToArray()
@@ -1834,10 +1839,10 @@ Friend Module FormGrid
 
         Public Overrides Sub UpdateData(row As DataRow, item As DataGridItem)
             If (row IsNot Nothing AndAlso item IsNot Nothing) And CheckPermission(GroupEdit) AndAlso row.Table.Columns.Contains(Name) Then
-                Dim value = If(ReadValue(item), String.Empty)
+                Dim value = ReadValue(item)
                 ' Same comparison rule as LabelField.UpdateData: an empty selection over
                 ' DBNull leaves the row Unchanged.
-                If Not value = TryCast(row(Name), String) Then
+                If value IsNot Nothing AndAlso Not value = TryCast(row(Name), String) Then
                     row(Name) = value
                 End If
             End If
@@ -2132,7 +2137,7 @@ Friend Module FormGrid
             ' For sensitive fields the saved path is encrypted too, in addition to the newly
             ' moved file.
             If sensible Then
-                value = Library.Encryption.Encrypt(value.ToString, True)
+                value = Library.Encryption.Encrypt(If(value, String.Empty), True)
                 parameterType = dbGUID
             End If
 
