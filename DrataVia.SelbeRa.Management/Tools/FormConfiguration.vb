@@ -34,7 +34,7 @@ Public Module FormConfiguration
             lxmlDoc.Load(pathXML)
             lxmlNodes = lxmlDoc.SelectNodes("*/Objetos")
             For Each lxmlNode As XmlNode In lxmlNodes(0).ChildNodes
-                If lxmlNode.Name.ToUpper().Contains("DIV") AndAlso Not divDpen.Contains(lxmlNode.Name) AndAlso Not divNames.Contains(lxmlNode.Name) Then
+                If lxmlNode.Name.ToUpper().Contains("DIV") AndAlso Not divDpen.Contains(lxmlNode.Name) AndAlso Not divNames.Contains(lxmlNode("Apelido").InnerText) Then
                     divNames.Add(lxmlNode("Apelido").InnerText)
                 End If
             Next
