@@ -77,8 +77,8 @@ Public Class CodeConfigInterface
                         End If
                     End If
                 Next
-            Else
-                ' Divs are never read when the page has no img, even if a div holds a control.
+            ElseIf objListDiv.Count = 0 Then
+                ' With neither img nor div the page holds no control.
                 Return False
             End If
 
