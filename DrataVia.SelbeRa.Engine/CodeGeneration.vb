@@ -138,7 +138,9 @@ Public Class CodeGeneration
             Dim strAlias As String = (New Management.DLFormulario()).GetInfo_FormID(Me.intFormID, Management.DataTools.CurrentUserId()).Apelido
             Dim strASCXPath As String = strBinFolder & strAlias & ".dll"
 
-            Dim strSource As String = Nothing
+            ' The compiler reads the source from this file (Compiler.MakeAssembly compiles from a
+            ' file), the one GenerateCodeBehindASCX writes.
+            Dim strSource As String = Me.strFilesPath & strAlias & ".ascx.vb"
 
             Dim arrReference As ArrayList = New ArrayList(Me.GetReference(xmlTemplate))
             ' Debug build only when CompilerOption reads DEBUG in any case, ignoring
