@@ -37,9 +37,9 @@ Partial Public Class AlvitixMobileImport
             Response.Redirect(AppSettings.Paths.Root & "AccessDenied.htm")
             Exit Sub
         End If
+        'Check Permission On a Admin Item
+        DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Alvitix/AlvitixMobile.aspx")
         If Not IsPostBack Then
-            'Check Permission On a Admin Item
-            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Alvitix/AlvitixMobile.aspx")
             pnlStart.Visible = True
             pnlConfirm.Visible = False
             LoadGlobalization()
