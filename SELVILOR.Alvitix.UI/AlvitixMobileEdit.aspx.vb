@@ -60,8 +60,8 @@ Partial Public Class AlvitixMobileEdit
             Response.Redirect(DrataVia.ValdaRex.Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm")
             Exit Sub
         End If
+        DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Alvitix/AlvitixMobile.aspx")
         If Not IsPostBack Then
-            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Alvitix/AlvitixMobile.aspx")
             lnkSettings.Text = MngGlossary.GetText("forms")
             lnkFields.Text = MngGlossary.GetText("fields")
             lnkData.Text = MngGlossary.GetText("datasources")
