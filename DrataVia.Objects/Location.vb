@@ -46,11 +46,11 @@ Imports DrataVia.DataMapper.DMPAttributes
 		Me._Name = LocationName
 	End Sub
 	''' <summary>
-	''' Equality rests on Id alone. The argument is cast to Location, so it must be one, and
+	''' Equality rests on Id alone; Nothing or a non-Location argument returns False, and
 	''' records still at Id 0 all compare equal.
 	''' </summary>
 	Public Overrides Function Equals(ByVal obj As Object) As Boolean
-		Return (Me.Id = CType(obj, DrataVia.Objects.Location).Id)
+		Return TypeOf obj Is DrataVia.Objects.Location AndAlso (Me.Id = CType(obj, DrataVia.Objects.Location).Id)
 	End Function
 	''' <summary>
 	''' Keyed on Id like Equals; changing Id while the record sits in a hash-based set makes it
