@@ -151,7 +151,7 @@ Public Class LogMessage
   ''' </summary>
   Public Overrides Function Equals(ByVal obj As Object) As Boolean
 
-    If Me.Id = CType(obj, LogMessage).Id Then
+    If TypeOf obj Is LogMessage AndAlso Me.Id = CType(obj, LogMessage).Id Then
       Return True
     Else
       Return False
