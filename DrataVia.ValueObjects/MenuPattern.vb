@@ -59,11 +59,11 @@ Public Class MenuPattern
 
 
     ''' <summary>
-    ''' Equality is by Id alone. Nothing or another type throws rather than returning False.
+    ''' Equality is by Id alone. Nothing or another type returns False.
     ''' </summary>
     Public Overrides Function Equals(ByVal Obj As Object) As Boolean
-        Dim m As MenuPattern = CType(Obj, MenuPattern)
-        If m.Id = intId Then
+        Dim m As MenuPattern = TryCast(Obj, MenuPattern)
+        If m IsNot Nothing AndAlso m.Id = intId Then
             Return True
         Else
             Return False
