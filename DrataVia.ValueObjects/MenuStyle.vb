@@ -20,11 +20,11 @@ Public Class MenuStyle
 
     ''' <summary>
     ''' Equality is by Id alone; MenuPattern.Styles relies on this through Contains to skip
-    ''' duplicates. Nothing or another type throws.
+    ''' duplicates. Nothing or another type returns False.
     ''' </summary>
     Public Overrides Function Equals(ByVal Obj As Object) As Boolean
-        Dim m As MenuStyle = CType(Obj, MenuStyle)
-        If m.Id = intId Then
+        Dim m As MenuStyle = TryCast(Obj, MenuStyle)
+        If m IsNot Nothing AndAlso m.Id = intId Then
             Return True
         Else
             Return False
