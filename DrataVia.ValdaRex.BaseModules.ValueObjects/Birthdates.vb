@@ -47,7 +47,7 @@ Public Class Birthdates
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         ' Only an exact Birthdates type can be equal; a derived type never is.
-        If obj.GetType IsNot GetType(Birthdates) Then
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(Birthdates) Then
             Return False
         Else
             If Me.UserId = CType(obj, Birthdates).UserId Then
