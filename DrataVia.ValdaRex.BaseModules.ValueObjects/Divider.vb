@@ -32,7 +32,7 @@ Public Class Divider
     ''' same Id are equal even if their other fields differ.
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        If obj.GetType IsNot GetType(Divider) Then
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(Divider) Then
             Return False
         Else
             If Me.Id = CType(obj, Divider).Id Then
