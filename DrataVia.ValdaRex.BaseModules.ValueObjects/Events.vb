@@ -44,7 +44,7 @@ Public Class Events
     ''' Only an exact Events type with the same Id is equal. The other fields are not compared.
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        If obj.GetType IsNot GetType(Events) Then
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(Events) Then
             Return False
         Else
             If Me.Id = CType(obj, Events).Id Then
