@@ -90,6 +90,20 @@ Public Class AlvitixScreensTests
     End Sub
 
     <Fact>
+    Public Sub MobileFormsListExportsAFormOnceNotOnTheNextPostBack()
+        Dim b = Portal.AdminScreensTests.NewAdmin()
+        Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
+        Dim form As Objects.Form = NewForm(subPortal.RootAreaId, "Inspecao")
+        b.Open("WFAdmin/Alvitix/AlvitixMobile.aspx").Change("ddlPortal", subPortal.Id.ToString())
+        ' "export": the page opens the package
+        b.Change("PostBackHidden", "EXPORT" & DrataVia.Library.Encryption.EncNumber(form.Id))
+        Assert.Contains("openDownloadForm('", b.Html)
+        ' then "search": the list posts back, and no package is made or opened again
+        b.Click("btnbuscar")
+        Assert.DoesNotContain("openDownloadForm('", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub MobileFormStepKeepsTheFormChosen()
         Dim activityId As Integer
         Dim b = OpenStepEditor(Published.Value.AreaId, "1b34d0fa-d951-425a-97f7-7f1c6652794d", "AlvitixFormMobile.aspx", activityId)
