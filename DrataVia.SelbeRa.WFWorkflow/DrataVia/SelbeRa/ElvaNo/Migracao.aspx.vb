@@ -296,6 +296,7 @@ Public Class Migracao
             If String.IsNullOrWhiteSpace(GenData) Then
                 GenData = gen.GenerateASCX
             End If
+            If Not String.IsNullOrWhiteSpace(GenData) Then Throw New Exception(GenData)
 
             Dim file As System.IO.StreamWriter = Nothing
             Try
