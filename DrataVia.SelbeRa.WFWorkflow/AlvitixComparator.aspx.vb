@@ -50,6 +50,10 @@ Public Class AlvitixComparator
         If Not lista Is Nothing Then
             hasForm = lista.Any
         End If
+        If Not hasForm Then
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "alert", String.Format("alert('{0}')", MngGlossary.GetText("emptyselect")), True)
+            Return
+        End If
 
 
         Dim aliasAtividade As String = txtAlias.Text
