@@ -78,6 +78,19 @@ Namespace SelbeRa
         End Sub
 
         <Fact>
+        Public Sub ProcedureGetsAnIntegerParameterAboveOne()
+            ' a form in an area of its own (an id above 1), listed by a procedure that takes the area as an INT
+            Dim areaId As Integer = 100000 + New Random().Next(1, 800000)
+            Dim form As New confFormulario With {.PortalID = 1, .AreaID = areaId, .Titulo = "Pedido",
+                                                 .Apelido = "S" & Guid.NewGuid().ToString("N").Substring(0, 12)}
+            form.Id = New DLFormulario().Add(form, 0)
+            Dim sep As String = DrataVia.SelbeRa.Management.Constants.Separador
+            Dim parameters As New ArrayList From {"IN_N_AREAID" & sep & "INT" & sep & "4" & sep & areaId}
+            Dim forms As DataTable = DataTools.Execute("ConnectionString", "frm_ListFormsByArea", parameters)
+            Assert.Equal(form.Apelido, CStr(Assert.Single(forms.Rows.Cast(Of DataRow)())("Apelido")))
+        End Sub
+
+        <Fact>
         Public Sub DeletedFormIsGone()
             Dim form As confFormulario = NewForm()
             Dim dl As New DLFormulario()
