@@ -123,7 +123,7 @@ Partial Public Class FormsControl
         ' The mode as the designer stores it (ConfigDataSources): 1 Basic, 2 Digest, 3 WSE 3.0.
         Dim mode As String = dataSourceNode.Attributes("AUTHENTICATIONMODE")?.Value
         If dataSourceNode.Attributes("CREDENTIAL") IsNot Nothing AndAlso (mode = "1" OrElse mode = "2" OrElse mode = "3") Then
-            Dim credential As String() = System.Text.Encoding.UTF8.GetString(System.Convert.FromBase64String(dataSourceNode.Attributes("CREDENTIAL").Value)).Split(":"c)
+            Dim credential As String() = System.Text.Encoding.UTF8.GetString(System.Convert.FromBase64String(dataSourceNode.Attributes("CREDENTIAL").Value)).Split(New Char() {":"c}, 2)
             Dim authentication = If(mode = "1", Library.WebServices.WebServiceAuthenticationType.Basic, If(mode = "2", Library.WebServices.WebServiceAuthenticationType.Digest, Library.WebServices.WebServiceAuthenticationType.WSE3))
             service = New Library.WebServices(url, credential(0), If(credential.Length > 1, credential(1), String.Empty), authentication, userAgent)
         Else
