@@ -680,14 +680,14 @@ Partial Class FormsDataSources
 
 
         'Verifica se e vazio
-        If dplProcSel.SelectedIndex = 0 Then
+        If dplProcSel.SelectedIndex <= 0 Then
             ' SelecionarPor is also removed when autocomplete is cleared; this page never writes
             ' it.
             RemoveNodeProc("NomeProcedureSel;ParametroSaidaSel;SelecionarPor")
             Return True
         End If
 
-        If dplParamSel.SelectedIndex = 0 Then
+        If dplParamSel.SelectedIndex <= 0 Then
             lblErro.Text = MngGlossary.GetText("T129")
             lblErro.Visible = True
             Return False
@@ -777,12 +777,12 @@ Partial Class FormsDataSources
     Private Function SalvarComplete() As Boolean
 
         'Verifica se e vazio
-        If dplProcComplete.SelectedIndex = 0 Then
+        If dplProcComplete.SelectedIndex <= 0 Then
             ' Also removes SelecionarPor, as clearing the selection does.
             RemoveNodeProc("NomeProcedureComplete;ParametroSaidaComplete;SelecionarPor")
             Return True
         End If
-        If dplParamComplete.SelectedIndex = 0 Then
+        If dplParamComplete.SelectedIndex <= 0 Then
             lblErro.Text = MngGlossary.GetText("T129")
             lblErro.Visible = True
             Return False
