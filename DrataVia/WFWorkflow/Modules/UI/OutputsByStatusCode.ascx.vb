@@ -166,11 +166,11 @@ Partial Public Class OutputsByStatusCode
                     ValAddOutput.IsValid = False
                 End If
         End Select
-        If result IsNot Nothing And String.IsNullOrWhiteSpace(hdEditKey.Value) Then
-            ' Duplicates are checked only when adding, not when editing. Exception entries keep
-            ' both codes at 0, so a second exception entry overlaps the first (0 <= 0 and 0 >= 0)
-            ' and is rejected.
-            If ErrorOutputs?.Any(Function(o) (o.InitialStatusCode <= result.InitialStatusCode AndAlso o.FinalStatusCode >= result.InitialStatusCode) OrElse (o.InitialStatusCode <= result.FinalStatusCode AndAlso Not (o.FinalStatusCode < result.FinalStatusCode))) Then
+        If result IsNot Nothing Then
+            ' Duplicates are checked when adding and when editing; an edit leaves out the entry
+            ' being edited. Exception entries keep both codes at 0, so a second exception entry
+            ' overlaps the first (0 <= 0 and 0 >= 0) and is rejected.
+            If ErrorOutputs?.Any(Function(o) (String.IsNullOrWhiteSpace(hdEditKey.Value) OrElse o.Value <> hdEditKey.Value) AndAlso ((o.InitialStatusCode <= result.InitialStatusCode AndAlso o.FinalStatusCode >= result.InitialStatusCode) OrElse (o.InitialStatusCode <= result.FinalStatusCode AndAlso Not (o.FinalStatusCode < result.FinalStatusCode)))) Then
                 ValAddOutput.Text = MngGlossary.GetText("outputDup")
                 ValAddOutput.IsValid = False
                 result = Nothing
