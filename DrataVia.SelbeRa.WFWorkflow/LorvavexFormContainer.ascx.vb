@@ -457,6 +457,8 @@ Partial Public Class LorvavexFormContainer
             ' Runs last, after the entry and attachments are recorded.
             ExecEntryPoint(SolItem)
 
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
             Monitoring.Events.Raise(EventTypes.MustBeCorrected, "SelbeRa.UI.FormContainer.SendEmailAfterSave", ex.ToString, EventCodes.ControlSubTypeInitializationError)
 
