@@ -183,7 +183,7 @@ Namespace DrataVia.SelbeRa.UI
                 strNomeMethodEdit = methodName
                 strNomeMethod = methodName
                 'REST A SER EDITADO
-                Dim editXML As XmlNode = GetXML(False).SelectSingleNode($"DATASOURCES/DATASOURCE[@TYPE='REST' and @NAME='{methodName}']")
+                Dim editXML As XmlNode = GetXML(False).SelectSingleNode($"DATASOURCES/DATASOURCE[@TYPE='REST' and @NAME={XPathLiteral(methodName)}]")
                 ' A method not saved as REST leaves the editor untouched.
                 If editXML Is Nothing Then
                     Exit Sub
