@@ -1224,7 +1224,7 @@ Partial Public Class FormsChild
             ' class is added only once.
             If Not objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/Obrigatorio") Is Nothing AndAlso
                CBool(objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/Obrigatorio").InnerText) AndAlso
-               Not divControl.Attributes.Item("class").Contains("wfRequiredSub") Then
+               Not If(divControl.Attributes.Item("class"), String.Empty).Contains("wfRequiredSub") Then
                 divControl.Attributes.Item("class") = "wfRequiredSub " & divControl.Attributes.Item("class")
                 ' The required message falls back from ObrigatorioMsg to ToolTip to Apelido.
                 Dim strMsg As String = String.Empty
