@@ -144,7 +144,7 @@ Public Class FormsAccessList
                 ' XmlConfig eventualmente fazer isso cada uma que não queira validação JS
                 If objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/Obrigatorio") IsNot Nothing AndAlso
                 CBool(objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/Obrigatorio").InnerText) AndAlso
-                Not Me.divControl.Attributes("class").Contains("wfRequiredLst") Then
+                Not If(Me.divControl.Attributes("class"), String.Empty).Contains("wfRequiredLst") Then
                     Me.divControl.Attributes("class") = "wfRequiredLst " & Me.divControl.Attributes("class")
 
                     ' The client message falls back from ObrigatorioMsg to ToolTip to Apelido, and
