@@ -40,10 +40,8 @@ Public Class ItemReadersFinalizado
     ''' </summary>
     ''' <param name="obj">Objeto para ser comparado.</param>
     Public Overrides Function Equals(obj As Object) As Boolean
-        ' The cast is to ItemReadersFinalizado, so an ItemReaders passed in throws
-        ' InvalidCastException. A List of IWItemReaders holding both classes therefore cannot
-        ' be searched with Contains or IndexOf. Passing Nothing throws NullReferenceException.
-        If Me.Id = DirectCast(obj, ItemReadersFinalizado).Id Then
+        ' Only an ItemReadersFinalizado is compared by Id; an ItemReaders or Nothing is not equal.
+        If TypeOf obj Is ItemReadersFinalizado AndAlso Me.Id = DirectCast(obj, ItemReadersFinalizado).Id Then
             Return True
         Else
             Return False
