@@ -42,10 +42,10 @@ Public Class Events
         Try
             Dim eventInfo = DBContext.GetItem(Of DrataVia.ValdaRex.BaseModules.ValueObjects.Events)(Id, Nothing, Nothing, CacheType.PerRequest)
             If Not eventInfo Is Nothing Then
+                DBContext.DeleteItem(Of DrataVia.ValdaRex.BaseModules.ValueObjects.Events)(eventInfo, Nothing, False)
                 ' Only the count key is cached for events. The list is read again on every call,
                 ' so nothing else needs clearing.
                 RemoveFromCache("EVENTCOUNT_" & eventInfo.ContentId)
-                DBContext.DeleteItem(Of DrataVia.ValdaRex.BaseModules.ValueObjects.Events)(eventInfo, Nothing, False)
             End If
             Return True
         Catch ex As Exception
