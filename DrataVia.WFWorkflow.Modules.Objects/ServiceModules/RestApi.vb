@@ -118,11 +118,11 @@ Public Class RestApi
                 Return False
             End If
 
-            Return If(other.Key, String.Empty).Equals(Me.Key, StringComparison.OrdinalIgnoreCase)
+            Return String.Equals(If(other.Key, String.Empty), If(Me.Key, String.Empty), StringComparison.OrdinalIgnoreCase)
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Return If(Key, String.Empty).GetHashCode()
+            Return StringComparer.OrdinalIgnoreCase.GetHashCode(If(Key, String.Empty))
         End Function
 
     End Class
