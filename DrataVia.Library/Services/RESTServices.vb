@@ -431,13 +431,13 @@ Public Class ServiceParameter
  Public Overrides Function Equals(obj As Object) As Boolean
   Dim nextParam As ServiceParameter = TryCast(obj, ServiceParameter)
   If nextParam IsNot Nothing Then
-   Return If(nextParam.ParameterName, String.Empty).Equals(Me.ParameterName, StringComparison.OrdinalIgnoreCase)
+   Return String.Equals(If(nextParam.ParameterName, String.Empty), If(Me.ParameterName, String.Empty), StringComparison.OrdinalIgnoreCase)
   End If
   Return False
  End Function
 
  Public Overrides Function GetHashCode() As Integer
-  Return If(Me.ParameterName, String.Empty).GetHashCode
+  Return StringComparer.OrdinalIgnoreCase.GetHashCode(If(Me.ParameterName, String.Empty))
  End Function
 
 End Class
