@@ -65,6 +65,23 @@ Public Class AccessListTests
     End Sub
 
     <Fact>
+    Public Sub AllOfTestForTheSignedInUser()
+        Dim login As String = NewLogin("all")
+        CreateUser(login, "Secret#123")
+        Dim role As IRole = NewRole(NewLogin("AllRole"))
+        Dim otherRole As IRole = NewRole(NewLogin("AllOther"))
+        NewRequest()
+        Roles.AddUserToRole(login, role.Name)
+
+        ' the current-request form answers for the signed-in user, not for a blank name
+        Dim provider As New DrataVia.BaseProviders.WFFAccessControlProvider()
+        NewRequest(login)
+        Assert.True(provider.IsInAllRoles(role.Id.ToString()))
+        Assert.True(provider.IsInAllRoles(String.Format("{0};-2", role.Id)))
+        Assert.False(provider.IsInAllRoles(String.Format("{0};{1}", role.Id, otherRole.Id)))
+    End Sub
+
+    <Fact>
     Public Sub EmptyListGrantsEveryone()
         NewRequest()
         Assert.True(Security.IsUserInRoles("whoever", String.Empty))
