@@ -82,6 +82,16 @@ Public Class AccessListTests
     End Sub
 
     <Fact>
+    Public Sub MissingRoleGroupGrantsNobody()
+        Dim login As String = NewLogin("nog")
+        CreateUser(login, "Secret#123")
+
+        ' a "p" entry naming no role group matches nobody, as in the other access paths
+        NewRequest()
+        Assert.False(Security.IsUserInRoles(login, "p" & Integer.MaxValue))
+    End Sub
+
+    <Fact>
     Public Sub EmptyListGrantsEveryone()
         NewRequest()
         Assert.True(Security.IsUserInRoles("whoever", String.Empty))
