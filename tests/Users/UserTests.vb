@@ -43,6 +43,26 @@ Public Class UserTests
     End Sub
 
     <Fact>
+    Public Sub UnlockStartsTheFailedAttemptsAgain()
+        Dim login As String = NewLogin("unl")
+        CreateUser(login, "Secret#123")
+        For i As Integer = 1 To 5
+            NewRequest()
+            Assert.False(Membership.ValidateUser(login, "wrong" & i))
+        Next
+        NewRequest()
+        Assert.True(Membership.GetUser(login, False).IsLockedOut)
+        NewRequest()
+        Assert.True(Membership.Provider.UnlockUser(login))
+
+        ' one mistyped password after the unlock leaves the account open
+        NewRequest()
+        Assert.False(Membership.ValidateUser(login, "wrong6"))
+        NewRequest()
+        Assert.True(Membership.ValidateUser(login, "Secret#123"))
+    End Sub
+
+    <Fact>
     Public Sub CreateRefusesDuplicatesAndShortPasswords()
         Dim login As String = NewLogin("dup")
         CreateUser(login, "Secret#123")
