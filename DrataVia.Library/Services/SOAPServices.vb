@@ -374,7 +374,7 @@ Public Class SOAPServices
                         retValue = Convert.ChangeType(paramValue, objProperty.PropertyType)
                     End If
                 Else
-                    retValue = Activator.CreateInstance(objProperty.PropertyType)
+                    retValue = If(objProperty.PropertyType Is GetType(String), String.Empty, Activator.CreateInstance(objProperty.PropertyType))
                 End If
             End If
             If retValue IsNot Nothing Then objValue.GetType.GetProperty(objProperty.Name).SetValue(objValue, retValue)
