@@ -63,8 +63,8 @@ Public Class CacheRemoteEngine
   End Sub
 
   Public Sub ClearAllCache(keyPattern As String) Implements ICache.ClearAllCache
-    RemoteEngine.ClearAllCache(keyPattern)
     LocalEngine.ClearAllCache(keyPattern)
+    RemoteEngine.ClearAllCache(keyPattern)
   End Sub
 
   Public Function CacheContains(cacheKey As String) As Boolean Implements ICache.CacheContains
