@@ -25,9 +25,8 @@ Public Module XMLTools
                              ByRef List As StringCollection)
         For Each currentNode As XmlNode In XMLNode.ChildNodes
             Dim xPath As String = ""
-            ' Comments and other child-less nodes also get a path, ending in names such as
-            ' "#comment".
-            If currentNode.NodeType <> XmlNodeType.XmlDeclaration Then
+            ' Comments are skipped like the declaration, since they are not part of any element path.
+            If currentNode.NodeType <> XmlNodeType.XmlDeclaration AndAlso currentNode.NodeType <> XmlNodeType.Comment Then
                 ' Only leaf nodes get a path of their own. A text child maps to its parent's path
                 ' because MakeXPath skips "#text", so <a><b>x</b></a> gives "a/b".
                 If currentNode.ChildNodes.Count < 1 Then
