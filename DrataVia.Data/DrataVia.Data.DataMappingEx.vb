@@ -9,19 +9,22 @@ Imports DrataVia.Monitoring
 ''' </summary>
 Public Class DataMappingEx
     Private Shared _ORMProxy As ORMProxy
+    Private Shared ReadOnly _InitLock As New Object()
 
     ''' <summary>
     ''' Runs at the start of every public member. The proxy is created once and then kept for
     ''' the life of the AppDomain.
     ''' </summary>
     Private Shared Sub Initialize()
-        If _ORMProxy Is Nothing Then
-            Dim cfg As New DrataVia.Remoting.Config("DrataVia/Remoting")
-            cfg.ConfigRemotingClient(GetType(ORMProxy)) '<-- if DAL was centralized remove this line
-            ' The only setup difference from DataMapping is the True passed to this
-            ' constructor.
-            _ORMProxy = New ORMProxy(True)
-        End If
+        SyncLock _InitLock
+            If _ORMProxy Is Nothing Then
+                Dim cfg As New DrataVia.Remoting.Config("DrataVia/Remoting")
+                cfg.ConfigRemotingClient(GetType(ORMProxy)) '<-- if DAL was centralized remove this line
+                ' The only setup difference from DataMapping is the True passed to this
+                ' constructor.
+                _ORMProxy = New ORMProxy(True)
+            End If
+        End SyncLock
     End Sub
 
 
@@ -157,7 +160,7 @@ Public Class DataMappingEx
         Initialize()
         WriteLog("ORM DeleteItembyKey Start" & PersistentClass.FullName)
         _ORMProxy.DeleteItem(PersistentClass, PrimaryKeyValue, SessionId)
-        WriteLog("ORM DeleteItembyKey Start " & PersistentClass.FullName)
+        WriteLog("ORM DeleteItembyKey End " & PersistentClass.FullName)
     End Sub
 
     <Obsolete("This method is deprecated, use DrataVia.DataMapper instead.")>
