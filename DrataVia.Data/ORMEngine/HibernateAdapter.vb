@@ -112,7 +112,7 @@ Public Class HibernateAdapter
             ' This is checked only when no dynamic mapping applies. An empty attribute alias is
             ' accepted and joins the group's alias.
             If FixedConnectionStringAlias = "" AndAlso it.ConnectionStringAlias <> "" AndAlso ConnectionStringAlias <> it.ConnectionStringAlias Then
-                Events.Raise(EventTypes.ERROR, "CreateSessionFactory", "Conflicting class connectionstrings on CreateSessionFactory (" & PersistentClass.GetType.ToString & ")", EventCodes.FAILED_DB_CONNECTION, PersistentClass)
+                Events.Raise(EventTypes.ERROR, "CreateSessionFactory", "Conflicting class connectionstrings on CreateSessionFactory (" & PersistentClass.FullName & ")", EventCodes.FAILED_DB_CONNECTION, PersistentClass)
                 Return
             End If
 
@@ -224,7 +224,7 @@ Public Class HibernateAdapter
                 ' Without a DAOClass attribute an event is raised and Nothing is returned. Nothing
                 ' is cached, so a later call tries again.
                 If it Is Nothing Then
-                    Events.Raise(EventTypes.ERROR, "GetSessionFactory", "Class Attributes not found for persistent Object " & PersistentClass.GetType.FullName, EventCodes.FAILED_DB_CONNECTION, PersistentClass)
+                    Events.Raise(EventTypes.ERROR, "GetSessionFactory", "Class Attributes not found for persistent Object " & PersistentClass.FullName, EventCodes.FAILED_DB_CONNECTION, PersistentClass)
                 Else
                     If _HibernateSessionFactories.ContainsKey(ConnectionStringAlias) Then
                         _WorkClasses.Remove(PersistentClass.ToString)
