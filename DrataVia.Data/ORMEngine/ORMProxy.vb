@@ -77,7 +77,7 @@ Public Class ORMProxy
             LogError(String.Format("CreateSession ({0})", PersistentClass.ToString()), exADO)
             Session = ""
         Catch ex As Exception
-            Events.Raise(EventTypes.ApplicationError, "CreateSession (" & PersistentClass.GetType().ToString() & ")", ex.Message, EventCodes.ApplicationError, ex)
+            Events.Raise(EventTypes.ApplicationError, "CreateSession (" & PersistentClass.ToString() & ")", ex.Message, EventCodes.ApplicationError, ex)
             Session = ""
         End Try
 
@@ -290,8 +290,10 @@ Public Class ORMProxy
     ''' and compares the property returned by GetPrimaryKey to one positional parameter.
     ''' </summary>
     Private Sub DeleteItemRetry(ByVal PersistentClass As Type, ByVal PrimaryKeyValue As String, ByVal SessionId As String, ByVal retryCounter As Integer)
+        Dim HibernateSession As NHibernate.ISession = Nothing
+
         Try
-            Dim HibernateSession As NHibernate.ISession = GetSession(PersistentClass, SessionId)
+            HibernateSession = GetSession(PersistentClass, SessionId)
             Dim daoClassAttribute As DAOClass = Attribute.GetCustomAttribute(PersistentClass, GetType(DAOClass))
             Dim deleteStatement As String = "from " & PersistentClass.FullName & " where " & GetPrimaryKey(PersistentClass) & " = ?"
             Dim idType As NHibernate.Type.IType = HibernateSession.SessionFactory.GetClassMetadata(PersistentClass).IdentifierType
@@ -308,8 +310,6 @@ Public Class ORMProxy
 
             If SessionId.Trim = "" Then
                 HibernateSession.Flush()
-                HibernateSession.Close()
-                HibernateSession.Dispose()
             End If
         Catch exAdo As ADOException
             If exAdo.ToString().ToLower().IndexOf("deadlock") <> -1 And retryCounter < 20 Then
@@ -327,6 +327,11 @@ Public Class ORMProxy
             Events.Raise(EventTypes.ApplicationError, "DeleteItem (" & PersistentClass.ToString & ")", ex.Message, EventCodes.ApplicationError, ex)
             If _ThrowExceptions Then
                 Throw ex
+            End If
+        Finally
+            If Not HibernateSession Is Nothing AndAlso SessionId.Trim = "" Then
+                HibernateSession.Close()
+                HibernateSession.Dispose()
             End If
         End Try
 
@@ -414,15 +419,15 @@ Public Class ORMProxy
     End Sub
 
     Private Sub UpdateItemRetry(ByRef PersistentObject As Object, ByVal ObjectId As Object, ByVal SessionId As String, ByVal retryCounter As Integer)
+        Dim HibernateSession As NHibernate.ISession = Nothing
+
         Try
-            Dim HibernateSession As NHibernate.ISession = GetSession(PersistentObject.GetType(), SessionId)
+            HibernateSession = GetSession(PersistentObject.GetType(), SessionId)
 
             HibernateSession.Update(PersistentObject, ObjectId)
 
             If SessionId.Trim = "" Then
                 HibernateSession.Flush()
-                HibernateSession.Close()
-                HibernateSession.Dispose()
             End If
         Catch exADO As NHibernate.ADOException
             If exADO.ToString().ToLower().IndexOf("deadlock") <> -1 And retryCounter < 20 Then
@@ -439,6 +444,11 @@ Public Class ORMProxy
             Events.Raise(EventTypes.ApplicationError, "UpdateItem (" & PersistentObject.GetType().ToString() & ")", ex.Message, EventCodes.ApplicationError, ex)
             If _ThrowExceptions Then
                 Throw ex
+            End If
+        Finally
+            If Not HibernateSession Is Nothing AndAlso SessionId.Trim = "" Then
+                HibernateSession.Close()
+                HibernateSession.Dispose()
             End If
         End Try
 
@@ -509,6 +519,10 @@ Public Class ORMProxy
                 DestroySession(GeneratedSession)
             End If
         Catch exADO As NHibernate.ADOException
+            If SessionId.Trim = "" Then
+                DestroySession(GeneratedSession)
+            End If
+
             If exADO.ToString().ToLower().IndexOf("deadlock") <> -1 And retryCounter < 20 Then
                 System.Threading.Thread.Sleep(retryCounter * 300)
                 FindItemRetry(PersistentObject, PropertyValue, PropertyName, SessionId, FullLoad, KeepBaseTypes, retryCounter + 1)
