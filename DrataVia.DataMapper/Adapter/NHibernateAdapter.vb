@@ -130,11 +130,13 @@ Namespace Adapter
         ''' <param name="ClassName">Full qualified class name</param>
         ''' <param name="ConnectionStringAlias">ConnectionString Alias</param>
         Public Sub AddConnStringMapping(ByVal ClassName As String, ByVal ConnectionStringAlias As String)
-            If _ConnStringDynMappings.ContainsKey(ClassName) Then
-                _ConnStringDynMappings(ClassName) = ConnectionStringAlias
-            Else
-                _ConnStringDynMappings.Add(ClassName, ConnectionStringAlias)
-            End If
+            SyncLock _WorkClasses
+                If _ConnStringDynMappings.ContainsKey(ClassName) Then
+                    _ConnStringDynMappings(ClassName) = ConnectionStringAlias
+                Else
+                    _ConnStringDynMappings.Add(ClassName, ConnectionStringAlias)
+                End If
+            End SyncLock
         End Sub
 
         ''' <summary>
@@ -142,7 +144,9 @@ Namespace Adapter
         ''' </summary>
         ''' <param name="ClassName">Full qualified class name</param>
         Public Sub RemoveConnStringMapping(ByVal ClassName As String)
-            If _ConnStringDynMappings.ContainsKey(ClassName) Then _ConnStringDynMappings.Remove(ClassName)
+            SyncLock _WorkClasses
+                If _ConnStringDynMappings.ContainsKey(ClassName) Then _ConnStringDynMappings.Remove(ClassName)
+            End SyncLock
         End Sub
 
         ''' <summary>
@@ -162,7 +166,7 @@ Namespace Adapter
 
                 ClassAttributes = GetAttributeInfo(PersistentClass, NHibernateAdapter.AttributeTypes.ClassInfo)
                 If ClassAttributes Is Nothing Then
-                    ThrowError("CreateSessionFactory", String.Format("Class Attributes not found for persistent Object [{0}]", PersistentClass.GetType.FullName), PersistentClass)
+                    ThrowError("CreateSessionFactory", String.Format("Class Attributes not found for persistent Object [{0}]", PersistentClass.FullName), PersistentClass)
                 End If
                 ConnnectionStringAlias = GetRealConnectionString(PersistentClass, ClassAttributes)
 
@@ -215,7 +219,7 @@ Namespace Adapter
                 ' later call tries again.
                 If (ConnectionStringInfo Is Nothing OrElse String.IsNullOrEmpty(ConnectionStringInfo.ConnectionString)) Then
                     ThrowError("CreateSessionFactory", String.Format("Connection String not found for class {0} - {1}", _
-                        PersistentClass.GetType.FullName, ConnnectionStringAlias), PersistentClass)
+                        PersistentClass.FullName, ConnnectionStringAlias), PersistentClass)
                 End If
 
                 '-- Now that we have the connectionString Avoid duplicated connectionStrings for 1 alias
@@ -238,7 +242,7 @@ Namespace Adapter
             End If
 
             '* Check if there are more than one connection string for the same class
-            If Not (String.IsNullOrWhiteSpace(RealConnnectionStringAlias) OrElse RealConnnectionStringAlias = ConnnectionStringAlias) Then ThrowError("GetRealConnectionString", String.Format("Conflicting class connectionstrings on CreateSessionFactory [{0}]", PersistentClass.GetType.ToString), PersistentClass)
+            If Not (String.IsNullOrWhiteSpace(RealConnnectionStringAlias) OrElse RealConnnectionStringAlias = ConnnectionStringAlias) Then ThrowError("GetRealConnectionString", String.Format("Conflicting class connectionstrings on CreateSessionFactory [{0}]", PersistentClass.FullName), PersistentClass)
 
             Return ConnnectionStringAlias
         End Function
@@ -378,7 +382,7 @@ Namespace Adapter
                     Dim ConnnectionStringAlias As String = GetRealConnectionString(PersistentClass, ClassAttributes)
 
                     If (ClassAttributes Is Nothing) Then
-                        ThrowError("GetSessionFactory", String.Format("Class Attributes not found for persistent Object [{0}]", PersistentClass.GetType.FullName), PersistentClass)
+                        ThrowError("GetSessionFactory", String.Format("Class Attributes not found for persistent Object [{0}]", PersistentClass.FullName), PersistentClass)
                     ElseIf _HibernateSessionFactories.ContainsKey(ConnnectionStringAlias) Then
                         ' Removing early is harmless because the Finally block calls Remove again.
                         ' List.Remove of a missing item only returns False.
