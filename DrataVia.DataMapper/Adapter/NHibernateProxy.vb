@@ -45,10 +45,10 @@ Namespace Adapter
             Try
                 Return CreatedSessions.Add(GetSession(PersistentClass))
             Catch DbEx As NHibernate.ADOException
-                LogError(String.Format("CreateSession ({0})", PersistentClass.GetType().ToString()), DbEx)
+                LogError(String.Format("CreateSession ({0})", PersistentClass.ToString()), DbEx)
                 Return ""
             Catch ex As Exception
-                Events.Raise(Monitoring.EventTypes.Error, "CreateSession (" + PersistentClass.GetType().ToString() + ")", ex.Message, Monitoring.EventCodes.ORM, ex)
+                Events.Raise(Monitoring.EventTypes.Error, "CreateSession (" + PersistentClass.ToString() + ")", ex.Message, Monitoring.EventCodes.ORM, ex)
                 Return ""
             End Try
         End Function
