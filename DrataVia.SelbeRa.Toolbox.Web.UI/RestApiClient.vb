@@ -169,7 +169,7 @@ Public Class RestApiClient
                 If Not String.IsNullOrWhiteSpace(config.Accept) AndAlso Not request.Headers.Contains("Accept") Then
                     Dim accepts As String() = config.Accept.Split(","c)
                     For Each accept In accepts
-                        request.Headers.Accept.Add(New MediaTypeWithQualityHeaderValue(accept))
+                        request.Headers.Accept.Add(New MediaTypeWithQualityHeaderValue(accept.Trim()))
                     Next
                 End If
                 If Not config.Method.Equals("GET", System.StringComparison.OrdinalIgnoreCase) AndAlso Not config.Method.Equals("DELETE", System.StringComparison.OrdinalIgnoreCase) AndAlso Not String.IsNullOrWhiteSpace(config.ContentType) Then
