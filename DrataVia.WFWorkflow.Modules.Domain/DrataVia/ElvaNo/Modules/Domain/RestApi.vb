@@ -612,7 +612,7 @@ Public Module RestApi
                 If Not String.IsNullOrWhiteSpace(config.Accept) AndAlso
                 Not request.Headers.Contains("Accept") Then
                     For Each accept In config.Accept.Split(","c)
-                        request.Headers.Accept.Add(New System.Net.Http.Headers.MediaTypeWithQualityHeaderValue(accept))
+                        request.Headers.Accept.Add(New System.Net.Http.Headers.MediaTypeWithQualityHeaderValue(accept.Trim()))
                     Next
                 End If
 
