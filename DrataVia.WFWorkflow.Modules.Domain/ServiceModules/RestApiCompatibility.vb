@@ -389,7 +389,7 @@ Namespace ServiceModules
                     If Not String.IsNullOrWhiteSpace(config.Accept) AndAlso
                         Not request.Headers.Contains("Accept") Then
                         For Each acphead As String In config.Accept.Split(","c)
-                            request.Headers.Accept.Add(New MediaTypeWithQualityHeaderValue(acphead))
+                            request.Headers.Accept.Add(New MediaTypeWithQualityHeaderValue(acphead.Trim()))
                         Next
                     End If
 
