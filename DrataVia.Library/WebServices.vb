@@ -515,7 +515,7 @@ Public Class WebServices
                     doc.XmlResolver = Nothing
                     doc.LoadXml(strResult)
                     ' The envelope's last child is the Body, which follows any Header.
-                    Dim xmn As XmlNode = doc.FirstChild.LastChild
+                    Dim xmn As XmlNode = doc.DocumentElement.LastChild
                     Dim results As List(Of Dictionary(Of String, Object)) = New List(Of Dictionary(Of String, Object))
                     If String.IsNullOrWhiteSpace(NivelXml) Then NivelXml = "0"
                     ' Only the first character of NivelXml picks the branch. "0" runs the
@@ -696,7 +696,7 @@ Public Class WebServices
                     Dim doc As New XmlDocument()
                     doc.XmlResolver = Nothing
                     doc.LoadXml(strResult)
-                    Dim xmn As XmlNode = doc.FirstChild.LastChild
+                    Dim xmn As XmlNode = doc.DocumentElement.LastChild
                     Dim results As List(Of Dictionary(Of String, Object)) = New List(Of Dictionary(Of String, Object))
                     If String.IsNullOrWhiteSpace(NivelXml) Then NivelXml = "0"
                     If Char.IsNumber(NivelXml) Then
