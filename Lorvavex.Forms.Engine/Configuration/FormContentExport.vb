@@ -145,7 +145,7 @@ Namespace Configuration
             Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf SSLResult
 
             If DrataVia.Library.Settings.GetSetting(Of Boolean)("Lorvavex.Services.DisableTLS1.0", False) Then
-                Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Ssl3
+                Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls11 Or Net.SecurityProtocolType.Tls12
             End If
 
             ' Or keeps the protocols already set and adds TLS 1.1, so these checks combine in
