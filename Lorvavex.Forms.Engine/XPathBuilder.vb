@@ -13,6 +13,8 @@ Public Class XPathBuilder
         Dim CurrentPath As String
 
         For Each subnode In XMLNode.ChildNodes
+            ' Comments are not part of any element path.
+            If subnode.NodeType = XmlNodeType.Comment Then Continue For
             CurrentPath = ""
 
             ' Only leaf nodes add a path. A text leaf maps to its element because MakeXPath
