@@ -15,6 +15,8 @@ Public Class XPathBuilder
         ' Each child is handled before its own children, so an element's attribute paths come
         ' before the paths found inside it.
         For Each XmlNeed In XMLNode.ChildNodes
+            ' Comments are not part of any element path.
+            If XmlNeed.NodeType = XmlNodeType.Comment Then Continue For
             xPath = ""
             ' A childless node is a leaf. For a text or CDATA node, MakeXPath skips its name,
             ' so the leaf maps to its parent element's path.
