@@ -199,20 +199,14 @@ Public Class Configuration
 
         Public Function GetMenuConfig(Id As Integer, Optional StyleId As Integer = Nothing) As ValueObjects.Menu
             If StyleId = 0 Then Return GetMenuFromCache(Id, "")
-            Dim Menu As ValueObjects.Menu = GetMenuFromDatabase(Id, "")
-            If Menu IsNot Nothing AndAlso Menu.Id > 0 Then
-                Dim Style As New ValueObjects.MenuStyle
-                Data.DataMapping.GetItem(Style, StyleId)
-                If Style.Id > 0 Then
-                    Menu.DefaultStyle = Style
-                Else
-                    Monitoring.Events.Raise(Monitoring.EventTypes.Warning,
-                                            "Menu Management",
-                                            $"Style {StyleId} not found found menu {Menu.MenuAlias}",
-                                            Monitoring.EventCodes.WFCollateral)
-                End If
-            End If
-            Return Menu
+            ' The style is found by its id, and the menu is then read through the cache under its alias.
+            Dim Style As ValueObjects.MenuStyle = Menus.Style.GetMenuStyle(StyleId)
+            If Style IsNot Nothing AndAlso Style.Id > 0 Then Return GetMenuFromCache(Id, Style.StyleAlias)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Warning,
+                                    "Menu Management",
+                                    $"Style {StyleId} not found for menu {Id}",
+                                    Monitoring.EventCodes.WFCollateral)
+            Return GetMenuFromCache(Id, "")
         End Function
 
         Public Function GetMenuConfigbyAlias(MenuAlias As String, Optional StyleAlias As String = "", Optional UseCache As Boolean = True) As ValueObjects.Menu
