@@ -735,7 +735,7 @@ Partial Class ConfigDataSources
     ''' Null becomes the empty literal ''. A value without single quotes is wrapped in them. One
     ''' with single but no double quotes is wrapped in double quotes.
     ''' </summary>
-    Private Function XPathLiteral(value As String) As String
+    Friend Shared Function XPathLiteral(value As String) As String
         If value Is Nothing Then Return "''"
         If Not value.Contains("'") Then Return "'" & value & "'"
         If Not value.Contains("""") Then Return """" & value & """"

@@ -172,7 +172,7 @@ Partial Class DataFrame1
                 ' The match uses TYPE plus only the file-name part of NAME, so NAME "a.xml"
                 ' matches "dir\a.xml". If nothing matches, the document is left as it was and is
                 ' still saved or deleted below.
-                Dim elm As XmlNode = doc.SelectSingleNode("DATASOURCES/DATASOURCE[@TYPE='" & DataSourceType & "' and @NAME=" & XPathLiteral(Path.GetFileName(DataSourceName)) & "]")
+                Dim elm As XmlNode = doc.SelectSingleNode("DATASOURCES/DATASOURCE[@TYPE='" & DataSourceType & "' and @NAME=" & ConfigDataSources.XPathLiteral(Path.GetFileName(DataSourceName)) & "]")
                 If elm IsNot Nothing Then
                     elm.ParentNode.RemoveChild(elm)
                 End If
@@ -199,12 +199,6 @@ Partial Class DataFrame1
                 LoadDataSources()
         End Select
     End Sub
-
-    Private Shared Function XPathLiteral(ByVal value As String) As String
-        If Not value.Contains("'") Then Return "'" & value & "'"
-        If Not value.Contains("""") Then Return """" & value & """"
-        Return "concat('" & value.Replace("'", "',""'"",'") & "')"
-    End Function
 
     Private Sub AddScripts()
         Dim strCode As String = "" & vbNewLine &
