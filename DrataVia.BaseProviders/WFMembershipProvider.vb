@@ -809,7 +809,7 @@ Partial Public Class WFMembershipProvider
 		Try
 			Dim membersOnly As IEnumerable(Of Membership) = DBContext.ListAllItems(Of Membership)(Nothing, False, Nothing, pageSize, pageSize * pageIndex, Nothing, True, CacheManagement.CacheType.Default)
 			toReturn = GetMembersFromVO(membersOnly)
-			totalRecords = DBContext.ListAllItems(Of Membership)(Nothing, False, Nothing, 0, 0, Nothing, True, CacheManagement.CacheType.Default).Count()
+			totalRecords = DBContext.CountItems(Of Membership)(Nothing, True, CacheManagement.CacheType.Default)
 		Catch ex As Exception
 			Events.Raise(EventTypes.Error, "WFMembershipProvider", ex.ToString, EventCodes.MembershipProvider, Nothing)
 			Throw New ProviderException(ProviderMessages.GetText("errormessage", Nothing))

@@ -202,7 +202,7 @@ Public Class WFProfileProvider
             ' example, pageIndex 2 with pageSize 25 starts at row 50.
             Dim profileCollection As IEnumerable(Of WFObjects.Profile) = DBContext.ListItems(Of WFObjects.Profile)(Nothing, f, Nothing, pageSize, pageSize * pageIndex, Nothing, True, CacheType.Application)
             ' totalRecords is the count of all profiles matching the filter, not only this page.
-            totalRecords = DBContext.ListItems(Of WFObjects.Profile)(Nothing, f, Nothing, 0, 0, Nothing, True, CacheType.Application).Count()
+            totalRecords = DBContext.CountItems(Of WFObjects.Profile)(f, True, CacheType.Application)
 
 
             If totalRecords <= 0 Then
