@@ -47,9 +47,11 @@ Public Class Exportation
             objConfFormulario = New confFormulario
 
             objReader = New StreamReader(pstrPathFolderTemp & "FormStruct.xml")
-            Dim objXMLSerializer As New System.Xml.Serialization.XmlSerializer(objConfFormulario.GetType)
-            objConfFormulario = objXMLSerializer.Deserialize(objReader)
-            objReader.Close()
+            Using objReader
+                Dim objXMLSerializer As New System.Xml.Serialization.XmlSerializer(objConfFormulario.GetType)
+                objConfFormulario = objXMLSerializer.Deserialize(objReader)
+                objReader.Close()
+            End Using
 
             Return objConfFormulario
 
