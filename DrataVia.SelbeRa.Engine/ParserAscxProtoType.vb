@@ -114,7 +114,7 @@ Public Class ParserAscxProtoType
 
     ''' <summary>
     ''' Joins the InnerText of every node matching the XPath. Each call fetches the template
-    ''' again. On error it logs and returns whatever text was gathered, or empty when nothing
+    ''' again. On error it logs and rethrows. Returns empty when nothing
     ''' matched.
     ''' </summary>
     Private Function GetTextFromSelectNodes(strXPath As String) As String
@@ -137,6 +137,7 @@ Public Class ParserAscxProtoType
 
         Catch ex As Exception
             Events.Raise(EventTypes.ApplicationError, "SelbeRa.Engine.ParserAscxProtoType.GetTextFromSelectNodes", ex.ToString, EventCodes.StackList, Nothing)
+            Throw
         End Try
 
         Return stbHtml.ToString
