@@ -204,7 +204,7 @@ Public Class ParserHTMLAscx
                 strStyle = ""
             Else
                 strStyle = objXMLAttrStyle.Value
-                strStylePosicao = strStyle.ToUpper.IndexOf("HEIGHT:")
+                strStylePosicao = IndexOfStyleProperty(strStyle, "HEIGHT:")
                 If strStylePosicao > -1 Then
                     strHeigth = strStyle.Substring(strStylePosicao)
                     strStyle = strStyle.Substring(0, strStylePosicao)
@@ -212,13 +212,13 @@ Public Class ParserHTMLAscx
                     If strStylePosicao > -1 Then
                         strStyle &= strHeigth.Substring(strStylePosicao + 1)
                         strHeigth = strHeigth.Substring(0, strStylePosicao)
-                        strHeigth = strHeigth.ToUpper.Replace(":", String.Empty).Replace(";", String.Empty).Replace(" ", String.Empty).Replace("HEIGHT", String.Empty)
 
                     End If
+                    strHeigth = strHeigth.ToUpper.Replace(":", String.Empty).Replace(";", String.Empty).Replace(" ", String.Empty).Replace("HEIGHT", String.Empty)
 
                 End If
 
-                strStylePosicao = strStyle.ToUpper.IndexOf("WIDTH:")
+                strStylePosicao = IndexOfStyleProperty(strStyle, "WIDTH:")
                 If strStylePosicao > -1 Then
                     strWidth = strStyle.Substring(strStylePosicao)
                     strStyle = strStyle.Substring(0, strStylePosicao)
@@ -226,9 +226,9 @@ Public Class ParserHTMLAscx
                     If strStylePosicao > -1 Then
                         strStyle &= strWidth.Substring(strStylePosicao + 1)
                         strWidth = strWidth.Substring(0, strStylePosicao)
-                        strWidth = strWidth.ToUpper.Replace(":", String.Empty).Replace(";", String.Empty).Replace(" ", String.Empty).Replace("WIDTH", String.Empty)
 
                     End If
+                    strWidth = strWidth.ToUpper.Replace(":", String.Empty).Replace(";", String.Empty).Replace(" ", String.Empty).Replace("WIDTH", String.Empty)
 
                 End If
 
@@ -292,9 +292,19 @@ Public Class ParserHTMLAscx
     End Function
 
     ''' <summary>
+    ''' Position of a style declaration name such as "HEIGHT:", ignoring names that only end
+    ''' with it, like "line-height:"; -1 when absent.
+    ''' </summary>
+    Private Function IndexOfStyleProperty(ByVal pstrStyle As String, ByVal pstrName As String) As Integer
+        Dim objMatch As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(pstrStyle, "(?<![\w-])" & System.Text.RegularExpressions.Regex.Escape(pstrName), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        If objMatch.Success Then Return objMatch.Index
+        Return -1
+    End Function
+
+    ''' <summary>
     ''' Returns a String typed as Object. Placeholders are filled in a fixed order: template
     ''' properties, item templates, namespace, id, style, width, mask. Any exception is logged
-    ''' and the text built so far, possibly "", is returned.
+    ''' and rethrown to the caller.
     ''' </summary>
     Private Function GetTagControl(ByVal pstrID As String _
                                    , ByVal pstrTipo As String _
@@ -332,7 +342,7 @@ Public Class ParserHTMLAscx
             ' "width :40px;" yields "40px", with Substring(5) dropping the word "width".
             If String.IsNullOrWhiteSpace(pstrWidth) Then
                 Dim strWidth As String = pstrStyle
-                Dim posicao As Integer = strWidth.ToUpper.IndexOf("WIDTH")
+                Dim posicao As Integer = IndexOfStyleProperty(strWidth, "WIDTH")
 
                 If posicao > -1 Then
 
@@ -342,11 +352,10 @@ Public Class ParserHTMLAscx
 
                     If posicao > -1 Then
                         pstrStyle = pstrStyle & pstrWidth.Substring(posicao + 1)
-                        pstrWidth = pstrWidth.Trim().Substring(0, posicao).Substring(5)
-
-                        pstrWidth = pstrWidth.Replace(":", String.Empty).Replace(";", String.Empty).Trim()
+                        pstrWidth = pstrWidth.Trim().Substring(0, posicao)
 
                     End If
+                    pstrWidth = pstrWidth.Substring(5).Replace(":", String.Empty).Replace(";", String.Empty).Trim()
                 End If
             End If
 
@@ -364,6 +373,7 @@ Public Class ParserHTMLAscx
 
         Catch Exp As Exception
             Events.Raise(EventTypes.DebugError, "SelbeRa.Engine.ParserHTMLAscx.GetTagControl", Exp.ToString, EventCodes.SelbeRaEngine, Nothing)
+            Throw
         End Try
 
         Return strRetorno
@@ -698,7 +708,7 @@ Public Class ParserHTMLAscx
         ' string literal, line breaks are dropped, and before each <ModItemID> and
         ' <RETURNVALUES> the literal is closed and continued with " & _ on a new line.
         ' Example: <a b="1"> becomes <a b=""1"">.
-        Return pstrText.Replace(strMetaReplace, objXML.OuterXml.Replace("""", """""").Replace(vbNewLine, "").Replace("<ModItemID>", """ & _ " & vbNewLine & """<ModItemID>").Replace("<RETURNVALUES>", """ & _ " & vbNewLine & """<RETURNVALUES>"))
+        Return pstrText.Replace(strMetaReplace, objXML.OuterXml.Replace("""", """""").Replace(vbNewLine, "").Replace(vbLf, "").Replace(vbCr, "").Replace("<ModItemID>", """ & _ " & vbNewLine & """<ModItemID>").Replace("<RETURNVALUES>", """ & _ " & vbNewLine & """<RETURNVALUES>"))
     End Function
 
     Private Function GetRegisterASCX() As ArrayList
