@@ -235,10 +235,10 @@ Public Class Scripts
                         obj = CType(childs(i), XmlElement)
 
                         If obj.ChildNodes(j).Name <> "Chave" Then
-                            campos = obj.GetElementsByTagName(obj.ChildNodes(j).Name)
+                            campos = obj.ChildNodes(j).SelectNodes(".")
                             retorno(j) = New ConfCampos
 
-                            For k As Integer = 0 To childs.Count - 1
+                            For k As Integer = 0 To campos.Count - 1
                                 obj = CType(campos(k), XmlElement)
 
                                 If obj.GetElementsByTagName("Apelido").Count > 0 Then
@@ -550,16 +550,16 @@ Public Class Scripts
                     Obj.AppendChild(newElem)
                     newElem = Nothing
 
-                    childs = root.GetElementsByTagName("Chave")
+                    Dim chaves As XmlNodeList = root.GetElementsByTagName("Chave")
 
-                    Dim obj2 As XmlElement = CType(childs.Item(i), XmlElement)
+                    Dim obj2 As XmlElement = CType(chaves.Item(i), XmlElement)
 
                     ' Only Chave elements that are still empty get filled. The second call
                     ' therefore fills just the element it appended and leaves the key written by
                     ' the first call as it is.
-                    For j As Integer = 0 To childs.Count - 1
-                        If childs.Item(j).ChildNodes.Count = 0 Then
-                            Obj = CType(childs.Item(j), XmlElement)
+                    For j As Integer = 0 To chaves.Count - 1
+                        If chaves.Item(j).ChildNodes.Count = 0 Then
+                            Obj = CType(chaves.Item(j), XmlElement)
                             newElem = objXml.CreateElement("Apelido")
                             newElem.InnerText = Campo
                             Obj.AppendChild(newElem)
