@@ -163,7 +163,7 @@ Namespace ControlDefinitions
         ' Otherwise it stays empty as well.
         If (tempFiles IsNot Nothing AndAlso tempFiles.Length >= 1) Then
           For i As Integer = 0 To tempFiles.Length - 1
-            If (Not tempFiles(i).ToUpperInvariant.Equals("DEFAULTMSGBOARDTEMPLATE.HTML")) Then
+            If (Not Path.GetFileName(tempFiles(i)).ToUpperInvariant.Equals("DEFAULTMSGBOARDTEMPLATE.HTML")) Then
               ' Keeps the text after the last backslash, so "C:\site\...\Blue.html" gives
               ' "Blue.html". That name is used as both the item text and the value.
               Dim tempFN As String = tempFiles(i).Substring(tempFiles(i).LastIndexOf("\") + 1)
@@ -185,7 +185,7 @@ Namespace ControlDefinitions
 
           If (tempFiles IsNot Nothing AndAlso tempFiles.Length >= 1) Then
             For i As Integer = 0 To tempFiles.Length - 1
-              If (Not tempFiles(i).ToUpperInvariant.Equals("DEFAULTMSGBOARDCONTAINER.HTML")) Then
+              If (Not Path.GetFileName(tempFiles(i)).ToUpperInvariant.Equals("DEFAULTMSGBOARDCONTAINER.HTML")) Then
                 Dim tempFN As String = tempFiles(i).Substring(tempFiles(i).LastIndexOf("\") + 1)
                 tempItems.Add(New ListItem(tempFN, tempFN))
               End If
