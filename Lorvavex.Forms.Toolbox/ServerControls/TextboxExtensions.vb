@@ -107,9 +107,9 @@ Public Module TextboxExtensions
                 ' date, no min is set.
                 If dtValue.Contains("%") Then
                     Dim dtStartFill As String = ContextManager.ReplaceContextValues(dtValue)
-                    If Not String.IsNullOrWhiteSpace(dtStartFill) AndAlso IsDate(dtStartFill) Then baseControl.Attributes.Add("min", CDate(dtStartFill).ToString("yyyy-MM-dd"))
+                    If Not String.IsNullOrWhiteSpace(dtStartFill) AndAlso IsDate(dtStartFill) Then baseControl.Attributes.Add("min", CDate(dtStartFill).ToString(If(baseControl.TextMode = TextBoxMode.DateTimeLocal, "yyyy-MM-ddTHH:mm", "yyyy-MM-dd")))
                 ElseIf IsDate(dtValue) Then
-                    baseControl.Attributes.Add("min", CDate(dtValue).ToString("yyyy-MM-dd"))
+                    baseControl.Attributes.Add("min", CDate(dtValue).ToString(If(baseControl.TextMode = TextBoxMode.DateTimeLocal, "yyyy-MM-ddTHH:mm", "yyyy-MM-dd")))
                 ElseIf Not String.IsNullOrWhiteSpace(dateDependencies) Then
                     ' dateDependencies holds "start|end". It is only used when DateStart is
                     ' neither a context placeholder nor a date.
@@ -121,9 +121,9 @@ Public Module TextboxExtensions
                 Dim dtValue = cfg.DateEnd
                 If dtValue.Contains("%") Then
                     Dim dtEndFill As String = ContextManager.ReplaceContextValues(dtValue)
-                    If Not String.IsNullOrWhiteSpace(dtEndFill) AndAlso IsDate(dtEndFill) Then baseControl.Attributes.Add("max", CDate(dtEndFill).ToString("yyyy-MM-dd"))
+                    If Not String.IsNullOrWhiteSpace(dtEndFill) AndAlso IsDate(dtEndFill) Then baseControl.Attributes.Add("max", CDate(dtEndFill).ToString(If(baseControl.TextMode = TextBoxMode.DateTimeLocal, "yyyy-MM-ddTHH:mm", "yyyy-MM-dd")))
                 ElseIf IsDate(dtValue) Then
-                    baseControl.Attributes.Add("max", CDate(dtValue).ToString("yyyy-MM-dd"))
+                    baseControl.Attributes.Add("max", CDate(dtValue).ToString(If(baseControl.TextMode = TextBoxMode.DateTimeLocal, "yyyy-MM-ddTHH:mm", "yyyy-MM-dd")))
                 ElseIf Not String.IsNullOrWhiteSpace(dateDependencies) Then
                     Dim endValue = dateDependencies.Split("|"c)(1)
                     If Not String.IsNullOrWhiteSpace(endValue) Then dtEnd = endValue
