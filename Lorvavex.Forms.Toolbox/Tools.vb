@@ -48,9 +48,9 @@ Public Module Tools
     ' one key, so a second alert for the same type and key in one request is ignored.
     Dim parentUpdatePanel = GetParentUpdatePanel(baseControl)
     If parentUpdatePanel IsNot Nothing Then
-      ScriptManager.RegisterStartupScript(parentUpdatePanel, parentUpdatePanel.GetType, "SelbeRaMessage", "alert('" & strMessage & "');", True)
+      ScriptManager.RegisterStartupScript(parentUpdatePanel, parentUpdatePanel.GetType, "SelbeRaMessage", "alert('" & System.Web.HttpUtility.JavaScriptStringEncode(strMessage) & "');", True)
     Else
-      currentPage.ClientScript.RegisterStartupScript(currentPage.GetType(), "SelbeRaMessage", "alert('" & strMessage & "');", True)
+      currentPage.ClientScript.RegisterStartupScript(currentPage.GetType(), "SelbeRaMessage", "alert('" & System.Web.HttpUtility.JavaScriptStringEncode(strMessage) & "');", True)
     End If
 
   End Sub
