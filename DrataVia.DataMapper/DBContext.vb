@@ -410,7 +410,7 @@ Public Module DBContext
         Try
             If (Cache <> CacheType.NoCache) Then
                 ' As in ListXML, the key is the list prefix followed by ".CSV".
-                cacheKey = GetListCacheKey(PersistentObjectType, "CSV", SortFields, _
+                cacheKey = GetListCacheKey(PersistentObjectType, If(AddHeader, "CSV", "CSV.NOHEADER"), SortFields, _
                                                 ListFilter, Distinct, MaximumRows, StartRowIndex, PreloadProperties)
 
                 CSVString = GetFromCache(cacheKey)
@@ -472,9 +472,9 @@ Public Module DBContext
             Else
                 ' Distinct is passed as False so the builder adds no ".DISTINCT" of its own.
                 ' Without a filter, the key for property Status is
-                ' "WFCache.My.Order.List.DISTINCT.Status".
-                Dim cacheKey As String = String.Format("{0}.DISTINCT.{1}", GetListCacheKey(PersistentObjectType, String.Empty, Nothing, _
-                                                                             ListFilter, False), PropertyName)
+                ' "WFCache.My.Order.List.DISTINCT.Status.True" when ascending.
+                Dim cacheKey As String = String.Format("{0}.DISTINCT.{1}.{2}", GetListCacheKey(PersistentObjectType, String.Empty, Nothing, _
+                                                                             ListFilter, False), PropertyName, Ascending)
 
                 Dim List As IEnumerable = GetFromCache(cacheKey)
 
@@ -509,10 +509,11 @@ Public Module DBContext
                 Return NHProxy.ListProcedure(Of T)(Parameters, Cache)
             Else
                 ' Each parameter adds ".name-value", so {"@Top", 10} gives
-                ' "WFCache.My.Report.List.@Top-10". The same parameters added in another order
+                ' "WFCache.My.Report.List.PROCEDURE.@Top-10". The same parameters added in another order
                 ' produce another key.
                 Dim cacheKey As New StringBuilder
                 cacheKey.Append(GetCachePrefix(PersistentObjectType, True))
+                cacheKey.Append(".PROCEDURE")
 
                 If (Parameters IsNot Nothing) Then
                     For Each key As String In Parameters.Keys
@@ -605,10 +606,9 @@ Public Module DBContext
             ' Finally still logs the End message.
             If (objectList Is Nothing OrElse Not objectList.Any) Then Exit Sub
 
-            ' _HasRemoting is read here before NHProxy, and it is only set once NHProxy has been
-            ' read somewhere. If this is the first data call in the process, the direct path below
-            ' is taken.
-            If (_HasRemoting) Then
+            ' NHProxy is read first, so _HasRemoting is set before it is checked, even when this
+            ' is the first data call in the process.
+            If (NHProxy IsNot Nothing AndAlso _HasRemoting) Then
                 Try
                     NHProxy.BulkInsert(Of T)(objectList, identityInsert)
                 Catch
@@ -620,9 +620,10 @@ Public Module DBContext
                 NHProxy.BulkInsert(Of T)(objectList, identityInsert)
             End If
 
-            ' Only list entries and the type's relationship marker are cleared. Item entries for
-            ' the inserted objects are not touched.
+            ' List entries and the type's relationship marker are cleared, then every item entry
+            ' of the type, including lookup and find miss markers.
             ClearListCache(persistentObjectType)
+            ClearAllCache(GetCachePrefix(persistentObjectType, False))
         Finally
             WriteLog(String.Format("DataMapper BulkInsert End [{0}]", persistentObjectType.FullName))
         End Try
@@ -645,9 +646,10 @@ Public Module DBContext
                 NHProxy.BulkUpdate(ObjectList)
             End If
 
-            ' As in BulkInsert, only list entries and the relationship marker are cleared. Cached
-            ' item entries of the updated objects stay in place.
+            ' As in BulkInsert, list entries and the relationship marker are cleared, then every
+            ' cached item entry of the type.
             ClearListCache(PersistentObjectType)
+            ClearAllCache(GetCachePrefix(PersistentObjectType, False))
         Finally
             WriteLog(String.Format("DataMapper BulkUpdate End [{0}]", PersistentObjectType.FullName))
         End Try
@@ -670,9 +672,10 @@ Public Module DBContext
                 NHProxy.BulkDelete(ObjectList)
             End If
 
-            ' Only list entries and the relationship marker are cleared. Cached item entries of
-            ' the deleted objects stay in place.
+            ' List entries and the relationship marker are cleared, then every cached item entry
+            ' of the type.
             ClearListCache(PersistentObjectType)
+            ClearAllCache(GetCachePrefix(PersistentObjectType, False))
         Finally
             WriteLog(String.Format("DataMapper BulkDelete End [{0}]", PersistentObjectType.FullName))
         End Try
@@ -735,12 +738,20 @@ Public Module DBContext
         Library.Trace.Write(Message)
     End Sub
 
+    <System.ThreadStatic> Private _SavingItemKeys As HashSet(Of String)
+
     ''' <summary>
     ''' Unlike SaveToCache, this attaches the dependency string built from the item's key and
     ''' relationships.
     ''' </summary>
     Private Sub SaveItemtoCache(ByVal CacheKey As String, ByVal Item As Object, ByVal Cache As CacheType)
-        SaveToCache(CacheKey, Item, Cache, GetCacheDependency(CacheKey, Item, Cache))
+        If _SavingItemKeys Is Nothing Then _SavingItemKeys = New HashSet(Of String)
+        If Not _SavingItemKeys.Add(CacheKey) Then Return
+        Try
+            SaveToCache(CacheKey, Item, Cache, GetCacheDependency(CacheKey, Item, Cache))
+        Finally
+            _SavingItemKeys.Remove(CacheKey)
+        End Try
     End Sub
 
     Private Function GetCacheDependency(ByVal CacheKey As String, ByVal cachedObject As Object, ByVal Cache As CacheType) As String
