@@ -8,8 +8,8 @@ Public Class RequiredException
     Public ReadOnly Property PropertyValue As String
     Private _Message As String
     ''' <summary>
-    ''' Only the three-argument constructor sets _Message. The base Exception is never given the
-    ''' message.
+    ''' Only the three-argument and deserialization constructors set _Message. The base Exception
+    ''' is never given the message.
     ''' </summary>
     Public Overrides ReadOnly Property Message As String
         Get
@@ -22,11 +22,20 @@ Public Class RequiredException
         Me._Message = Message
     End Sub
     ''' <summary>
-    ''' The runtime calls this when deserializing. It reads only the base Exception state from
-    ''' info.
+    ''' The runtime calls this when deserializing. It reads the base Exception state and the
+    ''' message and property values from info.
     ''' </summary>
     Public Sub New(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext)
         MyBase.New(info, context)
+        Me._Message = info.GetString("RequiredMessage")
+        Me.PropertyName = info.GetString("RequiredPropertyName")
+        Me.PropertyValue = info.GetString("RequiredPropertyValue")
+    End Sub
+    Public Overrides Sub GetObjectData(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext)
+        MyBase.GetObjectData(info, context)
+        info.AddValue("RequiredMessage", Me._Message)
+        info.AddValue("RequiredPropertyName", Me.PropertyName)
+        info.AddValue("RequiredPropertyValue", Me.PropertyValue)
     End Sub
 End Class
 
