@@ -164,7 +164,7 @@ Namespace Configuration
             Dim ru As String
             Dim queryString As String = HttpContext.Current.Request.Url.Query
             'Replace "'" in the querystring for the </script> found in XSS request
-            queryString = queryString.Replace("'", "&quote;")
+            queryString = queryString.Replace("'", "%26quote%3B")
             'keep any query string beyond the ajax file name
             If HttpContext.Current.Request.Url.AbsolutePath.ToLower.Contains(".ashx") AndAlso Not HttpContext.Current.Request.Url.AbsolutePath.ToLower.EndsWith(".ashx") Then
                 Dim url = HttpContext.Current.Request.Url.AbsolutePath
