@@ -118,7 +118,7 @@ Public Class Content
                 IndexValue = CompareInfo(i).Split("=")(1)
                 If Not String.IsNullOrEmpty(IndexValue) Then
                     If Not CurrentIndex.ContainsKey(indexname) Then
-                        Return True
+                        Continue For
                     ElseIf Not String.IsNullOrEmpty(CurrentIndex(indexname)) AndAlso CurrentIndex(indexname).ToLower.Trim <> IndexValue.ToLower.Trim Then
                         Return False
                     End If
