@@ -151,6 +151,7 @@ Public Class LicenseInfoProvider
       }
       Dim versionDate = DataAccess.DAContext.ExecuteScalar(connection, command, "")
 
+      If String.IsNullOrWhiteSpace(Convert.ToString(version)) AndAlso String.IsNullOrWhiteSpace(Convert.ToString(versionDate)) Then Return String.Empty
       Return String.Format("{0} | {1}", version, versionDate)
     Catch ex As Exception
       Monitoring.Events.Raise(Monitoring.EventTypes.Error, "MixPanel.GetDBs", ex.ToString, Monitoring.EventCodes.MixPanel, Nothing)
