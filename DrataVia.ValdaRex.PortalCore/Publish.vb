@@ -182,6 +182,7 @@ Public Class Publish
 
         approvalflow1.Counter = roleinfo1.Missing
         approvalflow1.RoleId = roleinfo1.RoleId
+        Approval.Flow.Update(approvalflow1)
 
         Return ApprovalStatus.Pending
 
@@ -235,7 +236,9 @@ Public Class Publish
 
         For i As Short = 0 To dv1.Count - 1
             strFile = dv1(i).Row(0)
-            Library.Files.DeleteFile(strFolder & strFile, Nothing)
+            If Not Char.IsDigit(strFile, ("PAG_" & PageId).Length) Then
+                Library.Files.DeleteFile(strFolder & strFile, Nothing)
+            End If
         Next
 
         Approval.Flow.Delete(PageId)
