@@ -218,8 +218,8 @@ Public Class Render
         Dim tmpMeta As String
         Dim output As String = ContentString
 
-        tmpMeta = "    <meta name=""description"" content=""" & Settings.Request.CurrentPage.Title & """ />" & vbCrLf
-        tmpMeta = tmpMeta & " <meta name=""keywords"" content=""" & Settings.Request.CurrentPage.MetaTags & """ />" & vbCrLf
+        tmpMeta = "    <meta name=""description"" content=""" & Web.HttpUtility.HtmlAttributeEncode(Settings.Request.CurrentPage.Title) & """ />" & vbCrLf
+        tmpMeta = tmpMeta & " <meta name=""keywords"" content=""" & Web.HttpUtility.HtmlAttributeEncode(Settings.Request.CurrentPage.MetaTags) & """ />" & vbCrLf
         tmpMeta = tmpMeta & " <meta name=""author"" content=""" & Settings.AppSettings.SiteTitle & """ />" & vbCrLf
         tmpMeta = tmpMeta & " <meta name=""language"" content=""" & Settings.Request.CurrentCulture & """ />" & vbCrLf
 
@@ -236,7 +236,10 @@ Public Class Render
         ' Request.Item also reads form, cookie and server variables, so PRINT can come from
         ' any of them.
         If CStr(Web.HttpContext.Current.Request.Item("PRINT")) = "AUTO" Then
-            ContentString = ContentString.Substring(0, ContentString.ToLower.IndexOf("</form") - 1) & vbCrLf & "<SCRIPT>print();</SCRIPT>" & vbCrLf & ContentString.Substring(ContentString.ToLower.IndexOf("</form"))
+            Dim formPos As Integer = ContentString.ToLower.IndexOf("</form")
+            If formPos <> -1 Then
+                ContentString = ContentString.Substring(0, formPos) & vbCrLf & "<SCRIPT>print();</SCRIPT>" & vbCrLf & ContentString.Substring(formPos)
+            End If
 
             Dim i As Integer = 0
             Dim tmpS As String = ContentString
@@ -345,7 +348,7 @@ Public Class Render
         Return Replace(Replace(Replace(Replace(Replace(Replace(ContentString, "/%%PORTAL%%", Settings.AppSettings.Paths.Root),
             "/%%CONTENT%%", Settings.AppSettings.Paths.RootContent),
             "%%ROOTPATH%%", Settings.GetResponseScheme & Uri.SchemeDelimiter & tmpReq.Host & Settings.AppSettings.Paths.Root),
-            "%%RAWURL%%", tmpReq.ToString),
+            "%%RAWURL%%", Web.HttpUtility.HtmlEncode(tmpReq.ToString)),
             "%%PORTAL%%", Settings.AppSettings.Paths.Root),
             "%%CONTENT%%", Settings.AppSettings.Paths.RootContent)
     End Function
