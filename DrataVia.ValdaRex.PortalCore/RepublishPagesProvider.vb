@@ -93,9 +93,9 @@ Public Class RepublishPagesProvider
                 ' page requests below reuse them.
                 Dim objStream As Stream = wcClient.OpenRead(startURL)
 
-                Dim sr = New StreamReader(objStream)
-                Dim pageHTML As String = sr.ReadToEnd()
-                sr.Close()
+                Using sr = New StreamReader(objStream)
+                    Dim pageHTML As String = sr.ReadToEnd()
+                End Using
 
             End If
 
@@ -115,9 +115,9 @@ Public Class RepublishPagesProvider
                             Publish.StartPublish(page.Id)
                             Dim objStream As Stream = wcClient.OpenRead(url)
 
-                            Dim sr = New StreamReader(objStream)
-                            Dim pageHTML As String = sr.ReadToEnd()
-                            sr.Close()
+                            Using sr = New StreamReader(objStream)
+                                Dim pageHTML As String = sr.ReadToEnd()
+                            End Using
                         Else
                             ' Under Windows authentication no request is made. The exported
                             ' file is only removed.
