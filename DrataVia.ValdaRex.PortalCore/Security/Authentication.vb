@@ -89,9 +89,8 @@ Public Class Authentication
             ' In case of failure
             Dim loginFailCount As Integer
             ' The first failure counts as 1, and each failure stores double the count. Delays run
-            ' 1s, 2s, 4s, 8s: the third failure sleeps 4s and stores 8. The multiply below is
-            ' checked Integer arithmetic, so at a count of 2^22 it throws OverflowException
-            ' instead of sleeping.
+            ' 1s, 2s, 4s, 8s: the third failure sleeps 4s and stores 8. The count and the delay
+            ' stay at 8 after that.
             If CacheManagement.GetFromCache(cacheToken) IsNot Nothing Then
                 loginFailCount = CInt(CacheManagement.GetFromCache(cacheToken))
             Else
@@ -99,10 +98,11 @@ Public Class Authentication
             End If
 
             ' Sleep the thread for a given seconds (1000 Milliseconds multiply per attempt count)
-            Threading.Thread.Sleep(1000 * loginFailCount)
+            Threading.Thread.Sleep(1000 * Math.Min(loginFailCount, 8))
 
             ' Increment the fail by two
-            loginFailCount = loginFailCount * 2
+            loginFailCount = Math.Min(loginFailCount, 8) * 2
+            loginFailCount = Math.Min(loginFailCount, 8)
 
             ' Add to Cache the new count
             CacheManagement.SaveToCache(cacheToken, loginFailCount)
