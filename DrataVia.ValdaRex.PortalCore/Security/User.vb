@@ -428,7 +428,7 @@ Namespace Security
                     End If
 
                     'Validamos si el usuario es lector de la página actual
-                    If Not IsDefaultReader Then
+                    If Not IsDefaultReader AndAlso Not IsReader Then
                         ' Reader lists are inherited downward. The page list wins if not blank,
                         ' otherwise the area list, otherwise the portal list, and all three blank
                         ' means open to everyone. No level may hold Nothing, since Trim on Nothing
@@ -648,7 +648,7 @@ Namespace Security
         ''' </summary>
         Friend Shared Function CheckSpecialRoles(ByVal Roles As String, ByVal RoleId As DrataVia.ValdaRex.ValueObjects.Constants.SpecialRoles) As Boolean
             Dim SpecialRole As String = CStr(Int32.Parse(CStr(CInt(RoleId))))
-            If Roles = SpecialRole Or Roles.IndexOf(SpecialRole & ";") > -1 Or Roles.IndexOf(";" & SpecialRole & ";") > -1 Or Right(Roles, SpecialRole.Length + 1) = ";" & SpecialRole Then
+            If Roles = SpecialRole Or Roles.StartsWith(SpecialRole & ";") Or Roles.IndexOf(";" & SpecialRole & ";") > -1 Or Right(Roles, SpecialRole.Length + 1) = ";" & SpecialRole Then
                 Return True
             Else
                 Return False
