@@ -20,10 +20,11 @@ Public Class PageMonitoring
             With PageAccess
                 .MenuItemId = 0
                 .MenuPath = ""
-                ' Both checks must pass before the menu is queried. A missing or non-numeric NAVID
+                ' Both checks must pass before the menu is queried. A missing or non-integer NAVID
                 ' leaves MenuItemId at 0 and MenuPath empty.
-                If Not String.IsNullOrEmpty(HttpContext.Current.Request("NAVID")) AndAlso IsNumeric(HttpContext.Current.Request("NAVID")) Then
-                    .MenuItemId = HttpContext.Current.Request("NAVID")
+                Dim navId As Integer
+                If Not String.IsNullOrEmpty(HttpContext.Current.Request("NAVID")) AndAlso Integer.TryParse(HttpContext.Current.Request("NAVID"), navId) Then
+                    .MenuItemId = navId
                     Dim itemFields As New Generic.List(Of String)
                     ' The field list names ParentMenu.MenuAlias, which is read below to build
                     ' MenuPath.
