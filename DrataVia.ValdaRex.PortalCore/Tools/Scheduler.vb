@@ -62,7 +62,7 @@ Namespace Tools
                 ' Cut to 68 characters so the archived alias, with "@" and a 12-digit timestamp,
                 ' is at most 81 characters (68 + 1 + 12).
                 If PageOut.Alias.Length > 68 Then PageOut.Alias = PageOut.Alias.Substring(0, 68)
-                PageOut.Alias = PageOut.Alias & "@" & Now.ToString("yyyyMMddhhmm")
+                PageOut.Alias = PageOut.Alias & "@" & Now.ToString("yyyyMMddHHmm")
                 ' PageOut is saved under its archived alias before PageIn is saved under the old
                 ' one.
                 Management.PortalPage.Update(PageOut, False)
