@@ -14,8 +14,8 @@ Public Class Adapter
   Implements IAdapter
   Private objType As System.Type
   Private _ConnectionAlias As String
-  Private Shared _AtividadeHTMLReferencia As String
-  Private Shared _AtividadeIdReferencia As Integer
+  <ThreadStatic> Private Shared _AtividadeHTMLReferencia As String
+  <ThreadStatic> Private Shared _AtividadeIdReferencia As Integer
   ''' <summary>
   ''' Leitura do conjunto SQL utilizado por métodos automáticos
   ''' </summary>
@@ -133,7 +133,7 @@ Public Class Adapter
       objDA.ExecuteNonQuery(objCommand, Alias_Renamed)
     Catch Exp As Exception
       'grava log
-      Events.Raise(EventTypes.[Error], objCommand.CommandText, Exp.ToString, EventCodes.ErroOperacao, Nothing)
+      Events.Raise(EventTypes.[Error], If(objCommand Is Nothing, "DeleteByPK", objCommand.CommandText), Exp.ToString, EventCodes.ErroOperacao, Nothing)
       ' A delete failure is logged and reported only through the False return value.
       RetCode = False
     Finally
@@ -175,7 +175,7 @@ Public Class Adapter
       End If
     Catch Exp As Exception
       'grava log
-      Events.Raise(EventTypes.[Error], objCommand.CommandText, Exp.ToString, EventCodes.ErroOperacao, Nothing)
+      Events.Raise(EventTypes.[Error], If(objCommand Is Nothing, "GetByPK", objCommand.CommandText), Exp.ToString, EventCodes.ErroOperacao, Nothing)
     Finally
       objDA.Close(Alias_Renamed)
       objDA.Dispose()
@@ -249,8 +249,8 @@ Public Class Adapter
     Dim hasAtividade = itemWf.DataFim.HasValue AndAlso itemWf.DataFim.HasValue
     Dim anexoHtml = ItemWorkflow.Anexo.GetInfo(anexoHtmlId, hasAtividade)
     If anexoHtml IsNot Nothing Then
-      ' These are Shared fields, so one value is seen by every Adapter in the process. GetFormXml
-      ' reads them, so this call must run first within the same request.
+      ' These are per-thread Shared fields, so each thread sees its own values. GetFormXml
+      ' reads them, so this call must run first on the same thread.
       _AtividadeIdReferencia = anexoHtml.AtividadeId
       _AtividadeHTMLReferencia = anexoHtml.AliasAtiv
       Return anexoHtml.Inclusao
@@ -286,7 +286,7 @@ Public Class Adapter
                   values.Add(xe.Value)
                 End If
               Else
-                values.Add(xe.Value)
+                values.Add(If(String.IsNullOrEmpty(xe.Value) AndAlso Not col.DataType.Equals(GetType(String)), Nothing, xe.Value))
               End If
             Else
               values.Add(Nothing)
