@@ -43,7 +43,7 @@ Public Class Facade
         ' step runs.
         Me.ExecuteExtentions(Item, ExecutionMoment.BeforeDeleteByPK)
         RaiseEvent OnBeforeDeleteByPK(Me, System.EventArgs.Empty)
-        Call objAdapter.DeleteByPK(Item)
+        DeleteByPK = objAdapter.DeleteByPK(Item)
         Me.ExecuteExtentions(Item, ExecutionMoment.AfterDeleteByPK)
         RaiseEvent OnAfterDeleteByPK(Me, System.EventArgs.Empty)
     End Function
@@ -54,10 +54,11 @@ Public Class Facade
         ' the replacement.
         Me.ExecuteExtentions(Item, ExecutionMoment.BeforeGetByPK)
         RaiseEvent OnBeforeGetByPK(Me, System.EventArgs.Empty)
-        GetByPK = objAdapter.GetByPK(Item)
-        ' The After extensions receive Item, not the object the adapter returned.
-        Me.ExecuteExtentions(Item, ExecutionMoment.AfterGetByPK)
+        Dim loaded As DrataVia.SelbeRa.Toolbox.Entity.IValueObject = objAdapter.GetByPK(Item)
+        ' The After extensions receive the object the adapter returned, and may replace it.
+        Me.ExecuteExtentions(loaded, ExecutionMoment.AfterGetByPK)
         RaiseEvent OnAfterGetByPK(Me, System.EventArgs.Empty)
+        GetByPK = loaded
 
     End Function
 
