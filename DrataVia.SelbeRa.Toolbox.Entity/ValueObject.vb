@@ -68,7 +68,7 @@ Public Class ValueObject
     End If
     ' A GUID property, whatever its case, never clears the empty flag. Any other value that
     ' differs from its type's default does.
-    If Value.CompareTo(GetPrimitive(Value.GetType)) <> 0 AndAlso PropertyName.ToUpper <> "GUID" Then
+    If Value IsNot Nothing AndAlso Value.CompareTo(GetPrimitive(Value.GetType)) <> 0 AndAlso PropertyName.ToUpper <> "GUID" Then
       blnIsEmpty = False
     End If
   End Sub
