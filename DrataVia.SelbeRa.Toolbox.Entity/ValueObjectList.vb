@@ -169,7 +169,7 @@ Public Class ValueObjectList
       intEnd = intPageSize
       If intEnd + intBegin > MyBase.Count Then intEnd = MyBase.Count - intBegin
     End If
-    intPosition = intBegin - 1
+    intPosition = -1
   End Sub
 
   Public Overloads Sub Clear()
