@@ -416,7 +416,7 @@ Namespace ServiceModules
                     Throw New ApplicationException($"The requested RestApi did not return data or was not in a supported format for ActivityId {itemParams.AtividadeId}")
                 End If
             ElseIf config.AttachErrorResponse AndAlso Not execReturn.IsSuccessStatusCode AndAlso Not String.IsNullOrWhiteSpace(execReturn.ReturnContent) Then
-                Dim attAlias As String = _ModulesHelper.GenerateErrorAttachmentAlias(itemParams.AtividadeId.ToString)
+                Dim attAlias As String = _ModulesHelper.GenerateErrorAttachmentAlias(config.AttachmentAlias)
                 Dim attachment As New AnexoItem() With {
                     .AliasAtiv = attAlias,
                     .AtividadeId = itemParams.AtividadeId,
