@@ -179,7 +179,12 @@ Namespace ServiceModules
 				End If
 
 				If paramType.ToUpper.Contains("SINGLE") Then
-					Return CSng(paramValue)
+					Dim result As Single
+					If Single.TryParse(paramValue, result) = False Then
+						Return 0
+					Else
+						Return CSng(paramValue)
+					End If
 				End If
 
 				' No acceptable value detected 
