@@ -331,17 +331,17 @@ Public Module UserCodePython
         Dim result As StringBuilder = New StringBuilder()
         result.Append("<Item>")
         For Each element As KeyValuePair(Of String, Object) In dictionary
-            result.Append($"<{RemoveSpecialCaracters(element.Key)}>{element.Value}</{RemoveSpecialCaracters(element.Key)}>")
+            result.Append($"<{RemoveSpecialCaracters(element.Key)}>{System.Security.SecurityElement.Escape(element.Value?.ToString())}</{RemoveSpecialCaracters(element.Key)}>")
         Next
         result.Append("</Item>")
         Return result.ToString()
     End Function
 
     ''' <summary>
-    ''' Keeps only Unicode uppercase letters. For example, "OrderId_2" becomes "OI".
+    ''' Keeps only letters, digits and underscores. For example, "Order Id_2!" becomes "OrderId_2".
     ''' </summary>
     Public Function RemoveSpecialCaracters(text As String) As String
         Dim output As String = text
-        Return New String(output.Where(Function(x) Char.GetUnicodeCategory(x) = System.Globalization.UnicodeCategory.UppercaseLetter).ToArray())
+        Return New String(output.Where(Function(x) Char.IsLetterOrDigit(x) OrElse x = "_"c).ToArray())
     End Function
 End Module
