@@ -104,7 +104,7 @@ Public Class ApprovalComment
 
       dt = DAContext.ExecuteDataTable("ValdaRex", cmd, "")
 
-      If cacheman Is Nothing Then cacheman = New Dictionary(Of String, DataTable)
+      If cacheman Is Nothing Then cacheman = New Dictionary(Of String, DataTable) Else cacheman = New Dictionary(Of String, DataTable)(cacheman)
       cacheman(PublisherName) = dt
       CacheManagement.SaveToCache("LastPublish." & AreaId, cacheman)
     End If
@@ -184,13 +184,9 @@ Public Class ApprovalComment
   Public Shared Function Create(ByRef ItemInfo As ValdaRex.ValueObjects.ApprovalComment) As Integer
     Try
 
-      ' The previous newest comment is marked inactive before the new one is added, so only the
+      ' The previous newest comment is marked inactive once the new one is saved, so only the
       ' latest comment on a page stays active.
       Dim oldApproval As ValdaRex.ValueObjects.ApprovalComment = GetLastComment(ItemInfo.PageId)
-      If Not oldApproval Is Nothing Then
-        oldApproval.Active = False
-        DBContext.UpdateItem(Of ValdaRex.ValueObjects.ApprovalComment)(oldApproval, Nothing)
-      End If
 
       ItemInfo.Active = True
       DBContext.AddItem(Of ValdaRex.ValueObjects.ApprovalComment)(ItemInfo, Nothing)
@@ -198,6 +194,11 @@ Public Class ApprovalComment
       ' AddItem is expected to fill in CommentId. A value of 0 is treated as a failed save, so
       ' the caller gets 0.
       If ItemInfo.CommentId = 0 Then Throw New Exception("Error on saving approval comment info")
+
+      If Not oldApproval Is Nothing Then
+        oldApproval.Active = False
+        DBContext.UpdateItem(Of ValdaRex.ValueObjects.ApprovalComment)(oldApproval, Nothing)
+      End If
 
       Events.Raise(EventTypes.Information, "Management.ApprovalComment.Create", "PageId : " & ItemInfo.PageId & " Id : " & ItemInfo.CommentId, EventCodes.ApprovalComment, Nothing)
 
