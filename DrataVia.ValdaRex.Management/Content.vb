@@ -429,6 +429,7 @@ Public Class Content
             Dim IDList As List(Of PublishedContent) = List(PageID, False)
 
             Dim Icontent As String = Library.Objects.ConvertObjectToString(IDList, System.Configuration.SettingsSerializeAs.Binary)
+            Library.Files.DeleteFile(AppSettings.Paths.AppDataPhysical & "PAGE" & PageID & ".BKP", Nothing)
             Library.Files.AppendtoFile(AppSettings.Paths.AppDataPhysical & "PAGE" & PageID & ".BKP", Icontent, Nothing)
             For i As Int16 = 0 To CType(IDList.Count - 1, Int16)
                 Delete(IDList(i))
@@ -440,12 +441,13 @@ Public Class Content
 
             Dim IDList As List(Of PublishedContent) = List(PageID, False)
 
+            Dim text As String
+            text = Library.Files.ReadFile(AppSettings.Paths.AppDataPhysical & "PAGE" & PageID & ".BKP", Nothing, Nothing)
+            Dim BackupList As List(Of PublishedContent) = DirectCast(Library.Objects.GetObjectFromString(IDList.GetType(), System.Configuration.SettingsSerializeAs.Binary, text), List(Of PublishedContent))
             For i As Int16 = 0 To CType(IDList.Count - 1, Int16)
                 Delete(IDList(i))
             Next i
-            Dim text As String
-            text = Library.Files.ReadFile(AppSettings.Paths.AppDataPhysical & "PAGE" & PageID & ".BKP", Nothing, Nothing)
-            IDList = DirectCast(Library.Objects.GetObjectFromString(IDList.GetType(), System.Configuration.SettingsSerializeAs.Binary, text), List(Of PublishedContent))
+            IDList = BackupList
             For i As Int16 = 0 To CType(IDList.Count - 1, Int16)
                 Create(IDList(i))
             Next i
@@ -461,6 +463,7 @@ Public Class Content
             Try
                 ' Clear Cache of Content List
                 CacheManagement.RemoveFromCache("PBCTT_" & ContentInfo.PageId & "_" & ContentInfo.ContentArea)
+                CacheManagement.RemoveFromCache("PBCTT_" & ContentInfo.PageId & "_")
                 CacheManagement.RemoveFromCache("PBCTTITEM_" & ContentInfo.ContentId)
 
                 ' Delete the PulishedContent Physically on the Database
@@ -508,6 +511,7 @@ Public Class Content
 
                 ' Clear Cache of Content List
                 CacheManagement.RemoveFromCache("PBCTT_" & ContentInfo.PageId & "_" & ContentInfo.ContentArea)
+                CacheManagement.RemoveFromCache("PBCTT_" & ContentInfo.PageId & "_")
                 DBContext.AddItem(Of PublishedContent)(ContentInfo, Nothing)
                 Return ContentInfo.ContentId
 
@@ -527,6 +531,7 @@ Public Class Content
             Try
                 ' Clear Cache of Content List
                 CacheManagement.RemoveFromCache("PBCTT_" & ContentInfo.PageId & "_" & ContentInfo.ContentArea)
+                CacheManagement.RemoveFromCache("PBCTT_" & ContentInfo.PageId & "_")
                 DBContext.UpdateItem(Of PublishedContent)(ContentInfo, Nothing)
                 Return True
 
