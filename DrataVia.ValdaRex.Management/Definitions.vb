@@ -108,7 +108,7 @@ Public Class GlossaryTerm
         ' space gets "+" in its term= value.
         Dim terms As GlossaryTerm() = GlossaryTerm.List()
 
-        If terms IsNot Nothing AndAlso terms.Length > 0 Then
+        If processedHTML IsNot Nothing AndAlso terms IsNot Nothing AndAlso terms.Length > 0 Then
             Dim termURLEncoded As String
             For i As Integer = 0 To terms.Length - 1
                 ' HttpContext.Current must exist whenever at least one term is stored, so
@@ -224,6 +224,8 @@ Public Class GlossaryTerm
                 Else
                     DrataVia.DataMapper.DBContext.UpdateItem(Of GlossaryTerm)(Me)
                 End If
+            Else
+                Return False
             End If
             ' Clearing the pattern makes the next Encode rebuild it from the current terms.
             GlossaryTerm.EncodePattern = Nothing
@@ -266,7 +268,7 @@ Public Class GlossaryTerm
         Try
             Dim item As GlossaryTerm = GlossaryTerm.GetInfo(id)
             If item IsNot Nothing Then
-                item.Delete()
+                Return item.Delete()
             End If
             Return True
         Catch ex As Exception
@@ -371,10 +373,15 @@ Public Class HeaderFooter
 
             ' The page must exist first because its Id is stored in the header/footer record.
             HeaderInfo.PageId = PortalPage.Create(NewPage, False)
-            DrataVia.DataMapper.DBContext.AddItem(Of ValdaRex.ValueObjects.HeaderFooter)(HeaderInfo)
+            Try
+                DrataVia.DataMapper.DBContext.AddItem(Of ValdaRex.ValueObjects.HeaderFooter)(HeaderInfo)
 
-            ' AddItem is expected to fill Id, so zero is treated as a failed insert.
-            If HeaderInfo.Id = 0 Then Throw New Exception("Error on saving header info")
+                ' AddItem is expected to fill Id, so zero is treated as a failed insert.
+                If HeaderInfo.Id = 0 Then Throw New Exception("Error on saving header info")
+            Catch
+                If HeaderInfo.PageId <> 0 Then PortalPage.Delete(HeaderInfo.PageId)
+                Throw
+            End Try
             Monitoring.Events.Raise(Monitoring.EventTypes.Info, "Management.HeaderFooter.Add", "Alias : " & HeaderInfo.Alias & " Id : " & HeaderInfo.Id, Monitoring.EventCodes.ValdaRex_Management)
             Return HeaderInfo.Id
         Catch ex As Exception
