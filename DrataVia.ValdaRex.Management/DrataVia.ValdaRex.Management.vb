@@ -110,6 +110,7 @@ Public Class Area
             If auxArea Is Nothing OrElse auxArea.Id = 0 Then
 
                 Dim auxSession = DataMapper.DBContext.CreateSession(GetType(PortalCfg.Area))
+                Try
                 auxArea = DataMapper.DBContext.GetItem(Of PortalCfg.Area)(Id, auxSession)
                 ' A missing row gives back an empty Area with Id 0, not Nothing. It is not
                 ' cached, so the next call queries again.
@@ -130,7 +131,9 @@ Public Class Area
                     End If
                 End If
 
-                DataMapper.DBContext.DestroySession(auxSession)
+                Finally
+                    DataMapper.DBContext.DestroySession(auxSession)
+                End Try
             End If
 
             Return auxArea
@@ -199,8 +202,7 @@ Public Class Area
 
                 ' Folders are removed only when no other area in the same portal uses this
                 ' folder. The count includes this area, so 1 means it is the only user.
-                ' FindByFolderAndPortal returns an empty list on error, which also passes this
-                ' test.
+                ' An error in FindByFolderAndPortal is rethrown, so no folder is deleted then.
                 If auxArea.Folder <> "" AndAlso FindByFolderAndPortal(auxArea.Folder, auxArea.Portal.Id).Count <= 1 Then
                     ' This builds the same SubPortal & Portal.Folder & Folder path that Create
                     ' uses, so it removes exactly the folders Create made.
@@ -236,13 +238,13 @@ Public Class Area
         Catch ex As Exception
             Monitoring.Events.Raise(Monitoring.EventTypes.Error, "Management.Area.FindByFolderAndPortal", ex.ToString, Monitoring.EventCodes.PFMgmtArea_Find, ex)
 
-            Return New ArrayList
+            Throw
         End Try
     End Function
 
     Public Shared Function Find(ByVal PropertyName As String, ByVal PropertyValue As Object) As ArrayList
         Try
-            Dim filterAux = Filter.CreateFilter(Expressions.CreateFilter("Folder", DMPAttributes.Interfaces.IListFilter.CompareType.Equal_To, PropertyValue))
+            Dim filterAux = Filter.CreateFilter(Expressions.CreateFilter(PropertyName, DMPAttributes.Interfaces.IListFilter.CompareType.Equal_To, PropertyValue))
             Dim result As ICollection = DataMapper.DBContext.ListItems(Of PortalCfg.Area)(Sort.CreateSortList("Name", True), filterAux)
             Return New ArrayList(result)
 
@@ -347,6 +349,7 @@ Public Class Area
                 Dim oldFolder As String = Library.Folders.GetPhysicalPath(Settings.AppSettings.Paths.SubPortal & oldInfo.Portal.Folder & oldInfo.Folder)
                 Dim newFolder As String = Library.Folders.GetPhysicalPath(Settings.AppSettings.Paths.SubPortal & oldInfo.Portal.Folder & AreaInfo.Folder)
                 Library.Folders.Move(oldFolder, newFolder)
+                Library.Folders.Move(Library.Folders.GetPhysicalPath(Settings.AppSettings.Paths.AppData & oldInfo.Portal.Folder & oldInfo.Folder), Library.Folders.GetPhysicalPath(Settings.AppSettings.Paths.AppData & oldInfo.Portal.Folder & AreaInfo.Folder))
                 If Find("Folder", oldInfo.Folder).Count < 2 Then
                     Library.Folders.Delete(oldFolder)
                 End If
@@ -354,6 +357,7 @@ Public Class Area
 
             DataMapper.DBContext.UpdateItem(AreaInfo)
             Library.CacheManagement.RemoveFromCache("WFAREA" & AreaInfo.Id)
+            Library.CacheManagement.RemoveFromCache("AREALIAS_" & AreaInfo.Portal.Id & "_" & oldInfo.Alias)
 
             Monitoring.Events.Raise(Monitoring.EventTypes.Information, "Management.Area.Update", "Area : " & AreaInfo.Name & " Id : " & AreaInfo.Id, Monitoring.EventCodes.PFMgmtArea_Update, Nothing)
 
