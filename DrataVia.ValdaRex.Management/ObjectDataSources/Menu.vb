@@ -46,15 +46,15 @@ Public Class Menu
         Dim al As New ArrayList
 
         For Each m As Objects.Menu In data
-            ' i counts every row, editable or not. A StartRowIndex of 10 therefore skips the first
-            ' ten fetched rows, not the first ten editable ones.
-            If Security.IsInRoles(m.Editors) AndAlso i >= StartRowIndex Then
-                al.Add(m)
+            ' i counts editable rows only. A StartRowIndex of 10 therefore skips the first
+            ' ten editable rows.
+            If Security.IsInRoles(m.Editors) Then
+                If i >= StartRowIndex Then al.Add(m)
+                i += 1
             End If
 
             ' A MaximumRows of 0 or less sets no limit.
             If MaximumRows > 0 AndAlso al.Count >= MaximumRows Then Exit For
-            i += 1
         Next
 
         Return al
