@@ -28,7 +28,7 @@ Namespace ObjectDataSources
             Dim SortColumn As String
             Dim Ascending As Boolean = True
             If Column.LastIndexOf(".") <> -1 Then
-                Column = Column.Substring(Column.LastIndexOf("."))
+                Column = Column.Substring(Column.LastIndexOf(".") + 1)
             End If
             If Column.LastIndexOf(" ") <> -1 Then
                 Dim parts() As String = Column.Split(" "c)
