@@ -209,6 +209,7 @@ Public Class Portal
         Dim _Users As List(Of Integer)
         Dim _AdminRole As Integer
         Dim _area As ValueObjects.Area
+        Dim _NewId As Integer = 0
 
         Try
 
@@ -232,6 +233,7 @@ Public Class Portal
             If PortalInfo.Id = 0 Then
                 Throw New Exception("Error on saving Portal Info.")
             End If
+            _NewId = PortalInfo.Id
 
             ' The portal is registered as an owner under its own Id, so roles can be scoped to it
             ' through Owner. Delete removes this owner again.
@@ -309,6 +311,10 @@ Public Class Portal
 
         Catch ex As Exception
             Events.Raise(DrataVia.Monitoring.EventTypes.EventError, "Management.Portal.Create", ex.ToString, EventCodes.PortalManagement_GenericError, ex)
+            ' Remove what was stored before the failure so the alias can be used again.
+            If _NewId <> 0 Then
+                Delete(_NewId)
+            End If
             ' Nothing converts to 0, the failure value for Create.
             Return Nothing
         End Try
@@ -381,7 +387,7 @@ Public Class Portal
             ' Checks if admin and readers changed
             If _OrigPortal.Readers <> PortalInfo.Readers OrElse _OrigPortal.AdminId <> PortalInfo.AdminId Then
                 ' Update the home area
-                Dim _area As ValueObjects.Area = Area.GetInfo(PortalInfo.RootAreaId)
+                Dim _area As ValueObjects.Area = Area.GetInfo(_OrigPortal.RootAreaId)
                 ' The root (home) area mirrors the portal's Readers and AdminId, so any change to
                 ' either is copied to it.
                 _area.Readers = PortalInfo.Readers
@@ -398,9 +404,10 @@ Public Class Portal
 
             ' Sync portal cache
             Library.CacheManagement.RemoveFromCache("VALDAREX" & PortalInfo.Id)
+            Library.CacheManagement.RemoveFromCache("PORALIAS_" & PortalInfo.Alias)
 
-            ' Only the id cache key is cleared here. The alias key was dropped above only when the
-            ' alias changed.
+            ' Both the id and the current alias cache keys are cleared here. The old alias key was
+            ' dropped above when the alias changed.
             Events.Raise(DrataVia.Monitoring.EventTypes.Event_Audit, "Management.Portal.Update", "Portal : " & PortalInfo.Name & " Id : " & PortalInfo.Id, EventCodes.PortalManagement_GenericError)
 
             Return True
