@@ -104,7 +104,7 @@ Public Class PortalPage
         If Not (URL.ToLower.EndsWith("ashx") OrElse URL.ToLower.Contains(".ashx")) Then Return Nothing
         ' Cuts off anything after the extension, so "portal/area/page.ashx?x=1" becomes
         ' "portal/area/page.ashx". The 5 is the length of ".ashx".
-        If Not URL.ToLower.EndsWith(".ashx") Then URL = URL.Substring(0, URL.IndexOf(".ashx") + 5)
+        If Not URL.ToLower.EndsWith(".ashx") Then URL = URL.Substring(0, URL.IndexOf(".ashx", StringComparison.OrdinalIgnoreCase) + 5)
         ' The key is built from the URL as received, before the site URL is removed, with "/"
         ' replaced by "_".
         Dim cachekey As String = "PAGEMAP" & URL.Replace("/", "_")
@@ -160,10 +160,12 @@ Public Class PortalPage
     ''' <returns>Boolean</returns>
     Public Shared Function Delete(ByVal PageId As Integer) As Boolean
         Try
-            ' The cache entry is removed before anything is deleted because GetURL needs the page
-            ' record to build the key. After the delete it would return an empty string. The key
-            ' is the page URL without the site URL, with "/" replaced by "_".
-            CacheManagement.RemoveFromCache("PAGEMAP" & GetURL(PageId).Replace("/", "_").Replace(Settings.Request.SiteURL.Replace("/", "_"), ""))
+            ' The cache entries are removed before anything is deleted because GetURL needs the page
+            ' record to build the keys. After the delete it would return an empty string. The keys
+            ' are the page URL with the site URL and, as a page request stores it, its path alone,
+            ' with "/" replaced by "_".
+            CacheManagement.RemoveFromCache("PAGEMAP" & GetURL(PageId).Replace("/", "_"))
+            CacheManagement.RemoveFromCache("PAGEMAP" & GetURL(PageId).Replace(Settings.Request.SiteURL, Settings.AppSettings.Paths.Root).Replace("/", "_"))
             Dim lstcontent As List(Of ValueObjects.Content) = Content.List(PageId)
             ' Stops at the first content that fails to delete and returns False. Contents already
             ' deleted stay deleted, and the page itself remains.
