@@ -62,7 +62,7 @@ Public Class Schedule
             If System.Boolean.Parse(DrataVia.Library.Settings.GetSetting(Of String)("ValdaRex.SetupMode", "false")) Then Return New List(Of PageSchedule)
             Dim pages As IEnumerable(Of PageSchedule) = DBContext.ListItems(Of PageSchedule)(Nothing, Filter.CreateFilter(Expressions.CreateRangeFilter("Schedule", StartDate, EndDate)), Nothing, 0, 0, Nothing, True, CacheManagement.CacheType.Default)
             Dim l As New List(Of PageSchedule)
-            For i As Int16 = 0 To (pages.Count - 1) 'conversion to boost llist performance
+            For i As Integer = 0 To (pages.Count - 1) 'conversion to boost llist performance
                 l.Add(pages(i))
             Next
             Return l
