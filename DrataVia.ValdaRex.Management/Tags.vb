@@ -40,7 +40,7 @@ Public Class Tags
             ' Passing an empty tag name leaves only the Identifier and Qualifier filters. If
             ' both are also blank, List applies no filter and every tag is returned and
             ' deleted.
-            Dim list As ArrayList = Tags.List("", Identifier, Qualifier)
+            Dim list As ArrayList = Tags.List("", Identifier, Qualifier, True)
             ' Tags are deleted one at a time. If one throws, the earlier ones stay deleted,
             ' the method returns False and no security event is written.
             For i As Integer = 0 To list.Count - 1
@@ -126,6 +126,10 @@ Public Class Tags
     ''' returned.
     ''' </summary>
     Public Shared Function List(Optional ByVal tagName As String = "", Optional ByVal Identifier As String = "", Optional ByVal Qualifier As String = "") As ArrayList
+        Return List(tagName, Identifier, Qualifier, False)
+    End Function
+
+    Private Shared Function List(ByVal tagName As String, ByVal Identifier As String, ByVal Qualifier As String, ByVal rethrow As Boolean) As ArrayList
         Try
             Dim FI As FilterItem = Nothing
             If tagName.Trim() <> "" Then
@@ -154,6 +158,7 @@ Public Class Tags
             Dim result As New ArrayList(DataMapper.DBContext.ListItems(Of ValueObjects.Tags)(DataMapper.Sort.CreateSortList("Name", True), FI, Nothing, 0, 0, Nothing, True, CacheType.Default))
             Return result
         Catch ex As Exception
+            If rethrow Then Throw
             Events.Raise(EventTypes.Error, "Management.Tags.List", ex.ToString(), EventCodes.ValdaRex, ex)
             Return New ArrayList()
         End Try
