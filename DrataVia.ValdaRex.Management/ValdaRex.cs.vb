@@ -431,9 +431,9 @@ Public Class Settings
         Public Shared Function IsExtentionValid(ByVal Filename As String) As Boolean
             Dim ReadersList As Dictionary(Of String, Reader) = Management.Settings.Readers.GetReaders
             For Each key As String In ReadersList.Keys
-                ' The filename is lowercased and compared against the stored extension as a
+                ' The filename is lowercased and compared against the lowercased stored extension as a
                 ' plain suffix. Only entries with AllowUpload set can make the file valid.
-                If ReadersList.Item(key).AllowUpload AndAlso Filename.ToLower.EndsWith(ReadersList.Item(key).Extention) Then Return True
+                If ReadersList.Item(key).AllowUpload AndAlso Filename.ToLower.EndsWith(ReadersList.Item(key).Extention.ToLower()) Then Return True
             Next
             Return False
         End Function
