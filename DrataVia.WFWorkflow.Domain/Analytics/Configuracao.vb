@@ -28,6 +28,7 @@ Namespace Analytics
                     configData = configMgr.ConfigData
                 End If
                 configInfo = GetConfig(configData)
+                configInfo.ContentId = contentId
                 CacheManagement.SaveToCache(configKey, configInfo)
                 Return Clone(configInfo)
             End If
