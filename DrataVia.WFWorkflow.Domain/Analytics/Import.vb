@@ -176,8 +176,8 @@ Public Class Import
 	End Function
 
 	''' <summary>
-	''' Errors are raised as events and swallowed, so the caller still goes on to the step records
-	''' and marks the row processed.
+	''' Errors are raised as events and then rethrown, so the caller skips the step records and
+	''' leaves the row unprocessed.
 	''' </summary>
 	Public Shared Sub CreateActiveProcessAnalytics(itemInfo As IWItemProcesso)
 		Try
@@ -203,6 +203,7 @@ Public Class Import
 			DBContext.AddItem(ProcessAnalytics, Nothing)
 		Catch ex As Exception
 			Events.Raise(EventTypes.FAIL, "Analytics.UpdateProcessAnalytics", ex.ToString, EventCodes.EXCEPTION_THROWN, Nothing)
+			Throw
 		End Try
 	End Sub
 
@@ -228,6 +229,7 @@ Public Class Import
 			DBContext.AddItem(ProcessAnalytics, Nothing)
 		Catch ex As Exception
 			Events.Raise(EventTypes.FAIL, "Analytics.UpdateProcessAnalytics", ex.ToString, EventCodes.EXCEPTION_THROWN, Nothing)
+			Throw
 		End Try
 	End Sub
 
