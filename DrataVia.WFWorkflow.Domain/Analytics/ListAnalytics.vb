@@ -239,12 +239,14 @@ Public Class ListAnalytics
             If Not String.IsNullOrWhiteSpace(name) Then
                 Dim stepIds = EtapaProcesso.List(processId, Nothing).Where(Function(p) p.Nome.ToLower.Contains(name.ToLower)).Select(Function(p) p.Id)
 
-                ' If no step name matches, the name filter is dropped and every step of the
-                ' process is listed. ListProcesses returns Nothing in that case.
+                ' If no step name matches, the method returns Nothing, as ListProcesses does in
+                ' that case.
                 If stepIds IsNot Nothing AndAlso stepIds.Any Then
                     Dim listaIds As New ArrayList
                     listaIds.AddRange(stepIds.ToArray)
                     fi.AndFilter.Add(Filter.CreateFilter(Expressions.CreateInFilter("StepId", listaIds, False)))
+                Else
+                    Return Nothing
                 End If
             End If
         End If
