@@ -90,7 +90,7 @@ Public Module AnexoItem
         ' alone. This branch forces oldest-first and overrides the caller's sortAscending.
         If IsNumeric(activityIdentifier) Then
             mainFilter.AndFilter.Add(Filter.CreateFilter(CreateFilter("AtividadeId", IListFilter.CompareType.Equal, Integer.Parse(activityIdentifier))))
-            Dim aliasCheck = Filter.CreateFilter(CreateFilter("AliasAtiv", IListFilter.CompareType.IsNot, vbNullString))
+            Dim aliasCheck = Filter.CreateFilter(CreateFilter("AliasAtiv", IListFilter.CompareType.IsNull, vbNullString))
             aliasCheck.OrFilter.Add(Filter.CreateFilter(CreateFilter("AliasAtiv", IListFilter.CompareType.Equal, String.Empty)))
             mainFilter.AndFilter.Add(aliasCheck)
             sortAscending = True
