@@ -35,9 +35,10 @@ Namespace AreadeTrabalho
          End If
 
          ' With no saved row, the parsed result is all defaults and is cached as well. Its
-         ' ContentId is then 0, not the requested contentId, because ContentId comes only from the
-         ' XML. Malformed saved XML makes XElement.Parse throw here, and nothing is cached.
+         ' ContentId is set to the requested contentId, which is also the cache key.
+         ' Malformed saved XML makes XElement.Parse throw here, and nothing is cached.
          resultInfo = GetConfig(configData)
+         resultInfo.ContentId = contentId
          CacheManagement.SaveToCache(key, resultInfo)
 
          ' retorna um clone...
