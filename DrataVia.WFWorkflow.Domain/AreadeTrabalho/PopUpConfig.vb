@@ -151,6 +151,9 @@ Public module PopUpConfig
             configInfo.IsDefault = True
         End If
 
+        ' Read before saving, so the alias it was cached under before this save is still known.
+        Dim previousConfig = LorvavexConfig.GetInfo(ConfigTypeId, configInfo.ConfigId)
+
         Dim lorvavexConfigInfo As New Objects.LorvavexConfig() With {.ConfigType = ConfigTypeId, .ConfigData = GetConfig(configInfo), .ConfigAlias = configInfo.ConfigAlias, .ConfigId = configInfo.ConfigId}
 
         LorvavexConfig.SaveInfo(lorvavexConfigInfo)
@@ -165,6 +168,9 @@ Public module PopUpConfig
 
         CacheManagement.RemoveFromCache(String.Format("LORVAVEX.POPUP.CFG.{0}", configInfo.ConfigId))
         CacheManagement.RemoveFromCache(String.Format("LORVAVEX.POPUP.CFG.{0}", configInfo.ConfigAlias))
+        If previousConfig IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(previousConfig.ConfigAlias) Then
+            CacheManagement.RemoveFromCache(String.Format("LORVAVEX.POPUP.CFG.{0}", previousConfig.ConfigAlias))
+        End If
 
     End Sub
 
