@@ -149,7 +149,7 @@ Public Module Atalho
                     End If
                 Else
                     ' se não tem node de origin
-                    If nodeOrigin.Dependencies IsNot Nothing AndAlso Not nodeOrigin.Dependencies.Any Then
+                    If nodeOrigin?.Dependencies IsNot Nothing AndAlso Not nodeOrigin.Dependencies.Any Then
                         Node.Update(nodeOrigin)
                     End If
                 End If
