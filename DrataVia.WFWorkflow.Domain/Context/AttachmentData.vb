@@ -209,7 +209,7 @@ Namespace Context
 
                                     Else
                                         Try
-                                            If rawVal Mod 1 > 0 Then
+                                            If rawVal Mod 1 <> 0 Then
                                                 newVal = CDbl(rawVal)
                                             ElseIf rawVal.Contains(",") OrElse rawVal.Contains(".") Then
                                                 newVal = rawVal
