@@ -77,6 +77,6 @@ Public Class ContextInformationObject
 	End Function
 
 	Public Overrides Function GetHashCode() As Integer
-		Return Me.DropDownText.GetHashCode()
+		Return StringComparer.InvariantCultureIgnoreCase.GetHashCode(Me.DropDownText)
 	End Function
 End Class
