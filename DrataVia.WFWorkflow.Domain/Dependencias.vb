@@ -211,6 +211,9 @@ Public Module Dependencias
         ''' The text between each token and the next "%%" must be an integer, or CInt throws.
         ''' </summary>
         Private Sub IncluiDependenciasEtapa(ByVal textValue As String, ByVal processoId As Integer, ByVal etapaId As Integer, ByRef depList As List(Of Integer))
+            If textValue Is Nothing Then
+                Return
+            End If
             Dim startIndex As Integer = 0
 
             While textValue.IndexOf(AgentesProcesso.ExecutordaEtapa, startIndex) <> -1
