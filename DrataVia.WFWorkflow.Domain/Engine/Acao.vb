@@ -76,7 +76,7 @@ Public Module Acao
 
         'Pega o Id do modulo interAction
         Dim moduleInteract = Domain.Modulo.GetInfobyGuid("B190949D-2519-4A59-BE72-3DD0F1033810")
-        Dim interactId As Integer = IIf(moduleInteract IsNot Nothing, moduleInteract.Id, 0)
+        Dim interactId As Integer = If(moduleInteract IsNot Nothing, moduleInteract.Id, 0)
 
         Dim acaoInfo As AcaoPrazo
 
@@ -236,9 +236,11 @@ Public Module Acao
     ''' Only asks the runners to stop; this does not wait for them.
     ''' </summary>
     Friend Sub InterrompeExecucaoAcoesAgendadas()
-        For Each runner As ScheduledProcessActionsRunner In ProcessActionRunners.Values
-            runner.Finish()
-        Next
+        SyncLock PROCESS_ACTION_RUNNERS_LOCK
+            For Each runner As ScheduledProcessActionsRunner In ProcessActionRunners.Values
+                runner.Finish()
+            Next
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -735,7 +737,7 @@ Public Module Acao
                     lCalcPrazo.AddTimespan(GetTimespan(lValue), CalcPrazo.SpanType.Hours)
                     Return lCalcPrazo.BaseDate
                 Case TipoPrazo.Minutos
-                    Return If(baseDate.HasValue AndAlso baseDate.HasValue, baseDate.Value, Now).AddDays(lValue)
+                    Return If(baseDate.HasValue AndAlso baseDate.HasValue, baseDate.Value, Now).AddMinutes(lValue)
                 Case TipoPrazo.Segundos
                     Dim ts = GetTimespan(lValue)
                     Return If(baseDate.HasValue AndAlso baseDate.HasValue, baseDate.Value, Now).AddSeconds(ts.TotalSeconds)
@@ -1400,9 +1402,20 @@ Public Module Acao
                   TaskScheduler.Default)
         End Function
 
+        Private Function TryBeginRun() As Boolean
+            SyncLock Me
+                Dim canRun As Boolean = _starting AndAlso Not _isProcessing
+                If (canRun) Then
+                    _starting = False
+                    _isProcessing = True
+                End If
+                Return canRun
+            End SyncLock
+        End Function
+
         Private Sub Run()
 
-            If (Me.Starting) Then
+            If (TryBeginRun()) Then
 
                 Try
 
