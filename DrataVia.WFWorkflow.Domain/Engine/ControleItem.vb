@@ -190,10 +190,10 @@ Public Module ControleItem
       ' Gera o nome real da instância
       ' caso esteja baseado em um contador (counterId)
       ' caso a gestão de nome seja manual, não altera
-      If Not Settings.GetSetting("WFWorkflow.AutoGenerateItemName", False) Then
+      If Settings.GetSetting("WFWorkflow.AutoGenerateItemName", True) Then
         itemInfo.Nome = GetItemName(itemProcessoInfo, processoInfo, etapaInicialInfo)
       Else
-        itemInfo.Nome = String.Empty
+        itemInfo.Nome = If(itemInfo.Nome, String.Empty)
       End If
 
       ItemWorkflowAtivo.Update(itemInfo)
@@ -514,7 +514,7 @@ Public Module ControleItem
     Public itemPath As String
 
     ''' <summary>
-    ''' Exceptions are discarded here. If the folder delete fails, the database row is also left in
+    ''' Exceptions are logged here, not rethrown. If the folder delete fails, the database row is also left in
     ''' place.
     ''' </summary>
     Private Sub DeleteItem()
@@ -525,6 +525,13 @@ Public Module ControleItem
         ItemWorkflow.Delete(itemWorkflowId)
 
       Catch ex As Exception
+
+        Monitoring.Events.Raise(
+          Monitoring.EventTypes.Error,
+          "WFWorkflow ExcluiItem",
+          ex.ToString,
+          Monitoring.EventCodes.Workflow,
+          Nothing)
 
       End Try
 
