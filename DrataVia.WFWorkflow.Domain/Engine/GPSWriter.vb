@@ -54,13 +54,17 @@ Public Module GPSWriter
                     If (imageId IsNot Nothing) Then
                         ' Filenames may use forward slashes; they are turned into backslashes
                         ' before being joined to the content folder.
-                        DrataVia.WFWorkflow.Domain.Engine.GPS.Generate(imageId.Id, ContentPath, Path.Combine(ContentPath, imageId.Filename.Replace("/", "\")), True)
+                        Try
+                            DrataVia.WFWorkflow.Domain.Engine.GPS.Generate(imageId.Id, ContentPath, Path.Combine(ContentPath, imageId.Filename.Replace("/", "\")), True)
+                        Catch ex As Exception
+                            System.Diagnostics.Trace.TraceError(ex.ToString())
+                        End Try
                     End If
                     imageId = PopItem()
 
                     ' When the queue is empty the worker waits 30 seconds and then ends, because
-                    ' the loop condition still sees no item. Any exception also ends this worker
-                    ' without being reported.
+                    ' the loop condition still sees no item. An exception outside the generation
+                    ' of a single item ends this worker without being reported.
                     If (imageId Is Nothing) Then
                         Threading.Thread.Sleep(30000)
                     End If
@@ -99,6 +103,7 @@ Public Module GPSWriter
                     Dim thread As New Thread(AddressOf Generate)
                     thread.SetApartmentState(ApartmentState.STA)
                     thread.Name = String.Format("GenerateGpsImage_{0}", i)
+                    ExecThreads(i) = thread
                     thread.Start()
                     Exit For
                 End If
@@ -139,7 +144,7 @@ Public Module GPSWriter
 
         Dim id = New ItemInfo() With {.Id = itemProcessoId, .Filename = imagePath}
         ' A queued entry with the same Id is dropped, since the image is made here at once.
-        SyncLock _initLock
+        SyncLock Ids
             If (Ids.Contains(id)) Then
                 Ids.Remove(id)
             End If
@@ -156,7 +161,7 @@ Public Module GPSWriter
         End If
 
         If (String.IsNullOrWhiteSpace(contentPath)) Then
-            contentPath = GetType(ThreadController).Assembly.EscapedCodeBase.Substring(8).Replace("/", "\")
+            contentPath = GetType(ThreadController).Assembly.CodeBase.Substring(8).Replace("/", "\")
             contentPath = contentPath.Substring(0, contentPath.LastIndexOf("\")).Replace("bin", "WFContent")
             If (Not contentPath.Contains("WFContent") OrElse Not Library.Folders.Exists(contentPath)) Then
                 Throw New Exception("Content path missing ! Use ValdaRex.WFContentPath setting on service config!")
