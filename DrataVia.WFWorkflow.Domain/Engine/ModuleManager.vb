@@ -64,9 +64,11 @@ Namespace Engine
     Private Shared Function GetClassInfo(ByVal moduleGuid As String) As TypeInfo
 
 
-      If _loadedClasses.ContainsKey(moduleGuid.ToLower) Then
-        Return _loadedClasses(moduleGuid.ToLower)
-      End If
+      SyncLock _loadedClasses
+        If _loadedClasses.ContainsKey(moduleGuid.ToLower) Then
+          Return _loadedClasses(moduleGuid.ToLower)
+        End If
+      End SyncLock
 
       Dim info As DrataVia.WFWorkflow.Objects.Modulo
       info = Modulo.GetInfobyGuid(moduleGuid.ToLower)
@@ -108,9 +110,11 @@ Namespace Engine
       typeInf.HasBrowserInterface = Not String.IsNullOrWhiteSpace(info.ASCXFile)
       typeInf.HasMobileInterface = Not classType.GetInterface("IWFLMobile") Is Nothing
       typeInf.ComponentName = info.ASCXFile
-      _loadedClasses.Add(moduleGuid.ToLower, typeInf)
+      SyncLock _loadedClasses
+        If Not _loadedClasses.ContainsKey(moduleGuid.ToLower) Then _loadedClasses.Add(moduleGuid.ToLower, typeInf)
 
-      Return _loadedClasses(moduleGuid.ToLower)
+        Return _loadedClasses(moduleGuid.ToLower)
+      End SyncLock
 
 
     End Function
