@@ -13,6 +13,7 @@ Public Module Package
     ''' <param name="itemWorkflowId">Identificador único da instância do workflow</param>
 
     Public Sub GeraPacote(itemWorkflowId As Integer, itemPath As String)
+        Dim iis As System.IO.FileStream = Nothing
         Try
 
 
@@ -37,7 +38,7 @@ Public Module Package
             ' built in GetPackagePath.
             Files.DeleteFile(itemPath & "WFWORKFLOWITEM_" & iwf.Id.ToString("000") & ".wfp", Nothing)
 
-            Dim iis As System.IO.FileStream = System.IO.File.Open(itemPath & "WFITEMINFO.XML", FileMode.Create)
+            iis = System.IO.File.Open(itemPath & "WFITEMINFO.XML", FileMode.Create)
             Dim writer As New System.Xml.XmlTextWriter(iis, System.Text.Encoding.UTF8)
             writer.Formatting = System.Xml.Formatting.Indented
 
@@ -241,6 +242,7 @@ Public Module Package
             Dim oldImpersonationContext As String = Impersonation.StartImpersonation(Settings.GetSetting(Of String)("WFFramework.Security.Credentials", String.Empty))
             ' The package file is created inside the same folder it zips. It was deleted
             ' beforehand so that a package from an earlier run is not packed into the new one.
+            Try
             Using zip As New ZipFile(itemPath & "WFWORKFLOWITEM_" & iwf.Id.ToString("000") & ".wfp")
                 zip.Password = "PACKAGE_PASSWORD_PLACEHOLDER"
                 ' Entry names are stored as UTF-8 only when they need characters the default
@@ -252,7 +254,9 @@ Public Module Package
                 zip.AddDirectory(itemPath, "")
                 zip.Save()
             End Using
-            Impersonation.EndImpersonation(oldImpersonationContext)
+            Finally
+                Impersonation.EndImpersonation(oldImpersonationContext)
+            End Try
 
         Catch ex As Exception
 
@@ -266,10 +270,14 @@ Public Module Package
                                    Nothing
                                )
 
+        Finally
+            If iis IsNot Nothing Then
+                iis.Close()
+            End If
         End Try
     End Sub
     ''' <summary>
-    ''' Converte uma data no formato esperado: dd/MM/yyyy hh:mm pois o formato default
+    ''' Converte uma data no formato esperado: dd/MM/yyyy HH:mm pois o formato default
     ''' é dependente das configurações regionais do sistema (máquina/webserver)
     ''' </summary>
     Private Function GetDateString(ByVal Dateval As Nullable(Of Date)) As String
@@ -281,7 +289,7 @@ Public Module Package
 
         ' The explicit pattern fixes field order and padding, so day 5, month 3 at 09:05 gives
         ' "05/03/... 09:05".
-        Return Dateval.Value.ToString("dd/MM/yyyy hh:mm")
+        Return Dateval.Value.ToString("dd/MM/yyyy HH:mm")
 
     End Function
 
