@@ -63,9 +63,9 @@ Namespace Engine
 
 
                     'Se o prazo foi removido, apaga ação
-                    If Not selAction Is Nothing AndAlso slaInfo.SLAValue = "%%EMPTY%%" Then
+                    If slaInfo.SLAValue = "%%EMPTY%%" Then
                         'Cancela ação
-                        AcaoItem.Delete(selAction.Id)
+                        If Not selAction Is Nothing Then AcaoItem.Delete(selAction.Id)
                     Else
 
                         'Verifica se o prazo de disparo já passou e executa o disparo direto
