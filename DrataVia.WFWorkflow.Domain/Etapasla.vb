@@ -100,6 +100,9 @@ Public Module EtapaSla
 
         DBContext.AddItem(Of WFWorkflow.Objects.EtapaSla)(itemInfo)
 
+        ' remove from cache
+        Call CacheManagement.RemoveFromCache("Lorvavex.DefaultSLA")
+
         Return itemInfo.Id
 
     End Function
