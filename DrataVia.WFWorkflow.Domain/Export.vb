@@ -385,7 +385,7 @@ Public Module Export
             TrataAcesso(etapa.Gestores, relatedItems)
 
             Dim jornada As DrataVia.WFWorkflow.Objects.Workdays = WorkDays.GetInfobyEtapa(etapa.Id)
-            If Not jornada Is Nothing AndAlso jornada.Id < 1 Then
+            If Not jornada Is Nothing AndAlso jornada.Id > 0 Then
                 sb.AppendLine(GetInnerXML(ConvertObjectToString(jornada)))
             End If
 
