@@ -121,7 +121,7 @@ Partial Public Module Import
                     ' The node linked through PartId gets the same title so the two stay in step.
                     If newAct.Nome.Contains("[") AndAlso newAct.Nome.Contains("]") Then
                         Dim origId = Text.GetEnclosedContent(newAct.Nome, "[", "]", 0, False)
-                        If IsNumeric(origId) Then
+                        If IsNumeric(origId) AndAlso mappingInfo.ExistsMappedValue(TipoMapeamento.Atividade, origId) Then
                             newAct.Nome = newAct.Nome.Replace($"[{origId}]", $"[{mappingInfo.GetMappedValue(TipoMapeamento.Atividade, origId)}]")
                         End If
 
@@ -170,9 +170,9 @@ Partial Public Module Import
                     End If
                     If item.StartsWith("u") OrElse item.StartsWith("p") OrElse IsNumeric(item) Then
                         Dim mappedItem = ReplaceMappedValue(item, usersInProcess, mappingInfo, controlName, impResult)
-                        ' An entry that is already contained anywhere in the text built so far is
+                        ' An entry that already appears as an entry in the text built so far is
                         ' not appended, and neither is an empty result.
-                        If Not String.IsNullOrWhiteSpace(mappedItem) AndAlso Not returnvalue.ToString.Contains(mappedItem) Then
+                        If Not String.IsNullOrWhiteSpace(mappedItem) AndAlso Not returnvalue.ToString.Split(CChar(";")).Contains(mappedItem) Then
                             returnvalue.Append(mappedItem)
                         End If
                     Else
@@ -315,9 +315,11 @@ Partial Public Module Import
                 conteudo = conteudo.Replace(stringorigtoreplace, ReplaceMappedValue(stringorigtoreplace, False, mappingInfo, controlName, impResult))
                 ' Path-like segments are remapped as well. For example, with 12 mapped to 57,
                 ' "_12/" becomes "_57/".
-                Dim origidstr As String = $"_{origId}/"
-                Dim newidstr As String = $"_{mappingInfo.GetMappedValue(TipoMapeamento.Atividade, origId)}/"
-                conteudo = conteudo.Replace(origidstr, newidstr)
+                If mappingInfo.ExistsMappedValue(TipoMapeamento.Atividade, origId) Then
+                    Dim origidstr As String = $"_{origId}/"
+                    Dim newidstr As String = $"_{mappingInfo.GetMappedValue(TipoMapeamento.Atividade, origId)}/"
+                    conteudo = conteudo.Replace(origidstr, newidstr)
+                End If
             End If
             ' This moves the search past the marker just handled so the loop ends, even when the
             ' id is not numeric and nothing was replaced.
@@ -330,9 +332,11 @@ Partial Public Module Import
             Dim origId As String = Text.GetEnclosedContent(stringorigtoreplace, "#EXEC[", "]", 0, False)
             If IsNumeric(origId) Then
                 conteudo = conteudo.Replace(stringorigtoreplace, ReplaceMappedValue(stringorigtoreplace, False, mappingInfo, controlName, impResult))
-                Dim origidstr As String = $"_{origId}/"
-                Dim newidstr As String = $"_{mappingInfo.GetMappedValue(TipoMapeamento.Atividade, origId)}/"
-                conteudo = conteudo.Replace(origidstr, newidstr)
+                If mappingInfo.ExistsMappedValue(TipoMapeamento.Atividade, origId) Then
+                    Dim origidstr As String = $"_{origId}/"
+                    Dim newidstr As String = $"_{mappingInfo.GetMappedValue(TipoMapeamento.Atividade, origId)}/"
+                    conteudo = conteudo.Replace(origidstr, newidstr)
+                End If
             End If
             iniPosition = conteudo.IndexOf("#EXEC[", iniPosition) + 5
         End While
@@ -348,10 +352,10 @@ Partial Public Module Import
 
     Private Function ReplaceModuleXPATHS(baseString As String, oldId As String, newId As String) As String
         If baseString Is Nothing Then Return String.Empty
-        Return baseString.Replace($"WEBSERVICE_{oldId}", $"WEBSERVICE_{newId}").
-                          Replace($"PROCEDURE_{oldId}", $"PROCEDURE_{newId}").
-                          Replace($"PROCEXEC_{oldId}", $"PROCEXEC_{newId}").
-                          Replace($"RESTAPI_{oldId}", $"RESTAPI_{newId}")
+        Dim result = Regex.Replace(baseString, $"WEBSERVICE_{oldId}(?!\d)", $"WEBSERVICE_{newId}")
+        result = Regex.Replace(result, $"PROCEDURE_{oldId}(?!\d)", $"PROCEDURE_{newId}")
+        result = Regex.Replace(result, $"PROCEXEC_{oldId}(?!\d)", $"PROCEXEC_{newId}")
+        Return Regex.Replace(result, $"RESTAPI_{oldId}(?!\d)", $"RESTAPI_{newId}")
     End Function
 
     Private Function GetMappedItemId(ByVal mappingInfo As ImportMapping, ByVal tipoObjeto As Importacao.TipoMapeamento, ByVal idOriginal As Integer) As Integer
