@@ -55,7 +55,7 @@ Partial Public Module Import
     Dim actOp = GetArray(operations.Where(Function(o) o.Type = ImportComponent.StepInfo).Select(Function(o) o))
 
     ' update identifiers for steps
-    If String.IsNullOrWhiteSpace(actOp.First.Identifier) Then
+    If actOp IsNot Nothing AndAlso actOp.Any() AndAlso String.IsNullOrWhiteSpace(actOp.First.Identifier) Then
       UpdateStepIdentifier(processId, operations)
       ' Re-read after the call, since identifiers changed and steps were moved to the end of the
       ' list.
