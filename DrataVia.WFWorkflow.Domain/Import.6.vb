@@ -73,9 +73,10 @@ Partial Public Module Import
 
         If flowNodeLinks?.Any() AndAlso events?.Any() Then
 
+            Dim allOperations = GetArray(operations)
             ' Both snapshots are taken before any removal, so removing events does not change the
             ' node links checked below.
-            Dim relatedEvents = GetArray(From e In events Where IsRelated(e, flowNodeLinks) Select e)
+            Dim relatedEvents = GetArray(From e In events Where IsRelated(e, allOperations) Select e)
 
             If relatedEvents?.Any() Then
 
@@ -87,7 +88,7 @@ Partial Public Module Import
 
             End If
 
-            Dim relatedNodeLinks = GetArray(From nl In flowNodeLinks Where IsRelated(nl, events) Select nl)
+            Dim relatedNodeLinks = GetArray(From nl In flowNodeLinks Where IsRelated(nl, allOperations) Select nl)
 
             If relatedNodeLinks?.Any() Then
 
