@@ -104,7 +104,7 @@ Partial Public Module Import
                 Try
                     msgDesc = String.Format("LINK: {0} [{1}] / {2}", lnkExec.Name, lnkExec.Id, lnkExec.Operation)
                     If lnkExec.Operation = OperationType.Delete Then
-                        Evento.Delete(lnkExec.Id)
+                        Atalho.Delete(lnkExec.Id)
                     Else
                         Dim lnk = importDefs.ImportedInfo.ImpLinks _
                                                          .Where(Function(l) l.Id = lnkExec.Id) _
@@ -135,7 +135,7 @@ Partial Public Module Import
                 Try
                     msgDesc = String.Format("LINK: {0} [{1}] / {2}", lnkExec.Name, lnkExec.Id, lnkExec.Operation)
                     If lnkExec.Operation = OperationType.Delete Then
-                        Evento.Delete(lnkExec.Id)
+                        Continue For
                     Else
                         Dim lnk = importDefs.ImportedInfo.ImpLinks _
                                                          .Where(Function(l) l.Id = lnkExec.Id) _
