@@ -197,7 +197,8 @@ Public Module ItemExecucao
                     End If
                 Next
             End If
-            If orFilter IsNot Nothing Then itemFilter.AndFilter.Add(orFilter)
+            If orFilter Is Nothing Then Return 0
+            itemFilter.AndFilter.Add(orFilter)
             execList = DBContext.ListItems(Of Objects.ItemExecucao)(
                             Sort.CreateSortList("DataExecucao", False), itemFilter, Nothing, 0, 0, Nothing, True, CacheType.Undefined)
         End If
