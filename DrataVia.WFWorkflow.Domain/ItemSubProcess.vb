@@ -29,6 +29,8 @@ Public Module ItemSubProcess
   ''' </summary>
   Private impProcessInfo As IWItemProcesso = Nothing
 
+  Private ReadOnly impListsLock As New Object
+
   ''' <summary>
   ''' Update all than dont have activityid set to informations a subprocess writed on antecessors fields
   ''' </summary>
@@ -44,8 +46,8 @@ Public Module ItemSubProcess
     If Not active.Select(Function(s) s).Any Then Return 0
     Dim cont As Integer = 0
 
-    ' Ordering by ItemProcessId keeps rows of one item process together, so the lists built in
-    ' PrepareLists are reused rather than rebuilt per row. The count is of rows actually saved.
+    ' Ordering by ItemProcessId keeps rows of one item process together. The count is of rows
+    ' actually saved.
     For Each i In From s In listSubprocess Where s.ActivityId = 0 AndAlso Not String.IsNullOrWhiteSpace(s.Antecessors) Select s Order By s.ItemProcessId
       If UpdateExecInfo(i, itemLevel) Then
         cont += 1
@@ -110,6 +112,7 @@ Public Module ItemSubProcess
     'quando é subprocesso esperado que seja apenas 1 activity
 
     If itemlevel <> -1 AndAlso itemlevel <> activityLista.Count Then Return False
+    If activityLista.Count = 0 Then Return False
 
     If activityLista.Count = 1 Then
       itemInfo.ActivityId = activityLista(0)
@@ -167,11 +170,10 @@ Public Module ItemSubProcess
   Private Sub UpdateSubprocessParents(ByRef itemInfo As DrataVia.WFWorkflow.Objects.ItemSubprocess,
                                       ByVal activityIds As List(Of Integer))
 
-    ' The lists are module-level, shared by every caller in the process. They are rebuilt only
-    ' when a different ItemProcessId comes in.
-    If impProcessInfo Is Nothing OrElse impProcessInfo.Id <> itemInfo.ItemProcessId Then
-      PrepareLists(itemInfo)
-    End If
+    ' The lists are module-level, shared by every caller in the process. They are rebuilt on
+    ' every call and used under a lock.
+    SyncLock impListsLock
+    PrepareLists(itemInfo)
 
     Dim activeSubprocess As DrataVia.WFWorkflow.Objects.ItemSubprocess = Nothing
     Dim actId As Integer
@@ -223,6 +225,7 @@ Public Module ItemSubProcess
       End If
 
     End While
+    End SyncLock
 
   End Sub
 
