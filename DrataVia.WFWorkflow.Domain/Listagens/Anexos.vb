@@ -290,11 +290,12 @@ Namespace Listagens
             If attachmentIds Is Nothing OrElse Not attachmentIds.Any Then
                 Return Nothing
             Else
-                Dim attachmentCacheKey As String = String.Format("Lorvavex.Attachmente.TEMPFILE.{0}", itemWorkflowId)
-                Dim attachmentZip As String = String.Format("ItemAttachments.{0}.zip", itemWorkflowId)
+                Dim selectedAttachments As String = String.Join("|", attachmentIds)
+                Dim selectionHash As String = GetSelectionHash(selectedAttachments)
+                Dim attachmentCacheKey As String = String.Format("Lorvavex.Attachmente.TEMPFILE.{0}.{1}", itemWorkflowId, selectionHash)
+                Dim attachmentZip As String = String.Format("ItemAttachments.{0}.{1}.zip", itemWorkflowId, selectionHash)
                 Dim physicalZipPath As String = GetItemPath(itemWorkflowId, True)
                 Dim physicalZipFile As String = physicalZipPath & attachmentZip
-                Dim selectedAttachments As String = String.Join("|", attachmentIds)
                 Dim uri As String = DrataVia.ValdaRex.PortalCore.Handlers.DownloadHandler.GetLink(GetItemPath(itemWorkflowId, False) & attachmentZip, GetDownloadExpireDate(), String.Empty)
 
                 If System.IO.File.Exists(physicalZipFile) AndAlso
@@ -348,6 +349,12 @@ Namespace Listagens
             End If
         End Function
 
+
+        Private Function GetSelectionHash(ByVal selection As String) As String
+            Using sha As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
+                Return BitConverter.ToString(sha.ComputeHash(System.Text.Encoding.UTF8.GetBytes(selection))).Replace("-", String.Empty)
+            End Using
+        End Function
 
     End Module
 
