@@ -68,7 +68,7 @@ Namespace Listagens
 		''' <returns></returns>
 		Public Function ListProcessData(fullProcessIds As IEnumerable(Of Integer), stepIds As IEnumerable(Of Integer), includeStopped As Boolean) As IEnumerable(Of PainelControleResumo)
 
-			Dim cacheText = $"Lorvavex.PainelControle.ListProcessData.{GetCacheText(fullProcessIds, stepIds)}"
+			Dim cacheText = $"Lorvavex.PainelControle.ListProcessData.{GetCacheText(fullProcessIds, stepIds)}.{includeStopped}"
 			If CacheManagement.CacheContains(cacheText) Then
 				Return CType(CacheManagement.GetFromCache(cacheText), IEnumerable(Of PainelControleResumo))
 			End If
@@ -234,7 +234,7 @@ Namespace Listagens
 		Public Function ListProcessSLAData(fullProcessIds As IEnumerable(Of Integer), stepIds As IEnumerable(Of Integer), includeStopped As Boolean) As IEnumerable(Of PainelControleResumo)
 
 
-			Dim cacheText = $"Lorvavex.PainelControle.ListProcessSLAData.{GetCacheText(fullProcessIds, stepIds)}"
+			Dim cacheText = $"Lorvavex.PainelControle.ListProcessSLAData.{GetCacheText(fullProcessIds, stepIds)}.{includeStopped}"
 			If CacheManagement.CacheContains(cacheText) Then
 				Return CType(CacheManagement.GetFromCache(cacheText), IEnumerable(Of PainelControleResumo))
 			End If
@@ -331,7 +331,7 @@ Namespace Listagens
 		''' <returns></returns>
 		Public Function ListStepsSLAData(processIds As IEnumerable(Of Integer), stepIds As IEnumerable(Of Integer)) As IEnumerable(Of PainelControleResumo)
 
-			Dim cacheText = $"Lorvavex.PainelControle.ListStepsSLAData.{GetCacheText(processIds, stepIds)}"
+			Dim cacheText = $"Lorvavex.PainelControle.ListStepsSLAData.{GetCacheText(processIds, stepIds)}.{AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser?.Id}"
 			If CacheManagement.CacheContains(cacheText) Then
 				Return CType(CacheManagement.GetFromCache(cacheText), IEnumerable(Of PainelControleResumo))
 			End If
@@ -401,7 +401,7 @@ Namespace Listagens
 			' the cache.
 			If processId = Nothing Then Return Nothing
 
-			Dim cacheText = $"Lorvavex.PainelControle.ListProcessStepData.{processId}"
+			Dim cacheText = $"Lorvavex.PainelControle.ListProcessStepData.{processId}.{AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser?.Id}"
 			If CacheManagement.CacheContains(cacheText) Then
 				Return CType(CacheManagement.GetFromCache(cacheText), IEnumerable(Of PainelControleResumo))
 			End If
@@ -440,7 +440,7 @@ Namespace Listagens
 							delayedStep.ItemsCount += pendency.ItemsCount
 							delayedStep.PendenciesCount += pendency.PendenciesCount
 
-							If pendency.ProcessSLAOrder < delayedSLAOrderValue Then
+							If pendency.StepSLAOrder < delayedSLAOrderValue Then
 								delayedCount += pendency.PendenciesCount
 							End If
 						Next
@@ -743,7 +743,7 @@ Namespace Listagens
 
 			If Not If(processIds?.Any OrElse stepIds?.Any, False) Then Return Nothing
 
-			Dim cacheText = $"Lorvavex.ControlPanel.GetStepData.{GetCacheText(processIds, stepIds)}"
+			Dim cacheText = $"Lorvavex.ControlPanel.GetStepData.{GetCacheText(processIds, stepIds)}.{AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser?.Id}"
 			If CacheManagement.CacheContains(cacheText) Then
 				Return CType(CacheManagement.GetFromCache(cacheText), IEnumerable(Of PainelControleEtapa))
 			End If
