@@ -35,9 +35,8 @@ Namespace Listagens
             End If
 
             If listToReturn IsNot Nothing AndAlso listToReturn.Any Then
-                For Each item In listToReturn
-                    item.ItemProcessId = itemProcessId
-                Next
+                ' The cached rows are shared, so each returned user is a copy that carries itemProcessId.
+                listToReturn = (From item In listToReturn Select New Objects.Listagem.UsuariosItemProcesso With {.ItemProcessId = itemProcessId, .UserId = item.UserId, .UserFullName = item.UserFullName, .UserMail = item.UserMail}).ToList
             End If
 
             Return listToReturn
