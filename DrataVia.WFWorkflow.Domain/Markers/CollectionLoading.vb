@@ -87,9 +87,12 @@ Namespace Markers
                 If markerConfig.Campos.Any(Function(x) x.Mostrar AndAlso (x.Identificador.Contains("ETAPA") OrElse x.Identificador.Contains("STEP"))) Then
                     Dim itemIds As String = "Id"
                     Dim separator As String = ";"
+                    Dim pageOrder As List(Of Object) = (From c As MarkerItem In resultList Select CObj(c.Id)).ToList
                     Dim listFilter As FilterItem = DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateInFilter(itemIds, String.Join(separator, (From c As MarkerItem In resultList Select c.Id)), ";", False))
                     listFilter.AndFilter.Add(DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("MarkerName", IListFilter.CompareType.Equal, GetMainMarkerName(markerConfig), True)))
                     resultList = GetReturnList(DBContext.ListItems(Of AllMarkersSteps)(Nothing, listFilter, Nothing, 0, 0, Nothing, True, Library.CacheManagement.CacheType.Local), markerConfig)
+                    If resultList Is Nothing Then Return New List(Of MarkerItem)
+                    resultList = resultList.OrderBy(Function(r) pageOrder.IndexOf(r.Id)).ToList
                 End If
 
             End If
@@ -635,7 +638,7 @@ Namespace Markers
                     Return Nothing
                 End If
 
-                Return (From l As MarkerResultFinished In finishedItems Select New FinishedMarkers With {.Id = l.Id, .MarkerName = l.MarkerName, .MarkerValue = l.MarkerValue, .ExecUserId = l.ExecUserId}).ToArray()
+                Return (From l As MarkerResultFinished In finishedItems Select New FinishedMarkers With {.Id = l.Id, .MarkerName = l.MarkerName, .MarkerValue = l.MarkerValue, .ExecUserId = l.ExecUserId, .ExecDate = l.ExecDate}).ToArray()
             Else
                 Dim activeItems As IEnumerable(Of MarkerResult) = DBContext.ListItems(Of MarkerResult)(Nothing, markerFilter, Nothing, 0, 0, Nothing, True, Library.CacheManagement.CacheType.Dictionary)
                 If activeItems Is Nothing Then
