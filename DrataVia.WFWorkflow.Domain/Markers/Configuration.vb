@@ -523,7 +523,7 @@ Namespace Markers
                     End If
                 End If
             Next
-            Return lista
+            Return If(lista, New List(Of CampoMarcador))
         End Function
 
         ''' <summary>
