@@ -115,9 +115,9 @@ Namespace Markers
             For Each dr As DataRow In dt.Rows
                 ' Rows with a blank FIELDVALUE are skipped. A repeated FIELDVALUE makes Add throw,
                 ' because each key may appear only once.
-                If Not String.IsNullOrWhiteSpace(dr("FIELDVALUE")) Then
+                If Not dr.IsNull("FIELDVALUE") AndAlso Not String.IsNullOrWhiteSpace(dr("FIELDVALUE")) Then
                     ' When FIELDTEXT is blank, the value doubles as its own display text.
-                    If String.IsNullOrWhiteSpace(dr("FIELDTEXT")) Then
+                    If dr.IsNull("FIELDTEXT") OrElse String.IsNullOrWhiteSpace(dr("FIELDTEXT")) Then
                         values.Add(dr("FIELDVALUE"), dr("FIELDVALUE"))
                     Else
                         values.Add(dr("FIELDVALUE"), dr("FIELDTEXT"))
