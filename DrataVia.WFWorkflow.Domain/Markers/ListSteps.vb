@@ -1055,7 +1055,7 @@ Public Module ListSteps
                             Else
                                 ' Update to absolute Process Ids
                                 Dim itemIds = From p As Integer In processos.Keys
-                                              Where processos.Item(p).Equals(tid) And processos.Item(p).Contains(tid)
+                                              Where processos.Item(p).Equals(tid, StringComparison.InvariantCultureIgnoreCase) OrElse processos.Item(p).ToLower.Contains(tid.ToLower)
 
                                 ' Add results if any
                                 For Each tidq As Integer In (From p In itemIds Select p).ToList()
@@ -1240,12 +1240,12 @@ Public Module ListSteps
         ' in the case it is filtering by time, operator 1 and 2 must be integers
         If filter.Identificador = "StepTime" Then
 
-            ' Operador2 is converted whenever Operador1 is numeric, so it must then be numeric
-            ' too. CInt throws on an empty or non-numeric string.
+            ' Operador2 is converted only when it is numeric as well, since a single operand
+            ' leaves it empty.
             If IsNumeric(filter.Operador1) Then
 
                 filter.Operador1 = CStr(CInt(filter.Operador1))
-                filter.Operador2 = CStr(CInt(filter.Operador2))
+                If IsNumeric(filter.Operador2) Then filter.Operador2 = CStr(CInt(filter.Operador2))
 
             End If
 
@@ -1393,10 +1393,12 @@ Public Module ListSteps
 
             Monitoring.Events.Raise(Monitoring.EventTypes.Erro, "Markers.ListSteps.GetDistinctCollectionValues", ex.ToString, Monitoring.EventCodes.FuncaoExtensao, Nothing)
 
+            Return New Dictionary(Of String, String)
+
         End Try
 
-        ' A failed or empty lookup is also turned into an empty dictionary, and that empty result
-        ' is cached like any other.
+        ' An empty lookup is also turned into an empty dictionary, and that empty result
+        ' is cached like any other. A failed lookup returns an empty dictionary without caching.
         If valueList Is Nothing Then
 
             ' create empty list to avoid nulls
