@@ -567,7 +567,7 @@ Namespace Markers
                     ' identifiers must carry the marker name in upper case. A Nothing result marks
                     ' the field as dynamic: it has no list table column and is filtered or sorted
                     ' elsewhere.
-                    If fieldIdentifier.StartsWith($"MKR:{mainMarkerName.ToUpper()}") Then
+                    If mainMarkerName IsNot Nothing AndAlso fieldIdentifier.StartsWith($"MKR:{mainMarkerName.ToUpper()}") Then
                         If fieldIdentifier.EndsWith("DATE") Then
                             result = "ExecDate"
                         ElseIf fieldIdentifier.EndsWith("EXEC") Then
@@ -670,10 +670,14 @@ Namespace Markers
                     Return markerIdentifier.Substring(markerIdentifier.IndexOf(":") + 1, (markerIdentifier.LastIndexOf("VALUE") - markerIdentifier.IndexOf(":") - 1))
                 ElseIf markerIdentifier.EndsWith("EXEC") Then
                     Return markerIdentifier.Substring(markerIdentifier.IndexOf(":") + 1, (markerIdentifier.LastIndexOf("EXEC") - markerIdentifier.IndexOf(":") - 1))
-                Else
-                    ' Every identifier that does not end in COUNT, VALUE or EXEC is cut at its
-                    ' last DATE, so MKR:ID_34DATE gives ID_34.
+                ElseIf markerIdentifier.EndsWith("DATE") Then
+                    ' An identifier ending in DATE is cut at its last DATE, so MKR:ID_34DATE
+                    ' gives ID_34.
                     Return markerIdentifier.Substring(markerIdentifier.IndexOf(":") + 1, (markerIdentifier.LastIndexOf("DATE") - markerIdentifier.IndexOf(":") - 1))
+                ElseIf markerIdentifier.EndsWith("TEXT") Then
+                    Return markerIdentifier.Substring(markerIdentifier.IndexOf(":") + 1, (markerIdentifier.LastIndexOf("TEXT") - markerIdentifier.IndexOf(":") - 1))
+                Else
+                    Return markerIdentifier.Substring(markerIdentifier.IndexOf(":") + 1)
                 End If
 
             Else
@@ -799,7 +803,7 @@ Namespace Markers
                     ' Zero uses the "n" format because the # pattern prints an empty string for 0.
                     ' Fractions keep two decimals, so 0 gives 0.00 and 1234.5 gives 1,234.50 in
                     ' en-US.
-                    If IsNumeric(valor) AndAlso (CInt(valor) = 0 OrElse CDbl(valor) Mod 1 > 0) Then
+                    If IsNumeric(valor) AndAlso (CDbl(valor) = 0 OrElse CDbl(valor) Mod 1 <> 0) Then
                         Return CDbl(valor).ToString("n")
                     End If
                     If IsNumeric(valor) Then
@@ -934,9 +938,10 @@ Namespace Markers
 
                 ' if both base and operator are boolans => compare their equality
                 If (compareType = "EQUAL" OrElse compareType = "NOTEQUAL") AndAlso
-                    IsBooleanValue(baseValue) AndAlso IsBooleanValue(operator1) Then
-                    ' IsBooleanValue accepts numbers from -1 to 1, so 0 equals False here, and -1
-                    ' equals 1 because both convert to True.
+                    IsBooleanValue(baseValue) AndAlso IsBooleanValue(operator1) AndAlso
+                    Not (IsNumeric(baseValue) AndAlso IsNumeric(operator1) AndAlso Not TypeOf baseValue Is Boolean AndAlso Not TypeOf operator1 Is Boolean) Then
+                    ' IsBooleanValue accepts numbers from -1 to 1, so 0 equals False here. Two
+                    ' plain numbers are compared as numbers below.
                     Return (CBool(baseValue) = CBool(operator1)) = (compareType = "EQUAL")
                 End If
 
