@@ -46,9 +46,9 @@ Namespace Markers
                     If Library.CacheManagement.CacheContains(String.Format("LORVAVEX.MARKERUPDATE.EXEC.{0}", markerName)) Then
                         Dim updateTask As Task = DirectCast(CacheManagement.GetFromCache(String.Format("LORVAVEX.MARKERUPDATE.EXEC.{0}", markerName)), Task)
 
-                        ' Only a task in Running status blocks a new start. A finished or faulted
+                        ' Only a task that has not completed blocks a new start. A finished or faulted
                         ' task in the cache is replaced by a new one.
-                        If updateTask IsNot Nothing AndAlso updateTask.Status = TaskStatus.Running Then
+                        If updateTask IsNot Nothing AndAlso Not updateTask.IsCompleted Then
                             Return False
                         End If
                     End If
