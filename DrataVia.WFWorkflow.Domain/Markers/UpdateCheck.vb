@@ -123,9 +123,14 @@ Namespace Markers
                 Dim WindowStartTime = Today.Add(WindowStart)
                 Dim WindowEndTime As DateTime
                 ' A start later than the end means the window crosses midnight. For example, 22:00
-                ' to 06:00 runs from 22:00 today to 06:00 tomorrow.
+                ' to 06:00 runs from 22:00 on one day to 06:00 on the next.
                 If WindowStart > WindowEnd Then
-                    WindowEndTime = Today.AddDays(1).Add(WindowEnd)
+                    If Now.TimeOfDay <= WindowEnd Then
+                        WindowStartTime = Today.AddDays(-1).Add(WindowStart)
+                        WindowEndTime = Today.Add(WindowEnd)
+                    Else
+                        WindowEndTime = Today.AddDays(1).Add(WindowEnd)
+                    End If
                 Else
                     WindowEndTime = Today.Add(WindowEnd)
                 End If
@@ -185,7 +190,12 @@ Namespace Markers
                 Dim WindowStartTime = Today.Add(WindowStart)
                 Dim WindowEndTime As DateTime
                 If WindowStart > WindowEnd Then
-                    WindowEndTime = Today.AddDays(1).Add(WindowEnd)
+                    If Now.TimeOfDay <= WindowEnd Then
+                        WindowStartTime = Today.AddDays(-1).Add(WindowStart)
+                        WindowEndTime = Today.Add(WindowEnd)
+                    Else
+                        WindowEndTime = Today.AddDays(1).Add(WindowEnd)
+                    End If
                 Else
                     WindowEndTime = Today.Add(WindowEnd)
                 End If
