@@ -22,6 +22,7 @@ Public Class UpdatedCacheDates
         Dim updates As New List(Of UpdatedCacheDates)
         For Each m In campos
             Dim marker = Values.GetMarkerExec(m.MarkerName)
+            If marker Is Nothing Then Continue For
             updates.Add(New UpdatedCacheDates(m.MarkerName, marker.LastUpdated))
         Next
         Dim ttSb As New StringBuilder
