@@ -388,7 +388,8 @@ Public Module Values
         DBContext.BulkInsert(Of MarkerValue)(markersList)
     End Sub
     Private Sub Delete(fieldName As String)
-        DBContext.BulkDelete(Of MarkerValue)(List(fieldName))
+        Dim fieldFilter As FilterItem = Filter.CreateFilter(Expressions.CreateFilter("FieldName", DMPAttributes.Interfaces.IListFilter.CompareType.Equals, ItemCache.CacheInfo.GetFieldName(fieldName), True))
+        DBContext.BulkDelete(Of MarkerValue)(DBContext.ListItems(Of MarkerValue)(Nothing, fieldFilter, Nothing, 0, 0, Nothing, True, Library.CacheManagement.CacheType.None))
     End Sub
 #End Region
 End Module
