@@ -14,6 +14,7 @@ Public Module Modulo
     ''' Shared icon cache for the whole application, keyed by the full file path.
     ''' </summary>
     Private _gpsImageSources As New Dictionary(Of String, Drawing.Image)
+    Private ReadOnly _gpsImageSourcesLock As New Object
 
     '-------------- CRUD Methods
     Public Function GetInfo(itemId As Int32) As DrataVia.WFWorkflow.Objects.Modulo
@@ -139,7 +140,7 @@ Public Module Modulo
                             asmbly = System.Reflection.Assembly.LoadFrom(Settings.AppSettings.Paths.RootPhysical & "bin\" & moduloInfo.AssemblyInfo.Split("|")(0).Trim)
                         End If
 
-                        If asmbly.GetType(moduloInfo.AssemblyInfo.Split("|")(1)).GetInterface("IWMessage") IsNot Nothing Then
+                        If asmbly.GetType(moduloInfo.AssemblyInfo.Split("|")(1).Trim).GetInterface("IWMessage") IsNot Nothing Then
                             mensagemGuid = moduloInfo.Guid
                         Else
                             mensagemGuid = String.Empty
@@ -240,21 +241,23 @@ Public Module Modulo
     Private Sub LoadImageSources()
         ' The count is checked again inside the lock so that concurrent first callers fill the
         ' cache only once.
-        SyncLock (_gpsImageSources)
+        SyncLock (_gpsImageSourcesLock)
             If _gpsImageSources.Count > 0 Then Return
+            Dim loaded As New Dictionary(Of String, Drawing.Image)
             ' The cache covers every module, basic ones included, in the default Order and Titulo
             ' sort.
             For Each moduleInfo In List(, True)
                 Dim fileName As String = Path.Combine(RootPath, moduleInfo.Icone)
                 ' Modules that share an icon file load it only once.
-                If Not _gpsImageSources.ContainsKey(fileName) Then
+                If Not loaded.ContainsKey(fileName) Then
                     Dim icon = LoadImage(fileName)
                     ' Files that are missing or not images are left out of the cache.
                     If icon IsNot Nothing Then
-                        _gpsImageSources.Add(fileName, icon)
+                        loaded.Add(fileName, icon)
                     End If
                 End If
             Next
+            _gpsImageSources = loaded
         End SyncLock
     End Sub
 
