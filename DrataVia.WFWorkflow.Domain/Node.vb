@@ -323,10 +323,10 @@ Public Module Node
             Return result
         Catch ex As Exception
              ' On any failure after the insert, the node is removed again and the exception is
-             ' logged and rethrown. Delete reloads the node from the database, so removing the
-             ' linked record depends on the ActivityId stored there.
+             ' logged and rethrown. Delete uses the node in memory, so removing the linked
+             ' record depends on the ActivityId set on it.
              If result > 0 Then
-                Delete(result)
+                Delete(itemInfo)
              End If
             Events.Raise(EventTypes.Failure, "Node insert", ex.ToString(), EventCodes.CannotAddItem)
             Throw
@@ -572,6 +572,7 @@ Public Module Node
                     If entidade.Id = 0 Then
                         entidade.Id = DrataVia.WFWorkflow.Domain.EtapaProcesso.Create(entidade)
                         If entidade.Id < 1 Then Throw New Exception
+                        node.ActivityId = entidade.Id
                         proc.EtaInicial = entidade.Id
                         DrataVia.WFWorkflow.Domain.Processo.Update(proc)
                     Else
@@ -632,6 +633,7 @@ Public Module Node
                     End With
                     pe.Id = DrataVia.WFWorkflow.Domain.PontoEntrada.Create(pe)
                     If pe.Id < 1 Then
+                        EtapaProcesso.Delete(et.Id)
                         Throw New Exception
                     End If
                     'Ponto de entrada criado
@@ -661,6 +663,7 @@ Public Module Node
                     If act.Id < 1 Then
                         Throw New Exception
                     End If
+                    node.ActivityId = act.Id
 
                     'Verificar o tipo de atividade para Incluir a saida que sera usada no roteamento
                     If (oModule.TipoSaida = Constantes.TipoSaida.Anexos Or oModule.TipoSaida = Constantes.TipoSaida.Registros) Then
@@ -810,7 +813,7 @@ Public Module Node
                     item.Title = filterInfo.Nome
                 End If
             ' These types have no linked record with a name, so the node keeps its own title.
-            Case ClassIds.Comentarios, ClassIds.Condensador, ClassIds.Fim, ClassIds.Distribuidor, ClassIds.PontoSemVolta
+            Case ClassIds.Comentarios, ClassIds.Condensador, ClassIds.Fim, ClassIds.Distribuidor, ClassIds.PontoSemVolta, ClassIds.CancelaItem
             Case Else
                 'Verificar o tipo de componente atividade e recuperar suas informações
                 Dim activity = Atividade.GetInfo(item.ActivityId)
