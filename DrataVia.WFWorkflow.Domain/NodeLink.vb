@@ -29,7 +29,12 @@ Public Module NodeLink
             ' Id as the event's PartId.
             DBContext.AddItem(item)
             k = item.Id
-            CreateEvent(item)
+            Try
+                CreateEvent(item)
+            Catch
+                DBContext.DeleteItem(item)
+                Throw
+            End Try
             ' Saves the EventId that CreateEvent set. An Etapa-to-Decisao link creates no
             ' event, so its EventId stays as it was.
             DBContext.UpdateItem(item)
@@ -190,7 +195,7 @@ Public Module NodeLink
                 ' either end. For example, origin "A" linked to an unscoped destination gives
                 ' that destination, and its unscoped neighbours, scope "A". Scoped nodes stop
                 ' the walk.
-                Dim scope As String = If(originNode.Scope, destinationNode.Scope),
+                Dim scope As String = If(String.IsNullOrWhiteSpace(originNode.Scope), destinationNode.Scope, originNode.Scope),
                     linked As IEnumerable(Of Objects.Node) = ListUnscopedConnectedNodes(originNode, destinationNode)
 
                 SetScope(scope, linked)
