@@ -45,12 +45,9 @@ Public Module Prioridade
             rst = (From p In result Where p.ProcessoId = 1 Select p).FirstOrDefault
         End If
 
-        Dim v As New Objects.Prioridade() With {.Titulo = $"N/A [{priorityValue}]"}
-        If rst Is Nothing Then
-            SaveToCache(key, v)
-        Else
-            v = rst
-            SaveToCache(key, v)
+        ' A value with no row is not cached, so it gives Nothing on every call.
+        If rst IsNot Nothing Then
+            SaveToCache(key, rst)
         End If
 
         Return rst
@@ -96,7 +93,7 @@ Public Module Prioridade
     End Sub
 
     Private Sub AjustaValor(itemInfo As Objects.Prioridade)
-        Dim existing = (From i In List() Where i.Valor = itemInfo.Valor Select i).FirstOrDefault
+        Dim existing = (From i In DBContext.ListItems(Of Objects.Prioridade)(Sort.CreateSortList("Valor", True), Filter.CreateFilter(Expressions.CreateFilter("ProcessoId", IListFilter.CompareType.Equals, itemInfo.ProcessoId, True)), Nothing, 0, 0, Nothing, True, CacheType.Default) Where i.Valor = itemInfo.Valor AndAlso i.Id <> itemInfo.Id Select i).FirstOrDefault
 
         ' A clash moves the other row up by one and saves it through Update, which checks
         ' again, so the shift cascades: saving 2 over 1, 2, 3 moves 2 to 3 and 3 to 4.
