@@ -198,7 +198,7 @@ Public Module ProcessVerify
                 ' A link whose origin node has this module is checked against the process steps.
                 ' Its target must then be a node of the decision module, and that decision must
                 ' exist. Any other target is reported for deletion.
-                If nodeSource.ModuleGuid.Equals("CA4F303D-F89E-4B92-9D4B-D8071358C57F", StringComparison.InvariantCultureIgnoreCase) Then
+                If Not nodeSource Is Nothing AndAlso nodeSource.ModuleGuid.Equals("CA4F303D-F89E-4B92-9D4B-D8071358C57F", StringComparison.InvariantCultureIgnoreCase) Then
                     Dim originActivity As Objects.EtapaProcesso = processSteps.Where(Function(s) s.Id = nodeSource.ActivityId).Select(Function(s) s).FirstOrDefault
                     If originActivity Is Nothing Then
                         result.Add(New VerifyResult With {.Id = processLink.Id, .Name = String.Format("ORIGIN STEP {0}", nodeSource.ActivityId), .Type = NODELINK, .Action = DELETE, .Description = "STEP NOT FOUND!"})
