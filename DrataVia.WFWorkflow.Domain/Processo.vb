@@ -106,7 +106,7 @@ Public Module Processo
             If areaId <> -1 Then
                 areaIds.Add(-1)
             End If
-            filter = DataMapper.Filter.CreateFilter(Expressions.CreateInFilter("AreaId", areaIds, False))
+            filter.AndFilter.Add(DataMapper.Filter.CreateFilter(Expressions.CreateInFilter("AreaId", areaIds, False)))
         End If
         If somenteAtivos Then filter.AndFilter.Add(DataMapper.Filter.CreateFilter(Expressions.CreateFilter("Ativo", IListFilter.CompareType.Equals, True, True)))
 
@@ -377,7 +377,7 @@ Public Module Processo
     Public Function ListProcessosUser(userId As Int32, includeHidden As Boolean) As IEnumerable(Of DrataVia.WFWorkflow.Objects.Processo)
 
         Dim processos As IEnumerable(Of DrataVia.WFWorkflow.Objects.Processo)
-        Dim cacheKey As String = String.Format("PROCUSR.User.{0}", userId)
+        Dim cacheKey As String = String.Format("PROCUSR.User.{0}.{1}", userId, includeHidden.ToString())
         processos = Library.CacheManagement.GetFromCache(cacheKey)
         If processos Is Nothing Then
 
@@ -420,7 +420,7 @@ Public Module Processo
                         Dim proc = GetInfo(eta.ProcessoId)
                         ' GetInfo returns an empty Processo for a missing or deleted id; the Nome
                         ' and Id checks keep those out of the list.
-                        If proc.Nome IsNot Nothing AndAlso proc.Id <> 0 Then processos.Add(proc)
+                        If proc.Nome IsNot Nothing AndAlso proc.Id <> 0 AndAlso (Not somenteAtivos OrElse proc.Ativo) Then processos.Add(proc)
                     End If
                 Next
             End If
