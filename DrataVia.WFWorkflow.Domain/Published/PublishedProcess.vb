@@ -27,6 +27,7 @@ Namespace Published
                 End If
 
             Catch ex As Exception
+                Throw
 
             End Try
         End Sub
