@@ -79,8 +79,8 @@ Public Module PushNotificationMessage
         lstFields.Add("UserMobile.DeviceId")
 
         Dim filtro As FilterItem = Nothing
-        ' Contains, not Equals: any DeviceId that includes mobileId as a substring matches.
-        filtro = Filter.CreateFilter(Expressions.CreateFilter("UserMobile.DeviceId", DMPAttributes.Interfaces.IListFilter.CompareType.Contains, mobileId))
+        ' Equals: only a DeviceId identical to mobileId matches.
+        filtro = Filter.CreateFilter(Expressions.CreateFilter("UserMobile.DeviceId", DMPAttributes.Interfaces.IListFilter.CompareType.Equals, mobileId))
 
         Dim mensagens = DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.PushNotificationMessage)(Nothing, filtro, Nothing, 0, 0, lstFields)
         If mensagens Is Nothing OrElse Not mensagens.Any Then
@@ -95,8 +95,8 @@ Public Module PushNotificationMessage
         lstFields.Add("UserMobile.DeviceId")
 
         Dim filtro As FilterItem = Nothing
-        filtro = Filter.CreateFilter(Expressions.CreateFilter("UserMobile.DeviceId", DMPAttributes.Interfaces.IListFilter.CompareType.Contains, mobileId))
-        ' Both conditions must hold, and the message text is also matched as a substring.
+        filtro = Filter.CreateFilter(Expressions.CreateFilter("UserMobile.DeviceId", DMPAttributes.Interfaces.IListFilter.CompareType.Equals, mobileId))
+        ' Both conditions must hold, and the message text is matched as a substring.
         filtro.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Message", DMPAttributes.Interfaces.IListFilter.CompareType.Contains, message)))
         Dim mensagens = DBContext.ListItems(Of DrataVia.WFWorkflow.Objects.PushNotificationMessage)(Nothing, filtro, Nothing, 0, 0, lstFields)
         If mensagens Is Nothing OrElse Not mensagens.Any Then
