@@ -727,6 +727,8 @@ Public Module Restore
 
                     For Each step_ As Objects.EtapaProcesso In (From s In allparams.ImportedInfo.ImpSteps Where IDs.Contains(s.Id) Select s).ToArray
 
+                        step_name = step_.Id.ToString
+
                         ' The item backup sits beside the export file and is named per step:
                         ' X.wex and step 42 give X_STPITEM_42.bkp. Steps without such a file
                         ' are skipped.
