@@ -53,8 +53,12 @@ Public Class RoleUsersCheck
 		Return DBContext.ListItems(Of RolesUsersHash)(Nothing, Nothing, Nothing, 0, 0, Nothing, True, CacheType.None).Select(Function(role) RoleUsersCheck.LoadCurrent(role, roles)).Where(Function(r) r.CurrentHash <> r.UsersHash).ToArray()
 	End Function
 	Public Shared Function LoadCurrent(ByVal roleInfo As RolesUsersHash, ByVal roles As IEnumerable(Of IRole)) As RolesUsersHash
-		' First throws when a stored role has no matching role in the list.
-		Dim role = roles.Where(Function(r) r.Id = roleInfo.Id).First()
+		' A stored role with no matching role in the list keeps its stored hash and is not treated as changed.
+		Dim role = roles.Where(Function(r) r.Id = roleInfo.Id).FirstOrDefault()
+		If role Is Nothing Then
+			roleInfo.CurrentHash = roleInfo.UsersHash
+			Return roleInfo
+		End If
 		' Ids are sorted so the same membership always gives the same text. For example, users
 		' 3 and 1 give "1;3". String.GetHashCode can differ between runtimes and between 32-
 		' and 64-bit processes.
