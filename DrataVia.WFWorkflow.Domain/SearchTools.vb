@@ -171,12 +171,18 @@ Public NotInheritable Class SearchTools
         If Not Library.Settings.GetSetting(Of Boolean)("Lorvavex.EnableDeepSearch", False) AndAlso Not String.IsNullOrWhiteSpace(parameters.SearchText) Then
 
             ' Numeric text also matches item ids exactly. CInt rounds fractional text such as
-            ' "1.5" and throws OverflowException for values beyond Integer range.
+            ' "1.5"; values beyond Integer range skip the item id conditions.
             If IsNumeric(parameters.SearchText) Then
 
-                searchFilter = Filter.CreateFilter(Expressions.CreateFilter("ItemWorkflowId", IListFilter.CompareType.EQUALS, CInt(parameters.SearchText), True))
-                searchFilter.OrFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("ItemOrigem", IListFilter.CompareType.EQUALS, CInt(parameters.SearchText), True)))
-                searchFilter.OrFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("NomeItem", IListFilter.CompareType.CONTAINS, String.Format("%{0}%", parameters.SearchText.Trim()), True)))
+                Dim searchNumber As Double = Math.Round(CDbl(parameters.SearchText))
+
+                If searchNumber >= Integer.MinValue AndAlso searchNumber <= Integer.MaxValue Then
+                    searchFilter = Filter.CreateFilter(Expressions.CreateFilter("ItemWorkflowId", IListFilter.CompareType.EQUALS, CInt(parameters.SearchText), True))
+                    searchFilter.OrFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("ItemOrigem", IListFilter.CompareType.EQUALS, CInt(parameters.SearchText), True)))
+                    searchFilter.OrFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("NomeItem", IListFilter.CompareType.CONTAINS, String.Format("%{0}%", parameters.SearchText.Trim()), True)))
+                Else
+                    searchFilter = Filter.CreateFilter(Expressions.CreateFilter("NomeItem", IListFilter.CompareType.CONTAINS, String.Format("%{0}%", parameters.SearchText.Trim()), True))
+                End If
 
                 searchFilter.OrFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("SubProcessTitle", IListFilter.CompareType.CONTAINS, String.Format("%{0}%", parameters.SearchText.Trim()), True)))
 
@@ -291,13 +297,9 @@ Public NotInheritable Class SearchTools
 
                             Case Else
 
-                                ' objCampoListagem is never Nothing here, so an unrecognised
-                                ' operator keeps EQUALS rather than throwing.
-                                If objCampoListagem Is Nothing Then
-
-                                    Throw New Exception(String.Format("Information for operator {0} cannot be retrieved !", sOperator))
-
-                                End If
+                                ' An unrecognised operator is rejected, so this pre-filter
+                                ' is logged and skipped.
+                                Throw New Exception(String.Format("Information for operator {0} cannot be retrieved !", sOperator))
 
                         End Select
 
