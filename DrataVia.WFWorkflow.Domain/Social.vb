@@ -62,8 +62,8 @@ Module Social
                         Dim reader = GetReaderInfo(user, message.Id)
                         If reader IsNot Nothing AndAlso Not reader.Read Then
                             toUpdate.Add(reader)
+                            reader.Read = True
                         End If
-                        reader.Read = True
                     End If
                 Next
                 If toUpdate.Any Then
