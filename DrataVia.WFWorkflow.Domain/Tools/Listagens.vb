@@ -43,7 +43,8 @@ Namespace Tools
         ''' <summary>
         ''' Orders the list in place with a Dynamic LINQ ordering string built from entries of the
         ''' form "Field" or "Field:DESC". The default keys are appended after the caller's, and they
-        ''' are also added to the caller's list object. Example: {"NomeItem:DESC"} becomes "NomeItem
+        ''' are also added to the caller's list object; UserPriority is added only when
+        ''' useUserPriority is True. Example with True: {"NomeItem:DESC"} becomes "NomeItem
         ''' DESC, UserPriority DESC, PrioridadeInt DESC, StartDate ASC, StepStart ASC".
         ''' </summary>
         Public Sub SortList(ByRef itemsList As List(Of Listagem.Item), sortFields As List(Of String), useUserPriority As Boolean)
@@ -52,7 +53,7 @@ Namespace Tools
             If sortFields Is Nothing Then
                 sortFields = New List(Of String)
             End If
-            If Not sortFields.Contains("UserPriority") Then
+            If useUserPriority AndAlso Not sortFields.Contains("UserPriority") Then
                 sortFields.Add("UserPriority:DESC")
             End If
             If Not sortFields.Contains("PrioridadeInt") Then
@@ -160,16 +161,16 @@ Namespace Tools
         End Sub
 
         Private Sub SearchText(ByRef itemsList As List(Of Listagem.Item), searchText As String)
-            ' Numeric text also matches the four Id columns exactly, while NomeItem and the Param
-            ' columns are still matched by substring.
+            ' Numeric text that parses as an Integer also matches the four Id columns exactly,
+            ' while NomeItem and the Param columns are still matched by substring.
             If IsNumeric(searchText) Then
                 Dim itemId As Integer = 0
-                Integer.TryParse(searchText, itemId)
+                Dim isId As Boolean = Integer.TryParse(searchText, itemId)
                 itemsList = (From i In itemsList
-                             Where i.IdProcesso = itemId Or
+                             Where (isId AndAlso (i.IdProcesso = itemId Or
                              i.ItemId = itemId Or
                              i.ItemOrigem = itemId Or
-                             i.ItemWorkflowId = itemId Or
+                             i.ItemWorkflowId = itemId)) Or
                              ContainsText(i.NomeItem, searchText) Or
                              ContainsText(i.Param1, searchText) Or
                              ContainsText(i.Param2, searchText) Or
