@@ -69,7 +69,7 @@ Namespace Versioning
         ''' EXPORTFORM_007_VERSION_002.fex, and 1234 stays 1234.
         ''' </summary>
         Private Shared Function GetRelativeExportPath(ByVal formId As Integer, ByVal version As Integer) As String
-            Return GetFormPath(formId, True) & $"/Export/EXPORTFORM_{formId.ToString("000")}_VERSION_{version.ToString("000")}.fex"
+            Return GetFormPath(formId, True) & $"Export/EXPORTFORM_{formId.ToString("000")}_VERSION_{version.ToString("000")}.fex"
         End Function
 
         Private Shared Function ExportToDisk(ByVal formId As Integer, versionId As Integer) As String
@@ -105,6 +105,7 @@ Namespace Versioning
                 zip.AddFile(tempFilePath, "")
                 zip.Save()
             End Using
+            IO.File.Delete(tempFilePath)
 
             Return relativePath
 
