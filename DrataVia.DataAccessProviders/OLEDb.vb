@@ -69,10 +69,11 @@ Public Class OLEDb : Inherits DrataVia.Providers.DataAccessProvider
         ' The connection is created and opened only once for each Config. Later calls return
         ' it as it is, without checking its state.
         If Config.connManager Is Nothing = True Then
-            Config.connManager = New OleDbConnection(Config.strConnectingString)
-            ' If Open throws, connManager is already set to the unopened connection, and later
-            ' calls return it without opening it.
-            If Config.connManager.State <> ConnectionState.Open Then Config.connManager.Open()
+            Dim conn As New OleDbConnection(Config.strConnectingString)
+            ' connManager is set only after Open succeeds, so if Open throws it stays Nothing
+            ' and a later call tries again.
+            If conn.State <> ConnectionState.Open Then conn.Open()
+            Config.connManager = conn
             If Config.connManager Is Nothing = True Then
                 Throw New Exception("Failed to get Connection object.")
             End If
@@ -105,7 +106,7 @@ Public Class OLEDb : Inherits DrataVia.Providers.DataAccessProvider
     End Sub
 
     ''' <summary>
-    ''' DAXml and DAText are sent as Binary. DAImage, DAVariant and any DAType without a case
+    ''' DAXml and DAText are sent as LongVarWChar. DAImage, DAVariant and any DAType without a case
     ''' throw.
     ''' </summary>
     Public Shared Function ConvertDbTypeToOleDbType(ByVal type As DrataVia.Providers.DAControls.DATypes) As System.Data.SqlDbType
@@ -159,9 +160,9 @@ Public Class OLEDb : Inherits DrataVia.Providers.DataAccessProvider
             Case Providers.DAControls.DATypes.DAVarNumeric
                 Return OleDbType.VarNumeric
             Case DAControls.DATypes.DAXml
-                Return OleDbType.Binary 'don't know the real constant.
+                Return OleDbType.LongVarWChar 'sent as long Unicode text.
             Case DAControls.DATypes.DAText
-                Return OleDbType.Binary 'don't know the real constant.
+                Return OleDbType.LongVarWChar 'sent as long Unicode text.
             Case DAControls.DATypes.DAImage
                 Throw New SystemException("Value is of unknown data type to OLEDb.")       'this seems restrictive
             Case DAControls.DATypes.DAVariant
@@ -234,8 +235,7 @@ Public Class OLEDb : Inherits DrataVia.Providers.DataAccessProvider
             Case "varnumeric"
                 retVal = DAControls.DATypes.DAVarNumeric
             ' Both "binary" and "varbinary" map to DABytes, so DABytes converts back to
-            ' VarBinary. Values sent as Binary for DAXml or DAText therefore come back as
-            ' DABytes.
+            ' VarBinary.
             Case "binary" 'I am assuming here, but no evidence yet.
                 retVal = DAControls.DATypes.DABytes
             Case Else
