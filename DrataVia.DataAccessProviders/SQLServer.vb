@@ -50,9 +50,9 @@ Public Class SQLServer : Inherits DrataVia.Providers.DataAccessProvider
 			If Command.Parameters(y).Value Is Nothing = False Then     ' careful to assign Nothing objects.
 				TempParam.Value = Command.Parameters(y).Value
 			Else
-				' A parameter whose Value is Nothing is sent as an empty string, not as
-				' DBNull.Value, so the server receives '' for it.
-				TempParam.Value = ""
+				' A parameter whose Value is Nothing is sent as DBNull.Value, so the server
+				' receives NULL for it.
+				TempParam.Value = DBNull.Value
 			End If
 			RetCommand.Parameters.Add(TempParam)
 		Next
