@@ -563,7 +563,7 @@ Public Class Encryption
         ''' </summary>
         Public Overridable Function Encrypt(plainText As String) As String
             '* Create Plain Bytes
-            Dim plainBytes As Byte() = Encoding.ASCII.GetBytes(plainText)
+            Dim plainBytes As Byte() = Encoding.UTF8.GetBytes(plainText)
 
             '** Get Key
             Dim keyBytes As Byte() = GetKey()
