@@ -243,7 +243,8 @@ namespace Lorvavex.Workflow.Rules.Engine
 		{
 			string fName = "RULEENGINEDEFS_" + activity.Identifier + ".dat";
 			PolicyModuleConfig conf = Lorvavex.Workflow.Rules.Domain.PolicyModule.GetConfiguration(activity);
-			Files.WriteFile(Path.Combine(filesPath, fName), policyManager.ExportContent(conf.PolicyRepositoryId));
+			string error = null;
+			Files.WriteFile(Path.Combine(filesPath, fName), policyManager.ExportContent(conf.PolicyRepositoryId), ref error);
 		}
 
 		public override void ImportFiles(ref IActivity activity, string filesPath)

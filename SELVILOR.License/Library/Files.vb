@@ -4,9 +4,10 @@ Imports System.Security.Permissions
 Namespace Global.DrataVia.Library
 Public Class Files
 
-    Public Shared Function WriteFile(fileName As String, fileContent As String, Optional ErrInfo As String = Nothing, Optional Encoding As System.Text.Encoding = Nothing) As Boolean
+    Public Shared Function WriteFile(fileName As String, fileContent As String, Optional ByRef ErrInfo As String = Nothing, Optional Encoding As System.Text.Encoding = Nothing) As Boolean
         Try
             Dim impersonationContext As String = Impersonation.StartImpersonation(Settings.GetSetting(Of String)("WFFramework.Security.Credentials", String.Empty))
+            Try
             If File.Exists(fileName) Then
                 File.Delete(fileName)
             End If
@@ -17,11 +18,16 @@ Public Class Files
             Else
                 fileWriter = New StreamWriter(fileName)
             End If
-            fileWriter.Write(fileContent)
-            fileWriter.Close()
-            If Not String.IsNullOrWhiteSpace(impersonationContext) Then
-                Impersonation.EndImpersonation(impersonationContext)
-            End If
+            Try
+                fileWriter.Write(fileContent)
+            Finally
+                fileWriter.Close()
+            End Try
+            Finally
+                If Not String.IsNullOrWhiteSpace(impersonationContext) Then
+                    Impersonation.EndImpersonation(impersonationContext)
+                End If
+            End Try
             ErrInfo = String.Empty
             Return True
         Catch ex As Exception
@@ -37,10 +43,13 @@ Public Class Files
     Public Shared Function RenameFile(oldfileName As String, newFileName As String) As Boolean
         If File.Exists(oldfileName) Then
             Dim impersonationContext As String = Impersonation.StartImpersonation(Settings.GetSetting(Of String)("WFFramework.Security.Credentials", String.Empty))
-            File.Move(oldfileName, newFileName)
-            If Not String.IsNullOrWhiteSpace(impersonationContext) Then
-                Impersonation.EndImpersonation(impersonationContext)
-            End If
+            Try
+                File.Move(oldfileName, newFileName)
+            Finally
+                If Not String.IsNullOrWhiteSpace(impersonationContext) Then
+                    Impersonation.EndImpersonation(impersonationContext)
+                End If
+            End Try
             Return True
         Else
             Return False
@@ -65,14 +74,15 @@ Public Class Files
         Return result
     End Function
 
-    Public Shared Function AppendtoFile(fileName As String, Message As String, Optional ErrInfo As String = Nothing) As Boolean
+    Public Shared Function AppendtoFile(fileName As String, Message As String, Optional ByRef ErrInfo As String = Nothing) As Boolean
         Dim Count As Integer = 256
         Dim Offset As Integer = 0
 
         Try
 
             Dim impersonationContext As String = Impersonation.StartImpersonation(Settings.GetSetting(Of String)("WFFramework.Security.Credentials", String.Empty))
-            Dim fs As FileStream
+            Dim fs As FileStream = Nothing
+            Try
             If File.Exists(fileName) Then
                 fs = New FileStream(fileName, FileMode.Append, FileAccess.Write)
             Else
@@ -86,10 +96,12 @@ Public Class Files
             sw.Flush()
             fs.Unlock(CType(Offset, System.Int32), CType(Count, System.Int32))
             sw.Close()
-            fs.Close()
-            If Not String.IsNullOrWhiteSpace(impersonationContext) Then
-                Impersonation.EndImpersonation(impersonationContext)
-            End If
+            Finally
+                If fs IsNot Nothing Then fs.Close()
+                If Not String.IsNullOrWhiteSpace(impersonationContext) Then
+                    Impersonation.EndImpersonation(impersonationContext)
+                End If
+            End Try
             ErrInfo = String.Empty
             Return True
         Catch ex As Exception
