@@ -181,10 +181,12 @@ Namespace Library
 
             ' FIND ACTIVE SESSION
             Dim ImpCtx As WindowsImpersonationContext = ImpersonateSessions(ContextId)
+            ImpersonateSessions.Remove(ContextId)
             If ImpCtx Is Nothing Then Exit Sub
 
             ' UNDO IMPERSONATE
             ImpCtx.Undo()
+            ImpCtx.Dispose()
 
         End Sub
 
