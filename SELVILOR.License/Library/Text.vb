@@ -94,7 +94,7 @@ Namespace Library
 
         Public Shared Function Tabs(ByVal Quantity As Short) As String
             Dim ReturnVal As String = String.Empty
-            For ct As Short = 0 To Quantity
+            For ct As Short = 1 To Quantity
                 ReturnVal &= ChrW(9)
             Next
             Return ReturnVal
@@ -102,7 +102,7 @@ Namespace Library
 
         Public Shared Function Spaces(ByVal Quantity As Short) As String
             Dim ReturnVal As String = String.Empty
-            For ct As Short = 0 To Quantity
+            For ct As Short = 1 To Quantity
                 ReturnVal &= " "
             Next
             Return ReturnVal
