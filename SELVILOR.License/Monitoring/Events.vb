@@ -126,7 +126,7 @@ Namespace Global.DrataVia.Monitoring
                 errorString &= "Message  : " & EventMessage & vbCrLf
             Else
                 ' SOURCE FROM EXCEPTION
-                errorString &= "Message  : " & EventSource.ToString
+                errorString &= "Message  : " & EventSource.ToString & vbCrLf
             End If
 
             ' ERROR CODE AND DETAIL
