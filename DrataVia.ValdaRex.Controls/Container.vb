@@ -283,7 +283,7 @@ Public Class Container
             Management.Content.Config.Create(_ContentConfig)
             Me.Title = Title
             ' Set before LoadPortalControl, which compares Me.ID with the ERRITEM list.
-            Me.ID = "CONTAINER_" & _ContainerInfo.Id
+            Me.ID = "CONTAINER_" & NewContent.Id
             LoadPortalControl(Management.Settings.AppSettings.Paths.Modules & _ModuleInfo.Component, NewContent.Id)
 
             Return True
@@ -411,7 +411,7 @@ Public Class Container
                     If Not String.IsNullOrWhiteSpace(ModConfig.PageURL) AndAlso ModuleInfo.Component.IndexOf("/") <> -1 Then
                         ModConfig.PageURL = ModuleInfo.Component.Substring(0, ModuleInfo.Component.LastIndexOf("/") + 1) & ModConfig.PageURL
                     End If
-                    ModConfig.PageURL = ModConfig.PageURL.Replace("//", "/")
+                    ModConfig.PageURL = If(ModConfig.PageURL, String.Empty).Replace("//", "/")
                     ModConfig.ConfigText = .GetText(.EditText)
                     If String.IsNullOrWhiteSpace(ModConfig.ConfigText) Then
                         ModConfig.ConfigText = DrataVia.Globalization.Glossary.GetText("configuration", Nothing)
@@ -524,7 +524,7 @@ Public Class Container
             Temp = conthtml.ToString
         End If
 
-        Temp = Temp.Replace("<STRING", "<string").Replace("</SCRIPT>", "</script>")
+        Temp = Temp.Replace("<SCRIPT", "<script").Replace("</SCRIPT>", "</script>")
 
         Dim tmpScripts As New SortedDictionary(Of String, String)
         Dim i As Integer = 1
