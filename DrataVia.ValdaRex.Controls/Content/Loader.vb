@@ -39,7 +39,7 @@ Namespace Content
       If PortalCore.Security.User.IsContentEditor(_ContentId) Then
         ' AllowConfig is false when the content is published and approval is not bypassed. Even
         ' editors then get no buttons and no docking.
-        If AllowConfig Then
+        If AllowConfig AndAlso _ConfigData IsNot Nothing Then
           AddConfigControl()
           AddEditControl()
           AddSettingsControl()
