@@ -876,6 +876,8 @@ Namespace Content
                     HttpContext.Current.Response.Redirect("/login.aspx")
                 End If
 
+            Catch ex As System.Threading.ThreadAbortException
+                Throw
             Catch ex As Exception
                 HttpContext.Current.Response.Redirect("/login.aspx")
             End Try
