@@ -118,7 +118,7 @@ Public Class Repository
                 Library.Trace.Write("ValdaRex", String.Format("End {0} loading [{1}]", ErrMsg, ContentConfig.ContentId))
             Next
         Catch ex As Exception
-            Monitoring.Events.Raise(Monitoring.EventTypes.System_Error, String.Format("Error loading {0} [{1}]", ErrMsg, ContentConfig.ContentId), ex.ToString, Monitoring.EventCodes.UnkownUnhandled, ex)
+            Monitoring.Events.Raise(Monitoring.EventTypes.System_Error, String.Format("Error loading {0} [{1}]", ErrMsg, If(ContentConfig Is Nothing, "", CStr(ContentConfig.ContentId))), ex.ToString, Monitoring.EventCodes.UnkownUnhandled, ex)
             'Catch any error and continue.
             If HttpContext.Current.Items("PUBLISHERROR") Is Nothing Then
                 HttpContext.Current.Items.Add("PUBLISHERROR", True)
@@ -181,6 +181,7 @@ Public Class Repository
 
     Private Sub LoadPublishMode()
 
+        If BasePage = 0 Then BasePage = Settings.Request.CurrentPage.Id
         Management.Content.Published.ClearCache(BasePage, "DZ" & Me.ID)
         Dim ConfigItems As List(Of ValueObjects.ContentConfig) = Management.Content.Config.List(Settings.Request.CurrentPage.Id, "DZ" & Me.ID)
         For Each ConfigItem As ValueObjects.ContentConfig In ConfigItems
@@ -255,20 +256,20 @@ Public Class Repository
         Dim FilePath As String = PublishPath & MasterPath
         Dim MasterIndex As String = Library.Files.ReadFile(FilePath, Nothing, Nothing)
 
-        Dim FileList As New SortedDictionary(Of Short, String)
+        Dim FileList As New SortedDictionary(Of Tuple(Of Short, String), String)
         ' Entries were written with vbNewLine, so splitting on CR leaves a leading LF. Trim
         ' removes it here and when the path is built below.
         For Each ModuleFile As String In MasterIndex.Split(Chr(13))
             If ModuleFile.Trim = "" Then Continue For
-            ' The text between "OR_" and "CTT_" must be a number. Two entries with the same order
-            ' make Add throw.
+            ' The text between "OR_" and "CTT_" must be a number. Entries are sorted by order, then
+            ' by name; a repeated entry is read once.
             Dim FileOrder As Short = ModuleFile.Substring(ModuleFile.IndexOf("OR_") + 3, ModuleFile.IndexOf("CTT_") - ModuleFile.IndexOf("OR_") - 3)
-            FileList.Add(FileOrder, ModuleFile)
+            FileList(Tuple.Create(FileOrder, ModuleFile.Trim)) = ModuleFile
         Next
 
-        ' FileList(i) looks up by key, so the orders must run from 0 to Count - 1 with no gaps.
-        For i As Int16 = 0 To FileList.Count - 1
-            Dim PathValue As String = PublishPath & FileList(i).Trim
+        ' FileList values are read in ascending order of their keys.
+        For Each ModuleFileName As String In FileList.Values
+            Dim PathValue As String = PublishPath & ModuleFileName.Trim
             Dim StringValue As String = Library.Files.ReadFile(PathValue, Nothing, Nothing)
             Dim pubCntRecord As New ValueObjects.PublishedContent
             pubCntRecord = Library.Objects.GetObjectFromString(pubCntRecord.GetType, System.Configuration.SettingsSerializeAs.Binary, StringValue)
