@@ -112,9 +112,9 @@ Public Class RichTextEditor
             Dim IsAuth As Boolean = False
             Dim PhysPath As String = HttpContext.Current.Server.MapPath(path)
             For Each viewPath As String In ViewPaths
-                Dim AuthPath As String = HttpContext.Current.Server.MapPath(viewPath)
-                ' The mapped path must start with the mapped form of a view path.
-                If PhysPath.StartsWith(AuthPath) Then
+                Dim AuthPath As String = HttpContext.Current.Server.MapPath(viewPath).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
+                ' The mapped path must be the mapped form of a view path or a folder inside it.
+                If (PhysPath.TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar).StartsWith(AuthPath) Then
                     IsAuth = True
                     Exit For
                 End If
@@ -138,9 +138,12 @@ Public Class RichTextEditor
 
         Public Overrides Function StoreFile(file As UploadedFile, path As String, name As String, ParamArray arguments As String()) As String
             For Each UploadPath As String In UploadPaths
-                ' The target path must contain every upload path and must not contain "..".
+                ' The target path must map inside every upload path and must not contain "..".
                 ' Otherwise Nothing is returned and the file is not stored.
-                If Not path.Contains(UploadPath) OrElse path.Contains("..") Then Return Nothing
+                If path.Contains("..") Then Return Nothing
+                Dim TargetPhys As String = HttpContext.Current.Server.MapPath(path).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
+                Dim UploadPhys As String = HttpContext.Current.Server.MapPath(UploadPath).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
+                If Not TargetPhys.StartsWith(UploadPhys) Then Return Nothing
             Next
             Return MyBase.StoreFile(file, path, name, arguments)
         End Function
