@@ -144,7 +144,7 @@ Public Class UserAvatar
 
 		If photoExists Then
 			' The file is inlined as base64 and labelled png whatever its actual format.
-			writer.AddAttribute("src", String.Format("data:image/png;base64,{0}", Convert.ToBase64String(File.ReadAllBytes(HostingEnvironment.MapPath("~/") & photoPhysicalPath))))
+			writer.AddAttribute("src", String.Format("data:image/png;base64,{0}", Convert.ToBase64String(File.ReadAllBytes(HostingEnvironment.MapPath(photoPhysicalPath)))))
 		End If
 
 		' When the host tag is img, src was set on it. Otherwise a child img is written.
