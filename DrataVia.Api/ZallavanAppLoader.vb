@@ -99,7 +99,8 @@ Public Class ZallavanAppLoader
     Private Sub RegisterRoutes()
         ' Only GET requests to api/auth reach the Token action of nammaauth.
         MapApiRoute(
-            "api/auth", New With {.controller = "nammaauth", .action = "Token", .httpMethod = New HttpMethodConstraint("GET")}
+            "api/auth", New With {.controller = "nammaauth", .action = "Token"},
+            New With {.httpMethod = New HttpMethodConstraint("GET")}
         )
     End Sub
 
@@ -219,12 +220,16 @@ Public Class ZallavanAppLoader
         End Function
 
         Private Function ReadStream(ByVal stream As Stream) As Stream
+            Dim raw As New MemoryStream()
+            stream.CopyTo(raw)
             Try
-                ' The whole body is read as base64 text and decoded into a new in-memory stream.
-                Dim bytes As Byte() = Convert.FromBase64String(New StreamReader(stream).ReadToEnd())
+                ' The whole body is buffered, read as base64 text and decoded into a new in-memory
+                ' stream. A body that is not base64 text is returned as the raw bytes.
+                Dim bytes As Byte() = Convert.FromBase64String(New StreamReader(New MemoryStream(raw.ToArray())).ReadToEnd())
                 Return New MemoryStream(bytes, 0, bytes.Length)
             Catch ex As Exception
-                Return stream
+                raw.Position = 0
+                Return raw
             End Try
         End Function
 
