@@ -46,6 +46,7 @@ Public Class DLFiltros
                 ' Convert.ToInt32 turns a Nothing scalar into 0. A DBNull scalar throws
                 ' instead, and that exception is caught and logged below.
                 intIDReturn = Convert.ToInt32(.ExecuteScalar(daCmd, connKey))
+                Events.Raise(EventTypes.Info, daCmd.CommandText, "OK", EventCodes.DL, Nothing)
             Catch ex As Exception
                 Events.Raise(EventTypes.Error_, procName, ex.ToString, EventCodes.DL, Nothing)
             Finally
@@ -55,8 +56,6 @@ Public Class DLFiltros
                 .Dispose()
             End Try
         End With
-
-        Events.Raise(EventTypes.Info, daCmd.CommandText, "OK", EventCodes.DL, Nothing)
 
         Return intIDReturn
     End Function
