@@ -48,7 +48,11 @@ Public Class DLFiltrosProcedure
             Dim connKey As String = .StartSession(Constantes.GetConnectionAlias)
 
             Try
-                .ExecuteScalar(daCmd, connKey)
+                Dim scalarResult As Object = .ExecuteScalar(daCmd, connKey)
+                If scalarResult IsNot Nothing AndAlso Not IsDBNull(scalarResult) Then
+                    intIDReturn = Convert.ToInt32(scalarResult)
+                End If
+                Events.Raise(EventTypes.Info, daCmd.CommandText, "OK", EventCodes.DL, Nothing)
             Catch ex As Exception
                 Events.Raise(EventTypes.Error_, procName, ex.ToString, EventCodes.DL, Nothing)
             Finally
@@ -56,7 +60,6 @@ Public Class DLFiltrosProcedure
                 .Dispose()
             End Try
         End With
-        Events.Raise(EventTypes.Info, daCmd.CommandText, "OK", EventCodes.DL, Nothing)
         Return intIDReturn
     End Function
 
@@ -194,9 +197,11 @@ Public Class DLFiltrosProcedure
                         Dim intNome = dr.GetOrdinal("param_name")
                         Dim intTipo = dr.GetOrdinal("param_type")
                         While dr.Read
-                            parametros.Add(New ConfFiltrosProcedureParametros With {.Parametro = dr.GetString(intNome),
-                                                                                    .TipoParametro = dr.GetString(intTipo),
-                                                                                    .ParametroDefault = String.Empty})
+                            If Not dr.IsDBNull(intNome) AndAlso Not dr.IsDBNull(intTipo) Then
+                                parametros.Add(New ConfFiltrosProcedureParametros With {.Parametro = dr.GetString(intNome),
+                                                                                        .TipoParametro = dr.GetString(intTipo),
+                                                                                        .ParametroDefault = String.Empty})
+                            End If
                         End While
                     End If
                 End Using
