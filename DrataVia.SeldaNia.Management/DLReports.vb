@@ -2,6 +2,7 @@ Imports DrataVia.Data
 Imports DrataVia.Library
 Imports DrataVia.DataAccess
 Imports System.Data.SqlClient
+Imports System.Text.RegularExpressions
 Imports DrataVia.Monitoring
 Imports DrataVia.SeldaNia.Structs
 Imports DrataVia.ConnectionString
@@ -392,15 +393,15 @@ Public Class DLReports
                         str = DrataVia.Library.Context.ReplaceContextStrs(str)
                     End If
 
-                    ' The whole value is lowercased, then every "data" in it becomes today's
-                    ' short date in the current culture. "Data" becomes the date, and
-                    ' "metadata" becomes "meta" followed by the date.
-                    str = Replace(LCase(str), "data", Date.Now.ToShortDateString)
+                    ' Every standalone word "data", in any case, becomes today's short date
+                    ' in the current culture. "Data" becomes the date, and "metadata" is
+                    ' kept as it is.
+                    str = Regex.Replace(str, "\bdata\b", Date.Now.ToShortDateString, RegexOptions.IgnoreCase)
                     ' "null", an empty value or '' adds no parameter, so the procedure uses
                     ' its own default. The position counter still advances, so later values
                     ' keep their slots. An empty strParams splits into one empty value and
                     ' adds nothing.
-                    If str <> "null" AndAlso str <> Nothing AndAlso str <> "''" Then
+                    If Not String.Equals(str, "null", StringComparison.OrdinalIgnoreCase) AndAlso str <> Nothing AndAlso str <> "''" Then
                         ' The size of 9999 is the same for every parameter whatever its type;
                         ' the value is always passed as a string.
                         dac.Parameters.Add(New DAParameter(objProcedureParams(cont).ParamName, objProcedureParams(cont).ParamType, 9999))
