@@ -27,10 +27,10 @@ Public Class CSVHelperReports
             Dim items() As Object = DataRow.ItemArray
 
             For i As Integer = 0 To items.Length - 1
-                ' A value is quoted only when ";" occurs after its first character. CRLF pairs
+                ' A value is quoted when it contains ";" or a double quote, and its quotes are doubled. CRLF pairs
                 ' become spaces; lone line feeds stay.
-                If items(i).ToString.IndexOf(";") > 0 Then
-                    linhaExcel += """" + items(i).ToString.Replace(vbCrLf, " ") + """" + ";"
+                If items(i).ToString.IndexOf(";") >= 0 OrElse items(i).ToString.IndexOf("""") >= 0 Then
+                    linhaExcel += """" + items(i).ToString.Replace(vbCrLf, " ").Replace("""", """""") + """" + ";"
                 Else
                     linhaExcel += items(i).ToString.Replace(vbCrLf, " ") + ";"
                 End If
