@@ -26,7 +26,7 @@ Partial Public Class Download : Inherits System.Web.UI.Page
         ' The footer is bound after every data row, so GridExcel.Items already holds all rows
         ' when the totals are computed.
         If Session("HasFooter") IsNot Nothing AndAlso CBool(Session("HasFooter")) _
-        AndAlso e.Item.ItemType = ListItemType.Footer Then
+        AndAlso e.Item.ItemType = ListItemType.Footer AndAlso GridExcel.Items.Count > 0 Then
             Dim decCount As Decimal = 0
             For j As Integer = 0 To GridExcel.Items(0).Cells.Count - 1
                 For i As Integer = 0 To GridExcel.Items.Count - 1
@@ -34,7 +34,7 @@ Partial Public Class Download : Inherits System.Web.UI.Page
                     ' The first other cell resets the total and leaves that column's footer
                     ' empty.
                     If IsNumeric(GridExcel.Items(i).Cells(j).Text) OrElse GridExcel.Items(i).Cells(j).Text.Trim = "" OrElse GridExcel.Items(i).Cells(j).Text.Trim = "&nbsp;" Then
-                        Dim intContador As Integer = 0
+                        Dim intContador As Decimal = 0
                         If GridExcel.Items(i).Cells(j).Text.Trim <> "" AndAlso _
                             GridExcel.Items(i).Cells(j).Text.Trim <> "&nbsp;" Then
                             intContador = GridExcel.Items(i).Cells(j).Text
@@ -49,8 +49,8 @@ Partial Public Class Download : Inherits System.Web.UI.Page
                 ' gets no footer value.
                 If decCount > 0 Then
                     e.Item.Cells(j).Text = decCount
-                    decCount = 0
                 End If
+                decCount = 0
             Next
         End If
     End Sub
@@ -288,7 +288,7 @@ Partial Public Class Download : Inherits System.Web.UI.Page
             '' Escreve as linhas de dados
             For Each row In dsExport.Rows
                 For c As Integer = intColIni To dsExport.Columns.Count - 1
-                    csv.AppendFormat("{2}{0}{2}{1}", row(c), csvDelimiter, delimitador)
+                    csv.AppendFormat("{2}{0}{2}{1}", If(FormatType = ExportType.CSV, Convert.ToString(row(c)).Replace("""", """"""), row(c)), csvDelimiter, delimitador)
                 Next
                 csv.AppendLine()
             Next
