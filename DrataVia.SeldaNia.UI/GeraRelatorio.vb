@@ -172,7 +172,7 @@ Public Class GeraRelatorio
                         CarregaDadosGrafico(objReport)
                     End If
 
-                    If chrTipoRelatorio = "F" Then
+                    If objReport IsNot Nothing AndAlso chrTipoRelatorio = "F" Then
                         pnlFiltro.Visible = True
                         pnlCampos.Visible = True
                         txttituloreport.Text = objReport.Titulo
@@ -193,7 +193,7 @@ Public Class GeraRelatorio
                         BuscaRelatorioFormulario()
                         rdbProcedure.Checked = False
 
-                    ElseIf chrTipoRelatorio = "P" Then
+                    ElseIf objReport IsNot Nothing AndAlso chrTipoRelatorio = "P" Then
                         Me.ddlProcedure.ClearSelection()
                         Me.ddlConnection.ClearSelection()
 
@@ -1310,7 +1310,7 @@ Public Class GeraRelatorio
                 Dim objReportTipo As New Structs.confReports
                 Dim strParametrosSalvos() As String
 
-                strParametrosSalvos = objRelatorioDB.GetInfo(Me.ContentId).Parametros.Split(",")
+                strParametrosSalvos = If(objRelatorioDB.GetInfo(Me.ContentId)?.Parametros, String.Empty).Split(",")
 
                 Dim intCont As Integer = 0
                 For Each dtgItem As DataGridItem In Me.dtgParametros.Items
@@ -1399,6 +1399,10 @@ Public Class GeraRelatorio
         Dim objConfFiltroProc As New SeldaNia.Structs.ConfFiltrosProcedure
 
         Try
+            If Not DatasParametrosValidas() Then
+                Return False
+            End If
+
             'apaga os filtros da procedure
             objFiltrosProcedure.DelProcedureFiltro(Me.ContentId)
 
@@ -1539,6 +1543,24 @@ Public Class GeraRelatorio
         End Try
 
         Return False
+    End Function
+
+    Private Function DatasParametrosValidas() As Boolean
+        Dim blnValido As Boolean = True
+        For Each dtgItem As DataGridItem In dtgParametros.Items
+            Dim txtValor As TextBox = dtgItem.FindControl("ptxtValorDefault")
+            Dim strTipo As String = dtgItem.Cells(1).Text.ToUpper()
+            Dim dataValida As Date
+            If (strTipo = "DATETIME" OrElse strTipo = "DATE") AndAlso txtValor.Text <> String.Empty AndAlso Not Date.TryParse(txtValor.Text, dataValida) Then
+                Dim validator As CustomValidator = dtgItem.FindControl("cvValidator")
+                validator.IsValid = False
+                validator.Visible = True
+                validator.ErrorMessage = MngGlossary.GetText("E3")
+                validator.Text = "*"
+                blnValido = False
+            End If
+        Next
+        Return blnValido
     End Function
 
 #Region "Set control data type"
