@@ -567,7 +567,7 @@ Public Class RelatorioDinamico
             End If
 
         Catch ex As Exception
-
+            Monitoring.Events.Raise(Monitoring.EventTypes.ErrorException, "SeldaNia.UI.RelatorioDinamico.Calc", ex.ToString, Monitoring.EventCodes.SeldaNia, Nothing)
         End Try
         Return result
     End Function
@@ -678,7 +678,7 @@ Public Class RelatorioDinamico
                                 objConfCampos = objCampos.GetInfo(Me.ID, -1, objDVProcedure.Table.Columns(I).Caption)
                                 If Not objConfCampos Is Nothing Then
                                     If Not IsDBNull(objConfCampos.Width) Then
-                                        dtgRelatorio.Items(0).Cells(I).Width = Unit.Percentage(objConfCampos.Width)
+                                        dtgRelatorio.Items(0).Cells(I + 3).Width = Unit.Percentage(objConfCampos.Width)
                                     End If
                                 End If
                             Next
@@ -954,6 +954,9 @@ Public Class RelatorioDinamico
                 While rolesEnumerator.MoveNext() AndAlso rolesEnumerator.Current IsNot Nothing
                     strComparacao &= rolesEnumerator.Current & ","
                 End While
+                If strComparacao = String.Empty Then
+                    strComparacao = "NULL,"
+                End If
 
                 If I = 0 Then
                     strComparacao = Left(strComparacao, strComparacao.Length - 1)
@@ -998,7 +1001,7 @@ Public Class RelatorioDinamico
                         End If
 
                     Case "T"
-                        strNomeCompara = " '" & strComparacao & "'"
+                        strNomeCompara = " '" & strComparacao.Replace("'", "''") & "'"
                 End Select
                 strFiltro = strFiltro & "UPPER(" & strNomeCampo & ") " & drwFiltros("FIL_C_OPERACAO") & " UPPER(" & strNomeCompara & ") AND "
                 strFiltroSemAlias = strFiltroSemAlias & "UPPER(" & strNomeCampo & ") " & drwFiltros("FIL_C_OPERACAO") & " UPPER(" & strNomeCompara & ") AND "
@@ -1181,7 +1184,7 @@ Public Class RelatorioDinamico
             Try
                 dt = DataTools.Execute(conn, procedureName, parameters)
             Catch ex As Exception
-                'nop
+                Monitoring.Events.Raise(Monitoring.EventTypes.ErrorException, "SeldaNia.UI.RelatorioDinamico.GetXmlProc", ex.ToString, Monitoring.EventCodes.SeldaNia, Nothing)
             End Try
         End If
         Return dt
@@ -1728,7 +1731,7 @@ Public Class RelatorioDinamico
                             If e.Item.DataItem(strColName).ToString.ToLower.IndexOf(".gif") > 0 OrElse
                                 e.Item.DataItem(strColName).ToString.ToLower.IndexOf(".jpg") > 0 OrElse
                                 e.Item.DataItem(strColName).ToString.ToLower.IndexOf(".jpeg") > 0 Then
-                                e.Item.Cells(i + 3).Text = "<img src='" & e.Item.DataItem(strColName) & "' " & strTagImg & ">"
+                                e.Item.Cells(i + 3).Text = "<img src='" & HttpUtility.HtmlAttributeEncode(e.Item.DataItem(strColName).ToString) & "' " & strTagImg & ">"
                             End If
                         End If
                     Next i
@@ -1958,7 +1961,7 @@ Public Class RelatorioDinamico
             Try
                 _Args = New SeldaNia.Management.ExportArgs() With {.Type = objType}
 
-                Response.Redirect(String.Format("{0}SeldaNia/Download.aspx?ExportType={1}&RelType={2}&ContentId={3}", ValdaRex.Management.Settings.AppSettings.Paths.Modules, CInt(objType), lblTipoRelatorio.Text, CInt(Me.ID)))
+                Response.Redirect(String.Format("{0}SeldaNia/Download.aspx?ExportType={1}&RelType={2}&ContentId={3}", ValdaRex.Management.Settings.AppSettings.Paths.Modules, CInt(objType), lblTipoRelatorio.Text, CInt(Me.ID)), False)
 
             Catch ex As Exception
                 Monitoring.Events.Raise(Monitoring.EventTypes.ErrorException, "SeldaNia.UI.RelatorioDinamico.Export", ex.ToString, Monitoring.EventCodes.SeldaNia, Nothing)
@@ -2048,7 +2051,7 @@ Public Class RelatorioDinamico
             For I As Integer = 0 To e.Item.Cells.Count - 1
                 objConfCampos = objDLCampos.GetInfo(Me.ID, intFormID, e.Item.Cells(I).Text)
                 'When ordering the values, the controls does not find the field of the form.
-                If IsNothing(objConfCampos) Or String.IsNullOrEmpty(objConfCampos.cAlias) Then
+                If IsNothing(objConfCampos) OrElse String.IsNullOrEmpty(objConfCampos.cAlias) Then
                     objConfCampos = objDLCampos.GetInfo_Apelido(Me.ID, intFormID, e.Item.Cells(I).Text)
                 End If
                 e.Item.Cells(I).CssClass = Library.Text.ClearString(objConfCampos.cAlias)

@@ -42,14 +42,14 @@ Public Class ReportScreensTests
             Call New DLFiltros().Add(New DrataVia.SeldaNia.Structs.confFiltros With {.RepNCodigo = page.ContentId, .CampoAlias = "NOME", .Operacao = "=", .ValorComparacao = "Ana", .TipoComparacao = "T"})
             Call New DLReports().Atualiza(New DrataVia.SeldaNia.Structs.confReports With {.MoiNCodigo = page.ContentId, .Tipo = "P", .Titulo = "Filtros",
                 .Procedure = "rep_ListFiltro", .Parametros = page.ContentId.ToString(), .Connection = "SelbeRa"})
-            ' its columns (the fields tab's save): the field and the value of each filter are shown
+            ' its columns (the fields tab's save): the field and the value of each filter are shown, each cell with its column's width
             Dim campos As New DLCampos()
             For Each c In {"FIL_N_CODIGO", "FIL_N_REP_N_CODIGO", "FIL_C_CAM_C_ALIAS=Campo", "FIL_C_OPERACAO", "FIL_C_VALOR_COMPARACAO=Valor", "FIL_C_TIPO_COMPARACAO"}.Select(Function(n, i) New With {.Name = n.Split("="c)(0), .Title = n.Split("="c).Last(), .Visible = n.Contains("="), .Order = i + 1})
                 campos.AtualizaCamposProc(New DrataVia.SeldaNia.Structs.confCampos With {.RepNCodigo = page.ContentId, .cAlias = c.Name, .Apelido = c.Title, .Width = 20, .Visible = If(c.Visible, 1S, 0S), .Ordem = c.Order, .Acesso = ""})
             Next
 
             Dim report As String = page.Edit().Html
-            Assert.Matches(">Campo</td><td[^>]*>Valor</td>\s*</tr><tr>\s*<td>NOME</td><td>Ana</td>", report)
+            Assert.Matches(">Campo</td><td[^>]*>Valor</td>\s*</tr><tr>\s*<td style=""width:\d+%;"">NOME</td><td style=""width:\d+%;"">Ana</td>", report)
         End Using
     End Sub
 
