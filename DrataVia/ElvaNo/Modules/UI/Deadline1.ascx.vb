@@ -231,7 +231,7 @@ Partial Public Class Deadline1
 
             If Not String.IsNullOrWhiteSpace(deadlineItem.ValorDinamico) Then
                 Dim valueParam As Object = Services.Tools.GetDataValue(ItemParams, deadlineItem.ValorDinamico)
-                If valueParam IsNot Nothing AndAlso IsDate(valueParam) Then
+                If valueParam IsNot Nothing AndAlso IsDate(valueParam) AndAlso prazoINfo IsNot Nothing AndAlso prazoINfo.Id >= 1 Then
                     CriaAcaoItem(prazoINfo, CDate(valueParam), ItemParams)
                     _presetUsed = True
                     Continue For
