@@ -133,9 +133,13 @@ Public Class UserCodeParameters
 
     Protected Sub addParam_Click(sender As Object, e As EventArgs)
         Dim parameters As IList(Of UserCodeParameter) = Me.Items
+        Dim index As Integer = parameters.Count + 1
+        While parameters.Any(Function(p) String.Equals(p.Name, String.Format("param{0}", index), StringComparison.OrdinalIgnoreCase))
+            index += 1
+        End While
         Dim newArg As New UserCodeParameter() With
             {
-                .Name = String.Format("param{0}", parameters.Count + 1),
+                .Name = String.Format("param{0}", index),
                 .Type = "System.String",
                 .Value = String.Empty,
                 .TestValue = String.Empty
