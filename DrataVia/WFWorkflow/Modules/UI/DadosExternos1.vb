@@ -132,7 +132,7 @@ Public Class DadosExternos1
             End If
 
             nDadoExt.AtividadeId = atividadeId
-            nDadoExt.ProcessoId = subProcesso.Id
+            nDadoExt.ProcessoId = If(subProcesso IsNot Nothing, subProcesso.Id, 0)
             nDadoExt.AliasAnexo = xConfig.Attribute("AliasAnexo").Value
 
             If updateValue Then
