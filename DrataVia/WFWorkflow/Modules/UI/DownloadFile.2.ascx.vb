@@ -121,8 +121,8 @@ Public Class DownloadFile1
         Else
             downloadPath = Services.ItemWorkflow.GetItemPath(Item.ItemProcesso.Item, False)
             downloadPath &= attachment.NomeArquivo
+            downloadPath = ValdaRex.PortalCore.Handlers.DownloadHandler.GetLink(downloadPath, New Guid(ModuleGuid), fileContext, Date.MinValue, "")
         End If
-        downloadPath = ValdaRex.PortalCore.Handlers.DownloadHandler.GetLink(downloadPath, New Guid(ModuleGuid), fileContext, Date.MinValue, "")
         scriptDownload.AppendFormat("window.open('{0}');", downloadPath)
         ' After 1000 ms the postback fires btncontinue_Click, which returns Ok and moves the
         ' workflow on.
