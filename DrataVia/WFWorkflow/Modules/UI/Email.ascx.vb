@@ -244,7 +244,7 @@ Namespace WFWorkflow.Modules.UI
 		Public Function IsValidemail(ByVal email As String) As Boolean
 			If String.IsNullOrWhiteSpace(email) Then Return True
 			If email.Contains("%%") Then Return True
-			Return Regex.IsMatch(email, "^[_a-z0-9-]+(\.[_a-z0-9-]+)*@[a-z0-9-]+(\.[a-z0-9-]+)*(\.[a-z]{2,4})$")
+			Return Regex.IsMatch(email, "^[_a-z0-9-]+(\.[_a-z0-9-]+)*@[a-z0-9-]+(\.[a-z0-9-]+)*(\.[a-z]{2,})$", RegexOptions.IgnoreCase)
 		End Function
 		Protected Sub btnok_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnok.Click
 			Dim blnNew As Boolean
