@@ -258,7 +258,7 @@ Namespace WFWorkflow.Modules.UI
 
         Public Function RelatedItems(atividadeId As Integer) As IEnumerable(Of DrataVia.WFWorkflow.Objects.RelatedItemsInfo) _
             Implements IWFLModule.RelatedItems
-            Dim moduleInfo = DrataVia.WFWorkflow.Modules.Domain.FiltroDinamico.GetInfo(atividadeId)
+            Dim moduleInfo = DrataVia.WFWorkflow.Modules.Domain.FiltroUsuario.GetInfo(atividadeId)
             If moduleInfo Is Nothing Then Return Nothing
             If String.IsNullOrWhiteSpace(moduleInfo.Filtro) Then Return Nothing
             Dim lista As New List(Of String)
