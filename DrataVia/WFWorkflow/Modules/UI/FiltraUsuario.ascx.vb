@@ -196,7 +196,7 @@ Partial Public Class FiltraUsuario1
             listaacesso.SelectedValues = String.Empty
         Else
             Dim contexto As String = ddlFiltro.GetSelectedValue
-            If Not filters.Contains(contexto) Then
+            If Not String.IsNullOrWhiteSpace(contexto) AndAlso Not filters.Contains(contexto) Then
                 filters.Add(contexto)
             End If
             ddlFiltro.Text = String.Empty
