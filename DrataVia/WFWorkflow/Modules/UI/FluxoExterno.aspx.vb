@@ -208,12 +208,10 @@ Public Class FluxoExterno
             End If
         Else
             If tipoItemValor = TipoItem.Novo Then
-                Me.chkshowparent.Visible = False
                 Me.phanexos.Visible = False
-            Else
-                Me.phLoop.Visible = False
-                Me.ddlAttachment.SelectedIndex = 0
             End If
+            Me.phLoop.Visible = False
+            Me.ddlAttachment.SelectedIndex = 0
         End If
     End Sub
     ''' <summary>
@@ -461,19 +459,18 @@ Public Class FluxoExterno
         oItem.GravaConfiguracao("tipoexecucao", Me.lstTipoExec.SelectedValue)
         oItem.GravaConfiguracao("loopattalias", Me.ddlAttachment.SelectedValue)
         ' Blank or non-numeric text saves 0. IsNumeric also accepts decimals, which CInt rounds to
-        ' even (2.5 gives 2). It accepts values beyond Integer range too, and for those CInt
-        ' throws OverflowException.
-        If String.IsNullOrWhiteSpace(Me.txtMaxItems.Text) OrElse Not IsNumeric(Me.txtMaxItems.Text) Then
+        ' even (2.5 gives 2). Values beyond Integer range also save 0.
+        If String.IsNullOrWhiteSpace(Me.txtMaxItems.Text) OrElse Not IsNumeric(Me.txtMaxItems.Text) OrElse Math.Round(CDbl(Me.txtMaxItems.Text)) > Integer.MaxValue OrElse Math.Round(CDbl(Me.txtMaxItems.Text)) < Integer.MinValue Then
             Me.txtMaxItems.Text = "0"
         End If
         oItem.GravaConfiguracao("loopmaxitems", CInt(Me.txtMaxItems.Text))
 
-        ' A failure here only shows an alert. Execution continues and still saves the flow record
-        ' below.
+        ' A failure here shows an alert and stops before the flow record below is saved.
         Try
             DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.Update(oItem)
         Catch ex As Exception
             Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType, "Error", "alert('" + String.Format(Globalization.Glossary.GetText("errupdatef", Nothing), DrataVia.WFWorkflow.Modules.Domain.MngGlossary.GetText("externalflow")) + "');", True)
+            Exit Sub
         End Try
 
         ' An existing record is reused. Otherwise a new one is built and created further down.
@@ -552,7 +549,7 @@ Public Class FluxoExterno
             Next
         End If
 
-        ' Reached unless saving the flow record or changing an output failed.
+        ' Reached unless saving the activity, the flow record or changing an output failed.
         Me.CloseAndRefresh()
     End Sub
     Private Sub lstprocesso_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstprocesso.SelectedIndexChanged
