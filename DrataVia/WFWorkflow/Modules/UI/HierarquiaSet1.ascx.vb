@@ -107,6 +107,7 @@ Partial Public Class HierarquiaSet1
         Dim _id As Integer
         Dim _newId As Integer
         Dim _child As Integer
+        Dim _oldParent As Integer
         For c = 0 To _Hier.Count - 1
             _id = _Hier(c).Codigo
             ' A zero id lets Create assign a new id; the old one is kept in _id only to build the
@@ -117,9 +118,18 @@ Partial Public Class HierarquiaSet1
             ' The role id is translated through the import mapping, matching the GrupoPapeis
             ' entries that RelatedItems reports.
             _Hier(c).RoleId = Services.Processo.Import.GetMappedValue(importIdentifier, Constantes.Importacao.TipoMapeamento.GrupoPapeis, _Hier(c).RoleId)
+            ' A parent already imported is translated now; otherwise it is recorded in hierChilds
+            ' and repointed when that parent is created.
+            _oldParent = _Hier(c).Parent
+            If _oldParent <> 0 AndAlso hierParents.ContainsKey(_oldParent) Then
+                _Hier(c).Parent = hierParents(_oldParent)
+            End If
 
             _newId = Modules.Domain.Hierarquia.Create(_Hier(c))
             If _newId < 1 Then Throw New Exception("Error importing hierarchy info!")
+            If _oldParent <> 0 AndAlso Not hierParents.ContainsKey(_oldParent) Then
+                hierChilds(_newId) = _oldParent
+            End If
             ' The old id must be unique within this process's import: Dictionary.Add throws if the
             ' same old id was already mapped by an earlier call.
             hierParents.Add(_id, _newId)
@@ -135,6 +145,7 @@ Partial Public Class HierarquiaSet1
         Next
 
         Library.Context.SetContextValue("PRO" & processoId & "_HIERPARENTS", hierParents)
+        Library.Context.SetContextValue("PRO" & processoId & "_HIERCHILDS", hierChilds)
     End Sub
 
     Public Event ReturnItem(Returns As Constantes.RetornoAtividade, EmailsToNotify As List(Of Integer)) Implements WFWorkflow.Objects.Interfaces.IWFLModule.ReturnItem
@@ -214,7 +225,7 @@ Partial Public Class HierarquiaSet1
 
         'Cria Arquivo
         _Path &= "Hierarquia_" & ItemParams.ItemProcesso.Id.ToString & ".xml"
-        Dim _xml = "<XMLHierarquia name=""" & HierarquiaName & """ value=""" & CStr(HierarquiaId) & """ />"
+        Dim _xml = "<XMLHierarquia name=""" & System.Security.SecurityElement.Escape(HierarquiaName) & """ value=""" & CStr(HierarquiaId) & """ />"
         Files.WriteFile(_Path, _xml, Nothing, Nothing)
 
     End Sub
