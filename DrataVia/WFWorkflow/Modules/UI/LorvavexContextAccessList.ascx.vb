@@ -161,7 +161,7 @@ Public Class LorvavexContextAccessList
         If Me.CheckUsers Then Me.chkType.Items(0).Selected = True
 
 
-        ' A value of zero or less falls back to 20, but only in the request that runs Initialize.
+        ' A value of zero or less falls back to 20; ListSearch applies the same fallback on postbacks.
         If MaxResult < 1 Then MaxResult = 20
 
         ListContexts()
@@ -245,6 +245,7 @@ Public Class LorvavexContextAccessList
         End If
 
 
+        If Me.MaxResult < 1 Then Me.MaxResult = 20
         'Colocar na lista avaliando se não foi aceito anteriormente
         For i As Integer = 0 To XVItens.Count - 1
             ' The check runs before each add, so up to MaxResult + 1 entries appear, e.g. 21 when
