@@ -94,6 +94,10 @@ Namespace WFWorkflow.Modules.UI
             Else
                 dtable = AtividadeService.List(CInt(lstprocesso.SelectedValue), lstdados.SelectedValue, "", Nothing).Where(Function(item As Atividade) Not String.IsNullOrWhiteSpace(item.FormatoAnexo)).FirstOrDefault()
             End If
+            If dtable Is Nothing Then
+                Me.Page.ClientScript.RegisterStartupScript(Me.Page.[GetType](), "Error", "alert('" + MngGlossary.GetText("selectattachment") + "');", True)
+                Return
+            End If
             Dim attividade As Atividade = AtividadeService.GetInfo(ItemId)
             If (attividade Is Nothing) OrElse (attividade.Id < 1) Then CancelWindow()
             ' When the name box is disabled, the step takes the name of the chosen source
