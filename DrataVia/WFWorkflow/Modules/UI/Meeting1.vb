@@ -408,8 +408,8 @@ Namespace WFWorkflow.Modules.UI
 
                 ' With a "1" flag the value is kept as text. It is checked only in MontaeEnvia,
                 ' after dynamic fields are replaced.
-                If values(0)(0).Equals("1"c) Then sext = Me.txtInicialDate.Text
-                If values(1)(0).Equals("1"c) Then fntxt = Me.txtFinalDate.Text
+                If values(0)(0).Equals("1"c) Then sext = Me.txtConInicDate.Text
+                If values(1)(0).Equals("1"c) Then fntxt = Me.txtCoFinDate.Text
 
                 ' A location is required whatever the flags say.
                 If String.IsNullOrWhiteSpace(Me.txtLocations.Text) Then
@@ -506,15 +506,15 @@ Namespace WFWorkflow.Modules.UI
                 ' Both dates must resolve, both must lie in the future, and the start must not be
                 ' after the end. Each rule throws, so nothing is sent and the catch below logs the
                 ' reason.
-                If dataStart.Equals(Date.MinValue) OrElse dataEnd.Equals(Date.MinValue) Then Throw New Exception(String.Format(strLog & " Email deve ter data inicial/final válidas", itemParams.AtividadeId, itemParams.ItemProcesso.Id))
-                If Date.Compare(dataStart, Date.Now) < 0 OrElse Date.Compare(dataEnd, Date.Now) < 0 Then Throw New Exception(String.Format(strLog & " Email deve ter data inicial/final superiores à data atual", itemParams.AtividadeId, itemParams.ItemProcesso.Id))
-                If Date.Compare(dataStart, dataEnd) > 0 Then Throw New Exception(String.Format(strLog & " Email deve ter data inicial inferior à data final", itemParams.AtividadeId, itemParams.ItemProcesso.Id))
+                If dataStart.Equals(Date.MinValue) OrElse dataEnd.Equals(Date.MinValue) Then Throw New Exception(String.Format(strLog & " Email deve ter data inicial/final válidas", email.AtividadeId, itemProcessoId))
+                If Date.Compare(dataStart, Date.Now) < 0 OrElse Date.Compare(dataEnd, Date.Now) < 0 Then Throw New Exception(String.Format(strLog & " Email deve ter data inicial/final superiores à data atual", email.AtividadeId, itemProcessoId))
+                If Date.Compare(dataStart, dataEnd) > 0 Then Throw New Exception(String.Format(strLog & " Email deve ter data inicial inferior à data final", email.AtividadeId, itemProcessoId))
                 ' Both dates are written out again in UTC iCalendar form, whichever way they were
                 ' parsed.
                 dtstt = dataStart.ToUniversalTime.ToString("yyyyMMddTHHmmssZ")
                 dtnd = dataEnd.ToUniversalTime.ToString("yyyyMMddTHHmmssZ")
 
-                EnviaInvite(email.Sender, destin, destCopy, msgTitulo, mItem, dtstt, dtnd, dtloc)
+                EnviaInvite(email.Sender, destin, destCopy, dest_Oculta, msgTitulo, mItem, dtstt, dtnd, dtloc)
                 'ENVIAR O EMAIL
                 Dim hstAll AS String = String.Format(DrataVia.WFWorkflow.Modules.Domain.MngGlossary.GetText("emailsent"), msgTitulo, GetAllRecipients(destin, destCopy))
                 ' History is recorded through the item parameters when present, otherwise through
@@ -528,23 +528,24 @@ Namespace WFWorkflow.Modules.UI
             Catch exp As Exception
                 Dim sbLog As New System.Text.StringBuilder
                 sbLog.AppendLine("Error sending meeting invite")
-                sbLog.AppendFormat("ItemProcessID : {0}", itemParams.ItemProcesso.Id)
-                sbLog.AppendFormat("  /  ActivityId : {0}", itemParams.AtividadeId)
+                sbLog.AppendFormat("ItemProcessID : {0}", itemProcessoId)
+                sbLog.AppendFormat("  /  ActivityId : {0}", email.AtividadeId)
                 sbLog.AppendLine()
                 sbLog.AppendLine(exp.ToString)
                 Monitoring.Events.Raise(Monitoring.EventTypes.MissingData, "WFWorkflow.Meeting.Email.Send", sbLog.ToString, Monitoring.EventCodes.WFWorkflow_Errors, Nothing)
-                Return True
+                Return False
             End Try
         End Function
 
-        Private Sub EnviaInvite(emailSender As String, emailTo As String, emailCopy As String, emailTitle As String, emailText As String, startTime As String, endTime As String, location As String)
-            Dim inviteMsg As New System.Net.Mail.MailMessage
+        Private Sub EnviaInvite(emailSender As String, emailTo As String, emailCopy As String, emailHiddenCopy As String, emailTitle As String, emailText As String, startTime As String, endTime As String, location As String)
+            Using inviteMsg As New System.Net.Mail.MailMessage
             If Not String.IsNullOrWhiteSpace(emailSender) Then
                 inviteMsg.From = New System.Net.Mail.MailAddress(emailSender)
             End If
 
             AddMsgDest(inviteMsg.To, emailTo)
             AddMsgDest(inviteMsg.CC, emailCopy)
+            If Not String.IsNullOrWhiteSpace(emailHiddenCopy) Then AddMsgDest(inviteMsg.Bcc, emailHiddenCopy)
 
             ' Only the To list must hold a recipient; CC may be empty. MailAddress throws for a
             ' malformed entry, which also aborts the send.
@@ -581,9 +582,11 @@ Namespace WFWorkflow.Modules.UI
             str.AppendLine(String.Format("DESCRIPTION:{0}", ""))
             str.AppendLine(String.Format("X-ALT-DESC;FMTTYPE=text/html:{0}", ""))
             str.AppendLine(String.Format("SUMMARY:{0}", inviteMsg.Subject))
-            str.AppendLine(String.Format("ORGANIZER:MAILTO:{0}", inviteMsg.From.Address))
+            If inviteMsg.From IsNot Nothing Then str.AppendLine(String.Format("ORGANIZER:MAILTO:{0}", inviteMsg.From.Address))
 
-            str.AppendLine(String.Format("ATTENDEE;CN=\""{0}"";RSVP=TRUE:mailto:{0}", GetAllRecipients(emailTo, emailCopy)))
+            For Each attendee As String In GetAllRecipients(emailTo, emailCopy).Split(";"c)
+                str.AppendLine(String.Format("ATTENDEE;CN=""{0}"";RSVP=TRUE:mailto:{0}", attendee))
+            Next
 
             str.AppendLine("STATUS:CONFIRMED")
             str.AppendLine("BEGIN:VALARM")
@@ -615,6 +618,7 @@ Namespace WFWorkflow.Modules.UI
             If Not DrataVia.Library.Email.SendEmail(inviteMsg) Then
                 Throw New Exception("E-mail not sent. SMTP Error, check the application log.")
             End If
+            End Using
         End Sub
 
         ''' <summary>
@@ -713,10 +717,10 @@ Namespace WFWorkflow.Modules.UI
                         Dim itParams As New Execucao.ItemParametro(Services.ItemProcesso.GetInfo(itemProcessoId), Services.ItemProcesso.EtapaItem.GetInfo(etapaItemId, Nothing), Nothing, Nothing)
                         nItem.Destinatarios = Services.Tools.GetDestinatariosEmail(itParams, nItem.Destinatarios, True)
                         If Not String.IsNullOrWhiteSpace(nItem.DestinatariosCopia) Then
-                            nItem.DestinatariosCopia = Services.Tools.GetDestinatariosEmail(itemParams, nItem.DestinatariosCopia, False)
+                            nItem.DestinatariosCopia = Services.Tools.GetDestinatariosEmail(itParams, nItem.DestinatariosCopia, False)
                         End If
                         If Not String.IsNullOrWhiteSpace(nItem.DestinatariosCopiaOculta) Then
-                            nItem.DestinatariosCopiaOculta = Services.Tools.GetDestinatariosEmail(itemParams, nItem.DestinatariosCopiaOculta, False)
+                            nItem.DestinatariosCopiaOculta = Services.Tools.GetDestinatariosEmail(itParams, nItem.DestinatariosCopiaOculta, False)
                         End If
                         ' efetua o envio
                         Return MontaeEnvia(nItem, userId, itemProcessoId, etapaItemId, etapaItem.EtapaId, Nothing)
