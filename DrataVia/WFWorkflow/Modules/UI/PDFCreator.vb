@@ -101,11 +101,12 @@ Public Class PDFCreator
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' Setup and loading run only on the first request. Postbacks rely on ViewState.
         If Page.IsPostBack = False Then
-            TrataRegionalization()
             If CurrentActivity Is Nothing OrElse CurrentActivity.Id = 0 Then
                 CancelWindow()
+                Exit Sub
             End If
 
+            TrataRegionalization()
             RecuperaItem()
         End If
 
