@@ -206,7 +206,7 @@ Public Class Procedure
 
     Private Sub repParams_ItemCommand(source As Object, e As RepeaterCommandEventArgs) Handles repParams.ItemCommand
         If (e.CommandName = "DELPARAM") Then
-            Dim myIdentifier As String = e.CommandArgument.ToString.Split("þ")(0)
+            Dim myIdentifier As String = CType(e.Item.FindControl("hidIdentifier"), HiddenField).Value.Split("þ")(0)
             ' Removing a row ends the loop at once, because changing Rows while enumerating it
             ' throws. Matching here is exact and case-sensitive, unlike GetDataRow.
             For Each dRow As DataRow In Me.DynamicParameters.Rows
@@ -283,17 +283,24 @@ Public Class Procedure
 
             Me.btnAddParam.Visible = False
 
-            ' The value columns are added only when at least one parameter row came back.
+            ' The value columns are added here only when at least one parameter row came back.
+            ' Manual mode adds them below when they are missing.
             If (listControls.Rows.Count > 0) Then
                 listControls.Columns.Add(New DataColumn("Parameter_value", GetType(String)))
                 listControls.Columns.Add(New DataColumn("Parameter_testvalue", GetType(String)))
             End If
 
             ' Manual mode starts when the setting forces it, or when the only row returned is
-            ' named "UNDEFINED". That first row is removed and the remaining table becomes the
-            ' editable list. In this branch the repeater is not bound here.
+            ' named "UNDEFINED". A first row named "UNDEFINED" is removed and the remaining table
+            ' becomes the editable list. In this branch the repeater is not bound here.
             If (Settings.GetSetting(Of Boolean)("Lorvavex.ForceManualProcParams", False) OrElse (listControls.Rows.Count = 1 AndAlso CStr(listControls.Rows(0)("Parameter_name")) = "UNDEFINED")) Then
-                listControls.Rows.RemoveAt(0)
+                If (listControls.Rows.Count > 0 AndAlso CStr(listControls.Rows(0)("Parameter_name")) = "UNDEFINED") Then
+                    listControls.Rows.RemoveAt(0)
+                End If
+                If (Not listControls.Columns.Contains("Parameter_value")) Then
+                    listControls.Columns.Add(New DataColumn("Parameter_value", GetType(String)))
+                    listControls.Columns.Add(New DataColumn("Parameter_testvalue", GetType(String)))
+                End If
                 Me.DynamicParameters = listControls
                 Me.btnAddParam.Visible = True
             Else
@@ -324,10 +331,12 @@ Public Class Procedure
 
             Dim myDtRow As DataRow = Me.GetDataRow(myHid.Value.Split("þ")(0), Me.DynamicParameters)
             If (myDtRow IsNot Nothing) Then
-                myDtRow("Parameter_name") = myParamName.Text
-                ' The hidden identifier is rebuilt with the new name so the next lookup by name
-                ' finds the renamed row.
-                myHid.Value = String.Format("{0}{1}{2}{1}", myParamName.Text, "þ", myHid.Value.Split("þ")(1))
+                If (Not String.IsNullOrWhiteSpace(myParamName.Text)) Then
+                    myDtRow("Parameter_name") = myParamName.Text
+                    ' The hidden identifier is rebuilt with the new name so the next lookup by name
+                    ' finds the renamed row.
+                    myHid.Value = String.Format("{0}{1}{2}{1}", myParamName.Text, "þ", myHid.Value.Split("þ")(1))
+                End If
                 myDtRow("Parameter_value") = myLorvavexCxt.GetSelectedValue
                 myDtRow("Parameter_testvalue") = myTextStVar.Text
             End If
@@ -487,11 +496,12 @@ Public Class Procedure
             myAtividade.Nome = Me.txtnome.Text
 
             If (chkaddXML.Checked) Then
-                Me.AttAlias = String.Format("PROCEXEC_{0}", Me.AtividadeId)
-                ' AttAlias is reset to the default before the replace. Only the root tags written
-                ' exactly as the default alias are renamed, and the sourcepath values inside keep
-                ' the alias used at test time.
-                myAtividade.FormatoAnexo = Me.FileFormat.Replace(String.Format("<{0}>", Me.AttAlias), String.Format("<{0}>", Me.txtAttachmentAlias.Text)).Replace(String.Format("</{0}>", Me.AttAlias), String.Format("</{0}>", Me.txtAttachmentAlias.Text))
+                If (String.IsNullOrWhiteSpace(Me.AttAlias)) Then
+                    Me.AttAlias = String.Format("PROCEXEC_{0}", Me.AtividadeId)
+                End If
+                ' AttAlias holds the alias used at test time. The root tags and sourcepath values
+                ' written with it are renamed to the current alias.
+                myAtividade.FormatoAnexo = Me.FileFormat.Replace(String.Format("<{0}>", Me.AttAlias), String.Format("<{0}>", Me.txtAttachmentAlias.Text)).Replace(String.Format("</{0}>", Me.AttAlias), String.Format("</{0}>", Me.txtAttachmentAlias.Text)).Replace(String.Format("sourcepath=""{0}/", Me.AttAlias), String.Format("sourcepath=""{0}/", Me.txtAttachmentAlias.Text))
                 myAtividade.AliasAnexo = Me.txtAttachmentAlias.Text
             Else
                 myAtividade.FormatoAnexo = String.Empty
@@ -525,7 +535,7 @@ Public Class Procedure
             If (Not (myHid.Value.StartsWith("#DYNPARAM#"))) Then
                 ' In fixed mode the name box is never filled, so this branch applies only to named
                 ' manual rows. It rebuilds the value as name þ type þ without any trailing text.
-                If (Not (String.IsNullOrWhiteSpace(myParamName.Text)) AndAlso (myHid.Value.StartsWith($"{myParamName.Text.Trim}{"þ"}"))) Then
+                If (Not (String.IsNullOrWhiteSpace(myParamName.Text)) AndAlso Not (myHid.Value.StartsWith($"{myParamName.Text.Trim}{"þ"}"))) Then
                     myHid.Value = $"{myParamName.Text.Trim}{"þ"}{myHid.Value.Split("þ")(1)}{"þ"}"
                 End If
                 ' ParamName stores the whole identifier, which LoadConfiguration splits back into
