@@ -232,7 +232,7 @@ Namespace WFWorkflow.Modules.UI
                         .Modulo = Domain.MngGlossary.GetText("procedure")
                         ' A non-zero sub-process id is added to the attachment name, so the name
                         ' reads [atividadeId/subProcessId] instead of [atividadeId].
-                        If itemParams.SubProcessId <> 0 Then
+                        If itemParams IsNot Nothing AndAlso itemParams.SubProcessId <> 0 Then
                             .Nome = $"PROCEDURE {execInfo.NomeProcedure} [{atividadeId}/{itemParams.SubProcessId}]"
                         Else
                             .Nome = $"PROCEDURE {execInfo.NomeProcedure} [{atividadeId}]"
@@ -242,7 +242,7 @@ Namespace WFWorkflow.Modules.UI
                         .TipoAnexo = Constantes.TipoAnexo.XML
                         .UserId = userId
                         .SubProcessId = GetSubProcessId(itemParams)
-                        .EtapaId = itemParams.StepId
+                        If itemParams IsNot Nothing Then .EtapaId = itemParams.StepId
                     End With
 
                     If Services.ItemWorkflow.Anexo.Create(anexoInserir) < 1 Then Throw New Exception("Item attachment could not be created!")
