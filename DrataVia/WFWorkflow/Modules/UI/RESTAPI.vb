@@ -19,7 +19,7 @@ Public Class RestApi
     End Function
 
     Public Function RecuperaConfig(ByVal atividadeId As Integer) As String Implements IWFLModule.RecuperaConfig
-        Dim ser = JsonConvert.SerializeObject(ServiceModules.Tools.GetSOAPConfig(Configuration.Atividade.GetInfo(atividadeId)))
+        Dim ser = JsonConvert.SerializeObject(ServiceModules.Tools.GetRESTConfig(atividadeId))
         ' The export format is "REST|" followed by Base64 of the UTF-8 JSON. GravaConfig decodes
         ' exactly this format.
         Return "REST|" + Convert.ToBase64String(Encoding.UTF8.GetBytes(ser))
