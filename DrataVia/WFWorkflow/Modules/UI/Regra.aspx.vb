@@ -465,6 +465,7 @@ Partial Public Class Regra
         Try
 
             Dim Output As AtividadeSaida = AtividadeConfig.GetSaida(ruleId)
+            If value.ToLower = "else" OrElse value.ToLower = "[else]" Then value = String.Format("|{0}|", value.Replace("[", "").Replace("]", ""))
             Output.Titulo = title
             Output.Valor = value
             AtividadeConfig.UpdateSaida(Output)
