@@ -83,6 +83,7 @@ Partial Public Class RegraCondicao
 
     Private Sub ddlPart1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddlPart1.SelectedIndexChanged
         UpdatePart1Dependency()
+        UpdateOperatorDependency()
     End Sub
 
     Private Sub ddlOperator_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddlOperator.SelectedIndexChanged
