@@ -241,6 +241,9 @@ Partial Public Class RestApiConfig
                 ' This runs after the sign-in type is set, so the panels and validators match the
                 ' loaded type.
                 CheckAuthentication()
+                If retCfg.RESTCfg.AuthenticationType = ServiceAuthenticationType.CERT AndAlso Not String.IsNullOrWhiteSpace(retCfg.RESTCfg.Certificate) Then
+                    ddlCertificates.SelectedValue = retCfg.RESTCfg.Certificate
+                End If
                 chkResult.Checked = retCfg.RESTCfg.UseMock
                 txtResult.Text = retCfg.RESTCfg.MockReturn
                 phMockDef.Visible = chkResult.Checked
@@ -255,13 +258,13 @@ Partial Public Class RestApiConfig
     Private Sub CheckAuthentication()
         ' The value "1" means basic sign-in. The user and password validators are active only
         ' then, so other sign-in types can be saved with both boxes empty.
-        Dim selected As Boolean = (rdlTipoAutenticacao.SelectedItem.Value = "1")
+        Dim selected As Boolean = (rdlTipoAutenticacao.SelectedValue = "1")
         rfvUsuario.Enabled = selected
         rfvSenha.Enabled = selected
         pnlAuthentication.Visible = selected
         ' The value "4" is the certificate item added in Regionalization. The certificate list is
         ' bound only while that item is selected.
-        If rdlTipoAutenticacao.SelectedItem.Value = "4" Then
+        If rdlTipoAutenticacao.SelectedValue = "4" Then
             pnlCertificate.Visible = True
             LoadCertificates()
         Else
