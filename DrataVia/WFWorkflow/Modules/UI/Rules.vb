@@ -150,7 +150,7 @@ Public Module Rules
     End Function
 
     Public Sub GetCompareText(compareInfo As String, ByRef returnPart1 As String, ByRef returnPart2 As String)
-        Dim compare As String = compareInfo.ToUpper
+        Dim compare As String = If(compareInfo, String.Empty).ToUpper
         Dim part2Text As String
 
         ' An unknown operator leaves both outputs unchanged. Marker cases set only returnPart1,
