@@ -57,6 +57,7 @@ Public Class Texto
 
         If objAtividade Is Nothing OrElse objAtividade.Id < 1 Then
             Me.CancelWindow()
+            Return
         End If
 
         'Retrocompatibilidade
@@ -100,6 +101,7 @@ Public Class Texto
 
         If objAtividade Is Nothing OrElse objAtividade.Id < 1 Then
             Me.CancelWindow()
+            Return
         End If
 
         'Grava tipo de mensagem
