@@ -286,7 +286,7 @@ Namespace WFWorkflow.Modules.UI
                 .SenderStep = String.Empty
                 .Recipient = String.Empty
                 .CarbonCopy = String.Empty
-                .Subject = String.Empty
+                .Subject = mensagem.Titulo
             End With
 
             DrataVia.WFWorkflow.Services.Listagens.Mensagens.Save(mngMensagem)
