@@ -37,7 +37,7 @@ Public Module Tools
     Public Function GetRadUploadFileMaxSize() As Integer
         If _radUploadFileMaxSize = Nothing Then
 
-            _radUploadFileMaxSize = 4096000
+            Dim fileMaxSize As Integer = 4096000
 
             Dim valueChanged as Boolean = False
             Dim maxSize As Long
@@ -60,11 +60,11 @@ Public Module Tools
                                     If requestLimitsNode IsNot Nothing Then
                                         Dim maxAllwedContentLengthAttribute = requestLimitsNode.Attribute("maxAllowedContentLength")
                                         If maxAllwedContentLengthAttribute IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(maxAllwedContentLengthAttribute.Value) Then
-                                            If Integer.TryParse(maxAllwedContentLengthAttribute.Value, _radUploadFileMaxSize) Then
+                                            If Integer.TryParse(maxAllwedContentLengthAttribute.Value, fileMaxSize) Then
                                                 valueChanged = True
                                             ElseIf Long.TryParse(maxAllwedContentLengthAttribute.Value, maxSize) Then
                                                 '' It gets the max value for integer
-                                                _radUploadFileMaxSize = 2147483647
+                                                fileMaxSize = 2147483647
                                             End If
                                         End If
 
@@ -82,12 +82,14 @@ Public Module Tools
                 Dim srHttpRuntime As Object = System.Configuration.ConfigurationManager.GetSection("system.web/httpRuntime")
                 If srHttpRuntime IsNot Nothing Then
                     Dim srHttpRuntimeSection As System.Web.Configuration.HttpRuntimeSection = CType(srHttpRuntime, System.Web.Configuration.HttpRuntimeSection)
-                    maxSize = srHttpRuntimeSection.MaxRequestLength * 1000  ''KB to bytes
-                    If Not Integer.TryParse(maxSize.ToString(), _radUploadFileMaxSize) Then
-                        _radUploadFileMaxSize = 2147483647
+                    maxSize = srHttpRuntimeSection.MaxRequestLength * 1024  ''KB to bytes
+                    If Not Integer.TryParse(maxSize.ToString(), fileMaxSize) Then
+                        fileMaxSize = 2147483647
                     End If
                 End If
             End If
+
+            _radUploadFileMaxSize = fileMaxSize
 
         End If
 
