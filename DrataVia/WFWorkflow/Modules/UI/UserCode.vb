@@ -146,6 +146,7 @@ Public Class UserCode : Inherits LorvavexComponentFactory
 
             Dim ae = New ApplicationException("User code module execution error for: " & configJson, ex)
             Monitoring.Events.Raise(EventTypes.Exception, "[IWFLDueExec] UserCode.ExecMethod(ExecParams)", ex.ToString, EventCodes.ExecutionComponentNotFound, Nothing)
+            Throw ae
 
         End Try
 
