@@ -100,7 +100,7 @@ Public Class UserCodeConfig
                 Me.codeParameters.ParseGeneratedParams(hParts.Groups("params")?.Value?.Trim.Split(","c))
                 Me.funcHeaderStart.Text = MarkComments(hParts.Groups("start").Value.Trim())
                 Me.funcHeaderEnd.Text = MarkComments(hParts.Groups("end").Value.Trim())
-                Me.funcFooter.InnerText = MarkComments(parts.Groups("f").Value.TrimEnd())
+                Me.funcFooter.InnerHtml = MarkComments(parts.Groups("f").Value.TrimEnd())
                 Me.funcHeader.Visible = True
                 Me.funcFooter.Visible = True
                 ' Test passes True so the code is not compiled and then tested on the same click.
