@@ -636,7 +636,7 @@ Public Module DBContext
             WriteLog(String.Format("DataMapper BulkUpdate Start [{0}]", PersistentObjectType.FullName))
 
             If (ObjectList Is Nothing OrElse Not ObjectList.Any) Then Exit Sub
-            If (_HasRemoting) Then
+            If (NHProxy IsNot Nothing AndAlso _HasRemoting) Then
                 Try
                     NHProxy.BulkUpdate(ObjectList)
                 Catch
@@ -662,7 +662,7 @@ Public Module DBContext
             WriteLog(String.Format("DataMapper BulkDelete Start [{0}]", PersistentObjectType.FullName))
 
             If (ObjectList Is Nothing OrElse Not ObjectList.Any) Then Exit Sub
-            If (_HasRemoting) Then
+            If (NHProxy IsNot Nothing AndAlso _HasRemoting) Then
                 Try
                     NHProxy.BulkDelete(ObjectList)
                 Catch
