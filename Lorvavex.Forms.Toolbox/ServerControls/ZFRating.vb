@@ -62,7 +62,7 @@ Namespace ServerControls
                 Me.SetControlValue(value, Me.ControlConfig.SelectBy, "text")
             End Set
             Get
-                Return Me.SelectedValue
+                Return If(Me.SelectedItem Is Nothing, String.Empty, Me.SelectedItem.Text)
             End Get
         End Property
 
