@@ -35,13 +35,13 @@ Public Module Tools
             ' key, so a second message in the same request is dropped.
             ScriptManager.RegisterStartupScript(myPanel,
                                                 myPanel.GetType, "SelbeRaMessage",
-                                                "alert('" & strMessage & "');",
+                                                "alert('" & System.Web.HttpUtility.JavaScriptStringEncode(strMessage) & "');",
                                                 True)
         Else
             currentPage.ClientScript.RegisterStartupScript(
                                                 currentPage.GetType,
                                                 "SelbeRaMessage",
-                                                "alert('" & strMessage & "');", True)
+                                                "alert('" & System.Web.HttpUtility.JavaScriptStringEncode(strMessage) & "');", True)
         End If
     End Sub
 
