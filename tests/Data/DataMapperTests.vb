@@ -74,6 +74,21 @@ Namespace Data
         End Sub
 
         <Fact>
+        Public Sub BulkUpdatedAndDeletedLocationIsNotReadFromTheCache()
+            Dim name As String = NewName("blk")
+            Dim location As New Location With {.Name = name, .TimeZone = 1}
+            DBContext.AddItem(location)
+            ' Read once, so the cache holds it.
+            Assert.Equal(1, DBContext.GetItem(Of Location)(location.Id).TimeZone)
+
+            DBContext.BulkUpdate({New Location(location.Id, name) With {.TimeZone = 4}})
+            Assert.Equal(4, DBContext.GetItem(Of Location)(location.Id).TimeZone)
+
+            DBContext.BulkDelete({DBContext.GetItem(Of Location)(location.Id, Cache:=CacheType.NoCache)})
+            Assert.Null(DBContext.GetItem(Of Location)(location.Id))
+        End Sub
+
+        <Fact>
         Public Sub UserKeepsItsMembershipColumnsInTheJoinedTable()
             Dim login As String = NewName("dmu")
             Dim user As New User With {.Login = login, .FullName = "Data Mapper", .Password = "pwd-" & login, .IsApproved = True}
