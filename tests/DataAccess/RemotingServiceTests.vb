@@ -70,6 +70,17 @@ Namespace DataAccess
             Dim remote As Boolean = Runtime.Remoting.RemotingServices.IsTransparentProxy(New DataAccessProxy())
             Return New Object() {add.Parameters("DAC_N_ID").Value, table.Rows.Count, table.Rows(0)("DAC_N_ID"), remote}
         End Function
+
+        ''' <summary>Adds a user, then a second one with the same login, through the data mapper (DBContext).</summary>
+        Public Function RefusedTwin(ByVal login As String) As String()
+            DrataVia.DataMapper.DBContext.AddItem(New DrataVia.Objects.User With {.Login = login, .FullName = "Remoting", .Password = "pwd-" & login, .IsApproved = True})
+            Try
+                DrataVia.DataMapper.DBContext.AddItem(New DrataVia.Objects.User With {.Login = login, .FullName = "Twin"})
+            Catch refused As DrataVia.DataMapper.UniqueException
+                Return New String() {refused.PropertyName, refused.Message}
+            End Try
+            Return Nothing
+        End Function
     End Class
 
     Public Class RemotingServiceTests
@@ -90,6 +101,26 @@ Namespace DataAccess
                 Assert.True(CBool(result(3)))
             Finally
                 AppDomain.Unload(domain)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub DataMapperRefusalKeepsItsPropertyAndMessageThroughTheService()
+            Dim setup As New AppDomainSetup With {
+                .ApplicationBase = AppDomain.CurrentDomain.BaseDirectory,
+                .ConfigurationFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RemotingClient.config")}
+            Dim domain As AppDomain = AppDomain.CreateDomain("RemotingClient", Nothing, setup)
+            Dim login As String = "rmu" & Guid.NewGuid().ToString("N").Substring(0, 10)
+            Try
+                Dim client As RemotingClient = CType(domain.CreateInstanceAndUnwrap(GetType(RemotingClient).Assembly.FullName, GetType(RemotingClient).FullName), RemotingClient)
+                Dim refused As String() = client.RefusedTwin(login)
+                Assert.NotNull(refused)
+                Assert.Equal("Login", refused(0))
+                Assert.Contains("already in use for property [Login]", refused(1))
+            Finally
+                AppDomain.Unload(domain)
+                Dim user As DrataVia.Objects.User = DrataVia.DataMapper.DBContext.FindItem(Of DrataVia.Objects.User)("Login", login, Cache:=DrataVia.Library.CacheManagement.CacheType.NoCache)
+                If user IsNot Nothing Then DrataVia.DataMapper.DBContext.DeleteItem(user)
             End Try
         End Sub
     End Class
