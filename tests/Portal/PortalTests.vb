@@ -142,6 +142,30 @@ Namespace Portal
             End Try
         End Sub
 
+        <Fact>
+        Public Sub RollingBackASecondPublishRestoresTheContentItBackedUp()
+            ' A rolled back publish leaves its backup behind; the next publish backs up anew.
+            Dim pageId As Integer = 900000 + New Random().Next(99999)
+            NewRequest("http://localhost/site/Home/home.ashx")
+            Dim item As New ValueObjects.PublishedContent With {.ContentId = pageId, .PageId = pageId, .Content = "first", .ContentArea = "main"}
+            Management.Content.Published.Create(item)
+            Try
+                Publish.StartPublish(pageId)
+                Publish.RollbackPublish(pageId)
+                item = Management.Content.Published.List(pageId, False)(0)
+                item.Content = "second"
+                Management.Content.Published.Update(item)
+                Publish.StartPublish(pageId)
+                Publish.RollbackPublish(pageId)
+                Dim restored As List(Of ValueObjects.PublishedContent) = Management.Content.Published.List(pageId, False)
+                Assert.Equal(1, restored.Count)
+                Assert.Equal("second", restored(0).Content)
+            Finally
+                Management.Content.Published.MarkDeleteAll(pageId)
+                Management.Content.Published.DeleteAllMarked(pageId)
+            End Try
+        End Sub
+
     End Class
 
 End Namespace
