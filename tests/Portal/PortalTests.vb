@@ -166,6 +166,21 @@ Namespace Portal
             End Try
         End Sub
 
+        <Fact>
+        Public Sub DeletedPageNoLongerResolvesFromItsAddress()
+            NewRequest("http://localhost/site/Home/home.ashx")
+            Dim page As New ValueObjects.PortalPage With {.Alias = "gone" & Guid.NewGuid().ToString("N").Substring(0, 10), .Title = "gone", .Area = Management.Area.GetInfo(1), .Readers = "", .Editors = "", .Keywords = "", .MetaTags = "", .Published = True}
+            Management.PortalPage.Create(page)
+            NewRequest("http://localhost/site/Home/" & page.Alias & ".ashx")
+            RunPageRequestStep("SetCurrentPage")
+            Assert.Equal(page.Id, Management.Settings.Request.CurrentPage.Id)
+
+            Assert.True(Management.PortalPage.Delete(page.Id))
+            NewRequest("http://localhost/site/Home/" & page.Alias & ".ashx")
+            RunPageRequestStep("SetCurrentPage")
+            Assert.Equal(ValueObjects.RequestSettings.RequestAction.PageNotFound, Management.Settings.Request.Action)
+        End Sub
+
     End Class
 
 End Namespace
