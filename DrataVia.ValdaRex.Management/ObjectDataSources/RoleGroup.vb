@@ -23,7 +23,7 @@ Namespace ObjectDataSources
             ' "Name DESC" sorts Name descending; a blank column sorts by Name, and Name is added
             ' as a second key so equal rows keep a fixed order between pages.
             If Column.LastIndexOf(".") <> -1 Then
-                Column = Column.Substring(Column.LastIndexOf("."))
+                Column = Column.Substring(Column.LastIndexOf(".") + 1)
             End If
             If Column.LastIndexOf(" ") <> -1 Then
                 Dim parts() As String = Column.Split(" "c)
