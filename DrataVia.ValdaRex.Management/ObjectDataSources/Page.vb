@@ -23,7 +23,7 @@ Namespace ObjectDataSources
             ' any second word other than exact "DESC" sorts ascending. A Nothing Column throws
             ' here.
             If Column.LastIndexOf(".") <> -1 Then
-                Column = Column.Substring(Column.LastIndexOf("."))
+                Column = Column.Substring(Column.LastIndexOf(".") + 1)
             End If
             If Column.LastIndexOf(" ") <> -1 Then
                 Dim parts() As String = Column.Split(" "c)
