@@ -24,7 +24,7 @@ Namespace ObjectDataSources
             ' "Name DESC" sorts Name descending; a blank column falls back to Name, which is also
             ' added as a second key so equal rows keep a fixed order between pages.
             If Column.LastIndexOf(".") <> -1 Then
-                Column = Column.Substring(Column.LastIndexOf("."))
+                Column = Column.Substring(Column.LastIndexOf(".") + 1)
             End If
             If Column.LastIndexOf(" ") <> -1 Then
                 Dim parts() As String = Column.Split(" "c)
