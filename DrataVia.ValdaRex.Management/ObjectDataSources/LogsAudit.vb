@@ -17,7 +17,7 @@ Public Class LogsAudit
         Dim DateFrom As DateTime
         Dim DateTo As DateTime
 
-        If Column.LastIndexOf(".") <> -1 Then Column = Column.Substring(Column.LastIndexOf("."))
+        If Column.LastIndexOf(".") <> -1 Then Column = Column.Substring(Column.LastIndexOf(".") + 1)
 
         If Column.LastIndexOf(" ") <> -1 Then
 
