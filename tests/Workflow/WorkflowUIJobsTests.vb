@@ -372,6 +372,25 @@ Namespace Workflow
         End Function
 
         <Fact>
+        Public Sub AnActivitysAttachmentWithoutAliasIsTheOneFoundByTheActivity()
+            Dim run = ActivityOnItem("9B13B80D-2A64-4266-B023-9A9C48E88C54", "Parecer")
+            Dim item As WFO.ItemProcesso = run.ItemInfo.ItemProcesso
+            Dim attach = Function(aliasName As String, added As Date)
+                             Dim a As New WFO.AnexoItem With {.AliasAtiv = aliasName, .Ativo = True, .Content = "", .Descricao = "Parecer", .Inclusao = added,
+                                 .Item = item.Item, .SubProcessId = 0, .Modulo = "", .Nome = "parecer", .NomeArquivo = "parecer.txt", .ProcessoId = item.ProcessoId,
+                                 .TipoAnexo = Constantes.TipoAnexo.Arquivo, .UserId = run.UserId, .EtapaId = run.ItemInfo.Etapa.Id, .AtividadeId = run.ItemInfo.AtividadeId}
+                             Assert.True(Services.ItemWorkflow.Anexo.Create(a) > 0)
+                             Return a.Id
+                         End Function
+            ' the activity's own attachment, and an earlier one of the same activity kept under an alias
+            Dim own As Integer = attach("", Now)
+            Call attach("nota", Now.AddMinutes(-5))
+
+            Dim found = Services.ItemWorkflow.Anexo.GetInfo(item.Id, run.ItemInfo.AtividadeId.ToString(), False)
+            Assert.Equal(own, found.Id)
+        End Sub
+
+        <Fact>
         Public Sub ProcedureStepAttachesWhatTheDatabaseProcedureReturns()
             Dim run = ActivityOnItem("9B13B80D-2A64-4266-B023-9A9C48E88C54", "Resumo")
             Dim parameters = DrataVia.WFWorkflow.Modules.Domain.Procedure.GetParameters({New DrataVia.WFWorkflow.Modules.Objects.ProcedureConfig With {
