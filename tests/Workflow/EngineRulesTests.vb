@@ -106,6 +106,18 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub AnalyticsStepsSearchedByANameNoStepHasListNone()
+            Dim role As DrataVia.Objects.Interfaces.IRole = Nothing
+            Dim workerId As Integer
+            Dim item As WFO.ItemProcesso = StartedOnARolesStep(role, workerId)
+            Dim me_ As Integer = DrataVia.AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id
+
+            Assert.Single(Services.Analytics.ListAnalytics.ListSteps(item.ProcessoId, "pedi", Nothing, Nothing, Nothing, Nothing, True, False, Nothing, True, me_))
+            Dim none = Services.Analytics.ListAnalytics.ListSteps(item.ProcessoId, "no such step", Nothing, Nothing, Nothing, Nothing, True, False, Nothing, True, me_)
+            Assert.True(none Is Nothing OrElse Not none.Any())
+        End Sub
+
+        <Fact>
         Public Sub AnalyticsOpenedFromAProcessLinkOpensTheProcessesList()
             ' WFAnalytics.LoadItemConfig: the link's LISTTYPE (a process link: Processes) picks the start list, which
             ' WFAnalytics.GetFilterParams turns into a list type
