@@ -447,7 +447,7 @@ Public Class DocumentationGen
         ' AssemblyInfo holds two parts split on "|": the assembly file name, loaded from the
         ' application's bin folder, and the full type name inside it. Both parts must be present,
         ' or indexing (1) throws.
-        Dim baseType As Type = System.Reflection.Assembly.LoadFrom(ValdaRex.Management.Settings.AppSettings.Paths.RootPhysical + "bin\" + moduloInfo.AssemblyInfo.Split("|")(0).Trim).GetType(moduloInfo.AssemblyInfo.Split("|")(1))
+        Dim baseType As Type = System.Reflection.Assembly.LoadFrom(ValdaRex.Management.Settings.AppSettings.Paths.RootPhysical + "bin\" + moduloInfo.AssemblyInfo.Split("|")(0).Trim).GetType(moduloInfo.AssemblyInfo.Split("|")(1).Trim)
 
         If baseType.GetInterface("IWFLDocumentation") Is Nothing = False Then
             'Module loaded as expected.
