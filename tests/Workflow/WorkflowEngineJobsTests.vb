@@ -234,6 +234,17 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub ADeletedProcessIsLeftOutOfItsAreasList()
+            Dim userId As Integer = SignInNewUser("wfj")
+            Dim proc As WFO.Processo = DesignProcess()
+            ' a process that has items is only flagged as deleted
+            StartItem(userId, proc)
+            Services.Processo.Delete(proc.Id)
+
+            Assert.DoesNotContain(Services.Processo.List(proc.AreaId, False).Cast(Of WFO.Processo)(), Function(p) p.Id = proc.Id)
+        End Sub
+
+        <Fact>
         Public Sub ProcessWithASubProcessStepAndAnEmailDeadlineRunsAndIsExportedToAWexPackage()
             Dim userId As Integer = SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
