@@ -245,6 +245,15 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub APriorityValueThatNoPriorityHasIsUnknownOnEveryLookup()
+            SignInNewUser("wfj")
+            Dim value As Integer = New Random().Next(500000, 999999)
+            ' as the item's details and the item information step look it up, the latter keeping the item's priority for an unknown value
+            Assert.Null(Services.Configuration.Prioridade.GetInfobyValue(value, 1))
+            Assert.Null(Services.Configuration.Prioridade.GetInfobyValue(value, 1))
+        End Sub
+
+        <Fact>
         Public Sub ProcessWithASubProcessStepAndAnEmailDeadlineRunsAndIsExportedToAWexPackage()
             Dim userId As Integer = SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
