@@ -102,10 +102,11 @@ Namespace Providers
             ' The connection is created and opened only on the first call; later calls return the
             ' same config.connManager in whatever state it is then.
             If config.connManager Is Nothing Then
-                config.connManager = New OleDbConnection(config.strConnectingString)
-                ' If Open throws, config.connManager is already assigned, and a later call returns
-                ' that unopened connection without opening it.
-                If config.connManager.State <> ConnectionState.Open Then config.connManager.Open()
+                Dim conn As New OleDbConnection(config.strConnectingString)
+                ' config.connManager is set only after Open succeeds, so if Open throws it stays
+                ' Nothing and a later call tries again.
+                If conn.State <> ConnectionState.Open Then conn.Open()
+                config.connManager = conn
                 If config.connManager Is Nothing Then Throw New Exception("Failed to get Connection object.")
             End If
             Return config.connManager
@@ -147,8 +148,6 @@ Namespace Providers
         ''' <param name="type">DATypes type</param>
         ''' <remarks></remarks>
         Shared Function ConvertDbTypeToOleDbType(ByVal type As DataAccess.Controls.DATypes) As OleDbType
-            ' The two conversions are not exact inverses: Text and NText go out as Binary, which
-            ' GetDAType reads back as DATypes.Binary.
             Select Case type
                 Case DataAccess.Controls.DATypes.Boolean
                     Return OleDbType.Boolean
@@ -199,9 +198,9 @@ Namespace Providers
                 Case DataAccess.Controls.DATypes.VarNumeric
                     Return OleDbType.VarNumeric
                 Case DataAccess.Controls.DATypes.Text
-                    Return OleDbType.Binary
+                    Return OleDbType.LongVarChar
                 Case DataAccess.Controls.DATypes.NText
-                    Return OleDbType.Binary
+                    Return OleDbType.LongVarWChar
                 Case DataAccess.Controls.DATypes.Timestamp
                     ' Timestamp and Cursor throw here instead of falling through to a default
                     ' type.
