@@ -83,7 +83,7 @@ Namespace Providers
                 If (command.Parameters.Item(Index).Value IsNot Nothing) Then
                     DParam.Value = command.Parameters.Item(Index).Value
                 Else
-                    DParam.Value = ""
+                    DParam.Value = DBNull.Value
                 End If
 
                 retCommand.Parameters.Add(DParam)
@@ -102,8 +102,9 @@ Namespace Providers
             ' connManager is returned without checking its state. config is a Structure passed
             ' ByRef, so the assignment reaches the caller's copy.
             If (config.connManager Is Nothing) Then
-                config.connManager = New SqlConnection(config.strConnectingString)
-                If (config.connManager.State <> ConnectionState.Open) Then config.connManager.Open()
+                Dim conn As New SqlConnection(config.strConnectingString)
+                If (conn.State <> ConnectionState.Open) Then conn.Open()
+                config.connManager = conn
                 If (config.connManager Is Nothing) Then
                     Throw New Exception("Failed to get Connection object.")
                 End If
