@@ -89,8 +89,9 @@ Namespace Providers
         ''' </summary>
         Public Overrides Function GetConnection(ByRef config As Controls.DAConfiguration) As System.Data.IDbConnection
             If (config.connManager Is Nothing) Then
-                config.connManager = New MySqlConnection(config.strConnectingString)
-                If (config.connManager.State <> ConnectionState.Open) Then config.connManager.Open()
+                Dim conn As New MySqlConnection(config.strConnectingString)
+                If (conn.State <> ConnectionState.Open) Then conn.Open()
+                config.connManager = conn
             End If
             Return config.connManager
         End Function
