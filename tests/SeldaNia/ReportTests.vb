@@ -35,6 +35,19 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub ProcedureReportPassesItsValuesAsWritten()
+        Dim contentId As Integer = NewContentId()
+        Try
+            DLReports.ExecutaProcedure("rep_AddFiltros", $"Nome,{contentId},=,Ana,T", "SelbeRa")
+            Dim filtro As DataRow = Assert.Single(New DLFiltros().ListFiltro(contentId).Rows.Cast(Of DataRow))
+            Assert.Equal("Nome", filtro("FIL_C_CAM_C_ALIAS"))
+            Assert.Equal("Ana", filtro("FIL_C_VALOR_COMPARACAO"))
+        Finally
+            DLReports.DeleteReport(contentId)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub FormGuidIsNotLookedUpForAnUnsafeTableNameOrNoRecord()
         Assert.Null(DLReports.GetReportFormGuid("Clientes; DROP TABLE RREP_REPORTS", 1))
         Assert.Null(DLReports.GetReportFormGuid("RREP_REPORTS", 0))
