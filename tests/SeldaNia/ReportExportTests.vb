@@ -48,4 +48,22 @@ Public Class ReportExportTests
         Assert.Equal(0, New DLFiltros().ListFiltro(contentId).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub AValueWithQuotesStaysOneCsvField()
+        Dim contentId As Integer = -New Random().Next(1000, Integer.MaxValue)
+        Try
+            Dim filterId As Integer = New DLFiltros().Add(New confFiltros With {.RepNCodigo = contentId, .CampoAlias = "NOME",
+                                                                                .Operacao = "=", .ValorComparacao = "Ana ""Bia""", .TipoComparacao = "T"})
+            Dim result As DataSet = DLReports.ExecutaProcedure("rep_ListFiltro", contentId.ToString, "SelbeRa")
+
+            Dim login As String = NewLogin("rpq")
+            CreateUser(login, "Secret#123")
+            Dim b As New Browser(login)
+            b.WithSession("DTResult", result).Open("WFContent/Modules/SeldaNia/Download.aspx", "ExportType=" & CInt(ExportType.CSV))
+            Assert.Equal($"""{filterId}"";""{contentId}"";""NOME"";""="";""Ana """"Bia"""""";""T"";", Lines(b)(1))
+        Finally
+            DLReports.DeleteReport(contentId)
+        End Try
+    End Sub
+
 End Class
