@@ -248,7 +248,7 @@ Public Partial Class Registration
         If UserInfo.Image1 <> "" Then
             ' The photo is read from disk and inlined as a data URI labelled PNG, whatever the
             ' file's extension.
-            Me.imgPhoto.ImageUrl = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(File.ReadAllBytes(Server.MapPath("~/") & Management.Settings.AppSettings.Paths.Users & UserInfo.Id & "/" & UserInfo.Image1)))
+            Me.imgPhoto.ImageUrl = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(File.ReadAllBytes(Server.MapPath(Management.Settings.AppSettings.Paths.Users & UserInfo.Id & "/" & UserInfo.Image1))))
             Me.imgPhoto.Visible = True
         Else
             imgPhoto.Visible = False
@@ -257,7 +257,7 @@ Public Partial Class Registration
         If UserInfo.Image2 <> "" Then
             lnkimage2.Text = UserInfo.Image2
             lnkimage2.Target = "_blank"
-            lnkimage2.NavigateUrl = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(File.ReadAllBytes(Server.MapPath("~/") & Management.Settings.AppSettings.Paths.Users & UserInfo.Id & "/" & UserInfo.Image2)))
+            lnkimage2.NavigateUrl = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(File.ReadAllBytes(Server.MapPath(Management.Settings.AppSettings.Paths.Users & UserInfo.Id & "/" & UserInfo.Image2))))
         Else
             lnkimage2.Visible = False
         End If
