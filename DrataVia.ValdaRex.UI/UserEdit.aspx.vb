@@ -208,13 +208,13 @@ Partial Public Class UserEdit
                     End If
 
                     If Not .Image1 = "" Then
-                        imgPhoto.ImageUrl = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(System.IO.File.ReadAllBytes(Server.MapPath("~/") & AppSettings.Paths.Users & UserId & "/" & .Image1)))
+                        imgPhoto.ImageUrl = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(System.IO.File.ReadAllBytes(Server.MapPath(AppSettings.Paths.Users & UserId & "/" & .Image1))))
                         imgPhoto.Visible = True
                         btnRemoveImage1.Visible = True
                     End If
 
                     If Not .Image2 = "" Then
-                        lnkimage2.NavigateUrl = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(System.IO.File.ReadAllBytes(Server.MapPath("~/") & AppSettings.Paths.Users & UserId & "/" & .Image2)))
+                        lnkimage2.NavigateUrl = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(System.IO.File.ReadAllBytes(Server.MapPath(AppSettings.Paths.Users & UserId & "/" & .Image2))))
                         btnRemoveImage2.Visible = True
                         lnkimage2.Visible = True
                     End If
