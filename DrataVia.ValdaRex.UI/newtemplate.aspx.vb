@@ -40,7 +40,7 @@ Public Class newtemplate
 
                 imgUser.Src = String.Format("data:image/png;base64,{0}",
                                             System.Convert.ToBase64String(
-                                            System.IO.File.ReadAllBytes(Server.MapPath("~/") & Settings.AppSettings.Paths.Users & Settings.CurrentUser.Id & "/" & Settings.CurrentUser.Image1)))
+                                            System.IO.File.ReadAllBytes(Server.MapPath(Settings.AppSettings.Paths.Users & Settings.CurrentUser.Id & "/" & Settings.CurrentUser.Image1))))
             Else
                 'busca do studio
                 imgUser.Src = "data:image/png;base64,iVBORw0KGgoAAAANSUhEUgAAAC0AAAAtCAQAAACQEyoRAAAAoklEQVR4Ae3WuQ0DMAxDUY6RWVxqCbfZfwmnSmd8EGbuCOqfb5la12fV79Jz1aamTQM71mVTY82Ennv2jvPcZcBUBXQE07YAXQaMuKI546aI59x00003/X467Xxv6NfBvOvkb6xkzjld7/rRg3nDdqR05ekpof15+6lPnE8583Fi1QFqDiAj9B4OoIO5mrFY0Vxx/gpZuD0KWcAVAlBNv46+AR5dvGwF+g/lAAAAAElFTkSuQmCC"
