@@ -159,9 +159,8 @@ Public Class Meeting
         End If
     End Function
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
-        ' An empty sender is allowed. The pattern has only lowercase letters and is
-        ' case-sensitive, so an address with capitals fails.
-        If (Not String.IsNullOrWhiteSpace(txtsender.Text) AndAlso Not Regex.IsMatch(txtsender.Text, "^[_a-z0-9-]+(\.[_a-z0-9-]+)*@[a-z0-9-]+(\.[a-z0-9-]+)*(\.[a-z]{2,4})$")) Then
+        ' An empty sender is allowed.
+        If (Not String.IsNullOrWhiteSpace(txtsender.Text) AndAlso Not Regex.IsMatch(txtsender.Text, "^[_a-z0-9-]+(\.[_a-z0-9-]+)*@[a-z0-9-]+(\.[a-z0-9-]+)*(\.[a-z]{2,})$", RegexOptions.IgnoreCase)) Then
             Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & String.Format(DM.MngGlossary.GetText("invalidemail") & """" & DM.MngGlossary.GetText("sender")) & """');", True)
             Exit Sub
         End If
