@@ -14,8 +14,8 @@ Public Class Constantes
             ' requests. A result that ends up 0 is recomputed on every call.
             If _radUploadFileMaxSize = 0 Then
                 ' Starting value. It is returned unchanged only when neither configuration source
-                ' replaces it.
-                _radUploadFileMaxSize = 4096000
+                ' replaces it. The field is set only once the final value is known.
+                Dim fileMaxSize As Integer = 4096000
                 Dim value As Long
                 Dim successConvertInt As Boolean = False
                 ' This needs a current HTTP request. HttpContext.Current is dereferenced directly,
@@ -40,16 +40,16 @@ Public Class Constantes
                                             Dim maxAllowedContentLengthAtribute As XAttribute = requestLimitsNode.Attribute("maxAllowedContentLength")
                                             If maxAllowedContentLengthAtribute IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(maxAllowedContentLengthAtribute.Value) Then
                                                 ' maxAllowedContentLength is in bytes. If
-                                                ' Integer.TryParse fails, it sets the field to 0. A
+                                                ' Integer.TryParse fails, it sets the value to 0. A
                                                 ' value too large for Integer but valid as Long,
                                                 ' such as 3000000000, is capped at Integer.MaxValue.
-                                                ' Otherwise the field stays 0 and the httpRuntime
+                                                ' Otherwise the value stays 0 and the httpRuntime
                                                 ' fallback below runs.
-                                                If Integer.TryParse(maxAllowedContentLengthAtribute.Value, _radUploadFileMaxSize) Then
+                                                If Integer.TryParse(maxAllowedContentLengthAtribute.Value, fileMaxSize) Then
                                                     successConvertInt = True
                                                 Else
                                                     If Long.TryParse(maxAllowedContentLengthAtribute.Value, value) Then
-                                                        _radUploadFileMaxSize = Integer.MaxValue
+                                                        fileMaxSize = Integer.MaxValue
                                                     End If
                                                 End If
                                             End If
@@ -65,14 +65,14 @@ Public Class Constantes
                 If Not successConvertInt Then
                     Dim httpRuntimeSection = ConfigurationManager.GetSection("system.web/httpRuntime")
                     If httpRuntimeSection IsNot Nothing Then
-                        ' maxRequestLength is in kilobytes and is multiplied by 1000, not 1024.
-                        ' For example, 4096 gives 4096000, which equals the starting default.
-                        value = CType(httpRuntimeSection, System.Web.Configuration.HttpRuntimeSection).MaxRequestLength * 1000
-                        If Not Integer.TryParse(value.ToString, _radUploadFileMaxSize) Then
-                            _radUploadFileMaxSize = Integer.MaxValue
+                        ' maxRequestLength is in kilobytes. For example, 4096 gives 4194304.
+                        value = CType(httpRuntimeSection, System.Web.Configuration.HttpRuntimeSection).MaxRequestLength * 1024
+                        If Not Integer.TryParse(value.ToString, fileMaxSize) Then
+                            fileMaxSize = Integer.MaxValue
                         End If
                     End If
                 End If
+                _radUploadFileMaxSize = fileMaxSize
             End If
             Return _radUploadFileMaxSize
         End Get
