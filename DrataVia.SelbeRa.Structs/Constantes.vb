@@ -37,10 +37,9 @@ Public Class Constantes
             ' application, so web.config is normally read only on the first call. A configured
             ' limit of 0 is not cached and is read again on every call.
             If _radUploadFileMaxSize = 0 Then
-                ' This default applies when neither setting can be read. It is 4096000 bytes,
-                ' the same figure the httpRuntime fallback gives for a maxRequestLength of
-                ' 4096 KB.
-                _radUploadFileMaxSize = 4096000
+                ' This default applies when neither setting can be read. It is 4096000 bytes.
+                ' The field is set only once the final value is known.
+                Dim fileMaxSize As Integer = 4096000
 
                 Dim maxAllowedContentLength As Long
                 Dim isNumeric As Boolean = False
@@ -51,7 +50,7 @@ Public Class Constantes
 
                 ' retrieve maxAllowedContentLength from system.webServer or, if the value was not found,  
                 ' system.web httpRuntime maxRequestLength 
-                ' value is expected to be in bytes, so value from maxRequestLength is multiplied by 1000 to return the number of bytes instead of Kbytes 
+                ' value is expected to be in bytes, so value from maxRequestLength is multiplied by 1024 to return the number of bytes instead of Kbytes 
 
                 Dim configuration = WebConfigurationManager.OpenWebConfiguration(HttpContext.Current.Request.ApplicationPath)
                 If Not configuration Is Nothing Then
@@ -87,7 +86,7 @@ Public Class Constantes
                                                     ' used unchanged. isNumeric is set only here, when
                                                     ' the value fits in Int32, and that is what skips
                                                     ' the httpRuntime fallback.
-                                                    If Int32.TryParse(maxAllowedContentLengthAttribute.Value, _radUploadFileMaxSize) Then
+                                                    If Int32.TryParse(maxAllowedContentLengthAttribute.Value, fileMaxSize) Then
 
                                                         ' tenta converter valor para inteiro
                                                         isNumeric = True
@@ -102,7 +101,7 @@ Public Class Constantes
                                                             ' tenta converter valor para inteiro longo
                                                             ' verifica extrapolação de limite de inteiro
 
-                                                            _radUploadFileMaxSize = Int32.MaxValue
+                                                            fileMaxSize = Int32.MaxValue
 
                                                         End If
 
@@ -133,20 +132,21 @@ Public Class Constantes
                     Dim section = System.Configuration.ConfigurationManager.GetSection("system.web/httpRuntime")
                     If Not section Is Nothing Then
 
-                        ' maxRequestLength is in kilobytes and is multiplied by 1000, not
-                        ' 1024. For example, 4096 becomes 4096000 bytes and 10240 becomes
-                        ' 10240000 bytes.
-                        maxAllowedContentLength = DirectCast(section, HttpRuntimeSection).MaxRequestLength * 1000
+                        ' maxRequestLength is in kilobytes. For example, 4096 becomes 4194304
+                        ' bytes and 10240 becomes 10485760 bytes.
+                        maxAllowedContentLength = DirectCast(section, HttpRuntimeSection).MaxRequestLength * 1024
 
-                        If Not Int32.TryParse(maxAllowedContentLength, _radUploadFileMaxSize) Then
+                        If Not Int32.TryParse(maxAllowedContentLength, fileMaxSize) Then
 
-                            _radUploadFileMaxSize = Int32.MaxValue
+                            fileMaxSize = Int32.MaxValue
 
                         End If
 
                     End If
 
                 End If
+
+                _radUploadFileMaxSize = fileMaxSize
             End If
 
             Return _radUploadFileMaxSize
