@@ -289,6 +289,30 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub RestApiActivityIsExportedAndImportedWithItsRequest()
+            SignInNewUser("wfj")
+            Dim proc As WFO.Processo = DesignProcess()
+            AddNode(proc.Id, "A89369F6-55F7-4854-B216-79F394BAB6EE", "Consulta")
+            AddNode(proc.Id, "A89369F6-55F7-4854-B216-79F394BAB6EE", "Consulta importada")
+            Dim activities = Services.Processo.Configuration.Atividade.List(proc.Id)
+            Dim config As New DrataVia.WFWorkflow.Modules.Objects.ServiceModules.RESTServiceConfig With {
+                .ActivityId = activities.Single(Function(a) a.Nome = "Consulta").Id, .AttachmentAlias = "consulta"}
+            config.RESTCfg.Method = "GET"
+            config.RESTCfg.Endpoint = "http://localhost/situacao"
+            DrataVia.WFWorkflow.Modules.Domain.ServiceModules.Tools.UpdateRESTConfig(config)
+            Dim importedId As Integer = activities.Single(Function(a) a.Nome = "Consulta importada").Id
+
+            ' the export writes the module's configuration into the package (Export's RecuperaConfig), the import hands it
+            ' to the new activity (Import's GravaConfig)
+            Dim restModule As New DrataVia.WFWorkflow.Modules.UI.RestApi()
+            restModule.GravaConfig("", proc.Id, importedId, restModule.RecuperaConfig(config.ActivityId), False)
+
+            Dim saved = DrataVia.WFWorkflow.Modules.Domain.ServiceModules.Tools.GetRESTConfig(importedId)
+            Assert.Equal("GET", saved.RESTCfg.Method)
+            Assert.Equal("http://localhost/situacao", saved.RESTCfg.Endpoint)
+        End Sub
+
+        <Fact>
         Public Sub MarkerOnAStepIsListedWithItsValueOnTheItem()
             Dim userId As Integer = SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
