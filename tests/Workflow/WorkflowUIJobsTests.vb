@@ -501,6 +501,19 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub TextoStepSavesItsFeedMessageWithItsTitle()
+            Dim run = ActivityOnItem("368BE043-E052-4e8e-A6A8-1B242960EEC8", "Aviso")
+            DrataVia.WFWorkflow.Modules.Domain.Texto.Create(New DrataVia.WFWorkflow.Modules.Objects.Texto With {
+                .AtividadeId = run.ItemInfo.AtividadeId, .Texto = "Pedido recebido"})
+
+            Assert.Equal(Constantes.RetornoAtividade.Finalizar, New DrataVia.WFWorkflow.Modules.UI.Texto1().ExecMethod(run))
+
+            Dim filter = DrataVia.DataMapper.Filter.CreateFilter(DrataVia.DataMapper.Expressions.CreateFilter("ProcessId", 0, run.ItemInfo.ItemProcesso.ProcessoId))
+            Dim saved = Assert.Single(DrataVia.DataMapper.DBContext.ListItems(Of WFO.Mensagens)(Nothing, filter), Function(m) m.Message.Contains("Pedido recebido"))
+            Assert.Equal($"{DrataVia.WFWorkflow.Modules.Domain.MngGlossary.GetText("exec")}: {run.ItemInfo.ItemProcesso.Item.Nome}", saved.Subject)
+        End Sub
+
+        <Fact>
         Public Sub RuleStepFollowsTheExitWhoseConditionHolds()
             Dim run = ActivityOnItem("C4698902-BFFE-45d2-8E0C-F18DC716F2DB", "Valor")
             Dim activity = Services.Processo.Configuration.Atividade.GetInfo(run.ItemInfo.AtividadeId)
