@@ -692,6 +692,10 @@ Public Module RestApi
                 Dim msg = $"REST Api request error:{vbNewLine}### REQUEST ###{vbNewLine}{request?.Method} {request?.RequestUri}{vbNewLine}### RESPONSE ###{vbNewLine}{If(response?.ToString, String.Empty)}"
                 Events.Raise(EventTypes.error_ERROR, "Lorvavex.API.REST", msg, EventCodes.Application_failure, Nothing)
                 Throw New ApplicationException(msg, ex)
+            Finally
+                response?.Dispose()
+                request.Dispose()
+                client.Dispose()
             End Try
         End If
     End Function
@@ -873,6 +877,7 @@ Public Module RestApi
                     If node.NodeType = Xml.XmlNodeType.Element Then
                         Dim ele = TryCast(node, XElement)
                         For Each att In ele.Attributes
+                            type = "A"
                             sourcepath = GetFullName(node) & "/@" & att.Name.LocalName
                             str = att.Value
                             targetname = Regex.Replace(sourcepath, "/@{0,1}", "__")
