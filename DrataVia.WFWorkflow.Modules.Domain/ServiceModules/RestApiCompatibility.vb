@@ -339,7 +339,7 @@ Namespace ServiceModules
                         For Each match In reg.Matches(Url)
                             Dim key As String = match.ToString().Replace("{", String.Empty).Replace("}", String.Empty)
                             If paraDic.ContainsKey(key) Then
-                                Url = Url.Replace(String.Format("{{{0}}}", key), paraDic(key))
+                                Url = Url.Replace(String.Format("{{{0}}}", key), Uri.EscapeDataString(If(paraDic(key), String.Empty)))
                                 paraDic.Remove(key)
                             End If
                         Next
@@ -473,6 +473,10 @@ Namespace ServiceModules
                     Dim message As String = String.Format("REST Api request error:{0}### REQUEST ###{1}{2}{3}### RESPONSE ###{4}{5}", vbNewLine, vbNewLine, String.Format("{0} {1}", request?.Method, request?.RequestUri), vbNewLine, vbNewLine, If(result?.ToString(), String.Empty))
                     Monitoring.Events.Raise(Monitoring.EventTypes.Error, "Lorvavex.API.REST", message, Monitoring.EventCodes._111000_OTHERS___GENERAL_ERROR, Nothing)
                     Throw New ApplicationException(message, ex)
+                Finally
+                    result?.Dispose()
+                    request.Dispose()
+                    client.Dispose()
                 End Try
 
             End If
