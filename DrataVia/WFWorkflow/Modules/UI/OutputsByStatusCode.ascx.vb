@@ -170,7 +170,7 @@ Partial Public Class OutputsByStatusCode
             ' Duplicates are checked when adding and when editing; an edit leaves out the entry
             ' being edited. Exception entries keep both codes at 0, so a second exception entry
             ' overlaps the first (0 <= 0 and 0 >= 0) and is rejected.
-            If ErrorOutputs?.Any(Function(o) (String.IsNullOrWhiteSpace(hdEditKey.Value) OrElse o.Value <> hdEditKey.Value) AndAlso ((o.InitialStatusCode <= result.InitialStatusCode AndAlso o.FinalStatusCode >= result.InitialStatusCode) OrElse (o.InitialStatusCode <= result.FinalStatusCode AndAlso Not (o.FinalStatusCode < result.FinalStatusCode)))) Then
+            If ErrorOutputs?.Any(Function(o) (String.IsNullOrWhiteSpace(hdEditKey.Value) OrElse o.Value <> hdEditKey.Value) AndAlso o.InitialStatusCode <= result.FinalStatusCode AndAlso o.FinalStatusCode >= result.InitialStatusCode) Then
                 ValAddOutput.Text = MngGlossary.GetText("outputDup")
                 ValAddOutput.IsValid = False
                 result = Nothing
