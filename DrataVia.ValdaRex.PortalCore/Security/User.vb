@@ -307,11 +307,9 @@ Namespace Security
                         Dim strKey As String = "ISPAGEEDITOR_" & System.Web.HttpContext.Current.User.Identity.Name & "_" & Management.Settings.Request.CurrentPage.Id
                         If CacheManagement.GetFromCache(strKey) Is Nothing Then
                             'Validamos si el usuario es editor de la página actual
-                            CacheManagement.SaveToCache(strKey, False)
-                            ' False was stored first, so a throw below leaves a cached False for
-                            ' this page.
+                            Dim IsEditor As Boolean = False
                             If IsInRoles(Management.Settings.Request.CurrentPage.Editors, True) Then
-                                CacheManagement.SaveToCache(strKey, True)
+                                IsEditor = True
                             Else
                                 'Validamos si el usuario es editor de alguno de los contenidos en la página actual
                                 Dim contnets As List(Of ContentConfig) = Management.Content.Config.List(Management.Settings.Request.CurrentPage.Id, "")
@@ -322,12 +320,14 @@ Namespace Security
                                 For j As Int16 = 0 To (contnets.Count - 1)
                                     If contnets.Item(j).Editors <> "" Then
                                         If IsInRoles(contnets.Item(j).Editors, True) Then
-                                            CacheManagement.SaveToCache(strKey, True)
+                                            IsEditor = True
                                             Exit For
                                         End If
                                     End If
                                 Next
                             End If
+                            CacheManagement.SaveToCache(strKey, IsEditor)
+                            Return IsEditor
                         End If
                         Return CBool(CacheManagement.GetFromCache(strKey))
                     End If
