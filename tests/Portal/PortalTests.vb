@@ -181,6 +181,40 @@ Namespace Portal
             Assert.Equal(ValueObjects.RequestSettings.RequestAction.PageNotFound, Management.Settings.Request.Action)
         End Sub
 
+        <Fact>
+        Public Sub ApprovalByTheFirstGroupMovesTheFlowToTheSecondGroup()
+            ' Area 1 needs one approval of role R1 (order 1), then one of role R2 (order 2).
+            Dim publisher As String = NewUser()
+            Dim approvers As New List(Of String) From {NewUser(), NewUser()}
+            Dim roles As New List(Of Integer)
+            Dim groups As New List(Of ValueObjects.ApprovalGroup)
+            For i As Integer = 0 To 1
+                Dim role As DrataVia.Objects.Interfaces.IRole = DrataVia.AccessManagement.RoleManager.RoleManagement.GetObject()
+                role.Name = "Approvers " & approvers(i)
+                role.Enabled = True
+                role.Id = DrataVia.AccessManagement.RoleManager.RoleManagement.AddRole(role)
+                DrataVia.AccessManagement.RoleManager.RoleManagement.AppendRolestoUser(CInt(Membership.GetUser(approvers(i)).ProviderUserKey), New List(Of Integer) From {role.Id})
+                roles.Add(role.Id)
+                groups.Add(New ValueObjects.ApprovalGroup With {.AreaId = 1, .GroupId = role.Id, .Quantity = 1, .Order = i + 1})
+                Management.Approval.Group.Create(groups(i))
+            Next
+            Try
+                NewRequest("http://localhost/site/Home/home.ashx", publisher)
+                Assert.Equal(Publish.ApprovalStatus.Pending, Publish.StartApproval(1))
+                NewRequest("http://localhost/site/Home/home.ashx", approvers(0))
+                Using Licence.GrantOn(New SiteHost() {})
+                    Assert.Equal(Publish.ApprovalStatus.Pending, Publish.UpdateApproval(1))
+                End Using
+                ' The stored flow now waits for R2.
+                Assert.Equal(roles(1), DrataVia.DataMapper.DBContext.GetItem(Of ValueObjects.ApprovalFlow)(1, Nothing, Nothing, DrataVia.Library.CacheManagement.CacheType.NoCache).RoleId)
+            Finally
+                For Each group As ValueObjects.ApprovalGroup In groups
+                    Management.Approval.Group.Delete(group.Id)
+                Next
+                Management.Approval.Flow.Delete(1)
+            End Try
+        End Sub
+
     End Class
 
 End Namespace
