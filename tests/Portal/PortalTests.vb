@@ -215,6 +215,26 @@ Namespace Portal
             End Try
         End Sub
 
+        <Fact>
+        Public Sub StartingAnApprovalKeepsThePublishFilesOfOtherPages()
+            ' Page 1's approval clears page 1's publish files (PAG_1...), not those of page 12 (PAG_12...).
+            NewRequest("http://localhost/site/Home/home.ashx", NewUser())
+            Dim folder As String = Management.Settings.AppSettings.Paths.PagesPhysical & "Publish\"
+            DrataVia.Library.Folders.Create(folder, Nothing)
+            Dim own As String = folder & "PAG_1REPtest.APP"
+            Dim other As String = folder & "PAG_12REPtest.APP"
+            DrataVia.Library.Files.AppendtoFile(own, "PAG_1OR_1CTT_1.APP" & vbNewLine, Nothing)
+            DrataVia.Library.Files.AppendtoFile(other, "PAG_12OR_1CTT_1.APP" & vbNewLine, Nothing)
+            Try
+                Publish.StartApproval(1)
+                Assert.False(DrataVia.Library.Files.FileExists(own))
+                Assert.True(DrataVia.Library.Files.FileExists(other))
+            Finally
+                DrataVia.Library.Files.DeleteFile(own, Nothing)
+                DrataVia.Library.Files.DeleteFile(other, Nothing)
+            End Try
+        End Sub
+
     End Class
 
 End Namespace
