@@ -472,10 +472,10 @@ Public Partial Class Registration
 
             ' Each failed sign-in waits for the cached count in seconds and then doubles it. The
             ' first failure waits 1 s and stores 2, the next waits 2 s and stores 4, then 4 s and
-            ' stores 8.
-            System.Threading.Thread.Sleep(1000 * loginErrorCount)
+            ' stores 8. The count and the delay stay at 8 after that.
+            System.Threading.Thread.Sleep(1000 * Math.Min(loginErrorCount, 8))
 
-            loginErrorCount *= 2
+            loginErrorCount = Math.Min(loginErrorCount * 2, 8)
             CacheManagement.SaveToCache(usrLoginErrorCount, loginErrorCount)
             Return
         Else
