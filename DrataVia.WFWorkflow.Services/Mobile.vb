@@ -44,8 +44,8 @@ Public Class Mobile
                 wait = 1
             End If
 
-            Threading.Thread.Sleep(1000 * wait)
-            wait = wait * 2
+            Threading.Thread.Sleep(1000 * Math.Min(wait, 8))
+            wait = Math.Min(wait * 2, 8)
             DrataVia.Library.CacheManagement.SaveToCache(_loginRetryControl, wait)
 
             result = Nothing
