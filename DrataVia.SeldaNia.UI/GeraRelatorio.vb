@@ -1399,6 +1399,7 @@ Public Class GeraRelatorio
         Dim objConfFiltroProc As New SeldaNia.Structs.ConfFiltrosProcedure
 
         Try
+            ' Every date parameter is checked before the stored filters are deleted.
             If Not DatasParametrosValidas() Then
                 Return False
             End If
@@ -1415,42 +1416,6 @@ Public Class GeraRelatorio
                 Dim chkFiltro As CheckBox = dtgItem.FindControl("pchkFiltro")
                 Dim txtTitulo As TextBox = dtgItem.FindControl("ptxtTitulo")
                 Dim txtValorDefault As TextBox = dtgItem.FindControl("ptxtValorDefault")
-
-                Dim validator As CustomValidator = dtgItem.FindControl("cvValidator")
-
-                'Validação de Datas
-                Select Case dtgItem.Cells(1).Text.ToUpper()
-                    Case "DATETIME"
-                        If txtValorDefault.Text <> String.Empty Then
-                            Dim tmpData As String = txtValorDefault.Text
-                            Dim DataValida As New Date(1900, 1, 1)
-                            If Date.TryParse(tmpData, DataValida) Then
-                                validator.IsValid = True
-                            Else
-                                validator.IsValid = False
-                                validator.Visible = True
-                                validator.ErrorMessage = MngGlossary.GetText("E3")
-                                validator.Text = "*"
-                                blnValidaParams = False
-                                Return blnValidaParams
-                            End If
-                        End If
-                    Case "DATE"
-                        If txtValorDefault.Text <> String.Empty Then
-                            Dim tmpData As String = txtValorDefault.Text
-                            Dim DataValida As New Date(1900, 1, 1)
-                            If Date.TryParse(tmpData, DataValida) Then
-                                validator.IsValid = True
-                            Else
-                                validator.IsValid = False
-                                validator.Visible = True
-                                validator.ErrorMessage = MngGlossary.GetText("E3")
-                                validator.Text = "*"
-                                blnValidaParams = False
-                                Return blnValidaParams
-                            End If
-                        End If
-                End Select
 
                 blnValidaParams = True
                 'preenchendo os parametros a ser salvos
