@@ -44,6 +44,9 @@ else:
     passed, failed = (len(done - bad), len(bad)) if 'Finished:    Tests' in out else (0, 1)
 for name in bad:
     print("failed: " + name)
+# what the first failures said, within the last lines that CI shows
+for name, details in re.findall(r"##teamcity\[testFailed .*? name='(.*?)' details='(.*?)'\]", open(t + '/drataVia-tests.out', errors='replace').read())[:3]:
+    print("why " + name + ": " + details[:500])
 print(f"{passed} passed, {failed} failed")
 raise SystemExit(1 if failed else 0)
 PY

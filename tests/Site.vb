@@ -512,8 +512,9 @@ Public Class Browser
         Return fields.Where(Function(f) f.Key = name).Select(Function(f) f.Value).FirstOrDefault()
     End Function
 
-    ''' <summary>What the page answered, for a failure's message: a redirect's target.</summary>
+    ''' <summary>What the page answered, for a failure's message: the error it failed with, or a redirect's target.</summary>
     Private Function Answered() As String
+        If Answer.Error IsNot Nothing Then Return " (which failed: " & Answer.Error.Split(ChrW(10))(0) & ")"
         Return If(Answer.Location Is Nothing, "", " (redirected to " & Answer.Location & "; the site's " & If(site, SiteHost.Current).LicenceState() & ")")
     End Function
 
