@@ -556,7 +556,7 @@ Namespace Security
 
         ''' <summary>
         ''' Brings the stored Authenticated, AreaAdministrator and SubPortalAdministrator roles in
-        ''' line with the computed state. The WFUserOK cookie holds the user name, so this runs once
+        ''' line with the computed state. The WFUserOK cookie holds a protected ticket for the user name, so this runs once
         ''' per browser session per user, and again when a different user signs in.
         ''' </summary>
         Public Shared Sub CreateUserSpecialRoles()
@@ -567,7 +567,7 @@ Namespace Security
                 End If
 
                 'Algun administrador cookie -------------------------------------
-                If System.Web.HttpContext.Current.Request.Cookies("WFUserOK") Is Nothing OrElse System.Web.HttpContext.Current.Request.Cookies("WFUserOK").Value <> System.Web.HttpContext.Current.User.Identity.Name Then
+                If Not HasUserSyncCookie() Then
 
                     ' The role names passed to Roles are the special role ids as text.
                     Dim AddRoles As String() = Nothing
@@ -611,7 +611,7 @@ Namespace Security
                     If Not DelRoles Is Nothing Then Roles.RemoveUserFromRoles(System.Web.HttpContext.Current.User.Identity.Name, DelRoles)
 
                     ' Se agrega la cookie de validacion
-                    System.Web.HttpContext.Current.Response.Cookies.Add(New System.Web.HttpCookie("WFUserOK", System.Web.HttpContext.Current.User.Identity.Name) With {.HttpOnly = True, .Secure = System.Web.HttpContext.Current.Request.IsSecureConnection})
+                    System.Web.HttpContext.Current.Response.Cookies.Add(New System.Web.HttpCookie("WFUserOK", FormsAuthentication.Encrypt(New FormsAuthenticationTicket(1, System.Web.HttpContext.Current.User.Identity.Name, Date.Now, Date.Now.Add(FormsAuthentication.Timeout), False, "WFUserOK"))) With {.HttpOnly = True, .Secure = System.Web.HttpContext.Current.Request.IsSecureConnection})
                     '-----------------------------------------------------------------------
 
                 End If
@@ -637,6 +637,20 @@ Namespace Security
             MyArray(UBound(MyArray)) = Value
 
         End Sub
+
+        ''' <summary>
+        ''' Returns True when the WFUserOK cookie holds a valid protected ticket for the current user.
+        ''' </summary>
+        Private Shared Function HasUserSyncCookie() As Boolean
+            Dim cookie As HttpCookie = System.Web.HttpContext.Current.Request.Cookies("WFUserOK")
+            If cookie Is Nothing OrElse String.IsNullOrEmpty(cookie.Value) Then Return False
+            Try
+                Dim ticket As FormsAuthenticationTicket = FormsAuthentication.Decrypt(cookie.Value)
+                Return ticket IsNot Nothing AndAlso ticket.UserData = "WFUserOK" AndAlso ticket.Name = System.Web.HttpContext.Current.User.Identity.Name
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
 
 #End Region
 
