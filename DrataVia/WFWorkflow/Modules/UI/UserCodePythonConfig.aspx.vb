@@ -156,7 +156,9 @@ Partial Public Class UserCodePythonConfig
     End Sub
 
     Private Function GetHash() As String
-        Return _ModulesHelper.ComputeHash(ddlSource.SelectedValue) & _ModulesHelper.ComputeHash(ddlReturnType.SelectedValue)
+        Dim sourcePath As String = $"{AppDomain.CurrentDomain.BaseDirectory}\Python\source\{ddlSource.SelectedValue}"
+        Dim sourceCode As String = If(IO.File.Exists(sourcePath), IO.File.ReadAllText(sourcePath), String.Empty)
+        Return _ModulesHelper.ComputeHash(ddlSource.SelectedValue) & _ModulesHelper.ComputeHash(sourceCode) & _ModulesHelper.ComputeHash(ddlReturnType.SelectedValue)
     End Function
 
     Private Property CodeResult As UserCodePythonResultMode
