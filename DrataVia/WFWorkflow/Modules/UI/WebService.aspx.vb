@@ -265,7 +265,7 @@ Partial Public Class WebService1
 
     Private Sub wsdlUpload_FileUploaded(sender As Object, e As Telerik.Web.UI.FileUploadedEventArgs) Handles wsdlUpload.FileUploaded
         ' The file is read from the temporary folder, under the client's file name.
-        Dim uploadedFile = Path.Combine(Server.MapPath(Me.wsdlUpload.TemporaryFolder), e.File.FileName)
+        Dim uploadedFile = Path.Combine(Server.MapPath(Me.wsdlUpload.TemporaryFolder), Path.GetFileName(e.File.FileName))
 
         Me.WSDLContent = Files.ReadFile(uploadedFile, Nothing, Nothing)
     End Sub
@@ -398,8 +398,8 @@ Partial Public Class WebService1
             baseConfig.XMLLevel = txtNivelXml.Text
         End If
 
-        ' Only Basic passes the user and password into the configuration here.
-        If baseConfig.AuthenticationType = ServiceAuthenticationType.Basic Then
+        ' Basic and WS-Security (item value "3") pass the user and password into the configuration here.
+        If baseConfig.AuthenticationType = ServiceAuthenticationType.Basic OrElse String.Equals(Me.rdlTipoAutenticacao.SelectedValue, "3") Then
             baseConfig.SetCredentials(Me.txtUsuario.Text, Me.GetPassword())
         End If
 
@@ -456,7 +456,7 @@ Partial Public Class WebService1
 
     Private Sub HideMethodsPanel()
         trMethods.Visible = False
-        Me.pnlNivelXml.Visible = False
+        Me.pnlNivelXml.Visible = Me.chkNivelXml.Checked
         Me.pnlToggleXml.Visible = False
         HideParamsPanel()
     End Sub
@@ -507,6 +507,7 @@ Partial Public Class WebService1
             paramsConfig.Visible = True
         Catch ex As Exception
             Monitoring.Events.Raise(Monitoring.EventTypes.Critical, "UI.WebService.aspx.LoadParamsIn()", ex.ToString(), EventCodes.WF_WorkflowStructureError_107000, Nothing)
+            Page.ClientScript.RegisterStartupScript(GetType(String), "Error", String.Format("alert('{0}!')", MngGlossary.GetText("webmethodnotfound")), True)
             Exit Sub
         End Try
     End Sub
@@ -848,7 +849,7 @@ Partial Public Class WebService1
                 Dim attachment = New AtividadeAnexo With {
                     .AliasAnexo = txtAttachmentAlias.Text,
                     .Atividade = itemCfg,
-                    .FormatoAnexo = Me.FileFormat,
+                    .FormatoAnexo = GetFileFormat(txtAttachmentAlias.Text),
                     .Nome = itemCfg.Nome,
                     .TipoAnexo = TipoAnexo.ArquivoXML
                 }
@@ -870,6 +871,20 @@ Partial Public Class WebService1
             Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & String.Format(Globalization.Glossary.GetText("errupdatem", Nothing), MngGlossary.GetText("webservice")) & "');", True)
         End Try
     End Sub
+
+    Private Function GetFileFormat(newAlias As String) As String
+        If String.IsNullOrWhiteSpace(Me.FileFormat) Then Return Me.FileFormat
+        Dim format As XElement = XElement.Parse(Me.FileFormat)
+        Dim oldAlias As String = format.Name.LocalName
+        If oldAlias = newAlias Then Return Me.FileFormat
+        format.Name = newAlias
+        For Each source As XAttribute In format.Descendants().Attributes("sourcepath").ToList()
+            If source.Value.StartsWith(oldAlias & "/") Then
+                source.Value = newAlias & source.Value.Substring(oldAlias.Length)
+            End If
+        Next
+        Return format.ToString()
+    End Function
 
 #End Region
 
