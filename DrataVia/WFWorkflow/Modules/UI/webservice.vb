@@ -185,6 +185,7 @@ Public Class WebService
                 Catch
                 End Try
             End If
+            ex.Response?.Close()
         End Sub
 
         Private Sub New(ByVal ex As Exception, ByVal outputs As IEnumerable(Of ServiceExceptionConfig))
@@ -516,7 +517,7 @@ Public Class WebService
             Dim resultDictionary As Dictionary(Of String, Object) = CType(result, Dictionary(Of String, Object))
 
             For Each element In resultDictionary
-                root.Element("ITEM").Add(New XElement(element.Key, New XCData(element.Value.ToString)))
+                root.Element("ITEM").Add(New XElement(element.Key, New XCData(Convert.ToString(element.Value))))
             Next
         ElseIf TypeOf result Is List(Of Dictionary(Of String, Object)) Then
             ' Checked before the generic List branch below, which would also match this type and
@@ -528,11 +529,11 @@ Public Class WebService
                 Dim dict As Dictionary(Of String, Object) = resultListDict.ElementAt(i)
 
                 For Each element In dict
-                    root.Elements.ElementAt(i).Add(New XElement(element.Key, New XCData(element.Value.ToString)))
+                    root.Elements.ElementAt(i).Add(New XElement(element.Key, New XCData(Convert.ToString(element.Value))))
                 Next
             Next
         ElseIf result.GetType.IsArray Then
-            Dim objectArray As Object() = CType(result, Object())
+            Dim objectArray As Object() = CType(result, Array).Cast(Of Object)().ToArray()
 
             For i As Integer = 0 To objectArray.Length - 1
                 root.Add(New XElement("ITEM"))
@@ -556,10 +557,14 @@ Public Class WebService
                 Dim pos As Integer = 0
                 While enumList.MoveNext
                     root.Add(New XElement("ITEM"))
-                    Dim enumValues As IList(Of Reflection.PropertyInfo) = enumList.Current.GetType.GetProperties
-                    For Each enumValue As Reflection.PropertyInfo In enumValues
-                        root.Elements.ElementAt(pos).Add(GetPropertyElement(enumValue, enumList.Current, enumValue.Name))
-                    Next
+                    If Library.Objects.IsObjectType(enumList.Current.GetType) Then
+                        Dim enumValues As IList(Of Reflection.PropertyInfo) = enumList.Current.GetType.GetProperties
+                        For Each enumValue As Reflection.PropertyInfo In enumValues
+                            root.Elements.ElementAt(pos).Add(GetPropertyElement(enumValue, enumList.Current, enumValue.Name))
+                        Next
+                    Else
+                        root.Elements.ElementAt(pos).Add(enumList.Current)
+                    End If
                     pos += 1
                 End While
             End If
@@ -603,7 +608,7 @@ Public Class WebService
             ElseIf item.PropertyType.IsPrimitive Then
                 propertyElement = New XElement(item.Name, New XCData(itemValue.ToString))
             ElseIf item.PropertyType.IsArray Then
-                Dim arrayValues As Object() = CType(itemValue, Object())
+                Dim arrayValues As Object() = CType(itemValue, Array).Cast(Of Object)().ToArray()
                 For i As Integer = 0 To arrayValues.Length - 1
                     If Library.Objects.IsObjectType(arrayValues(i).GetType) Then
                         propertyElement.Add(New XElement(arrayValues(i).GetType.Name.ToLowerInvariant()))
@@ -625,10 +630,14 @@ Public Class WebService
                     While itemsList.MoveNext
                         ' Child elements are named after each item's type name in lower case.
                         propertyElement.Add(New XElement(ienumList.Cast(Of Object).ElementAtOrDefault(pos).GetType.Name.ToLowerInvariant))
-                        Dim enumValues As IList(Of Reflection.PropertyInfo) = itemsList.Current.GetType.GetProperties
-                        For Each enumValue As Reflection.PropertyInfo In enumValues
-                            propertyElement.Elements.ElementAt(pos).Add(GetPropertyElement(enumValue, itemsList.Current, enumValue.Name))
-                        Next
+                        If Library.Objects.IsObjectType(itemsList.Current.GetType) Then
+                            Dim enumValues As IList(Of Reflection.PropertyInfo) = itemsList.Current.GetType.GetProperties
+                            For Each enumValue As Reflection.PropertyInfo In enumValues
+                                propertyElement.Elements.ElementAt(pos).Add(GetPropertyElement(enumValue, itemsList.Current, enumValue.Name))
+                            Next
+                        Else
+                            propertyElement.Elements.ElementAt(pos).Add(itemsList.Current)
+                        End If
                         pos += 1
                     End While
 
