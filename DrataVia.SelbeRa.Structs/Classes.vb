@@ -89,12 +89,12 @@ Public Class DataSourceFormConfig
 					New XElement("FormFieldSort", IIf(String.IsNullOrWhiteSpace(item.FormFieldSort), "", item.FormFieldSort)),
 					New XElement("SortAscending", IIf(String.IsNullOrWhiteSpace(item.SortAscending), "", item.SortAscending))),
 					New XElement("RETURNVALUES"))
-		Dim sort As String() = item.FormFields.Split(CChar(","))
+		Dim sort As String() = If(item.FormFields, String.Empty).Split(CChar(","))
 		For i As Integer = 0 To sort.Count - 1
 			If Not String.IsNullOrWhiteSpace(sort(i)) Then
 				newXElm.Element("RETURNVALUES").Add(New XElement("RETURNVALUE",
 				New XAttribute("NAME", sort(i).Trim()),
-				New XAttribute("OWNER", item.FormAlias)))
+				New XAttribute("OWNER", If(item.FormAlias, String.Empty))))
 			End If
 		Next
 
