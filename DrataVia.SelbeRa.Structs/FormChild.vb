@@ -90,7 +90,7 @@ Public Class FORMCHILD
 	End Property
 
 	Public Overrides Function Equals(ByVal obj As Object) As Boolean
-		If Me.Id = CType(obj, FORMCHILD).Id Then
+		If TypeOf obj Is FORMCHILD AndAlso Me.Id = CType(obj, FORMCHILD).Id Then
 			Return True
 		Else
 			Return False
