@@ -122,7 +122,7 @@ Namespace ValueObjects
 		End Property
 
 		Public Overrides Function Equals(ByVal obj As Object) As Boolean
-			If Not obj.GetType Is GetType(Formulario) Then Return False
+			If obj Is Nothing OrElse Not obj.GetType Is GetType(Formulario) Then Return False
 			If Me.Id = CType(obj, Formulario).Id Then
 				Return True
 			Else
