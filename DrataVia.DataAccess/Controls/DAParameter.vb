@@ -66,6 +66,7 @@ Namespace Controls
             Me.ParameterName = parameterName
             Me.Value = value
             Me.DbType = DATypes.None
+            Me.Direction = ParameterDirection.Input
         End Sub
 
         Public Sub New(ByVal parameterName As String, ByVal parameterValue As Object, ByVal databaseType As DATypes)
