@@ -15,21 +15,24 @@ Public Class DAContext
 
 #Region "Private Fields"
 	Private Shared _DataAccess As DataAccessProxy
+	Private Shared ReadOnly _DataAccessLock As New Object
 #End Region
 
 #Region "Private Properties"
 	Private Shared ReadOnly Property Instance As DataAccessProxy
 		Get
-			If _DataAccess Is Nothing Then
-				Dim rc As New Remoting.Config("DrataVia/Remoting")
+			SyncLock _DataAccessLock
+				If _DataAccess Is Nothing Then
+					Dim rc As New Remoting.Config("DrataVia/Remoting")
 
-				rc.ConfigRemotingClient(GetType(DataAccessProxy))
+					rc.ConfigRemotingClient(GetType(DataAccessProxy))
 
-				_DataAccess = New DataAccessProxy()
+					_DataAccess = New DataAccessProxy()
 
-			End If
+				End If
 
-			Return _DataAccess
+				Return _DataAccess
+			End SyncLock
 		End Get
 	End Property
 
@@ -151,11 +154,16 @@ Public Class DAContext
 				_sessionID = sessionId
 			End If
 
-			Dim daResult As DARemotingResult = Instance.ExecuteRemoteDataTable(command, _sessionID)
+			Dim daResult As DARemotingResult = Instance.ExecuteRemoteDataSet(command, _sessionID)
 
 			'copy out para's retun value and update sent parameters
 			daResult.UpdateParameters(command.Parameters)
-			result = daResult.DataTableResult
+			' As the proxy's ExecuteDataTable: fewer than tableIndex + 1 tables give an empty DataTable.
+			If daResult.DataSetResult IsNot Nothing AndAlso daResult.DataSetResult.Tables.Count > tableIndex Then
+				result = daResult.DataSetResult.Tables(tableIndex)
+			Else
+				result = New DataTable
+			End If
 
 		Finally
 			If String.IsNullOrWhiteSpace(sessionId) Then
@@ -320,6 +328,7 @@ Public Class DAContext
 			Dim cmd As New DACommand
 			cmd.CommandType = CommandType.Text
 
+			If Not IsValidTableName(tableName) Then Throw New ArgumentException("Invalid table name.", "tableName")
 			cmd.CommandText = String.Format("SELECT COUNT(*) FROM {0}", tableName)
 
 			' get records count
@@ -355,14 +364,21 @@ Public Class DAContext
 			'Create the command for selecting all
 			cmd.CommandType = CommandType.Text
 
+			If Not IsValidTableName(tableName) Then Throw New ArgumentException("Invalid table name.", "tableName")
 			cmd.CommandText = String.Format("SELECT * FROM {0} WHERE 1 = 0", tableName)
-			Return Instance.ExecuteReader(cmd, _sessionId).GetSchemaTable
+			Using dr As IDataReader = Instance.ExecuteReader(cmd, _sessionId)
+				Return dr.GetSchemaTable
+			End Using
 		Catch
 			Return Nothing
 		Finally
 			If Not String.IsNullOrWhiteSpace(_sessionId) Then Instance.Close(_sessionId)
 		End Try
 
+	End Function
+
+	Private Shared Function IsValidTableName(tableName As String) As Boolean
+		Return Not String.IsNullOrWhiteSpace(tableName) AndAlso Regex.IsMatch(tableName, "^[\w\.\[\]""#$]+$")
 	End Function
 
 #End Region
@@ -459,7 +475,7 @@ Public Class DAContext
 				Dim ParamNameIndex As Integer = dr.GetOrdinal("param_name")
 				Dim ParamTypeIndex As Integer = dr.GetOrdinal("param_type")
 				While dr.Read()
-					If (Instance.GetDAType(dr.GetString(ParamTypeIndex), sessionId) <> DATypes.Cursor) Then
+					If Not dr.IsDBNull(ParamNameIndex) AndAlso Not dr.IsDBNull(ParamTypeIndex) AndAlso (Instance.GetDAType(dr.GetString(ParamTypeIndex), sessionId) <> DATypes.Cursor) Then
 						result.Add(New ProcedureParams With {.ParamName = dr.GetString(ParamNameIndex), .ParamType = Instance.GetDAType(dr.GetString(ParamTypeIndex), sessionId), .DefaultValue = String.Empty})
 					End If
 				End While
@@ -637,12 +653,13 @@ Public Class DAContext
 		End Function
 
 		Public Shared Function ExecuteDataTable(ByRef command As DACommand, sessionId As String, tableIndex As Short) As DataTable
-			Dim daResult As DARemotingResult = Instance.ExecuteRemoteDataTable(command, sessionId)
+			Dim daResult As DARemotingResult = Instance.ExecuteRemoteDataSet(command, sessionId)
 
 			'copy out para's retun value and update sent parameters
 			daResult.UpdateParameters(command.Parameters)
 
-			Return daResult.DataTableResult
+			If daResult.DataSetResult Is Nothing OrElse daResult.DataSetResult.Tables.Count <= tableIndex Then Return New DataTable
+			Return daResult.DataSetResult.Tables(tableIndex)
 		End Function
 
 		Public Shared Function ExecuteDataSet(ByRef command As DACommand, sessionId As String) As DataSet
