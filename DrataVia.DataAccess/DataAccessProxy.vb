@@ -539,15 +539,17 @@ Public Class DataAccessProxy
                     Dim recItm As Integer
                     Dim tblItm As Integer
                     Dim colItm As Integer
-                    ' Unlike the DataTable path, this loop rewrites every column of every
-                    ' table, whatever its data type.
+                    ' As in the DataTable path, this loop rewrites only the String columns of
+                    ' every table.
                     For tblItm = 0 To TempDS.Tables.Count - 1
                         For recItm = 0 To TempDS.Tables(tblItm).Rows.Count - 1
                             For colItm = 0 To TempDS.Tables(tblItm).Columns.Count - 1
+                                If TempDS.Tables(tblItm).Columns.Item(colItm).DataType Is GetType(System.String) Then
                                 If Not IsDBNull(TempDS.Tables(tblItm).Rows.Item(recItm).Item(colItm)) AndAlso Convert.ToString(TempDS.Tables(tblItm).Rows.Item(recItm).Item(colItm)) = " " Then
                                     TempDS.Tables(tblItm).Rows.Item(recItm).Item(colItm) = ""
                                 Else
                                     TempDS.Tables(tblItm).Rows.Item(recItm).Item(colItm) = Convert.ToString(TempDS.Tables(tblItm).Rows.Item(recItm).Item(colItm)).Trim
+                                End If
                                 End If
                             Next
                         Next
