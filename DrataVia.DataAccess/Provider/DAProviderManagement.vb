@@ -47,7 +47,7 @@ Namespace Provider
                            CType(WebConfigurationManager.GetSection("DrataVia/DAProviders"), DAProviderSection)
 
                         ' Load registered providers
-                        _providers = New DAProviderCollection()
+                        Dim loaded As New DAProviderCollection()
                         ' If the DrataVia/DAProviders section is missing, a single SQLServer
                         ' provider is registered in code, so SQLServer and Default still resolve.
                         If section Is Nothing Then
@@ -60,8 +60,9 @@ Namespace Provider
                             section.Providers.Add(provider)
                         End If
                         ProvidersHelper.InstantiateProviders _
-                            (section.Providers, _providers, _
+                            (section.Providers, loaded, _
                            GetType(DAProvider))
+                        _providers = loaded
                     End If
                 End SyncLock
             End If
