@@ -30,11 +30,11 @@
         Set(value As String)
             ' Text not starting with "%@" is ignored and leaves the fields unchanged.
             ' Otherwise the name is the text before "[" and the return value is the text after
-            ' the first dot.
+            ' the first "].".
             If value.StartsWith(DataSourceIdentifier) Then
                 DataSourceName = value.Replace(DataSourceIdentifier, String.Empty).Split("["c)(0)
                 DataSourceId = CInt(DrataVia.Library.Text.GetEnclosedContent(value, "[", "]"))
-                DataSourceReturnValueName = value.Substring(value.IndexOf(".") + 1).Replace(DataSourceIdentifierInverted, String.Empty)
+                DataSourceReturnValueName = value.Substring(value.IndexOf("].") + 2).Replace(DataSourceIdentifierInverted, String.Empty)
             End If
         End Set
     End Property
