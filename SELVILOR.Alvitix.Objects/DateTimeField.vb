@@ -176,7 +176,7 @@ Public Class DateTimeField
             Dim values As Generic.Dictionary(Of String, Object) = DirectCast(responseValue, JToken).ToObject(Of Generic.Dictionary(Of String, Object))()
             Dim columnList = New Generic.Dictionary(Of String, Object)
             ' If none of the parses below succeeds, dateVal stays at DateTime.MinValue and
-            ' that value is still written to the column.
+            ' the column is given Nothing, so the generated SetProperty clears it.
             Dim dateVal As Date = Nothing
             If IsDate(values("value")) Then
                 dateVal = values("value")
@@ -201,7 +201,7 @@ Public Class DateTimeField
 
             End If
 
-            columnList.Add(String.Format(Me.GetDataField("fieldvalue").FieldFormat, columnName), dateVal)
+            columnList.Add(String.Format(Me.GetDataField("fieldvalue").FieldFormat, columnName), If(dateVal = Date.MinValue, Nothing, CObj(dateVal)))
             ' "finishTime" must be hours:minutes text, and the finishtime column must exist.
             ' For example, "17:30" becomes 17:30:00 on the same day as the start value.
             If values.ContainsKey("finishTime") Then
@@ -236,7 +236,7 @@ Public Class DateTimeField
     Friend Overrides Function GetUIInitCode() As String
         ' DateMode.ToString() emits the enum member name, so renaming a DateType member
         ' changes the generated code.
-        Return String.Format(Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixDate() With {{.ID = ""{1}"", .Title = ""{3}"", .UpdateSources = {5}, .IsRequired = {6}, .IsReadOnly = {7}, .DateMode = WF.Alvitix.Objects.DateTimeField.DateType.{8}, .ValidationGroup=""{9}"" }}, ""{2}""){0}", vbCrLf, Me.Name, Me.GroupName, Me.Title, Me.GetValue(Of DateTime)(Me.DefaultValue, DateTime.MinValue), Me.UpdateSources, Me.IsRequired, Me.IsReadOnly, Me.DateMode.ToString(), If(Me.ValidationGroup, String.Empty))
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixDate() With {{.ID = ""{1}"", .Title = ""{3}"", .UpdateSources = {5}, .IsRequired = {6}, .IsReadOnly = {7}, .DateMode = WF.Alvitix.Objects.DateTimeField.DateType.{8}, .ValidationGroup=""{9}"" }}, ""{2}""){0}", vbCrLf, Me.Name, Me.GroupName, If(Me.Title, String.Empty).Replace("""", """"""), Me.GetValue(Of DateTime)(Me.DefaultValue, DateTime.MinValue), Me.UpdateSources, Me.IsRequired, Me.IsReadOnly, Me.DateMode.ToString(), If(Me.ValidationGroup, String.Empty).Replace("""", """"""))
     End Function
 
     ''' <summary>
