@@ -147,7 +147,8 @@ Imports Newtonsoft.Json
     Public Overrides Function Equals(obj As Object) As Boolean
         ' Equality uses Id alone, so configs with the same Id are equal even if their settings
         ' differ. All unsaved configs with Id 0 compare equal.
-        If Me.Id = (DirectCast(obj, FieldDataConfig)).Id Then
+        Dim other As FieldDataConfig = TryCast(obj, FieldDataConfig)
+        If other IsNot Nothing AndAlso Me.Id = other.Id Then
             Return True
         End If
 
