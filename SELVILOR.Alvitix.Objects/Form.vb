@@ -266,10 +266,10 @@ Public Class Form
     ''' forms that all keep Id 0 therefore compare equal. obj is expected to be a Form.
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        Dim objForm As Form = obj
+        Dim objForm As Form = TryCast(obj, Form)
         Dim result As Boolean
 
-        If (Me.Id = objForm.Id) Then
+        If objForm IsNot Nothing AndAlso (Me.Id = objForm.Id) Then
             result = True
         Else
             result = False
