@@ -130,7 +130,9 @@ Public Class LocationField
         Me.LatitudeDefaultValue = MyBase.ApplyDataSourcetoField(Me.LatitudeDefaultValue, datasourceId, dataSourceValues)
         Me.LongitudeDefaultValue = MyBase.ApplyDataSourcetoField(Me.LongitudeDefaultValue, datasourceId, dataSourceValues)
         Me.CheckInDefaultValue = MyBase.ApplyDataSourcetoField(Me.CheckInDefaultValue, datasourceId, dataSourceValues)
-        Me.CheckOutDefaultValue = MyBase.ApplyDataSourcetoField(Me.CheckOutDefaultValue, datasourceId, dataSourceValues)
+        If (Me.GetDataField("exittime") IsNot Nothing) Then
+            Me.CheckOutDefaultValue = MyBase.ApplyDataSourcetoField(Me.CheckOutDefaultValue, datasourceId, dataSourceValues)
+        End If
         Me.Title = MyBase.ApplyDataSourcetoField(Me.Title, datasourceId, dataSourceValues)
     End Sub
     ''' <summary>
