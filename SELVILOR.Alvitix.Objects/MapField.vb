@@ -196,8 +196,12 @@ Public Class MapField
 
         ' A failed parse leaves decimalValue at 0, so empty or unreadable coordinates come out
         ' as 0 rather than raising.
-        [Decimal].TryParse(value, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InstalledUICulture, decimalValue)
+        [Decimal].TryParse(value, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, decimalValue)
         Return decimalValue
+    End Function
+
+    Private Shared Function EscapeCodeString(ByVal value As String) As String
+        Return If(value, [String].Empty).Replace("""", """""").Replace(ChrW(&H201C), ChrW(&H201C) & ChrW(&H201C)).Replace(ChrW(&H201D), ChrW(&H201D) & ChrW(&H201D))
     End Function
 
     ''' <summary>
@@ -241,8 +245,9 @@ Public Class MapField
     ''' <returns></returns>
     ''' <remarks></remarks>
     Friend Shared Overloads Function GetUIInitCode(ByVal name As String, ByVal title As String, ByVal showMap As Boolean, ByVal traceRoute As Boolean, ByVal locationName As String, ByVal description As String, ByVal height As Integer, ByVal latitude As Decimal, ByVal longitude As Decimal, ByVal groupName As String) As String
-        locationName = If(locationName, [String].Empty)
-        description = If(description, [String].Empty)
+        title = EscapeCodeString(title)
+        locationName = EscapeCodeString(locationName)
+        description = EscapeCodeString(description)
         ' Invariant formatting writes decimals with a dot and booleans as True/False, so the
         ' generated code does not depend on the server culture. Example: latitude -23.55 is
         ' written as ".Latitude = -23.55".
