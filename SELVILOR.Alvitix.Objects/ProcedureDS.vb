@@ -233,10 +233,10 @@ Public Class ProcedureDS
         Select Case dataType
             ' CBool accepts "true"/"false" and numeric text, where nonzero means True.
             Case DATypes.DATypeBool : Return CBool(dataValue)
-            ' All integer widths are sent as Long, and decimal, float and money types as
+            ' All integer widths are sent as Long, and decimal, numeric, float and money types as
             ' Double.
-            Case DATypes.DATypeInt, DATypes.DATypeLong, DATypes.DATypeSmall, DATypes.DATypeTiny, DATypes.DATypeVarNumeric, DATypes.DATypeNumeric, DATypes.DATypeBigInt, DATypes.DATypeByte : Return Long.Parse(dataValue)
-            Case DATypes.DATypeDecimal, DATypes.DATypeFloat, DATypes.DATypeSmallMoney, DATypes.DATypeMoney, DATypes.DATypeReal : Return CDbl(dataValue)
+            Case DATypes.DATypeInt, DATypes.DATypeLong, DATypes.DATypeSmall, DATypes.DATypeTiny, DATypes.DATypeBigInt, DATypes.DATypeByte : Return CLng(dataValue)
+            Case DATypes.DATypeDecimal, DATypes.DATypeFloat, DATypes.DATypeSmallMoney, DATypes.DATypeMoney, DATypes.DATypeReal, DATypes.DATypeVarNumeric, DATypes.DATypeNumeric : Return CDbl(dataValue)
             Case DATypes.DATypeDate, DATypes.DATypeDateTime, DATypes.DATypeNow, DATypes.DATypeVarDate : Return CDate(dataValue)
             Case Else : Return dataValue
         End Select
