@@ -88,10 +88,12 @@ Partial Public Class PublishedForm
     ''' expected to be a PublishedForm.
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        Dim obForm As PublishedForm = obj
+        Dim obForm As PublishedForm = TryCast(obj, PublishedForm)
         Dim result As Boolean
 
-        If (Me.Id = obForm.Id) Then
+        If obForm Is Nothing Then
+            result = False
+        ElseIf (Me.Id = obForm.Id) Then
             result = True
         Else
             result = False
