@@ -96,7 +96,7 @@ Public Class ScaleField
                 start = "CInt("
                 finish = ")"
             End If
-            readCode.AppendFormat("    returnValue.{2} = {3}n{1}.Value{0}{4}    returnValue.UpdatedProperties.Add(""{2}""){0}{0}", vbCrLf, Me.Name, String.Format(fieldColumn.FieldFormat, thisField.Name), start, finish)
+            readCode.AppendFormat("    returnValue.{2} = {3}n{1}.Value{4}{0}    returnValue.UpdatedProperties.Add(""{2}""){0}{0}", vbCrLf, Me.Name, String.Format(fieldColumn.FieldFormat, thisField.Name), start, finish)
         End If
 
         Return readCode.ToString
