@@ -192,7 +192,7 @@ Public Class WebServiceDS
 
                 For Each item In source
                     Dim row As DataRow = dt.NewRow
-                    row("VALUE") = item
+                    row("VALUE") = If(item, DBNull.Value)
                     dt.Rows.Add(row)
                 Next
                 Return dt
@@ -210,7 +210,7 @@ Public Class WebServiceDS
                 If item IsNot Nothing Then
                     Dim row As DataRow = dt.NewRow
                     For Each p As Reflection.PropertyInfo In properties
-                        row(p.Name) = p.GetValue(item, Nothing)
+                        row(p.Name) = If(p.GetValue(item, Nothing), DBNull.Value)
                     Next
                     dt.Rows.Add(row)
                 End If
