@@ -123,9 +123,11 @@ Public Class XMLFileDS
         'Leemos el archivo y entregamos el dataset resultante
         Dim dsXML As New DataSet
         dsXML.ReadXml(fileFullPath)
-        ' A document that infers one table returns it; otherwise the second inferred table is
-        ' returned.
-        If dsXML.Tables.Count = 1 Then
+        ' A document that infers no table returns an empty table, one that infers one table
+        ' returns it; otherwise the second inferred table is returned.
+        If dsXML.Tables.Count = 0 Then
+            Return New DataTable
+        ElseIf dsXML.Tables.Count = 1 Then
             Return dsXML.Tables(0)
         Else
             Return dsXML.Tables(1)
