@@ -31,7 +31,7 @@ Namespace Render
                 Events.Raise(EventTypes.Warning, "Menu.Render.GetMenuObjects", wex.ToString, 111000)
                 Return New List(Of DrataVia.Objects.MenuItem)
             Catch ex As Exception
-                Events.Raise(EventTypes.Trace, "Menu.Render.GetMenuObjects", ex.ToString, 111000)
+                Events.Raise(EventTypes.Warning, "Menu.Render.GetMenuObjects", ex.ToString, 111000)
                 Return New List(Of DrataVia.Objects.MenuItem)
             Finally
                 Events.Raise(EventTypes.Info, "Menu.Render.GetMenuObjects", "MenuScriptEnded", 101000)
