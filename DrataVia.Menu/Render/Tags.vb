@@ -14,7 +14,7 @@ Namespace Render
         ''' RenderMenuTags sets this before each render, and every level of RenderTags reads it, so
         ''' it must be set before RenderTags runs.
         ''' </summary>
-        Private internalMenu As Boolean = False
+        <ThreadStatic> Private internalMenu As Boolean
 
         ''' <summary>
         ''' Same as the full overload with noSurroundingDiv False, so the list is wrapped in a div.
@@ -32,16 +32,18 @@ Namespace Render
 
             Try
                 Events.Raise(EventTypes.Info, "Menu.Render.MenuTags", "MenuScriptStarted", 101000)
-                ' The key holds every argument that changes the markup except rootDivName and
-                ' imagesPath. For example, alias "main", no culture under UI culture "en-US" and
-                ' no classes give ".main.en-US.False.False." and then the user part.
+                ' The key holds every argument that changes the markup. For example, alias "main",
+                ' no culture under UI culture "en-US" and no classes, div name or images path
+                ' give ".main.en-US.False.False..." and then the user part.
                 Dim sbKey As New StringBuilder
                 sbKey.AppendFormat("WFCache.{0}.MenuTags", GetType(Objects.Menu).FullName)
-                sbKey.AppendFormat(".{0}.{1}.{2}.{3}.{4}", menuAlias,
+                sbKey.AppendFormat(".{0}.{1}.{2}.{3}.{4}.{5}.{6}", menuAlias,
                                                   If(culture, Thread.CurrentThread.CurrentUICulture.Name),
                                                   noSurroundingDiv,
                                                   disableLinks,
-                                                  If(menuClasses, String.Empty))
+                                                  If(menuClasses, String.Empty),
+                                                  If(rootDivName, String.Empty),
+                                                  If(imagesPath, String.Empty))
 
                 ' The output depends on the reader's roles, so HTML is cached per user name. All
                 ' readers without a name share one ANONYMOUS entry.
@@ -153,9 +155,10 @@ Namespace Render
                 ' Each level takes three characters of Hierarchy, so "001002" is level 2 and gets
                 ' a margin of (2 - 1) * 20 = 20px.
                 level = CInt(Int(treeItem.Hierarchy.Length / 3))
-                ' The identifier is "level-index within its sibling list", for example "2-0". In
+                ' The identifier is "level-index within its sibling list", for example "2-0",
+                ' prefixed with the father's identifier and "_" when there is one. In
                 ' the internal layout, children carry it as data-father.
-                sbHTML.AppendFormat("<li data-identifier=""{0}"" data-father=""{1}"" style=""--margin-left:{2}""", String.Format("{0}-{1}", level, menuTreeInfo.IndexOf(treeItem)), father, String.Format("{0}px", (level - 1) * 20))
+                sbHTML.AppendFormat("<li data-identifier=""{0}"" data-father=""{1}"" style=""--margin-left:{2}""", String.Format("{0}{1}-{2}", If(String.IsNullOrEmpty(father), "", father & "_"), level, menuTreeInfo.IndexOf(treeItem)), father, String.Format("{0}px", (level - 1) * 20))
                 If Not String.IsNullOrEmpty(father) Then sbHTML.AppendFormat(" data-child=""{0}""", "true")
 
                 If Not String.IsNullOrWhiteSpace(treeItem.Name) Then
@@ -214,7 +217,7 @@ Namespace Render
                 ' The menu item Id is appended so that the target page can tell which entry was
                 ' followed.
                 If Settings.GetSetting(Of Boolean)("WF.Framework.TrackVisitedMenu", False) Then
-                    url = String.Format("{0}?NAVID={1}", url, treeItem.Id)
+                    url = String.Format("{0}{1}NAVID={2}", url, If(url IsNot Nothing AndAlso url.Contains("?"), "&", "?"), treeItem.Id)
                 End If
 
                 sbHTML.AppendFormat("<a href=""{0}"" target=""{1}"">", HttpUtility.HtmlAttributeEncode(url), HttpUtility.HtmlAttributeEncode(treeItem.Target))
@@ -254,7 +257,7 @@ Namespace Render
                     ' in a ul inside the parent's li.
                     If internalMenu Then
                         sbHTML.AppendLine("</li>")
-                        sbHTML.Append(RenderTags(treeItem.Children, itemClasses, culture, imagesPath, disableLinks, String.Format("{0}-{1}", level, menuTreeInfo.IndexOf(treeItem))))
+                        sbHTML.Append(RenderTags(treeItem.Children, itemClasses, culture, imagesPath, disableLinks, String.Format("{0}{1}-{2}", If(String.IsNullOrEmpty(father), "", father & "_"), level, menuTreeInfo.IndexOf(treeItem))))
                     Else
                         sbHTML.AppendLine("<ul>")
                         sbHTML.Append(RenderTags(treeItem.Children, itemClasses, culture, imagesPath, disableLinks, ""))
