@@ -85,7 +85,7 @@ Public Module Tools
 
             Dim Found As Boolean = False
             For i As Integer = 0 To UBound(MenuCultures)
-                If cultureInfo.Substring(0, 2) = MenuCultures(i).Substring(0, 2) Then
+                If MenuCultures(i).Length >= 2 AndAlso cultureInfo.Substring(0, 2) = MenuCultures(i).Substring(0, 2) Then
                     Found = True : Exit For
                 End If
             Next
