@@ -97,7 +97,11 @@ Imports System.Collections
         Dim doc As New Xml.XmlDocument()
         ' With no resolver, external DTDs and entities referenced by the config are not fetched.
         doc.XmlResolver = Nothing
-        doc.Load(fs)
+        Try
+            doc.Load(fs)
+        Finally
+            fs.Close()
+        End Try
         Dim configNode As Xml.XmlNode = doc.Item("configuration")
         Dim appSettingsNode As Xml.XmlNode = Nothing
         For Each xmlnode In configNode
