@@ -63,7 +63,7 @@ Namespace ApiViewModels
             If Not String.IsNullOrWhiteSpace(list) Then
                 Dim lstParts = list.Split(";"c)
                 If lstParts IsNot Nothing AndAlso lstParts.Any Then
-                    lstOut = lstParts.Where(Function(u) Not String.IsNullOrWhiteSpace(u)).Select(Function(u) LorvavexIdentity.Parse(u)).Distinct.ToArray
+                    lstOut = lstParts.Where(Function(u) Not String.IsNullOrWhiteSpace(u)).Select(Function(u) LorvavexIdentity.Parse(u)).Where(Function(u) u IsNot Nothing).GroupBy(Function(u) u.Code).Select(Function(grp) grp.First).ToArray
                 End If
             End If
             If lstOut Is Nothing Then Return Nothing
