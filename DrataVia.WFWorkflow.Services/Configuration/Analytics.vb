@@ -17,7 +17,7 @@ Namespace Configuration
         End Function
 
         Public Sub DeleteInfo(ByVal contentId As Integer)
-            Domain.AreadeTrabalho.Configuracao.DeleteInfo(contentId)
+            Domain.Analytics.Configuracao.DeleteInfo(contentId)
         End Sub
 
         Public Sub SaveInfo(ByVal configInfo As DrataVia.WFWorkflow.Objects.Analytics.Configuracao)
