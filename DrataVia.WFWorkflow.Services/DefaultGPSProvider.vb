@@ -660,7 +660,7 @@ Friend Class DefaultGPSProvider : Inherits GPSViewProvider
             ' details box is drawn last, above everything.
             Dim graphic = New XElement(ns + "g", New XAttribute("class", css),
                                        New XAttribute("transform", $"translate({node.X} {node.Y})"),
-                                       New XElement("title", node.Title),
+                                       New XElement(ns + "title", node.Title),
                                        DrawExecutionVisual(node),
                                        DrawInport(node, reusable),
                                        DrawIcon(node, reusable, modules),
@@ -903,6 +903,7 @@ Friend Class DefaultGPSProvider : Inherits GPSViewProvider
                 Dim file As String = IO.Path.Combine(root, id.ToString, user.Image1)
                 If IO.File.Exists(file) Then
                     Dim image = Base64Image(file)
+                    If image Is Nothing Then Return Nothing
                     reusable.Add(userid)
                     Return New XElement(ns + "g", New XAttribute("id", userid),
                                         New XAttribute("class", "user-pic"),
