@@ -57,11 +57,11 @@ Public Class DocumentationGen
 
         'Sanity Check
         Dim oHDoc As New HTMLAgilityPack.HtmlDocument
-        oHDoc.LoadHtml(DrataVia.Library.Text.HTMLEncodeChars(docBuilder.ToString))
         oHDoc.OptionCheckSyntax = True
         oHDoc.OptionWriteEmptyNodes = True
         oHDoc.OptionFixNestedTags = True
         oHDoc.OptionAutoCloseOnEnd = True
+        oHDoc.LoadHtml(DrataVia.Library.Text.HTMLEncodeChars(docBuilder.ToString))
         Dim teste = oHDoc.ToString()
 
         ' Returns the markup as re-serialised by HtmlAgilityPack, not the raw builder text.
@@ -669,6 +669,9 @@ Public Class DocumentationGen
     Private Function GetSLAInfo(stepId As Integer) As String
         'Avalia SLA apenas para a maior prioridades
         Dim slaBase As Objects.EtapaSla = Domain.EtapaSla.List.Where(Function(s) s.GeraAtraso).OrderBy(Function(s) s.Ordem).Select(Function(s) s).FirstOrDefault
+        If slaBase Is Nothing Then
+            Return Nothing
+        End If
         ' Step id 0 stands for the process as a whole, whose deadline is read from its initial
         ' step.
         If stepId = 0 Then
