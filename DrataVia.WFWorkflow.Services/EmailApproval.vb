@@ -385,7 +385,7 @@ Public Class EmailApproval
         Protected Overridable Sub Dispose(disposing As Boolean)
             If Not Me.disposedValue Then
                 If disposing Then
-                    If IsConnected Then
+                    If client IsNot Nothing Then
                         Disconnect()
                     End If
                 End If
