@@ -97,6 +97,7 @@ Public MustInherit Class GPSViewProvider
 			Using bitmap = SvgDocument.Open(ToXmlDocument(svgElement)).Draw()
 				output = New MemoryStream()
 				bitmap.Save(output, ImageFormat.Png)
+				output.Position = 0
 			End Using
 		Catch ex As Exception
 		End Try
