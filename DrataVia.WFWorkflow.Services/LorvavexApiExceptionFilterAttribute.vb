@@ -1,5 +1,6 @@
 Imports System.Net
 Imports System.Net.Http
+Imports System.Runtime.ExceptionServices
 Imports System.Text
 Imports System.Web.Http
 Imports System.Web.Http.Filters
@@ -27,7 +28,7 @@ Public Class LorvavexApiExceptionFilterAttribute
             Dim httpException As HttpResponseException = TryCast(exc, HttpResponseException)
             sb.AppendLine(httpException.Response.ToString())
 
-            Raise(EventTypes.Error, "Lorvavex API", newException.ToString(), EventCodes.Workflow)
+            Raise(EventTypes.Error, "Lorvavex API", sb.ToString(), EventCodes.Workflow)
         ElseIf "INVALIDUSER".Equals(exc.Message, StringComparison.OrdinalIgnoreCase) Then
             newException = CreateResponseException(HttpStatusCode.Forbidden, "Este usuário não pode iniciar ítens do processo solicitado.")
         ElseIf "INACTIVE".Equals(exc.Message, StringComparison.OrdinalIgnoreCase) Then
@@ -37,10 +38,11 @@ Public Class LorvavexApiExceptionFilterAttribute
         End If
 
         ' Logs both the converted and the original exception, so the original stack trace is kept.
-        Raise(EventTypes.Error, "Lorvavex API", newException.ToString() & ControlChars.NewLine & exc.ToString(), EventCodes.Workflow)
+        If Not TypeOf exc Is HttpResponseException Then Raise(EventTypes.Error, "Lorvavex API", newException.ToString() & ControlChars.NewLine & exc.ToString(), EventCodes.Workflow)
 
         ' Web API turns a thrown HttpResponseException into the response. Any other exception type
         ' stays an error.
+        If newException Is exc Then ExceptionDispatchInfo.Capture(exc).Throw()
         Throw newException
     End Sub
 
