@@ -48,6 +48,7 @@ Public Class LorvavexProcessExec
             If Not String.IsNullOrWhiteSpace(startParams.AttachmentAlias) Then
 
                 If Not LorvavexAttachmentService.ContainsProvider(startParams.AttachmentProvider) Then
+                    DeleteItem(newItemId)
                     Return New LorvavexItemStartResult(404, "Attachment import provider not found!", 0)
                 End If
 
@@ -121,11 +122,13 @@ Public Class LorvavexProcessExec
             If newItemId = -999 Then
                 Return New LorvavexItemStartResult(200, "Creation skipped, item already exists on process!", newItemId)
             End If
+            isNewItem = isNewItem AndAlso newItemId <> execParams.ItemWorkflowId
 
             '2. Attach file information to item
             If Not String.IsNullOrWhiteSpace(execParams.AttachmentAlias) Then
 
                 If Not LorvavexAttachmentService.ContainsProvider(execParams.AttachmentProvider) Then
+                    If isNewItem Then DeleteItem(newItemId)
                     Return New LorvavexItemStartResult(400, "Attachment import provider not found!", 0)
                 End If
 
