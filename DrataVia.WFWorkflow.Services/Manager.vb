@@ -573,11 +573,13 @@ Public Class Manager
 
                     _CurrentItem = Nothing
 
+                    ExecWorkflow()
                     Exit Sub
                 End If
 
                 ' -----------------------------------------------
                 ' Verifica o retorno para cada uma das ações
+                Dim releaseItem As Boolean = False
                 For Each tp As RetornoExecucao.ActionDescription In execReturn.Acoes
 
                     ' Verifica se a interface suporta o processamento em lote
@@ -609,10 +611,14 @@ Public Class Manager
 
                         ' Não podemos carregar pois o suporte a lote pode ser assincrono
                         ' Requisita a liberação da thread
-                        _CurrentItem = Nothing
+                        releaseItem = True
                     End If
 
                 Next
+
+                If releaseItem Then
+                    _CurrentItem = Nothing
+                End If
 
         End Select
 
@@ -972,7 +978,7 @@ Public Class Manager
             .Item = objItemWF
             .ListaAcesso = Readers
             .Modulo = ""
-            .Nome = AttachmentName.Substring(0, AttachmentName.LastIndexOf(".")).Replace("_", " ")
+            .Nome = If(AttachmentName.LastIndexOf(".") < 0, AttachmentName, AttachmentName.Substring(0, AttachmentName.LastIndexOf("."))).Replace("_", " ")
             .NomeArquivo = AttachmentName
             .ProcessoId = ProcessId
             .TipoAnexo = TipoAnexo.Arquivo
