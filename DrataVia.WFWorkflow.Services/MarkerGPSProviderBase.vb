@@ -32,7 +32,7 @@ Friend MustInherit Class MarkerGPSProviderBase
                     ' Only the last recorded step can show as pending. If it is already executed,
                     ' the id and steps keep their defaults and every listed step counts as
                     ' executed.
-                    If Not IsMarkerExecuted(lastStep, item.ProcessoId, item.Item.Id) Then
+                    If lastStep IsNot Nothing AndAlso Not IsMarkerExecuted(lastStep, item.ProcessoId, item.Item.Id) Then
                         lastStepId = lastStep.Id
                         lastStepSteps = lastStep.ItemSteps
                     End If
