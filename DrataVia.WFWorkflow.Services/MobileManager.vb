@@ -129,8 +129,9 @@ Public Class MobileManager
                     Me.ReturnStatus = ViewModels.MobileItemExecDetail.ExecuteStatus.Ok
                     Return exec
                 Else
-                    ' A fresh Manager with its own handlers runs the single decision, and its
-                    ' events overwrite the status left by the first run.
+                    ' A fresh Manager with its own handlers runs the single decision. The status
+                    ' is reset to Error first so that only its events decide the result.
+                    Me.ReturnStatus = ViewModels.MobileItemExecDetail.ExecuteStatus.Error
                     Mgr = New Manager(usuario.Id, Constantes.InterfaceType.Externo)
                     AddHandler Mgr.ProcessamentoFinalizado, AddressOf ManagerProcessamentoFinalizado
                     AddHandler Mgr.LoadControl, AddressOf LoadControl
@@ -155,6 +156,7 @@ Public Class MobileManager
     Private Function GetStartStepContinueId(processId As Integer) As Integer
         Dim cacheKey As String = String.Format("ALVITIX.MOBILE.DIRECTSTEPSTART.{0}", processId)
         Dim cStepInfo As Integer = 0
+        Dim failed As Boolean = False
         If CacheManagement.GetFromCache(cacheKey) IsNot Nothing Then
             Return CInt(CacheManagement.GetFromCache(cacheKey))
         End If
@@ -164,12 +166,15 @@ Public Class MobileManager
             If cEvent Is Nothing Then Return 0
             If Not cEvent.Any Then Return 0
             If Not cEvent.Where(Function(e) e.SucessorTipo = ComponenteProcesso.Etapa).Select(Function(e) e).Any Then Return 0
-            cStepInfo = cEvent.FirstOrDefault.SucessorId
+            cStepInfo = cEvent.FirstOrDefault(Function(e) e.SucessorTipo = ComponenteProcesso.Etapa).SucessorId
             Return cStepInfo
+        Catch
+            failed = True
+            Throw
         Finally
-            ' This runs on every exit, including early returns and exceptions. A 0 result is
-            ' therefore cached as well, and later calls for the process skip the lookup.
-            CacheManagement.SaveToCache(cacheKey, cStepInfo)
+            ' This runs on every exit, including early returns; nothing is cached after an
+            ' exception. A 0 result is cached as well, and later calls for the process skip the lookup.
+            If Not failed Then CacheManagement.SaveToCache(cacheKey, cStepInfo)
         End Try
     End Function
 
@@ -284,7 +289,7 @@ Public Class MobileManager
                 Me.ReturnStatus = ViewModels.MobileItemExecDetail.ExecuteStatus.Cancel
                 Return
             Case StatusProcessamento.Interface
-                ReturnMessage = MngGlossary.GetText("errinterface")
+                Me.ReturnMessage = MngGlossary.GetText("errinterface")
                 Me.ReturnStatus = ViewModels.MobileItemExecDetail.ExecuteStatus.Error
                 Events.Raise(EventTypes.Alerta,
                               "Mobile Exec",
