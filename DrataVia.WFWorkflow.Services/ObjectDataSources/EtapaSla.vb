@@ -1,5 +1,6 @@
 Imports DrataVia.WFWorkflow.Objects
 Imports DrataVia.WFWorkflow.Domain
+Imports System.Linq
 Namespace ObjectDataSources
 Public Class EtapaSla
 
@@ -10,7 +11,7 @@ Public Class EtapaSla
         Dim Ordenar_Por As String
         Dim Ordenacao_Crescente As Boolean = True
 
-        If Column.LastIndexOf(".") <> -1 Then Column = Column.Substring(Column.LastIndexOf("."))
+        If Column.LastIndexOf(".") <> -1 Then Column = Column.Substring(Column.LastIndexOf(".") + 1)
 
         If (Column.LastIndexOf(" ") <> -1) Then
             Dim ColSort() As String = Column.Split(" "c)
@@ -25,6 +26,17 @@ Public Class EtapaSla
         End If
 
         Colecao = Domain.EtapaSla.List()
+
+        Dim Propriedade As System.Reflection.PropertyInfo = GetType(DrataVia.WFWorkflow.Objects.EtapaSla).GetProperty(Ordenar_Por)
+        If Propriedade IsNot Nothing Then
+            If Ordenacao_Crescente Then
+                Colecao = Colecao.OrderBy(Function(Item) Propriedade.GetValue(Item, Nothing))
+            Else
+                Colecao = Colecao.OrderByDescending(Function(Item) Propriedade.GetValue(Item, Nothing))
+            End If
+        End If
+
+        If MaximumRows > 0 Then Colecao = Colecao.Skip(StartRowIndex).Take(MaximumRows)
 
         Return Colecao
 
