@@ -10,7 +10,7 @@ Public Class Modulo
         Dim Ordenar_Por As String
         Dim Ordenacao_Crescente As Boolean = True
 
-        If Column.LastIndexOf(".") <> -1 Then Column = Column.Substring(Column.LastIndexOf("."))
+        If Column.LastIndexOf(".") <> -1 Then Column = Column.Substring(Column.LastIndexOf(".") + 1)
 
         If (Column.LastIndexOf(" ") <> -1) Then
             Dim ColSort() As String = Column.Split(" "c)
