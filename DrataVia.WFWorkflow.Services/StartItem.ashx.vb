@@ -114,7 +114,8 @@ Public Class StartItem : Implements System.Web.IHttpHandler
 
         Catch ex As Exception
 
-            returnContent = GetExecMessage("ERROR", ex.ToString(), String.Empty, String.Empty)
+            DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Exception, "StartItem", ex.ToString)
+            returnContent = GetExecMessage("ERROR", ex.Message, String.Empty, String.Empty)
 
         End Try
 
