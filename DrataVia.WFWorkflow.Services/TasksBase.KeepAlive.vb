@@ -82,7 +82,7 @@ Public Class KeepAlive
         Else
             DefaultUrl = String.Format("{0}default.ashx", DefaultUrl)
         End If
-        Net.WebRequest.Create(DefaultUrl).GetResponse()
+        Net.WebRequest.Create(DefaultUrl).GetResponse().Close()
 
         DefaultUrl = Library.Settings.GetSetting(Of String)("WFFramework.SiteURL", String.Empty)
         If String.IsNullOrWhiteSpace(DefaultUrl) Then
@@ -93,7 +93,7 @@ Public Class KeepAlive
         Else
             DefaultUrl = String.Format("{0}preloadlibraries.aspx", DefaultUrl)
         End If
-        Net.WebRequest.Create(DefaultUrl).GetResponse()
+        Net.WebRequest.Create(DefaultUrl).GetResponse().Close()
 
         Return False
     End Function
