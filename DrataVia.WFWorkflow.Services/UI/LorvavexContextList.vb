@@ -177,10 +177,10 @@ Namespace UI
             ' The paging end is capped at the total. For example, 20 items already loaded, 10 per
             ' request and 25 in all give 25, so the box shows "25 / 25" and reports the end of
             ' items.
-            Dim endOffset As Integer = e.NumberOfItems + ItemsPerRequest
+            Dim endOffset As Integer = If(ItemsPerRequest > 0, e.NumberOfItems + ItemsPerRequest, totalItems)
             If endOffset > totalItems Then endOffset = totalItems
 
-            If Not (ItemsPerRequest = 0) Then
+            If ItemsPerRequest > 0 Then
                 _lorvavexContextVariables = _lorvavexContextVariables.Select(Function(i) i) _
                 .Skip(e.NumberOfItems) _
                 .Take(ItemsPerRequest)
