@@ -249,14 +249,14 @@ Namespace UI
             ' Worked example: NumberOfItems 10, ItemsPerRequest 10 and 25 matches give endOffset
             ' 20, " 20 itens de 25" and more to load. The next request gives 30, clamped to 25,
             ' which sets EndOfItems.
-            Dim endOffset As Integer = e.NumberOfItems + ItemsPerRequest
+            Dim endOffset As Integer = If(Me.ItemsPerRequest > 0, e.NumberOfItems + ItemsPerRequest, itemCount)
             If endOffset > itemCount Then
                 endOffset = itemCount
             End If
 
             ' Paging applies only when ItemsPerRequest is set, which Load does only for a positive
-            ' PagerSize. Otherwise every match is added at once.
-            If Me.ItemsPerRequest <> 0 Then
+            ' PagerSize. Otherwise (the combo's default -1, or 0) every match is added at once.
+            If Me.ItemsPerRequest > 0 Then
                 items = items.Select(Function(i) i).Skip(e.NumberOfItems).Take(ItemsPerRequest)
 
             End If
