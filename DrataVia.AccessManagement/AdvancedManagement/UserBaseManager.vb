@@ -108,6 +108,8 @@ Public Module UserBaseManager
             End If
         End If
 
+        If userInfo Is Nothing Then Return String.Empty
+
         If Settings.IsWindowsAuthentication AndAlso Not String.IsNullOrWhiteSpace(userInfo.WinLogon) Then
             Return Library.User.ParseNumericLogin(userInfo.WinLogon)
         End If
