@@ -28,7 +28,7 @@ Public Module SecurityTools
             securityLog.AppendLine(String.Format("SECURITY EVENT: {0}", category))
             securityLog.AppendLine(String.Format("EXECUTED BY: {0}", user))
             securityLog.AppendLine(String.Format("EVENT DESCRIPTION: {0}", message))
-            Events.Raise(EventTypes.Security, category, message, EventCodes.Security, Nothing)
+            Events.Raise(EventTypes.Security, category, securityLog.ToString(), EventCodes.Security, Nothing)
         End If
 
     End Sub
