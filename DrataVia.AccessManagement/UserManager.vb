@@ -117,10 +117,10 @@ Public Module UserManager
 
         Dim cutoffDate As Date = Now.AddDays(-1 * daysCount)
 
-        ' Selects users whose LastActivityDate is before the cutoff, or whose LastLoginDate is not
-        ' equal to empty and whose CreateDate is before the cutoff.
+        ' Selects users whose LastActivityDate is before the cutoff, or who never logged in
+        ' (LastLoginDate is null) and whose CreateDate is before the cutoff.
         Dim lastActivityFilter As DMPAttributes.FilterItem = Filter.CreateFilter(Expressions.CreateFilter("LastActivityDate", IListFilter.CompareType.LessThen, cutoffDate))
-        Dim inactiveFilter As DMPAttributes.FilterItem = Filter.CreateFilter(Expressions.CreateFilter("LastLoginDate", IListFilter.CompareType.NotEqual, String.Empty))
+        Dim inactiveFilter As DMPAttributes.FilterItem = Filter.CreateFilter(Expressions.CreateFilter("LastLoginDate", IListFilter.CompareType.IsNull, Nothing))
         inactiveFilter.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("CreateDate", IListFilter.CompareType.LessThen, cutoffDate)))
         lastActivityFilter.OrFilter.Add(inactiveFilter)
 
