@@ -22,11 +22,13 @@ Public Class Areas
             If Not SELVILOR.License.Manager.IsFeatureLicensed("F78CAF5A-2369-4a20-9E4A-F5B749B2EDFF") Then
                 Response.Redirect(DrataVia.ValdaRex.Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=F78CAF5A-2369-4a20-9E4A-F5B749B2EDFF")
             End If
-            ' The access check runs only on the first request, not on postbacks.
+            ' The access check runs here on the first request and in the Else branch on postbacks.
             DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Areas.aspx")
 
             TrataRegionalization()
             InicializaScripts()
+        Else
+            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Areas.aspx")
         End If
 
         ' A value starting with DEL is a delete request: the DELETE prefix is stripped and the
