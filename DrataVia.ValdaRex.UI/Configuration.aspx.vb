@@ -120,6 +120,7 @@ Public Class Configuration
 
         Try
             Dim oSettings As DrataVia.ValdaRex.ValueObjects.Settings = Management.Settings.AppSettings
+            oSettings.CompatibilityMode = chkcompatibility.Checked
             oSettings.DefaultContainer = lstcontainer.SelectedValue
             oSettings.DefaultTemplate = lsttemplates.SelectedValue
             oSettings.EmailLogin = chkemaillogin.Checked
@@ -145,6 +146,7 @@ Public Class Configuration
 
         DrataVia.Library.Encryption.EncryptWebConfigSection("connectionStrings")
         DrataVia.Library.Encryption.EncryptWebConfigSection("appSettings")
+        DrataVia.Library.Encryption.EncryptWebConfigSection("system.net/mailSettings")
 
     End Sub
 
