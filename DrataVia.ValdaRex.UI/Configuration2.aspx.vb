@@ -317,9 +317,9 @@ Partial Public Class Configuration2
         body.AppendLine("<tr><td colspan=2 align=center>" & "Configurações" & "</td></tr>")
 
         ' Monitoring
-        If (Settings.GetSetting(Of Boolean)("WFFramework.Monitoring.RaiseAllErrors", True) = True) Then
-            ' An absent RaiseAllErrors setting counts as True here and shows Desenvolvimento,
-            ' while Page_Init reads it with False and keeps partial rendering on.
+        If (Settings.GetSetting(Of Boolean)("WFFramework.Monitoring.RaiseAllErrors", False) = True) Then
+            ' An absent RaiseAllErrors setting counts as False here and shows Produção, matching
+            ' Page_Init, which reads it with False and keeps partial rendering on.
             body.AppendLine("<tr><td align=right>Tratamento de erros :</td><td>Desenvolvimento</td></tr>")
         Else
             body.AppendLine("<tr><td align=right>Tratamento de erros :</td><td>Produção</td></tr>")
@@ -385,15 +385,15 @@ Partial Public Class Configuration2
 
             For Each itm In lst
                 ' Only root-relative URLs are prefixed; absolute or relative ones are left alone.
-                ' The StartsWith check keeps repeated runs from prefixing twice, but a URL such as
-                ' /admin.aspx already starts with /adm and is also left as is.
+                ' The StartsWith check keeps repeated runs from prefixing twice; it compares the
+                ' whole folder segment, so a URL such as /admin.aspx still gets the prefix.
                 If itm.Url.StartsWith("/") Then
-                    If Not itm.Url.StartsWith(menuadm) Then
+                    If Not itm.Url.StartsWith(menuadm.TrimEnd("/"c) & "/") Then
                         itm.Url = menuadm & itm.Url
                         ' Handles a prefix ending in a slash: "/adm/" plus "/users.aspx" gives
-                        ' "/adm//users.aspx", which becomes "/adm/users.aspx". Every "//" in the
-                        ' URL is replaced, not only the joint.
-                        itm.Url = itm.Url.Replace("//", "/")
+                        ' "/adm//users.aspx", which becomes "/adm/users.aspx". Only the slash at
+                        ' the joint is removed.
+                        If menuadm.EndsWith("/") Then itm.Url = itm.Url.Remove(menuadm.Length - 1, 1)
                         DrataVia.Menu.Management.MenuItem.Update(itm)
                     End If
                 End If
