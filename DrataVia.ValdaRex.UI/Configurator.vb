@@ -188,7 +188,7 @@ Friend Module Configurator
             End If
 
         Catch ex As Exception
-            result.Add("Ocorreu um problema como setup, verifique o log da aplicação (erros de execução no banco de dados)!")
+            result.Add("Ocorreu um problema como setup, verifique o log da aplicação (erros de execução no banco de dados)!", True)
             Events.Raise(EventTypes.SysError, "SETUP", ex.ToString, EventCodes.SetupError, Nothing)
         End Try
 
@@ -230,7 +230,7 @@ Friend Module Configurator
                             result.Add(String.Format("IMPORTADO - {0}", do_module))
                         End If
                     ElseIf vResult = ValueObjects.Constants.ModuleImportResult.Errors Then
-                        result.Add(String.Format("ERRO - {0}", do_module))
+                        result.Add(String.Format("ERRO - {0}", do_module), True)
                     ElseIf vResult = ValueObjects.Constants.ModuleImportResult.WithoutInterface Then
                         If Not silentMode Then
                             result.Add(String.Format("SEM INTERFACE - {0}", do_module))
@@ -261,7 +261,7 @@ Friend Module Configurator
 
             ' Group 1 captures the DynamicLoader tag up to "Configuration=", and "cfg" captures
             ' the quoted value without its quotes. Only the first match in each content is read.
-            Dim cfgMatch As String = "(\<WFC\:DynamicLoader.+Configuration=)""(?<cfg>[^""]+)"
+            Dim cfgMatch As String = "(\<WFC\:DynamicLoader.+Configuration=)""(?<cfg>[^""]+)"""
 
             For Each pubContent As PublishedContent In allContents
 
@@ -296,7 +296,7 @@ Friend Module Configurator
                                     cfgString = Library.Objects.ConvertObjectToString(cfg, SettingsSerializeAs.Binary)
                                     ' $1 keeps the tag text up to "Configuration=", and the
                                     ' re-serialized config is written back inside quotes.
-                                    pubContent.Content = Regex.Replace(pubContent.Content, cfgMatch, $"$1""{cfgString}""")
+                                    pubContent.Content = New Regex(cfgMatch).Replace(pubContent.Content, $"$1""{cfgString}""", 1)
                                     Management.Content.Published.Update(pubContent)
                                     result.Add("Módulo migrado")
 
@@ -422,8 +422,14 @@ Friend Module Configurator
     End Property
 
     Public Function IsDatabaseInitialized() As Boolean
-        ' ExecuteNonQuery returns 0 on any exception, so a missing table reads as not initialized.
-        Return Configurator.ExecuteNonQuery("SELECT POR_N_ID FROM WPPOR_PORTAL") > 0
+        ' Any exception returns False, so a missing table reads as not initialized.
+        Try
+            Dim command As New DACommand With {.CommandText = "SELECT POR_N_ID FROM WPPOR_PORTAL"}
+            Dim table = DAContext.ExecuteDataTable("WFFramework", command, "")
+            Return table IsNot Nothing AndAlso table.Rows.Count > 0
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     ''' <summary>
@@ -576,7 +582,10 @@ Friend Module Configurator
                 End If
 
                 ' Rewrites the globalization culture in web.config and loads language-pt.sql.
-                Configurator.ChangeLanguage("pt-BR")
+                Dim langResult = DirectCast(Configurator.ChangeLanguage("pt-BR"), ConfigurationResult)
+                For Each m As ConfigurationResult.ConfigurationResultMessage In langResult.Messages
+                    result.Add(m.Message, m.IsError, m.IsHeader)
+                Next
 
             Catch ex As Exception
                 Events.Raise(EventTypes.SysError, "Setup", ex.ToString, EventCodes.SetupError, Nothing)
@@ -788,7 +797,7 @@ Friend Module Configurator
             Dim newContainer As New ValueObjects.Container() With {.Id = 0, .Filename = filename, .Title = title}
 
             If Management.Container.Create(newContainer) <= 0 Then
-                result.Add(String.Format("Erro no insert do container {0}!", newContainer.Id), True)
+                result.Add(String.Format("Erro no insert do container {0}!", filename), True)
             End If
 
         End If
@@ -798,7 +807,8 @@ Friend Module Configurator
     Public Function UpdateRoleId(ByVal id As Integer, newid As Integer) As Boolean
 
         Try
-            Configurator.ExecuteNonQuery(String.Format("UPDATE WFROL_ROLE SET ROL_N_ID = {1} WHERE ROL_N_ID = {0}", id, newid))
+            Dim command As New DACommand With {.CommandText = String.Format("UPDATE WFROL_ROLE SET ROL_N_ID = {1} WHERE ROL_N_ID = {0}", id, newid)}
+            DAContext.ExecuteNonQuery("WFFramework", command, "")
         Catch ex As Exception
             Return False
         End Try
@@ -816,7 +826,7 @@ Friend Module Configurator
 
             If File.Exists(webconfig) Then
 
-                Dim content As String = File.ReadAllText(webconfig, System.Text.Encoding.Default)
+                Dim content As String = File.ReadAllText(webconfig, System.Text.Encoding.UTF8)
                 Dim originalContent As String = content
 
                 ' Example: [APPPATH] becomes the web.config folder, such as "C:\inetpub\site".
