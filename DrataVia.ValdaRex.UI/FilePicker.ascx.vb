@@ -60,7 +60,7 @@ Public Class FilePicker
                 Return ""
             End If
             If Not fileuploader.FileName = "" Then
-                Return fileuploader.FileName
+                Return System.IO.Path.GetFileName(fileuploader.FileName)
             End If
             If Not lstfiles.SelectedIndex = 0 Then
                 Return lstfiles.SelectedValue
@@ -95,9 +95,9 @@ Public Class FilePicker
                     fileuploader.SaveAs(DestinationPath & uploadName)
                     ' Forced reload so the new file appears in the list and can be selected.
                     LoadCombo(True)
-                    If Not lstfiles.Items.FindByText(fileuploader.FileName) Is Nothing Then
+                    If Not lstfiles.Items.FindByText(uploadName) Is Nothing Then
                         lstfiles.ClearSelection()
-                        lstfiles.Items.FindByText(fileuploader.FileName).Selected = True
+                        lstfiles.Items.FindByText(uploadName).Selected = True
                     End If
                 Else
                     ' The file is not saved when its type is rejected.
@@ -111,10 +111,13 @@ Public Class FilePicker
 
     Private Function CheckFileExt(Filename As String) As Boolean
 
-        ' "*.*" or an empty list accepts any name. A single "*.pdf" checks for ".pdf", ignoring
+        ' "*.*" accepts any name and an empty list accepts none. A single "*.pdf" checks for ".pdf", ignoring
         ' case.
-        If Extentions = "*.*" Or Extentions = "" Then
+        If Extentions = "*.*" Then
             Return True
+        End If
+        If Extentions = "" Then
+            Return False
         End If
 
         If Extentions.IndexOf(";") = -1 Then ' es un único tipo
@@ -143,7 +146,7 @@ Public Class FilePicker
         If lstfiles.Items.Count > 0 And ForceReload = False Then
             Exit Sub
         End If
-        ' With no extensions, the list stays empty, yet CheckFileExt then accepts any upload.
+        ' With no extensions, the list stays empty and CheckFileExt rejects every upload.
         If Not Extentions = "" Then
 
             lstfiles.DataTextField = "FILENAME"
