@@ -214,10 +214,10 @@ Public Class Global_asax
     End Sub
 
     Public Overrides Function GetVaryByCustomString(ByVal context As HttpContext, ByVal custom As String) As String
-        ' Output cache varies by the user's full name with spaces as underscores, e.g. "First
-        ' Last" gives "First_Last"; anonymous users and Id 0 or less share the empty key.
+        ' Output cache varies by the custom string and the user's Id; anonymous users and Id 0 or
+        ' less share the empty key.
         If DrataVia.ValdaRex.Management.Settings.CurrentUser IsNot Nothing AndAlso DrataVia.ValdaRex.Management.Settings.CurrentUser.Id > 0 Then
-            Return DrataVia.ValdaRex.Management.Settings.CurrentUser.FullName.Replace(" ", "_")
+            Return custom & "_" & DrataVia.ValdaRex.Management.Settings.CurrentUser.Id.ToString()
         Else
             Return ""
         End If
