@@ -112,6 +112,10 @@ Public Class HeaderFooterConfig
     Private Sub UpdateItem()
         ' Loads the stored record so that fields not shown in the dialog keep their values.
         Dim info As ValueObjects.HeaderFooter = Management.HeaderFooter.GetInfo(HeaderId)
+        If info Is Nothing Then
+            Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & String.Format(Glossary.GetText("errupdatem"), MngGlossary.GetText("headerfooter").ToLower) & "');", True)
+            Return
+        End If
         With info
             .Alias = txtalias.Text
             .Editors = lsteditors.SelectedValues
