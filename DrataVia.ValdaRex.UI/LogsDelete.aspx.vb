@@ -34,9 +34,11 @@ Public Class LogsDelete
                 Dim dttFrom As DateTime = CDate(datefrom.Text)
                 Dim dttTo As DateTime = CDate(dateto.Text)
 
-                ' Extends the end to 23:59 so entries from the chosen last day are deleted.
+                ' Extends the end to 23:59:59.997 so entries from the whole chosen last day are deleted.
                 dttTo = dttTo.AddHours(23)
                 dttTo = dttTo.AddMinutes(59)
+                dttTo = dttTo.AddSeconds(59)
+                dttTo = dttTo.AddMilliseconds(997)
 
                 AccessLogs.DeleteItems(dttFrom, dttTo)
 
