@@ -101,13 +101,13 @@ Public Class MenuEdit
         menutab.SelectedIndex = 1
         menupages.SelectedIndex = 1
         CurrentMenu = menu
-        DSMenuItems.MenuAlias = menu.MenuAlias
+        If menu IsNot Nothing Then DSMenuItems.MenuAlias = menu.MenuAlias
     End Sub
 
     Private Sub AddScripts()
-        Dim script As String = "function ClientContextClicked(node, itemText, itemID){" & vbCrLf
+        Dim script As String = "function ClientContextClicked(sender, args){" & vbCrLf
         ' Confirmation is asked only for the item whose value is DELETE, matching mnuDel.Value.
-        script &= "if(itemID=='DELETE'){" & vbCrLf & "    return confirm( """ & WFM.MngGlossary.GetText("msgsure") & " "" + node.Text + ""?"");}}"
+        script &= "if(args.get_menuItem().get_value()=='DELETE'){" & vbCrLf & "    if(!confirm( """ & WFM.MngGlossary.GetText("msgsure") & " "" + args.get_node().get_text() + ""?"")) args.set_cancel(true);}}"
         Page.ClientScript.RegisterClientScriptBlock(Page.GetType(), "ConfDelete", script, True)
     End Sub
 
@@ -258,6 +258,9 @@ Public Class MenuEdit
         txtdescription.Text = ""
         cmbopen.ClearSelection()
         ItemURL.PageURL = ""
+        simplesmenuitem.Checked = False
+        patternicon.Checked = False
+        customicon.Checked = False
     End Sub
 
     Protected Sub btncancelitem_Click(sender As Object, e As EventArgs) Handles btncancelitem.Click
@@ -407,7 +410,7 @@ Public Class MenuEdit
         ' Over makes the source the target's last child. The destination is renumbered only when
         ' it is a different container from the source parent, so a move within one parent
         ' renumbers once.
-        If SourceParent.Id <> DestParent.Id Then UpdateTreeNodes(DestParent)
+        If SourceParent IsNot DestParent Then UpdateTreeNodes(DestParent)
     End Sub
 
     Private Sub UpdateTreeNodes(ByVal TreeItem As Object)
@@ -538,7 +541,6 @@ Public Class MenuEdit
             menu.MenuAlias = txtalias.Text
             menu.Owner = PortalID
             menu.Readers = lstreaders.SelectedValues
-            menu.SystemMenu = False
             DrataVia.Menu.Management.MenuConfig.Update(menu)
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Close", "CloseAndRebind();", True)
         Catch ex As Exception

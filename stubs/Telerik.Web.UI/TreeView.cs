@@ -172,7 +172,7 @@ namespace Telerik.Web.UI
                         var item = ContextMenus[m].Items[i];
                         string img = item.ImageUrl.Length > 0 ? $"<img src=\"{HttpUtility.HtmlAttributeEncode(ResolveUrl(item.ImageUrl))}\" alt=\"\" />" : "";
                         string click = OnClientContextMenuItemClicking.Length > 0
-                            ? $" onclick=\"var a={{get_menuItem:function(){{return {{get_value:function(){{return '{HttpUtility.JavaScriptStringEncode(item.Value)}';}}}};}},cancel:false,set_cancel:function(c){{this.cancel=c;}}}};if(window['{OnClientContextMenuItemClicking}'])window['{OnClientContextMenuItemClicking}'](null,a);return !a.cancel;\"" : "";
+                            ? $" onclick=\"var a={{get_node:function(){{return {{get_text:function(){{return '{HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(n.Text))}';}}}};}},get_menuItem:function(){{return {{get_value:function(){{return '{HttpUtility.JavaScriptStringEncode(item.Value)}';}}}};}},cancel:false,set_cancel:function(c){{this.cancel=c;}}}};if(window['{OnClientContextMenuItemClicking}'])window['{OnClientContextMenuItemClicking}'](null,a);return !a.cancel;\"" : "";
                         writer.Write($" <a class=\"rtCtx\" href=\"{Page.ClientScript.GetPostBackClientHyperlink(this, $"Ctx${n.Path}${m}${i}")}\"{click}>{img}{HttpUtility.HtmlEncode(item.Text)}</a>");
                     }
                 if (n.Nodes.Count > 0 && n.Expanded) RenderNodes(writer, n.Nodes, drop);
