@@ -55,8 +55,11 @@ Partial Public Class MenuImp
             sPath = Server.MapPath(sPath)
 
             Dim Impersonate As String = Impersonation.StartImpersonation(Library.Settings.GetSetting("WFFramework.Security.Credentials", ""))
-            uploadfile.SaveAs(sPath)
-            If Impersonate <> "" Then Impersonation.EndImpersonation(Impersonate)
+            Try
+                uploadfile.SaveAs(sPath)
+            Finally
+                If Impersonate <> "" Then Impersonation.EndImpersonation(Impersonate)
+            End Try
 
             Dim idMenu As Integer = Menu.Export.MenuConfig.ImportFromFile(sPath, txtalias.Text, PortalID)
             If idMenu > 0 Then
