@@ -29,6 +29,7 @@ Partial Class Messages
         ' isn't a number makes the Integer conversion throw.
         If PostBackHidden.Value.StartsWith("DEL") Then
             Me.DeleteItem(CType(PostBackHidden.Value.Replace("DELETE", ""), Integer))
+            PostBackHidden.Value = ""
         Else
             ' Any other non-blank value, such as the one the refresh link posts, rebinds the grid.
             If PostBackHidden.Value.Trim <> "" Then
