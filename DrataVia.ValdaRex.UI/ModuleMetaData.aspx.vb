@@ -104,7 +104,7 @@ Public Class ModuleMetaData
 
             Select Case Metadata.InputType
                Case ValdaRex.ValueObjects.Modules.Metadata.InputTypes.AccessList
-                  Dim mylist As DrataVia.ServerControls.AccessList = CType(Page.LoadControl(Management.Settings.AppSettings.Paths.Root & "WFControls/AccessList.ascx"), DrataVia.ServerControls.AccessList)
+                  Dim mylist As New DrataVia.ServerControls.AccessList
                   mylist.ID = "META_" & Metadata.PropertyName
                   If (AddDefaults And Metadata.DefaultValue IsNot Nothing) Then
                      mylist.SelectedValues = Metadata.DefaultValue.ToString
@@ -365,7 +365,7 @@ Public Class ModuleMetaData
                ' These strings must match the full type names exactly. A control whose type
                ' matches no case keeps its default.
                Select Case TmpType
-                  Case "DrataVia.WebControls.AccessList"
+                  Case "DrataVia.ServerControls.AccessList"
                      CType(TmpCtrl, DrataVia.ServerControls.AccessList).SelectedValues = CType(Values(Meta), String)
                   Case "DrataVia.ValdaRex.UI.ImagePicker"
                      CType(TmpCtrl, ImagePicker).ImageName = Values(Meta)
@@ -440,6 +440,9 @@ Public Class ModuleMetaData
          Return
       End If
 
+      Me.Page.Validate()
+      If Not Me.Page.IsValid Then Return
+
       Try
          Dim CurrentContent As ValueObjects.ContentConfig = Management.Content.Config.GetInfo(Me.ContentId)
          Dim Values As New Hashtable
@@ -455,7 +458,7 @@ Public Class ModuleMetaData
                End If
 
                Select Case TmpType
-                  Case "DrataVia.WebControls.AccessList"
+                  Case "DrataVia.ServerControls.AccessList"
                      ' The key strips "META_". Replace removes every occurrence, so a PropertyName
                      ' should not itself contain "META_".
                      Values.Add(Item.Replace("META_", ""), CType(TmpCtrl, DrataVia.ServerControls.AccessList).SelectedValues)
