@@ -85,7 +85,8 @@ Public Partial Class PageConfig
 #Region " Initialisations "
     Private Sub RestoreValues()
         'Restaurar valores de la página.
-        LoadPageFields(MngPage.GetInfo(PageId))
+        Dim p As PortalPage = MngPage.GetInfo(PageId)
+        If p IsNot Nothing Then LoadPageFields(p)
     End Sub
     Private Sub CopyPage()
         Dim p As PortalPage
@@ -250,6 +251,11 @@ Public Partial Class PageConfig
 
         ' The stored record is loaded first so that fields outside this form keep their values.
         PageInfo = MngPage.GetInfo(PageId)
+        If PageInfo Is Nothing Then
+            Page.ClientScript.RegisterStartupScript(Page.GetType,
+                                 "Error", "alert('" & String.Format(Glossary.GetText("errupdatef"), Glossary.GetText("page").ToLower) & "');", True)
+            Exit Sub
+        End If
         AddPageProperties(PageInfo)
 
         If MngPage.Update(PageInfo, DuplicatedName) = True Then
