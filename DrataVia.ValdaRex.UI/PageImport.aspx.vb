@@ -242,6 +242,7 @@ Partial Public Class PageImport
         pageInfo.LocalOnly = ImportedPage.LocalOnly
         pageInfo.Status = PageStatus.Alteracao
         pageInfo.Published = False
+        Management.PortalPage.Update(pageInfo)
         CreateContent(pageInfo.Id)
         OpenPreview(pageInfo.Id)
     End Sub
