@@ -35,6 +35,7 @@ Partial Class Pages
             DeleteItem(Encryption.DecNumber(PostBackHidden.Value.Replace("DELETE", "")))
         ElseIf PostBackHidden.Value.StartsWith("HP") Then
             SetHomePage(Encryption.DecNumber(PostBackHidden.Value.Substring(2)))
+            PostBackHidden.Value = ""
         ElseIf PostBackHidden.Value.Trim <> "" Then
             grdPage.DataBind()
         End If
