@@ -20,6 +20,7 @@ Public Class Portals
 
             TrataRegionalization()
             InicializaScripts()
+            BindLog()
         Else
             ' Every postback, including the export click and the hidden-field refresh, rebinds
             ' here so the grid holds rows before an event handler reads them.
@@ -45,15 +46,17 @@ Public Class Portals
         End If
 
         If dateto.Text = "" Then
-            ' Midnight plus 23 hours and 59 minutes stretches the end date over its whole day, so
-            ' a "to" of the 10th becomes the 10th at 23:59.
+            ' Midnight plus 23 hours, 59 minutes and 59 seconds stretches the end date over its whole day, so
+            ' a "to" of the 10th becomes the 10th at 23:59:59.
             pDateTo = New DateTime(Now.Year, Now.Month, Now.Day)
             pDateTo = pDateTo.AddHours(23)
             pDateTo = pDateTo.AddMinutes(59)
+            pDateTo = pDateTo.AddSeconds(59)
         Else
             pDateTo = CDate(dateto.Text)
             pDateTo = pDateTo.AddHours(23)
             pDateTo = pDateTo.AddMinutes(59)
+            pDateTo = pDateTo.AddSeconds(59)
 
         End If
 
@@ -109,7 +112,7 @@ Public Class Portals
             If Not justGrid Then
                 Dim dtFrom As DateTime = New DateTime(Now.Year, Now.Month, 1, 0, 0, 0)
                 ' The chart title reads SelectedDate, not Text, so it shows the chosen days
-                ' without the 23:59 added for the query.
+                ' without the 23:59:59 added for the query.
                 If datefrom.SelectedDate.HasValue Then dtFrom = datefrom.SelectedDate.Value
                 Dim dtTo As DateTime = New DateTime(Now.Year, Now.Month, Now.Day, 0, 0, 0)
                 If dateto.SelectedDate.HasValue Then dtTo = dateto.SelectedDate.Value
