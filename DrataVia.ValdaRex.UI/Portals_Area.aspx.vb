@@ -91,6 +91,7 @@ Public Class AreaEdit
             End If
             listaacesso.SelectedValues = obj.Readers
             Call LoadPageTemplates()
+            If Me.lstpagetemplates.Items.FindByValue(If(obj.TemplateFile, String.Empty)) Is Nothing Then Me.lstpagetemplates.Items.Add(obj.TemplateFile)
             Me.lstpagetemplates.SelectedValue = If(obj.TemplateFile, String.Empty)
             If lstmenu.Items.FindByValue(obj.MenuId) IsNot Nothing Then
                 lstmenu.ClearSelection()
