@@ -412,6 +412,10 @@ Public Partial Class Registration
             ' record to the portal user.
             Membership.CreateUser(Login, txtpwd.Text, txtemail.Text, "NOQUESTIONSET", "ZURIV9", IsApproved, UInfo.Id, createStatus)
 
+            If createStatus <> MembershipCreateStatus.Success Then
+                DrataVia.AccessManagement.AdvancedManagement.UserInfoManager.DeleteUser(newUserid)
+            End If
+
             Select Case createStatus
                 Case MembershipCreateStatus.DuplicateEmail
                     Return New ExecReturn(False, MngGlossary.GetText("erremailduplicated"))
@@ -587,11 +591,11 @@ Public Partial Class Registration
                 Dim msUser = Membership.GetUser(UserInf.Id.ToString)
                 Dim passwordKey As String
                 ' ChangePassword needs the current stored password. It is either read back or
-                ' replaced by ResetPassword, which yields a newly generated one.
+                ' taken from the current password already validated above.
                 If Membership.EnablePasswordRetrieval Then
                     passwordKey = msUser.GetPassword()
                 Else
-                    passwordKey = msUser.ResetPassword()
+                    passwordKey = txtcurr.Text
 
                 End If
                 Try
@@ -626,11 +630,11 @@ Public Partial Class Registration
 
     Private Sub UploadImages(ByVal UserId As Integer)
 
+        Dim impersonationContext As String = ""
         Try
 
             Dim FileName1 As String = ""
             Dim FileName2 As String = ""
-            Dim impersonationContext As String
             impersonationContext = Impersonation.StartImpersonation(Library.Settings.GetSetting(Of String)("WFFramework.Security.Credentials", ""))
 
             '
@@ -642,7 +646,7 @@ Public Partial Class Registration
                 imgImage1.Save()
                 ' The stored name keeps the uploaded extension, so "photo.JPG" becomes
                 ' "Image1.JPG". Only newly uploaded images replace the stored names.
-                FileName1 = "Image1" & imgImage1.FileName.Substring(imgImage1.FileName.LastIndexOf("."))
+                FileName1 = "Image1" & If(imgImage1.FileName.Contains("."), imgImage1.FileName.Substring(imgImage1.FileName.LastIndexOf(".")), "")
             End If
 
             '
@@ -652,12 +656,13 @@ Public Partial Class Registration
                 imgimage2.SaveAsFileName = "Image2"
                 imgimage2.DestinationPath = Management.Settings.AppSettings.Paths.Users & UserId
                 imgimage2.Save()
-                FileName2 = "Image2" & imgimage2.FileName.Substring(imgimage2.FileName.LastIndexOf("."))
+                FileName2 = "Image2" & If(imgimage2.FileName.Contains("."), imgimage2.FileName.Substring(imgimage2.FileName.LastIndexOf(".")), "")
             End If
 
             ' Impersonation is ended only when StartImpersonation returned a non-empty context.
             If impersonationContext <> "" Then
                 Impersonation.EndImpersonation(impersonationContext)
+                impersonationContext = ""
             End If
 
             If FileName1 <> "" Or FileName2 <> "" Then
@@ -672,6 +677,10 @@ Public Partial Class Registration
 
         Catch ex As Exception
             Monitoring.Events.Raise(EventTypes.Error, "Registration.UploadImages", ex.ToString(), EventCodes.ValdaRexImportGoogleCalError, Nothing)
+        Finally
+            If impersonationContext <> "" Then
+                Impersonation.EndImpersonation(impersonationContext)
+            End If
         End Try
 
     End Sub
