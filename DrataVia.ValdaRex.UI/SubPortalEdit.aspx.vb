@@ -149,7 +149,6 @@ Partial Public Class SubPortalEdit
                 .Folder = txtfolder.Text
                 .Name = txtname.Text
                 .Readers = listaacesso.SelectedValues
-                .SystemPortal = False
             End With
 
             Dim RootArea As ValueObjects.Area = Management.Area.GetInfo(oPortal.RootAreaId)
