@@ -41,7 +41,7 @@ Public Class ThemeSettings
                 Next
             End If
         Catch ex As Exception
-
+            Monitoring.Events.Raise(Monitoring.EventTypes.Error, HttpContext.Current.Request.Url.AbsolutePath, $"Erro carregando painéis de tema: {ex}", 103000, Nothing)
         End Try
 
     End Sub
@@ -314,9 +314,12 @@ Public Class ThemeSettings
             Dim filePath = Path.Combine(Path.Combine(Management.Settings.AppSettings.Paths.AppDataPhysical, "Theme"), filename)
             If File.Exists(filePath) Then
                 Dim impersonated As String = Library.Impersonation.StartImpersonation(Library.Settings.GetSetting(Of String)("WFFramework.Security.Credentials", String.Empty))
-                File.Delete(filePath)
-                LoadLogos()
-                Library.Impersonation.EndImpersonation(impersonated)
+                Try
+                    File.Delete(filePath)
+                    LoadLogos()
+                Finally
+                    Library.Impersonation.EndImpersonation(impersonated)
+                End Try
                 Me.msg.Text = $"[{Now.ToString("o")}] {String.Format(If(MngGlossary.GetText("msgdeletokm"), "Ok"), $"'{filename}'")}"
                 Me.msg.CssClass = "success"
             End If
