@@ -49,10 +49,10 @@ Public Class TrackUser
             End If
 
             If dateto.Text = "" Then
-                ' Adding 23:59 takes in the whole last day, e.g. the 5th becomes the 5th at 23:59.
-                p_to = New Date(Now.Year, Now.Month, Now.Day).AddHours(23).AddMinutes(59)
+                ' Moving to the last instant of the day takes in the whole last day, e.g. the 5th becomes the 5th at 23:59:59.997.
+                p_to = New Date(Now.Year, Now.Month, Now.Day).AddDays(1).AddMilliseconds(-3)
             Else
-                p_to = CDate(dateto.Text).AddHours(23).AddMinutes(59)
+                p_to = CDate(dateto.Text).AddDays(1).AddMilliseconds(-3)
             End If
 
             Dim itemsList = AccessLogs.TrackUser(CInt(userpicker.SelectedValue), from, p_to)
