@@ -40,6 +40,7 @@ Public Class URLPicker
                 txturl.Text = Value
                 URLPagePicker.InitializeValues(0, 0, 0)
             Else
+                txturl.Text = ""
                 URLPagePicker.PageURL = Value
             End If
         End Set
