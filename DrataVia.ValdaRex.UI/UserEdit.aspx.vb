@@ -730,6 +730,11 @@ Partial Public Class UserEdit
 
             End With
 
+            If Not String.IsNullOrWhiteSpace(txtpwd.Text) AndAlso Not PortalCore.Security.Authentication.IsPasswordValid(txtpwd.Text) Then
+                Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & MngGlossary.GetText("errpwdsec") & "');", True)
+                Exit Sub
+            End If
+
             If Not UserInfoManager.UpdateUser(userToSave) Then Throw New Exception
 
 
@@ -766,6 +771,7 @@ Partial Public Class UserEdit
 
                 Catch exProvider As System.Configuration.Provider.ProviderException
                     Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "ErrChangePWD", "alert('" & MngGlossary.GetText("errpwdsec") & "');", True)
+                    Exit Sub
                 Catch exx As Exception
                     Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & MngGlossary.GetText("errpwd") & "');", True)
                     Exit Sub
