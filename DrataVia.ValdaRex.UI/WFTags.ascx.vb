@@ -50,8 +50,8 @@ Public Class WFTags
             End If
         End Get
         Set(ByVal value As String)
-            ' The stored tags load only once both keys are set. InitValues appends without
-            ' clearing, so each load after the first adds the same tags again.
+            ' The stored tags load only once both keys are set. InitValues skips tags already
+            ' listed, so a later load does not add the same tags again.
             Me.ViewState.Add("Identifier", value)
             If Qualifier <> "" Then
                 Call InitValues()
@@ -150,7 +150,9 @@ Public Class WFTags
             For i As Integer = 0 To arr.Count - 1
                 tag = DirectCast(arr(i), ValueObjects.Tags)
                 ' The Id is kept as the item value so that btndel can delete the stored tag.
-                Me.lsttags.Items.Add(New ListItem(tag.Name, CStr(tag.Id)))
+                If Me.lsttags.Items.FindByValue(CStr(tag.Id)) Is Nothing Then
+                    Me.lsttags.Items.Add(New ListItem(tag.Name, CStr(tag.Id)))
+                End If
             Next
 
         End If
@@ -160,9 +162,10 @@ Public Class WFTags
     Private Sub btnadd_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) _
     Handles btnadd.Click
         If Me.txttags.Text.Trim <> "" Then
+            Me.txttags.Text = Me.txttags.Text.Trim
             'only if tag not already in the list
             For sel As Integer = 0 To Me.lsttags.Items.Count - 1
-                ' The match is exact and case-sensitive against the untrimmed text. A duplicate
+                ' The match is exact and case-sensitive against the trimmed text. A duplicate
                 ' only empties the box.
                 If Me.lsttags.Items(sel).Text = Me.txttags.Text Then
                     Me.txttags.Text = ""
@@ -265,9 +268,9 @@ Public Class WFTags
 End Class
 
 ''' <summary>
-''' Validators attached to this list read its Id property as the value to check.
+''' Validators attached to this list read its SelectedValue property as the value to check.
 ''' </summary>
-<ValidationProperty("Id")> _
+<ValidationProperty("SelectedValue")> _
 Public Class MyList
     Inherits DropDownList
 End Class
