@@ -33,9 +33,9 @@ Public Class newtemplate
 
         If Settings.CurrentUser IsNot Nothing Then
 
-            ' The profile file is read from disk under the users path and inlined as a data URI,
-            ' so ReadAllBytes throws if the file is missing.
-            If Not String.IsNullOrWhiteSpace(Settings.CurrentUser.Image1) Then
+            ' The profile file is read from disk under the users path and inlined as a data URI;
+            ' a missing file falls back to the default photo.
+            If Not String.IsNullOrWhiteSpace(Settings.CurrentUser.Image1) AndAlso System.IO.File.Exists(Server.MapPath(Settings.AppSettings.Paths.Users & Settings.CurrentUser.Id & "/" & Settings.CurrentUser.Image1)) Then
                 'busca a imagem do perfil de usuário no portal
 
                 imgUser.Src = String.Format("data:image/png;base64,{0}",
