@@ -240,7 +240,7 @@ Public Class ControValidationBuilder
                 Case ValidationDataType.Date
                     Try
                         If Not objValidation.RangeMinimum = "" Then
-                            objRange.MinimumValue = objValidation.RangeMinimum
+                            objRange.MinimumValue = Date.Parse(objValidation.RangeMinimum).ToString
                         Else
                             objRange.MinimumValue = Date.MinValue.ToString
                         End If
