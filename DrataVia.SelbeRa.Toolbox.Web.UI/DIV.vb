@@ -136,7 +136,10 @@ Public Class DIV
             End If
 
             ' For an ID of "divA" this reads //Objetos/divA/DefaultVisibility.
-            Dim xVisible As XmlNode = objXmlConfig.SelectSingleNode("//Objetos/" & Me.ID & "/DefaultVisibility")
+            Dim xVisible As XmlNode = Nothing
+            If objXmlConfig IsNot Nothing Then
+                xVisible = objXmlConfig.SelectSingleNode("//Objetos/" & Me.ID & "/DefaultVisibility")
+            End If
             If xVisible IsNot Nothing Then
                 ' The match ignores case. The panel is still rendered and only hidden by CSS,
                 ' unlike Visible = False.
