@@ -274,7 +274,7 @@ Partial Public Class FormsControl
             For i As Integer = 0 To objControl.Items.Count - 1
                 ' Items with a blank value are never looked up in the configuration.
                 If Not String.IsNullOrWhiteSpace(objControl.Items(i).Value) Then
-                    objNode = objXmlConfig.SelectSingleNode(String.Concat("//Objetos/", control.ID, "/Items/Item[@Value='", System.Security.SecurityElement.Escape(objControl.Items(i).Value), "']"))
+                    objNode = objXmlConfig.SelectSingleNode(String.Concat("//Objetos/", control.ID, "/Items/Item[@Value=", XPathLiteral(objControl.Items(i).Value), "]"))
                     If Not objNode Is Nothing AndAlso Not objNode.Attributes("DependencyValue") Is Nothing Then
                         Dim DependentDivId As String = objNode.Attributes("DependencyValue").Value
                         ' For the Toolbox CheckBoxList, only a DependencyValue of the form
@@ -332,6 +332,15 @@ Partial Public Class FormsControl
 
 
     End Sub
+
+    ''' <summary>
+    ''' Builds an XPath string literal that matches the given value exactly.
+    ''' </summary>
+    Private Shared Function XPathLiteral(ByVal value As String) As String
+        If Not value.Contains("'") Then Return "'" & value & "'"
+        If Not value.Contains("""") Then Return """" & value & """"
+        Return "concat('" & value.Replace("'", "',""'"",'") & "')"
+    End Function
 
 #End Region ' ApplyDependencies
 
