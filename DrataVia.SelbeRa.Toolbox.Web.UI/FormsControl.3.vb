@@ -374,7 +374,7 @@ Partial Public Class FormsControl
                        Try
 
                            ' updateBind starts as False. When both datasources are affected, the
-                           ' Sel pass below overwrites the value set by the list pass.
+                           ' Sel pass below keeps a True set by the list pass.
                            Dim contentModified As Boolean = False, updateBind As Boolean
 
                            Dim objControl As Control = FindControlByName(objNodeConfig.ParentNode.Name, Parent)
@@ -420,7 +420,7 @@ Partial Public Class FormsControl
 
                                        ' NomeProcedureSel selects among the existing items, so it
                                        ' runs after the list rebuild.
-                                       updateBind = LoadDataSourceItem(objControl, objNodeConfig, objNodeSource, False, False, True)
+                                       updateBind = LoadDataSourceItem(objControl, objNodeConfig, objNodeSource, False, False, True) OrElse updateBind
 
                                        contentModified = True
 
@@ -740,7 +740,7 @@ Partial Public Class FormsControl
 
                            ' The T103 placeholder goes at index 0 only when it is missing, so
                            ' repeated binds do not stack it. Selecting index 0 is overridden
-                           ' below when an earlier selection exists.
+                           ' below when an earlier selection is still listed.
                            If listControl.Items.Count = 0 OrElse Not listControl.Items(0).Text = SelbeRa.Management.MngGlossary.GetText("T103") Then
 
                                baseControl.Items.Insert(0, New ListItem(SelbeRa.Management.MngGlossary.GetText("T103"), String.Empty))
@@ -752,7 +752,7 @@ Partial Public Class FormsControl
                        End If
 
                        ' A CheckBoxList is rebound without restoring its previous selection.
-                       If Not String.IsNullOrWhiteSpace(selectedValue) AndAlso Not baseControl.[GetType]().Name = "CheckBoxList" Then
+                       If Not String.IsNullOrWhiteSpace(selectedValue) AndAlso Not baseControl.[GetType]().Name = "CheckBoxList" AndAlso baseControl.Items.FindByValue(CStr(selectedValue)) IsNot Nothing Then
 
                            baseControl.[GetType]().GetProperty("SelectedValue").SetValue(baseControl, selectedValue)
 
