@@ -397,7 +397,7 @@ Partial Public Class FormsControl
                     If Not strValue.ToUpper = "NULL" Then
                         Select Case pdaType
                             Case DATypes.Int
-                                If (Not strValue.StartsWith("%%")) AndAlso (Not strValue.StartsWith("##")) AndAlso ((CDbl(strValue) < -1) Or (CDbl(strValue) > 1)) Then
+                                If (Not strValue.StartsWith("%%")) AndAlso (Not strValue.StartsWith("##")) AndAlso (Not IsNumeric(strValue)) Then
                                     strValue = "NULL"
                                 End If
                             Case DATypes.NChar, DATypes.NVarChar, DATypes.Char, DATypes.VarChar, DATypes.NText, DATypes.Text
