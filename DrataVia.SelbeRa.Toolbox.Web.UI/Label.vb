@@ -44,7 +44,7 @@ Public Class Label
     ''' </summary>
     Public Sub Update(ByVal Value As Object) Implements IObserver.Update
 
-        If Value.GetType Is GetType(System.DateTime) OrElse Value.GetType Is GetType(Date) Then
+        If Value IsNot Nothing AndAlso (Value.GetType Is GetType(System.DateTime) OrElse Value.GetType Is GetType(Date)) Then
 
             Me.Text = Library.DateTime.ToShortDate(Value)
         Else
