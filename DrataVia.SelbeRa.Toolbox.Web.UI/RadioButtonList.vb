@@ -76,7 +76,11 @@ Public Class RadioButtonList
             Me.Enabled = ControlPermission.EnableVerify(Me)
         End If
 
-        Me.Visible = ControlPermission.AccessVerify(Me)
+        ' Permission can only hide the list, so a list hidden on purpose stays hidden. The check
+        ' runs even while a parent hides it, so a parent shown later cannot reveal it.
+        If Not ControlPermission.AccessVerify(Me) Then
+            Me.Visible = False
+        End If
 
         Dim parentobject As Object
 
