@@ -188,7 +188,7 @@ Public Class Subject
                         If voField.SensibleFields IsNot Nothing AndAlso voField.SensibleFields.Contains(objControl.DataSourceProperty) Then
                             ' Only values carrying the marker prefix are decrypted; a
                             ' sensitive value stored without it reaches the control as it is.
-                            If ValueDB.ToString.StartsWith("!@9!") Then
+                            If ValueDB IsNot Nothing AndAlso ValueDB.ToString.StartsWith("!@9!") Then
                                 Try
                                     ValueDB = Encryption.Decrypt(ValueDB.ToString())
                                 Catch ex As Exception
