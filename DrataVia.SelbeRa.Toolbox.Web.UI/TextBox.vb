@@ -98,7 +98,7 @@ Public Class TextBox
             End If
 
             If Text.IndexOf(")") > -1 Then
-                Text = "-" & Text.Replace(")", "")
+                Text = "-" & Text.Replace(")", "").Replace("(", "").Replace(System.Globalization.NumberFormatInfo.CurrentInfo.CurrencySymbol, "")
             End If
         End If
     End Sub
@@ -156,7 +156,7 @@ Public Class TextBox
         ' register it. Multi-line boxes use it to cut input at MaxLength.
         Page.RegisterStartupScript("KeyLock", js)
 
-        If TextMode = TextBoxMode.MultiLine AndAlso Rows > 0 Then
+        If TextMode = TextBoxMode.MultiLine AndAlso Rows > 0 AndAlso MaxLength > 0 Then
             Attributes.Add("onkeyup", "CharacterLimit(this, " & MaxLength & ")")
         End If
 
