@@ -67,7 +67,7 @@ Public Class ApprovalFlow
 
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        If obj.GetType IsNot GetType(ApprovalFlow) Then Return False
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(ApprovalFlow) Then Return False
         If Me.PageId = DirectCast(obj, ApprovalFlow).PageId Then Return True _
                                     Else Return False
     End Function
@@ -95,7 +95,7 @@ Public Class ApprovalGroup
     Public Overridable Property Order As Integer
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        If obj.GetType IsNot GetType(ApprovalGroup) Then Return False
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(ApprovalGroup) Then Return False
         If Me.Id = DirectCast(obj, ApprovalGroup).Id Then Return True _
                                     Else Return False
     End Function
