@@ -117,7 +117,7 @@ Public Class Area
     ''' Id 0 compare equal.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Not obj.GetType() Is GetType(Area) Then Return False
+        If obj Is Nothing OrElse Not obj.GetType() Is GetType(Area) Then Return False
         If Id = CType(obj, Area).Id Then Return True
         Return False
     End Function
