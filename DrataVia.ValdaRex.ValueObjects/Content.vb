@@ -18,7 +18,7 @@ Public Class Content
 
     Public Overrides Function Equals(obj As Object) As Boolean
         ' An exact type match is required, so instances of a derived type never compare equal.
-        If obj.GetType IsNot GetType(Content) Then Return False
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(Content) Then Return False
         If Id = DirectCast(obj, Content).Id Then Return True
 
         Return False
