@@ -261,7 +261,7 @@ Public Class ContentConfig
                     Dim root As XElement = XElement.Parse(ContentMetadata)
                     ' The key is looked up only as an attribute of the root element, never in
                     ' child elements.
-                    rc = If(root IsNot Nothing, root.Attributes(XName.Get(key)).FirstOrDefault?.Value, Nothing)
+                    rc = If(If(root IsNot Nothing, root.Attributes(XName.Get(key)).FirstOrDefault?.Value, Nothing), fallback)
                 End If
             Catch ex As Exception
             End Try
@@ -317,7 +317,7 @@ Public Class ContentConfig
     Public Overrides Function Equals(obj As Object) As Boolean
         ' Requires the exact runtime type, so an instance of a derived class never equals a
         ' ContentConfig here.
-        If obj.GetType IsNot GetType(ContentConfig) Then Return False
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(ContentConfig) Then Return False
 
         If ContentId = DirectCast(obj, ContentConfig).ContentId Then Return True
 
