@@ -39,7 +39,7 @@ Public Class HeaderFooter
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         ' Only an exact type match can be equal, so a derived type never compares equal.
         ' Otherwise Id alone decides, and GetHashCode returns that Id.
-        If obj.GetType IsNot GetType(HeaderFooter) Then Return False
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(HeaderFooter) Then Return False
         If Me.Id = DirectCast(obj, HeaderFooter).Id Then Return True _
                                     Else Return False
     End Function
