@@ -86,7 +86,7 @@ Public Class PublishedContent
     Public Overrides Function Equals(obj As Object) As Boolean
         ' Compares exact runtime types, so an object of a class derived from PublishedContent
         ' never equals one of this class, even with the same ContentId.
-        If obj.[GetType]() IsNot GetType(PublishedContent) Then
+        If obj Is Nothing OrElse obj.[GetType]() IsNot GetType(PublishedContent) Then
             Return False
         End If
 
