@@ -73,7 +73,7 @@ Public Class Tags
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         ' Only an exact type match can be equal, so a subclass instance never is. Any two Tags
         ' with the same Id are equal whatever their Name or Readers.
-        If obj.GetType IsNot GetType(Tags) Then Return False
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(Tags) Then Return False
         If Me.Id = DirectCast(obj, Tags).Id Then Return True _
                                                      Else Return False
     End Function
