@@ -232,7 +232,8 @@ Public Class UserComplement
     ''' treat matching ids as one entry.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If UserId = DirectCast(obj, UserComplement).UserId Then
+        Dim other As UserComplement = TryCast(obj, UserComplement)
+        If other IsNot Nothing AndAlso UserId = other.UserId Then
             Return True
         Else
             Return False
