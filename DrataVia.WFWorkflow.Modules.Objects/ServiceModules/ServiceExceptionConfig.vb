@@ -21,8 +21,8 @@ Public Class ServiceExceptionConfig
     End Property
 
     Public Overrides Function ToString() As String
-        ' Generated titles show only the bare Value.
-        If "exception".Equals(Title, StringComparison.InvariantCultureIgnoreCase) OrElse Title.StartsWith("http-status", StringComparison.InvariantCultureIgnoreCase) Then
+        ' Missing or generated titles show only the bare Value.
+        If Title Is Nothing OrElse "exception".Equals(Title, StringComparison.InvariantCultureIgnoreCase) OrElse Title.StartsWith("http-status", StringComparison.InvariantCultureIgnoreCase) Then
             Return Value
         End If
 
