@@ -26,7 +26,7 @@ Friend Class ServiceExeptionOutputConfiguration
     Public Overrides Function ToString() As String
         ' When the title already is a generated value, only Value is shown, which avoids output
         ' like "exception [exception]".
-        If "exception".Equals(Title, StringComparison.InvariantCultureIgnoreCase) OrElse Title.StartsWith("http-status", StringComparison.InvariantCultureIgnoreCase) Then
+        If "exception".Equals(Title, StringComparison.InvariantCultureIgnoreCase) OrElse (Title IsNot Nothing AndAlso Title.StartsWith("http-status", StringComparison.InvariantCultureIgnoreCase)) Then
             Return Value
         End If
 
