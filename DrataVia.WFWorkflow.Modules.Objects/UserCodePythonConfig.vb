@@ -64,7 +64,7 @@ Public Class UserCodePythonConfig
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Return If(Name, String.Empty).GetHashCode()
+            Return StringComparer.OrdinalIgnoreCase.GetHashCode(If(Name, String.Empty))
         End Function
 
     End Class
