@@ -776,7 +776,7 @@ Public Class BaseAccessList
 
             Dim lbl As Label = CType(e.Item.FindControl("itemName"), Label)
 
-            lbl.Text = itemInfo.ListName
+            lbl.Text = System.Web.HttpUtility.HtmlEncode(itemInfo.ListName)
             lbl.CssClass = GetCss(itemInfo.ItemAccessType)
 
             Dim hidItem As HiddenField = TryCast(e.Item.FindControl("aclId"), HiddenField)
