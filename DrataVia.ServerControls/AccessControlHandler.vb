@@ -335,9 +335,9 @@ Public Class AccessControlHandler
         Dim result As New RadComboBoxData With {
             .Items = roles.[Select](Function(r) New RadComboBoxItemData With {.Text = GetRoleText(r), .Value = CStr(r.Id)}).ToArray()
         }
-        ' Example: with 25 roles and an offset of 10, 25 >= 20, so more items remain and the
+        ' Example: with 25 roles and an offset of 10, 25 > 20, so more items remain and the
         ' message shows 20 of 25. With an offset of 20, 25 < 30, so the list ends at 25 of 25.
-        If roleCount >= requestInfo.NumberOfItems + 10 Then
+        If roleCount > requestInfo.NumberOfItems + 10 Then
             result.EndOfItems = False
             itemCount = requestInfo.NumberOfItems + 10
         Else
@@ -424,7 +424,7 @@ Public Class AccessControlHandler
         Dim result As New RadComboBoxData With {
             .Items = roleGroups.[Select](Function(r) New RadComboBoxItemData With {.Text = GetRoleGroupText(r), .Value = CStr(r.Id)}).ToArray()
         }
-        If roleGroupCount >= requestInfo.NumberOfItems + 10 Then
+        If roleGroupCount > requestInfo.NumberOfItems + 10 Then
             result.EndOfItems = False
             itemCount = requestInfo.NumberOfItems + 10
         Else
@@ -503,7 +503,7 @@ Public Class AccessControlHandler
         Dim result As New RadComboBoxData With {
             .Items = users.[Select](Function(u) New RadComboBoxItemData With {.Text = u.FullName, .Value = CStr(u.Id)}).ToArray()
         }
-        If userCount >= requestInfo.NumberOfItems + 10 Then
+        If userCount > requestInfo.NumberOfItems + 10 Then
             result.EndOfItems = False
             itemCount = requestInfo.NumberOfItems + 10
         Else
