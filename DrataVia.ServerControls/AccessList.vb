@@ -176,10 +176,15 @@ Public Class AccessList
     End Property
 
     Public Overrides Sub RenderBeginTag(writer As HtmlTextWriter)
-        ' The attribute has to be queued before the base writes the tag, or it would not land
-        ' on the div.
-        writer.AddAttribute("class", "wf-accesslist")
-        MyBase.RenderBeginTag(writer)
+        ' The class has to be set before the base writes the tag, or it would not land on the
+        ' div. The page's own CssClass is kept beside it in the same attribute.
+        Dim pageClass As String = MyBase.CssClass
+        MyBase.CssClass = If(String.IsNullOrEmpty(pageClass), "wf-accesslist", "wf-accesslist " & pageClass)
+        Try
+            MyBase.RenderBeginTag(writer)
+        Finally
+            MyBase.CssClass = pageClass
+        End Try
     End Sub
 
 End Class
