@@ -3,6 +3,7 @@ Imports System.Web
 
 Public Class CaptchaImageHandler
     Implements System.Web.IHttpHandler
+    Implements System.Web.SessionState.IReadOnlySessionState
 
     Public Sub ProcessRequest(context As HttpContext) Implements System.Web.IHttpHandler.ProcessRequest
         Dim CurrentApp As HttpApplication = context.ApplicationInstance
