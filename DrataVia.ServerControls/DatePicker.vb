@@ -63,7 +63,7 @@ Public Class DatePicker
     End Property
 
     <CategoryAttribute("DatePicker"), _
-    DefaultValueAttribute(True), _
+    DefaultValueAttribute(False), _
     DescriptionAttribute("If the date is not valid then returns blank for the control value")>
     Public Property OnErrorReturnBlank As Boolean
         Get
