@@ -236,15 +236,15 @@ Public Class FileSystemDataSource
                     If String.IsNullOrWhiteSpace(_SearchPattern) Then
                         For Each fsi In di.GetFileSystemInfos()
                             If String.IsNullOrWhiteSpace(_ExcludePath) OrElse Not fsi.FullName.ToLower.Contains(_ExcludePath.ToLower) Then
-                                ' Children receive this item's parent path, not a path
-                                ' extended by this folder's name.
-                                dir.Add(New FileSystemHierarchyData(fsi, _ParentPath, _PhysicalAddress, _SearchPattern, _ExcludePath))
+                                ' Children receive this item's own path, extended by this
+                                ' folder's name.
+                                dir.Add(New FileSystemHierarchyData(fsi, Me.Path, _PhysicalAddress, _SearchPattern, _ExcludePath))
                             End If
                         Next
                     ElseIf _SearchPattern.IndexOf(";") = -1 Then
                         For Each fsi In di.GetFileSystemInfos(_SearchPattern)
                             If String.IsNullOrWhiteSpace(_ExcludePath) OrElse Not fsi.FullName.ToLower.Contains(_ExcludePath.ToLower) Then
-                                dir.Add(New FileSystemHierarchyData(fsi, _ParentPath, _PhysicalAddress, _SearchPattern, _ExcludePath))
+                                dir.Add(New FileSystemHierarchyData(fsi, Me.Path, _PhysicalAddress, _SearchPattern, _ExcludePath))
                             End If
                         Next
                     Else
@@ -252,7 +252,7 @@ Public Class FileSystemDataSource
                         For _searchitem_ctr As Integer = 0 To UBound(_patterns)
                             For Each fsi In di.GetFileSystemInfos(_patterns(_searchitem_ctr))
                                 If String.IsNullOrWhiteSpace(_ExcludePath) OrElse Not fsi.FullName.ToLower.Contains(_ExcludePath.ToLower) Then
-                                    dir.Add(New FileSystemHierarchyData(fsi, _ParentPath, _PhysicalAddress, _SearchPattern, _ExcludePath))
+                                    dir.Add(New FileSystemHierarchyData(fsi, Me.Path, _PhysicalAddress, _SearchPattern, _ExcludePath))
                                 End If
                             Next
                         Next
@@ -267,14 +267,19 @@ Public Class FileSystemDataSource
 
                 Dim dir As New FileSystemHierarchicalEnumerable
 
+                If String.IsNullOrEmpty(_ParentPath) Then Return Nothing
+                Dim sep As String = If(_PhysicalAddress, "\", "/")
+                Dim sepIndex As Integer = _ParentPath.LastIndexOf(sep)
+                Dim grandParentPath As String = If(sepIndex < 0, String.Empty, _ParentPath.Substring(0, sepIndex))
+
                 If fileSystemObject.GetType Is GetType(IO.DirectoryInfo) Then
 
                     ' A new wrapper is built on every call; wrappers are not cached or shared.
-                    Return New FileSystemHierarchyData(CType(fileSystemObject, IO.DirectoryInfo).Parent, _ParentPath, _PhysicalAddress, _SearchPattern, _ExcludePath)
+                    Return New FileSystemHierarchyData(CType(fileSystemObject, IO.DirectoryInfo).Parent, grandParentPath, _PhysicalAddress, _SearchPattern, _ExcludePath)
 
                 ElseIf fileSystemObject.GetType Is GetType(IO.FileInfo) Then
 
-                    Return New FileSystemHierarchyData(CType(fileSystemObject, IO.FileInfo).Directory, _ParentPath, _PhysicalAddress, _SearchPattern, _ExcludePath)
+                    Return New FileSystemHierarchyData(CType(fileSystemObject, IO.FileInfo).Directory, grandParentPath, _PhysicalAddress, _SearchPattern, _ExcludePath)
 
                 End If
 
