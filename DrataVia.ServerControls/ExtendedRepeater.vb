@@ -412,6 +412,7 @@ Public Class ImageUpload
         If Not String.IsNullOrWhiteSpace(Cred) Then
             ImpersonationContext = DrataVia.Library.Impersonation.StartImpersonation(Cred)
         End If
+        Try
         If Me.FileContent.Length Then
             If Me.FileName.ToLower.EndsWith(".gif") OrElse Me.FileName.ToLower.EndsWith(".jpg") OrElse Me.FileName.ToLower.EndsWith(".png") Then
                 If Not Me._DestinationPath.EndsWith("/") Then
@@ -437,10 +438,13 @@ Public Class ImageUpload
                     Dim ResizedBmp As Bitmap = Nothing
                     If Me._MaxWidth > 0 And Me._MaxHeight > 0 Then
                         ResizedBmp = DrataVia.Library.Imaging.ResizeImage(Bmp, CInt(Me._MaxWidth), CInt(Me._MaxHeight), System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic, System.Drawing.Drawing2D.PixelOffsetMode.HighQuality)
+                        If ResizedBmp IsNot Bmp Then Bmp.Dispose()
                         Bmp = New Bitmap(ResizedBmp)
+                        ResizedBmp.Dispose()
                     End If
                     If Me._MaxFileSize > 0 Then
                         ResizedBmp = DrataVia.Library.Imaging.ReduceImageToSize(Bmp, Me._MaxFileSize)
+                        If ResizedBmp IsNot Bmp Then Bmp.Dispose()
                         Bmp = New Bitmap(ResizedBmp)
                     End If
                     ResizedBmp.Dispose()
@@ -465,9 +469,12 @@ Public Class ImageUpload
                     Dim Bmp As Bitmap = New Bitmap(FilePath)
                     FilePath = System.Web.HttpContext.Current.Server.MapPath(Me.ResolveUrl(Me._ThumbPath)) & SaveAsFile.Substring(0, SaveAsFile.LastIndexOf(".")) & Me._ThumbSuffix & SaveAsFile.Substring(SaveAsFile.LastIndexOf("."))
                     Dim ResizedBmp As Bitmap = DrataVia.Library.Imaging.ResizeImage(Bmp, CInt(Me._ThumbWidth), CInt(Me._ThumbHeight), System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic, System.Drawing.Drawing2D.PixelOffsetMode.HighQuality)
+                    If ResizedBmp IsNot Bmp Then Bmp.Dispose()
                     Bmp = New Bitmap(ResizedBmp)
+                    ResizedBmp.Dispose()
                     If Me._ThumbFileSize > 0 Then
                         ResizedBmp = DrataVia.Library.Imaging.ReduceImageToSize(Bmp, Me._ThumbFileSize)
+                        If ResizedBmp IsNot Bmp Then Bmp.Dispose()
                         Bmp = New Bitmap(ResizedBmp)
                     End If
                     ResizedBmp.Dispose()
@@ -482,9 +489,11 @@ Public Class ImageUpload
                 End If
             End If
         End If
+        Finally
         If Not String.IsNullOrWhiteSpace(ImpersonationContext) Then
             DrataVia.Library.Impersonation.EndImpersonation(ImpersonationContext)
         End If
+        End Try
     End Sub
 End Class
 Public Class LocalGlossary
