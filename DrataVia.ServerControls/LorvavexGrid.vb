@@ -106,7 +106,7 @@ Public Class LorvavexGrid
 
         Response.Clear()
         Response.ContentType = ResolveContentType(fileName)
-        Response.AddHeader("content-disposition", $"attachment; filename={fileName}")
+        Response.AddHeader("content-disposition", BuildContentDisposition(fileName))
         fileStream.Position = 0
         Response.BinaryWrite(fileStream.ToArray())
         Response.Flush()
@@ -114,6 +114,20 @@ Public Class LorvavexGrid
         ' runs.
         Response.End()
     End Sub
+
+    Private Shared Function BuildContentDisposition(fileName As String) As String
+        ' Quoted ASCII name for older browsers, plus a UTF-8 percent-encoded name for the rest.
+        Dim fallback = New StringBuilder()
+        For Each c As Char In fileName
+            If c < " "c OrElse c > "~"c OrElse c = """"c OrElse c = "\"c Then
+                fallback.Append("_"c)
+            Else
+                fallback.Append(c)
+            End If
+        Next
+        Dim encoded = Uri.EscapeDataString(fileName).Replace("'", "%27").Replace("(", "%28").Replace(")", "%29").Replace("*", "%2A")
+        Return $"attachment; filename=""{fallback.ToString()}""; filename*=UTF-8''{encoded}"
+    End Function
 
     Private Shared Function ResolveContentType(fileName As String) As String
         ' Extensions are compared in lower case, so "Data.CSV" maps to text/csv. An unknown or
