@@ -11,7 +11,7 @@ Public Class ThumbHandler
 
     Public ReadOnly Property IsReusable() As Boolean Implements System.Web.IHttpHandler.IsReusable
         Get
-            Return True
+            Return False
         End Get
     End Property
 
@@ -40,6 +40,8 @@ Public Class ThumbHandler
         If Not String.IsNullOrWhiteSpace(credentials) Then
             contextInfo = Library.Impersonation.StartImpersonation(credentials)
         End If
+
+        Try
 
         'get the parms from the url.
         _Url = request("URL")
@@ -105,13 +107,14 @@ Public Class ThumbHandler
         _ReturnImage.Save(app.Context.Response.OutputStream, ImageFormat.Jpeg)
         _ReturnImage.Dispose()
 
-        If Not String.IsNullOrWhiteSpace(contextInfo) Then
-            Library.Impersonation.EndImpersonation(contextInfo)
-        End If
-
         app.Response.ContentType = "image/jpeg"
         app.Response.StatusCode = 200
         context.ApplicationInstance.CompleteRequest()
+        Finally
+            If Not String.IsNullOrWhiteSpace(contextInfo) Then
+                Library.Impersonation.EndImpersonation(contextInfo)
+            End If
+        End Try
 
     End Sub
 
@@ -145,7 +148,7 @@ Public Class ThumbHandler
 
         Dim urlThumb As New Library.Imaging.URLThumbnailer
         Dim strippedUrl As String = _Url
-        If strippedUrl.IndexOf("?") > 1 Then strippedUrl = strippedUrl.Substring(0, strippedUrl.IndexOf("?") - 1)
+        If strippedUrl.IndexOf("?") > 1 Then strippedUrl = strippedUrl.Substring(0, strippedUrl.IndexOf("?"))
         Dim tnFile As String = String.Concat(_ImagePath, "TN_", strippedUrl.Replace("/", "_").Replace(".", "_"), Now.Date.ToString("dd_MM_yyyy"), ".jpg")
 
         Dim tnWidth As Short = 1024
@@ -154,11 +157,11 @@ Public Class ThumbHandler
         If tnWidth < _Width Then tnWidth = _Width
         If tnHeight < _Height Then tnHeight = _Height
 
+        Try
         urlThumb.CreateThumbnail(_http & _Url, tnFile, _Height, _Width, 0, tnWidth, tnHeight, 200000)
 
         If urlThumb.Thumbnail IsNot Nothing Then
             _ReturnImage = New Bitmap(urlThumb.Thumbnail)
-            urlThumb.Dispose()
 
             Dim tn As New DrataVia.Objects.Thumbnails
             With tn
@@ -168,6 +171,9 @@ Public Class ThumbHandler
             End With
             DrataVia.DataMapper.DBContext.AddItem(tn, Nothing)
         End If
+        Finally
+            urlThumb.Dispose()
+        End Try
     End Sub
 
 #End Region
