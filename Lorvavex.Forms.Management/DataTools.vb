@@ -166,7 +166,7 @@ Public Class DataTools
                     Dim daParam As New DataAccess.Controls.DAParameter(param.ParameterName, paramType)
                     ' Empty or whitespace values, and a ParameterValue of "NULL" in any case,
                     ' leave the parameter value as Nothing.
-                    If String.IsNullOrWhiteSpace(valor) OrElse param.ParameterValue.ToString.ToUpper = "NULL" Then
+                    If String.IsNullOrWhiteSpace(valor) OrElse (param.ParameterValue IsNot Nothing AndAlso param.ParameterValue.ToString.ToUpper = "NULL") Then
                         daParam.Value = Nothing
                     Else
                         'Substitui strs de "Context" (e.g. #PortalID#, #FrontEnd.UserId#) em casos de SQL e BLL Datasources
