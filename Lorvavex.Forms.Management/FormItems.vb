@@ -52,8 +52,7 @@ Public Class FormItems
     ''' <remarks></remarks>
     Public Overloads Shared Function ExisteApelido(ByVal pstrApelido As String) As Boolean
         ' An alias counts as taken when a form already uses it, or else when any database object
-        ' has that name. If the database check fails it returns False, so the alias then reads as
-        ' free.
+        ' has that name. If the database check fails the error is passed on to the caller.
         If FormManagement.GetByAlias(pstrApelido) IsNot Nothing Then
             Return True
         Else
@@ -74,12 +73,12 @@ Public Class FormItems
         cmm.Parameters("@IN_C_APELIDO").Value = objName
         Try
             ' Any nonzero result from the procedure means the object exists and 0 means it does
-            ' not. Any error is logged and reported as False.
+            ' not. Any error is logged and passed on to the caller.
             Return Convert.ToBoolean(CInt(DAContext.ExecuteScalar("SelbeRa", cmm, "")))
         Catch ex As Exception
             Events.Raise(EventTypes.Error, cmm.CommandText, ex.ToString, CType(105000, EventCodes), Nothing)
             Events.Raise(EventTypes.Error, cmm.CommandText, $"ObjectName:{objName}", CType(105000, EventCodes), Nothing)
-            Return False
+            Throw
         End Try
     End Function
 
