@@ -122,11 +122,14 @@ Public Class PublishedForm
     Public Shared Function PreparePublish(ByVal formConfig As FormularioConfig) As Objects.PublishedForm
         ' An unfinished record for the alias is reused, so preparing several times before
         ' completing does not use up version numbers.
-        Dim publishInfo As Objects.PublishedForm = GetPending(formConfig)
+        Dim publishInfo As Objects.PublishedForm
+        SyncLock SyncObject
+            publishInfo = GetPending(formConfig)
 
-        If publishInfo Is Nothing Then
-            publishInfo = Create(formConfig)
-        End If
+            If publishInfo Is Nothing Then
+                publishInfo = Create(formConfig)
+            End If
+        End SyncLock
 
         Return publishInfo
     End Function
