@@ -92,7 +92,7 @@ Public Class FormActions
     ''' several providers share an identifier, the first one in Title order wins.
     ''' </summary>
     Public Shared Function GetProvider(identifier As String) As Lorvavex.Forms.Providers.ActionProvider
-        Return ListProviders.Where(Function(m) m.Identifier.Equals(identifier, StringComparison.InvariantCultureIgnoreCase)).Select(Function(m) m).FirstOrDefault()
+        Return ListProviders()?.Where(Function(m) m.Identifier.Equals(identifier, StringComparison.InvariantCultureIgnoreCase)).Select(Function(m) m).FirstOrDefault()
     End Function
 
 End Class
@@ -133,7 +133,7 @@ Public Class FormModule
     ''' default listing leaves them out.
     ''' </summary>
     Public Shared Function GetModule(identifier As String) As Lorvavex.Forms.Providers.ControlProviderBase
-        Return ListModules(True).Where(Function(m) m.Identifier.Equals(identifier, StringComparison.InvariantCultureIgnoreCase)).Select(Function(m) m).FirstOrDefault()
+        Return ListModules(True)?.Where(Function(m) m.Identifier.Equals(identifier, StringComparison.InvariantCultureIgnoreCase)).Select(Function(m) m).FirstOrDefault()
     End Function
 
     Public NotInheritable Class FormsModules
