@@ -96,10 +96,10 @@ Partial Public Class Birthdates
     Public ReadOnly Property AniversariantesList As IEnumerable(Of ValueObjects.Birthdates)
         Get
             Dim list As IEnumerable(Of ValueObjects.Birthdates)
-            ' The key has the form WFAniver.yyyyMMdd.<listmode>.<control ID>. The list is
-            ' therefore reloaded once per calendar day and kept apart for each list mode and
-            ' each module instance. filterarea is not part of the key.
-            Dim cacheKey As String = String.Format("WFAniver.{0}.{1}.{2}", Now.ToString("yyyyMMdd"), Integer.Parse(GetMetaValue("listmode").ToString()), Me.ID)
+            ' The key has the form WFAniver.yyyyMMdd.<listmode>.<control ID>.<filterarea>. The
+            ' list is therefore reloaded once per calendar day and kept apart for each list
+            ' mode, each module instance and each filterarea value.
+            Dim cacheKey As String = String.Format("WFAniver.{0}.{1}.{2}.{3}", Now.ToString("yyyyMMdd"), Integer.Parse(GetMetaValue("listmode").ToString()), Me.ID, GetMetaValue("filterarea").ToString())
             list = DirectCast(Library.CacheManagement.GetFromCache(cacheKey), IEnumerable(Of ValueObjects.Birthdates))
             If list Is Nothing Then
                 ' listmode is converted to ListMode, so its stored value must be a whole
