@@ -162,6 +162,7 @@ Public MustInherit Class BaseModulesFactory
                 Exit Sub
             End If
             myObjectInstance = myObjectInstance.Parent
+            myCounter += 1
             ' The walk stops when no ancestor is left, leaving visibility unchanged.
             If myObjectInstance Is Nothing Then myEnd = True
             If myCounter = 10 Then myEnd = True
@@ -191,6 +192,7 @@ Public MustInherit Class BaseModulesFactory
                 Exit Sub
             End If
             myObjectInstance = myObjectInstance.Parent
+            myCounter += 1
             ' The walk stops when no ancestor is left, leaving visibility unchanged.
             If myObjectInstance Is Nothing Then myEnd = True
             If myCounter = 10 Then myEnd = True
