@@ -30,7 +30,7 @@ Partial Public Class Classifieds
     End Property
 
     ''' <summary>
-    ''' Counted once from the store and then kept in ViewState across postbacks; GetItemCount fills
+    ''' Counted from the store and then kept in ViewState across postbacks; GetItemCount fills
     ''' it through the setter.
     ''' </summary>
     Private Property ItemCount() As Integer
@@ -102,6 +102,7 @@ Partial Public Class Classifieds
         ' Borra los items del classifiedStore de la categoria
         Folders.Delete(Server.MapPath(String.Format("{0}TMPCLASSIFIED_{1}/", path, ContentId)), Nothing)
         Management.Classifieds.DeleteAll(ContentId)
+        Return True
 
     End Function
     ''' <summary>
@@ -204,6 +205,7 @@ Partial Public Class Classifieds
                 DeleteImages(ValdaRex.Management.Area.GetPath(Settings.Request.CurrentPage.Area.Id), Management.Classifieds.GetInfo(CInt(e.CommandArgument)))
 
                 Management.Classifieds.Delete(CInt(e.CommandArgument))
+                GetItemCount()
                 ' Rebinding drops the deleted ad from the list shown.
                 BindDataBase()
         End Select
