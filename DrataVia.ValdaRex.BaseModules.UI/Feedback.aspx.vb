@@ -100,6 +100,7 @@ Public Class Feedback
     ''' <remarks>DeleteContent() is used to delete the Custom Content for this module. The method should be implemented in derived Module classes.</remarks>
     Public Overrides Function DeleteContent(ByVal ContentId As Integer) As Boolean
         Management.Feedback.DeleteAll(ContentId)
+        Return True
     End Function
 
 #End Region
@@ -356,7 +357,7 @@ Public Class Feedback
             ' below 1 means no real subject was chosen. With exactly one subject there is no
             ' placeholder and index 0 is valid. The placeholder's value is its text, and this
             ' check keeps that value away from GetInfo.
-            Page.ClientScript.RegisterStartupScript(Page.GetType, "Error", "alert('" & Management.MngGlossary.GetText("selectsubject") & "');", True)
+            ScriptManager.RegisterStartupScript(Me.pnlforms, Me.pnlforms.GetType, "Error", "alert('" & Management.MngGlossary.GetText("selectsubject") & "');", True)
             Exit Sub
         End If
 
@@ -428,14 +429,14 @@ Public Class Feedback
                     ScriptManager.RegisterStartupScript(Me.pnlforms, Me.pnlforms.GetType, "MsgOK", "alert('" + Management.MngGlossary.GetText("sentconfirm") + "');", True)
 
                 Else
-                    Page.ClientScript.RegisterStartupScript(Page.GetType, "CloseWindow", "alert('" & Management.MngGlossary.GetText("erremail") & "');", True)
+                    ScriptManager.RegisterStartupScript(Me.pnlforms, Me.pnlforms.GetType, "CloseWindow", "alert('" & Management.MngGlossary.GetText("erremail") & "');", True)
                 End If
 
             Catch ex As Exception
                 ' Any failure while building or sending is logged with the full exception, and the
                 ' visitor sees only the generic "erremail" alert.
                 Monitoring.Events.Raise(Monitoring.EventTypes.Error, "Feedback.SendEmail", ex.ToString, Monitoring.EventCodes.ModuleError, Nothing)
-                Page.ClientScript.RegisterStartupScript(Page.GetType, "CloseWindow", "alert('" & Management.MngGlossary.GetText("erremail") & "');", True)
+                ScriptManager.RegisterStartupScript(Me.pnlforms, Me.pnlforms.GetType, "CloseWindow", "alert('" & Management.MngGlossary.GetText("erremail") & "');", True)
             End Try
 
 
