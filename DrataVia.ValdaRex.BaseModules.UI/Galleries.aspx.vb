@@ -8,8 +8,9 @@ Partial Public Class Galleries
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
+        DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Modules/Gallery/Galleries.aspx")
+
         If Not IsPostBack Then
-            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Modules/Gallery/Galleries.aspx")
 
             TrataRegionalization()
 
