@@ -308,6 +308,7 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
 
             If Me.MyGallery IsNot Nothing Then
                 Me.UpdateGalleryInfo(False)
+                Return
             End If
 
             MyGallery = New Gallery()
@@ -344,7 +345,7 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
 
     Private Sub MoveConteudo(ByVal PathOrigem As String, ByVal PathDestino As String)
         Dim CaminhoGaleriaOrigem As String = Server.MapPath(DrataVia.ValdaRex.BaseModules.Management.Gallery.GetPath(Me.AreaId, PathOrigem))
-        Dim CaminhoGaleriaDestino As String = CaminhoGaleriaOrigem.Replace(PathOrigem, PathDestino)
+        Dim CaminhoGaleriaDestino As String = Server.MapPath(DrataVia.ValdaRex.BaseModules.Management.Gallery.GetPath(Me.AreaId, PathDestino))
         Folders.Move(CaminhoGaleriaOrigem, CaminhoGaleriaDestino, Nothing)
     End Sub
 
@@ -429,6 +430,7 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
             Dim NewFileImage As Bitmap = If(String.IsNullOrWhiteSpace(uplGalleryItem.FileName), Nothing, New Bitmap(uplGalleryItem.FileContent))
 
             AddGalleryItem(uplGalleryItem.FileName, txtTitulo.Text, txtDescricao.Text, CInt(txtOrdem.Text), NewFileImage)
+            If NewFileImage IsNot Nothing Then NewFileImage.Dispose()
 
         End If
 
@@ -461,6 +463,7 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
             Dim newFileDescription As String = If(String.IsNullOrEmpty(txtDescricao.Text), newFileName, txtDescricao.Text)
 
             Me.AddGalleryItem(newFileName, newFileTitle, newFileDescription, itemOrder, slideImage)
+            slideImage.Dispose()
             Me.MyItem = Nothing
 
             itemOrder = itemOrder + 1
@@ -698,6 +701,8 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
             Me.DeleteItem(Item.FileName)
             Me.RefreshGridItems(True)
         Catch ex As Exception
+            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "Gallery Delete", ex.ToString, CType(111000, Monitoring.EventCodes), Nothing)
+            ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & MngGlossary.GetText("errinsert") & "');", True)
         End Try
 
     End Sub
@@ -736,14 +741,16 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
         Dim token As String = ""
 
         If (Credentials <> "") Then token = Library.Impersonation.StartImpersonation(Credentials)
-        If previousFileName <> currentFileName AndAlso previousFileName.Trim() <> "" Then
-            DeleteItem(previousFileName)
-        End If
+        Try
+            If previousFileName <> currentFileName AndAlso previousFileName.Trim() <> "" Then
+                DeleteItem(previousFileName)
+            End If
 
-        Dim FileName As String = Server.MapPath(DrataVia.ValdaRex.BaseModules.Management.Gallery.GetPath(Me.MyGallery)) & currentFileName
-        SaveImage(FileName, itemImage)
-
-        If (token <> "") Then Library.Impersonation.EndImpersonation(token)
+            Dim FileName As String = Server.MapPath(DrataVia.ValdaRex.BaseModules.Management.Gallery.GetPath(Me.MyGallery)) & currentFileName
+            SaveImage(FileName, itemImage)
+        Finally
+            If (token <> "") Then Library.Impersonation.EndImpersonation(token)
+        End Try
     End Sub
 
     Private Sub SaveContentVideo(ByVal previousFileName As String, ByVal currentFileName As String)
@@ -755,21 +762,23 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
         Dim token As String = ""
 
         If (Credentials <> "") Then token = Library.Impersonation.StartImpersonation(Credentials)
-        If previousFileName <> currentFileName AndAlso previousFileName.Trim() <> "" Then
-            DeleteItem(previousFileName)
-        End If
+        Try
+            If previousFileName <> currentFileName AndAlso previousFileName.Trim() <> "" Then
+                DeleteItem(previousFileName)
+            End If
 
-        Dim FileName As String = Server.MapPath(DrataVia.ValdaRex.BaseModules.Management.Gallery.GetPath(Me.MyGallery)) & currentFileName
-        uplGalleryItem.PostedFile.SaveAs(FileName)
-        CreateVideoThumb(FileName, currentFileName)
-
-        If (token <> "") Then Library.Impersonation.EndImpersonation(token)
+            Dim FileName As String = Server.MapPath(DrataVia.ValdaRex.BaseModules.Management.Gallery.GetPath(Me.MyGallery)) & currentFileName
+            uplGalleryItem.PostedFile.SaveAs(FileName)
+            CreateVideoThumb(FileName, currentFileName)
+        Finally
+            If (token <> "") Then Library.Impersonation.EndImpersonation(token)
+        End Try
     End Sub
 
     Private Sub SaveImage(ByVal fileName As String, ByVal itemImage As Image)
 
         Dim saveFormat As System.Drawing.Imaging.ImageFormat = System.Drawing.Imaging.ImageFormat.Png
-        Dim ext As String = System.IO.Path.GetExtension(fileName)
+        Dim ext As String = System.IO.Path.GetExtension(fileName).ToLowerInvariant()
 
         Select Case ext
             Case ".gif"
@@ -819,6 +828,7 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
         Dim width As Integer = Library.Settings.GetSetting(Of Integer)("ValdaRex.Gallery.ThumbsWidth", 60)
 
         bmp2 = ResizeImage(bmp, width, height, Drawing2D.InterpolationMode.HighQualityBicubic, Drawing2D.PixelOffsetMode.HighQuality)
+        bmp.Dispose()
         bmp = New Bitmap(bmp2)
         bmp2.Dispose()
 
@@ -846,6 +856,7 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
         Dim width As Integer = Library.Settings.GetSetting(Of Integer)("ValdaRex.Gallery.ThumbsWidth", 60)
 
         bmp2 = ResizeImage(bmp, width, height, Drawing2D.InterpolationMode.HighQualityBicubic, Drawing2D.PixelOffsetMode.HighQuality)
+        bmp.Dispose()
         bmp = New Bitmap(bmp2)
         bmp2.Dispose()
 
