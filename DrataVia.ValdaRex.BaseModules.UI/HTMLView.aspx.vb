@@ -27,6 +27,7 @@ Public Class HTMLView
     Public Overrides Function DeleteContent(ByVal ContentId As Integer) As Boolean
 
         Management.HTMLView.Delete(ContentId)
+        Return True
 
     End Function
 
