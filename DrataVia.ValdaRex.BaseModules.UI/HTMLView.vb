@@ -28,6 +28,7 @@ Public Class HTMLView
 
     Public Overrides Function DeleteContent(ByVal ContentId As Integer) As Boolean
         BaseModules.Management.HTMLView.Delete(ContentId)
+        Return True
     End Function
 
     ''' <summary>
