@@ -270,9 +270,9 @@ Partial Public Class HeadlineScroll
             If Not lbl Is Nothing Then
                 If CType(GetMetaValue("showauthor"), Boolean) Then
                     lbl.Visible = True
-                    ' The dash follows the showsource setting, not whether a source was actually
+                    ' The dash follows the showsource setting only when a source was actually
                     ' written for this item.
-                    If (Boolean.Parse(CStr(GetMetaValue("showdate"))) Or Boolean.Parse(CStr(GetMetaValue("showtime"))) Or Boolean.Parse(CStr(GetMetaValue("showsource")))) Then
+                    If (Boolean.Parse(CStr(GetMetaValue("showdate"))) Or Boolean.Parse(CStr(GetMetaValue("showtime"))) Or (Boolean.Parse(CStr(GetMetaValue("showsource"))) AndAlso Not String.IsNullOrEmpty(oNot.Fonte))) Then
                         lbl.Text = " - "
                     Else
                         lbl.Text = ""
