@@ -37,6 +37,7 @@ Partial Public Class Heir1
     Public Overrides Function DeleteContent(ByVal ContentId As Integer) As Boolean
 
         Management.Heir.Delete(ContentId)
+        Return True
 
     End Function
 
@@ -52,6 +53,10 @@ Partial Public Class Heir1
         'Copy Existing Data to Modified Data
         'Get Data for Base Version
         BaseContent = Management.Heir.GetInfo(BaseContentId)
+        ' No base record means nothing is configured, so there is nothing to copy.
+        If BaseContent Is Nothing Then
+            Return True
+        End If
         'Get Data for New Version, If already exists.
         NewContent = Management.Heir.GetInfo(NewContentId)
         If NewContent Is Nothing Then
