@@ -13,6 +13,7 @@ Public Class Heir1
 #Region " DrataVia.ValdaRex.BaseModules.UI.BaseModulesFactory "
     Public Overrides Function DeleteContent(ByVal ContentId As Integer) As Boolean
         BaseModules.Management.Heir.Delete(ContentId)
+        Return True
     End Function
 
     ''' <summary>
@@ -22,6 +23,9 @@ Public Class Heir1
     Public Overrides Function DuplicateContent(ByVal BaseContentId As Integer, ByVal NewContentId As Integer) As Boolean
 
         Dim objHeir As ValueObjects.Heir = Heir.GetInfo(BaseContentId)
+        If objHeir Is Nothing Then
+            Return False
+        End If
 
         'INSERT
         'SEE IF THE NEW CONTENT-ID ALREADY EXISTS; IF IT DOES, JUST UPDATE. IF NOT, INSERT A NEW ENTRY IN PLACE OF IT
