@@ -122,6 +122,8 @@ Public Class NewsBanner
                     BindList()
             End Select
             Me.Initialized = True
+        Else
+            AddNavigationButtons()
         End If
         Management.CentralNoticias.Tools.AddCacheDependency()
     End Sub
