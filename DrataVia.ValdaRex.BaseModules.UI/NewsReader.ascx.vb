@@ -179,12 +179,14 @@ Partial Public Class NewsReader1
             If CType(GetMetaValue("showsource"), Boolean) Then
                 ' The source and author are appended to whatever text the label already holds, not
                 ' assigned.
+                lblFonte.EnableViewState = False
                 lblFonte.Text &= .Fonte
             Else
                 lblFonte.Visible = False
             End If
             If CType(GetMetaValue("showauthor"), Boolean) Then
                 lblAuthor.Visible = True
+                lblAuthor.EnableViewState = False
                 Dim uAutor As Objects.Interfaces.IUserInfo = AccessManagement.AdvancedManagement.UserInfoManager.GetUser(objNoticia.Criador)
                 If uAutor IsNot Nothing Then
                     lblAuthor.Text &= uAutor.FullName
