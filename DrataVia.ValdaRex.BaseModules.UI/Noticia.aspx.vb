@@ -80,6 +80,7 @@ Partial Class Noticia
                     Me.ViewState.Add("EditoriasUser", New ArrayList())
                 Else
                     Me.ViewState.Add("EditoriasUser", list)
+                    Me.ViewState.Add("EditoriasNone", list.Count = 0)
                 End If
 
             End If
@@ -322,6 +323,9 @@ Partial Class Noticia
             ' The grid page index starts at 0 and ListAdm receives it plus 1, so grid page 0 is
             ' requested as page 1.
             NoticiasList = Management.Noticia.ListAdm(Me.TotalCount, NewIndex + 1, Me.gridNoticia.PageSize, txtTitleSearch.Text, publishDateFrom, publishDateTo, New System.Collections.ArrayList(selectedList.ToArray()))
+        ElseIf Me.EditoriasUser().Count = 0 AndAlso True.Equals(Me.ViewState("EditoriasNone")) Then
+            Me.TotalCount = 0
+            NoticiasList = New List(Of NoticiaList)
         Else
             NoticiasList = Management.Noticia.ListAdm(Me.TotalCount, NewIndex + 1, Me.gridNoticia.PageSize, txtTitleSearch.Text, publishDateFrom, publishDateTo, Me.EditoriasUser())
         End If
