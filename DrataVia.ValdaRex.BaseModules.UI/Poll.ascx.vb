@@ -71,6 +71,7 @@ Public Class Poll1
 
     Public Overrides Function DeleteContent(ByVal ContentId As Integer) As Boolean
         Management.Poll.Reference.Delete(ContentId)
+        Return True
     End Function
 
     Public Overrides Function DuplicateContent(ByVal BaseContentId As Integer, ByVal NewContentId As Integer) As Boolean
@@ -166,7 +167,7 @@ Public Class Poll1
     End Sub
 
     Protected Sub btnshowresults_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnshowresults.Click
-        ShowResult()
+        If btnshowresults.Visible Then ShowResult()
     End Sub
 
     Private Function AlreadyVoted() As Boolean
@@ -330,7 +331,7 @@ Public Class Poll1
             TotalVotes += Answer.Votes
         Next
         For Each Answer As PollAnswer In CurrentPoll.Answers
-            Answer.Message = Answer.Votes & " [" & String.Format("{0:###}", (Answer.Votes / TotalVotes) * 100) & "%]"
+            Answer.Message = Answer.Votes & " [" & String.Format("{0:0}", If(TotalVotes > 0, (Answer.Votes / TotalVotes) * 100, 0)) & "%]"
         Next
 
         phresult.Visible = True
