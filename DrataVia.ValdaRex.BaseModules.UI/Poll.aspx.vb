@@ -27,9 +27,9 @@ Partial Class Poll
 #Region "Page Events"
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        'Determinar si el Usuario tiene acceso a esta pagina del Portal
+        Global.DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Modules/Poll/Poll.aspx")
         If Not IsPostBack Then
-            'Determinar si el Usuario tiene acceso a esta pagina del Portal
-            Global.DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Modules/Poll/Poll.aspx")
             ' Labels and scripts are set only on the first request; later postbacks keep the
             ' values the controls already hold.
             TrataRegionalization()
