@@ -37,6 +37,7 @@ Partial Public Class Popup
 #Region "Public Methods"
 	Public Overrides Function DeleteContent(ByVal ContentId As Integer) As Boolean
 		BaseModules.Management.Popup.Delete(ContentId)
+		Return True
 	End Function
 
 	''' <summary>
