@@ -35,6 +35,7 @@ Public Class Window
 
     Public Overrides Function DeleteContent(ByVal ContentId As Integer) As Boolean
         Windows.Delete(ContentId)
+        Return True
     End Function
 
     ''' <summary>
@@ -46,6 +47,11 @@ Public Class Window
         'get module data
         Dim BasewindowInfo As DrataVia.ValdaRex.BaseModules.ValueObjects.Window = Windows.GetInfo(BaseContentId)
         Dim NewWindowInfo As DrataVia.ValdaRex.BaseModules.ValueObjects.Window = Windows.GetInfo(NewContentId)
+
+        If BasewindowInfo Is Nothing Then
+            'source has no stored settings, so there is nothing to copy
+            Return True
+        End If
 
         If NewWindowInfo Is Nothing Then
             'create new window object
