@@ -107,6 +107,7 @@ Partial Public Class _Event
     ''' <remarks>The Events Management-DeleteAll function is called</remarks>
     Public Overrides Function DeleteContent(ByVal ContentId As Integer) As Boolean
         Management.Events.DeleteAll(ContentId)
+        Return True
     End Function
     ''' <summary>
     ''' Duplicate a Content
@@ -274,6 +275,7 @@ Partial Public Class _Event
         Select Case e.CommandName
             Case "DELETE"
                 Management.Events.Delete(CInt(e.CommandArgument))
+                GetItemCount()
         End Select
 
         BindDataBase()
@@ -324,8 +326,8 @@ Partial Public Class _Event
             editlink = CType(e.Item.FindControl("editlink"), HyperLink)
             If Not editlink Is Nothing Then
                 editlink.NavigateUrl = "javascript:ShowNewForm('" & ViewState("EditPath") & Encryption.EncNumber(eventItem.Id) & "');"
+                editlink.ImageUrl = Settings.AppSettings.Paths.Root & "WFResources/common/Images/Icons/edit.png"
             End If
-            editlink.ImageUrl = Settings.AppSettings.Paths.Root & "WFResources/common/Images/Icons/edit.png"
 
             Dim btndel As ImageButton
             btndel = CType(e.Item.FindControl("btndel"), ImageButton)
@@ -337,8 +339,8 @@ Partial Public Class _Event
                 ' The event id travels as the command argument and is read back with CInt in
                 ' repevent_ItemCommand.
                 btndel.CommandArgument = eventItem.Id
+                btndel.ImageUrl = Settings.AppSettings.Paths.Root & "WFResources/Common/Images/Icons/delete.png"
             End If
-            btndel.ImageUrl = Settings.AppSettings.Paths.Root & "WFResources/Common/Images/Icons/delete.png"
 
         Else
             Dim editlink As HyperLink
