@@ -67,8 +67,9 @@ Public Class FormContent
                          Optional sortField As String = Nothing,
                          Optional ascending As Boolean = True) As IEnumerable(Of Objects.FormContent)
 
-        ' Returns the links for one form, read with CacheType.Smart.
-        Return DBContext.ListItems(Of Objects.FormContent)(Nothing,
+        ' Returns the links for one form, read with CacheType.Smart. A blank sortField gives no
+        ' sort list, so the order is then the store's.
+        Return DBContext.ListItems(Of Objects.FormContent)(DataMapper.Sort.CreateSortList(sortField, ascending),
             DataMapper.Filter.CreateFilter(
                 DataMapper.Expressions.CreateFilter(
                 "FormId",
