@@ -140,7 +140,7 @@ Public Class Anexos1
             If _extensoes Is Nothing Then
                 _extensoes = New List(Of String)
                 If ParentForm.CurrentStep IsNot Nothing AndAlso ParentForm.CurrentStep.Extensoes <> String.Empty Then
-                    _extensoes.AddRange(ParentForm.CurrentStep.Extensoes.Replace("*", String.Empty).Split(";"c))
+                    _extensoes.AddRange(ParentForm.CurrentStep.Extensoes.Replace("*", String.Empty).Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries))
                 End If
             End If
             Return _extensoes
@@ -252,7 +252,7 @@ Public Class Anexos1
     End Sub
 
     Private Sub btnok_Click(sender As System.Object, e As System.EventArgs) Handles btnok.Click
-        If pnlFileUpload.Visible And uplArquivo.FileName = "" Then
+        If pnlFileUpload.Visible And Me.CurrentId = 0 And uplArquivo.FileName = "" Then
             SetModuleStartupScript("Error", String.Format("alert('{0}');", MngGlossary.GetText("errfilemissing")))
             Exit Sub
         End If
@@ -299,7 +299,7 @@ Public Class Anexos1
             EtapaId = ItemParams.EtapaItem.EtapaId
         End If
         With Anexo
-            .AliasAtiv = Now.ToString("yyyyMMddhhmmss")
+            .AliasAtiv = Now.ToString("yyyyMMddHHmmss")
             .AtividadeId = 0
             .Ativo = True
             .Content = ""
@@ -654,6 +654,8 @@ Public Class Anexos1
                 End If
             Next
         End If
+
+        grdanexos.MasterTableView.GroupByExpressions.Clear()
 
         If CurrentProcess.AgruparAnexos Then
             Dim gridGroup As New GridGroupByExpression()
