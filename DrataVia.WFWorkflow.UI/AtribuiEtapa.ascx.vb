@@ -91,6 +91,7 @@ Partial Class AtribuiEtapa
         If Etapa.Acesso = "" Then
             Monitoring.Events.Raise(Monitoring.EventTypes.EventError, "WFWorkflow - Interface", "The selected step does not have an access group attached so it can't be attached to a user -" & Etapa.Nome, Monitoring.EventCodes.WFWorkflowControlError)
             RaiseEvent ReturnItem(RetornoAtividade.Erro, New List(Of Integer))
+            Exit Sub
         End If
 
         Dim dicUsers As Dictionary(Of Integer, String) = Services.Tools.GetAllUsers(Etapa.Acesso)
