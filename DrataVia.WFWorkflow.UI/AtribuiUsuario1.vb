@@ -101,9 +101,10 @@ Public Class AtribuiUsuario1
 
     Public Function ExecMethod(ByRef ExecParams As ExecParametros) As RetornoAtividade Implements IWFLBlindExec.ExecMethod
 
-        ' This reads the configured value without TrataCamposDinamicos; dynamic fields are
-        ' resolved only in PrepareExec.
+        ' This reads the configured value and resolves dynamic fields with TrataCamposDinamicos,
+        ' as PrepareExec does.
         Dim user As String = Services.Processo.Configuration.Atividade.GetInfo(ExecParams.ItemInfo.AtividadeId).LeConfiguracao(Of String)("seluser", String.Empty)
+        user = Tools.TrataCamposDinamicos(user, ExecParams.ItemInfo)
 
         Dim IsOK As Boolean = ExecutaItem(ExecParams.ItemInfo.AtividadeId, ExecParams.ItemInfo.EtapaItem.Id, ExecParams.ItemInfo.ItemProcesso.Id, ExecParams.UserId, user)
 
