@@ -250,7 +250,7 @@ Public Class ConfigMarker
     End Sub
 
     Private Sub BindValues()
-        ddlValue.DataSource = Services.Configuration.Marker.ListValues(ddlName.SelectedValue)
+        ddlValue.DataSource = Services.Configuration.Marker.ListValues(ddlName.Text)
         ddlValue.DataBind()
     End Sub
 
@@ -270,6 +270,7 @@ Public Class ConfigMarker
             markerInfo = New Marker
         Else
             markerInfo = Services.Configuration.Marker.GetInfo(markerId.Value)
+            If markerInfo Is Nothing Then markerInfo = New Marker
         End If
 
         With markerInfo
