@@ -96,7 +96,6 @@ Public Class ConnOrigin : Inherits ComponentEditorFactory
       End If
     Else
       btnok.Enabled = True
-      lstDestino.Enabled = True
       msgDestino.Visible = False
     End If
   End Sub
