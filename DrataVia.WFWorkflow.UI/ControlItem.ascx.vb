@@ -171,6 +171,11 @@ Partial Public Class ControlItem
             Exit Sub
 
         ElseIf execResult.ExecutionStatus = ItemReassignResult.ExecStatus.ReassignError Then
+            phExecObs.Visible = True
+            phWaitOBS.Visible = False
+            refreshTimer.Enabled = False
+            btnobserv.Enabled = True
+            ObserverReassignIdentifier = String.Empty
             ShowErrorMsg()
             Exit Sub
         End If
@@ -502,6 +507,9 @@ Partial Public Class ControlItem
         ' Guards a click made without a successful search, since DisableRestart zeroes both ids.
         If CurrentItemWorkflowId = 0 OrElse CurrentItemProcessId = 0 Then
             resultado = MngGlossary.GetText("rstnoitem")
+        ElseIf ddlSteps.SelectedValue = "0" Then
+            ScriptManager.RegisterStartupScript(pnlRestart, GetType(String), "ITEMRESTART", String.Format("alert('{0}');", HttpUtility.JavaScriptStringEncode(MngGlossary.GetText("selstep"))), True)
+            Exit Sub
         Else
             Try
                 Dim itmp As IWItemProcesso = Services.ItemProcesso.GetInfo(CurrentItemProcessId)
