@@ -76,7 +76,7 @@ Partial Public Class Deadline
                 End If
             End If
         Catch ex As Exception
-
+            Return Nothing
         End Try
 
         Return itens
@@ -114,6 +114,8 @@ Partial Public Class Deadline
 
                 gridItens.DataSource = itens
                 gridItens.DataBind()
+                ViewState("ProcessoId") = processoId
+                ViewState("DataInicio") = dataInicio
             Else
                 ScriptManager.RegisterStartupScript(Me, [GetType](), "AlerMsg", "alert('Nenhum processo encontrado!')", True)
             End If
@@ -121,9 +123,9 @@ Partial Public Class Deadline
     End Sub
 
     Protected Sub btnAtualizar_Click(sender As Object, e As EventArgs)
-        ' The list is rebuilt from the text boxes instead of read from the grid, so they must
-        ' still hold the values btnListar accepted, since Parse is used here.
-        Dim itens = ListarItensProcesso(Integer.Parse(txtProcesso.Text), Date.Parse(txtDataInicio.Text))
+        ' The list is rebuilt instead of read from the grid, using the values btnListar accepted,
+        ' kept in ViewState, so later edits to the text boxes are not used here.
+        Dim itens = ListarItensProcesso(CInt(ViewState("ProcessoId")), CDate(ViewState("DataInicio")))
 
         If itens IsNot Nothing Then
             Dim count = 0
