@@ -43,6 +43,7 @@ Public Partial Class Decisao
         Dim objCurrentDecision As Global.DrataVia.WFWorkflow.Objects.Decisao = Services.Processo.Configuration.Decisao.GetInfo(Me.ItemId)
         If objCurrentDecision Is Nothing OrElse objCurrentDecision.Id < 1 Then
             CancelWindow()
+            Exit Sub
         End If
 
         txtdecisao.Text = objCurrentDecision.Nome
@@ -64,6 +65,7 @@ Public Partial Class Decisao
         Dim objCurrentDecision As Global.DrataVia.WFWorkflow.Objects.Decisao = Services.Processo.Configuration.Decisao.GetInfo(Me.ItemId)
         If objCurrentDecision Is Nothing OrElse objCurrentDecision.Id < 1 Then
             CancelWindow()
+            Exit Sub
         End If
 
         objCurrentDecision.Nome = txtdecisao.Text
