@@ -146,12 +146,14 @@ Public Class Decisoes : Inherits LorvavexComponentFactory
 
             lstdelegar.Visible = True
             userPkr.Visible = False
-            For Each key As Integer In Users.Keys
-                lstdelegar.Items.Add(New ListItem(Users(key), CStr(key)))
-            Next
-            ' The placeholder sits at index 0 with value "0", so SelectedIndex < 1 in
-            ' btndelegar_Click means no user was chosen.
-            lstdelegar.Items.Insert(0, New ListItem(Glossary.GetText("msgselect"), "0"))
+            If lstdelegar.Items.Count = 0 Then
+                For Each key As Integer In Users.Keys
+                    lstdelegar.Items.Add(New ListItem(Users(key), CStr(key)))
+                Next
+                ' The placeholder sits at index 0 with value "0", so SelectedIndex < 1 in
+                ' btndelegar_Click means no user was chosen.
+                lstdelegar.Items.Insert(0, New ListItem(Glossary.GetText("msgselect"), "0"))
+            End If
 
         Else
             Me.pnlDelegar.Visible = False
