@@ -187,7 +187,7 @@ Public Class EmailEdit
             ' registered in a request is shown.
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & String.Format(MngGlossary.GetText("errmissing"), Glossary.GetText("title", Nothing).ToLower()) & "');", True)
             Return False
-        ElseIf String.IsNullOrWhiteSpace(HTMLContent.Content) AndAlso String.IsNullOrWhiteSpace(txtPlainText.Text) Then
+        ElseIf (UsePlainText AndAlso String.IsNullOrWhiteSpace(txtPlainText.Text)) OrElse (Not UsePlainText AndAlso String.IsNullOrWhiteSpace(HTMLContent.Content)) Then
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & String.Format(MngGlossary.GetText("errmissing"), MngGlossary.GetText("mailcontent").ToLower()) & "');", True)
             Return False
         End If
@@ -298,7 +298,8 @@ Public Class EmailEdit
     End Sub
 
     Private Function GetEmailHtml() As String
-        Dim firstPos As Integer = HTMLContent.Content.IndexOf("<style", StringComparison.InvariantCultureIgnoreCase)
+        Dim content As String = HTMLContent.Content
+        Dim firstPos As Integer = content.IndexOf("<style", StringComparison.InvariantCultureIgnoreCase)
         Dim secondPos As Integer = 0
         Dim mailHTML As String = String.Empty
 
@@ -306,12 +307,11 @@ Public Class EmailEdit
         ' For example, with "<p>a</p><style>x</style>", firstPos is 8 and secondPos is 16, so 16 +
         ' 8 - 8 = 16 characters are cut out.
         While (firstPos > -1)
-            secondPos = HTMLContent.Content.IndexOf("</style", StringComparison.InvariantCultureIgnoreCase)
-            mailHTML += HTMLContent.Content.Substring(firstPos, secondPos + 8 - firstPos)
-            ' This writes back to the editor, so after a call HTMLContent.Content no longer holds
-            ' the style blocks.
-            HTMLContent.Content = HTMLContent.Content.Remove(firstPos, secondPos + 8 - firstPos)
-            firstPos = HTMLContent.Content.IndexOf("<style", StringComparison.InvariantCultureIgnoreCase)
+            secondPos = content.IndexOf("</style", StringComparison.InvariantCultureIgnoreCase)
+            mailHTML += content.Substring(firstPos, secondPos + 8 - firstPos)
+            ' This works on a local copy, so HTMLContent.Content keeps its style blocks.
+            content = content.Remove(firstPos, secondPos + 8 - firstPos)
+            firstPos = content.IndexOf("<style", StringComparison.InvariantCultureIgnoreCase)
         End While
 
         ' A CRLF goes between the collected style blocks and the body, unless the editor's Text
@@ -319,7 +319,7 @@ Public Class EmailEdit
         If Not HTMLContent.Text.StartsWith(vbCrLf) Then
             mailHTML += vbCrLf
         End If
-        mailHTML += HTMLContent.Content
+        mailHTML += content
         Return mailHTML
     End Function
 
@@ -363,7 +363,7 @@ Public Class EmailEdit
 
     Private Function ValidateEmail(emailText As String) As Boolean
         Dim retorno As Boolean
-        If (emailText.IndexOf("@") >= 2 AndAlso emailText.LastIndexOf(".") > 4) OrElse (emailText.StartsWith("%%") AndAlso emailText.EndsWith("%%")) Then
+        If (emailText.IndexOf("@") >= 2 AndAlso emailText.LastIndexOf(".") > emailText.IndexOf("@") + 1) OrElse (emailText.StartsWith("%%") AndAlso emailText.EndsWith("%%")) Then
             retorno = True
         Else
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", String.Format("alert('{0}');", "O e-mail informado não é válido!"), True)
