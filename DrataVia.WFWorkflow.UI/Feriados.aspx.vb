@@ -177,7 +177,7 @@ Public Class Feriados
         Next
 
         '' Preenche os detalhes do dia de hoje
-        feriadoHoje = (From i In listaFeriados Where i.Dia = Date.Today.Day AndAlso i.Ano = Date.Today.Year Select i).FirstOrDefault
+        feriadoHoje = (From i In listaFeriados Where BaseDate.Month = Date.Today.Month AndAlso BaseDate.Year = Date.Today.Year AndAlso i.Dia = Date.Today.Day AndAlso (i.Ano = Date.Today.Year OrElse i.Ano = 0) Select i).FirstOrDefault
 
         If Not feriadoHoje Is Nothing Then
             txtDescricao.Text = feriadoHoje.Nome
@@ -464,10 +464,10 @@ Public Class Feriados
             ' Ids of zero or less are ignored.
             If holidayId > 0 Then
                 Services.Configuration.WorkDays.DeleteHoliday(holidayId)
-                If SelectedDate.HasValue Then
+                If SelectedDate.HasValue AndAlso SelectedDate.Value.Month = calFeriados.FocusedDate.Month AndAlso SelectedDate.Value.Year = calFeriados.FocusedDate.Year Then
                     LoadCalendar(SelectedDate.Value)
                 Else
-                    LoadCalendar(Now.Date)
+                    LoadCalendar(calFeriados.FocusedDate)
                 End If
                 CheckButtons()
             End If
@@ -572,6 +572,7 @@ Public Class Feriados
                                 ' Counts folders, whether a whole process folder or one item
                                 ' folder, against itemCount.
                                 contador += 1
+                                If contador >= itemCount Then Exit For
 
                             Else
 
@@ -665,6 +666,7 @@ Public Class Feriados
                                 Library.Folders.Delete(dirName, Nothing)
                                 linhas.Add(String.Format("# PASTA REMOVIDA : {0}", dirName))
                                 contador += 1
+                                If contador >= itemCount Then Exit For
                             Else
                                 linhas.Add(String.Format("# PROCESSO : {0}", processoInfo.Nome))
 
