@@ -297,7 +297,7 @@ Partial Public Class GPSSettings
                 mvPages.ActiveViewIndex = 0
             End If
 
-            viewType.Text = GPSViewProvider.GetProvider(v.ProviderIdentifier).Name
+            viewType.Text = If(GPSViewProvider.GetProvider(v.ProviderIdentifier)?.Name, "--")
 
             'Carregar configurador
             Dim vc = LoadViewConfigurator(v)
@@ -409,9 +409,9 @@ Partial Public Class GPSSettings
         End If
 
         If lnkSetDefault IsNot Nothing Then
-            ' A comparison with Nothing is not True, so without a saved view (Id > 0) the link is
+            ' A missing view counts as Id 0, so without a saved view (Id > 0) the link is
             ' hidden.
-            lnkSetDefault.Visible = (SelectedView?.Id > 0)
+            lnkSetDefault.Visible = (If(SelectedView?.Id, 0) > 0)
         End If
 
         If btSave IsNot Nothing Then
@@ -421,7 +421,7 @@ Partial Public Class GPSSettings
         End If
 
         If btRemove IsNot Nothing Then
-            btRemove.Visible = (SelectedView?.Id > 0)
+            btRemove.Visible = (If(SelectedView?.Id, 0) > 0)
         End If
 
     End Sub
