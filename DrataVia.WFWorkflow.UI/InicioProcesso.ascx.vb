@@ -136,6 +136,13 @@ Public Class InicioProcesso
                 LorvavexLoader.AddDependentRefresh("RedirectItem" & ID)
                 LorvavexLoader.SetRedirectPageId(CInt(GetMetaValue("redirecturl")))
             End If
+        ElseIf Not ValdaRex.Management.Settings.Request.IsEditMode Then
+            ' The description is added at run time and is not kept by view state, so it is
+            ' added again on each postback.
+            Dim ei As Objects.Processo = Processo.GetInfo(CurrentProcess)
+            If ei IsNot Nothing AndAlso ei.Id > 0 Then
+                phdescricao.Controls.Add(New LiteralControl(ei.Descricao))
+            End If
         End If
     End Sub
     Private Sub InicializaScripts()
