@@ -29,9 +29,9 @@ Partial Class ItemInfo
             chkUpdateMain.Visible = IsSubProcessItem
             lblSubprocessName.Visible = IsSubProcessItem
             txtSubProcessName.Visible = IsSubProcessItem
-            ' Priority is editable only for plain steps with "update main" unchecked. The checkbox
-            ' handler below can re-enable it.
-            ddlPrioridade.Enabled = Not chkUpdateMain.Checked And Not IsSubProcessItem
+            ' Priority is editable for plain steps, or when "update main" is checked. This matches
+            ' the checkbox handler below.
+            ddlPrioridade.Enabled = chkUpdateMain.Checked OrElse Not IsSubProcessItem
 
         End If
 
