@@ -356,7 +356,7 @@ Public Class ItemInfo1
             If configs.Count > 4 Then ItemParam1 = configs.Item(4)
             If configs.Count > 5 Then ItemParam2 = configs.Item(5)
             If configs.Count > 6 Then ItemParam3 = configs.Item(6)
-            If configs.Count > 8 Then ItemParam4 = configs.Item(7)
+            If configs.Count > 7 Then ItemParam4 = configs.Item(7)
             If configs.Count > 8 Then ItemParam5 = configs.Item(8)
         End Sub
 
