@@ -103,7 +103,7 @@ Public Class ItemSLA1
         Dim currentSlaConfigs As New Dictionary(Of String, String)
         For Each cfg As String In slaCfgs
             If cfg.StartsWith("SLA_") Then
-                currentSlaConfigs.Add(cfg, activityInfo.LeConfiguracao(Of String)("tipoSLA", String.Empty))
+                currentSlaConfigs.Add(cfg, activityInfo.LeConfiguracao(Of String)(cfg, String.Empty))
             End If
         Next
 
