@@ -66,6 +66,7 @@ Public Class ConnOrigin : Inherits ComponentEditorFactory
     item = Services.Processo.Configuration.Atalho.GetInfo(ItemId)
     If item Is Nothing OrElse item.Id < 1 Then
       CancelWindow()
+      Exit Sub
     End If
     ' SelectedValue is an Atalho Id from MontaCombo. The origin takes the destination's name and
     ' colour, and its Id as ParentId. If no shortcut is found, the item is saved unchanged.
