@@ -36,6 +36,7 @@ Public Class ConnDestination : Inherits ComponentEditorFactory
     Dim item = Services.Processo.Configuration.Atalho.GetInfo(ItemId)
     If item Is Nothing OrElse item.Id < 1 Then
       CancelWindow()
+      Exit Sub
     End If
     txtnome.Text = item.Nome
     cpkCor.Text = item.Cor
@@ -45,6 +46,7 @@ Public Class ConnDestination : Inherits ComponentEditorFactory
     Dim item = Services.Processo.Configuration.Atalho.GetInfo(ItemId)
     If item Is Nothing OrElse item.Id < 1 Then
       CancelWindow()
+      Exit Sub
     End If
     item.Nome = txtnome.Text.Trim
     item.Cor = cpkCor.Text.Trim

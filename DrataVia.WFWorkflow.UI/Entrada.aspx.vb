@@ -53,6 +53,7 @@ Public Class Entrada
         Dim Entrada As PontoEntrada = Services.Processo.Configuration.PontoEntrada.GetInfo(Me.ItemId)
         If Entrada Is Nothing OrElse Entrada.Id < 1 Then
             Me.CancelWindow()
+            Exit Sub
         End If
         txtnome.Text = Entrada.Nome
         txtstatus.Text = Entrada.Status
@@ -63,6 +64,7 @@ Public Class Entrada
         Dim Entrada As PontoEntrada = Services.Processo.Configuration.PontoEntrada.GetInfo(Me.ItemId)
         If Entrada Is Nothing OrElse Entrada.Id < 1 Then
             Me.CancelWindow()
+            Exit Sub
         End If
 
         Dim coll = Services.Processo.Configuration.PontoEntrada.List(Me.ProcessId, 0)

@@ -54,6 +54,7 @@ Partial Public Class Filtro
         ' A missing filter or a negative Id counts as not found.
         If Not (o IsNot Nothing AndAlso o.Id >= 0) Then
             CancelWindow()
+            Exit Sub
         End If
 
         txtnome.Text = o.Nome
@@ -70,6 +71,7 @@ Partial Public Class Filtro
 
         If Not (o IsNot Nothing AndAlso o.Id >= 0) Then
             CancelWindow()
+            Exit Sub
         End If
 
         lstfiltros.DataSource = o.Itens
@@ -84,6 +86,7 @@ Partial Public Class Filtro
 
         If Not (o IsNot Nothing AndAlso o.Id >= 0) Then
             CancelWindow()
+            Exit Sub
         End If
 
         o.Nome = txtnome.Text
@@ -142,6 +145,7 @@ Partial Public Class Filtro
 
         If Not (o IsNot Nothing AndAlso o.Id >= 0) Then
             CancelWindow()
+            Exit Sub
         End If
 
         ' A CurrentPortal of 0 means no portal is picked. A CurrentArea of 0 means the whole

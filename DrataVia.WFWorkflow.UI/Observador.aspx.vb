@@ -44,6 +44,7 @@ Partial Public Class Observador
         Dim info As Objects.Observador = Processo.Configuration.Observador.GetInfo(ItemId)
         If (info Is Nothing OrElse info.Id < 0) Then
             CancelWindow()
+            Exit Sub
         End If
 
         txtnome.Text = info.Nome
