@@ -409,10 +409,12 @@ Namespace DAEngine
                     For tbls As Integer = 0 To output.Tables.Count - 1
                         For row As Integer = 0 To output.Tables(tbls).Rows.Count - 1
                             For col As Integer = 0 To output.Tables(tbls).Columns.Count - 1
-                                If Not IsDBNull(output.Tables(tbls).Rows(row)(col)) AndAlso Convert.ToString(output.Tables(tbls).Rows(row)(col)) = " " Then
-                                    output.Tables(tbls).Rows(row)(col) = ""
-                                Else
-                                    output.Tables(tbls).Rows(row)(col) = Convert.ToString(output.Tables(tbls).Rows(row)(col)).Trim()
+                                If output.Tables(tbls).Columns(col).DataType Is GetType(String) Then
+                                    If Not IsDBNull(output.Tables(tbls).Rows(row)(col)) AndAlso Convert.ToString(output.Tables(tbls).Rows(row)(col)) = " " Then
+                                        output.Tables(tbls).Rows(row)(col) = ""
+                                    Else
+                                        output.Tables(tbls).Rows(row)(col) = Convert.ToString(output.Tables(tbls).Rows(row)(col)).Trim()
+                                    End If
                                 End If
                             Next
                         Next
