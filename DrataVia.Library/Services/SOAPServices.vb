@@ -230,6 +230,7 @@ Public Class SOAPServices
                 Catch
                 End Try
             End If
+            ex.Response?.Close()
         Catch ex As Exception
             Events.Raise(EventTypes.Error, $"Library.WebServices.GetParameters ({_CurrentConfig.ServiceName}/{_Configuration.MethodName})",
                         ex.ToString, EventCodes.WS_Exception)
