@@ -276,7 +276,7 @@ Public Class FormField
   ''' compare False even with the same Id. Two unsaved fields with Id 0 are equal.
   ''' </summary>
   Public Overrides Function Equals(ByVal obj As Object) As Boolean
-    If obj.GetType IsNot GetType(FormField) Then
+    If obj Is Nothing OrElse obj.GetType IsNot GetType(FormField) Then
       Return False
     End If
     If Id = CType(obj, FormField).Id Then
