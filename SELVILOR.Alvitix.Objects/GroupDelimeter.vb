@@ -45,9 +45,9 @@ Imports DrataVia.DataMapper.DMPAttributes
     End Property
 
     Friend Overrides Function GetUIInitCode() As String
-        ' Only ID, title and group are emitted. The title is inserted into the string literal
-        ' as it stands.
-        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixGroup() With {{.ID = ""{1}"", .Title = ""{3}""}}, ""{2}""){0}", ControlChars.CrLf, Name, GroupName, Title)
+        ' Only ID, title and group are emitted. Quotes in the title are doubled so the string
+        ' literal stays whole.
+        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixGroup() With {{.ID = ""{1}"", .Title = ""{3}""}}, ""{2}""){0}", ControlChars.CrLf, Name, GroupName, If(Title, String.Empty).Replace("""", """"""))
     End Function
 
     Friend Overrides Function GetUIDeclareCode() As String
