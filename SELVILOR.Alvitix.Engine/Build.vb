@@ -150,7 +150,7 @@ If Not String.IsNullOrWhiteSpace(aux.{0}) Then
     aux.{0} = newfile
 End If
 
-", dataField, If(a.Title, a.Name))
+", dataField, If(a.Title, a.Name).Replace("""", """"""))
                 Next
             Next
             ' The item is saved once, after all attachment fields, and only if a path changed.
