@@ -72,7 +72,7 @@ Namespace Render
                 Events.Raise(EventTypes.Warning, "Menu.Render.MenuTags", wex.ToString, 111000)
                 Return String.Empty
             Catch ex As Exception
-                Events.Raise(EventTypes.Trace, "Menu.Render.MenuTags", ex.ToString, 111000)
+                Events.Raise(EventTypes.Warning, "Menu.Render.MenuTags", ex.ToString, 111000)
                 Return String.Empty
             Finally
                 Events.Raise(EventTypes.Info, "Menu.Render.MenuTags", "MenuScriptEnded", 101000)
