@@ -12,7 +12,7 @@ Public Class Container
         Dim sortDirection As Boolean = True
         Dim sortColName As String
 
-        If Column.LastIndexOf(".") <> -1 Then Column = Column.Substring(Column.LastIndexOf("."))
+        If Column.LastIndexOf(".") <> -1 Then Column = Column.Substring(Column.LastIndexOf(".") + 1)
 
         If Column.LastIndexOf(" ") <> -1 Then
 
