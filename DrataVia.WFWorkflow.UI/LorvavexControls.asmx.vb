@@ -136,7 +136,7 @@ Public Class LorvavexControls
 
         Catch ex As Exception
             Monitoring.Events.Raise(EventTypes.Exception, "Integration.IniciaProcesso", ex.ToString, EventCodes.Integration, Nothing)
-            Return GetExecMessage("ERROR", ex.ToString(), String.Empty, String.Empty)
+            Return GetExecMessage("ERROR", ex.Message, String.Empty, String.Empty)
         End Try
 
     End Function
@@ -165,7 +165,7 @@ Public Class LorvavexControls
 
         Catch ex As Exception
             Monitoring.Events.Raise(EventTypes.Exception, "Integration.IniciaProcessoDetalhado", ex.ToString, EventCodes.Integration, Nothing)
-            Return GetExecMessage("ERROR", ex.ToString(), String.Empty, String.Empty)
+            Return GetExecMessage("ERROR", ex.Message, String.Empty, String.Empty)
         End Try
     End Function
 
@@ -260,7 +260,7 @@ Public Class LorvavexControls
 
         Catch ex As Exception
             Monitoring.Events.Raise(EventTypes.Exception, "Integration.ExecutaPontoEntrada", ex.ToString, EventCodes.Integration, Nothing)
-            Return GetExecMessage("ERROR", ex.ToString(), String.Empty, String.Empty)
+            Return GetExecMessage("ERROR", ex.Message, String.Empty, String.Empty)
         End Try
     End Function
 
