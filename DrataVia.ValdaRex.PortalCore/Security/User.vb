@@ -141,15 +141,16 @@ Namespace Security
             'Obtener el path del menú de administración
             Dim admMenuPath As String = DrataVia.Library.Settings.GetSetting(Of String)("WFFramework.AdmMenuPath", String.Empty)
             ' When an admin menu path is configured, item paths not already under it are rooted
-            ' there. With an empty setting, ItemPath is used as given. Example: "/admin/" joined
-            ' with "/pages/edit" gives "/admin//pages/edit", and the Replace turns it into
-            ' "/admin/pages/edit". ItemPath must not be Nothing while the setting is set, or
-            ' StartsWith throws, and nothing here catches it.
+            ' there, as Configuration2.AjustaMenuAdm roots the stored menu URLs. With an empty
+            ' setting, ItemPath is used as given. Example: "/admin/" joined with "/pages/edit"
+            ' gives "/admin//pages/edit", and the slash at the join is dropped: "/admin/pages/edit".
+            ' The folder segment is compared whole, so "/administration.aspx" is rooted too.
+            ' ItemPath must not be Nothing while the setting is set, or StartsWith throws, and
+            ' nothing here catches it.
             If Not String.IsNullOrWhiteSpace(admMenuPath) AndAlso
-               Not ItemPath.StartsWith(admMenuPath) Then
+               Not ItemPath.StartsWith(admMenuPath.TrimEnd("/"c) & "/") Then
                 ItemPath = admMenuPath & ItemPath
-                ' Every "//" in the joined path is collapsed, not only the one at the join.
-                ItemPath = ItemPath.Replace("//", "/")
+                If admMenuPath.EndsWith("/") AndAlso ItemPath.Length > admMenuPath.Length AndAlso ItemPath(admMenuPath.Length) = "/"c Then ItemPath = ItemPath.Remove(admMenuPath.Length - 1, 1)
             End If
 
             If Not HasAdminItemAccess(ItemPath) Then
