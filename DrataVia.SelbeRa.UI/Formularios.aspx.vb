@@ -23,6 +23,7 @@ Partial Class Formularios
         ' a delete. It runs before BindList so the grid is built without the removed form.
         If PostBackHidden.Value.StartsWith("DEL") Then
             DeleteItem(Encryption.DecNumber(PostBackHidden.Value.Replace("DELETE", "")))
+            PostBackHidden.Value = ""
         End If
         BindList()
         Page.Title = WFManagement.MngGlossary.GetText("webforms")

@@ -90,6 +90,7 @@ Partial Public Class EtapaSla
         ' is decoded to the stage id. Any other non-blank value is a refresh.
         If PostBackHidden.Value.StartsWith("DEL") Then
             DeleteItem(DecNumber(PostBackHidden.Value.Replace("DELETE", "")))
+            PostBackHidden.Value = ""
         ElseIf PostBackHidden.Value.Trim <> "" Then
             grdEtapaSla.DataBind()
         End If

@@ -25,6 +25,7 @@ Partial Public Class PopupPresets
             ' The hidden field carries the encrypted id of the selected row, set from
             ' MySelectedItem. Any other non-blank value means a plain refresh.
             DeleteItem(Encryption.DecNumber(PostBackHidden.Value.Replace("DELETE", "")))
+            PostBackHidden.Value = ""
         ElseIf PostBackHidden.Value.Trim <> "" Then
             'Executa apenas Rebind
             BindList()
