@@ -80,9 +80,9 @@ Partial Public Class EtapaSla
     End Sub
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        ' The access check runs on every request, postbacks (the delete below) included.
+        ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/EtapaSla.aspx")
         If Not IsPostBack Then
-            ' The access check runs only on the first load.
-            ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/EtapaSla.aspx")
             TrataRegionalization()
         End If
         InicializaScripts()
