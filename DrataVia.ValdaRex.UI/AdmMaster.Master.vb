@@ -131,10 +131,10 @@ Partial Public Class AdmMaster
             pnlaction.Visible = False
         End If
 
-        ' Runs on every render; the avatar file is read from disk each time, and File.ReadAllBytes
-        ' throws if it is missing.
+        ' Runs on every render; the avatar file is read from disk each time, and a missing file
+        ' falls back to the default photo.
         Dim currentUser As IUserInfo = AdvancedManagement.UserInfoManager.GetUser(Management.Settings.CurrentUser.Id)
-        If Not String.IsNullOrWhiteSpace(currentUser.Image1) Then
+        If Not String.IsNullOrWhiteSpace(currentUser.Image1) AndAlso File.Exists(Server.MapPath(Management.Settings.AppSettings.Paths.Users & currentUser.Id & "/" & currentUser.Image1)) Then
             imgUser.Src = String.Format("data:image/png;base64,{0}", Convert.ToBase64String(File.ReadAllBytes(Server.MapPath(Management.Settings.AppSettings.Paths.Users & currentUser.Id & "/" & currentUser.Image1))))
         Else
             imgUser.Src = "data:image/png;base64,iVBORw0KGgoAAAANSUhEUgAAAC0AAAAtCAQAAACQEyoRAAAAoklEQVR4Ae3WuQ0DMAxDUY6RWVxqCbfZfwmnSmd8EGbuCOqfb5la12fV79Jz1aamTQM71mVTY82Ennv2jvPcZcBUBXQE07YAXQaMuKI546aI59x00003/X467Xxv6NfBvOvkb6xkzjld7/rRg3nDdqR05ekpof15+6lPnE8583Fi1QFqDiAj9B4OoIO5mrFY0Vxx/gpZuD0KWcAVAlBNv46+AR5dvGwF+g/lAAAAAElFTkSuQmCC"
