@@ -85,6 +85,7 @@ Partial Public Class SubPortalEdit
             listaacesso.SelectedValues = oPortal.Readers
             LoadPageTemplates()
             Dim RootArea As ValueObjects.Area = Management.Area.GetInfo(oPortal.RootAreaId)
+            If lstpagetemplates.Items.FindByValue(If(RootArea.TemplateFile, String.Empty)) Is Nothing Then lstpagetemplates.Items.Add(RootArea.TemplateFile)
             lstpagetemplates.SelectedValue = If(RootArea.TemplateFile, String.Empty)
             ' System portals lock the name, folder and administrator, but access groups and
             ' template stay editable.
