@@ -58,16 +58,18 @@ Public Class Areas1
             dttFrom = CDate(datefrom.Text)
         End If
 
-        ' The end date is pushed to 23:59 of that day, so entries from the chosen day are
+        ' The end date is pushed to 23:59:59 of that day, so entries from the chosen day are
         ' included.
         If dateto.Text = "" Then
             dttTo = New DateTime(Now.Year, Now.Month, Now.Day)
             dttTo = dttTo.AddHours(23)
             dttTo = dttTo.AddMinutes(59)
+            dttTo = dttTo.AddSeconds(59)
         Else
             dttTo = CDate(dateto.Text)
             dttTo = dttTo.AddHours(23)
             dttTo = dttTo.AddMinutes(59)
+            dttTo = dttTo.AddSeconds(59)
         End If
 
         Dim dt As DataTable = AccessLogs.ListAreas(dttFrom, dttTo)
@@ -124,7 +126,7 @@ Public Class Areas1
             grdAccess.DataBind()
 
             If Not justGrid Then
-                ' The title falls back to today at 00:00, unlike the query's 23:59 end; only the
+                ' The title falls back to today at 00:00, unlike the query's 23:59:59 end; only the
                 ' short date is shown.
                 Dim itemFrom As DateTime = New DateTime(Now.Year, Now.Month, 1, 0, 0, 0)
                 If datefrom.SelectedDate.HasValue Then itemFrom = datefrom.SelectedDate.Value

@@ -42,11 +42,11 @@ Public Class TrackArea
 
 
             If (Me.dateto.Text = "") Then
-                ' The end date is moved to 23:59 so visits made during that day fall inside the
+                ' The end date is moved to 23:59:59 so visits made during that day fall inside the
                 ' range.
-                dateto = New Date(Now.Year, Now.Month, Now.Day).AddHours(23).AddMinutes(59)
+                dateto = New Date(Now.Year, Now.Month, Now.Day).AddHours(23).AddMinutes(59).AddSeconds(59)
             Else
-                dateto = CType(Me.dateto.Text, Date).AddHours(23).AddMinutes(59)
+                dateto = CType(Me.dateto.Text, Date).AddHours(23).AddMinutes(59).AddSeconds(59)
             End If
 
             Dim itemsList As DataTable = DrataVia.ValdaRex.Management.AccessLogs.TrackArea(portalpicker.CurrentArea, datefrom, dateto)

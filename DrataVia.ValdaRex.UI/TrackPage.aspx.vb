@@ -48,11 +48,13 @@ Partial Public Class TrackPage
             _to = New DateTime(Now.Year, Now.Month, Now.Day)
             _to = _to.AddHours(23)
             _to = _to.AddMinutes(59)
+            _to = _to.AddSeconds(59)
         Else
             _to = CDate(Me.dateto.Text)
-            ' A chosen end day D becomes D 23:59, so hits from that day are included.
+            ' A chosen end day D becomes D 23:59:59, so hits from that day are included.
             _to = _to.AddHours(23)
             _to = _to.AddMinutes(59)
+            _to = _to.AddSeconds(59)
         End If
         Dim itemsList = ValdaRex.Management.AccessLogs.TrackPage(portalpicker.CurrentPage, _from, _to)
         Me.grdLog.DataSource = itemsList

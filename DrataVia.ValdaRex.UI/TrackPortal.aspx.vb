@@ -33,11 +33,11 @@ Public Class TrackPortal
             ' With no start date, the range starts on the first day of the current month.
             If datefrom.Text = "" Then datef = New Date(Now.Year, Now.Month, 1) Else datef = CDate(datefrom.Text)
             If dateto.Text = "" Then
-                ' Adding 23 h 59 min to midnight makes the range end at 23:59 of that day, so the
-                ' last day is included.
-                dateT = New Date(Now.Year, Now.Month, Now.Day).AddHours(23).AddMinutes(59)
+                ' Adding 23 h 59 min 59 s to midnight makes the range end at 23:59:59 of that day, so
+                ' the last day is included.
+                dateT = New Date(Now.Year, Now.Month, Now.Day).AddHours(23).AddMinutes(59).AddSeconds(59)
             Else
-                dateT = CDate(dateto.Text).AddHours(23).AddMinutes(59)
+                dateT = CDate(dateto.Text).AddHours(23).AddMinutes(59).AddSeconds(59)
             End If
             data = AccessLogs.TrackPortal(portalpicker.CurrentPortal, datef, dateT)
 

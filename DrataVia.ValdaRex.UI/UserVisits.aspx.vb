@@ -33,9 +33,9 @@ Partial Public Class UserVisits
             fdtFrom = CDate(datefrom.Text)
         End If
         If dateto.Text = "" Then
-            fdtTo = New System.DateTime(Now.Year, Now.Month, Now.Day).AddHours(23).AddMinutes(59)
+            fdtTo = New System.DateTime(Now.Year, Now.Month, Now.Day).AddHours(23).AddMinutes(59).AddSeconds(59)
         Else
-            fdtTo = CDate(dateto.Text).AddHours(23).AddMinutes(59)
+            fdtTo = CDate(dateto.Text).AddHours(23).AddMinutes(59).AddSeconds(59)
         End If
 
         Dim oData As DataTable = AccessLogs.ListUserVisits(portalpicker.CurrentPage, fdtFrom, fdtTo)

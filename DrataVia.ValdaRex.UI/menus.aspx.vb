@@ -43,11 +43,11 @@ Partial Public Class Menus1
 
         Dim ToDate As DateTime
         If dateto.Text = "" Then
-            ToDate = New Date(Now.Year, Now.Month, Now.Day).AddHours(23).AddMinutes(59)
+            ToDate = New Date(Now.Year, Now.Month, Now.Day).AddDays(1).AddMilliseconds(-3)
         Else
-            ' The end is moved to 23:59 so the last chosen day is included; with no date the range
-            ' ends today at 23:59.
-            ToDate = CDate(dateto.Text).AddHours(23).AddMinutes(59)
+            ' The end is moved to the end of the day so the last chosen day is included; with no
+            ' date the range ends at the end of today.
+            ToDate = CDate(dateto.Text).Date.AddDays(1).AddMilliseconds(-3)
         End If
 
 
