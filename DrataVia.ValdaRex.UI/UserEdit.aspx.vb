@@ -820,39 +820,43 @@ Partial Public Class UserEdit
         Dim _imagename As String = ""
         Dim errupload As String = String.Empty
 
-        Impersonation.StartImpersonation(Library.Settings.GetSetting(Of String)("WFFramework.Security.Credentials", ""))
+        Dim impersonationContext As String = Impersonation.StartImpersonation(Library.Settings.GetSetting(Of String)("WFFramework.Security.Credentials", ""))
+        Try
+            If ImageUpload1.FileName <> "" Then
+                'JPG Or GIF Or PNG
+                If ImageUpload1.FileName.ToLower.EndsWith(".gif") OrElse
+                    ImageUpload1.FileName.ToLower.EndsWith(".jpg") OrElse
+                    ImageUpload1.FileName.ToLower.EndsWith(".png") Then
+                    ImageUpload1.SaveAsFileName = "Image1"
+                    ImageUpload1.DestinationPath = AppSettings.Paths.Users & UserId
+                    ImageUpload1.Save()
 
-        If ImageUpload1.FileName <> "" Then
-            'JPG Or GIF Or PNG
-            If ImageUpload1.FileName.ToLower.EndsWith(".gif") OrElse
-                ImageUpload1.FileName.ToLower.EndsWith(".jpg") OrElse
-                ImageUpload1.FileName.ToLower.EndsWith(".png") Then
-                ImageUpload1.SaveAsFileName = "Image1"
-                ImageUpload1.DestinationPath = AppSettings.Paths.Users & UserId
-                ImageUpload1.Save()
-
-                _photoname = "Image1" & ImageUpload1.FileName.Substring(ImageUpload1.FileName.LastIndexOf("."))
-            Else
-                errupload = String.Format(MngGlossary.GetText("errimgfiletype"), Glossary.GetText("image") + " #1")
-                _photoname = String.Empty
+                    _photoname = "Image1" & ImageUpload1.FileName.Substring(ImageUpload1.FileName.LastIndexOf("."))
+                Else
+                    errupload = String.Format(MngGlossary.GetText("errimgfiletype"), Glossary.GetText("image") + " #1")
+                    _photoname = String.Empty
+                End If
             End If
-        End If
 
 
-        If ImageUpload2.FileName <> "" Then
-            If ImageUpload2.FileName.ToLower.EndsWith(".gif") OrElse
-                ImageUpload2.FileName.ToLower.EndsWith(".jpg") OrElse
-                ImageUpload2.FileName.ToLower.EndsWith(".png") Then
-                ImageUpload2.SaveAsFileName = "Image2"
-                ImageUpload2.DestinationPath = AppSettings.Paths.Users & UserId
-                ImageUpload2.Save()
-                _imagename = "Image2" & ImageUpload2.FileName.Substring(ImageUpload2.FileName.LastIndexOf("."))
-            Else
-                If Not String.IsNullOrEmpty(errupload) Then errupload &= "\n"
-                errupload &= String.Format(MngGlossary.GetText("errimgfiletype"), Glossary.GetText("image") + " #2")
-                _imagename = String.Empty
+            If ImageUpload2.FileName <> "" Then
+                If ImageUpload2.FileName.ToLower.EndsWith(".gif") OrElse
+                    ImageUpload2.FileName.ToLower.EndsWith(".jpg") OrElse
+                    ImageUpload2.FileName.ToLower.EndsWith(".png") Then
+                    ImageUpload2.SaveAsFileName = "Image2"
+                    ImageUpload2.DestinationPath = AppSettings.Paths.Users & UserId
+                    ImageUpload2.Save()
+                    _imagename = "Image2" & ImageUpload2.FileName.Substring(ImageUpload2.FileName.LastIndexOf("."))
+                Else
+                    If Not String.IsNullOrEmpty(errupload) Then errupload &= "\n"
+                    errupload &= String.Format(MngGlossary.GetText("errimgfiletype"), Glossary.GetText("image") + " #2")
+                    _imagename = String.Empty
+                End If
             End If
-        End If
+        Finally
+            If impersonationContext <> "" Then Impersonation.EndImpersonation(impersonationContext)
+        End Try
+
 
         If Not String.IsNullOrEmpty(_photoname) OrElse Not String.IsNullOrEmpty(_imagename) Then
             Dim userToSave As Interfaces.IUserInfo = UserInfoManager.GetUser(UserId)
