@@ -296,7 +296,10 @@ Public Class CheckBoxList : Inherits System.Web.UI.WebControls.CheckBoxList : Im
             Me.Enabled = ControlPermission.EnableVerify(Me)
         End If
 
-        Me.Visible = ControlPermission.AccessVerify(Me)
+        ' Permission can only hide the control; one hidden on purpose stays hidden.
+        If Not ControlPermission.AccessVerify(Me) Then
+            Me.Visible = False
+        End If
         Dim objParent As Object = Me.Parent
         ' Inside a DIV, a disabled container also disables this control.
         If objParent.[GetType]() Is GetType(DIV) Then

@@ -338,8 +338,10 @@ Public Class DropDownList
             Enabled = ControlPermission.EnableVerify(Me)
         End If
 
-        ' Visible is reassigned on every load, not only when it is currently True.
-        Visible = ControlPermission.AccessVerify(Me)
+        ' Permission can only hide the list; one hidden on purpose stays hidden.
+        If Not ControlPermission.AccessVerify(Me) Then
+            Visible = False
+        End If
 
         Dim parentControl As Object = Me.Parent
         ' Only a direct parent of exactly type DIV is checked. A disabled DIV disables this

@@ -139,13 +139,15 @@ Public Class TextBox
 
     Private Sub TextBox_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        ' Permission checks run on every Load. They can only narrow Enabled, while Visible is
-        ' replaced outright.
+        ' Permission checks run on every Load. They can only narrow Enabled and Visible, so a
+        ' box hidden on purpose stays hidden.
         If Enabled Then
             Enabled = ControlPermission.EnableVerify(Me)
 
         End If
-        Visible = ControlPermission.AccessVerify(Me)
+        If Not ControlPermission.AccessVerify(Me) Then
+            Visible = False
+        End If
 
         Dim js As String
 
