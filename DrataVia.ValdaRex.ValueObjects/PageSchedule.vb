@@ -42,7 +42,7 @@ Public Class PageSchedule
     ''' so two rows for the same pages stay distinct.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Not obj.GetType() Is GetType(PageSchedule) Then Return False
+        If obj Is Nothing OrElse Not obj.GetType() Is GetType(PageSchedule) Then Return False
         If Id = CType(obj, PageSchedule).Id Then Return True
         Return False
     End Function

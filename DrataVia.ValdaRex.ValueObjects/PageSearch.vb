@@ -42,7 +42,7 @@ Public Class PageSearch
 #Region "Equality"
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Not obj.GetType() Is GetType(PageSearch) Then Return False
+        If obj Is Nothing OrElse Not obj.GetType() Is GetType(PageSearch) Then Return False
         If ContentId = CType(obj, PageSearch).ContentId Then Return True
         Return False
     End Function

@@ -105,7 +105,7 @@ Public Class Portal
     ''' with Id 0 compare equal.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Not obj.GetType() Is GetType(Portal) Then Return False
+        If obj Is Nothing OrElse Not obj.GetType() Is GetType(Portal) Then Return False
         If Id = CType(obj, Portal).Id Then Return True
         Return False
     End Function

@@ -83,7 +83,7 @@ Public Class PortalModule
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         ' Only an exact type match on Id alone counts, so a derived type never compares equal.
         ' Two modules that share an Id are equal whatever their other fields.
-        If obj.GetType IsNot GetType(PortalModule) Then Return False
+        If obj Is Nothing OrElse obj.GetType IsNot GetType(PortalModule) Then Return False
         If Me.Id = DirectCast(obj, PortalModule).Id Then Return True _
                                     Else Return False
     End Function

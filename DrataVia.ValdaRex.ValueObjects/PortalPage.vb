@@ -183,7 +183,7 @@ Public Class PortalPage
     ''' equals a PortalPage, and any two pages with Id 0 compare equal.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        If Not obj.GetType() Is GetType(PortalPage) Then Return False
+        If obj Is Nothing OrElse Not obj.GetType() Is GetType(PortalPage) Then Return False
         If Id = CType(obj, PortalPage).Id Then Return True
         Return False
     End Function
