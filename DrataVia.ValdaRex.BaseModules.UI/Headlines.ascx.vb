@@ -247,9 +247,9 @@ Partial Public Class Headlines
         If Not Tlabel Is Nothing Then
             If CBool(GetMetaValue("showauthor")) Then
                 Tlabel.Visible = True
-                ' The separator follows the showsource setting even when the source label was
-                ' hidden because the item has no source.
-                If (Boolean.Parse(GetMetaValue("showdate")) = True) Or (Boolean.Parse(GetMetaValue("showtime")) = True) Or (Boolean.Parse(GetMetaValue("showsource")) = True) Then
+                ' The separator follows the showsource setting only when the item has a source,
+                ' since the source label is hidden otherwise.
+                If (Boolean.Parse(GetMetaValue("showdate")) = True) Or (Boolean.Parse(GetMetaValue("showtime")) = True) Or (Boolean.Parse(GetMetaValue("showsource")) = True AndAlso Not String.IsNullOrEmpty(Noticia.Fonte)) Then
                     Tlabel.Text = " - "
                 Else
                     Tlabel.Text = ""
