@@ -506,7 +506,7 @@ Public Class NewsList
 
                 myLabel.Visible = True
 
-                If Boolean.Parse(GetMetaValue("showdate")) Or Boolean.Parse(GetMetaValue("showtime")) Or Boolean.Parse(GetMetaValue("showsource")) Then
+                If Boolean.Parse(GetMetaValue("showdate")) Or Boolean.Parse(GetMetaValue("showtime")) Or (Boolean.Parse(GetMetaValue("showsource")) AndAlso Not String.IsNullOrEmpty(myNews.Fonte)) Then
                     myLabel.Text = " - "
                 Else
                     myLabel.Text = ""
