@@ -49,6 +49,11 @@ Partial Public Class Popup
 		Dim BaseContentInfo As ValueObjects.Popup = BaseModules.Management.Popup.GetInfo(BaseContentId)
 		Dim NewContentInfo As ValueObjects.Popup = BaseModules.Management.Popup.GetInfo(NewContentId)
 
+		' The base content has no popup stored, so there is nothing to copy.
+		If BaseContentInfo Is Nothing Then
+			Return True
+		End If
+
 		If (NewContentInfo Is Nothing) Then
 			NewContentInfo = New ValueObjects.Popup
 			' ContentId is set after cloning so the copy belongs to NewContentId, whatever Clone
