@@ -113,6 +113,9 @@ Partial Class Noticia
 
         Else
 
+            ' Postbacks delete and rebind, so the access check runs on them too.
+            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess(ListPageUrl)
+
             ' postBackDelete fills the field with "DELETE" plus the encrypted Id of the selected
             ' row, so removing "DELETE" leaves only the value DecNumber expects. Any other
             ' non-empty value comes from postBackHiddenField and only rebinds the current page.
