@@ -94,6 +94,10 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
             If (Request.Item("AreaId") <> "") Then
                 Me.AreaId = Encryption.DecNumber(Request.Item("AreaId"))
             End If
+        Else
+            ' Postbacks add, change and delete galleries and items, so the access check runs on
+            ' them too.
+            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Modules/Gallery/Galleries.aspx")
         End If
         Response.Expires = 0
         Response.Cache.SetCacheability(System.Web.HttpCacheability.NoCache)
