@@ -66,6 +66,25 @@ Public Class AlvitixJobsTests
     End Sub
 
     ''' <summary>
+    ''' A data source whose name holds a dot ("Places.xml") still hands its NAME column to the field.
+    ''' </summary>
+    <Fact>
+    Public Sub SourceNameWithADotFillsTheField()
+        Dim form As Objects.Form = NewForm("Dotted")
+        Dim xmlFile As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N") & ".xml")
+        File.WriteAllText(xmlFile, "<places><place><CODE>OPO</CODE><NAME>Porto</NAME></place></places>")
+        Dim places As New XMLFileDS With {.FormId = form.Id, .Title = "Places.xml", .FileName = xmlFile}
+        Management.DataSource.Create(places)
+        NewField(form, "Place", New DataSourceValue(places.Id, "Places.xml", "NAME").Value)
+
+        Dim fields As IEnumerable(Of Objects.FormField) = Management.FormField.List(form.Id)
+        Services.Execution.LoadDataSources(fields)
+
+        Assert.Equal("Porto", fields.Single(Function(f) f.Name = "PLACE").DefaultValue)
+        File.Delete(xmlFile)
+    End Sub
+
+    ''' <summary>
     ''' A web service source asks the service for its description, builds a proxy from it and calls the
     ''' method; a single value comes back as a one-column table (VALUE).
     ''' </summary>

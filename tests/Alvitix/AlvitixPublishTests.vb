@@ -100,4 +100,37 @@ Public Class AlvitixPublishTests
         Assert.True(DrataVia.DataAccess.DAContext.TableHasContent(Constants.AlvitixDBName, form.TableName))
     End Sub
 
+    ''' <summary>
+    ''' A title with quotes (Say "hi") is written into the generated classes as a whole string literal, so the
+    ''' form still compiles and loads.
+    ''' </summary>
+    <Fact>
+    Public Sub TitleWithQuotesStillCompiles()
+        UseVbnc()
+        Dim form As Objects.Form = NewForm("Quotes")
+        Management.FormField.Create(New TextBoxField With {.FormId = form.Id, .Name = "Remark", .Title = "Say ""hi""", .FieldSize = 50}, False)
+
+        SELVILOR.Alvitix.Engine.Publish.PublishForm(form.Id, 1)
+
+        Assert.True(Services.Execution.GetExecEngine(form.Id).IsLoaded)
+        Dim source As String = Management.PublishedForm.GetInfo(Management.PublishedForm.GetLastPublishedConfigId(form.Id)).Source
+        Assert.Contains(".Title = ""Say """"hi""""""", source)
+    End Sub
+
+    ''' <summary>
+    ''' A date range left empty ({"value":""}) leaves the date unset; it does not become 1 January of the year 1.
+    ''' </summary>
+    <Fact>
+    Public Sub EmptyDateRangeLeavesTheDateUnset()
+        UseVbnc()
+        Dim form As Objects.Form = NewForm("Visits")
+        Management.FormField.Create(New DateTimeField With {.FormId = form.Id, .Title = "Visit", .DateMode = DateTimeField.DateType.DateTimeRange}, False)
+        SELVILOR.Alvitix.Engine.Publish.PublishForm(form.Id, 1)
+
+        Dim formEngine As IAlvitixEngine = Services.Execution.GetExecEngine(form.Id)
+        Dim item As DBBaseObject = formEngine.GetObject(0, formEngine.GetFormFields(),
+                                                       New Dictionary(Of String, Object) From {{"VISIT", Newtonsoft.Json.Linq.JObject.Parse("{""value"":""""}")}})
+        Assert.Null(formEngine.GetValue(item, "VISIT"))
+    End Sub
+
 End Class

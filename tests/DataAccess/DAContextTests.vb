@@ -124,6 +124,16 @@ Namespace DataAccess
             Assert.Contains("WFDAC_NO_SUCH_TABLE", Assert.ThrowsAny(Of Exception)(Sub() DAContext.ExecuteDataTable(ConnectionAlias, cmd)).Message)
         End Sub
 
+        <Fact>
+        Public Sub DataTableByIndexIsTheRequestedResultTable()
+            ' two result tables in one batch: the index picks the second
+            Dim cmd As New DACommand("SELECT 1 AS FIRST_TABLE; SELECT 2 AS SECOND_TABLE")
+            Dim table As DataTable = DAContext.ExecuteDataTable(ConnectionAlias, cmd, CShort(1))
+
+            Assert.True(table.Columns.Contains("SECOND_TABLE"))
+            Assert.Equal(2, CInt(table.Rows(0)("SECOND_TABLE")))
+        End Sub
+
     End Class
 
 End Namespace

@@ -184,6 +184,19 @@ Namespace Forms
         End Sub
 
         <Fact>
+        Public Sub OldFormProcedureSourceSendsItsIntegerValue()
+            NewRequest()
+            Dim areaId As Integer = NewArea("Jobs").Id
+            Dim form As FormularioConfig = NewForm(areaId, "Nome")
+
+            ' an old form's PROCEDURE source (DrataVia.SelbeRa.Toolbox.Web.UI's FormsControl), its parameter as the
+            ' source editor stores it: name, type, size, value and test value; the area's id is a plain integer
+            Dim table = New DrataVia.SelbeRa.Toolbox.Web.UI.FormsControl().ExecuteProcedure("WFFramework", "frm_ListFormsByArea",
+                {"IN_N_AREAIDþIntþ9999þ" & areaId & "þ" & areaId})
+            Assert.Equal({form.Apelido}, table.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Apelido"))).ToArray())
+        End Sub
+
+        <Fact>
         Public Sub AfterSaveActionsCloseTextRedirectMailAndProcess()
             Dim login As String = CreateUser(NewLogin("frm"), "Secret#123").UserName
             Dim form As FormularioConfig = NewForm(NewArea("Jobs").Id, "Nome", "Cidade")

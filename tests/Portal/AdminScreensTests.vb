@@ -258,10 +258,10 @@ Namespace Portal
             Assert.Contains(Rows(b), Function(r) r.Contains("<td>DrataVia.Library.dll</td>"))
         End Sub
 
-        ''' <summary>A visit of a page, as the site's tracking provider stores it.</summary>
-        Private Shared Sub Visit(page As ValueObjects.PortalPage, Optional menuItemId As Integer = 0, Optional menuPath As String = "")
+        ''' <summary>A visit of a page, as the site's tracking provider stores it; at the time given, else now.</summary>
+        Private Shared Sub Visit(page As ValueObjects.PortalPage, Optional menuItemId As Integer = 0, Optional menuPath As String = "", Optional at As Date? = Nothing)
             DrataVia.DataMapper.DBContext.AddItem(New ValueObjects.Tracking With {.PageId = page.Id, .PageAlias = page.Alias, .AreaId = page.Area.Id, .AreaName = page.Area.Name,
-                .PortalId = page.Area.Portal.Id, .PortalName = page.Area.Portal.Name, .MenuItemId = menuItemId, .MenuPath = menuPath, .TimeStamp = Now, .UserId = 0, .Username = "visitor", .UserIP = "127.0.0.1"})
+                .PortalId = page.Area.Portal.Id, .PortalName = page.Area.Portal.Name, .MenuItemId = menuItemId, .MenuPath = menuPath, .TimeStamp = If(at, Now), .UserId = 0, .Username = "visitor", .UserIP = "127.0.0.1"})
         End Sub
 
         <Theory>
@@ -281,6 +281,31 @@ Namespace Portal
             Assert.Single(Rows(b), Function(r) r.Contains("<td>" & HttpUtility.HtmlEncode(name) & "</td><td>2</td>"))
             ' the chart's column of the same count
             Assert.Contains("<th>" & HttpUtility.HtmlEncode(name) & "</th><td>2</td>", Regex.Match(b.Html, "(?s)class=""RadHtmlChart"".*?</table>").Value)
+        End Sub
+
+        <Fact>
+        Public Sub PortalsListsTheVisitsOfTheMonthOnItsFirstLoad()
+            Dim b = NewAdmin()
+            Dim page = NewPage(b, "visited")
+            Visit(page)
+
+            ' no search: the default range (the first of the month to today) is listed as the page opens
+            b.Open("WFAdmin/Reports/Portals.aspx")
+            Assert.Single(Rows(b), Function(r) r.Contains("<td>" & HttpUtility.HtmlEncode(page.Area.Portal.Name) & "</td><td>1</td>"))
+        End Sub
+
+        <Theory>
+        <InlineData("WFAdmin/Reports/Portals.aspx", "portal")>
+        <InlineData("WFAdmin/Reports/pages.aspx", "page")>
+        Public Sub AccessReportsCountAVisitInTheLastMinuteOfToday(path As String, counted As String)
+            Dim b = NewAdmin()
+            Dim page = NewPage(b, "late")
+            ' today at 23:59:30, inside the range that ends with today
+            Visit(page, at:=Today.AddHours(23).AddMinutes(59).AddSeconds(30))
+
+            b.Open(path).Click("btnbuscar")
+            Dim name As String = If(counted = "portal", page.Area.Portal.Name, page.Alias)
+            Assert.Single(Rows(b), Function(r) r.Contains("<td>" & HttpUtility.HtmlEncode(name) & "</td><td>1</td>"))
         End Sub
 
         <Theory>
@@ -339,6 +364,30 @@ Namespace Portal
             Assert.Contains("window.open(", import.Html)
             Dim imported As ValueObjects.PortalPage = Management.PortalPage.GetPagebyAlias(page.Area.Id, page.Alias & "b")
             Assert.Equal(page.Title, imported.Title)
+        End Sub
+
+        <Fact>
+        Public Sub PageImportOverTheExportedPageSavesTheImportedSettings()
+            Dim login As String = Nothing
+            Dim b = NewAdmin(login:=login)
+            Dim import As Browser = New Browser(login).Open("WFAdmin/Pages/PageImport.aspx")
+            Dim page As New ValueObjects.PortalPage With {.Alias = NewLogin("exported"), .Title = "exported", .Area = Management.Area.GetInfo(PickAreaOfTheFirstPortal(import)), .Readers = "", .Editors = "", .Keywords = "", .MetaTags = "", .Published = True}
+            NewRequest()
+            Management.PortalPage.Create(page)
+            b.Open("WFAdmin/Pages/PageExport.aspx", "AreaId=" & HttpUtility.UrlEncode(Enc.EncNumber(page.Area.Id)) & "&ExportId=" & HttpUtility.UrlEncode(Enc.EncNumber(page.Id))).Click("btnExport")
+            Dim exported As String = Download(b, Regex.Match(b.Html, "Close\('([^']*)'\);").Groups(1).Value)
+            ' the page is retitled after its export
+            page.Title = "retitled"
+            NewRequest()
+            Assert.True(Management.PortalPage.Update(page))
+
+            ' the file's alias is the page's own, so PageImport offers that page; picking it imports over it
+            import.Upload("fuArquivo", page.Alias & ".page", Text.Encoding.ASCII.GetBytes(exported)).Click("btnOk")
+            import.Set("lstPages", page.Id.ToString()).Click("btnOkUpdate")
+            Assert.Contains("window.open(", import.Html)
+            Dim stored As ValueObjects.PortalPage = DrataVia.DataMapper.DBContext.GetItem(Of ValueObjects.PortalPage)(page.Id, Nothing, Nothing, DrataVia.Library.CacheManagement.CacheType.NoCache)
+            Assert.Equal("exported", stored.Title)
+            Assert.False(stored.Published)
         End Sub
 
         <Fact>
@@ -459,6 +508,19 @@ Namespace Portal
             Finally
                 b.Open("WFAdmin/Management/Configuration.aspx").Set("txtlogintext", before).Click("btnok")
             End Try
+        End Sub
+
+        <Fact>
+        Public Sub ConfigurationSavesTheCompatibilityModeThatItShowsAgain()
+            Dim b = NewAdmin().Open("WFAdmin/Management/Configuration.aspx")
+            Assert.NotEqual("on", b.Field("chkcompatibility"))
+            Try
+                b.Set("chkcompatibility", "on").Click("btnok")
+                Assert.Equal("on", b.Open("WFAdmin/Management/Configuration.aspx").Field("chkcompatibility"))
+            Finally
+                b.Open("WFAdmin/Management/Configuration.aspx").Uncheck("chkcompatibility").Click("btnok")
+            End Try
+            Assert.NotEqual("on", b.Open("WFAdmin/Management/Configuration.aspx").Field("chkcompatibility"))
         End Sub
 
     End Class

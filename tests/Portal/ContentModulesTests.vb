@@ -118,6 +118,27 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub PollWithoutVotesShowsZeroPercent()
+            Licensed(Features.Administration, PollModule)
+            Dim page As New EditedPage("poll")
+            Dim poll As Integer = page.Insert("poll")
+            Dim question As New ValueObjects.Poll With {.AreaId = page.Info.Area.Id, .Question = "Walk or ride?", .Published = True, .GraphType = 1, .Image = "", .Message = "", .Voted = ""}
+            question.Answers = New List(Of ValueObjects.PollAnswer) From {
+                New ValueObjects.PollAnswer With {.Answer = "Walk", .Poll = question, .Image = "", .AltText = "", .Message = ""},
+                New ValueObjects.PollAnswer With {.Answer = "Ride", .Poll = question, .Image = "", .AltText = "", .Message = ""}}
+            Management.Poll.Create(question)
+            Management.Poll.Reference.Create(New ValueObjects.PollContent With {.ContentId = poll, .Poll = question})
+            EditedPage.WithPageExport(page.Editor,
+                Sub()
+                    page.Publish()
+                    ' a visitor votes without picking an answer: the results show no votes, each at 0%
+                    Dim b As Browser = page.Visit().Click("btnVote")
+                    Assert.DoesNotContain("[NaN%]", b.Html)
+                    Assert.Equal(2, Regex.Matches(b.Html, ">0 \[0%\]</TD>").Count)
+                End Sub)
+        End Sub
+
+        <Fact>
         Public Sub NewsModulesShowTheNewsAndTheReaderItsText()
             Licensed(Features.Administration, Features.News, NewsListModule, HeadlinesModule, NewsBannerModule, HeadlineScrollModule, NewsReaderModule)
             Dim page As New EditedPage("news")
@@ -228,6 +249,24 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub GalleryEditKeepsItsGalleryWhenTheEditorGoesBackAStep()
+            Licensed(Features.Administration, Features.Gallery)
+            Dim page As New EditedPage("album")
+            Dim picture As New IO.MemoryStream()
+            Using image As New Drawing.Bitmap(4, 4)
+                image.Save(picture, Drawing.Imaging.ImageFormat.Png)
+            End Using
+            Dim name As String = NewLogin("Album")
+            Dim b As Browser = page.Editor.Open("WFAdmin/Modules/Gallery/GalleryEdit.aspx", "AreaId=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(page.Info.Area.Id)))
+            ' the first step makes the gallery; the editor goes back to it, retitles it and goes on again
+            b.Set("txtGaleria", name).Set("txtGalleryPath", name.ToLower()).Click("btnNextStepImagem").Click("btnBackStepGaleria")
+            b.Set("txtGaleria", name & " 2").Click("btnNextStepImagem").Click("btnNewItem")
+            b.Set("txtOrdem", "1").Set("txtTitulo", "Cake").Upload("uplGalleryItem", "cake.png", picture.ToArray()).Click("btnAdicionarItem")
+            ' the image goes into the gallery made at the first step
+            Assert.Matches("href=""/[^""]*/" & name.ToLower() & "/cake.png""[^>]*>Cake</a>", b.Html)
+        End Sub
+
+        <Fact>
         Public Sub FilesShowTheFilesItsConfigurationAdds()
             Licensed(Features.Administration, FilesModule)
             Dim page As New EditedPage("files")
@@ -242,6 +281,26 @@ Namespace Portal
                     page.Publish()
                     Assert.Matches("class=""file pdf""[^>]*download=""prices.pdf"" href=""[^""]+""><span class=""title"">Price list</span></a>", page.Visit().Html)
                 End Sub)
+        End Sub
+
+        <Fact>
+        Public Sub GalleryEditSavesAPictureNamedInCapitalsInTheFormatItsNameGives()
+            Licensed(Features.Administration, Features.Gallery)
+            Dim page As New EditedPage("photos")
+            Dim picture As New IO.MemoryStream()
+            Using image As New Drawing.Bitmap(4, 4)
+                image.Save(picture, Drawing.Imaging.ImageFormat.Png)
+            End Using
+            Dim name As String = NewLogin("Trip")
+            Dim b As Browser = page.Editor.Open("WFAdmin/Modules/Gallery/GalleryEdit.aspx", "AreaId=" & HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(page.Info.Area.Id)))
+            b.Set("txtGaleria", name).Set("txtGalleryPath", name.ToLower()).Click("btnNextStepImagem").Click("btnNewItem")
+            ' a camera names its pictures in capitals
+            b.Set("txtOrdem", "1").Set("txtTitulo", "Beach").Upload("uplGalleryItem", "IMG_0001.JPG", picture.ToArray()).Click("btnAdicionarItem")
+            Dim added As Match = Regex.Match(b.Html, "href=""(/[^""]*/" & name.ToLower() & "/IMG_0001\.JPG)""[^>]*>Beach</a>")
+            Assert.True(added.Success, "the gallery lists no image Beach")
+            ' JPEG data begins with FF D8, PNG data with 89 50
+            Dim saved As Byte() = IO.File.ReadAllBytes(IO.Path.Combine(SiteHost.WebFolder, added.Groups(1).Value.TrimStart("/"c)))
+            Assert.Equal(New Byte() {&HFF, &HD8}, saved.Take(2).ToArray())
         End Sub
 
         <Fact>

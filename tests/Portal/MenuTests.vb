@@ -55,6 +55,45 @@ Namespace Portal
             End Try
         End Sub
 
+        <Fact>
+        Public Sub TheSameMenuUnderAnotherDivNameCarriesThatName()
+            HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/site/Home/home.ashx", ""), New HttpResponse(New StringWriter()))
+            Dim menuAlias As String = "mnu" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Dim menu As New Menu With {.MenuAlias = menuAlias, .Readers = "", .Editors = "", .Languages = ""}
+            menu.Id = DrataVia.Menu.Management.MenuConfig.Add(menu)
+            Dim item As New MenuItem With {.ParentMenu = menu, .Hierarchy = "001", .Name = "News", .Url = "/site/Home/news.ashx", .Readers = ""}
+            Try
+                item.Id = DrataVia.Menu.Management.MenuItem.Add(item)
+
+                ' the first render is cached; a second placement of the same menu names its own div
+                Assert.StartsWith("<div id=""topmenu"">", DrataVia.Menu.Render.Tags.MenuTags(menuAlias, "topmenu"))
+                Assert.StartsWith("<div id=""sidemenu"">", DrataVia.Menu.Render.Tags.MenuTags(menuAlias, "sidemenu"))
+            Finally
+                DrataVia.Menu.Management.MenuItem.Delete(item.Id)
+                DrataVia.Menu.Management.MenuConfig.Delete(menu.Id)
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AMenuWhoseLanguageListEndsWithASemicolonStillLoads()
+            HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/site/Home/home.ashx", ""), New HttpResponse(New StringWriter()))
+            Dim menuAlias As String = "mnu" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            ' "en;" splits into "en" and an empty entry
+            Dim menu As New Menu With {.MenuAlias = menuAlias, .Readers = "", .Editors = "", .Languages = "en;"}
+            menu.Id = DrataVia.Menu.Management.MenuConfig.Add(menu)
+            Dim item As New MenuItem With {.ParentMenu = menu, .Hierarchy = "001", .Name = "News", .Url = "/site/Home/news.ashx", .Readers = ""}
+            Try
+                item.Id = DrataVia.Menu.Management.MenuItem.Add(item)
+
+                ' a reader in another culture falls back to the default culture and still sees the item
+                Dim items = DrataVia.Menu.Render.ObjectList.GetMenuObjects(menuAlias, "pt-BR")
+                Assert.Contains(items, Function(i) i.Url = "/site/Home/news.ashx")
+            Finally
+                DrataVia.Menu.Management.MenuItem.Delete(item.Id)
+                DrataVia.Menu.Management.MenuConfig.Delete(menu.Id)
+            End Try
+        End Sub
+
     End Class
 
 End Namespace

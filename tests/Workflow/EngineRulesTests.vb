@@ -193,6 +193,25 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub OldFormChoiceWithAnAmpersandStillDrivesItsPanel()
+            NewRequest()
+            ' an old form's choice "P&D" whose panel shows only while it is chosen, as the form designer saves it
+            Dim page As New System.Web.UI.HtmlControls.HtmlForm()
+            Dim choice As New DrataVia.SelbeRa.Toolbox.Web.UI.RadioButtonList With {.ID = "Setor"}
+            choice.Items.Add(New System.Web.UI.WebControls.ListItem("P&D", "P&D"))
+            Dim panel As New DrataVia.SelbeRa.Toolbox.Web.UI.DIV With {.ID = "divPesquisa"}
+            page.Controls.Add(choice)
+            page.Controls.Add(panel)
+            Dim config As New System.Xml.XmlDocument()
+            config.LoadXml("<ControlConfig><Objetos><Setor><Items><Item Value=""P&amp;D"" DependencyValue=""divPesquisa"" DependencyCheck=""True"" /></Items></Setor></Objetos></ControlConfig>")
+
+            DrataVia.SelbeRa.Toolbox.Web.UI.FormsControl.ApplyDependencies(choice, choice.GetType(), config, config.SelectNodes("//Objetos/Setor/Items/Item"))
+
+            ' not chosen: its panel is hidden
+            Assert.False(panel.Visible)
+        End Sub
+
+        <Fact>
         Public Sub MobileFormRestSourceReadsTheServicesJsonRows()
             Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
             probe.Start()

@@ -83,6 +83,19 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub EmailStepTakesARecipientWhoseDomainIsShort()
+            Dim node = StepNode("5DA76359-A239-467b-8B94-EDBF05A542B5", "Aviso")
+            Dim b = Configure(Admin(), "Modules/Email.aspx", node)
+            ' a valid address whose only dot comes right after a one-letter domain name
+            b.Set("txtemail", "jo@x.pt").Click("btnAdd")
+            b.Set("txttitulo", "Pedido recebido").Change("chkUsePlainText", "on")
+            b.Set("txtPlainText", "O pedido chegou").Click("btnok")
+
+            AssertSaved(b, node)
+            Assert.Equal("jo@x.pt", DrataVia.WFWorkflow.Modules.Domain.Email.GetInfo(node.ActivityId).Destinatarios)
+        End Sub
+
+        <Fact>
         Public Sub DownloadFileStepOffersTheProcesssAttachmentsAndKeepsTheOneChosen()
             Dim node = StepNode("0E91097C-C199-4C77-8727-65B1A6EA8833", "Baixar")
             ' an activity of the process that makes an attachment, under its alias
@@ -235,6 +248,49 @@ Namespace Workflow
                 Assert.Equal(url, saved.SOAPCfg.Endpoint)
                 Assert.Equal("Situacao", saved.SOAPCfg.MethodName)
                 Assert.Equal("codigo", Assert.Single(saved.SOAPCfg.Parameters).ParameterName)
+            Finally
+                service.Stop()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub WebServiceStepSavesItsAttachmentFormatUnderTheAliasGivenAfterTheTest()
+            Dim node = StepNode("E8588324-A835-408D-A85B-41803920A1E2", "Situacao")
+            Dim service As Net.HttpListener = Nothing
+            Dim url As String = Nothing
+            Dim wsdl = Function(address As String) <definitions xmlns="http://schemas.xmlsoap.org/wsdl/" xmlns:soap12="http://schemas.xmlsoap.org/wsdl/soap12/"
+                                                       xmlns:s="http://www.w3.org/2001/XMLSchema" xmlns:tns="http://tempuri.org/" targetNamespace="http://tempuri.org/">
+                                                       <types><s:schema elementFormDefault="qualified" targetNamespace="http://tempuri.org/">
+                                                           <s:element name="Situacao"><s:complexType><s:sequence><s:element minOccurs="0" maxOccurs="1" name="codigo" type="s:string"/></s:sequence></s:complexType></s:element>
+                                                           <s:element name="SituacaoResponse"><s:complexType><s:sequence><s:element minOccurs="0" maxOccurs="1" name="SituacaoResult" type="s:string"/></s:sequence></s:complexType></s:element>
+                                                       </s:schema></types>
+                                                       <message name="SituacaoIn"><part name="parameters" element="tns:Situacao"/></message>
+                                                       <message name="SituacaoOut"><part name="parameters" element="tns:SituacaoResponse"/></message>
+                                                       <portType name="ConsultaSoap"><operation name="Situacao"><input message="tns:SituacaoIn"/><output message="tns:SituacaoOut"/></operation></portType>
+                                                       <binding name="ConsultaSoap12" type="tns:ConsultaSoap"><soap12:binding transport="http://schemas.xmlsoap.org/soap/http"/>
+                                                           <operation name="Situacao"><soap12:operation soapAction="http://tempuri.org/Situacao" style="document"/>
+                                                               <input><soap12:body use="literal"/></input><output><soap12:body use="literal"/></output></operation></binding>
+                                                       <service name="Consulta"><port name="ConsultaSoap12" binding="tns:ConsultaSoap12"><soap12:address location=<%= address %>/></port></service>
+                                                   </definitions>
+            Dim answer As String = "<?xml version=""1.0"" encoding=""utf-8""?><soap12:Envelope xmlns:soap12=""http://www.w3.org/2003/05/soap-envelope""><soap12:Body>" &
+                "<SituacaoResponse xmlns=""http://tempuri.org/""><SituacaoResult>aprovado</SituacaoResult></SituacaoResponse></soap12:Body></soap12:Envelope>"
+            ' the service's description names its own address
+            service = Serve(Function(method) If(method = "POST", {"application/soap+xml; charset=utf-8", answer}, {"text/xml", wsdl(url).ToString()}))
+            url = service.Prefixes.First() & "Consulta.asmx"
+            Try
+                Dim b = Configure(Admin(), "Modules/WebService.aspx", node)
+                b.Set("txtnome", "Situacao").Set("txtUrl", url).Click("btnCheckUrl")
+                b.Change("ddlMethod", "Situacao")
+                Assert.Contains("codigo", b.Html)
+                b.Set("txtParTestValue", "1").Click("btnTestWeb")
+                b.Set("txtAttachmentAlias", "situacao").Click("btnOk")
+
+                AssertSaved(b, node)
+                ' the test named the answer SITUACAO; the alias typed afterwards names its format too
+                Dim attachment = Assert.Single(Services.Processo.Configuration.Atividade.GetInfo(node.ActivityId).Anexos)
+                Assert.Equal("situacao", attachment.AliasAnexo)
+                Assert.Equal("situacao", XElement.Parse(attachment.FormatoAnexo).Name.LocalName)
+                Assert.Contains("sourcepath=""situacao/ITEM/@VALUE""", attachment.FormatoAnexo)
             Finally
                 service.Stop()
             End Try

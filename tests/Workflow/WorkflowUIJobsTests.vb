@@ -490,6 +490,48 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub WebServiceStepAttachesAnAnswerThatIsAListOfNumbers()
+            Dim run = ActivityOnItem("E8588324-A835-408D-A85B-41803920A1E2", "Codigos")
+            Dim service = Serve("application/soap+xml; charset=utf-8",
+                "<?xml version=""1.0"" encoding=""utf-8""?><soap12:Envelope xmlns:soap12=""http://www.w3.org/2003/05/soap-envelope""><soap12:Body>" &
+                "<CodigosResponse xmlns=""http://tempuri.org/""><CodigosResult><int>7</int><int>9</int></CodigosResult></CodigosResponse></soap12:Body></soap12:Envelope>")
+            Try
+                Dim url As String = service.Prefixes.First() & "Consulta.asmx"
+                ' a method whose answer is an array of numbers (Integer() in the service's proxy)
+                Dim wsdl = <definitions xmlns="http://schemas.xmlsoap.org/wsdl/" xmlns:soap12="http://schemas.xmlsoap.org/wsdl/soap12/"
+                               xmlns:s="http://www.w3.org/2001/XMLSchema" xmlns:tns="http://tempuri.org/" targetNamespace="http://tempuri.org/">
+                               <types><s:schema elementFormDefault="qualified" targetNamespace="http://tempuri.org/">
+                                   <s:element name="Codigos"><s:complexType><s:sequence><s:element minOccurs="0" maxOccurs="1" name="codigo" type="s:string"/></s:sequence></s:complexType></s:element>
+                                   <s:element name="CodigosResponse"><s:complexType><s:sequence><s:element minOccurs="0" maxOccurs="1" name="CodigosResult" type="tns:ArrayOfInt"/></s:sequence></s:complexType></s:element>
+                                   <s:complexType name="ArrayOfInt"><s:sequence><s:element minOccurs="0" maxOccurs="unbounded" name="int" type="s:int"/></s:sequence></s:complexType>
+                               </s:schema></types>
+                               <message name="CodigosIn"><part name="parameters" element="tns:Codigos"/></message>
+                               <message name="CodigosOut"><part name="parameters" element="tns:CodigosResponse"/></message>
+                               <portType name="ConsultaSoap"><operation name="Codigos"><input message="tns:CodigosIn"/><output message="tns:CodigosOut"/></operation></portType>
+                               <binding name="ConsultaSoap12" type="tns:ConsultaSoap"><soap12:binding transport="http://schemas.xmlsoap.org/soap/http"/>
+                                   <operation name="Codigos"><soap12:operation soapAction="http://tempuri.org/Codigos" style="document"/>
+                                       <input><soap12:body use="literal"/></input><output><soap12:body use="literal"/></output></operation></binding>
+                               <service name="Consulta"><port name="ConsultaSoap12" binding="tns:ConsultaSoap12"><soap12:address location=<%= url %>/></port></service>
+                           </definitions>
+                ' as the step's settings page saves it: the answer kept as it comes, not as XML
+                Dim config As New DrataVia.WFWorkflow.Modules.Objects.ServiceModules.SOAPServiceConfig With {.ActivityId = run.ItemInfo.AtividadeId, .AttAlias = "codigos", .ExportXml = True}
+                config.SOAPCfg.Endpoint = url
+                config.SOAPCfg.MethodName = "Codigos"
+                config.SOAPCfg.ReturnAsXML = False
+                config.SOAPCfg.WSDLContent = wsdl.ToString()
+                config.SOAPCfg.Parameters = {New DrataVia.Library.Services.ServiceParameter With {.ParameterName = "codigo", .ParameterValue = "%%WFLParams.ItemProcesso.Item.Id%%", .TestValue = "1"}}
+                DrataVia.WFWorkflow.Modules.Domain.ServiceModules.Tools.SaveSOAPConfig(Services.Processo.Configuration.Atividade.GetInfo(run.ItemInfo.AtividadeId), config)
+
+                Assert.Equal(Constantes.RetornoAtividade.FluxoPadrao, New DrataVia.WFWorkflow.Modules.UI.WebService().ExecMethod(run))
+            Finally
+                service.Stop()
+            End Try
+            Dim content As String = Attachment(run, "codigos").Content
+            Assert.Contains("<ITEM>7</ITEM>", content)
+            Assert.Contains("<ITEM>9</ITEM>", content)
+        End Sub
+
+        <Fact>
         Public Sub TextoStepPostsItsTextWithTheItemsFields()
             Dim run = ActivityOnItem("368BE043-E052-4e8e-A6A8-1B242960EEC8", "Aviso")
             DrataVia.WFWorkflow.Modules.Domain.Texto.Create(New DrataVia.WFWorkflow.Modules.Objects.Texto With {
@@ -556,6 +598,17 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub AtribuiUsuarioStepAssignsTheStepToTheUserOfTheConfiguredField()
+            Dim run = ActivityOnItem("ACFDE8CE-9386-4C0D-A6B5-E6E8FA7EC3C7", "Atribuir")
+            ' a field of the item, as the module's editor saves one chosen in its field list: the item's owner
+            Configure(run, "seluser", "%%WFLParams.ItemProcesso.Item.UsuOwner%%")
+
+            Assert.Equal(Constantes.RetornoAtividade.Continua, New AtribuiUsuario1().ExecMethod(run))
+
+            Assert.Equal(run.UserId, Services.ItemProcesso.EtapaItem.GetInfo(run.ItemInfo.EtapaItem.Id).UsuVinculado)
+        End Sub
+
+        <Fact>
         Public Sub DesviaStepMovesTheItemToTheConfiguredStep()
             Dim run = ActivityOnItem("B190949D-2519-4A59-BE72-3DD0F1033810", "Desviar")
             Dim approval As EtapaProcesso = StepOf(run.ItemInfo.Processo, "Aprovação")
@@ -579,6 +632,17 @@ Namespace Workflow
             Assert.Equal(Constantes.RetornoAtividade.Sucesso, New ItemSLA1().ExecMethod(run))
 
             Assert.Contains(DrataVia.WFWorkflow.Domain.AcaoItem.ListSLAs(run.ItemInfo.ItemProcesso.Id, run.ItemInfo.EtapaItem.EtapaId), Function(a) a.Parametro = sla.ToString())
+        End Sub
+
+        <Fact>
+        Public Sub ItemInfoStepSetsTheFourthParameterOfItsOlderPositionalSetting()
+            Dim run = ActivityOnItem("C54FD91E-6D86-488E-B448-F2BEED66537D", "Dados")
+            ' a setting in the older positional form, "name|status|colour|?|param1|...|param4", as a due stored it
+            Call New ItemInfo1().ExecMethod(run.ItemInfo.AtividadeId, run.ItemInfo.EtapaItem.Id, run.ItemInfo.ItemProcesso.Id, run.UserId, "Pedido|Aberto|#ffffff||um|dois|tres|quatro")
+
+            Dim item = Services.ItemWorkflow.GetInfo(run.ItemInfo.ItemProcesso.Item.Id, Nothing)
+            Assert.Equal("tres", item.Param3)
+            Assert.Equal("quatro", item.Param4)
         End Sub
 
     End Class
