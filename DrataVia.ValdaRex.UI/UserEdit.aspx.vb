@@ -730,6 +730,7 @@ Partial Public Class UserEdit
 
             End With
 
+            'Check password strenght, before anything is saved.
             If Not String.IsNullOrWhiteSpace(txtpwd.Text) AndAlso Not PortalCore.Security.Authentication.IsPasswordValid(txtpwd.Text) Then
                 Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & MngGlossary.GetText("errpwdsec") & "');", True)
                 Exit Sub
@@ -744,13 +745,7 @@ Partial Public Class UserEdit
             'save profile fields
             SaveProfileValues()
 
-            'Check password strenght.
-
             If Not String.IsNullOrWhiteSpace(txtpwd.Text) Then
-                If Not PortalCore.Security.Authentication.IsPasswordValid(txtpwd.Text) Then
-                    Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & MngGlossary.GetText("errpwdsec") & "');", True)
-                    Exit Sub
-                End If
                 Dim user As MembershipUser = Membership.GetUser(UserName)
                 Dim sOldPass As String
 
