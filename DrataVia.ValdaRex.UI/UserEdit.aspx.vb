@@ -710,6 +710,11 @@ Partial Public Class UserEdit
 
             If Not CheckDateFormat() Then Exit Sub
 
+            'Check password strenght, before the user is changed.
+            If Not String.IsNullOrWhiteSpace(txtpwd.Text) AndAlso Not PortalCore.Security.Authentication.IsPasswordValid(txtpwd.Text) Then
+                Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & MngGlossary.GetText("errpwdsec") & "');", True)
+                Exit Sub
+            End If
 
             With userToSave
                 If Not txtbirthdate.Text.Trim = "" Then
@@ -729,12 +734,6 @@ Partial Public Class UserEdit
                 .WinLogon = winlogon
 
             End With
-
-            'Check password strenght, before anything is saved.
-            If Not String.IsNullOrWhiteSpace(txtpwd.Text) AndAlso Not PortalCore.Security.Authentication.IsPasswordValid(txtpwd.Text) Then
-                Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & MngGlossary.GetText("errpwdsec") & "');", True)
-                Exit Sub
-            End If
 
             If Not UserInfoManager.UpdateUser(userToSave) Then Throw New Exception
 
