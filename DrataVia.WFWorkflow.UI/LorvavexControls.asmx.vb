@@ -19,6 +19,7 @@ Public Class LorvavexControls
     Dim _chainedIds As New List(Of Integer)
 
     Dim skipObject As New Object
+    Private Shared ReadOnly execCounterLock As New Object
 
     Private ReadOnly Property ExecuteRate As Integer
         Get
@@ -31,7 +32,7 @@ Public Class LorvavexControls
     ''' </summary>
     Private Sub CheckExecuteRate()
         If ExecuteRate <> 0 Then
-            SyncLock execCounter
+            SyncLock execCounterLock
                 Dim diff As Long
                 Try
                     execCounter = DirectCast(DrataVia.Library.CacheManagement.GetFromCache("Lorvavex_WSExecuteRate"), ExecCount)
@@ -309,7 +310,7 @@ Public Class LorvavexControls
 
         CheckChainedActions(userId)
 
-        If returnContent.Contains("ERROR") Then Throw New Exception
+        If returnContent.Contains("ExecResult=""ERROR""") Then Throw New Exception
         Return returnContent
 
     End Function
@@ -363,7 +364,7 @@ Public Class LorvavexControls
 
         CheckChainedActions(userId)
 
-        If returnContent.Contains("ERROR") Then Throw New Exception
+        If returnContent.Contains("ExecResult=""ERROR""") Then Throw New Exception
         Return returnContent
 
     End Function
@@ -401,7 +402,7 @@ Public Class LorvavexControls
 
         CheckChainedActions(userId)
 
-        If returnContent.Contains("ERROR") Then Throw New Exception
+        If returnContent.Contains("ExecResult=""ERROR""") Then Throw New Exception
         Return returnContent
 
     End Function
@@ -436,8 +437,8 @@ Public Class LorvavexControls
                         EtapaCorrente = EtapaItemCollection.FirstOrDefault
                     End If
 
-                    For Each EtapaCorrente In EtapaItemCollection
-                        Services.ItemProcesso.EtapaItem.Delete(EtapaCorrente.Id)
+                    For Each etapaItemExcluir As Objects.EtapaItem In EtapaItemCollection
+                        Services.ItemProcesso.EtapaItem.Delete(etapaItemExcluir.Id)
                     Next
                     'atualiza para finalizado = true
                     inProc.Finalizado = True
