@@ -530,7 +530,7 @@ Partial Public Class LorvavexItem
             Dim qUserName As String = "N/A"
             Dim qUser As DrataVia.Objects.User = UserManager.GetUser(StepItemInfo.UsuVinculado.ToString, False)
             If qUser IsNot Nothing Then
-                qUserName = qUser.FullName
+                qUserName = HttpUtility.JavaScriptStringEncode(qUser.FullName)
             End If
             CancelExec(String.Format(Services.MngGlossary.GetText("execuser"), qUserName))
             Monitoring.Events.Raise(EventTypes.SecurityWarning, "Item Execution", $"The step info with the ID [{testStepItemId}] is attached to other user !", EventCodes.WarningInvalidParameter, Nothing)
@@ -596,6 +596,8 @@ Partial Public Class LorvavexItem
                     End If
                 End If
             Next
+
+            If RequestParams.MessageId <> 0 AndAlso [ReadOnly] AndAlso tabsList.Any(Function(t) t.CommandName = "MSGS") Then defaultTab = "MSGS"
 
             CurrentTab = defaultTab
 
@@ -675,7 +677,9 @@ Partial Public Class LorvavexItem
                 lblSubProcessTitle.Text = Services.MngGlossary.GetText("subprocess") & ":&nbsp;"
 
                 Dim qSubProcess As IWSubprocess = DrataVia.WFWorkflow.Services.ItemProcesso.SubProcess.GetInfo(MyManager.CurrentItem.ExecParams.ItemInfo.EtapaItem.SubProcessId)
-                If Not String.IsNullOrWhiteSpace(qSubProcess.Title) Then
+                If qSubProcess Is Nothing Then
+                    phsubprocess.Visible = False
+                ElseIf Not String.IsNullOrWhiteSpace(qSubProcess.Title) Then
                     lblSubProcess.Text = qSubProcess.Title
                 Else
                     lblSubProcess.Text = qSubProcess.Identifier
@@ -1245,7 +1249,7 @@ Partial Public Class LorvavexItem
                                        Where itemLista.StatusRetorno = Constantes.StatusProcessamento.Sucesso)
 
                     For i As Integer = 0 To successItems.Count - 1
-                        msg.AppendFormat("   . {0}\n", successItems(i).ItemName)
+                        msg.AppendFormat("   . {0}\n", HttpUtility.JavaScriptStringEncode(successItems(i).ItemName))
                     Next
 
                     msg.Append("\n")
@@ -1259,7 +1263,7 @@ Partial Public Class LorvavexItem
                                           Where itemLista.StatusRetorno = Constantes.StatusProcessamento.Cancelado)
 
                     For i As Integer = 0 To cancelledItems.Count - 1
-                        msg.AppendFormat("   . {0}\n", cancelledItems(i).ItemName)
+                        msg.AppendFormat("   . {0}\n", HttpUtility.JavaScriptStringEncode(cancelledItems(i).ItemName))
                     Next
 
                     msg.Append("\n")
@@ -1272,7 +1276,7 @@ Partial Public Class LorvavexItem
                                       Where itemLista.StatusRetorno = Constantes.StatusProcessamento.Erro Or itemLista.StatusRetorno = Constantes.StatusProcessamento.ErroInterface)
 
                     For i As Integer = 0 To errorItems.Count - 1
-                        msg.AppendFormat("   . {0}\n", errorItems(i).ItemName)
+                        msg.AppendFormat("   . {0}\n", HttpUtility.JavaScriptStringEncode(errorItems(i).ItemName))
                     Next
 
                     msg.Append("\n")
