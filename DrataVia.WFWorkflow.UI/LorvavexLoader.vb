@@ -250,9 +250,11 @@ Public Class LorvavexLoader
             End If
             If RefreshList IsNot Nothing AndAlso RefreshList.Count > 0 Then
                 sb.AppendLine("function RefreshLists() {")
-                sb.Append("    ")
-                sb.Append(RefreshList(0) & "();")
-                sb.AppendLine()
+                For Each refreshCommand In RefreshList
+                    sb.Append("    ")
+                    sb.Append(refreshCommand & "();")
+                    sb.AppendLine()
+                Next
                 sb.AppendLine("}")
                 'guardando config de refresh de lista para as atividades abertas via portal ou tabview
                 If System.Web.HttpContext.Current.Items("LorvavexRefreshList") IsNot Nothing Then
