@@ -64,7 +64,7 @@ Public Class LorvavexServicesController
 			End If
 
 		Catch ex As Exception
-			result = Nothing
+			Events.Raise(EventTypes.Reject, "LorvavexServicesController.GetProcess", ex.ToString, EventCodes.DefaultException, Nothing)
 		End Try
 
 		Return JsonContent(result)
@@ -190,7 +190,7 @@ Public Class LorvavexServicesController
 			End If
 
 		Catch ex As Exception
-
+			Events.Raise(EventTypes.Reject, "LorvavexServicesController.UpdateProcessEditingState", ex.ToString, EventCodes.DefaultException, Nothing)
 		End Try
 
 		Return JsonContent(New With {.status = result})
@@ -334,6 +334,7 @@ Public Class LorvavexServicesController
 
 		If id > 0 Then
 			Dim item = Services.ItemProcesso.GetInfo(id)
+			If item Is Nothing Then Return JsonContent(processItem)
 			Dim stages = Services.ItemProcesso.EtapaItem.List(id, -1, False, 0, Nothing)
 
 			processItem = item.Item.ToProcessItem()
@@ -452,6 +453,7 @@ Public Class LorvavexServicesController
 	Function GetProcessItemStepInfo(ByVal workflowItemId As Integer, ByVal stepId As Integer, ByVal processItemId As Integer) As System.Web.Mvc.ActionResult
 		Dim result As ViewModels.MobileItemExecDetail
 		Dim processItem = Services.ItemProcesso.EtapaItem.List(processItemId, stepId, False, 0, Nothing).FirstOrDefault
+		If processItem Is Nothing Then Return JsonContent(Nothing)
 
 		result = Services.Mobile.GetItemProcessDetail(workflowItemId, processItem.Id, "b4aa1704-c8b5-46ae-8e70-ce00253ee023", Nothing, 0)
 		result.Gps = Services.GPS.ListURLs(processItemId, 0)
