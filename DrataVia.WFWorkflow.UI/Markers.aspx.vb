@@ -11,8 +11,8 @@ Public Class Markers
     Private mkrConfig As MarkerUpdateConfig
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/Markers.aspx")
         If Not IsPostBack Then
-            ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/Markers.aspx")
             LoadLabels()
             LoadMarkers()
         End If
@@ -114,7 +114,7 @@ Public Class Markers
         Next
 
         Configuration.Marker.SaveUpdateConfig(mkrConfig)
-        Me.Page.ClientScript.RegisterStartupScript(GetType(String), "ITEMUPDATED", String.Format("alert('{0}');", MngGlossary.GetText("mkrsaveok")), True)
+        Me.Page.ClientScript.RegisterStartupScript(GetType(String), "ITEMUPDATED", String.Format("alert('{0}');", HttpUtility.JavaScriptStringEncode(MngGlossary.GetText("mkrsaveok"))), True)
         LoadMarkers()
     End Sub
 
@@ -123,9 +123,9 @@ Public Class Markers
             Dim mkrname As String = (e.CommandArgument.ToString())
 
             If Listagens.Markers.UpdateMarkerValues(mkrname) Then
-                Me.Page.ClientScript.RegisterStartupScript(GetType(String), "ITEMUPDATED", String.Format("alert('{0}');", String.Format(MngGlossary.GetText("mkrupdstarted"), mkrname)), True)
+                Me.Page.ClientScript.RegisterStartupScript(GetType(String), "ITEMUPDATED", String.Format("alert('{0}');", HttpUtility.JavaScriptStringEncode(String.Format(MngGlossary.GetText("mkrupdstarted"), mkrname))), True)
             Else
-                Me.Page.ClientScript.RegisterStartupScript(GetType(String), "ITEMUPDATED", String.Format("alert('{0}');", String.Format(MngGlossary.GetText("mkrupdpending"), mkrname)), True)
+                Me.Page.ClientScript.RegisterStartupScript(GetType(String), "ITEMUPDATED", String.Format("alert('{0}');", HttpUtility.JavaScriptStringEncode(String.Format(MngGlossary.GetText("mkrupdpending"), mkrname))), True)
             End If
         End If
 
