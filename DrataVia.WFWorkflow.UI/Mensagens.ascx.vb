@@ -167,7 +167,7 @@ Partial Public Class Mensagens
     Private ReadOnly Property ItemParams As ItemParametro
         Get
             If _ItemParams Is Nothing Then
-                _ItemParams = ParentForm.ItemParams
+                If ParentForm IsNot Nothing Then _ItemParams = ParentForm.ItemParams
 
                 If _ItemParams Is Nothing Then
                     Dim etapaAtual As Objects.EtapaItem
@@ -731,7 +731,7 @@ Partial Public Class Mensagens
     End Sub
 
     Private Function GetReadURL(ByVal messageId As Integer) As String
-        Dim returnUrl As New System.Text.StringBuilder(Me.Request.Url.PathAndQuery.Replace(Me.Request.Url.Query, String.Empty))
+        Dim returnUrl As New System.Text.StringBuilder(Me.Request.Url.AbsolutePath)
         returnUrl.AppendFormat("?MESSAGEID={0}", Library.Encryption.EncNumber(messageId))
         returnUrl.AppendFormat("&ITEMID={0}", Library.Encryption.EncNumber(CurrentItem.Item.Id))
         returnUrl.AppendFormat("&PROCESSOID={0}", Library.Encryption.EncNumber(CurrentItem.ProcessoId))
@@ -807,7 +807,7 @@ Partial Public Class Mensagens
 
         For Each userMailItem In mails
             If Not String.IsNullOrWhiteSpace(userMailItem) Then
-                If Not Regex.IsMatch(userMailItem, "^[_a-z0-9-]+(\.[_a-z0-9-]+)*@[a-z0-9-]+(\.[a-z0-9-]+)*(\.[a-z]{2,4})$") Then
+                If Not Regex.IsMatch(userMailItem, "^[_a-z0-9-]+(\.[_a-z0-9-]+)*@[a-z0-9-]+(\.[a-z0-9-]+)*(\.[a-z]{2,})$", RegexOptions.IgnoreCase) Then
                     userMailItem = AccessManagement.AdvancedManagement.UserInfoManager.GetUser(CInt(userMailItem)).Email
                 End If
                 If Not String.IsNullOrWhiteSpace(mailCollection) Then mailCollection += ";"
@@ -864,7 +864,7 @@ Partial Public Class Mensagens
 
     Private Function ValidateEntry(ByVal e As AutoCompleteEntryEventArgs) As AutoCompleteEntryEventArgs
         If String.IsNullOrWhiteSpace(e.Entry.Value) Then
-            If Regex.IsMatch(e.Entry.Text, "^[_a-z0-9-]+(\.[_a-z0-9-]+)*@[a-z0-9-]+(\.[a-z0-9-]+)*(\.[a-z]{2,4})$") Then
+            If Regex.IsMatch(e.Entry.Text, "^[_a-z0-9-]+(\.[_a-z0-9-]+)*@[a-z0-9-]+(\.[a-z0-9-]+)*(\.[a-z]{2,})$", RegexOptions.IgnoreCase) Then
                 e.Entry.Value = e.Entry.Text
             Else
                 MyBase.SetModuleStartupScript("Error", "alert('" & Services.MngGlossary.GetText("errvalidatemail") & "');")
