@@ -95,9 +95,13 @@ Public Partial Class MobileConfig
 
 
     Private Shared Function GetSize(filename As String) As String
-        Using img As New Bitmap(filename)
-            Return String.Format("{0} x {1}", img.Width, img.Height)
-        End Using
+        Try
+            Using img As New Bitmap(filename)
+                Return String.Format("{0} x {1}", img.Width, img.Height)
+            End Using
+        Catch ex As ArgumentException
+            Return String.Empty
+        End Try
     End Function
 
     Private Sub btAddLogo_Click(sender As Object, e As System.EventArgs) Handles btAddLogo.Click
