@@ -13,7 +13,7 @@ Public Class MobileConfigThemeItem
         ddlType.Items.Add(New ListItem("Imagem", "Image"))
         MyBase.OnInit(e)
         isInit = True
-        Call LoadItem(_item)
+        If _item IsNot Nothing Then Call LoadItem(_item)
     End Sub
     Private _item As MobileThemePartDefinition
     Public Property Item As MobileThemePartDefinition
@@ -32,6 +32,8 @@ Public Class MobileConfigThemeItem
             If t.Type = MobileThemePartType.Color Then
                 ' Only colours get a preview. An image leaves the panel unstyled.
                 pnContent.Style.Add("background-color", t.Value)
+            Else
+                pnContent.Style.Remove("background-color")
             End If
             pnTheme.ToolTip = $"{t.Name} ({t.Type.ToString}): {t.Value}"
         End If
