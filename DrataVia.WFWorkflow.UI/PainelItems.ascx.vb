@@ -386,9 +386,9 @@ Public Class WFPainelItems
             grdListagem.PagerStyle.Mode = GridPagerMode.NumericPages
             grdListagem.PagerStyle.PagerTextFormat = Services.MngGlossary.GetText("Friendpager")
 
-            btndelitems.Visible = PanelControl.EnableDelete
-            btnfinishitems.Visible = PanelControl.EnableManagement
-            btndetach.Visible = PanelControl.EnableManagement
+            btndelitems.Visible = IsManager AndAlso PanelControl.EnableDelete
+            btnfinishitems.Visible = IsManager AndAlso PanelControl.EnableManagement
+            btndetach.Visible = IsManager AndAlso PanelControl.EnableManagement
 
             If (PanelControl.ShowPriority) Then
                 grdListagem.Columns.FindByUniqueName("PRIORIDADE").Visible = True
@@ -869,7 +869,6 @@ Public Class WFPainelItems
         End If
 
         Me.CurrentSearch = SearchText
-        CurrentProcess = idProcesso
         Select Case Referrer
             Case "PROCESS"
                 btnGoBack.Text = Services.MngGlossary.GetText("backtoprocess")
