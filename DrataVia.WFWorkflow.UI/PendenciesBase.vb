@@ -113,7 +113,7 @@ Public MustInherit Class PendenciesBase
 				Dim m = Management.Content.GetMetaValues(c.Id)
 				If m Is Nothing OrElse String.IsNullOrEmpty(m("configuration")) Then
 					Dim page = Management.PortalPage.GetInfo(c.PageId)
-					If page.Id > 0 Then
+					If page IsNot Nothing AndAlso page.Id > 0 Then
 						p.Add(page)
 					End If
 				End If
