@@ -13,8 +13,8 @@ Partial Public Class PopupPresets
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/PopupPresets.aspx")
         If Not IsPostBack Then
-            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/PopupPresets.aspx")
             TrataRegionalization()
             BindList()
         End If
