@@ -137,6 +137,7 @@ Partial Public Class PopupPreset
     End Sub
 
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
+        If Not Page.IsValid Then Return
         Try
             ' Reloads the stored preset and overwrites only the fields on this page, so any other
             ' stored values are kept.
