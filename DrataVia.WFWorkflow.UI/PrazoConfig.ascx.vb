@@ -230,7 +230,7 @@ Public Class PrazoConfig
             End If
             ' When editing, the module comes from the stored trigger, not from ModuloId.
             Dim _module As Objects.Modulo = Configuration.Modulo.GetInfo(item.ModuloId)
-            If (_module Is Nothing OrElse _module.Id < Me.ItemId) Then
+            If (_module Is Nothing OrElse _module.Id < 1) Then
                 Throw New Exception("Module not found for Due configuration!")
             End If
 
