@@ -565,6 +565,11 @@ Public Class ProcessoImport
                 Dim newvalue = String.Empty
                 If userp.SelectedValue.StartsWith("ADD:") Then
                     newvalue = AddUser(CInt(userp.SelectedValue.Split(":"c)(1))).ToString()
+                    If newvalue = "0" Then
+                        Dim namelbl = DirectCast(rep.FindControl("lblname"), Label)
+                        ScriptManager.RegisterStartupScript(updImportPanel, GetType(String), "Error", String.Format("alert('{0}');", String.Format(Services.MngGlossary.GetText("errusrmap"), namelbl.Text)), True)
+                        Exit Sub
+                    End If
                 Else
                     newvalue = userp.SelectedValue
                 End If
@@ -657,13 +662,13 @@ Public Class ProcessoImport
             newuser.Location = 1
 
             Dim intNewuserId = AdvancedManagement.UserInfoManager.AddUser(newuser)
-            If userId = 0 Then
+            If intNewuserId = 0 Then
                 Throw New Exception
             End If
 
             ' Cria o usuário no membership
             Dim status As MembershipCreateStatus
-            Membership.CreateUser(newuser.Login, "CHANGE_ME_1234%%", newuser.Email, "NOQUESTIONSET", "CHANGE_ME_1234%%", False, intNewuserId, status)
+            Membership.CreateUser(newuser.Login, Membership.GeneratePassword(Membership.MinRequiredPasswordLength, Membership.MinRequiredNonAlphanumericCharacters), newuser.Email, "NOQUESTIONSET", Membership.GeneratePassword(Membership.MinRequiredPasswordLength, Membership.MinRequiredNonAlphanumericCharacters), False, intNewuserId, status)
             If status <> MembershipCreateStatus.Success Then
                 AdvancedManagement.UserInfoManager.DeleteUser(intNewuserId)
                 Return 0
