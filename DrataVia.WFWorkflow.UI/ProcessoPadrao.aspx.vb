@@ -10,8 +10,8 @@ Public Class ProcessoPadrao
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' Loading and label text run only on the first request, so on postback the values the user
         ' typed survive in view state and reach btnok_Click.
+        DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/ProcessoPadrao.aspx")
         If Not IsPostBack Then
-            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/ProcessoPadrao.aspx")
             RecuperaPadrao()
             TrataRegionalization()
         End If
@@ -111,6 +111,7 @@ Public Class ProcessoPadrao
 
         With proc
             .Alteracao = Now
+            .SkipDuplicate = chkskipdup.Checked
 
             If txtarquivamento.Text <> "" Then
                 ' Empty text stores 0. Any other text must convert to Short, or CShort throws; for
