@@ -36,6 +36,7 @@ Public Class Processos
       InicializaScripts()
       BindList()
     ElseIf PostBackHidden.Value.StartsWith("DEL") Then
+      ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/Processos.aspx")
       DeleteItem(Encryption.DecNumber(PostBackHidden.Value.Replace("DELETE", String.Empty)))
     ElseIf PostBackHidden.Value.Trim() <> String.Empty Then
       BindList()
