@@ -54,6 +54,7 @@ Partial Class ProcessosFavoritos1
 #Region "Save Preferences"
 
     Private Sub btnsalvar_Click(sender As Object, e As EventArgs) Handles btnsalvar.Click
+        If Settings.CurrentUser Is Nothing Then Exit Sub
         Dim Favoritos As ArrayList = DefineProfile
         ' The saved selection is replaced as a whole, so unticked processes are dropped.
         If Favoritos.Count > 0 Then Favoritos.Clear()
