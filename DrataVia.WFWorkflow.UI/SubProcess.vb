@@ -417,6 +417,8 @@ Public Class SubProcess
     ''' </summary>
     Private Sub ScheduleNextChunk(ByRef execParams As ExecParametros, Optional ByVal startItem As Integer = 0)
         Dim chunkExecParams = New StringBuilder()
+        ' The scheduler takes the first field as the activity id and hands the rest to ExecMethod,
+        ' which reads the activity id again.
         chunkExecParams.AppendFormat("{0}þ", execParams.ItemInfo.AtividadeId)
         chunkExecParams.AppendFormat("{0}þ", execParams.ItemInfo.AtividadeId)
         chunkExecParams.AppendFormat("{0}þ", execParams.ItemInfo.EtapaItem.EtapaId)
@@ -663,7 +665,9 @@ Public Class SubProcess
     Private Sub DeletePartialAtt(ByVal execConfig As SubProcessConfigurator, ByVal itemParams As ItemParametro)
         If Not Library.Settings.GetSetting("Lorvavex.Subprocess.KeepLoopAttachments", False) AndAlso
             itemParams.EtapaItem.SubProcessId <> 0 Then
-            Dim attInfo = Services.ItemWorkflow.Anexo.GetInfo(itemParams.ItemProcesso.Id, execConfig.SubProcessConfig.Attachment, itemParams.EtapaItem.SubProcessId, True)
+            Dim attName As String = execConfig.SubProcessConfig.Attachment
+            If attName.Contains("/") Then attName = attName.Substring(0, attName.IndexOf("/"))
+            Dim attInfo = Services.ItemWorkflow.Anexo.GetInfo(itemParams.ItemProcesso.Id, attName, itemParams.EtapaItem.SubProcessId, True)
             If Not attInfo Is Nothing AndAlso attInfo.SubProcessId = itemParams.EtapaItem.SubProcessId Then
                 Services.ItemWorkflow.Anexo.Delete(attInfo.Id)
             End If
