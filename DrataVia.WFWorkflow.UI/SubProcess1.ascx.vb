@@ -221,6 +221,7 @@ Partial Public Class SubProcess1
             Dim objBase = Services.Processo.Configuration.Atividade.GetInfo(ItemId)
             If objBase Is Nothing OrElse objBase.Id < 1 Then
                 CancelWindow()
+                Exit Sub
             End If
 
             ' The name and title are bracketed, for example "[Approval]".
