@@ -107,7 +107,7 @@ Public Class SubProcessEnd
                     Dim pEvents_subProcessStartEnd As New EventoPendente
                     With pEvents_subProcessStartEnd
                         .EtapaId = ExecParams.ItemInfo.EtapaItem.EtapaId
-                        .EtapaItemId = ExecParams.ItemInfo.EtapaItem.EtapaId
+                        .EtapaItemId = ExecParams.ItemInfo.EtapaItem.Id
                         .ExecOrder = orderedSubProcessEvents.Count() + 1
                         .ItemProcessoId = ExecParams.ItemInfo.ItemProcesso.Id
                         .OrigemId = ExecParams.ItemInfo.AtividadeId
