@@ -147,6 +147,10 @@ Public Class SubProcessStart1
 
     Private Sub imgAddField_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles imgAddField.Click
         If Not String.IsNullOrWhiteSpace(txtfield.Text) Then
+            If ClearStr(txtfield.Text) = "IDTEXT" Then
+                ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", String.Format("alert('{0}');", MngGlossary.GetText("errdupparam")), True)
+                Return
+            End If
             For i As Integer = 0 To lstFields.Items.Count - 1
                 ' Names count as duplicates when ClearString gives the same result for both.
                 If DrataVia.Library.Text.ClearString(lstFields.Items(i).Text) = DrataVia.Library.Text.ClearString(txtfield.Text) Then
