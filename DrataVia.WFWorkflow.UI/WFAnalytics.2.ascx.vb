@@ -145,14 +145,18 @@ Partial Public Class WFAnalytics
 
                 Dim textoCriterio As String = Nothing
                 Dim idCriterio As Integer = 0
-                ' Numeric text is a request number and any other text is a name. Typing "0" leaves
-                ' both criteria empty, so the level is listed unfiltered. Text that IsNumeric
-                ' accepts but that does not fit in an Integer throws on the conversion and is only
-                ' logged by the outer Catch.
+                ' Numeric text is a request number and any other text is a name. Typing "0" or a
+                ' negative number leaves both criteria empty, so the level is listed unfiltered.
+                ' Numeric text with decimals or too large for an Integer is searched as a name.
                 If txtBusca.Text IsNot Nothing AndAlso Not IsNumeric(txtBusca.Text) Then
                     textoCriterio = txtBusca.Text
                 ElseIf txtBusca.Text IsNot Nothing AndAlso IsNumeric(txtBusca.Text) Then
-                    idCriterio = CType(txtBusca.Text, Integer)
+                    Dim valorBusca As Double = CDbl(txtBusca.Text)
+                    If valorBusca <> Math.Truncate(valorBusca) OrElse valorBusca > Integer.MaxValue Then
+                        textoCriterio = txtBusca.Text
+                    ElseIf valorBusca > 0 Then
+                        idCriterio = CInt(valorBusca)
+                    End If
                 End If
                 ' The name becomes String.Empty, not Nothing; a request number is still used.
                 If itemCommand Then
