@@ -241,7 +241,7 @@ Partial Public Class WFAnalytics
 					' Day 0 of the next month is the last day of this month. In December,
 					' month 13 rolls into January of the next year, and day 0 steps back to 31
 					' December.
-					.DueEndDate = DateSerial(Now.Year, Now.Month + 1, 0)
+					.DueEndDate = DateSerial(Now.Year, Now.Month + 1, 0).AddDays(1).AddSeconds(-1)
 				Case Constantes.FilterType.Late
 					' There is no start date, so every item due before this moment counts as
 					' late.
