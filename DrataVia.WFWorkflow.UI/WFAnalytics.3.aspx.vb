@@ -219,9 +219,9 @@ Partial Public Class WFAnalytics
 
             For index As Integer = 0 To cvtList.Count - 1
                 Dim item As Item = cvtList(index)
-                ' The match is on ItemOrigem. Exit For stops the loop right after the inserts,
+                ' The match is on ItemWorkflowId. Exit For stops the loop right after the inserts,
                 ' so the list growing during the loop does no harm.
-                If item.ItemOrigem() = CurrentParentSelected Then
+                If item.ItemWorkflowId = CurrentParentSelected Then
                     For Each child In subitems
                         ' Each child is inserted at the same index + 1, so children end up in
                         ' reverse order of subitems; children A, B, C give parent, C, B, A.
