@@ -500,7 +500,10 @@ Partial Public Class WFAnalytics
             Listagens.PainelControle.ClearCache()
             BindList(False, False)
         Catch ex As Exception
+            Library.Trace.Write("ExecCommand", ex.ToString)
             DisplayMessage(MngGlossary.GetText("errcmdexec"))
+            Listagens.PainelControle.ClearCache()
+            BindList(False, False)
             Exit Sub
         End Try
     End Sub
@@ -522,8 +525,7 @@ Partial Public Class WFAnalytics
     End Sub
 
     Private Sub FinalizaItem(itemWorkflowId As Integer)
-        ' Declared outside the loop, so its value carries over to later process items that
-        ' have no step items.
+        ' Declared outside the loop and reset for each process item.
         Dim etapa As Objects.EtapaItem = Nothing
 
         Dim itensProcesso As IEnumerable(Of IWItemProcesso) = Services.ItemProcesso.List(itemWorkflowId)
@@ -533,6 +535,7 @@ Partial Public Class WFAnalytics
                 Library.Trace.Write("FinalizaItem", $"ItemProcesso {itemProcess.Id}")
                 Dim etapasItem As IEnumerable(Of EtapaItem) = Services.ItemProcesso.EtapaItem.List(itemProcess.Id, -1, False, 0, Nothing)
                 Dim oetapa As EtapaProcesso
+                etapa = Nothing
 
                 For etapaIndex As Int32 = 0 To etapasItem.Count - 1
 
