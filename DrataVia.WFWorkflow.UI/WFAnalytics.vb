@@ -54,7 +54,7 @@ Partial Public Class WFAnalytics
 
         Dim lblOwners As Label = CType(e.Item.FindControl("lblOwners"), Label)
         If lblOwners IsNot Nothing Then
-            If processItem.ProcessOwners IsNot Nothing Then
+            If processItem.ProcessOwners IsNot Nothing AndAlso processItem.ProcessOwners.Count > 0 Then
                 ' With several owners the label shows a generic text and the tooltip lists the
                 ' names one per line.
                 If processItem.ProcessOwners.Count > 1 Then
@@ -137,7 +137,7 @@ Partial Public Class WFAnalytics
 
         Dim lblOwners As Label = CType(e.Item.FindControl("lblOwners"), Label)
         If lblOwners IsNot Nothing Then
-            If stepItem.StepOwners IsNot Nothing Then
+            If stepItem.StepOwners IsNot Nothing AndAlso stepItem.StepOwners.Count > 0 Then
                 If stepItem.StepOwners.Count > 1 Then
                     lblOwners.Text = MngGlossary.GetText("severalmanagers")
                     Dim sbOwners As New StringBuilder
