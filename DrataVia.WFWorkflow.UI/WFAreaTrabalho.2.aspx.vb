@@ -65,9 +65,9 @@ Partial Class WFAreaTrabalho
             End If
 
             Dim etapas As IEnumerable(Of EtapaProcesso) = Nothing
-            ' The cache is keyed per user, process and item type, for example
-            ' "Inbox.StepList.42.7.INBOX". Process 0 means no process filter.
-            Dim cachekey As String = String.Format("Inbox.StepList.{0}.{1}.{2}", DrataVia.ValdaRex.Management.Settings.CurrentUser.Id, ProcessId, CurrentItemType)
+            ' The cache is keyed per user, process, item type and step filter, for example
+            ' "Inbox.StepList.42.7.INBOX.ADDSTEP.3;5". Process 0 means no process filter.
+            Dim cachekey As String = String.Format("Inbox.StepList.{0}.{1}.{2}.{3}.{4}", DrataVia.ValdaRex.Management.Settings.CurrentUser.Id, ProcessId, CurrentItemType, ItemConfig?.FilterProcessStep?.FilterType, ItemConfig?.FilterProcessStep?.StepsList)
             ' A cache hit skips the prefixing and StepsList filtering below, because the list was
             ' stored after both were applied.
             If CacheManagement.CacheContains(cachekey) Then
