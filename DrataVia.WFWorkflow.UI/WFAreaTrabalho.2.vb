@@ -439,6 +439,7 @@ Partial Class WFAreaTrabalho
                 ' The placeholder is inserted after DataBind, because DataBind replaces the bound
                 ' items.
                 lstprocesso.Items.Insert(0, New ListItem(Globalization.Glossary.GetText("msgselect", Nothing), "0"))
+                lstetapa.Items.Clear()
                 lstetapa.Items.Insert(0, New ListItem(Globalization.Glossary.GetText("msgselect", Nothing), "0"))
                 ' The step list stays disabled until a process is chosen.
                 lstetapa.Enabled = False
