@@ -60,7 +60,7 @@ Partial Public Class WFAreaTrabalho
                 Me.AjustaFiltro("ITEMPARAM10", Me.flItemParam10, Me.lblParam10)
 
                 Me.flConteudo.Visible = Not Me.pnlBuscaSimples.Visible 'se tem busca simples, nao mostra conteudo (senao fica confuso)
-                If Not Me.pnlBuscaSimples.Visible AndAlso Me.pnlBuscaAvancada.Visible Then
+                If Me.pnlBuscaSimples.Visible AndAlso Me.pnlBuscaAvancada.Visible Then
                     Me.flConteudo.Visible = False
                 End If
 
@@ -238,7 +238,7 @@ Partial Public Class WFAreaTrabalho
 
         Dim parids = (From i In fullList Select i.ItemWorkflowId).Distinct
 
-        Dim others = (From i In fullList Where Not parids.Contains(i.ItemOrigem) Select i)
+        Dim others = (From i In fullList Where i.ItemOrigem = i.ItemWorkflowId OrElse Not parids.Contains(i.ItemOrigem) Select i)
 
         ' Re-inserts the selected parent's children right after the first kept item whose
         ' ItemOrigem equals CurrentParentSelected; only that first match gets them.

@@ -97,7 +97,7 @@ Partial Public Class WFAreaTrabalho
             End If
 
             .ItemOwner = UserPicker.SelectedValue
-            .SearchText = txtBusca.Text
+            .SearchText = If(flConteudo.Visible, txtBusca2.Text, txtBusca.Text)
             .CurrentUser = UserInfoManager.CurrentUser.Id
             .ExecuteBatch = ItemConfig.HabilitarLote
 
