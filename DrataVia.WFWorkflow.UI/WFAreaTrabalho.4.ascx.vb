@@ -167,9 +167,9 @@ Partial Public Class WFAreaTrabalho
                     .DueEndDate = New Date(Now.Year, Now.Month, Now.Day, 23, 59, 59).AddDays(7 - Now.DayOfWeek)
                 Case FilterType.MonthToComplete
                     .DueStartDate = New Date(Now.Year, Now.Month, Now.Day, 0, 0, 0)
-                    ' Day 0 of next month is the last day of the current month, at midnight. In
+                    ' Day 0 of next month is the last day of the current month, taken at 23:59:59. In
                     ' December, month 13 rolls over into January of the next year.
-                    .DueEndDate = DateSerial(Now.Year, Now.Month + 1, 0)
+                    .DueEndDate = DateSerial(Now.Year, Now.Month + 1, 0).Add(New TimeSpan(23, 59, 59))
                 Case FilterType.LateStart
                     ' Anything due before this moment matches.
                     .DueEndDate = Now
