@@ -221,7 +221,7 @@ Partial Public Class WFAreaTrabalho
                     lnkchildren.ImageUrl = "/WFResources/Process/Images/more.png"
                     lnkchildren.CommandName = "SHOWCHILDREN"
                     lnkchildren.CommandArgument = item.ItemWorkflowId.ToString
-                ElseIf item.ItemOrigem = CurrentParentSelected Then
+                ElseIf CurrentParentSelected <> 0 AndAlso item.ItemOrigem = CurrentParentSelected Then
                     lnkchildren.Visible = True
                     lnkchildren.ImageUrl = "/WFResources/Process/Images/child.png"
                     lnkchildren.Enabled = False
@@ -382,7 +382,7 @@ Partial Public Class WFAreaTrabalho
             'MS Excel format
             e.Cell.Style("mso-number-format") = "yyyy-MM-dd hh:mm:ss"
             'LibreOffice format
-            e.Cell.Text = dateTime.ToString("yyyy-MM-dd hh:mm:ss")
+            e.Cell.Text = dateTime.ToString("yyyy-MM-dd HH:mm:ss")
         End If
     End Sub
 
