@@ -238,8 +238,8 @@ Partial Public Class WFAreaTrabalho
     Private Sub SaveSearchState()
         If pnlBuscaSimples.Visible Then
             ' The simple search is stored positionally as text|finished|SLAETAPA|SLAPROCESSO,
-            ' for example "abc|True|False|True". LoadSearchState reads the fields back by
-            ' index 0 to 3, so the order must match.
+            ' for example "abc|True|False|True". LoadSearchState reads the three flags back
+            ' from the end and joins the rest as the text, so the order must match.
             SaveToCache(String.Format("{0}.SEARCH", GetStateKey()), String.Format("{0}|{1}|{2}|{3}", txtBusca.Text, chkfinished.Checked, grdListagem.Columns.FindByUniqueName("SLAETAPA").Visible, grdListagem.Columns.FindByUniqueName("SLAPROCESSO").Visible), PersistTimespan, Nothing)
 
         End If
@@ -306,11 +306,11 @@ Partial Public Class WFAreaTrabalho
 
         If CacheContains(String.Format("{0}.SEARCH", GetStateKey())) Then
             Dim tstate As String() = CType(GetFromCache(String.Format("{0}.SEARCH", GetStateKey())), String).Split("|"c)
-            txtBusca.Text = tstate(0)
-            chkfinished.Checked = CBool(tstate(1))
+            txtBusca.Text = String.Join("|", tstate, 0, tstate.Length - 3)
+            chkfinished.Checked = CBool(tstate(tstate.Length - 3))
 
-            grdListagem.Columns.FindByUniqueName("SLAETAPA").Visible = CBool(tstate(2))
-            grdListagem.Columns.FindByUniqueName("SLAPROCESSO").Visible = CBool(tstate(3))
+            grdListagem.Columns.FindByUniqueName("SLAETAPA").Visible = CBool(tstate(tstate.Length - 2))
+            grdListagem.Columns.FindByUniqueName("SLAPROCESSO").Visible = CBool(tstate(tstate.Length - 1))
         End If
 
         If CacheContains(String.Format("{0}.ADVSEARCH", GetStateKey())) Then
