@@ -62,7 +62,7 @@ Partial Public Class WFAreaTrabalho
             rptSLAProc.Visible = ItemConfig.AgruparSLAProcesso
             If ItemConfig.AgruparSLAProcesso Then
                 slaProc = Services.Processo.Configuration.SLA.List
-                EtapaId = slaProc.FirstOrDefault.Id
+                If slaProc.Any() Then EtapaId = slaProc.First().Id
                 Dim rptlSla = (From itm In slaProc Select GetItemAgrupador(itm.Id.ToString(), dataItems, "SlaProcessoId", False))
 
                 rptSLAProc.DataSource = rptlSla
@@ -73,7 +73,7 @@ Partial Public Class WFAreaTrabalho
             If ItemConfig.AgruparSLAEtapa Then
                 ' Reuses the SLA list already loaded for the process SLA tiles, if there is one.
                 If slaProc Is Nothing Then slaProc = Services.Processo.Configuration.SLA.List()
-                EtapaId = slaProc.FirstOrDefault.Id
+                If slaProc.Any() Then EtapaId = slaProc.First().Id
                 Dim rptSLAStepLst = (From itm In slaProc Select GetItemAgrupador(itm.Id.ToString(), dataItems, "SlaEtapaStatus", False))
                 rptSLAStep.DataSource = rptSLAStepLst
                 rptSLAStep.DataBind()
@@ -115,7 +115,7 @@ Partial Public Class WFAreaTrabalho
                     lstMarkers.Add("N/A")
                 End If
 
-                Dim markers = (From marker In lstMarkers Select GetItemAgrupador(marker, dataItems, ItemConfig.AgruparMarcador, False)).ToList()
+                Dim markers = (From marker In lstMarkers Select New ItemAgrupador("MARKER", marker, marker, CountMarkers(dataItems, marker), String.Empty)).ToList()
                 AjustaListagem("MARKER", markers)
 
                 rptMarker.DataSource = (From f In markers Select f).OrderBy(Function(f) f.Nome)
