@@ -325,6 +325,7 @@ Partial Class WFAreaTrabalho1
         ' The empty value means no field filter, and SaveValues then stores an empty FiltrarCampo.
         Me.ddlValues.Items.Insert(0, New ListItem("Selecione", ""))
 
+        Me.ddlCompare.Items.Clear()
         Me.ddlCompare.Items.Add(New ListItem("=", "="))
         Me.ddlCompare.Items.Add(New ListItem("<>", "<>"))
         Me.ddlCompare.Items.Add(New ListItem(">", ">"))
@@ -504,6 +505,7 @@ Partial Class WFAreaTrabalho1
                 Exit For
             End If
         Next
+        If DropIndex > orderedFields.Count Then DropIndex = orderedFields.Count
         ' insert all dragged items in the collection
         For i = draggedItems.Count - 1 To 0 Step -1
             ' Inserting in reverse at the same index keeps the dragged rows in their original
@@ -518,8 +520,16 @@ Partial Class WFAreaTrabalho1
         Next
 
         'Executa o Bind
+        Dim keptLists As ListControl() = {ddlSortColumn, ddlGroupMarkers, ddlFilterMarker, ddlValues, ddlCompare, ddlFormaVisualizacao, ddlTemplates, ddlFilterProcess, ddlFilterStepProcess}
+        Dim keptValues As String() = keptLists.Select(Function(l) l.SelectedValue).ToArray
         ItemConfig.Campos = orderedFields
         BindCampos()
+        For i = 0 To keptLists.Length - 1
+            If keptLists(i).Items.FindByValue(keptValues(i)) IsNot Nothing Then
+                keptLists(i).ClearSelection()
+                keptLists(i).Items.FindByValue(keptValues(i)).Selected = True
+            End If
+        Next
     End Sub
 
 #Region "Save Data"
@@ -615,9 +625,9 @@ Partial Class WFAreaTrabalho1
             .AgruparOrigem = chkGroupParent.Checked
             .AgruparSLAProcesso = chkGroupSLAP.Checked
             .AgruparSLAEtapa = chkGroupSLAS.Checked
-            ' Keeps the list's current selection, which is only populated once the grouping tab
-            ' has been opened.
-            .AgruparCampo = ddlGroupFields.SelectedValue
+            ' Takes the list's current selection, which is only populated once the grouping tab
+            ' has been opened. Until then the stored value is kept.
+            If ddlGroupFields.Items.Count > 0 Then .AgruparCampo = ddlGroupFields.SelectedValue
             .AgruparMarcador = ddlGroupMarkers.SelectedValue
             .FormaVisualizacao = ddlFormaVisualizacao.SelectedValue
             .PermitirBuscaSimples = chkBasicSearch.Checked
