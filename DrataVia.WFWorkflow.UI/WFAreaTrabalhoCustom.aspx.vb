@@ -122,6 +122,10 @@ Public Class WFAreaTrabalhoCustom
 
 
     Private Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
+        If Not ProfilePropertyOK Then
+            Page.ClientScript.RegisterStartupScript(GetType(String), "ClosePage", "CancelEdit();", True)
+            Exit Sub
+        End If
         Dim defaultProf As ProfileBase
         ' The profile key must match the one used in RecuperaCampos (WinLogon or Login), or saves
         ' and reads would hit different profiles.
