@@ -209,12 +209,13 @@ Public Class WFEstatistica
                    StartDate = Today.AddDays(-Date.Today.DayOfWeek).AddDays(-7)
                Case Else
                    ' custom period
-                   If String.IsNullOrWhiteSpace(datefrom.Text) Then
-                       ' A blank custom start falls back to one month before today.
+                   Dim parsedFrom As Date
+                   If String.IsNullOrWhiteSpace(datefrom.Text) OrElse Not Date.TryParse(datefrom.Text, parsedFrom) Then
+                       ' A blank or unreadable custom start falls back to one month before today.
                        StartDate = Today.AddMonths(-1)
                    Else
-                       ' CDate parses with the current culture. Text it cannot parse throws.
-                       StartDate = CDate(datefrom.Text).Date
+                       ' TryParse parses with the current culture.
+                       StartDate = parsedFrom.Date
                    End If
            End Select
            If StartDate.HasValue Then
@@ -241,11 +242,12 @@ Public Class WFEstatistica
                    EndDate = Today.AddDays(-Date.Today.DayOfWeek).AddMilliseconds(-1)
                Case Else
                    ' custom period
-                   If String.IsNullOrWhiteSpace(dateto.Text) Then
+                   Dim parsedTo As Date
+                   If String.IsNullOrWhiteSpace(dateto.Text) OrElse Not Date.TryParse(dateto.Text, parsedTo) Then
                        EndDate = Today.AddDays(1).AddMilliseconds(-1)
                    Else
                        ' The chosen end day is included up to its last millisecond.
-                       EndDate = CDate(dateto.Text).Date.AddDays(1).AddMilliseconds(-1)
+                       EndDate = parsedTo.Date.AddDays(1).AddMilliseconds(-1)
                    End If
            End Select
            If EndDate.HasValue Then
@@ -438,7 +440,7 @@ Public Class WFEstatistica
                                                             .Color = i.item.Cor,
                                                             .FontColor = GetContrastColor(i.item.Cor),
                                                             .Count = String.Format("{0}: {1}", countText, i.total),
-                                                            .Percentual = String.Format("<span>{0}:</span> <span>{1}</span>", DrataVia.Globalization.Glossary.GetText("percent", Nothing), (i.total / CDbl(slasExecuted.Count)).ToString("P2"))})
+                                                            .Percentual = String.Format("<span>{0}:</span> <span>{1}</span>", DrataVia.Globalization.Glossary.GetText("percent", Nothing), If(slasExecuted.Count = 0, 0.0, i.total / CDbl(slasExecuted.Count)).ToString("P2"))})
        End If
        rpt.DataBind()
    End Sub
