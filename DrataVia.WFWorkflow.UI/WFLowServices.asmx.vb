@@ -15,6 +15,7 @@ Public Class WFlowServices
 
     <WebMethod()> _
     Public Function EncQueryString(ByVal strInformation As String) As String
+        If ValdaRex.Management.Settings.CurrentUser Is Nothing OrElse ValdaRex.Management.Settings.CurrentUser.Id <= 0 Then Return String.Empty
         Return Encryption.EncQueryStr(strInformation)
     End Function
     <WebMethod()> _
