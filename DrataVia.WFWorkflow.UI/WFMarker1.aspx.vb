@@ -231,6 +231,9 @@ Partial Public Class WFMarker1
             Case 3
                 CarregaAgrupamentos()
                 btnPrevious.Visible = True
+                btnNext.Visible = True
+            Case 4
+                btnPrevious.Visible = True
                 btnNext.Visible = False
             Case Else
                 btnNext.Visible = True
@@ -1918,7 +1921,7 @@ Partial Public Class WFMarker1
     Private Function GetServiceLink() As String
         ' Built from the current request's scheme and host; ContentId is encrypted, the key goes
         ' as it is.
-        Return $"{Request.Url.Scheme}://{Request.Url.Authority}{Request.ApplicationPath}WFContent/Modules/WFWorkflow/WFMarkerHandler.aspx?ContentId={Encryption.EncNumber(Me.Configuracao.ContentId)}&Key={Configuracao.Key}"
+        Return $"{Request.Url.Scheme}://{Request.Url.Authority}{Request.ApplicationPath.TrimEnd("/"c)}/WFContent/Modules/WFWorkflow/WFMarkerHandler.aspx?ContentId={Encryption.EncNumber(Me.Configuracao.ContentId)}&Key={Configuracao.Key}"
     End Function
 
 #End Region
