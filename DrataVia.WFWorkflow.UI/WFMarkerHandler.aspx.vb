@@ -73,7 +73,7 @@ Public Class WFMarkerHandler
                     ' default 300-second timeout that is about 60 retries. The loop also stops at
                     ' the deadline even if results are still pending, and whatever was last
                     ' returned then goes to the check below.
-                    While resultFilter.GetType.Name.ToLower.Contains("waitingresults") AndAlso
+                    While resultFilter IsNot Nothing AndAlso resultFilter.GetType.Name.ToLower.Contains("waitingresults") AndAlso
                     endDateTime > Now
                         Thread.Sleep(5000)
                         resultFilter = DrataVia.WFWorkflow.Services.Listagens.Markers.ListDetailed(markerConfigClone, New List(Of MarkerList.FiltroListagem), 0, 0)
