@@ -600,7 +600,9 @@ Partial Class WFMarkerList
 
                                 anexoName = anexoName.Split(">")(2).Replace("</a", "")
                                 Dim anexo As IWAnexo = anexos.FirstOrDefault(Function(x) x.Nome.Contains(anexoName))
-                                cellLbl.Text = String.Format("<a href=""{0}"" target=""_blank"">{1}</a><br />", DownloadHandler.GetLink(Domain.Tools.Dados.GetItemPath(ItemRow.ItemWorkflowId) & anexo.NomeArquivo & "#" & anexo.Nome, role, csrc), anexo.Nome)
+                                If anexo IsNot Nothing Then
+                                    cellLbl.Text = String.Format("<a href=""{0}"" target=""_blank"">{1}</a><br />", DownloadHandler.GetLink(Domain.Tools.Dados.GetItemPath(ItemRow.ItemWorkflowId) & anexo.NomeArquivo & "#" & anexo.Nome, role, csrc), anexo.Nome)
+                                End If
 
 
                             ElseIf anexoName IsNot Nothing AndAlso anexoName.Contains("<br />") Then
@@ -616,9 +618,13 @@ Partial Class WFMarkerList
                                         nomeAnexoborda = index(index.Length - 1).ToString()
                                     End If
 
-                                    Dim anexo As IWAnexo = anexos.FirstOrDefault(Function(x) x.NomeArquivo.Contains(nomeAnexoborda))
+                                    Dim anexo As IWAnexo = If(String.IsNullOrWhiteSpace(nomeAnexoborda), Nothing, anexos.FirstOrDefault(Function(x) x.NomeArquivo.Contains(nomeAnexoborda)))
 
-                                    novoAnexoName += String.Format("<a href=""{0}"" target=""_blank"" >{1}</a><br />", DownloadHandler.GetLink(Domain.Tools.Dados.GetItemPath(ItemRow.ItemWorkflowId) & anexo.NomeArquivo & "#" & anexo.Nome, role, csrc), anexo.Nome)
+                                    If anexo IsNot Nothing Then
+                                        novoAnexoName += String.Format("<a href=""{0}"" target=""_blank"" >{1}</a><br />", DownloadHandler.GetLink(Domain.Tools.Dados.GetItemPath(ItemRow.ItemWorkflowId) & anexo.NomeArquivo & "#" & anexo.Nome, role, csrc), anexo.Nome)
+                                    ElseIf Not String.IsNullOrWhiteSpace(arquivo) Then
+                                        novoAnexoName += arquivo & "<br />"
+                                    End If
 
                                 Next
 
@@ -632,7 +638,7 @@ Partial Class WFMarkerList
 
                                 Dim anexo As IWAnexo = anexos.FirstOrDefault(Function(x) x.NomeArquivo.Contains(anexoName))
 
-                                If Not String.IsNullOrWhiteSpace(anexo.NomeArquivo) AndAlso Not anexo.NomeArquivo.EndsWith("htm") Then
+                                If anexo IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(anexo.NomeArquivo) AndAlso Not anexo.NomeArquivo.EndsWith("htm") Then
                                     cellLbl.Text = String.Format("<a href=""{0}"" target=""_blank"">{1}</a><br />", DownloadHandler.GetLink(Domain.Tools.Dados.GetItemPath(ItemRow.ItemWorkflowId) & anexo.NomeArquivo & "#" & anexo.Nome, role, csrc), anexo.Nome)
 
                                 End If
