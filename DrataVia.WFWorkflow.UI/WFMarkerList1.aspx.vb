@@ -180,7 +180,7 @@ Public Class WFMarkerList1
         ' Panels are reset before loading so that only ShowWaiting or ShowNoItems, called during
         ' the load, can bring back the waiting or empty state.
         HidePanels()
-        WFMarkerList.LoadItemsList(False)
+        WFMarkerList.LoadItemsList(exportView)
     End Sub
 
     Private Sub IMarkerParent_ShowWaiting(mode As String) Implements IMarkerParent.ShowWaiting
