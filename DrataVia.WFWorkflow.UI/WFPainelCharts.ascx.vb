@@ -123,10 +123,11 @@ Public Class WFPainelCharts
 
     Private Function InicializaPaineis() As Boolean
         Dim forceRefresh As Boolean = False
+        Dim searchChanged As Boolean = PreviousSearch <> CurrentSearch
 
         ' A change in search text or selected process since the last call forces the visible panel
         ' to reload.
-        If PreviousSearch <> CurrentSearch Then forceRefresh = True
+        If searchChanged Then forceRefresh = True
         If PreviousProcess <> CurrentProcess Then forceRefresh = True
 
         PreviousProcess = CurrentProcess
@@ -136,7 +137,7 @@ Public Class WFPainelCharts
         ' Keeps the panel as it was before a non-blank search switches to LIST; it is passed on as
         ' the list's referrer.
         Dim cp As String = CurrentPanel
-        If Not String.IsNullOrWhiteSpace(CurrentSearch) Then CurrentPanel = "LIST"
+        If searchChanged AndAlso Not String.IsNullOrWhiteSpace(CurrentSearch) Then CurrentPanel = "LIST"
         Select Case CurrentPanel
             Case "PROCESS"
                 If Not painelProcesso.Visible Then
