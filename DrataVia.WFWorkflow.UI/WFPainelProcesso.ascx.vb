@@ -245,7 +245,7 @@ Partial Public Class WFPainelProcesso
 
             ' For example, 40 items with a maximum of 80 gives 50 * 0.85 = 42.5. The largest step
             ' gets 85, and no bar goes below 10.
-            currentWidth = item.ItemCount / maxValue * 100
+            currentWidth = If(maxValue > 0, item.ItemCount / maxValue * 100, 0.0)
             currentWidth = currentWidth * 0.85
             If currentWidth < 10 Then
                 currentWidth = 10
