@@ -71,6 +71,7 @@ Public Class Pendencies
 			Dim myCounters = counters.Where(Function(c) c.CounterType.Equals(counterType)).ToArray
 			If myCounters IsNot Nothing AndAlso myCounters.Any Then
 				total = myCounters.Sum(Function(item) item.Total)
+				If total > Decimal.Zero Then
 				For Each c In myCounters
 					last = c
 					' Truncates each share to four decimals. For totals 1, 1 and 1, each share is
@@ -81,6 +82,7 @@ Public Class Pendencies
 				' The rounding remainder goes to the last bar so the widths add up to 100%. For 1,
 				' 1 and 1, the last share becomes 0.3334.
 				last.Percent = last.Percent + (1 - totalPercent)
+				End If
 
 				' Must be attached before DataBind so that each item receives its color, width and
 				' link.
@@ -91,7 +93,7 @@ Public Class Pendencies
 			End If
 		End If
 
-		summary.Text = $"<span class='span-with-total'>{total} {title}</span> <span class='span-with-sup'>{title}<span/><sup>{total}</sup>"
+		summary.Text = $"<span class='span-with-total'>{total} {title}</span> <span class='span-with-sup'>{title}</span><sup>{total}</sup>"
 		showall.Text = $"{Services.MngGlossary.GetText("showall")}<i data-feather='arrow-right'></i>"
 
 		' Links are set only when there are items. A zero total leaves them without a URL.
