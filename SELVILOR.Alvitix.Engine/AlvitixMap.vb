@@ -87,6 +87,11 @@ Public Class AlvitixMap
 		If loadState IsNot Nothing Then
 			baseState = loadState.BaseState
 			Me.Title = loadState.Title
+			Me.MapHeight = loadState.MapHeight
+			Me.Latitude = loadState.Latitude
+			Me.Longitude = loadState.Longitude
+			Me.LocationName = loadState.LocationName
+			Me.LocationDescription = loadState.LocationDescription
 		End If
 
 		MyBase.LoadControlState(baseState)
