@@ -23,7 +23,7 @@ Public Class AlvitixText
         Return New TextState With
             {
                 .BaseState = MyBase.SaveControlState,
-                .Text = Text,
+                .Text = If(IsPassword, Nothing, Text),
                 .Title = Title,
                 .MaxLenght = MaxLenght,
                 .IsPassword = IsPassword,
@@ -107,7 +107,7 @@ Public Class AlvitixText
         If IsReadOnly Then writer.AddAttribute("readonly", "readonly")
         ' Zero or a negative value renders no length limit.
         If MaxLenght > 0 Then
-            writer.AddAttribute("maxlenght", MaxLenght.ToString)
+            writer.AddAttribute("maxlength", MaxLenght.ToString)
         End If
         If Not String.IsNullOrWhiteSpace(Watermark) Then writer.AddAttribute("placeholder", Watermark)
         If Not String.IsNullOrWhiteSpace(Pattern) Then writer.AddAttribute("pattern", Pattern)
