@@ -216,7 +216,7 @@ End Sub")
                         addedFields.Add(colName)
                         ret.AppendFormat("                                   If values.ContainsKey(""{0}"") Then", ffield.Name)
                         ret.AppendLine()
-                        ret.AppendFormat("                                       .SetProperty(""{0}"", values(""{0}""), .{0})", dataField)
+                        ret.AppendFormat("                                       .SetProperty(""{0}"", values(""{1}""), .{0})", dataField, ffield.Name)
                         ret.AppendLine()
                         ' When an existing item is edited and the field is missing from
                         ' values, the property is still marked as updated.
@@ -462,6 +462,7 @@ End Sub")
     ''' cache. Names are full manifest resource names.
     ''' </summary>
     Private Function GetTemplateCode(templateName As String) As String
+        SyncLock _templateCodes
         If _templateCodes.Keys.Contains(templateName) Then
             Return _templateCodes(templateName)
         Else
@@ -476,6 +477,7 @@ End Sub")
             End Using
             Return _templateCodes(templateName)
         End If
+        End SyncLock
     End Function
 
     ''' <summary>
@@ -489,7 +491,7 @@ End Sub")
 
         Public Sub New(results As CodeDom.Compiler.CompilerResults)
             If results IsNot Nothing Then
-                _CompiledAssembly = results.CompiledAssembly
+                If results.Errors Is Nothing OrElse Not results.Errors.HasErrors Then _CompiledAssembly = results.CompiledAssembly
                 If results.Errors IsNot Nothing Then
                     _Success = Not results.Errors.HasErrors
                     Dim tempAux As New List(Of CodeDom.Compiler.CompilerError)
