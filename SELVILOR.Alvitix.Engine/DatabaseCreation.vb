@@ -69,6 +69,7 @@ Public Module DatabaseCreation
             End If
         Next
         For Each field As Objects.DataField In fieldsInfo
+            If field.Delete AndAlso Not (From f In schemaInfo Where f.ColumnName.ToLower = field.ColumnName.ToLower Select f).Any Then Continue For
             If Not (From f In schemaInfo Where f.ColumnName.ToLower = field.ColumnName.ToLower Select f).Any Then
                 ' nuovo campo
                 returnValue.Add(New ConfigurationResultMessage With {.Type = MessageType.Warning, .Message = String.Format(Management.MngGlossary.GetText("addedfield"), field.ColumnName)})
@@ -86,9 +87,9 @@ Public Module DatabaseCreation
                 Dim currentType As Constants.FieldTypeValues = ConvertType(schemaField.ColumnType)
                 ' controllo caratteristiche
                 If Not CanConvertType(currentType, field.FieldType) Then
-                    returnValue.Add(New ConfigurationResultMessage With {.Type = MessageType.Error, .Message = String.Format(Management.MngGlossary.GetText("typemismatch"), field.ColumnName, CStr(currentType).Replace("SELVILOR.Alvitix.Objects.Constants.FieldTypeValues.", String.Empty), CStr(field.FieldType).Replace("SELVILOR.Alvitix.Objects.Constants.FieldTypeValues.", String.Empty))})
+                    returnValue.Add(New ConfigurationResultMessage With {.Type = MessageType.Error, .Message = String.Format(Management.MngGlossary.GetText("typemismatch"), field.ColumnName, currentType.ToString().Replace("SELVILOR.Alvitix.Objects.Constants.FieldTypeValues.", String.Empty), field.FieldType.ToString().Replace("SELVILOR.Alvitix.Objects.Constants.FieldTypeValues.", String.Empty))})
                 ElseIf (currentType <> field.FieldType) Then
-                    returnValue.Add(New ConfigurationResultMessage With {.Type = MessageType.Warning, .Message = String.Format(Management.MngGlossary.GetText("typechange"), field.ColumnName, CStr(currentType).Replace("SELVILOR.Alvitix.Objects.Constants.FieldTypeValues.", String.Empty), CStr(field.FieldType).Replace("SELVILOR.Alvitix.Objects.Constants.FieldTypeValues.", String.Empty))})
+                    returnValue.Add(New ConfigurationResultMessage With {.Type = MessageType.Warning, .Message = String.Format(Management.MngGlossary.GetText("typechange"), field.ColumnName, currentType.ToString().Replace("SELVILOR.Alvitix.Objects.Constants.FieldTypeValues.", String.Empty), field.FieldType.ToString().Replace("SELVILOR.Alvitix.Objects.Constants.FieldTypeValues.", String.Empty))})
                 End If
                 If (currentType = FieldTypeValues.CharacterField) Then
                     ' Character sizes may only grow. For example, 50 to 100 is a warning, while
@@ -230,6 +231,7 @@ Public Module DatabaseCreation
         ' The key column name depends on the form's CompatibleFormat.
         Dim primaryKeyName As String = Defaults.GetPKFieldName(configInfo.CompatibleFormat)
         For Each field In fieldsInfo
+            If field.Delete Then Continue For
             ' The key column is matched case-insensitively and gets the primary key template
             ' instead of its own type and nullability.
             If field.ColumnName.Equals(primaryKeyName, StringComparison.OrdinalIgnoreCase) Then
