@@ -249,7 +249,7 @@ Namespace Execution
             ' calls skip them and a cycle between fields ends.
             updatedFields.AddRange(ignoreFields)
             updatedFields.AddRange(pendingDataSourceFields.Select(Function(f) f.FieldName).ToList)
-            For Each fld As DataSourceDependecy In pendingDataSourceFields
+            For Each fld As DataSourceDependecy In pendingDataSourceFields.GroupBy(Function(p) p.FieldName).Select(Function(g) g.First())
                 Dim triggerField As FormField = fieldsInfo.Where(Function(f) f.Name = fld.FieldName).Select(Function(f) f).FirstOrDefault()
                 triggerField.PrepareInterface()
                 resultList.Add(triggerField.GetMobileConfig())
