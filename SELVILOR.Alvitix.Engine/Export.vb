@@ -40,12 +40,12 @@ Public Module Export
             If attachFile.StartsWith("\") Then
               attachFile = attachFile.Substring(1)
             End If
-            ' Keeps the file name from its last "/" on, and it is copied from the form folder into
-            ' the export folder.
-            Dim attachFileNoFolder = attachFile.Substring(attachFile.LastIndexOf("/"))
+            ' Keeps the file name after its last folder separator, and it is copied from the form
+            ' folder into the export folder.
+            Dim attachFileNoFolder = IO.Path.GetFileName(attachFile)
             Dim toCopy = formPath + attachFileNoFolder
             Dim newLoc = exportPath + attachFileNoFolder
-            IO.File.Copy(toCopy, newLoc)
+            IO.File.Copy(toCopy, newLoc, True)
           Next
         End If
       Next
@@ -196,6 +196,7 @@ Public Module Export
 
       Dim xmlFile As String = importPath + "FormConfiguration.xml"
       Dim formId = ImportFormInfo(Files.ReadFile(xmlFile, Nothing, Nothing), updateFormId, newTableName, newFormTitle, areaId)
+      If formId = 0 Then Return 0
 
       formPath = Management.Form.GetPhysicalPath(formId)
       If ( Not formPath.EndsWith("\") ) Then
@@ -270,9 +271,11 @@ Public Module Export
                 ' Ids in the package belong to the exported form, so they are cleared to make
                 ' Create add new records.
                 fld.Id = 0
-                For Each fd As FieldDataConfig In fld.DataFields
-                  fd.Id = 0
-                Next
+                If fld.DataFields IsNot Nothing Then
+                  For Each fd As FieldDataConfig In fld.DataFields
+                    fd.Id = 0
+                  Next
+                End If
                 Management.FormField.Create(fld, compatible)
               Next
             End If
@@ -288,16 +291,19 @@ Public Module Export
                 Management.FormField.Delete(eFld.Id)
               Else
                 fldCheck.Id = eFld.Id
-                For Each fd In fldCheck.DataFields
-                  ' Inside a matched field, data configs are matched by NameKey. Unmatched ones
-                  ' get Id 0 and are added as new.
-                  Dim eFdCheck = (From f In eFld.DataFields Where (f.NameKey = fd.NameKey)).FirstOrDefault
-                  If eFdCheck IsNot Nothing Then
-                    fd.Id = eFdCheck.Id
-                  Else
-                    fd.Id = 0
-                  End If
-                Next
+                If fldCheck.DataFields IsNot Nothing Then
+                  For Each fd In fldCheck.DataFields
+                    ' Inside a matched field, data configs are matched by NameKey. Unmatched ones
+                    ' get Id 0 and are added as new.
+                    Dim fdKey = fd.NameKey
+                    Dim eFdCheck = If(eFld.DataFields Is Nothing, Nothing, (From f In eFld.DataFields Where (f.NameKey = fdKey)).FirstOrDefault)
+                    If eFdCheck IsNot Nothing Then
+                      fd.Id = eFdCheck.Id
+                    Else
+                      fd.Id = 0
+                    End If
+                  Next
+                End If
                 Management.FormField.Update(fldCheck, compatible)
                 ' Matched fields are removed so that the loop below only creates fields the form
                 ' does not yet have.
@@ -306,9 +312,11 @@ Public Module Export
             Next
             For Each fld In fields
               fld.Id = 0
-              For Each fd As FieldDataConfig In fld.DataFields
-                fd.Id = 0
-              Next
+              If fld.DataFields IsNot Nothing Then
+                For Each fd As FieldDataConfig In fld.DataFields
+                  fd.Id = 0
+                Next
+              End If
               Management.FormField.Create(fld, compatible)
             Next
           End If
