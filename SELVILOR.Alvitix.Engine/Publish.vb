@@ -113,9 +113,14 @@ Public Module Publish
         Next
 
         formInfo.PublishDate = Now()
-        ' Stores userId as passed, with no fallback to the current user, so 0 is stored when
-        ' no id was given.
-        formInfo.PublisherId = userId
+        ' Stores userId when given, otherwise the current user, the same as the publish record.
+        If userId > 0 Then
+            formInfo.PublisherId = userId
+        ElseIf UserInfoManager.CurrentUser IsNot Nothing Then
+            formInfo.PublisherId = UserInfoManager.CurrentUser.Id
+        Else
+            formInfo.PublisherId = userId
+        End If
         Management.Form.Update(formInfo)
     End Sub
 
