@@ -79,6 +79,7 @@ Public Class ControlStateList
                 ' Publishing the list in the request items lets every ControlStateList built later
                 ' in the same request pick up this same list. The key is dropped when the list is
                 ' empty.
+                If Not System.Web.HttpContext.Current Is Nothing Then
                 If System.Web.HttpContext.Current.Items("NINKICONTROLSTATE") Is Nothing AndAlso (Not lst Is Nothing AndAlso lst.Any) Then
                     System.Web.HttpContext.Current.Items.Add("NINKICONTROLSTATE", lst)
                 ElseIf Not lst Is Nothing AndAlso lst.Any Then
@@ -87,6 +88,7 @@ Public Class ControlStateList
                     If Not System.Web.HttpContext.Current.Items("NINKICONTROLSTATE") Is Nothing Then
                         System.Web.HttpContext.Current.Items.Remove("NINKICONTROLSTATE")
                     End If
+                End If
                 End If
             End If
             ' A blank name is ignored but still returns True. False only means an exception was
@@ -166,7 +168,7 @@ Public Class ControlState
     End Function
 
     Public Overrides Function GetHashCode() As Integer
-        Return Control.GetHashCode
+        Return If(Control Is Nothing, 0, System.StringComparer.InvariantCultureIgnoreCase.GetHashCode(Control))
     End Function
 
 End Class
