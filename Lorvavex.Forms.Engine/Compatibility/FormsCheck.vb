@@ -804,8 +804,6 @@ Namespace Compatibility
                     Dim formReturn = DrataVia.WFWorkflow.Services.Configuration.Modulo.GetInfo("415973B1-A7FC-4CB1-B648-22933131141B")
                     For Each act In activities.ToArray()
                         Try
-                            act.ModuloId = formReturn.Id
-
                             ' The second module type links forms by a child form alias looked up
                             ' by activity id. Activities without one are skipped.
                             Dim childform = FormWorkflowConfigManager.GetFormChildConfig(act.Id)
