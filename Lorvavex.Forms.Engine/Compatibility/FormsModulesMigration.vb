@@ -137,6 +137,7 @@ Namespace Compatibility
 				For Each cont As DrataVia.ValdaRex.ValueObjects.Content In contents
 					Dim cttcfg As ContentConfig = DrataVia.ValdaRex.Management.Content.Config.GetInfo(cont.Id)
 					If cttcfg Is Nothing Then
+						hasErrors = True
 
 						result.ReturnList.Add(New PortalConfigProvider.ExecResult() With {
 							.ExecMessage = $"Configuracao do conteúdo [{cont.Id}] não encontrado!",
@@ -156,6 +157,7 @@ Namespace Compatibility
 											  .ExecMessage = $"URL do conteúdo {cttcfg.Title}[{cont.Id}] não encontrada!",
 											  .IsError = True
 										  })
+						hasErrors = True
 						Continue For
 					End If
 
@@ -249,8 +251,8 @@ Namespace Compatibility
 							  })
 			End If
 
-			' Only exceptions inside the Try set hasErrors. Items skipped for a missing config or
-			' URL add to ErrorItems but do not stop the delete.
+			' Exceptions inside the Try and items skipped for a missing config or URL set
+			' hasErrors, which stops the delete.
 			If formmod IsNot Nothing AndAlso Not hasErrors Then
 				DrataVia.ValdaRex.Management.Modules.Delete(formmod.Id)
 			End If
@@ -315,7 +317,8 @@ Namespace Compatibility
 							result.ReturnList.Add(New PortalConfigProvider.ExecResult() With {
 												  .ExecMessage = $"Relatório {cttcfg.Title}[{cont.Id}] na página {pgurl} é de procedure. Foi mantido!"
 										  })
-							' Continue For here also skips the ExecItems increment after the Try.
+							' Continue For skips the ExecItems increment after the Try, so it is counted here.
+							result.ExecItems += 1
 							Continue For
 						End If
 
