@@ -105,7 +105,7 @@ Namespace Compatibility
       'creating a new thread to run the task
       Dim taskConfig = New MigrationTools.TaskConfig With {.Context = HttpContext.Current, .Key = threadKey}
       ' HttpContext.Current belongs to the request thread, so it travels in taskConfig and the
-      ' worker reassigns it. DisableOldModules needs it for Server.MapPath. LongRunning asks the
+      ' worker reassigns it. Code called by the worker may still read it. LongRunning asks the
       ' scheduler for a dedicated thread instead of a pool thread.
       Dim workerTask = Task.Factory.StartNew(AddressOf MigrateWorkflowModules, taskConfig, Threading.CancellationToken.None, TaskCreationOptions.LongRunning, TaskScheduler.Default)
       CacheManagement.SaveToCache($"{threadKey}.TASK", workerTask)
@@ -741,6 +741,7 @@ Namespace Compatibility
           result.ReturnList.Add(New ExecResult With {.ExecMessage = $"Mensagem de etapa PR:{processInfo.Nome} STP:{etapa.Nome}[{etapa.Id}] [ERROR]", .IsError = True})
           result.ErrorItems += 1
         End Try
+        result.TotalItems += 1
         result.ExecItems += 1
       Next
     End Sub
@@ -782,8 +783,8 @@ Namespace Compatibility
     End Sub
 
     Private Sub DisableOldModules()
-      ' MapPath needs HttpContext.Current, which the worker restores from taskConfig.
-      Dim updateFile = HttpContext.Current.Server.MapPath("/WFResources/Common/Setup/LorvavexForms.UpdateModules.sql")
+      ' MapPath goes through the hosting environment, so it does not depend on a request context.
+      Dim updateFile = HostingEnvironment.MapPath("/WFResources/Common/Setup/LorvavexForms.UpdateModules.sql")
       ' The script runs only when the file exists. A failure is logged and not rethrown, so the
       ' run still ends.
       If File.Exists(updateFile) Then
