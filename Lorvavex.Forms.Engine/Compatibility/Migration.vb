@@ -43,13 +43,16 @@ Namespace Compatibility
             Catch ex As Exception
                 ' The config is reloaded, and the layout, data sources, configuration, editor and
                 ' edit date are cleared before it is passed to RollBackUpdate.
-                Dim oConfig As FormularioConfig = FormConfigManager.GetInfo(formId)
-                oConfig.FormLayout = Nothing
-                oConfig.DataSources = Nothing
-                oConfig.Configuration = Nothing
-                oConfig.Editor = Nothing
-                oConfig.DataEdicao = Nothing
-                FormConfigManager.RollBackUpdate(oConfig)
+                Try
+                    Dim oConfig As FormularioConfig = FormConfigManager.GetInfo(formId)
+                    oConfig.FormLayout = Nothing
+                    oConfig.DataSources = Nothing
+                    oConfig.Configuration = Nothing
+                    oConfig.Editor = Nothing
+                    oConfig.DataEdicao = Nothing
+                    FormConfigManager.RollBackUpdate(oConfig)
+                Catch
+                End Try
                 DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.PortalApplicationError, "Forms Migration", ex.ToString)
                 Return New MigrationResult With {.MigrationOK = False, .ErrorMessage = String.Format(MngGlossary.GetText("errmigration"), $"{errorReportListLabel}[{formId}]")}
             End Try
