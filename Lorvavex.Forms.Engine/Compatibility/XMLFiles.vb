@@ -24,9 +24,9 @@ Namespace Compatibility
             Dim xmlLayoutPath As String = Diretorios.GetPathName(formConfig.AreaId, formConfig.Id, Lorvavex.Forms.Management.Ferramentas.Diretorios.TipoArquivo.CONFIG)
             Dim xmlFormPath As String = Diretorios.GetPathName(formConfig.AreaId, formConfig.Id, Lorvavex.Forms.Management.Ferramentas.Diretorios.TipoArquivo.LAYOUT)
 
-            ' Either file is enough to attempt migration; when both are missing, a critical event
+            ' Both files are needed to attempt migration; when either is missing, a critical event
             ' is logged.
-            If File.Exists(xmlFormPath) OrElse File.Exists(xmlLayoutPath) Then Return True
+            If File.Exists(xmlFormPath) AndAlso File.Exists(xmlLayoutPath) Then Return True
 
             Events.Raise(Monitoring.EventTypes.Critical, "LorvavexMigration",
                          $"Forms files not found {vbNewLine}CONFIG:{xmlLayoutPath}{vbNewLine}LAYOUT:{xmlFormPath}", Monitoring.EventCodes.Migration, Nothing)
@@ -223,7 +223,7 @@ Namespace Compatibility
                         ' The included file is resolved from the data file's folder and the NAME
                         ' attribute. Its text is stored as Base64 of UTF-8, and a missing file
                         ' leaves Content unset.
-                        Dim srcFile As String = String.Concat(XMLFile.Directory.ToString, "\\", newDocXML.ChildNodes(0).FirstChild.Attributes("NAME").Value)
+                        Dim srcFile As String = String.Concat(XMLFile.Directory.ToString, "\\", xChild.Attributes("NAME").Value)
                         If File.Exists(srcFile) Then
                             objDS.Content = Convert.ToBase64String(Encoding.UTF8.GetBytes(File.ReadAllText(srcFile)))
                         End If
@@ -814,10 +814,10 @@ Namespace Compatibility
                 'key= e value=
                 Dim vItem As New ControlConfig.CollectionItem
                 vItem.ItemText = itemNode.InnerText
-                ' Attribute names are case-sensitive, so the attribute must be spelled "Value". An
-                ' item without it throws, and the caller logs the error and drops the whole Items
-                ' property.
-                vItem.ItemValue = itemNode.Attributes("Value").Value
+                ' Attribute names are case-sensitive, so "Value" is read first and "value" after
+                ' it. An item with neither throws, and the caller logs the error and drops the
+                ' whole Items property.
+                vItem.ItemValue = If(itemNode.Attributes("Value"), itemNode.Attributes("value")).Value
                 vItem.DependencyType = ControlConfig.DepType.None
 
                 ' An item with both text and value blank is skipped. When only one is blank, it
@@ -1136,9 +1136,10 @@ Namespace Compatibility
                 End Using
 
             Catch ex As Exception
-                ' A failure here is only logged, and DeleteConfigFiles goes on to delete the
+                ' A failure here is logged and rethrown, so DeleteConfigFiles deletes no
                 ' files.
                 Monitoring.Events.Raise(Monitoring.EventTypes.Critical, "XMLFiles.ExportBackup()", ex.ToString, Monitoring.EventCodes.Compatibility, Nothing)
+                Throw
             End Try
 
         End Sub
@@ -1206,7 +1207,7 @@ Namespace Compatibility
 
                 document.Add(xfields)
 
-                Files.WriteFile(Diretorios.GetPathName(formConfig.AreaId, formConfig.Id, Ferramentas.Diretorios.TipoArquivo.CONFIG),
+                Files.WriteFile(Diretorios.GetPathName(formConfig.AreaId, formConfig.Id, Ferramentas.Diretorios.TipoArquivo.LAYOUT),
                     String.Concat(document.Declaration.ToString, document.ToString), Nothing, Nothing)
 
             Catch e As Exception
@@ -1221,7 +1222,7 @@ Namespace Compatibility
                 If datasources Is Nothing OrElse Not datasources.Any Then Exit Sub
 
                 Dim document As New XDocument
-                Dim xDataSources As New XElement("FORMFIELDS")
+                Dim xDataSources As New XElement("DATASOURCES")
 
                 For Each ds In datasources
                     Dim xNode As XElement = Lorvavex.Forms.Management.FormsDataSources.GetProvider(ds.Provider).ExportFileConfig(ds, formConfig)
