@@ -23,6 +23,7 @@ Public Module ConfigurationManager
         Dim mapping As New Dictionary(Of String, String)
 
         controlsConfig = GetFieldsConfiguration(formInfo)
+        If controlsConfig Is Nothing Then Return mapping
         '---------------------------------------------------
         Dim id As ControlConfig = controlsConfig.Where(Function(c) c.IsIdField).Select(Function(c) c).FirstOrDefault
         If id IsNot Nothing Then mapping.Add(id.Apelido, "Id")
@@ -386,6 +387,7 @@ Public Module ConfigurationManager
     Public Function GetDIVChildControls(formInfo As IFormConfigInfo, divAlias As String, dataOnly As Boolean) As IEnumerable(Of ControlConfig)
         Dim allconfigs As IEnumerable(Of ControlConfig) = ConfigurationManager.GetFieldsConfiguration(formInfo)
         Dim childrenList As New List(Of ControlConfig)
+        If allconfigs Is Nothing Then Return childrenList.ToArray
         'Get root controls
         Dim rootControls As List(Of ControlConfig) = allconfigs.Where(Function(c) String.IsNullOrWhiteSpace(c.ParentIdentifier)).Select(Function(c) c).ToList
         If rootControls?.Any Then childrenList.AddRange(rootControls)
