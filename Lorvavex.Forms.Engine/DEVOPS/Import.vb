@@ -33,9 +33,9 @@ Namespace DEVOPS
                                 Dim oldestDate As New Date(CInt(dirDate.Substring(0, 4)), CInt(dirDate.Substring(4, 2)), CInt(dirDate.Substring(6, 2)), 23, 59, 59)
                                 ' The folder date is set to 23:59:59 and compared with today at
                                 ' midnight. Only folders from previous days are deleted; today's
-                                ' are kept. Directory.Delete without recursion throws on a
-                                ' non-empty folder, which ends the loop through the catch.
-                                If oldestDate < Now.Date Then Directory.Delete(dirName)
+                                ' are kept. Directory.Delete is recursive, so the extracted
+                                ' files are removed with the folder.
+                                If oldestDate < Now.Date Then Directory.Delete(dirName, True)
                             End If
                         End If
                     End If
@@ -43,7 +43,7 @@ Namespace DEVOPS
             Catch ex As Exception
                 'nada. Se conseguir, limpou a pasta
             End Try
-            Dim tempPath As String = Path.Combine(phyDirPath, String.Format("IMP_{0}\", Now.ToString("yyyyMMddhhmmss")))
+            Dim tempPath As String = Path.Combine(phyDirPath, String.Format("IMP_{0}_{1}\", Now.ToString("yyyyMMddHHmmss"), impId))
             Folders.Create(tempPath)
 
             Return tempPath
@@ -267,7 +267,7 @@ Namespace DEVOPS
                     newList.Append(roleId)
                 End If
             Next
-            cfg.SetPropertyValue(propertyName, newList)
+            cfg.SetPropertyValue(propertyName, newList.ToString)
         End Sub
 
         ''' <summary>
@@ -290,6 +290,12 @@ Namespace DEVOPS
                         newRole.Name = roleInfo.RoleName
                         newRole.Owner = areaInfo.Portal.Id
                         RoleManagement.AddRole(newRole)
+                        Dim createdRole = RoleManagement.GetRolebyGuid(roleInfo.RoleGUID)
+                        For Each cfg In controls
+                            FixMapping(cfg, "AC_EDIT", roleInfo.RoleId, createdRole.Id)
+                            FixMapping(cfg, "AC_VIEW", roleInfo.RoleId, createdRole.Id)
+                            FixMapping(cfg, "AC_DELETE", roleInfo.RoleId, createdRole.Id)
+                        Next
                     ElseIf roleInfo.RoleId <> roleInfo.MappedId Then
                         For Each cfg In controls
                             FixMapping(cfg, "AC_EDIT", roleInfo.RoleId, roleInfo.MappedId)
