@@ -68,7 +68,8 @@ Namespace DEVOPS
       ''' dictionary keys.
       ''' </summary>
       Public Overrides Function Equals(obj As Object) As Boolean
-         Return TryCast(obj, RoleMappingInfo).RoleId = RoleId
+         Dim other As RoleMappingInfo = TryCast(obj, RoleMappingInfo)
+         Return other IsNot Nothing AndAlso other.RoleId = RoleId
       End Function
 
       Public Overrides Function GetHashCode() As Integer
