@@ -99,7 +99,7 @@ Namespace DataSources
           ' when spaces, parentheses or these operators surround it, so a name next to a comma is
           ' left as is. Numbers are written with "en" formatting so NCalc always sees a dot
           ' decimal, as in " ( 3.5 * 2 ) ".
-          workExpression = Regex.Replace(String.Format(" {0} ", workExpression), String.Format("(?<=[() +\-*\/%<>=])({0})(?=[() +\-*\/%<>=])", workingParam), numericValue.ToString(Globalization.CultureInfo.GetCultureInfo("en")), RegexOptions.IgnoreCase)
+          workExpression = Regex.Replace(String.Format(" {0} ", workExpression), String.Format("(?<=[() +\-*\/%<>=])({0})(?=[() +\-*\/%<>=])", Regex.Escape(workingParam)), numericValue.ToString(Globalization.CultureInfo.GetCultureInfo("en")), RegexOptions.IgnoreCase)
 
         Next
 
