@@ -77,7 +77,7 @@ Namespace DataSources
       Dim workingFormula As FormulaProvider = FormsFormulas.GetFormula(config.FormulaIdentifier)
 
       Dim workingParameters As New Dictionary(Of String, Object)
-      For Each workingParam As DataSourceParameter In config.Parameters
+      For Each workingParam As DataSourceParameter In If(config.Parameters, Enumerable.Empty(Of DataSourceParameter)())
         ' Parameter names must be unique because Dictionary.Add throws on a repeated key. Each
         ' value is resolved by GetParamValue: "%%" reads a context value, "$$" a form field or
         ' loaded text, and anything else passes through as a literal.
