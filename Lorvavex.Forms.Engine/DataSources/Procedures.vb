@@ -152,10 +152,10 @@ Namespace DataSources
 
             tmpDataSource.Add(New XAttribute("TYPE", "PROCEDURE"))
             tmpDataSource.Add(New XAttribute("NAME", tmpConfig.Title))
-            ' ConnectionAlias and Title must be set, because an XAttribute built with a Nothing
-            ' value throws ArgumentNullException. CONNECTION is optional on load, so it may be
-            ' unset here.
-            tmpDataSource.Add(New XAttribute("CONNECTION", tmpConfig.ConnectionAlias))
+            ' Title must be set, because an XAttribute built with a Nothing
+            ' value throws ArgumentNullException. CONNECTION is optional on load, so it is
+            ' written only when ConnectionAlias is set.
+            If tmpConfig.ConnectionAlias IsNot Nothing Then tmpDataSource.Add(New XAttribute("CONNECTION", tmpConfig.ConnectionAlias))
 
             Dim tmpParams As New System.Text.StringBuilder
             If tmpConfig.Parameters?.Any Then
