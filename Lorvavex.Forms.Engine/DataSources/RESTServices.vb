@@ -234,11 +234,10 @@ Public Class RESTServices
         Dim erNode As New XElement("RETURNVALUES")
         If cfg.ReturnValues?.Any Then
             Dim sOwner As String = cfg.Title
-            ' This cuts the title before "(" and also drops the character just before it, so
-            ' "Orders (open)" gives "Orders". A title starting with "(" gives a length of -1, and
-            ' Substring throws.
+            ' This cuts the title before "(" and trims the trailing spaces, so "Orders (open)"
+            ' gives "Orders".
             If sOwner.Contains("(") Then
-                sOwner = sOwner.Substring(0, sOwner.IndexOf("(") - 1)
+                sOwner = sOwner.Substring(0, sOwner.IndexOf("(")).TrimEnd()
             End If
 
             For Each dsField In cfg.ReturnValues
@@ -265,6 +264,7 @@ Public Class RESTServices
             .Accept = newValue.AcceptedReturnFormat,
             .AttachErrorResponse = newValue.ThrowErrorOnException,
             .ContentType = newValue.ContentType,
+            .Content = newValue.Content,
             .Description = newValue.Description,
             .Method = newValue.Method,
             .Headers = Nothing,
@@ -432,13 +432,12 @@ Public Class RESTServices
                 If jo IsNot Nothing Then
                     CreateDataTables(ds, $"{identifier}|{jvTag.Name}", jo)
                 Else
-                    ' Here the first element is used even when it is null, and an empty array
-                    ' throws. The exception reaches the Try in the calling CreateDataTables, which
-                    ' logs it, so that caller's table is never added.
-                    Dim jv As JToken = jvTag.Value.ToArray().First
+                    ' The column type comes from the first non-null element, and falls back to
+                    ' String when every element is null or the array is empty.
+                    Dim jv As JToken = jvTag.Value.ToArray().Where(Function(a) CType(a, JValue).Value IsNot Nothing).FirstOrDefault()
 
                     Dim multDtable As New System.Data.DataTable($"{identifier}|{jvTag.Name}")
-                    multDtable.Columns.Add(jvTag.Name, CType(jv, JValue).Value.GetType)
+                    multDtable.Columns.Add(jvTag.Name, If(jv IsNot Nothing, CType(jv, JValue).Value.GetType, GetType(String)))
                     DSTools.AppendTable(ds, multDtable)
                 End If
             End If
@@ -454,9 +453,9 @@ Public Class RESTServices
     Private Sub AppendRowsToDataTable(ByVal dt As System.Data.DataTable, ByVal baseObj As JObject)
         Try
             ' A one-column table uses its column name as a path from the root object. An array
-            ' gives one row per element and a scalar gives one row. This test runs before the "|"
-            ' check, so a one-column object table also loads this way.
-            If dt.Columns.Count = 1 Then
+            ' gives one row per element and a scalar gives one row. A one-column table whose "|"
+            ' path holds an array of objects goes to the "|" branch, so each element is read.
+            If dt.Columns.Count = 1 AndAlso Not (dt.TableName.Contains("|") AndAlso If(baseObj.SelectToken(dt.TableName.Substring(dt.TableName.IndexOf("|") + 1))?.Children(Of JObject)().Any(), False)) Then
                 Dim columnsPath As String = dt.Columns(0).ColumnName
 
                 Dim column As JToken = baseObj.SelectToken(columnsPath)
