@@ -360,9 +360,9 @@ Namespace DataSources
 
         Private Sub AppendRowsToDataTable(dt As DataTable, baseObj As Object)
             Try
-                ' Any table with exactly one column takes the whole value, or each array element,
-                ' in that column.
-                If dt.Columns.Count = 1 Then
+                ' A table with exactly one column takes a simple value, or each element of an
+                ' array value, in that column. Objects are read by property name below.
+                If dt.Columns.Count = 1 AndAlso (baseObj.GetType.IsArray OrElse Not DrataVia.Library.Objects.IsObjectType(baseObj.GetType)) Then
                     'WE HAVE TO PUT THE DATA INTO THE FIRST AND ONLY COLUMN
                     Dim columnName As String = dt.Columns(0).ColumnName
                     If baseObj.GetType.IsArray Then
@@ -414,7 +414,9 @@ Namespace DataSources
                 ' DBNull. The path "Address.City" reads Address, then City on that value.
                 If pInfo Is Nothing Then Return Nothing
                 'CONTINUE WITH LABEL UNTIL WE GET THE CORRECT VALUE
-                Return GetPropertyValue(propertyName.Substring(propertyName.IndexOf(".") + 1), pInfo.GetValue(baseObject))
+                Dim nextObject As Object = pInfo.GetValue(baseObject)
+                If nextObject Is Nothing Then Return Nothing
+                Return GetPropertyValue(propertyName.Substring(propertyName.IndexOf(".") + 1), nextObject)
             Else
                 'WE HAVE REACHED A SIMPLE PROPERTY LET'S RETURN IT
                 Dim pInfo As PropertyInfo = baseObject.GetType.GetProperty(propertyName)
