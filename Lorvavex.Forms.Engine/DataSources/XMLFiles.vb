@@ -183,7 +183,7 @@ Namespace DataSources
         End Function
 
         Private Sub SaveFileContent(filename As String, content As String)
-            If FormId Then
+            If FormId AndAlso content IsNot Nothing Then
                 Dim strContent As String = System.Text.ASCIIEncoding.UTF8.GetString(Convert.FromBase64String(content))
                 Dim contentDirectory As String = ResolveContentPath(filename)
                 If contentDirectory Is Nothing Then Return
@@ -207,6 +207,8 @@ Namespace DataSources
             ' plain XML text, while Content is Base64.
             If (overridenFiles IsNot Nothing AndAlso overridenFiles.ContainsKey($"{dsConfig.Identifier}|{dsConfigFile.Filename}")) Then
                 xmlContent = overridenFiles.Item($"{dsConfig.Identifier}|{dsConfigFile.Filename}")
+            ElseIf dsConfigFile.Content Is Nothing Then
+                Return New System.Data.DataSet
             Else
                 xmlContent = System.Text.ASCIIEncoding.UTF8.GetString(Convert.FromBase64String(dsConfigFile.Content))
             End If
