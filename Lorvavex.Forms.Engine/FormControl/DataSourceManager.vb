@@ -16,7 +16,7 @@ Namespace FormControl
          Try
             If pInfo IsNot Nothing Then
                If baseObject Is Nothing AndAlso Not required Then
-                  pInfo.SetValue(baseObject, Nothing)
+                  If pInfo.GetSetMethod(True)?.IsStatic Then pInfo.SetValue(baseObject, Nothing)
                Else
                   If String.IsNullOrWhiteSpace(baseValue) Then
                      pInfo.SetValue(baseObject, Nothing, Nothing)
@@ -212,7 +212,7 @@ Namespace FormControl
          Dim cttTable As DataTable = GetDataTable(valuePath, dataSourceResult)
          If cttTable IsNot Nothing Then
             Dim colName = GetColumnName(valuePath, cttTable)
-            If colName IsNot Nothing Then
+            If colName IsNot Nothing AndAlso cttTable.Rows.Count > 0 Then
                Dim valueToassign = cttTable.Rows(0)(colName)
                If IsDBNull(valueToassign) Then valueToassign = Nothing
                Return valueToassign
