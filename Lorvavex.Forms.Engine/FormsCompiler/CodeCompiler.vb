@@ -255,9 +255,10 @@ Namespace FormsCompiler
                 ' (Opcional) Inclua os que você já passou para o compilador (não obrigatório)
                 If allassemblies?.Any() Then
                     For Each n In allassemblies
-                        ' Entries are compared as given, case-sensitively, with the simple names
-                        ' gathered below.
-                        If Not reqList.Contains(n) Then reqList.Add(n)
+                        ' Entries, without a .dll suffix, are compared case-sensitively with the
+                        ' simple names gathered below.
+                        Dim simpleName As String = If(n.EndsWith(".dll", StringComparison.OrdinalIgnoreCase), n.Substring(0, n.Length - 4), n)
+                        If Not reqList.Contains(simpleName) Then reqList.Add(simpleName)
                     Next
                 End If
                 ' 1.2 — Carregar assemblies já carregados na AppDomain, seguindo o mesmo padrão
