@@ -23,6 +23,7 @@ Namespace FormsCompiler
             ReturnMessages.Add(New CompileMessage With {.Text = msg, .Type = type})
         End Sub
 
+        <Serializable()>
         Public Class CompileMessage
 
             Property Text As String
