@@ -598,7 +598,7 @@ Namespace FormsCompiler
                     End If
                 End If
 
-                content = Regex.Replace(content, prevCtrlDefinition, newCtrlDefinition, RegexOptions.IgnoreCase)
+                content = Regex.Replace(content, Regex.Escape(prevCtrlDefinition), newCtrlDefinition.Replace("$", "$$"), RegexOptions.IgnoreCase)
             Next
 
             Return UpdateCFLR(content)
