@@ -87,7 +87,7 @@ Namespace FormsCompiler
                         If Not GetDBFormattedType(dbCol.FieldType).Equals(GetDBType(adt.DBType, adt.Sensivel)) Then
                             ret.AddMessage(String.Format(MngGlossary.GetText("errcoldef"), adt.Apelido, adt.DBType, dbCol.FieldType), CompilerReturn.CompileMessage.MessageType.Error)
                         Else
-                            If GetDBType(dbCol.FieldType, False).Equals("nVarChar") Then
+                            If GetDBFormattedType(dbCol.FieldType).Equals("nVarChar") Then
                                 ' A wider existing column is only warned about, never shrunk, and
                                 ' a narrower one is flagged for widening. dbCol is found only when
                                 ' the table exists, so the tableExists test always holds here.
@@ -404,7 +404,7 @@ Namespace FormsCompiler
                         fieldsToCreate.Add(dbField)
                     Else
                         'Verify if the type is the same and, if varchar, the new size
-                        If GetDBType(moduleField.FieldType, False).Equals("nVarChar") Then
+                        If GetDBFormattedType(moduleField.FieldType).Equals("nVarChar") Then
                             ' Columns are only ever widened here. A column wider than the
                             ' configuration is left as is and is only warned about during
                             ' validation.
