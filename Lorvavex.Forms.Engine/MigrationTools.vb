@@ -40,6 +40,10 @@ Public Module MigrationTools
                 For i = 1 To loopCount
                     retTask = CacheManagement.GetFromCache(cacheKey)
 
+                    If retTask Is Nothing Then
+                        Return Nothing
+                    End If
+
                     If retTask.Ended = True Then
                         Exit For
                     End If
@@ -85,7 +89,7 @@ Public Module MigrationTools
 
                 ' A missing, faulted or canceled task is reported as an error and the cache is
                 ' cleared. RanToCompletion without Ended still counts as in progress.
-                If Not task Is Nothing AndAlso (task.Status = Threading.Tasks.TaskStatus.RanToCompletion OrElse task.Status = Threading.Tasks.TaskStatus.Running) Then
+                If Not task Is Nothing AndAlso (task.Status = Threading.Tasks.TaskStatus.RanToCompletion OrElse task.Status = Threading.Tasks.TaskStatus.Running OrElse task.Status = Threading.Tasks.TaskStatus.WaitingToRun OrElse task.Status = Threading.Tasks.TaskStatus.WaitingForActivation) Then
                     retList.Add(New ExecResult() With {.ExecMessage = $"<b>--- Execução em andamento...{retTask.ExecItems}/{retTask.TotalItems} ---</b>"})
                 Else
                     retList.Add(New ExecResult() With {.ExecMessage = $"<b>--- ERRO NA EXECUCAO!...Itens processados:{retTask.ExecItems}/{retTask.TotalItems} ---</b>", .IsError = True})
@@ -122,7 +126,7 @@ Public Module MigrationTools
 
         'Grava o arquivo de log com o resultado da execução
 
-        Dim logFilePath As String = IO.Path.Combine(AppSettings.Paths.AppDataPhysical, String.Format("FORMS{0}_{1}.log", action.ToUpper(), Now.ToString("yyMMddhhmm")))
+        Dim logFilePath As String = IO.Path.Combine(AppSettings.Paths.AppDataPhysical, String.Format("FORMS{0}_{1}.log", action.ToUpper(), Now.ToString("yyMMddHHmm")))
         Dim errMessage As String = Nothing
 
         ' Any existing file with the same name is deleted first. The name only resolves to the
