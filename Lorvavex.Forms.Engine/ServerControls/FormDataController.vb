@@ -352,7 +352,10 @@ Namespace ServerControls
 
             If Me.Controls.Count > 0 Then
                 ' The child is asked to reset its own state before it is removed from the tree.
-                DirectCast(Me.Controls(0), FormControlBase).ResetState()
+                Dim loadedForm As FormControlBase = TryCast(Me.Controls(0), FormControlBase)
+                If loadedForm IsNot Nothing Then
+                    loadedForm.ResetState()
+                End If
                 Me.Controls.Clear()
             End If
         End Sub
