@@ -157,7 +157,7 @@ Namespace ServerControls
             Dim endOffset As Integer = itemOffset + Me.ItemsPerRequest
             Dim itemsCount As Integer = allItems.Count
 
-            If endOffset > itemsCount Then
+            If endOffset > itemsCount OrElse Me.ItemsPerRequest = 0 Then
                 endOffset = itemsCount
             End If
 
