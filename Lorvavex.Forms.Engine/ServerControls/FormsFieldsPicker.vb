@@ -158,7 +158,7 @@ Namespace ServerControls
             ' message reads "20 / 23" and EndOfItems stays false.
             Dim numLimitItems As Integer = (e.NumberOfItems + Me.ItemsPerRequest)
 
-            If numLimitItems > numTotalItems Then
+            If numLimitItems > numTotalItems OrElse Me.ItemsPerRequest = 0 Then
                 numLimitItems = numTotalItems
             End If
 
