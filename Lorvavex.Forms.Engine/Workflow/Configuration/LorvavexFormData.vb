@@ -209,10 +209,10 @@ Namespace Workflow.Configuration
                     info = formData.GetType.GetProperty(fieldsMapping(cfg.Apelido))
                 End If
 
-                ' When neither name matches a property, the loop ends and the remaining fields are
-                ' not written.
+                ' When neither name matches a property, that field is skipped and the remaining
+                ' fields are still written.
                 If info Is Nothing Then
-                    Return
+                    Continue For
                 End If
 
                 ' Null values become empty elements; others use ToString.
