@@ -174,11 +174,13 @@ Namespace Workflow.Configuration
         Public Function GetInternalDependencies(activityId As Integer) As IEnumerable(Of String)
             Dim srcs = Engine.Configuration.ConfigurationManager.GetDataSourcesConfig(Management.PublishedForm.GetLastPublished(GetFormFillConfig(DrataVia.WFWorkflow.Services.Processo.Configuration.Atividade.GetInfo(activityId)).FormAlias))
             Dim retValue As New List(Of String)
-            For Each s In srcs
-                Dim provider As DataSourceProvider = Management.FormsDataSources.GetProvider(s.Provider)
-                Dim dep = provider.GetInternalDependency(s)
-                If Not String.IsNullOrWhiteSpace(dep) Then retValue.Add($"{s.Title} [{provider.Title}]: {dep}")
-            Next
+            If srcs IsNot Nothing Then
+                For Each s In srcs
+                    Dim provider As DataSourceProvider = Management.FormsDataSources.GetProvider(s.Provider)
+                    Dim dep = provider.GetInternalDependency(s)
+                    If Not String.IsNullOrWhiteSpace(dep) Then retValue.Add($"{s.Title} [{provider.Title}]: {dep}")
+                Next
+            End If
 
             ' Same Nothing-on-empty rule as the external dependencies.
             Return If(retValue.Any, retValue, Nothing)
