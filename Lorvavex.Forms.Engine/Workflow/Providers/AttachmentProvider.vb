@@ -73,8 +73,8 @@ Namespace Workflow.Providers
         End Function
 
         ''' <summary>
-        ''' Returns 0 when a precondition fails and 1 once the save steps run. Those steps log their
-        ''' own errors and do not change the result.
+        ''' Returns 0 when a precondition fails or the form data is not saved, and 1 otherwise. The
+        ''' link step logs its own errors and does not change the result.
         ''' </summary>
         Public Overrides Function AddAttachment(itemid As Integer, processId As Integer, attAlias As String, content As IEnumerable(Of ParamDetail)) As Integer
 
@@ -107,6 +107,9 @@ Namespace Workflow.Providers
             ' Dados do Formulário a ser salvo
             '----------------------------------------------------------------------------------------------------------
             Dim formData As IFormsDataObject = SaveFormData(finfo, content, latestDataListVersion, True)
+            If (formData Is Nothing) Then
+                Return 0
+            End If
 
             ' Item
             '----------------------------------------------------------------------------------------------------------
@@ -291,9 +294,13 @@ Namespace Workflow.Providers
                             If (detail.ListContent?.Any()) Then
                                 Dim childForm As Lorvavex.Forms.Objects.PublishedForm = PublishedForm.GetLastPublished(campo.GetPropertyValue(Of String)("ChildFormAlias", String.Empty))
                                 If (childForm IsNot Nothing) Then
-                                    ' Only the first entry of ListContent is saved, as one child
-                                    ' record of the last published child form.
-                                    SaveFormData(childForm, detail.ListContent.First(), iteminfo, False, formsData.GUID)
+                                    ' Each entry of ListContent is saved as one child record of
+                                    ' the last published child form.
+                                    For Each row In detail.ListContent
+                                        If (SaveFormData(childForm, row, iteminfo, False, formsData.GUID) Is Nothing) Then
+                                            Return Nothing
+                                        End If
+                                    Next
                                 End If
                             End If
                         End If
