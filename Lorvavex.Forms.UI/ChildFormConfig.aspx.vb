@@ -415,7 +415,7 @@ Public Class ChildFormConfig
     ''' <summary>
     ''' Each dragged row is removed from highest index to lowest, so the indexes still to be removed
     ''' stay valid. Inserting each one at position 0 keeps the dragged rows in their original order.
-    ''' Every removal at or before the drop point moves that point back by one. Example: with
+    ''' Every removal before the drop point moves that point back by one. Example: with
     ''' A,B,C,D, dropping B below D gives 4, then 3 after removing B, so the result is A,C,D,B.
     ''' </summary>
     Private Sub grdFields_RowDrop(sender As Object, e As GridDragDropEventArgs) Handles grdFields.RowDrop
@@ -436,7 +436,7 @@ Public Class ChildFormConfig
             Dim index = dragedItem.ItemIndex
             draggedLines.Insert(0, lst(index))
             lst.RemoveAt(index)
-            If index <= insertIndex Then insertIndex -= 1
+            If index < insertIndex Then insertIndex -= 1
         Next
 
         ' The clamp keeps InsertRange within 0..Count. Order is not renumbered here;
