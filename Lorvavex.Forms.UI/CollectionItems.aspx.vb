@@ -264,8 +264,8 @@ Public Class CollectionItems
 
         If FormControl.CurrentConfig.Collection IsNot Nothing Then
             listItems = FormControl.CurrentConfig.Collection.ToList()
-            ' New items go at the end. With 3 items the new one gets Order 4.
-            newItem.Order = listItems.Count + 1
+            ' New items go at the end. With highest Order 3 the new one gets Order 4.
+            newItem.Order = If(listItems.Any(), listItems.Max(Function(i) i.Order), 0) + 1
         Else
             listItems = New List(Of ControlConfig.CollectionItem)()
             newItem.Order = 1
