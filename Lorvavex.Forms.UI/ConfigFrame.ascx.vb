@@ -137,6 +137,8 @@ Partial Public Class ConfigFrame
                     ' Both the identifier and the module must match, ignoring case; the first
                     ' match wins.
                     CurrentConfig = FormControlsConfig.Where(Function(c) (c.Identifier.Equals(ControlId, StringComparison.InvariantCultureIgnoreCase) AndAlso c.ModuleIdentifier.Equals(moduleid, StringComparison.InvariantCultureIgnoreCase))).Select(Function(c) c).FirstOrDefault
+                Else
+                    CurrentConfig = Nothing
                 End If
 
                 If CurrentConfig Is Nothing Then
@@ -314,7 +316,7 @@ Partial Public Class ConfigFrame
     Private Function GetPopupOpen(pagename As String, pagetitle As String, frmId As String, ctrlid As String, Optional qryStr As String = Nothing) As String
         ' qryStr is appended as is and must start with "&". Returning false stops the button from
         ' posting back.
-        Return $"var ow = window.radopen('./Popups/{pagename}.aspx?FormId={frmId}&Controle={ctrlid}{qryStr}', 'EditDialog');ow.set_title('{pagetitle}');return false;"
+        Return $"var ow = window.radopen('./Popups/{pagename}.aspx?FormId={frmId}&Controle={ctrlid}{qryStr}', 'EditDialog');ow.set_title('{HttpUtility.JavaScriptStringEncode(pagetitle)}');return false;"
     End Function
 
     Private Sub ConfigFrame_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
