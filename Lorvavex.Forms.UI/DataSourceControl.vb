@@ -202,7 +202,7 @@ Public MustInherit Class DataSourceControl
   ''' "ORDERSþ001".
   ''' </summary>
   Private Function GetUniqueIdentifier(baseIdentifier As String) As String
-    Dim lastId = Me.FormControl.FormDataSources.Where(Function(d) d.Identifier.StartsWith(baseIdentifier)).Select(Function(d) d).OrderBy(Function(d) d.Identifier).LastOrDefault
+    Dim lastId = Me.FormControl.FormDataSources.Where(Function(d) d.Identifier.Equals(baseIdentifier) OrElse d.Identifier.StartsWith(String.Format("{0}þ", baseIdentifier))).Select(Function(d) d).OrderBy(Function(d) d.Identifier).LastOrDefault
     If lastId Is Nothing Then
       Return baseIdentifier
     Else
@@ -246,9 +246,9 @@ Public MustInherit Class DataSourceControl
   ''' </summary>
   Friend Sub ShowError(message As String)
     If message.StartsWith("@") Then
-      Page.ClientScript.RegisterStartupScript(GetType(String), "ERROR", String.Format("alert('{0}');", MngGlossary.GetText(message.Substring(1))), True)
+      Page.ClientScript.RegisterStartupScript(GetType(String), "ERROR", String.Format("alert('{0}');", System.Web.HttpUtility.JavaScriptStringEncode(MngGlossary.GetText(message.Substring(1)))), True)
     Else
-      Page.ClientScript.RegisterStartupScript(GetType(String), "ERROR", String.Format("alert('{0}');", message), True)
+      Page.ClientScript.RegisterStartupScript(GetType(String), "ERROR", String.Format("alert('{0}');", System.Web.HttpUtility.JavaScriptStringEncode(message)), True)
     End If
   End Sub
 
