@@ -66,7 +66,7 @@ Public Class MainEditor
         Get
             If _FormInfo Is Nothing Then
                 _FormInfo = Management.FormConfigManager.GetInfo(FormId)
-                RefreshControls()
+                If _FormInfo IsNot Nothing Then RefreshControls()
             End If
             Return _FormInfo
         End Get
@@ -284,7 +284,7 @@ Public Class MainEditor
         If IsMigrationPending() Then
             Dim oResult = Engine.Compatibility.Migration.MigrateForm(FormConfigInfo.Id)
             ' The error message is placed inside a single-quoted JavaScript string.
-            If oResult.MigrationOK = False Then Page.ClientScript.RegisterStartupScript(GetType(String), "MIGRATIONERROR", $"alert('{oResult.ErrorMessage}');", True)
+            If oResult.MigrationOK = False Then Page.ClientScript.RegisterStartupScript(GetType(String), "MIGRATIONERROR", $"alert('{System.Web.HttpUtility.JavaScriptStringEncode(oResult.ErrorMessage)}');", True)
             _FormInfo = oResult.ConfigInfo
         End If
         If FormConfigInfo IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(FormConfigInfo.FormLayout) Then
