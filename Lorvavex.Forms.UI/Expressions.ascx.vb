@@ -246,7 +246,7 @@ Public Class Expressions
             ' Because the pattern has no capture group, Regex.Split drops the operators,
             ' parentheses and spaces. Without IgnoreCase, only lowercase "and" and "or" act as
             ' separators.
-            Const REGEX_SPLIT As String = "[() +\-*\/%<>=]|and|or"
+            Const REGEX_SPLIT As String = "[() +\-*\/%<>=]|\band\b|\bor\b"
 
             Dim psExpression() As String = Regex.Split(txtFormula.Text, REGEX_SPLIT)
 
@@ -278,8 +278,8 @@ Public Class Expressions
                 ' still has a delimiter on both sides. Matches are rewritten in the field list's
                 ' casing; for example, with field "Total", " total*2 " becomes " Total*2 ".
                 replacedExpression = Regex.Replace(String.Format(" {0} ", replacedExpression),
-                                                   String.Format("([() +\-*\/%<>=])({0})([() +\-*\/%<>=])", Regex.Escape(fieldName)),
-                                                   String.Format("$1{0}$3", fieldName),
+                                                   String.Format("(?<=[() +\-*\/%<>=])({0})(?=[() +\-*\/%<>=])", Regex.Escape(fieldName)),
+                                                   fieldName,
                                                    RegexOptions.IgnoreCase)
             Next
 
