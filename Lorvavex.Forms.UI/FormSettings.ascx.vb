@@ -152,7 +152,7 @@ Partial Public Class FormSettings
 		' Only an editable alias can change, and it stops being editable once the form is
 		' published. The comparison ignores case, so a case-only edit is neither checked nor
 		' saved.
-		If txtapelido.Enabled AndAlso (Not String.IsNullOrWhiteSpace(txtapelido.Text) AndAlso (Not FormConfigInfo.Apelido.Equals(txtapelido.Text, StringComparison.InvariantCultureIgnoreCase))) Then
+		If txtapelido.Enabled AndAlso (Not String.IsNullOrWhiteSpace(txtapelido.Text) AndAlso (Not FormConfigInfo.Apelido.Equals(txtapelido.Text.Trim, StringComparison.InvariantCultureIgnoreCase))) Then
 			If Not CheckNewAlias() Then
 				Return False
 			End If
