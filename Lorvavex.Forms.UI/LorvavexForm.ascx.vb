@@ -234,6 +234,8 @@ Public Class LorvavexForm
                             Dim _execMod As IActionExecutionModule = DirectCast(Page.LoadControl(LoadedCFGControlPath), IActionExecutionModule)
                             DirectCast(_execMod, UserControl).ID = LoadedCFGControlId
                             _execMod.Execute(formData, isPartial, _Action.Configuration, Page, _Action.Identifier)
+                            LoadedCFGControlPath = String.Empty
+                            LoadedCFGControlId = String.Empty
                         Else
                             'asyncronous mode
                             LoadedCFGControlPath = String.Empty
@@ -284,7 +286,7 @@ Public Class LorvavexForm
 
     Private Sub ProcessPendingActions()
         If PendingActions.Actions?.Any Then 'Usless check, jus in case
-            For Each _Action In PendingActions.Actions
+            For Each _Action In PendingActions.Actions.ToList
                 Try
                     phActions.Controls.Clear()
                     Dim _Provider = FormActions.GetProvider(_Action.ModuleIdentifier)
@@ -299,6 +301,7 @@ Public Class LorvavexForm
                         _execMod.Execute(PendingActions.FormData, PendingActions.IsPartial, _Action.Configuration, Page, _Action.Identifier)
                         LoadedCFGControlPath = String.Empty
                         LoadedCFGControlId = String.Empty
+                        PendingActions.Actions.Remove(_Action)
 
                     Else
                         'asyncronous mode
@@ -310,15 +313,18 @@ Public Class LorvavexForm
                         Exit For
                     End If
                 Catch ex As Exception
+                    LoadedCFGControlPath = String.Empty
+                    LoadedCFGControlId = String.Empty
                     DrataVia.Monitoring.Events.Raise(EventTypes.Warning, "Forms.PageModule.ProcessPendingActions", ex.ToString, EventCodes.Generic, Nothing)
                     ShowClose(True)
+                    Exit Sub
                 End Try
             Next
         End If
 
         If String.IsNullOrWhiteSpace(LoadedCFGControlPath) Then
             'No more actions (or there were none)
-            Page.ClientScript.RegisterStartupScript(GetType(String), "REDIRECTPAGE", $"setTimeout(window.location.href=""{FormURL}"",1000);", True)
+            Page.ClientScript.RegisterStartupScript(GetType(String), "REDIRECTPAGE", $"setTimeout(function(){{window.location.href=""{FormURL}"";}},1000);", True)
         End If
 
     End Sub
