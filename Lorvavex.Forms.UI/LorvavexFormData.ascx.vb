@@ -161,6 +161,8 @@ Partial Public Class LorvavexFormData1
 
     Private Sub ClearFields()
         CurrentForm = Nothing
+        ReportFilters = New List(Of ReportFilter)
+        BindFilters()
 
         pnlFilters.Visible = False
     End Sub
