@@ -372,7 +372,9 @@ Partial Public Class LorvavexFormFill
                                 ' version suffixes never pile up. The counter starts at 2 and goes
                                 ' up until the name is free, so an existing file in the target
                                 ' folder is never overwritten.
-                                targetFile = String.Format("{0}_V{1}_{2}", targetFile.Substring(0, targetFile.LastIndexOf(".") - 1), counter, targetFile.Substring(targetFile.LastIndexOf(".")))
+                                Dim dotIndex As Integer = targetFile.LastIndexOf(".")
+                                If dotIndex <= targetFile.LastIndexOf("/") Then dotIndex = targetFile.Length
+                                targetFile = String.Format("{0}_V{1}_{2}", targetFile.Substring(0, dotIndex), counter, targetFile.Substring(dotIndex))
                                 counter += 1
                             End While
                             File.Copy(sourceFile, GetPath(targetFile))
