@@ -181,7 +181,7 @@ Partial Public Class LorvavexFormJSON1
     Private Sub btnAddFilter_Click(sender As Object, e As EventArgs) Handles btnAddFilter.Click
         Dim FilterValue = ctxOpValue.GetSelectedValue
 
-        If Not String.IsNullOrWhiteSpace(FilterValue) Then
+        If Not String.IsNullOrWhiteSpace(FilterValue) AndAlso Not String.IsNullOrWhiteSpace(ddlFilterFields.SelectedValue) Then
             Dim Filters = ReportFilters
             ' A fresh GUID lets the delete command remove one entry even when two filters have the
             ' same field, operation and value.
@@ -204,7 +204,7 @@ Partial Public Class LorvavexFormJSON1
         If e.Item.ItemType = GridItemType.AlternatingItem OrElse e.Item.ItemType = GridItemType.Item Then
             Dim dfilter = CType(e.Item.DataItem, ReportFilter)
             CType(e.Item.FindControl("hidIdentifier"), HiddenField).Value = dfilter.Identifier
-            CType(e.Item.FindControl("lblExpression"), Label).Text = $"{dfilter.Alias} <b>{dfilter.Operation}</b> {dfilter.Value}"
+            CType(e.Item.FindControl("lblExpression"), Label).Text = $"{System.Web.HttpUtility.HtmlEncode(dfilter.Alias)} <b>{System.Web.HttpUtility.HtmlEncode(dfilter.Operation)}</b> {System.Web.HttpUtility.HtmlEncode(dfilter.Value)}"
             Dim btnDel = CType(e.Item.FindControl("btnDel"), ImageButton)
             btnDel.CommandName = "DELITEM"
             btnDel.CommandArgument = dfilter.Identifier
