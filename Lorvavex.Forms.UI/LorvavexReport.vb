@@ -265,9 +265,11 @@ Public Class LorvavexReport
                                 baseList = baseList.Where($"{fld} == @0", fltValue)
                             End If
                         Case "RANGE"
-                            Dim fltValue2 = GetTypedValue(ctrl.PropertyName, ctrl.PropertyValue2)
                             baseList = baseList.Where($"{fld} >= @0", fltValue)
-                            baseList = baseList.Where($"{fld} <= @0", fltValue2)
+                            If Not String.IsNullOrWhiteSpace(ctrl.PropertyValue2) Then
+                                Dim fltValue2 = GetTypedValue(ctrl.PropertyName, ctrl.PropertyValue2)
+                                baseList = baseList.Where($"{fld} <= @0", fltValue2)
+                            End If
                         Case "VALUES"
                             baseList = baseList.Where($"{fld} == @0", fltValue)
                     End Select
@@ -516,7 +518,7 @@ Public Class LorvavexReport
                 .ShowSections = If(String.IsNullOrEmpty(ModuleConfig.ShowSections), {}, ModuleConfig.ShowSections.Split(";"))
             }
 
-            CType(viewLnk, HyperLink).NavigateUrl = $"javascript:OpenReportPopUp('{Engine.Configuration.FormPopupControl.GetPopupURL(viewconfig)}', '{CurrentForm.FormTitle}', '1024px', '768px','');"
+            CType(viewLnk, HyperLink).NavigateUrl = $"javascript:OpenReportPopUp('{Engine.Configuration.FormPopupControl.GetPopupURL(viewconfig)}', '{HttpUtility.JavaScriptStringEncode(CurrentForm.FormTitle)}', '1024px', '768px','');"
 
             Dim btn = e.Item.FindControl("btnEdit")
             CType(btn, ImageButton).CommandName = "EDTITEM"
@@ -605,7 +607,7 @@ Public Class LorvavexReport
     Private Sub ResetView()
         pnlFormEdit.Visible = False
         flFormEdit.Visible = False
-        pnlAdd.Visible = True
+        pnlAdd.Visible = ModuleConfig IsNot Nothing AndAlso ModuleConfig.AllowAddNewRecord AndAlso (String.IsNullOrWhiteSpace(ModuleConfig.CanInsert) OrElse DrataVia.AccessManagement.Security.IsInRoles(ModuleConfig.CanInsert))
     End Sub
 
 #Region "Insert/Update"
@@ -629,7 +631,7 @@ Public Class LorvavexReport
                     .ShowCancel = True,
                     .ShowSections = If(String.IsNullOrEmpty(ModuleConfig.ShowSections), {}, ModuleConfig.ShowSections.Split(";"))
                 }
-                ScriptManager.RegisterStartupScript(Page, GetType(String), "ADDNEW", $"OpenReportPopUp('{Engine.Configuration.FormPopupControl.GetPopupURL(formupd)}', '{CurrentForm.FormTitle}', '1024px', '768px','{lnkRefresh.UniqueID}');", True)
+                ScriptManager.RegisterStartupScript(Page, GetType(String), "ADDNEW", $"OpenReportPopUp('{Engine.Configuration.FormPopupControl.GetPopupURL(formupd)}', '{HttpUtility.JavaScriptStringEncode(CurrentForm.FormTitle)}', '1024px', '768px','{lnkRefresh.UniqueID}');", True)
         End Select
     End Sub
 #End Region
