@@ -165,10 +165,12 @@ Public Class LorvavexReportChart
             End If
 
             ' ValuesSource is matched case-sensitively, and any other value, including empty,
-            ' counts records. GroupByField "ALL" means no grouping and always yields one item.
+            ' counts records. GroupByField "ALL" means no grouping and yields one item, except
+            ' that MAX, MIN and AVG over no records yield no items.
             Select Case ChartConfig.ValuesSource
                 Case "MAX"
                     If ChartConfig.GroupByField = "ALL" Then
+                        If Items.Count = 0 Then Return New List(Of ChartData)
                         Dim Result = Items.Select(ChartConfig.ValuesField).Max
                         Return ToChartData(Result, Format)
                     Else
@@ -182,6 +184,7 @@ Public Class LorvavexReportChart
                     End If
                 Case "MIN"
                     If ChartConfig.GroupByField = "ALL" Then
+                        If Items.Count = 0 Then Return New List(Of ChartData)
                         Dim Result = Items.Select(ChartConfig.ValuesField).Min
                         Return ToChartData(Result, Format)
                     Else
@@ -190,6 +193,7 @@ Public Class LorvavexReportChart
                     End If
                 Case "AVG"
                     If ChartConfig.GroupByField = "ALL" Then
+                        If Items.Count = 0 Then Return New List(Of ChartData)
                         Dim Result = Items.Select(ChartConfig.ValuesField).Average
                         Return ToChartData(Result, Format)
                     Else
@@ -456,7 +460,10 @@ Public Class LorvavexReportChart
                     Lines.TooltipsAppearance.ClientTemplate = "#=dataItem.TTPVALUE#"
                     ' Next(0, 20) returns 0 to 19, so the line color is one of the first 20
                     ' entries and can change on every render.
-                    Dim ColorIndex = Randomizer.Next(0, 20)
+                    Dim ColorIndex As Integer
+                    SyncLock Randomizer
+                        ColorIndex = Randomizer.Next(0, 20)
+                    End SyncLock
                     Lines.Appearance.FillStyle.BackgroundColor = ChartColors(ColorIndex)
                     chtReport.PlotArea.Series.Add(Lines)
                     chtReport.DataSource = GetResultDT(Items)
@@ -521,7 +528,10 @@ Public Class LorvavexReportChart
         ' The start is random in 0 to 19 and is incremented before first use. The first row
         ' therefore gets an index between 1 and 20, and later rows wrap from the last of the
         ' 22 colors back to index 0.
-        Dim ColorIndex = Randomizer.Next(0, 20)
+        Dim ColorIndex As Integer
+        SyncLock Randomizer
+            ColorIndex = Randomizer.Next(0, 20)
+        End SyncLock
 
         Dim Total As Double = 0
         ' Total is only computed when percentages are shown. A zero sum is replaced by 1 to
