@@ -166,6 +166,7 @@ Public Class Procedures
                 If oItem IsNot Nothing Then
                     oParam.ParameterValue = oItem.ParameterValue
                     oParam.TestValue = oItem.TestValue
+                    oParam.IsRequired = oItem.IsRequired
                 End If
 
                 oNewParams.Add(oParam)
