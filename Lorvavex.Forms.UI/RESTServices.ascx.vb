@@ -297,7 +297,7 @@ Partial Public Class RESTServices
                     ' "A" while "a" exists drops row "b" with its values.
                     If Not (txtParamName.Text.Trim = btnDel.CommandArgument.Trim) Then
                         'Se é para renomear, verificar se não duplicou...
-                        If (From p In m_Params Where p.ParameterName.Equals(txtParamName.Text, StringComparison.InvariantCultureIgnoreCase) Select p).FirstOrDefault IsNot Nothing Then
+                        If (From p In m_Params Where p IsNot curParam AndAlso p.ParameterName.Equals(txtParamName.Text, StringComparison.InvariantCultureIgnoreCase) Select p).FirstOrDefault IsNot Nothing Then
                             'Remove o elemento duplicado
                             m_Params.Remove(curParam)
                             Continue For
