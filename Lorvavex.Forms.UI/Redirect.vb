@@ -74,6 +74,6 @@ Public Class Redirect
     Public Sub Execute(formData As IFormsDataObject, isPartial As Boolean, configuration As String, currentPage As Page, identifier As String) Implements IActionExecutionModule.Execute
         ' The fixed type and key register this script at most once per page. The True argument
         ' makes ASP.NET wrap it in script tags.
-        currentPage.ClientScript.RegisterStartupScript(GetType(String), "REDIRECTPAGE", $"setTimeout(window.location.href=""{configuration}"",1000);", True)
+        currentPage.ClientScript.RegisterStartupScript(GetType(String), "REDIRECTPAGE", $"setTimeout(function(){{window.location.href=""{configuration}"";}},1000);", True)
     End Sub
 End Class
