@@ -413,8 +413,14 @@ Public Class SOAPServices
                                                                                       .Title = "Form WebService",
                                                                                       .AuthenticationType = CShort(CInt(rdlTipoAutenticacao.SelectedValue)),
                                                                                       .WSDLContent = WSDLContent}
-        ' Only Basic authentication gets credentials attached here.
-        If baseConfig.AuthenticationType = DrataVia.Library.Services.ServiceAuthenticationType.Basic Then
+        If chkUserAgent.Checked Then
+            baseConfig.UserAgent = txtUserAgent.Text
+        End If
+        If chkNivelXml.Checked Then
+            baseConfig.XMLLevel = txtNivelXml.Text
+        End If
+        ' Basic and WSSE authentication (values "1" and "3") get credentials attached here.
+        If baseConfig.AuthenticationType = DrataVia.Library.Services.ServiceAuthenticationType.Basic OrElse String.Equals(rdlTipoAutenticacao.SelectedValue, "3") Then
             baseConfig.SetCredentials(txtSOAPUSR.Text, txtSOAPPWD.Text)
         End If
         Return baseConfig
