@@ -104,7 +104,7 @@ Public Class SendEmail
         ' Context placeholders in the destination are replaced before the list is split into
         ' addresses.
         Dim msgDest As String = DrataVia.Library.ContextManagement.ContextManager.ReplaceContextValues(modCfg.Destination)
-        Dim myMail As New System.Net.Mail.MailMessage()
+        Using myMail As New System.Net.Mail.MailMessage()
         'Carregando os destinatários do e-mail
         For Each dest As String In msgDest.Split(";"c)
             ' Recipients are separated by semicolons. Blank entries, as in "a;;b" or after a
@@ -131,6 +131,7 @@ Public Class SendEmail
 
         ' A False result is turned into an exception so the caller sees the send failure.
         If Not DrataVia.Library.Email.SendEmail(myMail) Then Throw New Exception($"E-mail not send. SMTP error, check application log.")
+        End Using
 
     End Sub
 
