@@ -78,7 +78,7 @@ Public Class ZFConnectedList
     End Sub
 
     Sub SetAutoPostback(ByVal enabled As Boolean) Implements IFormControl.SetAutoPostback
-        selLeft.AutoPostBackOnTransfer = True
+        selLeft.AutoPostBackOnTransfer = enabled
     End Sub
 
     Sub SetControlAttribute(ByVal attributeName As String, ByVal attributeValue As String) Implements IFormControl.SetControlAttribute
