@@ -316,10 +316,9 @@ Partial Public Class ZFFormChild
         If (Not publishedChild Is Nothing) Then
             ChildFormId = publishedChild.FormId
             ChildFormVersion = publishedChild.Version
+            Dim childForm = FormManagement.GetInfo(publishedChild.FormId)
+            ChildFormTitle = childForm.Titulo
         End If
-
-        Dim childForm = FormManagement.GetInfo(publishedChild.FormId)
-        ChildFormTitle = childForm.Titulo
 
         grdChildren.MasterTableView.NoMasterRecordsText = MngGlossary.GetText("noitemsadded")
 
@@ -349,7 +348,7 @@ Partial Public Class ZFFormChild
         Dim fileColumnList As New List(Of String)
         Dim sensibleColumnList As New List(Of String)
         For Each col In ControlConfig.GridColumns.Select(Function(g) g).OrderBy(Function(g) g.Order)
-            Dim fieldConfig = fieldsconfig.Where(Function(f) f.Apelido.Equals(col.FieldName)).Select(Function(f) f).FirstOrDefault
+            Dim fieldConfig = fieldsconfig?.Where(Function(f) f.Apelido.Equals(col.FieldName)).Select(Function(f) f).FirstOrDefault
 
             If Not fieldConfig Is Nothing Then
                 ' A field the user may not view gets no column at all and is left out of the file
@@ -381,7 +380,7 @@ Partial Public Class ZFFormChild
     End Sub
 
     Private Sub UpdateFormatString(fieldconfig As ControlConfig, ByRef col As GridBoundColumn)
-        If Not String.IsNullOrWhiteSpace(fieldconfig.DBType) Then
+        If fieldconfig IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(fieldconfig.DBType) Then
             If fieldconfig.DBType.Equals("Decimal", StringComparison.OrdinalIgnoreCase) Then
                 col.DataFormatString = "{0:N}"
                 ' Precisao defaults to 2. At 2, "{0:N}" uses the culture's default decimal digits.
@@ -393,7 +392,7 @@ Partial Public Class ZFFormChild
             ElseIf fieldconfig.DBType.Equals("DateTime", StringComparison.OrdinalIgnoreCase) Then
                 col.DataFormatString = "{0:d}"
             ElseIf fieldconfig.DBType.Equals("DateTimeFull", StringComparison.OrdinalIgnoreCase) Then
-                col.DataFormatString = String.Format("{{0:{0} hh:mm:ss}}", DrataVia.Globalization.Tools.GetDateFormat(False))
+                col.DataFormatString = String.Format("{{0:{0} HH:mm:ss}}", DrataVia.Globalization.Tools.GetDateFormat(False))
             End If
         End If
     End Sub
@@ -447,7 +446,7 @@ Partial Public Class ZFFormChild
     End Function
 
     Private Sub BindList(forcebind As Boolean)
-        If ControlConfig Is Nothing Then Exit Sub
+        If ControlConfig Is Nothing OrElse ChildFormId = 0 Then Exit Sub
         _ListBinded = True
         ' FormId must be set before CRUDController is used, and children are listed by the
         ' parent's CurrentGUID.
@@ -467,7 +466,7 @@ Partial Public Class ZFFormChild
         Dim lst = fdlCRUD.CRUDController.ListChildren(FormControl.CurrentGUID)
         'ordena a coluna se existir definida
         Dim ob = fdlCRUD.CRUDController.GetInfo(0)
-        For Each fieldConfig As String In displayColumns
+        For Each fieldConfig As String In displayColumns.AsEnumerable().Reverse()
             Dim prop = ob.GetType.GetProperty(fieldConfig)
             ' A column name with no matching property on the item type is skipped for sorting.
             If prop IsNot Nothing Then
@@ -490,7 +489,7 @@ Partial Public Class ZFFormChild
                 ' "docs/7/report.pdf" shows "report.pdf".
                 If FileColumns.Contains(column.FieldName) AndAlso value.Contains("/") AndAlso Not value.StartsWith("<a href") Then
                     ' The download link is created to expire 15 minutes after the list is bound.
-                    value = String.Format("<a href=""{0}"" target=""blank"">{1}</a>", DownloadHandler.GetLink(value, Now.AddMinutes(15), ""), value.Substring(value.LastIndexOf("/") + 1))
+                    value = String.Format("<a href=""{0}"" target=""blank"">{1}</a>", System.Web.HttpUtility.HtmlAttributeEncode(DownloadHandler.GetLink(value, Now.AddMinutes(15), "")), System.Web.HttpUtility.HtmlEncode(value.Substring(value.LastIndexOf("/") + 1)))
                 End If
                 Extensions.ObjSetValue(item, column.FieldName, value)
             Next
