@@ -236,7 +236,7 @@ Public Class ZFHTMLControl
     Private Function IsHistoryValue(message As String) As Boolean
         If (Not String.IsNullOrWhiteSpace(ControlConfig.DefaultValue)) Then
             ' Only hash codes are compared, not the strings themselves.
-            Return FormControl.GetDataSourceValue(ControlConfig.DefaultValue).ToString().GetHashCode <> message.GetHashCode
+            Return Convert.ToString(FormControl.GetDataSourceValue(ControlConfig.DefaultValue)).GetHashCode <> If(message, String.Empty).GetHashCode
         End If
         Return True
     End Function
@@ -249,14 +249,14 @@ Public Class ZFHTMLControl
         Dim reg As Regex = New Regex("/%%message%%", RegexOptions.IgnoreCase)
         ' Context values are replaced after substitution, so tokens inside the content are
         ' expanded as well.
-        Return DrataVia.Library.ContextManagement.ContextManager.ReplaceContextValues(reg.Replace(MsgBoardContainerTemplate, content))
+        Return DrataVia.Library.ContextManagement.ContextManager.ReplaceContextValues(reg.Replace(MsgBoardContainerTemplate, Function(m As Match) content))
     End Function
 
     Private Function GetFormattedMessage(content As String) As String
         MsgBoardContent = content
 
         Dim reg As Regex = New Regex("/%%message%%", RegexOptions.IgnoreCase)
-        Return DrataVia.Library.ContextManagement.ContextManager.ReplaceContextValues(reg.Replace(MsgBoardTemplate, content))
+        Return DrataVia.Library.ContextManagement.ContextManager.ReplaceContextValues(reg.Replace(MsgBoardTemplate, Function(m As Match) content))
     End Function
 
     ''' <summary>
