@@ -222,9 +222,12 @@ Partial Class ZFUploadFile
                     Library.Files.DeleteFile(backupFilePath, Nothing)
                 End If
             Catch ex As Exception
+                DrataVia.Monitoring.Events.Raise(EventTypes.Error, "ZFUploadFile.asyncUpload_FileUploaded", ex.ToString, Monitoring.EventCodes.Unhandled, Nothing)
                 If Not String.IsNullOrWhiteSpace(backupFilePath) Then
-                    Library.Files.RenameFile(backupFilePath, fileNameToSave)
+                    Library.Files.DeleteFile(filePath, Nothing)
+                    Library.Files.RenameFile(backupFilePath, filePath)
                 End If
+                Return
             End Try
 
             hidfileName.Text = FileURL & fileNameToSave
@@ -275,12 +278,17 @@ Partial Class ZFUploadFile
     End Sub
 
     Private Sub btnExcluir_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles btnExcluir.Click
+        If Not CanDelete Then
+            Return
+        End If
+
         pnlFile.Visible = False
         pnlUpload.Visible = True
 
         Dim uploadedFilePath As String = Server.MapPath(FileName)
 
-        If IsInsideFormFolder(uploadedFilePath) Then
+        Dim submissionPath As String = Path.GetFullPath(Server.MapPath(FileURL)).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
+        If IsInsideFormFolder(uploadedFilePath) AndAlso Path.GetFullPath(uploadedFilePath).StartsWith(submissionPath, StringComparison.OrdinalIgnoreCase) Then
             Library.Files.DeleteFile(uploadedFilePath, Nothing)
         End If
         hidfileName.Text = String.Empty
