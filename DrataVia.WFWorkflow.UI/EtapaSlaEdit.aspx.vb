@@ -23,8 +23,8 @@ Partial Public Class EtapaSlaEdit
     End Property
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/EtapaSla.aspx")
         If Not IsPostBack Then
-            ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/EtapaSla.aspx")
             ' The query id arrives encoded. When it is absent, the id stays 0 and the form creates
             ' a new stage.
             If Not String.IsNullOrEmpty(Request("id")) Then EtapaSlaId = DecNumber(Request("id"))

@@ -76,9 +76,8 @@ Public Class Feriados
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
+        CheckAdminItemAccess("/WFAdmin/WFWorkflow/Feriados.aspx")
         If Not IsPostBack Then
-
-            CheckAdminItemAccess("/WFAdmin/WFWorkflow/Feriados.aspx")
 
             '' Traduz labels e mensagens
             TrataRegionalization()

@@ -45,10 +45,10 @@ Partial Public Class PrioridadeEdit
     End Sub
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ' Access is checked against the priority list page, so this editor follows that page's
+        ' admin rights.
+        DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/Prioridades.aspx")
         If Not IsPostBack Then
-            ' Access is checked against the priority list page, so this editor follows that page's
-            ' admin rights.
-            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/Prioridades.aspx")
             If Not String.IsNullOrEmpty(Request.Item("id")) Then PrioridadeId = Library.Encryption.DecNumber(Request.Item("id"))
             TrataRegionalization()
             RestoreValues()
