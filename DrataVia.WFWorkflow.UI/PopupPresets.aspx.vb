@@ -22,8 +22,8 @@ Partial Public Class PopupPreset
     End Property
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Global.DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/PopupPresets.aspx")
         If Not IsPostBack Then
-            Global.DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/PopupPresets.aspx")
             ' The id arrives encoded and is turned back into a number with DecNumber before it is
             ' stored.
             If Not String.IsNullOrEmpty(Request("id")) Then ItemConfigId = DecNumber(Request("id"))

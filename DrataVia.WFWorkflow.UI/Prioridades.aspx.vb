@@ -54,8 +54,8 @@ Partial Public Class Prioridades
     End Sub
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/Prioridades.aspx")
         If Not IsPostBack Then
-            ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/WFWorkflow/Prioridades.aspx")
             TrataRegionalization()
             BindList()
         End If
