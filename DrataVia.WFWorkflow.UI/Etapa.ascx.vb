@@ -480,6 +480,7 @@ Public Class Etapa
         If objItem Is Nothing OrElse objItem.Id < 1 Then
 
             CancelWindow()
+            Exit Sub
 
         End If
 

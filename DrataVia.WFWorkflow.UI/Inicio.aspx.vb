@@ -113,7 +113,7 @@ Public Class Inicio
 
     Protected Sub btnok_Click(sender As Object, e As EventArgs) Handles btnok.Click
         Dim etapaAtual As EtapaProcesso = Services.Processo.Configuration.Etapa.GetInfo(Me.ItemId)
-        If etapaAtual Is Nothing OrElse etapaAtual.Id < 1 Then CancelWindow()
+        If etapaAtual Is Nothing OrElse etapaAtual.Id < 1 Then CancelWindow() : Exit Sub
 
         etapaAtual.Acesso = listaacesso.SelectedValues
         etapaAtual.AutoExec = chkautoexec.Checked

@@ -36,7 +36,7 @@ Public Class Link
         ' The link is loaded again on save, so this form changes only Status on the stored
         ' record.
         Dim eventoAtual As Evento = EventoConfig.GetInfo(Me.ItemId)
-        If eventoAtual Is Nothing OrElse eventoAtual.Id < 1 Then CancelWindow()
+        If eventoAtual Is Nothing OrElse eventoAtual.Id < 1 Then CancelWindow() : Exit Sub
 
         eventoAtual.Status = txtstatus.Text
 

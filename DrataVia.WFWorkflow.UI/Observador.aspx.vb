@@ -85,6 +85,7 @@ Partial Public Class Observador
             Dim info As Objects.Observador = Processo.Configuration.Observador.GetInfo(ItemId)
             If (info Is Nothing OrElse info.Id < 0) Then
                 CancelWindow()
+                Exit Sub
             End If
             ' Cleared first so a value from the mode not shown is never saved.
             info.ListaAcesso = String.Empty
