@@ -241,13 +241,13 @@ Partial Public Class WFAreaTrabalho
         Dim others = (From i In fullList Where i.ItemOrigem = i.ItemWorkflowId OrElse Not parids.Contains(i.ItemOrigem) Select i)
 
         ' Re-inserts the selected parent's children right after the first kept item whose
-        ' ItemOrigem equals CurrentParentSelected; only that first match gets them.
+        ' ItemWorkflowId equals CurrentParentSelected; only that first match gets them.
         If CurrentParentSelected > 0 Then
             Dim newfullist = others.ToList
             Dim children = From i In fullList Where i.ItemOrigem <> i.ItemWorkflowId AndAlso i.ItemOrigem = CurrentParentSelected Select i
 
             For j = 0 To newfullist.Count - 1
-                If newfullist(j).ItemOrigem = CurrentParentSelected Then
+                If newfullist(j).ItemWorkflowId = CurrentParentSelected Then
                     ' Each child goes in at j + 1, so the children end up in reverse order. The
                     ' query reads fullList, not newfullist, so inserting while iterating does not
                     ' disturb it.
