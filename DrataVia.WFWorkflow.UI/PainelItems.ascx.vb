@@ -767,7 +767,10 @@ Public Class WFPainelItems
 
             PanelControl.RefreshLists()
         Catch ex As Exception
+            Library.Trace.Write("ExecCommand", ex.ToString)
             PanelControl.DisplayMessage(Services.MngGlossary.GetText("errcmdexec"))
+            Services.Listagens.PainelControle.ClearCache()
+            Me.BindList()
         End Try
     End Sub
 
@@ -798,6 +801,7 @@ Public Class WFPainelItems
         If ListaitemProcesso?.Any Then
             For Each item As IWItemProcesso In ListaitemProcesso.Where(Function(i) i.GetType Is GetType(Objects.ItemProcesso))
                 Library.Trace.Write("FinalizaItem", $"ItemProcesso {item.Id}")
+                etapaItemInfo = Nothing
                 ' Recupera as etapas em execução e chama a execução do evento no portfólio de processos                
                 Dim listaEtapa As IEnumerable(Of Objects.EtapaItem) = Services.ItemProcesso.EtapaItem.List(item.Id)
 
