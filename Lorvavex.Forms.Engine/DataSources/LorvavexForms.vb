@@ -96,9 +96,9 @@ Namespace DataSources
             If serverConfig.ReturnValues?.Any Then
                 Dim dsName As String = serverConfig.Title
                 If dsName.Contains("(") Then
-                    ' "Pedidos (2)" gives OWNER "Pedidos": the "(" and the character before it are
-                    ' cut.
-                    dsName = dsName.Substring(0, dsName.IndexOf("(") - 1)
+                    ' "Pedidos (2)" gives OWNER "Pedidos": the text from the "(" is cut and the
+                    ' trailing spaces are trimmed.
+                    dsName = dsName.Substring(0, dsName.IndexOf("(")).TrimEnd()
                 End If
                 For Each returnInfo As DataSourceReturn In serverConfig.ReturnValues
                     Dim returNode As XElement = New XElement("RETURNVALUE")

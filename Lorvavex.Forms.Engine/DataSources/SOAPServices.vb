@@ -208,7 +208,7 @@ Namespace DataSources
                     ' This is the same cut as MethodName in LoadConfigFromFile, but at the first
                     ' "(" instead of the last. A title with several "(" therefore gives a shorter
                     ' OWNER.
-                    If providerName.Contains("(") Then providerName = providerName.Substring(0, providerName.IndexOf("(") - 1)
+                    If providerName.Contains("(") Then providerName = providerName.Substring(0, providerName.IndexOf("(")).TrimEnd()
                     For Each [return] As DataSourceReturn In .ReturnValues
                         Dim child As New XElement("RETURNVALUE")
                         child.Add(New XAttribute("NAME", [return].AccessPath))

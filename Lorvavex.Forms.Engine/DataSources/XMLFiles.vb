@@ -160,9 +160,9 @@ Namespace DataSources
             If serverConfig.ReturnValues?.Any Then
                 Dim dsName As String = serverConfig.Title
                 If dsName.Contains("(") Then
-                    ' Cuts the "(" and the character before it: "clientes (1)" gives OWNER
+                    ' Cuts from the "(" and trims the trailing spaces: "clientes (1)" gives OWNER
                     ' "clientes".
-                    dsName = dsName.Substring(0, dsName.IndexOf("(") - 1)
+                    dsName = dsName.Substring(0, dsName.IndexOf("(")).TrimEnd()
                 End If
                 For Each returnInfo As DataSourceReturn In serverConfig.ReturnValues
                     Dim returNode As XElement = New XElement("RETURNVALUE")
