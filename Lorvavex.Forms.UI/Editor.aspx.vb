@@ -247,11 +247,11 @@ Public Class MainEditor
         lnkInsertFormula.NavigateUrl = String.Format("./Popups/DSConfiguration.aspx?FormId={0}&ConfigFormulas=true", DrataVia.Library.Encryption.EncNumber(FormId))
         ' Opens the page in the EditDialog window; returning false cancels the normal link
         ' navigation.
-        lnkInsertFormula.Attributes.Add("onclick", $"var ow = window.radopen(this.href, 'EditDialog');ow.set_title('{Management.MngGlossary.GetText("frmgridFormula")}');return false;")
+        lnkInsertFormula.Attributes.Add("onclick", $"var ow = window.radopen(this.href, 'EditDialog');ow.set_title('{HttpUtility.JavaScriptStringEncode(Management.MngGlossary.GetText("frmgridFormula"))}');return false;")
 
         lnkInsertData.Target = "_blank"
         lnkInsertData.NavigateUrl = String.Format("./Popups/DSConfiguration.aspx?FormId={0}", DrataVia.Library.Encryption.EncNumber(FormId))
-        lnkInsertData.Attributes.Add("onclick", $"var ow = window.radopen(this.href, 'EditDialog');ow.set_title('{Management.MngGlossary.GetText("dsconfigs")}');return false;")
+        lnkInsertData.Attributes.Add("onclick", $"var ow = window.radopen(this.href, 'EditDialog');ow.set_title('{HttpUtility.JavaScriptStringEncode(Management.MngGlossary.GetText("dsconfigs"))}');return false;")
 
         lnkSettings.NavigateUrl = "javascript:ToggleConfig();"
     End Sub
@@ -359,16 +359,16 @@ Public Class MainEditor
     Private Sub lnkCompile_Click(sender As Object, e As EventArgs) Handles lnkCompile.Click
         ' Registering against pnlToolbar makes the script run after a partial postback of that
         ' panel. It shares the "OpenWindow" key with the other toolbar actions.
-        ScriptManager.RegisterStartupScript(Me.pnlToolbar, GetType(String), "OpenWindow", String.Format("OpenPopUp('./Popups/FormCompile.aspx?FormId={0}','{1}');", DrataVia.Library.Encryption.EncNumber(FormId), Management.MngGlossary.GetText("frmpublish")), True)
+        ScriptManager.RegisterStartupScript(Me.pnlToolbar, GetType(String), "OpenWindow", String.Format("OpenPopUp('./Popups/FormCompile.aspx?FormId={0}','{1}');", DrataVia.Library.Encryption.EncNumber(FormId), HttpUtility.JavaScriptStringEncode(Management.MngGlossary.GetText("frmpublish"))), True)
     End Sub
 
     Private Sub lnkTest_Click(sender As Object, e As EventArgs) Handles lnkTest.Click
-        ScriptManager.RegisterStartupScript(Me.pnlToolbar, GetType(String), "OpenWindow", String.Format("OpenPopUp('/WFAdmin/LorvavexForms/Tests/FormTest.aspx?FormId={0}','{1}');", DrataVia.Library.Encryption.EncNumber(FormId), Management.MngGlossary.GetText("frmtest")), True)
+        ScriptManager.RegisterStartupScript(Me.pnlToolbar, GetType(String), "OpenWindow", String.Format("OpenPopUp('/WFAdmin/LorvavexForms/Tests/FormTest.aspx?FormId={0}','{1}');", DrataVia.Library.Encryption.EncNumber(FormId), HttpUtility.JavaScriptStringEncode(Management.MngGlossary.GetText("frmtest"))), True)
     End Sub
 
     Private Sub lnkView_Click(sender As Object, e As EventArgs) Handles lnkView.Click
         ' VIEWCURRENT=TRUE opens the last published form rather than the editable one.
-        ScriptManager.RegisterStartupScript(Me.pnlToolbar, GetType(String), "OpenWindow", String.Format("OpenPopUp('/WFAdmin/LorvavexForms/Tests/FormTest.aspx?FormId={0}&VIEWCURRENT=TRUE','{1}');", DrataVia.Library.Encryption.EncNumber(FormId), Management.MngGlossary.GetText("frmtest")), True)
+        ScriptManager.RegisterStartupScript(Me.pnlToolbar, GetType(String), "OpenWindow", String.Format("OpenPopUp('/WFAdmin/LorvavexForms/Tests/FormTest.aspx?FormId={0}&VIEWCURRENT=TRUE','{1}');", DrataVia.Library.Encryption.EncNumber(FormId), HttpUtility.JavaScriptStringEncode(Management.MngGlossary.GetText("frmtest"))), True)
     End Sub
 
 #End Region
