@@ -143,6 +143,8 @@ Partial Public Class LorvavexFormJSON1
 
     Private Sub ClearFields()
         CurrentForm = Nothing
+        ReportFilters = New List(Of ReportFilter)
+        BindFilters()
         pnlFilters.Visible = False
     End Sub
 
