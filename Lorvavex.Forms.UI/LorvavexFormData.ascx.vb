@@ -202,8 +202,8 @@ Partial Public Class LorvavexFormData1
 
     Private Sub btnAddFilter_Click(sender As Object, e As EventArgs) Handles btnAddFilter.Click
         Dim theValue = ctxOpValue.GetSelectedValue
-        ' A blank value adds no filter.
-        If Not String.IsNullOrWhiteSpace(theValue) Then
+        ' A blank value or no field chosen adds no filter.
+        If Not String.IsNullOrWhiteSpace(theValue) AndAlso Not String.IsNullOrWhiteSpace(ddlFilterFields.SelectedValue) Then
             Dim theFilters = ReportFilters
             theFilters.Add(New ReportFilter With {
                 .Identifier = Guid.NewGuid.ToString,
