@@ -565,6 +565,7 @@ Public Class SOAPServices
                             paramValue.Value = param.ParameterValue
                             Dim testValue As TextBox = CType(itm.FindControl("txtTestValue"), TextBox)
                             testValue.Text = param.TestValue
+                            CType(itm.FindControl("chkRequired"), CheckBox).Checked = param.IsRequired
                         End If
                     Next
                 End If
