@@ -199,6 +199,18 @@ Public Class AlvitixJobsTests
         Assert.Equal({"AGE", "NAME"}, Management.FormField.List(imported.Id).Where(Function(f) Not TypeOf f Is SystemField).Select(Function(f) f.Name).OrderBy(Function(n) n))
     End Sub
 
+    <Fact>
+    Public Sub FormWithTwoSourcesOnOneXmlFileIsExported()
+        Dim form As Objects.Form = NewForm("Two sources")
+        NewField(form, "Name")
+        File.WriteAllText(Path.Combine(Management.Form.GetPhysicalPath(form.Id), "cities.xml"), "<cities><city><NAME>Porto</NAME></city></cities>")
+        For Each title As String In {"Cities", "Towns"}
+            Management.DataSource.Create(New XMLFileDS With {.FormId = form.Id, .Title = title, .FileName = Management.Form.GetPath(form.Id) & "/cities.xml"})
+        Next
+
+        Assert.EndsWith($"/MobileForm{form.Id}.fex", Engine.Export.GetExportedFormFiles(form.Id))
+    End Sub
+
     Private Shared Function Api(controller As NZ.AlvitixLorvavexController) As NZ.AlvitixLorvavexController
         controller.Request = New HttpRequestMessage(HttpMethod.Post, "http://localhost/api/alvitix/forms/offline/")
         controller.Request.SetConfiguration(New HttpConfiguration())

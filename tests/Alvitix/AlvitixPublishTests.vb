@@ -55,6 +55,20 @@ Public Class AlvitixPublishTests
         Assert.DoesNotContain("%%", source)
     End Sub
 
+    ''' <summary>A field marked for deletion before the first publish gets no column in the new table.</summary>
+    <Fact>
+    Public Sub NewTableLeavesOutAFieldMarkedForDeletion()
+        UseVbnc()
+        Dim form As Objects.Form = NewForm("Trip", "Name")
+        Management.FormField.Create(New TextBoxField With {.FormId = form.Id, .Title = "Old", .FieldSize = 50, .Delete = True}, False)
+
+        SELVILOR.Alvitix.Engine.Publish.PublishForm(form.Id, 1)
+
+        Dim columns As List(Of String) = DrataVia.DataAccess.DAContext.GetSchemaInfo(Constants.AlvitixDBName, form.TableName).Select(Function(c) c.ColumnName.ToUpper).ToList
+        Assert.Contains("N_NAME", columns)
+        Assert.DoesNotContain("N_OLD", columns)
+    End Sub
+
     ''' <summary>
     ''' The compiled classes are found by name and a record is filled from values. (Saving it goes through Entity
     ''' Framework 6, the generated manager being a DbContext, which has no provider for MariaDB here, as the README

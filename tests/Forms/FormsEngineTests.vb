@@ -108,6 +108,18 @@ Namespace Forms
             Assert.Equal({"Porto", "Lisboa"}, table.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))).ToArray())
         End Sub
 
+        <Fact>
+        Public Sub XmlFileBlankAtLoadGivesNoTable()
+            Assert.Null(Run(New XMLFiles.XMLConfig With {.Identifier = "blank", .Provider = "XML", .Filename = "blank.xml"}, Order()))
+        End Sub
+
+        <Fact>
+        Public Sub SourceWithoutRowsGivesNoValue()
+            Dim result As New DataSet()
+            result.Tables.Add("CITY").Columns.Add("name")
+            Assert.Null(New DataSourceManager().GetDataSourceValue("name", result))
+        End Sub
+
         ' --- the editor's API (its saves through the designer: FormsScreensTests) and the .fex package of a form ---
 
         Private Shared Function NewForm(areaId As Integer) As FormularioConfig
@@ -151,6 +163,20 @@ Namespace Forms
             FormConfigManager.Save(form)
             Dim refused = Assert.ThrowsAny(Of Exception)(Function() Export.ExportConfiguration(form.Id, 0))
             Assert.Contains($"Form {form.Id} needs to be migrated before export", refused.Message)
+        End Sub
+
+        <Fact>
+        Public Sub ImportedFormGivesTheFieldsAccessToTheRoleItCreates()
+            ' the package's field is seen by role 987654 of the site it came from; the import creates that role here
+            Dim nome As New ControlConfig With {.Identifier = "TextBox1", .Apelido = "Nome", .Titulo = "Nome", .DBType = "nVarChar", .ModuleIdentifier = "67076D67-CE44-49F4-ADFA-8D36C5C0B779"}
+            nome.SetPropertyValue("AC_VIEW", "987654")
+            Dim json As String = IO.Path.Combine(IO.Path.GetTempPath, "EXPORTFORM_" & Guid.NewGuid().ToString("N") & ".txt")
+            IO.File.WriteAllText(json, JsonConvert.SerializeObject(New FormularioConfig With {.FormLayout = "", .Configuration = JsonConvert.SerializeObject({nome})}))
+            Dim role As New RoleMappingInfo(987654, "Role " & Guid.NewGuid().ToString("N"), Guid.NewGuid().ToString()) With {.CreateNew = True}
+            Dim result = Import.ImportConfiguration(New ImportConfigs(1, IO.Path.GetTempPath, json, 0, False, New List(Of RoleMappingInfo) From {role}, Nothing) With {
+                .FormAlias = "F" & Guid.NewGuid.ToString("N").Substring(0, 12), .FormTitle = "Imported"})
+            Dim created = DrataVia.AccessManagement.RoleManager.RoleManagement.GetRolebyGuid(role.RoleGUID)
+            Assert.Equal(created.Id.ToString, Field(result.FormId, "TextBox1").GetPropertyValue(Of String)("AC_VIEW", ""))
         End Sub
 
     End Class

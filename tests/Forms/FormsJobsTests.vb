@@ -184,6 +184,16 @@ Namespace Forms
         End Sub
 
         <Fact>
+        Public Sub RestListOfOneFieldObjectsGivesItsRows()
+            NewRequest()
+            Using service As New LocalService(Function(request, body) "[{""name"":""Porto""},{""name"":""Lisboa""}]")
+                Dim rest As New Lorvavex.Forms.Engine.DataSources.RESTServices.RESTServiceConfig With {.Identifier = "NAMES", .Provider = "REST", .RESTConfig = New RESTConfiguration With {
+                    .Endpoint = service.Url & "names", .Method = "GET", .ContentType = "application/json", .Content = "", .AcceptedReturnFormat = "application/json"}}
+                Assert.Equal({"Porto", "Lisboa"}, RunDataSource(rest).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("name"))).ToArray())
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub OldFormProcedureSourceSendsItsIntegerValue()
             NewRequest()
             Dim areaId As Integer = NewArea("Jobs").Id

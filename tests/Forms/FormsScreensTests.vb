@@ -145,6 +145,17 @@ Namespace Forms
         End Sub
 
         <Fact>
+        Public Sub ExpressionTakesAFieldWhoseNameHoldsOr()
+            Dim form As FormularioConfig = NewForm(NewArea("Forms").Id, "Valor")
+            Dim b As New Browser(NewUser())
+            b.Open("WFAdmin/LorvavexForms/Editor/Popups/DSConfiguration.aspx", "FormId=" & Enc(form.Id) & "&PROVIDER=EXPRESSIONS")
+            ' the field as the dialog lists it, typed twice in another casing: saved, in the list's casing
+            b.Set("txtDSName", "Dobro").Set("txtFormula", "valor|TXT*valor|TXT").Click("btnOK")
+            Dim source = CType(ConfigurationManager.GetDataSourcesConfig(FormConfigManager.GetInfo(form.Id)).Single(), Lorvavex.Forms.Engine.DataSources.Expressions.ExpressionConfig)
+            Assert.Equal("Valor|TXT*Valor|TXT", source.ExpressionFormula)
+        End Sub
+
+        <Fact>
         Public Sub FieldDataSourceDialogBindsAListToASourcesColumns()
             Dim form As FormularioConfig = NewForm(NewArea("Forms").Id, "Cidade")
             Dim cities As New Lorvavex.Forms.Engine.DataSources.Procedures.ProcedureConfig With {.Identifier = "CIDADES", .Title = "Cidades", .Provider = "PROCEDURE", .ProcedureName = "alv_GetCity", .ConnectionAlias = "WFFramework",
@@ -160,6 +171,35 @@ Namespace Forms
             Assert.Contains("CancelEdit();", b.Html)
             Dim field = ConfigurationManager.GetFieldsConfiguration(FormConfigManager.GetInfo(form.Id), False).Single(Function(f) f.Identifier = "TextBox1")
             Assert.Equal({"%%|CIDADES|NAME%%", "%%|CIDADES|CODE%%"}, {field.GetPropertyValue(Of String)("ItemTextDataSource", ""), field.GetPropertyValue(Of String)("ItemValueDataSource", "")})
+        End Sub
+
+        ''' <summary>The data source dialog on a saved source of the form, as the designer's list opens it.</summary>
+        Private Shared Function OpenSource(form As FormularioConfig, source As Lorvavex.Forms.Structs.DataSourceConfig) As Browser
+            form.DataSources = ConfigurationManager.SerializeDataSourcesConfig({source})
+            FormConfigManager.Save(form)
+            Return New Browser(NewUser()).Open("WFAdmin/LorvavexForms/Editor/Popups/DSConfiguration.aspx", "FormId=" & Enc(form.Id) & "&DataSource=" & Web.HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncQueryStr(source.Identifier)))
+        End Function
+
+        <Fact>
+        Public Sub ProcedureSourceSavedAgainKeepsItsRequiredParameter()
+            Dim form As FormularioConfig = NewForm(NewArea("Forms").Id, "Nome")
+            Dim b = OpenSource(form, New Lorvavex.Forms.Engine.DataSources.Procedures.ProcedureConfig With {.Identifier = "EXISTE", .Title = "Existe", .Provider = "PROCEDURE", .ProcedureName = "frm_ExisteApelido", .ConnectionAlias = "WFFramework",
+                .Parameters = {New Lorvavex.Forms.Structs.DataSourceParameter With {.ParameterName = "IN_C_APELIDO", .TestValue = "FFOR_FORMULARIO", .IsRequired = True}}})
+            ' the parameters read again from the database show the saved flag, and OK keeps it
+            b.Click("btnOK")
+            Dim saved = CType(ConfigurationManager.GetDataSourcesConfig(FormConfigManager.GetInfo(form.Id)).Single(), Lorvavex.Forms.Engine.DataSources.Procedures.ProcedureConfig)
+            Assert.True(saved.Parameters.Single().IsRequired)
+        End Sub
+
+        <Fact>
+        Public Sub RestSourcesParameterRenamedInCaseKeepsItsValues()
+            NewRequest()
+            Dim b = OpenSource(NewForm(NewArea("Forms").Id, "Pais"), New Lorvavex.Forms.Engine.DataSources.RESTServices.RESTServiceConfig With {.Identifier = "CITIES", .Title = "Cities", .Provider = "REST",
+                .RESTConfig = New DrataVia.Library.Services.RESTConfiguration With {.Endpoint = "http://127.0.0.1/cities", .Method = "GET", .ContentType = "application/json",
+                    .Parameters = {New DrataVia.Library.Services.ServiceParameter With {.ParameterName = "country", .TestValue = "PT"}}}})
+            ' only the name's case changed, then another parameter added: the first is renamed, not dropped
+            b.Set("txtParamName", "Country").Click("btnAddParam")
+            Assert.Equal({"Country", "PT"}, {b.Field("txtParamName"), b.Field("txtTestValue")})
         End Sub
 
         <Fact>

@@ -52,6 +52,23 @@ Namespace Forms
         End Sub
 
         <Fact>
+        Public Sub FormDataStepDropsTheFiltersOfTheFormItLeaves()
+            ' two published forms of an area of their own (the site caches an area's list of forms)
+            Dim area As Integer = NewArea("Steps").Id
+            Dim first As FormularioConfig = NewForm(area, "Cidade"), other As FormularioConfig = NewForm(area, "Codigo")
+            Publish(first)
+            Publish(other)
+            Dim activityId As Integer
+            Dim b = OpenStepEditor(area, "415973B1-A7FC-4CB1-B648-22933131141B", "LorvavexForms/LorvavexFormData.aspx", activityId)
+            b.Change("ddlForms", first.Apelido)
+            b.Set("ddlFilterFields", "Cidade").Set("ddlOperation", "==").Set("ctxOpValue$Input", "Porto").Click("btnAddFilter")
+            ' another form chosen: the first one's filter is not saved with it
+            b.Change("ddlForms", other.Apelido).Click("btnok")
+            Assert.Contains("CloseAndRefresh(", b.Html)
+            Assert.Empty(LorvavexFormData.GetFormDataConfig(Activity(activityId)).Filters)
+        End Sub
+
+        <Fact>
         Public Sub SendFormByMailStepKeepsTheFormAndItsMessage()
             Dim activityId As Integer
             Dim b = OpenStepEditor(Published.Value.AreaId, "51E4341E-A2CC-4FFC-A0EA-8282C1E195B5", "LorvavexForms/LorvavexAnForm.aspx", activityId)

@@ -129,6 +129,18 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub SubProcessStartTakesNoSecondIdTextParameter()
+            Dim node = StepNode("E673CA71-CA02-48F4-9FAF-701B880E39E2", "Compras")
+            Dim b = Configure(Admin(), "Components/SubProcessStart.aspx", node)
+            ' the IDTEXT the page saves first anyway, typed as a parameter in lower case
+            b.Set("txtfield", "idtext").PostBack("imgAddField")
+            b.Set("txtnome", "Compras").Click("btnok")
+
+            AssertSaved(b, node)
+            Assert.Equal("IDTEXT;", Services.Processo.Configuration.SubProcess.GetInfo(node.ActivityId).Parameters)
+        End Sub
+
+        <Fact>
         Public Sub UserCodeStepIsTestedAndSavedWithItsCode()
             Dim node = StepNode("9E900659-89D6-4134-9C0A-2DBB53166824", "Saudacao")
             Dim b = Configure(Admin(), "Modules/UserCodeConfig.aspx", node)

@@ -77,6 +77,33 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub WorkAreaSavedWithoutOpeningTheGroupingTabKeepsItsGroupField()
+            Dim contentId As Integer = NewContent()
+            Dim settings = Services.Configuration.AreaDeTrabalho.GetInfo(contentId)
+            settings.AgruparCampo = "NomeEtapa"
+            Services.Configuration.AreaDeTrabalho.SaveInfo(settings)
+
+            Configure("WFAreaTrabalho.aspx", contentId).Click("btnok")
+
+            CacheManagement.ClearAllCache()
+            Assert.Equal("NomeEtapa", Services.Configuration.AreaDeTrabalho.GetInfo(contentId).AgruparCampo)
+        End Sub
+
+        <Fact>
+        Public Sub WorkAreaFieldDroppedBelowTheLastRowGoesLast()
+            Dim contentId As Integer = NewContent()
+            Dim b = Configure("WFAreaTrabalho.aspx", contentId)
+            Dim first As String = b.Field("identificador")
+            Dim grid As String = Regex.Match(b.Html, "RadGridDrop\(event,(?:'|&#39;)([^'&]*grdCampos)").Groups(1).Value
+            Dim last As Integer = Regex.Matches(b.Html, "data-i=""(\d+)""").Cast(Of Match)().Max(Function(m) CInt(m.Groups(1).Value))
+
+            b.PostBack(grid, "RowDrop$0$" & last & "$Below").Click("btnok")
+
+            CacheManagement.ClearAllCache()
+            Assert.Equal(first, Services.Configuration.AreaDeTrabalho.GetInfo(contentId).Campos.OrderBy(Function(c) c.Ordem).Last().Identificador)
+        End Sub
+
+        <Fact>
         Public Sub AnalyticsKeepsItsPanelsAndWhatItListsFirst()
             Dim contentId As Integer = NewContent()
             Dim b = Configure("WFAnalytics.aspx", contentId)

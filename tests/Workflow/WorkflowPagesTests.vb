@@ -44,6 +44,20 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub TheDefaultProcessKeepsItsSkipDuplicateChoiceOnEachSave()
+            Licensed(Features.Administration, Features.Processes)
+            ' process 1, which the setup made, ticked and saved, then unticked and saved (as it was)
+            Dim b = Portal.AdminScreensTests.NewAdmin()
+            For Each tick In {True, False}
+                b.Open("WFAdmin/WFWorkflow/ProcessoPadrao.aspx")
+                If tick Then b.Set("chkskipdup", "on") Else b.Uncheck("chkskipdup")
+                b.Click("btnok")
+                DrataVia.Library.CacheManagement.ClearAllCache()
+                Assert.Equal(tick, Services.Processo.GetInfo(1).SkipDuplicate)
+            Next
+        End Sub
+
+        <Fact>
         Public Sub AProcessExportedThroughItsDialogImportsBackAsANewProcess()
             Licensed(Features.Administration, Features.Processes)
             Dim login As String = Nothing

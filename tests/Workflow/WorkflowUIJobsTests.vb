@@ -172,6 +172,27 @@ Namespace Workflow
             Assert.True(Services.ItemProcesso.GetInfo(item.Id).Finalizado)
         End Sub
 
+        <Fact>
+        Public Sub ADecisionOnAnItemNamedWithTheWordErrorSucceeds()
+            Dim userId As Integer = SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim started = XElement.Parse(New LorvavexControls().IniciaProcessoDetalhado(userId, proc.Id, "ERROR log review", "", "", "")).Element("RESULT")
+            Dim request As EtapaProcesso = StepOf(proc, "Pedido")
+            Dim decision As WFO.Decisao = Services.Processo.Configuration.Decisao.List(request.Id).Single()
+
+            Dim answer = XElement.Parse(New LorvavexControls().ExecutarDecisao(userId, request.Id, CInt(started.@ItemId), decision.Id)).Element("RESULT")
+
+            Assert.Equal({"OK", "ERROR log review"}, {answer.@ExecResult, answer.@ItemName})
+            Assert.Single(Services.ItemProcesso.EtapaItem.List(ItemOf(CInt(started.@ItemId)).Id, StepOf(proc, "Aprovação").Id, True))
+        End Sub
+
+        <Fact>
+        Public Sub TheMobileItemOfACodeWithNoStoredItemIsNull()
+            SignIn()
+            Dim read = CType(New LorvavexServicesController().GetProcessItem(DrataVia.Library.Encryption.EncNumber(999999999)), ContentResult)
+            Assert.Equal("null", read.Content)
+        End Sub
+
         ''' <summary>
         ''' A mail server of one session on 127.0.0.1 (the port tests/app.config gives the program): greets, then hands each
         ''' line the client sends to answer, with a reader of the next lines and the writer, until QUIT; returns the lines read.
