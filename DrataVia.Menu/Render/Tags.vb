@@ -158,7 +158,8 @@ Namespace Render
                 ' The identifier is "level-index within its sibling list", for example "2-0",
                 ' prefixed with the father's identifier and "_" when there is one. In
                 ' the internal layout, children carry it as data-father.
-                sbHTML.AppendFormat("<li data-identifier=""{0}"" data-father=""{1}"" style=""--margin-left:{2}""", String.Format("{0}{1}-{2}", If(String.IsNullOrEmpty(father), "", father & "_"), level, menuTreeInfo.IndexOf(treeItem)), father, String.Format("{0}px", (level - 1) * 20))
+                Dim identifier As String = String.Format("{0}{1}-{2}", If(String.IsNullOrEmpty(father), "", father & "_"), level, menuTreeInfo.IndexOf(treeItem))
+                sbHTML.AppendFormat("<li data-identifier=""{0}"" data-father=""{1}"" style=""--margin-left:{2}""", identifier, father, String.Format("{0}px", (level - 1) * 20))
                 If Not String.IsNullOrEmpty(father) Then sbHTML.AppendFormat(" data-child=""{0}""", "true")
 
                 If Not String.IsNullOrWhiteSpace(treeItem.Name) Then
@@ -257,7 +258,7 @@ Namespace Render
                     ' in a ul inside the parent's li.
                     If internalMenu Then
                         sbHTML.AppendLine("</li>")
-                        sbHTML.Append(RenderTags(treeItem.Children, itemClasses, culture, imagesPath, disableLinks, String.Format("{0}{1}-{2}", If(String.IsNullOrEmpty(father), "", father & "_"), level, menuTreeInfo.IndexOf(treeItem))))
+                        sbHTML.Append(RenderTags(treeItem.Children, itemClasses, culture, imagesPath, disableLinks, identifier))
                     Else
                         sbHTML.AppendLine("<ul>")
                         sbHTML.Append(RenderTags(treeItem.Children, itemClasses, culture, imagesPath, disableLinks, ""))
