@@ -1,6 +1,5 @@
 Imports DrataVia.WFWorkflow.Objects
 Imports DrataVia.WFWorkflow.Domain
-Imports System.Linq
 Namespace ObjectDataSources
 Public Class EtapaSla
 
