@@ -272,8 +272,8 @@ Namespace DEVOPS
 
         ''' <summary>
         ''' Roles marked CreateNew are added under the imported Guid and owned by the area's portal.
-        ''' The Guid must not exist yet, or the whole import fails. Other roles are remapped in
-        ''' every field's access lists when the mapped id differs. Configuration is reserialized
+        ''' The Guid must not exist yet, or the whole import fails; the role created is its mapped id.
+        ''' Each role is remapped in every field's access lists when the mapped id differs. Configuration is reserialized
         ''' whenever any role is listed.
         ''' </summary>
         Friend Sub FixImportMappedRoles(ByRef cfgInfo As Lorvavex.Forms.Objects.FormularioConfig, configs As ImportConfigs)
@@ -290,13 +290,10 @@ Namespace DEVOPS
                         newRole.Name = roleInfo.RoleName
                         newRole.Owner = areaInfo.Portal.Id
                         RoleManagement.AddRole(newRole)
-                        Dim createdRole = RoleManagement.GetRolebyGuid(roleInfo.RoleGUID)
-                        For Each cfg In controls
-                            FixMapping(cfg, "AC_EDIT", roleInfo.RoleId, createdRole.Id)
-                            FixMapping(cfg, "AC_VIEW", roleInfo.RoleId, createdRole.Id)
-                            FixMapping(cfg, "AC_DELETE", roleInfo.RoleId, createdRole.Id)
-                        Next
-                    ElseIf roleInfo.RoleId <> roleInfo.MappedId Then
+                        ' The package's role maps to the role just created.
+                        roleInfo.MappedId = RoleManagement.GetRolebyGuid(roleInfo.RoleGUID).Id
+                    End If
+                    If roleInfo.RoleId <> roleInfo.MappedId Then
                         For Each cfg In controls
                             FixMapping(cfg, "AC_EDIT", roleInfo.RoleId, roleInfo.MappedId)
                             FixMapping(cfg, "AC_VIEW", roleInfo.RoleId, roleInfo.MappedId)
