@@ -184,14 +184,10 @@ Public Class LorvavexReport
         grdItems.PagerStyle.PagerTextFormat = Management.MngGlossary.GetText("pagertext")
 
         If ModuleConfig IsNot Nothing Then
-            pnlAdd.Visible = ModuleConfig.AllowAddNewRecord
+            pnlAdd.Visible = CanAddRecord()
             btnAdd.Enabled = Not DrataVia.ValdaRex.Management.Settings.Request.IsEditMode
             If Not String.IsNullOrWhiteSpace(ModuleConfig.ItemInsertText) Then
                 btnAdd.Text = ModuleConfig.ItemInsertText
-            End If
-
-            If pnlAdd.Visible AndAlso Not String.IsNullOrWhiteSpace(ModuleConfig.CanInsert) Then
-                pnlAdd.Visible = DrataVia.AccessManagement.Security.IsInRoles(ModuleConfig.CanInsert)
             End If
 
             btnExportCSV.Visible = ModuleConfig.AllowExportCSV
@@ -607,8 +603,13 @@ Public Class LorvavexReport
     Private Sub ResetView()
         pnlFormEdit.Visible = False
         flFormEdit.Visible = False
-        pnlAdd.Visible = ModuleConfig IsNot Nothing AndAlso ModuleConfig.AllowAddNewRecord AndAlso (String.IsNullOrWhiteSpace(ModuleConfig.CanInsert) OrElse DrataVia.AccessManagement.Security.IsInRoles(ModuleConfig.CanInsert))
+        pnlAdd.Visible = CanAddRecord()
     End Sub
+
+    ''' <summary>New records are offered when the module allows them, to the insert roles when it names any.</summary>
+    Private Function CanAddRecord() As Boolean
+        Return ModuleConfig IsNot Nothing AndAlso ModuleConfig.AllowAddNewRecord AndAlso (String.IsNullOrWhiteSpace(ModuleConfig.CanInsert) OrElse DrataVia.AccessManagement.Security.IsInRoles(ModuleConfig.CanInsert))
+    End Function
 
 #Region "Insert/Update"
     Private Sub btnAdd_Click(sender As Object, e As EventArgs) Handles btnAdd.Click
