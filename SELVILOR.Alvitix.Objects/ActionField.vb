@@ -102,7 +102,7 @@ Imports DrataVia.DataMapper.DMPAttributes
         ' Line breaks in the value are flattened so the generated string literal stays on one
         ' line. For example, "a" CrLf "b" becomes "a b": Lf turns into a space and Cr is
         ' dropped.
-        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixAction() With {{.ID = ""{1}"", .Title = ""{3}"", .Value = ""{4}"", .IsMainAction = {5}, .ValidationGroup=""{6}"", .Color = ""{7}""}}, ""{2}""){0}", ControlChars.CrLf, name, groupname, If(title, String.Empty).Replace("""", """"""), value.Replace(ControlChars.Lf, " ").Replace(ControlChars.Cr, String.Empty).Replace("""", """"""), isMainAction, validationGroup, color)
+        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixAction() With {{.ID = ""{1}"", .Title = ""{3}"", .Value = ""{4}"", .IsMainAction = {5}, .ValidationGroup=""{6}"", .Color = ""{7}""}}, ""{2}""){0}", ControlChars.CrLf, name, groupname, EscapeCodeString(title), EscapeCodeString(value.Replace(ControlChars.Lf, " ").Replace(ControlChars.Cr, String.Empty)), isMainAction, validationGroup, color)
     End Function
 
     Friend Overrides Function GetUIInitCode() As String

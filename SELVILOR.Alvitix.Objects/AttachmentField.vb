@@ -149,8 +149,8 @@ Public Class AttachmentField
             ' becomes the file name: for a field "Receipt", NewFileName is "Receipt".
             newFileName = name
         End If
-        title = If(title, String.Empty).Replace("""", """""")
-        value = If(value, String.Empty).Replace("""", """""")
+        title = EscapeCodeString(title)
+        value = EscapeCodeString(value)
         ' Doubled braces give literal braces in the generated VB initializer. keepOriginalName
         ' interpolates as True or False, which are valid VB literals.
         Return $"        n{name} = AddField(new WF.Alvitix.Engine.{uiControlName}() With {{.ID = ""{name}"", .Title=""{title}"" , .Value = ""{value}"", .KeepOriginalName = {keepOriginalName}, .NewFileName = ""{newFileName}""}}, ""{groupName}""){vbCrLf}".ToString(System.Globalization.CultureInfo.InstalledUICulture)

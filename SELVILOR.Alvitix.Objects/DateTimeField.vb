@@ -236,7 +236,7 @@ Public Class DateTimeField
     Friend Overrides Function GetUIInitCode() As String
         ' DateMode.ToString() emits the enum member name, so renaming a DateType member
         ' changes the generated code.
-        Return String.Format(Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixDate() With {{.ID = ""{1}"", .Title = ""{3}"", .UpdateSources = {5}, .IsRequired = {6}, .IsReadOnly = {7}, .DateMode = WF.Alvitix.Objects.DateTimeField.DateType.{8}, .ValidationGroup=""{9}"" }}, ""{2}""){0}", vbCrLf, Me.Name, Me.GroupName, If(Me.Title, String.Empty).Replace("""", """"""), Me.GetValue(Of DateTime)(Me.DefaultValue, DateTime.MinValue), Me.UpdateSources, Me.IsRequired, Me.IsReadOnly, Me.DateMode.ToString(), If(Me.ValidationGroup, String.Empty).Replace("""", """"""))
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixDate() With {{.ID = ""{1}"", .Title = ""{3}"", .UpdateSources = {5}, .IsRequired = {6}, .IsReadOnly = {7}, .DateMode = WF.Alvitix.Objects.DateTimeField.DateType.{8}, .ValidationGroup=""{9}"" }}, ""{2}""){0}", vbCrLf, Me.Name, Me.GroupName, EscapeCodeString(Me.Title), Me.GetValue(Of DateTime)(Me.DefaultValue, DateTime.MinValue), Me.UpdateSources, Me.IsRequired, Me.IsReadOnly, Me.DateMode.ToString(), EscapeCodeString(Me.ValidationGroup))
     End Function
 
     ''' <summary>

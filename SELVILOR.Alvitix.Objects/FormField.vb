@@ -272,6 +272,14 @@ Public Class FormField
     ColumnName = objFormField.ColumnName
   End Sub
   ''' <summary>
+  ''' A text for a string literal of the generated code, with its quotes doubled, the typographic ones
+  ''' too, which Visual Basic also reads as quotes.
+  ''' </summary>
+  Protected Shared Function EscapeCodeString(ByVal value As String) As String
+    Return If(value, [String].Empty).Replace("""", """""").Replace(ChrW(&H201C), ChrW(&H201C) & ChrW(&H201C)).Replace(ChrW(&H201D), ChrW(&H201D) & ChrW(&H201D))
+  End Function
+
+  ''' <summary>
   ''' Only an object whose runtime type is exactly FormField can be equal, so subclass instances
   ''' compare False even with the same Id. Two unsaved fields with Id 0 are equal.
   ''' </summary>

@@ -47,7 +47,7 @@ Imports DrataVia.DataMapper.DMPAttributes
     Friend Overrides Function GetUIInitCode() As String
         ' Only ID, title and group are emitted. Quotes in the title are doubled so the string
         ' literal stays whole.
-        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixGroup() With {{.ID = ""{1}"", .Title = ""{3}""}}, ""{2}""){0}", ControlChars.CrLf, Name, GroupName, If(Title, String.Empty).Replace("""", """"""))
+        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixGroup() With {{.ID = ""{1}"", .Title = ""{3}""}}, ""{2}""){0}", ControlChars.CrLf, Name, GroupName, EscapeCodeString(Title))
     End Function
 
     Friend Overrides Function GetUIDeclareCode() As String

@@ -155,7 +155,7 @@ Public Class LabelField
         ' Placeholders: {0} line break, {1} name, {2} group, {3} title, {4} text. LF becomes a
         ' space and CR is dropped, so "a" CR LF "b" becomes "a b" and the generated string
         ' literal stays on one line.
-        Return String.Format(Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixLabel() With {{.ID = ""{1}"", .Title = ""{3}"", .Value = ""{4}""}}, ""{2}""){0}", vbCrLf, Name, GroupName, If(Title, String.Empty).Replace("""", """"""), DefaultValue.Replace(vbLf, " ").Replace(vbCr, String.Empty).Replace("""", """"""))
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixLabel() With {{.ID = ""{1}"", .Title = ""{3}"", .Value = ""{4}""}}, ""{2}""){0}", vbCrLf, Name, GroupName, EscapeCodeString(Title), EscapeCodeString(DefaultValue.Replace(vbLf, " ").Replace(vbCr, String.Empty)))
     End Function
 
     ''' <summary>

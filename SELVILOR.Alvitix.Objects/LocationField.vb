@@ -187,7 +187,7 @@ Public Class LocationField
     ''' used internally only when generating the underlying UI for this Question
     ''' </summary>
     Friend Overloads Shared Function GetUIInitCode(name As String, title As String, groupName As String) As String
-        title = If(title, String.Empty).Replace("""", """""")
+        title = EscapeCodeString(title)
         ' Invariant formatting keeps the generated line culture-neutral, and the doubled
         ' braces emit literal braces. For name "Q1", title "Site" and group "G" the result is
         ' nQ1 = AddField(new WF.Alvitix.Engine.AlvitixLocation() With {.ID = "Q1", .Title="Site"},

@@ -200,10 +200,6 @@ Public Class MapField
         Return decimalValue
     End Function
 
-    Private Shared Function EscapeCodeString(ByVal value As String) As String
-        Return If(value, [String].Empty).Replace("""", """""").Replace(ChrW(&H201C), ChrW(&H201C) & ChrW(&H201C)).Replace(ChrW(&H201D), ChrW(&H201D) & ChrW(&H201D))
-    End Function
-
     ''' <summary>
     ''' Get the mobile configuration settings
     ''' </summary>

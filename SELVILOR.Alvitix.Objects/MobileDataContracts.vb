@@ -44,7 +44,7 @@ Public Class CheckBoxField
     Friend Overrides Function GetUIInitCode() As String
         ' Doubled braces are literal braces in the generated code. {0} is a newline, {1} is
         ' the control name and ID, and {2} is the group passed to AddField.
-        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixCheckBox() With {{.ID = ""{1}"", .Title = ""{3}"", .IsChecked = ""{4}"", .UpdateSources = {5}, .IsRequired = {6}, .IsReadOnly = {7}, .ValidationGroup=""{8}""}}, ""{2}""){0}", ControlChars.NewLine, Name, GroupName, If(Title, String.Empty).Replace("""", """"""), Me.GetValue(Of Boolean)(DefaultValue, False), UpdateSources, IsRequired, IsReadOnly, If(ValidationGroup, String.Empty))
+        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixCheckBox() With {{.ID = ""{1}"", .Title = ""{3}"", .IsChecked = ""{4}"", .UpdateSources = {5}, .IsRequired = {6}, .IsReadOnly = {7}, .ValidationGroup=""{8}""}}, ""{2}""){0}", ControlChars.NewLine, Name, GroupName, EscapeCodeString(Title), Me.GetValue(Of Boolean)(DefaultValue, False), UpdateSources, IsRequired, IsReadOnly, If(ValidationGroup, String.Empty))
     End Function
     Friend Overrides Function GetUIDeclareCode() As String
         Return FormField.GetUIDeclareCode("AlvitixCheckBox", Name)
@@ -420,7 +420,7 @@ Public Class SelectionField
     Friend Overrides Function GetUIInitCode() As String
         ' IsMultiple is True only for MultipleList, and DefaultValue is emitted as the initial
         ' SelectedValue.
-        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixSelection() With {{.ID = ""{1}"", .Title = ""{3}"", .SelectedValue = ""{4}"", .UpdateSources = {5}, .IsRequired = {6}, .IsReadOnly = {7}, .IsMultiple = {8}, .ValidationGroup=""{9}""}}, ""{2}""){0}", ControlChars.NewLine, Name, GroupName, If(Title, String.Empty).Replace("""", """"""), If(DefaultValue, String.Empty).Replace("""", """"""), UpdateSources, IsRequired, IsReadOnly, ListType = SelectionField.SelectionType.MultipleList, If(ValidationGroup, String.Empty))
+        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixSelection() With {{.ID = ""{1}"", .Title = ""{3}"", .SelectedValue = ""{4}"", .UpdateSources = {5}, .IsRequired = {6}, .IsReadOnly = {7}, .IsMultiple = {8}, .ValidationGroup=""{9}""}}, ""{2}""){0}", ControlChars.NewLine, Name, GroupName, EscapeCodeString(Title), EscapeCodeString(DefaultValue), UpdateSources, IsRequired, IsReadOnly, ListType = SelectionField.SelectionType.MultipleList, If(ValidationGroup, String.Empty))
     End Function
     Friend Overrides Function GetUIDeclareCode() As String
         Return FormField.GetUIDeclareCode("AlvitixSelection", Name)

@@ -76,7 +76,7 @@ Public Class ScaleField
         Dim step1 = If(Me.Type = ScaleType.Rating, 1, 0.5)
         ' InvariantCulture writes the step as "0.5", never with a comma decimal, which keeps
         ' the generated code valid. A Nothing ValidationGroup is emitted as an empty string.
-        Return String.Format(Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixScale() With {{.ID = ""{1}"", .Title = ""{3}"", .Value = ""{4}"", .UpdateSources = {5}, .IsRequired = {6}, .IsReadOnly = {7}, .MinValue = {8}, .MaxValue = {9}, .ValueStep = {10}, .ValidationGroup=""{11}""}}, ""{2}""){0}", vbCrLf, Me.Name, Me.GroupName, If(Me.Title, String.Empty).Replace("""", """"""), Me.GetValue(Of Double)(Me.DefaultValue, 0), Me.UpdateSources, Me.IsRequired, Me.IsReadOnly, Me.LowValue, Me.HighValue, step1, If(Me.ValidationGroup, String.Empty))
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "        n{1} = AddField(New WF.Alvitix.Engine.AlvitixScale() With {{.ID = ""{1}"", .Title = ""{3}"", .Value = ""{4}"", .UpdateSources = {5}, .IsRequired = {6}, .IsReadOnly = {7}, .MinValue = {8}, .MaxValue = {9}, .ValueStep = {10}, .ValidationGroup=""{11}""}}, ""{2}""){0}", vbCrLf, Me.Name, Me.GroupName, EscapeCodeString(Me.Title), Me.GetValue(Of Double)(Me.DefaultValue, 0), Me.UpdateSources, Me.IsRequired, Me.IsReadOnly, Me.LowValue, Me.HighValue, step1, If(Me.ValidationGroup, String.Empty))
 
     End Function
 

@@ -73,7 +73,7 @@ Public Class SystemField
         ' Placeholders: {0} line break, {1} group, {2} name (used both as the variable suffix
         ' and the ID), {3} value. Doubled braces emit literal braces for the generated With
         ' block.
-        Return String.Format(Globalization.CultureInfo.InvariantCulture, "        n{2} = AddField(new WF.Alvitix.Engine.AlvitixSystem() With {{.ID = ""{2}"" , .Value = ""{3}""}}, ""{1}""){0}", vbCrLf, groupName, name, If(value, String.Empty).Replace("""", """"""))
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "        n{2} = AddField(new WF.Alvitix.Engine.AlvitixSystem() With {{.ID = ""{2}"" , .Value = ""{3}""}}, ""{1}""){0}", vbCrLf, groupName, name, EscapeCodeString(value))
     End Function
 
     Friend Shared Overloads Function GetUIDeclareCode(ByVal name As String) As String
