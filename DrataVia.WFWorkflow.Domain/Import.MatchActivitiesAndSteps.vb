@@ -63,7 +63,7 @@ Partial Public Module Import
     End If
 
     Dim steps As Collections.Generic.List(Of Objects.EtapaProcesso) = New List(Of Objects.EtapaProcesso)
-    Dim stepColl As IEnumerable(Of Objects.EtapaProcesso) = EtapaProcesso.List(processId, CType(Nothing, List(Of String)))
+    Dim stepColl As IEnumerable(Of Objects.EtapaProcesso) = EtapaProcesso.List(processId, Nothing)
 
     ' update steps
     If actOp?.Any AndAlso stepColl?.Any Then
@@ -102,7 +102,7 @@ Partial Public Module Import
     Dim parallelOps = GetArray(operations.Where(Function(o) o.Type = ImportComponent.StepInfo And o.Operation = OperationType.Update).Select(Function(o) o))
 
     Dim steps As List(Of Objects.EtapaProcesso) = New List(Of Objects.EtapaProcesso)
-    Dim stepColl As IEnumerable(Of Objects.EtapaProcesso) = EtapaProcesso.List(processId, CType(Nothing, List(Of String)))
+    Dim stepColl As IEnumerable(Of Objects.EtapaProcesso) = EtapaProcesso.List(processId, Nothing)
 
     ' update identifiers for steps
     If parallelOps?.Any AndAlso actOpStep?.Any AndAlso stepColl?.Any Then

@@ -87,7 +87,7 @@ Public Module ItemWorkflow
         If itemInfo IsNot Nothing Then
             ' The origin process must exist, because processoInfo is dereferenced without a check.
             processoInfo = DrataVia.WFWorkflow.Domain.Processo.GetInfo(itemInfo.ProcessoOrigem)
-            RelativeItemPath = System.IO.Path.Combine(Area.GetDataPath(processoInfo.AreaId), "Workflow", String.Format("{0}_{1}", processoInfo.Alias, processoInfo.Id.ToString("000")), String.Format("Item_{0}", CType(itemInfo, DrataVia.WFWorkflow.Objects.Interfaces.IWItemWorkflow).Id.ToString("0000"))).Replace("\", "/")
+            RelativeItemPath = System.IO.Path.Combine(Area.GetDataPath(processoInfo.AreaId), "Workflow", String.Format("{0}_{1}", processoInfo.Alias, processoInfo.Id.ToString("000")), String.Format("Item_{0}", itemInfo.Id.ToString("0000"))).Replace("\", "/")
         End If
 
         Return RelativeItemPath
