@@ -80,7 +80,7 @@ Partial Public Module Import
                         markerInfo.IdComponente = mappingInfo.GetMappedValue(CType(markerInfo.Componente, Constantes.Importacao.TipoMapeamento), markerInfo.IdComponente)
                         ' For type 9, when no component id is mapped, the marker's mapped node id
                         ' is used as its component id.
-                        If (markerInfo.TipoInt = 9) AndAlso (markerInfo.IdComponente = 0) Then
+                        If (markerInfo.TipoInt = Constantes.ComponenteProcesso.Fim) AndAlso (markerInfo.IdComponente = 0) Then
                             markerInfo.IdComponente = markerInfo.NodeId
                         End If
                         ' An update for a marker that has no entry with comp.Id in the target list

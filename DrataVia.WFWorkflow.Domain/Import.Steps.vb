@@ -231,7 +231,7 @@ Partial Public Module Import
             For Each d In impActivity.Prazos
               ' Deadlines with Acao 0 are skipped. An existing one with Acao 0 stays in
               ' stpDeadlines and is deleted below.
-              If d.Acao <> 0 Then ' primeiro cria os ativos conforme esta no pacote
+              If d.Acao <> Constantes.TipoAcao.Nenhuma Then ' primeiro cria os ativos conforme esta no pacote
                 filterId = d.Id
                 d = CloneObject(d)
 
