@@ -9,8 +9,6 @@ Partial Public Module Import
     ''' </summary>
     Private Sub UpdateGPS(processId As Integer, ByRef operations As List(Of ImportExecution))
 
-        'SOLUÇÃO DO PROBLEMA DOS Process GPS MASSIVOS PARTE 2
-
         Dim processGps = GetList(Of Objects.ProcessGPSView)(ProcessGPSView.[List](processId))
 
         ' The delete pass below runs even when the package holds no GPS items, so then every
