@@ -16,7 +16,7 @@ Partial Public Class WFAnalytics
 
 #Region "Properties"
 
-    ' CurrentItemType and CurrentBindDetails are declared once, in WFAnalytics.2.aspx.vb.
+    ' CurrentItemType and CurrentBindDetails are declared once, in WFAnalytics.Properties.aspx.vb.
 
 
 #End Region
@@ -342,7 +342,7 @@ Partial Public Class WFAnalytics
         End If
     End Function
 
-    ' ListFilters is declared once, in WFAnalytics.2.aspx.vb.
+    ' ListFilters is declared once, in WFAnalytics.Properties.aspx.vb.
 
     Private Sub SetFilter(name As String, value As String)
         ' The dictionary is created on first use. Setting Nothing removes an existing key, but
