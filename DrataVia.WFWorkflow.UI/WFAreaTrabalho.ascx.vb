@@ -27,7 +27,7 @@ Partial Public Class WFAreaTrabalho
 
 #Region "Serialization Classes"
 
-    ' AreaTrabalhoState (the control's state snapshot) stands once, in WFAreaTrabalho.2.aspx.vb.
+    ' AreaTrabalhoState (the control's state snapshot) stands once, in WFAreaTrabalho.ColumnProviders.aspx.vb.
 
 
 #End Region
