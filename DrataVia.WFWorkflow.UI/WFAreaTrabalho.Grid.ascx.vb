@@ -73,8 +73,8 @@ Partial Public Class WFAreaTrabalho
             ' checks this server-side list, so a "DEL_" prefix in the hidden field is not
             ' enough on its own to delete.
             If item.OwnerId = UserInfoManager.CurrentUser.Id And Not item.ReadOnly Then
-                If Not DeletableItemIds.Contains(CInt(item.ItemWorkflowId)) Then
-                    DeletableItemIds.Add(CInt(item.ItemWorkflowId))
+                If Not DeletableItemIds.Contains(item.ItemWorkflowId) Then
+                    DeletableItemIds.Add(item.ItemWorkflowId)
                 End If
                 If Not tempHidden Is Nothing Then
                     tempHidden.Value = "DEL_" & Encryption.EncNumber(item.ItemWorkflowId)
@@ -82,12 +82,12 @@ Partial Public Class WFAreaTrabalho
             Else
                 ' An item that was added on an earlier bind but no longer qualifies is removed
                 ' here. Entries are only dropped when such a row is bound again.
-                DeletableItemIds.Remove(CInt(item.ItemWorkflowId))
+                DeletableItemIds.Remove(item.ItemWorkflowId)
                 If Not tempHidden Is Nothing Then
                     tempHidden.Value = "LST_" & Encryption.EncNumber(item.ItemWorkflowId)
                 End If
                 If Not grdListagem.Columns.FindByUniqueName("DECISOES").Visible Then
-                    CType(e.Item, Telerik.Web.UI.GridItem).Cells(2).Controls(0).Visible = False
+                    e.Item.Cells(2).Controls(0).Visible = False
                 End If
             End If
             CType(e.Item.FindControl("hidItemProcessId"), HiddenField).Value = Encryption.EncNumber(item.ItemProcessoId)
@@ -407,7 +407,7 @@ Partial Public Class WFAreaTrabalho
         ' Each selected row must both carry the "DEL_" prefix and be in DeletableItemIds
         ' before it is deleted. Any other row is reported back instead.
         For Each it As GridItem In grdListagem.SelectedItems
-            Dim idstring As String = CType(CType(it, GridItem).FindControl("hiddenitemid"), HiddenField).Value
+            Dim idstring As String = CType(it.FindControl("hiddenitemid"), HiddenField).Value
             If idstring.StartsWith("DEL_") AndAlso
                 DeletableItemIds.Contains(CInt(Encryption.DecNumber(idstring.Replace("DEL_", "")))) Then
                 Services.ItemWorkflow.Delete(Encryption.DecNumber(idstring.Replace("DEL_", "")))

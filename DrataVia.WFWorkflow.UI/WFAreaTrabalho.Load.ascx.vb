@@ -242,8 +242,8 @@ Partial Public Class WFAreaTrabalho
 
             ScriptUpdateBuilder.AppendFormat("function ConfirmDeleteItems{0}() {{", Me.ID)
             ScriptUpdateBuilder.AppendLine()
-            ' $find needs the grid's client ID. The cast only gives access to the RadGrid member.
-            ScriptUpdateBuilder.Append(String.Format("    if ($find(""{0}"").get_masterTableView().get_selectedItems().length > 0)", CType(Me.grdListagem, Telerik.Web.UI.RadGrid).ClientID))
+            ' $find needs the grid's client ID.
+            ScriptUpdateBuilder.Append(String.Format("    if ($find(""{0}"").get_masterTableView().get_selectedItems().length > 0)", Me.grdListagem.ClientID))
             ScriptUpdateBuilder.AppendLine("{")
             ' Glossary texts are placed inside single quotes without escaping, so they must not
             ' contain an apostrophe or a line break.
