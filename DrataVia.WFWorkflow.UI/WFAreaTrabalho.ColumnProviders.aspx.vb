@@ -203,7 +203,6 @@ Partial Class WFAreaTrabalho
 
 
         Dim script = New StringBuilder()
-        script = New StringBuilder
 
 
         script.AppendLine()
