@@ -109,7 +109,7 @@ Partial Public Class PopupPresets
         End If
     End Sub
 
-    Private Sub grdEtapaSla_ItemDataBound(sender As Object, e As GridItemEventArgs) Handles grdPopUps.ItemDataBound
+    Private Sub grdPopUps_ItemDataBound(sender As Object, e As GridItemEventArgs) Handles grdPopUps.ItemDataBound
         If TypeOf e.Item Is GridDataItem And e.Item.DataItem IsNot Nothing Then
             Dim Item As ItemPageConfig = CType(e.Item.DataItem, DrataVia.WFWorkflow.Objects.AreadeTrabalho.ItemPageConfig)
             Dim img As Image = CType(CType(e.Item, TableRow).Cells.Item(0).FindControl("imgDefault"), Image)
