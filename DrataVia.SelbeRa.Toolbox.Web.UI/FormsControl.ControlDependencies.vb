@@ -30,7 +30,7 @@ Partial Public Class FormsControl
     ''' <param name="Control">The control to verify</param>
     ''' <returns>True when the Control is Enabled, false otherwise.</returns>
     Private Function IsEnabled(Control As System.Web.UI.Control) As Boolean
-        If Control.Parent.GetType().FullName.ToUpper().ToString() = "ASP.WFCONTROLS_SELBERA_FORMSFILEUPLOAD_ASCX" Then
+        If Control.Parent.GetType().FullName.ToUpper() = "ASP.WFCONTROLS_SELBERA_FORMSFILEUPLOAD_ASCX" Then
             ' Inside the file upload control, only the parent's Enabled property decides; the
             ' child's own Visible and Enabled are not checked.
             Return Control.Parent.GetType.GetProperty("Enabled") IsNot Nothing AndAlso CBool(Control.Parent.GetType.GetProperty("Enabled").GetValue(Control.Parent, Nothing))

@@ -389,7 +389,7 @@ Partial Public Class FormsControl
 
                            If objNodeConfig("NomeProcedure") IsNot Nothing Then
 
-                               dataSource = objNodeConfig("NomeProcedure").InnerText.ToString().Trim()
+                               dataSource = objNodeConfig("NomeProcedure").InnerText.Trim()
 
                                If accessedDataSources.Contains(dataSource) Then
 
@@ -410,7 +410,7 @@ Partial Public Class FormsControl
 
                            If objNodeConfig("NomeProcedureSel") IsNot Nothing Then
 
-                               dataSource = objNodeConfig("NomeProcedureSel").InnerText.ToString().Trim()
+                               dataSource = objNodeConfig("NomeProcedureSel").InnerText.Trim()
 
                                If accessedDataSources.Contains(dataSource) Then
 

@@ -417,7 +417,7 @@ Partial Public Class FormsControl
                             cmd.Parameters(strName).Value = GetProcedureParamValue(strValue)
                             ' Unlike other tokens, the process item id becomes 0 rather than
                             ' DBNull when it resolves to blank.
-                            If strValue.Replace("%", "").ToString().ToUpper = "WFLPARAMS.ITEMPROCESSO.ID" Then
+                            If strValue.Replace("%", "").ToUpper = "WFLPARAMS.ITEMPROCESSO.ID" Then
                                 cmd.Parameters(strName).Value = DrataVia.Library.Context.ReplaceContextStrs(strValue)
                                 If String.IsNullOrWhiteSpace(CStr(cmd.Parameters(strName).Value)) Then
                                     cmd.Parameters(strName).Value = 0
@@ -425,7 +425,7 @@ Partial Public Class FormsControl
                             End If
                         ElseIf strValue.StartsWith("##") Then
                             'Se for GUID obtem o GUID pelo método nativo... > resolvemos em 6/2017 <<<<<<
-                            If strValue.Replace("#", "").ToString().ToUpper = "PARENTGUID" Then
+                            If strValue.Replace("#", "").ToUpper = "PARENTGUID" Then
                                 ' The value starts as an empty string, so if no source yields
                                 ' a GUID the parameter is sent as "" and not DBNull.
                                 cmd.Parameters(strName).Value = String.Empty
@@ -468,7 +468,7 @@ Partial Public Class FormsControl
                                         End If
                                     End If
                                 End If
-                            ElseIf strValue.Replace("#", "").ToString().ToUpper = "GUID" Then
+                            ElseIf strValue.Replace("#", "").ToUpper = "GUID" Then
                                 'Se for GUID obtem o GUID pelo método nativo... > resolvemos em 6/2017 <<<<<<
                                 cmd.Parameters(strName).Value = String.Empty
                                 Dim foundGUID As Boolean = False
@@ -500,7 +500,7 @@ Partial Public Class FormsControl
                                         End If
                                     End If
                                 End If
-                            ElseIf strValue.Replace("#", "").ToString().ToUpper = "WFLPARAMS.ITEMPROCESSO.ID" Then
+                            ElseIf strValue.Replace("#", "").ToUpper = "WFLPARAMS.ITEMPROCESSO.ID" Then
                                 cmd.Parameters(strName).Value = DrataVia.Library.Context.ReplaceContextStrs(strValue)
                                 If String.IsNullOrWhiteSpace(CStr(cmd.Parameters(strName).Value)) Then
                                     cmd.Parameters(strName).Value = 0
