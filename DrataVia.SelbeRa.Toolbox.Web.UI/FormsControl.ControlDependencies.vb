@@ -381,7 +381,7 @@ Partial Public Class FormsControl
     Public Shared Function DivLinkableControls(control As System.Web.UI.Control, addToList As Boolean) As List(Of System.Web.UI.Control)
         Try
             ' The flag is Shared, so it is set once per process, not per request. Later requests
-            ' reach 330 with no list in Current.Items, and it is created there on the first add.
+            ' reach the Nothing check below with no list in Current.Items, and it is created there on the first add.
             If Not MethodAlreadyStarted Then
                 DivLinkControls = New List(Of System.Web.UI.Control)
                 MethodAlreadyStarted = True
