@@ -354,15 +354,15 @@ Partial Class ConfigDataSources
             ' the original value at the end.
             Dim cfg As DrataVia.Objects.RestApi = If(value, New DrataVia.Objects.RestApi() With {.Id = 0})
 
-            txtName.Text = If(cfg.Name, CStr(String.Empty))
-            txtUrlRest.Text = If(cfg.Url, CStr(String.Empty))
+            txtName.Text = If(cfg.Name, String.Empty)
+            txtUrlRest.Text = If(cfg.Url, String.Empty)
             Me.RequestMethod = cfg.Method
             Me.RequestContentType = cfg.ContentType
             SetRestAPIParams(cfg.Parameters)
-            txtContent.Text = If(cfg.Content, CStr(String.Empty))
+            txtContent.Text = If(cfg.Content, String.Empty)
             restHeaders.Items = cfg.Headers
-            ddlResultType.SelectedValue = If(cfg.Accept, CStr(String.Empty))
-            AttachmentFormat = If(cfg.AttachmentFormat, CStr(String.Empty))
+            ddlResultType.SelectedValue = If(cfg.Accept, String.Empty)
+            AttachmentFormat = If(cfg.AttachmentFormat, String.Empty)
             SetAuthInfo(cfg.Authentication)
 
             serviceOutputs.LoadConfig(value)
@@ -715,7 +715,7 @@ Partial Class ConfigDataSources
         Dim ctrl As ITextControl = TryCast(item.FindControl(name), ITextControl)
 
         If ctrl IsNot Nothing Then
-            result = If(ctrl.Text, CStr(String.Empty))
+            result = If(ctrl.Text, String.Empty)
         End If
 
         Return result

@@ -154,9 +154,9 @@ Partial Public Class ConfigDataSources
             If parametersWeb.Length = parameterList.Length Then
                 Dim objList(parameterList.Length - 1) As Object
 
-                For i As Int32 = 0 To CType(parameterList.Length - 1, Integer)
+                For i As Int32 = 0 To parameterList.Length - 1
 
-                    Dim param() As String = parameterList(i).ToString.Split("þ"c)
+                    Dim param() As String = parameterList(i).Split("þ"c)
 
                     If param(1).Contains("[]") Then
                         Page.ClientScript.RegisterStartupScript(Page.GetType(), "Mensagem", String.Concat("alert('", MngGlossary.GetText("E40"), "');"), True)
