@@ -278,7 +278,7 @@ Partial Public Class Headlines
             End If
         End If
 
-        '#136192 - Load subtitle to Headline
+        ' Load subtitle to Headline
         Tlabel = e.Item.FindControl("lblSubTitulo")
 
         If Not Tlabel Is Nothing Then

@@ -250,7 +250,7 @@ Public Class Publish
     End Class
 
     Private Shared Function GetNextRole(ByRef RoleInfo As RoleInfoFactory) As ApprovalStatus
-        ' bug 724 - valida grupos que tem aprovadores
+        ' valida grupos que tem aprovadores
         Dim groups1 As ArrayList = Approval.Group.List(RoleInfo.AreaId)
 
         If groups1.Count = 0 Then

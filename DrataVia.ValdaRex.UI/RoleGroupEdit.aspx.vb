@@ -83,7 +83,6 @@ Partial Class RoleGroupEdit
         Page.Title = String.Format(Glossary.GetText("edition"), Glossary.GetText("profile").ToLower())
     End Sub
 
-    ' Note: Task #5383
     Private Sub SetOwner()
         ' Users default to owner -1. Roles keep their own owner unless encapsulation is on and a
         ' portal is known.
@@ -209,8 +208,7 @@ Partial Class RoleGroupEdit
             End If
 
         Else
-            ' Note: Task #3873
-            ' task #4129: passed erroneously an integer instead an IList(Of String) (RoleGroupId, now fixed)
+            ' The members to load go as an IList(Of String), not as an integer.
             Dim members As New List(Of String) From {
                 "Users(0).Id",
                 "Roles(0).Id"
