@@ -23,8 +23,8 @@ Public Class Publish
         If lst.Count = 0 Then
             Return PublishMode.Bypass
         ElseIf lst.Count = 1 Then
-            Dim approvalgroup1 As ApprovalGroup = CType(lst(0), ApprovalGroup)
-            If approvalgroup1.Quantity = 1 AndAlso Security.User.IsInRoles(approvalgroup1.GroupId) Then
+            Dim onlyGroup As ApprovalGroup = CType(lst(0), ApprovalGroup)
+            If onlyGroup.Quantity = 1 AndAlso Security.User.IsInRoles(onlyGroup.GroupId) Then
                 Return PublishMode.Bypass
             Else
                 Return PublishMode.Flow
@@ -74,12 +74,12 @@ Public Class Publish
         End If
 
         ' Remove fro cache
-        Dim longfubar As String = "LastPublish." & pageInfo.Area.Id
-        Library.CacheManagement.RemoveFromCache(longfubar)
+        Dim cacheKey As String = "LastPublish." & pageInfo.Area.Id
+        Library.CacheManagement.RemoveFromCache(cacheKey)
 
-        longfubar = "LastPublish.0"
+        cacheKey = "LastPublish.0"
         ' GLOBAL
-        Library.CacheManagement.RemoveFromCache(longfubar)
+        Library.CacheManagement.RemoveFromCache(cacheKey)
 
         PagePublishListenerBase.OnAfterPagePublishSuccess(PageId)
     End Sub
@@ -92,30 +92,30 @@ Public Class Publish
         Dim pinfo As ValueObjects.PortalPage = Management.PortalPage.GetInfo(PageId)
 
 
-        Dim roleinfo1 As New RoleInfoFactory()
-        roleinfo1.RoleId = -9999
-        roleinfo1.AreaId = pinfo.Area.Id
+        Dim nextRole As New RoleInfoFactory()
+        nextRole.RoleId = -9999
+        nextRole.AreaId = pinfo.Area.Id
 
-        If GetNextRole(roleinfo1) = ApprovalStatus.Ended Then
+        If GetNextRole(nextRole) = ApprovalStatus.Ended Then
             Return ApprovalStatus.Ended
         End If
 
-        Dim approvalflow1 As New ApprovalFlow()
+        Dim flow As New ApprovalFlow()
 
 
-        Dim roleInfo2 As DrataVia.Objects.Interfaces.IRole = AccessManagement.RoleManager.RoleManagement.GetRole(roleinfo1.RoleId)
+        Dim role As DrataVia.Objects.Interfaces.IRole = AccessManagement.RoleManager.RoleManagement.GetRole(nextRole.RoleId)
 
-        With approvalflow1
+        With flow
             .ApprovalDetails = New List(Of ApprovalDetails)()
             .AreaId = pinfo.Area.Id
-            .Counter = roleinfo1.Missing
+            .Counter = nextRole.Missing
             .PageId = pinfo.Id
-            .RoleId = roleinfo1.RoleId
-            .RoleName = roleInfo2.Name
+            .RoleId = nextRole.RoleId
+            .RoleName = role.Name
             .TimeStamp = Now()
             .UserName = AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.FullName
         End With
-        Approval.Flow.Create(approvalflow1)
+        Approval.Flow.Create(flow)
 
         Return UpdateApproval(PageId)
 
@@ -123,66 +123,66 @@ Public Class Publish
 
     Public Shared Function UpdateApproval(ByVal PageId As Integer) As ApprovalStatus
 
-        Dim approvalflow1 As ApprovalFlow = Approval.Flow.GetInfo(PageId)
+        Dim flow As ApprovalFlow = Approval.Flow.GetInfo(PageId)
 
-        approvalflow1.ApprovalDetails.Add(New ApprovalDetails(AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.FullName, AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id))
+        flow.ApprovalDetails.Add(New ApprovalDetails(AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.FullName, AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id))
 
-        Approval.Flow.Update(approvalflow1)
+        Approval.Flow.Update(flow)
 
-        Dim usersInRole As String() = System.Web.Security.Roles.GetUsersInRole(approvalflow1.RoleId)
-        Dim num1 As Short
+        Dim usersInRole As String() = System.Web.Security.Roles.GetUsersInRole(flow.RoleId)
+        Dim roleUserCount As Short
 
         If usersInRole Is Nothing Then
-            num1 = 0
+            roleUserCount = 0
         Else
-            num1 = CShort(UBound(usersInRole) + 1)
+            roleUserCount = CShort(UBound(usersInRole) + 1)
         End If
 
-        If approvalflow1.Counter > num1 Then
-            approvalflow1.Counter = 0
+        If flow.Counter > roleUserCount Then
+            flow.Counter = 0
         End If
 
-        Dim flag1 As Boolean = False
+        Dim roleApproved As Boolean = False
 
-        If num1 = 0 Then
-            flag1 = True
+        If roleUserCount = 0 Then
+            roleApproved = True
         Else
-            If Not AccessManagement.Security.IsInRoles(approvalflow1.RoleId) Then
+            If Not AccessManagement.Security.IsInRoles(flow.RoleId) Then
                 ' nao faço mais do que isso que nao pertenço à role!!!!
                 Return ApprovalStatus.Pending
             End If
-            Dim num2 As Short = 0
-            For num3 As Short = 0 To approvalflow1.ApprovalDetails.Count - 1
-                If AccessManagement.Security.IsUserInRoles(approvalflow1.ApprovalDetails(num3).UserId, approvalflow1.RoleId) Then
-                    num2 += 1
+            Dim approvals As Short = 0
+            For i As Short = 0 To flow.ApprovalDetails.Count - 1
+                If AccessManagement.Security.IsUserInRoles(flow.ApprovalDetails(i).UserId, flow.RoleId) Then
+                    approvals += 1
                 End If
             Next
 
-            If approvalflow1.Counter = 0 Then
-                If num1 <= num2 Then
-                    flag1 = True
+            If flow.Counter = 0 Then
+                If roleUserCount <= approvals Then
+                    roleApproved = True
                 End If
-            ElseIf approvalflow1.Counter <= num2 Then
-                flag1 = True
+            ElseIf flow.Counter <= approvals Then
+                roleApproved = True
             End If
 
         End If
 
-        If Not flag1 Then
+        If Not roleApproved Then
             Return ApprovalStatus.Pending
         End If
 
-        Dim roleinfo1 As New RoleInfoFactory()
-        roleinfo1.RoleId = approvalflow1.RoleId
-        roleinfo1.AreaId = approvalflow1.AreaId
+        Dim nextRole As New RoleInfoFactory()
+        nextRole.RoleId = flow.RoleId
+        nextRole.AreaId = flow.AreaId
 
-        If GetNextRole(roleinfo1) = ApprovalStatus.Ended Then
+        If GetNextRole(nextRole) = ApprovalStatus.Ended Then
             Return ApprovalStatus.Ended
         End If
 
-        approvalflow1.Counter = roleinfo1.Missing
-        approvalflow1.RoleId = roleinfo1.RoleId
-        Approval.Flow.Update(approvalflow1)
+        flow.Counter = nextRole.Missing
+        flow.RoleId = nextRole.RoleId
+        Approval.Flow.Update(flow)
 
         Return ApprovalStatus.Pending
 
@@ -193,33 +193,33 @@ Public Class Publish
         Management.Content.Published.MarkDeleteAll(PageId)
 
         ' Log Aprovation
-        Dim approvalflow1 As ApprovalFlow = Approval.Flow.GetInfo(PageId)
+        Dim flow As ApprovalFlow = Approval.Flow.GetInfo(PageId)
 
-        Dim portalpage1 As ValueObjects.PortalPage = Management.PortalPage.GetInfo(PageId)
+        Dim pageInfo As ValueObjects.PortalPage = Management.PortalPage.GetInfo(PageId)
 
-        Dim lnk1 As String = portalpage1.Area.Portal.Alias + "/" + portalpage1.Area.Alias + "/" + portalpage1.Alias + "<br />"
-        Dim str2 As String = vbCrLf & "======================================================" & vbCrLf
+        Dim pageLink As String = pageInfo.Area.Portal.Alias + "/" + pageInfo.Area.Alias + "/" + pageInfo.Alias + "<br />"
+        Dim approvers As String = vbCrLf & "======================================================" & vbCrLf
 
-        For i1 As Short = 0 To approvalflow1.ApprovalDetails.Count - 1
-            With approvalflow1.ApprovalDetails(i1)
-                str2 = str2 + "    " & .UserName & "[" & .UserId & "] - " & .ApprovalDate.ToShortDateString() + " " + .ApprovalDate.ToShortTimeString() & vbCrLf
+        For i As Short = 0 To flow.ApprovalDetails.Count - 1
+            With flow.ApprovalDetails(i)
+                approvers = approvers + "    " & .UserName & "[" & .UserId & "] - " & .ApprovalDate.ToShortDateString() + " " + .ApprovalDate.ToShortTimeString() & vbCrLf
             End With
         Next
 
-        str2 = str2 + "======================================================" & vbCrLf
+        approvers = approvers + "======================================================" & vbCrLf
 
-        Monitoring.Events.Raise(Monitoring.EventTypes.Information, "Page Publish", String.Format(Management.MngGlossary.GetText("pagepublished"), lnk1, str2), Monitoring.EventCodes.WFPPageApproved, Nothing)
+        Monitoring.Events.Raise(Monitoring.EventTypes.Information, "Page Publish", String.Format(Management.MngGlossary.GetText("pagepublished"), pageLink, approvers), Monitoring.EventCodes.WFPPageApproved, Nothing)
 
         ' Remove Flow
         Approval.Flow.Delete(PageId)
 
         ' Remove fro cache
-        Dim longfubar As String = "LastPublish." & portalpage1.Area.Id
-        Library.CacheManagement.RemoveFromCache(longfubar)
+        Dim cacheKey As String = "LastPublish." & pageInfo.Area.Id
+        Library.CacheManagement.RemoveFromCache(cacheKey)
 
-        longfubar = "LastPublish.0"
+        cacheKey = "LastPublish.0"
         ' GLOBAL
-        Library.CacheManagement.RemoveFromCache(longfubar)
+        Library.CacheManagement.RemoveFromCache(cacheKey)
 
     End Sub
 
@@ -251,46 +251,46 @@ Public Class Publish
 
     Private Shared Function GetNextRole(ByRef RoleInfo As RoleInfoFactory) As ApprovalStatus
         ' valida grupos que tem aprovadores
-        Dim groups1 As ArrayList = Approval.Group.List(RoleInfo.AreaId)
+        Dim groups As ArrayList = Approval.Group.List(RoleInfo.AreaId)
 
-        If groups1.Count = 0 Then
+        If groups.Count = 0 Then
             Return ApprovalStatus.Ended
         End If
 
-        Dim i1 As Short = 0
+        Dim i As Short = 0
 
         If RoleInfo.RoleId <> -9999 Then
 
-            For i1 = 0 To groups1.Count - 1
-                If CType(groups1(i1), ApprovalGroup).GroupId = RoleInfo.RoleId Then Exit For
+            For i = 0 To groups.Count - 1
+                If CType(groups(i), ApprovalGroup).GroupId = RoleInfo.RoleId Then Exit For
             Next
 
-            i1 += 1
+            i += 1
 
-            If i1 >= groups1.Count Then
+            If i >= groups.Count Then
                 Return ApprovalStatus.Ended
             End If
 
         End If
 
 
-        RoleInfo.RoleId = CType(groups1(i1), ApprovalGroup).GroupId
-        RoleInfo.Missing = CType(groups1(i1), ApprovalGroup).Quantity
+        RoleInfo.RoleId = CType(groups(i), ApprovalGroup).GroupId
+        RoleInfo.Missing = CType(groups(i), ApprovalGroup).Quantity
 
         Dim aUsers As String() = System.Web.Security.Roles.GetUsersInRole(RoleInfo.RoleId)
 
-        Dim num1 As Short
+        Dim roleUserCount As Short
 
         If aUsers Is Nothing Then
-            num1 = 0
+            roleUserCount = 0
         Else
-            num1 = CShort(UBound(aUsers) + 1)
+            roleUserCount = CShort(UBound(aUsers) + 1)
         End If
 
-        If num1 = 0 Then
+        If roleUserCount = 0 Then
             Return GetNextRole(RoleInfo)
         Else
-            If RoleInfo.Missing > num1 Then
+            If RoleInfo.Missing > roleUserCount Then
                 RoleInfo.Missing = 0
             End If
             Return ApprovalStatus.Pending
@@ -301,32 +301,32 @@ Public Class Publish
     Public Shared Function ListPendingPages() As ArrayList
 
 
-        Dim pending1 As ArrayList = Approval.Flow.List(0)
+        Dim pending As ArrayList = Approval.Flow.List(0)
 
-        If pending1 Is Nothing Then
+        If pending Is Nothing Then
             Return Nothing
         Else
-            Dim result1 As New ArrayList()
+            Dim result As New ArrayList()
 
             Dim af As ApprovalFlow
-            For i1 As Short = 0 To pending1.Count - 1
-                af = CType(pending1(i1), ApprovalFlow)
+            For i As Short = 0 To pending.Count - 1
+                af = CType(pending(i), ApprovalFlow)
                 If Security.User.IsInRoles(af.RoleId) Then
-                    Dim j1 As Short
-                    For j1 = 0 To af.ApprovalDetails.Count - 1
-                        If af.ApprovalDetails(j1).UserId = AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id Then
+                    Dim j As Short
+                    For j = 0 To af.ApprovalDetails.Count - 1
+                        If af.ApprovalDetails(j).UserId = AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id Then
                             Exit For
                         End If
                     Next
-                    If (j1 = af.ApprovalDetails.Count) Then
+                    If (j = af.ApprovalDetails.Count) Then
                         ' A Pagina não pode ter sido aprovada
                         af.Page = Management.PortalPage.GetInfo(af.PageId)
-                        result1.Add(af)
+                        result.Add(af)
                     End If
                 End If
             Next
 
-            Return result1
+            Return result
 
         End If
 
