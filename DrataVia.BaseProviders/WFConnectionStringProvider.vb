@@ -48,8 +48,8 @@ Public Class WFConnectionStringProvider
             End If
             '-- default values
             _ConnectionString = String.Empty
-            ' -1 is the "not yet determined" marker that the checks further down test for.
-            _ProviderType = CType(-1, ProviderTypes)
+            ' Undefined is the "not yet determined" marker that the checks further down test for.
+            _ProviderType = ProviderTypes.Undefined
 
             'does not load the connection string if had already done it before try to retrieve from config otherwise...
             Dim oConnectionString As ConnectionStringSettings
@@ -98,7 +98,7 @@ Public Class WFConnectionStringProvider
 
             ' Only when the provider name matched nothing is a "providertype" key inside the
             ' connection string consulted.
-            If CType(_ProviderType, Short) = -1 Then
+            If _ProviderType = ProviderTypes.Undefined Then
                 If _ConnectionString.ToLower.IndexOf("providertype") <> -1 Then
                     _ProviderType = GetProviderType(_ConnectionString)
                 End If
@@ -109,7 +109,7 @@ Public Class WFConnectionStringProvider
                 ClearConnectionString(_ConnectionString)
             End If
 
-            If CType(_ProviderType, Short) = -1 Then
+            If _ProviderType = ProviderTypes.Undefined Then
                 _ProviderType = ProviderTypes.SqlServer
             End If
             ' The requested alias is the cache key even when the fallback "ConnectionString"

@@ -41,7 +41,7 @@ Public Class MenuTranslation
 			Catch ex As System.Exception
 				' Every method logs under the same event code and swallows the exception.
 				' Callers only see -1, False or Nothing.
-				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "AddMenuTranslation Error : " & ex.Message, CType(101000, EventCodes), ex)
+				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "AddMenuTranslation Error : " & ex.Message, EventCodes.Framework, ex)
 				Return -1
 			End Try
 		End Function
@@ -52,7 +52,7 @@ Public Class MenuTranslation
 				DataMapping.DeleteItem(GetType(DrataVia.ValueObjects.MenuTranslation), CStr(MenuTranslationId), "") 'Delete Entry in Database Table. 
 				Return True
 			Catch ex As System.Exception
-				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "DeleteMenuTranslation Error : " & ex.Message, CType(101000, EventCodes), ex)
+				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "DeleteMenuTranslation Error : " & ex.Message, EventCodes.Framework, ex)
 				Return False
 			End Try
 
@@ -65,7 +65,7 @@ Public Class MenuTranslation
 				DataMapping.GetItem(NewMenuTranslationInfo, Id, "", False, False)
 				Return CType(NewMenuTranslationInfo, DrataVia.ValueObjects.MenuTranslation)
 			Catch ex As System.Exception
-				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "GetMenuTranslation Error : " & ex.Message, CType(101000, EventCodes), ex)
+				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "GetMenuTranslation Error : " & ex.Message, EventCodes.Framework, ex)
 				Return Nothing
 			End Try
 
@@ -88,7 +88,7 @@ Public Class MenuTranslation
 					Return ""
 				End If
 			Catch ex As System.Exception
-				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "GetMenuTranslation Error : " & ex.Message, CType(101000, EventCodes), ex)
+				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "GetMenuTranslation Error : " & ex.Message, EventCodes.Framework, ex)
 				Return Nothing
 			End Try
 
@@ -100,7 +100,7 @@ Public Class MenuTranslation
 				DataMapping.UpdateItem(MenuTranslationInfo, "") 'Update Database Table Entry. 
 				Return True
 			Catch ex As System.Exception
-				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "UpdateMenuTranslation Error : " & ex.Message, CType(101000, EventCodes), ex)
+				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "UpdateMenuTranslation Error : " & ex.Message, EventCodes.Framework, ex)
 				Return False
 			End Try
 		End Function
@@ -111,7 +111,7 @@ Public Class MenuTranslation
 				' list.
 				Return DataMapping.ListItems(GetType(DrataVia.ValueObjects.MenuTranslation), "", False, SortFields, ListFilters, Nothing, MaximumRows, StartRowIndex)
 			Catch ex As System.Exception
-				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "ListMenuTranslation Error : " & ex.Message, CType(101000, EventCodes), ex)
+				Events.Raise(EventTypes.Exception, "MenuTranslation Management", "ListMenuTranslation Error : " & ex.Message, EventCodes.Framework, ex)
 				Return Nothing
 			End Try
 		End Function

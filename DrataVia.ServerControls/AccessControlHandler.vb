@@ -189,7 +189,7 @@ Public Class AccessControlHandler
         Catch ex As Exception
             ' Errors, including access denied, are only logged. The response below still goes out
             ' with status 200 and no body, because ms stays Nothing.
-            Events.Raise(EventTypes.Error, "AccessControlHandler", ex.ToString(), CType(101000, EventCodes), Nothing)
+            Events.Raise(EventTypes.Error, "AccessControlHandler", ex.ToString(), EventCodes.Framework, Nothing)
         End Try
 
         If ms IsNot Nothing Then

@@ -580,7 +580,7 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
                     Me.MyItem = Nothing
                 End If
             End If
-            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "Gallery Save/Update", ex.ToString, CType(111000, Monitoring.EventCodes), Nothing)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "Gallery Save/Update", ex.ToString, Monitoring.EventCodes.General, Nothing)
             ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & MngGlossary.GetText("erritemadd") & "');", True)
             Exit Sub
 
@@ -633,7 +633,7 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
                     Me.MyItem = Nothing
                 End If
             End If
-            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "Gallery Save/Update", ex.ToString, CType(111000, Monitoring.EventCodes), Nothing)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "Gallery Save/Update", ex.ToString, Monitoring.EventCodes.General, Nothing)
             ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & MngGlossary.GetText("erritemadd") & "');", True)
             Exit Sub
 
@@ -705,7 +705,7 @@ Public Class GalleryEdit : Inherits System.Web.UI.Page
             Me.DeleteItem(Item.FileName)
             Me.RefreshGridItems(True)
         Catch ex As Exception
-            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "Gallery Delete", ex.ToString, CType(111000, Monitoring.EventCodes), Nothing)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "Gallery Delete", ex.ToString, Monitoring.EventCodes.General, Nothing)
             ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" & MngGlossary.GetText("errinsert") & "');", True)
         End Try
 

@@ -51,9 +51,9 @@ Namespace ObjectDataSources
             ' System pages are never listed. Status 1 keeps published pages, 2 unpublished ones,
             ' any other value both.
             f = Filter.CreateFilter(Expressions.CreateFilter("SystemPage", IListFilter.CompareType.Equal, False))
-            If Status = 1 Then
+            If Status = Constants.PageStatus.Active Then
                 f.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Published", IListFilter.CompareType.Equal, True)))
-            ElseIf Status = 2 Then
+            ElseIf Status = Constants.PageStatus.Inactive Then
                 f.AndFilter.Add(Filter.CreateFilter(Expressions.CreateFilter("Published", IListFilter.CompareType.Equal, False)))
             End If
             ' Prefix match: "news" also finds "newsletter". A Nothing alias equals "" in VB and
