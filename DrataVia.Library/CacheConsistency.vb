@@ -90,9 +90,9 @@ Module CacheConsistency
         Catch ex As Exception
 
             If Not requestURI Is Nothing Then
-                Events.Raise(EventTypes.Error, $"Library.CacheConsistency.CallSyncURL ({requestURI.ToString()})", ex.ToString, 101000, Nothing)
+                Events.Raise(EventTypes.Error, $"Library.CacheConsistency.CallSyncURL ({requestURI.ToString()})", ex.ToString, EventCodes.Framework, Nothing)
             Else
-                Events.Raise(EventTypes.Error, "Library.CacheConsistency.CallSyncURL (UNDEFINEDURI)", ex.ToString, 101000, Nothing)
+                Events.Raise(EventTypes.Error, "Library.CacheConsistency.CallSyncURL (UNDEFINEDURI)", ex.ToString, EventCodes.Framework, Nothing)
             End If
         End Try
 

@@ -107,7 +107,7 @@ Public Module Tools
 
             ' Items without a Hierarchy are logged and left out.
             If String.IsNullOrWhiteSpace(Item.Hierarchy) Then
-                Monitoring.Events.Raise(EventTypes.Trace, "GetMenuObjects", "MenuHierarchy not set. ItemID = " & Item.Id, 101000)
+                Monitoring.Events.Raise(EventTypes.Trace, "GetMenuObjects", "MenuHierarchy not set. ItemID = " & Item.Id, EventCodes.Framework)
 
             ElseIf Not existingHierarchy.Contains(Item.Hierarchy) Then
                 tmpMenu.Add(Item)

@@ -67,7 +67,7 @@ Public Class MenuDataSource
         If String.IsNullOrEmpty(_MenuAlias) Then Return New MenuDataSourceView(String.Empty, String.Empty, False)
 
         Dim RetVal As MenuDataSourceView = Nothing
-        DrataVia.Monitoring.Events.Raise(5, "MenuDataSource", "Start MenuDataSource reading for " & MenuAlias, 111000, Nothing)
+        DrataVia.Monitoring.Events.Raise(EventTypes.PerformanceMonitor, "MenuDataSource", "Start MenuDataSource reading for " & MenuAlias, EventCodes.General, Nothing)
 
         'return saved view with the menudatasource
 
@@ -86,7 +86,7 @@ Public Class MenuDataSource
             _View.Add(viewpathkey, RetVal)
         End If
 
-        DrataVia.Monitoring.Events.Raise(5, "MenuDataSource", "End MenuDataSource reading for " & MenuAlias, 111000, Nothing)
+        DrataVia.Monitoring.Events.Raise(EventTypes.PerformanceMonitor, "MenuDataSource", "End MenuDataSource reading for " & MenuAlias, EventCodes.General, Nothing)
         Return RetVal
     End Function
 

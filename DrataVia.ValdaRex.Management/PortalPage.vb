@@ -173,10 +173,10 @@ Public Class PortalPage
                 If Not Content.Delete(lstcontent(i).Id) Then Return False
             Next
             DBContext.DeleteItem(Of ValueObjects.PortalPage)(CStr(PageId), "", False)
-            Events.Raise(EventTypes.Information, "Management.PortalPage.Delete", " Id : " & PageId, 103000, Nothing)
+            Events.Raise(EventTypes.Information, "Management.PortalPage.Delete", " Id : " & PageId, EventCodes.ContentManagement, Nothing)
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.MajorError, "Management.PortalPage.Delete", ex.ToString, 103000, ex)
+            Events.Raise(EventTypes.MajorError, "Management.PortalPage.Delete", ex.ToString, EventCodes.ContentManagement, ex)
             Return False
         End Try
     End Function
@@ -202,7 +202,7 @@ Public Class PortalPage
             End If
             Return New ArrayList(DBContext.ListItems(Of ValueObjects.PortalPage)(Nothing, pageFilter, Nothing, 0, 0, Nothing, True, CacheManagement.CacheType.Default))
         Catch ex As Exception
-            Events.Raise(EventTypes.MajorError, "Management.PortalPage.List", ex.ToString, 103000, ex)
+            Events.Raise(EventTypes.MajorError, "Management.PortalPage.List", ex.ToString, EventCodes.ContentManagement, ex)
             Return New ArrayList
         End Try
     End Function
@@ -220,13 +220,13 @@ Public Class PortalPage
                 ' AddItem is expected to set the Id on PageInfo. An Id still at 0 is treated as a
                 ' failed save.
                 If PageInfo.Id = 0 Then Throw New Exception("Error on saving page info")
-                Events.Raise(EventTypes.Information, "Management.PortalPage.Create", "Page : " & PageInfo.Alias & " Id : " & PageInfo.Id, 103000, Nothing)
+                Events.Raise(EventTypes.Information, "Management.PortalPage.Create", "Page : " & PageInfo.Alias & " Id : " & PageInfo.Id, EventCodes.ContentManagement, Nothing)
                 Return PageInfo.Id
             End If
         Catch ex As Exception
             ' Every failure is logged and returns 0, so 0 alone does not say whether the alias was
             ' a duplicate.
-            Events.Raise(EventTypes.MajorError, "Management.PortalPage.Create", ex.ToString, 103000, ex)
+            Events.Raise(EventTypes.MajorError, "Management.PortalPage.Create", ex.ToString, EventCodes.ContentManagement, ex)
             Return 0
         End Try
     End Function
@@ -240,11 +240,11 @@ Public Class PortalPage
                 Return False
             Else
                 DBContext.UpdateItem(PageInfo, Nothing)
-                Events.Raise(EventTypes.Information, "Management.PortalPage.Update", "Page : " & PageInfo.Alias & " Id : " & PageInfo.Id, 103000, Nothing)
+                Events.Raise(EventTypes.Information, "Management.PortalPage.Update", "Page : " & PageInfo.Alias & " Id : " & PageInfo.Id, EventCodes.ContentManagement, Nothing)
                 Return True
             End If
         Catch ex As Exception
-            Events.Raise(EventTypes.MajorError, "Management.PortalPage.Update", ex.ToString, 103000, ex)
+            Events.Raise(EventTypes.MajorError, "Management.PortalPage.Update", ex.ToString, EventCodes.ContentManagement, ex)
             Return False
         End Try
     End Function
@@ -285,7 +285,7 @@ Public Class PortalPage
             If sourceContent.Published = False Then Continue For
             sourceContentConfig = Content.Config.GetInfo(sourceContent.Id)
             If sourceContentConfig Is Nothing OrElse sourceContentConfig.DeleteNextPublish Then
-                Events.Raise(EventTypes.Warning, "Content Copy", $"Content configuration not found. Skipped {sourceContent.Id}", 103000, Nothing)
+                Events.Raise(EventTypes.Warning, "Content Copy", $"Content configuration not found. Skipped {sourceContent.Id}", EventCodes.ContentManagement, Nothing)
                 Continue For
             End If
 
@@ -298,7 +298,7 @@ Public Class PortalPage
             ' The content must exist first so its new Id can be set on the cloned config.
             destinationContent.Id = Content.Create(destinationContent)
             If destinationContent.Id < 1 Then
-                Events.Raise(EventTypes.Warning, "Content Copy", $"Content cannot be added to database. Skipped {sourceContent.Id} - {sourceContentConfig.Title}", 103000, Nothing)
+                Events.Raise(EventTypes.Warning, "Content Copy", $"Content cannot be added to database. Skipped {sourceContent.Id} - {sourceContentConfig.Title}", EventCodes.ContentManagement, Nothing)
                 Continue For
             End If
 

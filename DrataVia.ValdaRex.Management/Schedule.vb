@@ -12,7 +12,7 @@ Public Class Schedule
             ' Errors are logged and give Nothing, the same result as a missing id.
             Return DBContext.GetItem(Of PageSchedule)(Id, Nothing, Nothing, CacheManagement.CacheType.Default)
         Catch ex As Exception
-            Events.Raise(EventTypes.MajorError, "Management.HeaderFooter.GetInfo", ex.ToString, 103000, ex)
+            Events.Raise(EventTypes.MajorError, "Management.HeaderFooter.GetInfo", ex.ToString, EventCodes.ContentManagement, ex)
             Return Nothing
         End Try
     End Function
@@ -24,10 +24,10 @@ Public Class Schedule
             Dim PageScheduleInfo As PageSchedule = DBContext.GetItem(Of PageSchedule)(Id, Nothing, Nothing, CacheManagement.CacheType.Default)
             If PageScheduleInfo Is Nothing Then Return False
             DBContext.DeleteItem(Of PageSchedule)(PageScheduleInfo, Nothing, False)
-            Events.Raise(EventTypes.Information, "Management.PageSchedule.Delete", "InID : " & PageScheduleInfo.PageInId & " OutId : " & PageScheduleInfo.PageOutId, 103000, Nothing)
+            Events.Raise(EventTypes.Information, "Management.PageSchedule.Delete", "InID : " & PageScheduleInfo.PageInId & " OutId : " & PageScheduleInfo.PageOutId, EventCodes.ContentManagement, Nothing)
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.MajorError, "Management.PageSchedule.Delete", ex.ToString, 103000, ex)
+            Events.Raise(EventTypes.MajorError, "Management.PageSchedule.Delete", ex.ToString, EventCodes.ContentManagement, ex)
             Return False
         End Try
     End Function
@@ -35,11 +35,11 @@ Public Class Schedule
     Public Shared Function Create(ByRef PageScheduleInfo As PageSchedule) As Integer
         Try
             DBContext.AddItem(PageScheduleInfo, Nothing)
-            Events.Raise(EventTypes.Information, "Management.PageSchedule.Create", "InID : " & PageScheduleInfo.PageInId & " OutId : " & PageScheduleInfo.PageOutId & " @" & PageScheduleInfo.Schedule.ToString, 103000, Nothing)
+            Events.Raise(EventTypes.Information, "Management.PageSchedule.Create", "InID : " & PageScheduleInfo.PageInId & " OutId : " & PageScheduleInfo.PageOutId & " @" & PageScheduleInfo.Schedule.ToString, EventCodes.ContentManagement, Nothing)
             ' AddItem is expected to set the Id. Any exception is logged and returns 0.
             Return PageScheduleInfo.Id
         Catch ex As Exception
-            Events.Raise(EventTypes.MajorError, "Management.Container.Create", ex.ToString, 103000, ex)
+            Events.Raise(EventTypes.MajorError, "Management.Container.Create", ex.ToString, EventCodes.ContentManagement, ex)
             Return 0
         End Try
     End Function
@@ -50,7 +50,7 @@ Public Class Schedule
             DBContext.UpdateItem(PageScheduleInfo, Nothing)
             Return True
         Catch ex As Exception
-            Events.Raise(EventTypes.MajorError, "Management.PageScheduleInfo.Update", ex.ToString, 103000, ex)
+            Events.Raise(EventTypes.MajorError, "Management.PageScheduleInfo.Update", ex.ToString, EventCodes.ContentManagement, ex)
             Return False
         End Try
     End Function
@@ -67,7 +67,7 @@ Public Class Schedule
             Next
             Return l
         Catch ex As Exception
-            Events.Raise(EventTypes.MajorError, "Management.Content.List", ex.ToString, 103000, ex)
+            Events.Raise(EventTypes.MajorError, "Management.Content.List", ex.ToString, EventCodes.ContentManagement, ex)
             Return New List(Of PageSchedule)
         End Try
     End Function

@@ -41,7 +41,7 @@ Public Class ThemeSettings
                 Next
             End If
         Catch ex As Exception
-            Monitoring.Events.Raise(Monitoring.EventTypes.Error, HttpContext.Current.Request.Url.AbsolutePath, $"Erro carregando painéis de tema: {ex}", 103000, Nothing)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Error, HttpContext.Current.Request.Url.AbsolutePath, $"Erro carregando painéis de tema: {ex}", Monitoring.EventCodes.ContentManagement, Nothing)
         End Try
 
     End Sub
@@ -187,11 +187,11 @@ Public Class ThemeSettings
                                 End If
                                 images.Add(New With {.value = name, .name = name, .path = $"{Management.Settings.AppSettings.Paths.AppData}Theme/{name}", .size = GetSize(f), .checked = checked})
                             Else
-                                Monitoring.Events.Raise(Monitoring.EventTypes.Warning, HttpContext.Current.Request.Url.AbsolutePath, $"Imagem ignorada pois o arquivo '{f}' está vazio.", 103000, Nothing)
+                                Monitoring.Events.Raise(Monitoring.EventTypes.Warning, HttpContext.Current.Request.Url.AbsolutePath, $"Imagem ignorada pois o arquivo '{f}' está vazio.", Monitoring.EventCodes.ContentManagement, Nothing)
                             End If
                         End If
                     Catch ex As Exception
-                        Monitoring.Events.Raise(Monitoring.EventTypes.Error, HttpContext.Current.Request.Url.AbsolutePath, $"Erro tentando carregar imagem {f}: {ex}", 103000, Nothing)
+                        Monitoring.Events.Raise(Monitoring.EventTypes.Error, HttpContext.Current.Request.Url.AbsolutePath, $"Erro tentando carregar imagem {f}: {ex}", Monitoring.EventCodes.ContentManagement, Nothing)
                     End Try
                 Next
             End If

@@ -33,7 +33,7 @@ Namespace Export
 
                 Return Files.WriteFile(Filename, Library.Objects.ConvertObjectToString(exported, SettingsSerializeAs.Binary))
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Export.MenuConfig.ExportToFile", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Export.MenuConfig.ExportToFile", ex.ToString, EventCodes.Framework, ex)
                 Return False
             End Try
         End Function
@@ -74,7 +74,7 @@ Namespace Export
                 End If
                 Return imported.Id
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Export.MenuConfig.ImportFromFile", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Export.MenuConfig.ImportFromFile", ex.ToString, EventCodes.Framework, ex)
                 Return 0
             End Try
         End Function

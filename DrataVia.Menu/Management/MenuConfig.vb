@@ -21,7 +21,7 @@ Namespace Management
             Try
                 Return DBContext.GetItem(Of Objects.Menu)(Id, Nothing, ItemsPreload(), CacheType.NoCache)
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.GetInfo", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.GetInfo", ex.ToString, EventCodes.Framework, ex)
                 Return Nothing
             End Try
         End Function
@@ -36,7 +36,7 @@ Namespace Management
                 If found Is Nothing Then Return Nothing
                 Return found.FirstOrDefault()
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.GetInfobyAlias", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.GetInfobyAlias", ex.ToString, EventCodes.Framework, ex)
                 Return Nothing
             End Try
         End Function
@@ -46,7 +46,7 @@ Namespace Management
                 Dim result As IEnumerable(Of Objects.Menu) = DBContext.ListItems(Of Objects.Menu)(SortFields, ListFilter, Nothing, MaximumRows, StartRowIndex, PreloadProperties)
                 Return If(result, New List(Of Objects.Menu))
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.List", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.List", ex.ToString, EventCodes.Framework, ex)
                 Return New List(Of Objects.Menu)
             End Try
         End Function
@@ -58,10 +58,10 @@ Namespace Management
             Try
                 DBContext.AddItem(MenuInfo)
                 Cache.ClearAllCache()
-                Events.Raise(EventTypes.Information, "Menu.Management.MenuConfig.Add", "Menu : " & MenuInfo.MenuAlias & " Id : " & MenuInfo.Id, 101000)
+                Events.Raise(EventTypes.Information, "Menu.Management.MenuConfig.Add", "Menu : " & MenuInfo.MenuAlias & " Id : " & MenuInfo.Id, EventCodes.Framework)
                 Return MenuInfo.Id
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.Add", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.Add", ex.ToString, EventCodes.Framework, ex)
                 Return -1
             End Try
         End Function
@@ -70,10 +70,10 @@ Namespace Management
             Try
                 DBContext.UpdateItem(MenuInfo)
                 Cache.ClearAllCache()
-                Events.Raise(EventTypes.Information, "Menu.Management.MenuConfig.Update", "Menu : " & MenuInfo.MenuAlias & " Id : " & MenuInfo.Id, 101000)
+                Events.Raise(EventTypes.Information, "Menu.Management.MenuConfig.Update", "Menu : " & MenuInfo.MenuAlias & " Id : " & MenuInfo.Id, EventCodes.Framework)
                 Return True
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.Update", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.Update", ex.ToString, EventCodes.Framework, ex)
                 Return False
             End Try
         End Function
@@ -89,10 +89,10 @@ Namespace Management
                 Next
                 DBContext.DeleteItem(Of Objects.Menu)(CStr(Id), Nothing, False)
                 Cache.ClearAllCache()
-                Events.Raise(EventTypes.Information, "Menu.Management.MenuConfig.Delete", "Id : " & Id, 101000)
+                Events.Raise(EventTypes.Information, "Menu.Management.MenuConfig.Delete", "Id : " & Id, EventCodes.Framework)
                 Return True
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.Delete", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuConfig.Delete", ex.ToString, EventCodes.Framework, ex)
                 Return False
             End Try
         End Function

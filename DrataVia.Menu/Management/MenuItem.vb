@@ -20,7 +20,7 @@ Namespace Management
             Try
                 Return DBContext.GetItem(Of Objects.MenuItem)(Id, Nothing, PreloadProperties)
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuItem.GetInfo", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuItem.GetInfo", ex.ToString, EventCodes.Framework, ex)
                 Return Nothing
             End Try
         End Function
@@ -42,7 +42,7 @@ Namespace Management
                 Dim result As IEnumerable(Of Objects.MenuItem) = DBContext.ListItems(Of Objects.MenuItem)(SortFields, ListFilter, Nothing, MaximumRows, StartRowIndex, PreloadProperties)
                 Return If(result, New List(Of Objects.MenuItem))
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuItem.List", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuItem.List", ex.ToString, EventCodes.Framework, ex)
                 Return New List(Of Objects.MenuItem)
             End Try
         End Function
@@ -54,10 +54,10 @@ Namespace Management
             Try
                 DBContext.AddItem(ItemInfo)
                 Cache.ClearAllCache()
-                Events.Raise(EventTypes.Information, "Menu.Management.MenuItem.Add", "Name : " & ItemInfo.Name & " Id : " & ItemInfo.Id, 101000)
+                Events.Raise(EventTypes.Information, "Menu.Management.MenuItem.Add", "Name : " & ItemInfo.Name & " Id : " & ItemInfo.Id, EventCodes.Framework)
                 Return ItemInfo.Id
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuItem.Add", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuItem.Add", ex.ToString, EventCodes.Framework, ex)
                 Return -1
             End Try
         End Function
@@ -66,10 +66,10 @@ Namespace Management
             Try
                 DBContext.UpdateItem(ItemInfo)
                 Cache.ClearAllCache()
-                Events.Raise(EventTypes.Information, "Menu.Management.MenuItem.Update", "Name : " & ItemInfo.Name & " Id : " & ItemInfo.Id, 101000)
+                Events.Raise(EventTypes.Information, "Menu.Management.MenuItem.Update", "Name : " & ItemInfo.Name & " Id : " & ItemInfo.Id, EventCodes.Framework)
                 Return True
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuItem.Update", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuItem.Update", ex.ToString, EventCodes.Framework, ex)
                 Return False
             End Try
         End Function
@@ -78,10 +78,10 @@ Namespace Management
             Try
                 DBContext.DeleteItem(Of Objects.MenuItem)(CStr(Id), Nothing, False)
                 Cache.ClearAllCache()
-                Events.Raise(EventTypes.Information, "Menu.Management.MenuItem.Delete", "Id : " & Id, 101000)
+                Events.Raise(EventTypes.Information, "Menu.Management.MenuItem.Delete", "Id : " & Id, EventCodes.Framework)
                 Return True
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuItem.Delete", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuItem.Delete", ex.ToString, EventCodes.Framework, ex)
                 Return False
             End Try
         End Function

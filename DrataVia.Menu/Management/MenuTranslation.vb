@@ -15,7 +15,7 @@ Namespace Management
             Try
                 Return DBContext.GetItem(Of Objects.MenuTranslation)(Id)
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.GetInfo", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.GetInfo", ex.ToString, EventCodes.Framework, ex)
                 Return Nothing
             End Try
         End Function
@@ -32,7 +32,7 @@ Namespace Management
                 If found Is Nothing Then Return String.Empty
                 Return found.Message
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.GetTranslation", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.GetTranslation", ex.ToString, EventCodes.Framework, ex)
                 Return String.Empty
             End Try
         End Function
@@ -42,7 +42,7 @@ Namespace Management
                 Dim result As IEnumerable(Of Objects.MenuTranslation) = DBContext.ListItems(Of Objects.MenuTranslation)(SortFields, ListFilter, Nothing, MaximumRows, StartRowIndex)
                 Return If(result, New List(Of Objects.MenuTranslation))
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.List", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.List", ex.ToString, EventCodes.Framework, ex)
                 Return New List(Of Objects.MenuTranslation)
             End Try
         End Function
@@ -53,7 +53,7 @@ Namespace Management
                 Cache.ClearAllCache()
                 Return TranslationInfo.Id
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.Add", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.Add", ex.ToString, EventCodes.Framework, ex)
                 Return -1
             End Try
         End Function
@@ -64,7 +64,7 @@ Namespace Management
                 Cache.ClearAllCache()
                 Return True
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.Update", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.Update", ex.ToString, EventCodes.Framework, ex)
                 Return False
             End Try
         End Function
@@ -75,7 +75,7 @@ Namespace Management
                 Cache.ClearAllCache()
                 Return True
             Catch ex As Exception
-                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.Delete", ex.ToString, 101000, ex)
+                Events.Raise(EventTypes.Error, "Menu.Management.MenuTranslation.Delete", ex.ToString, EventCodes.Framework, ex)
                 Return False
             End Try
         End Function

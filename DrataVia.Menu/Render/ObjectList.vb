@@ -19,7 +19,7 @@ Namespace Render
         ''' </summary>
         Public Function GetMenuObjects(ByVal menuAlias As String, Optional ByVal culture As String = Nothing, Optional ByVal checkCredentials As Boolean = False) As IEnumerable(Of MenuItem)
             Try
-                Events.Raise(EventTypes.Info, "Menu.Render.GetMenuObjects", "MenuScriptStarted", 101000)
+                Events.Raise(EventTypes.Info, "Menu.Render.GetMenuObjects", "MenuScriptStarted", EventCodes.Framework)
                 Dim menuInfo As New Objects.Menu
 
                 LoadMenuInfo(menuAlias, menuInfo, culture, checkCredentials, True)
@@ -28,13 +28,13 @@ Namespace Render
             Catch iex As IgnoreException
                 Return New List(Of DrataVia.Objects.MenuItem)
             Catch wex As WarningException
-                Events.Raise(EventTypes.Warning, "Menu.Render.GetMenuObjects", wex.ToString, 111000)
+                Events.Raise(EventTypes.Warning, "Menu.Render.GetMenuObjects", wex.ToString, EventCodes.General)
                 Return New List(Of DrataVia.Objects.MenuItem)
             Catch ex As Exception
-                Events.Raise(EventTypes.Warning, "Menu.Render.GetMenuObjects", ex.ToString, 111000)
+                Events.Raise(EventTypes.Warning, "Menu.Render.GetMenuObjects", ex.ToString, EventCodes.General)
                 Return New List(Of DrataVia.Objects.MenuItem)
             Finally
-                Events.Raise(EventTypes.Info, "Menu.Render.GetMenuObjects", "MenuScriptEnded", 101000)
+                Events.Raise(EventTypes.Info, "Menu.Render.GetMenuObjects", "MenuScriptEnded", EventCodes.Framework)
             End Try
 
         End Function

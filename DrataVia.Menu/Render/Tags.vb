@@ -31,7 +31,7 @@ Namespace Render
                                  ByVal imagesPath As String, ByVal culture As String, ByVal disableLinks As Boolean, ByVal noSurroundingDiv As Boolean) As String
 
             Try
-                Events.Raise(EventTypes.Info, "Menu.Render.MenuTags", "MenuScriptStarted", 101000)
+                Events.Raise(EventTypes.Info, "Menu.Render.MenuTags", "MenuScriptStarted", EventCodes.Framework)
                 ' The key holds every argument that changes the markup. For example, alias "main",
                 ' no culture under UI culture "en-US" and no classes, div name or images path
                 ' give ".main.en-US.False.False..." and then the user part.
@@ -69,13 +69,13 @@ Namespace Render
             Catch iex As IgnoreException
                 Return String.Empty
             Catch wex As WarningException
-                Events.Raise(EventTypes.Warning, "Menu.Render.MenuTags", wex.ToString, 111000)
+                Events.Raise(EventTypes.Warning, "Menu.Render.MenuTags", wex.ToString, EventCodes.General)
                 Return String.Empty
             Catch ex As Exception
-                Events.Raise(EventTypes.Warning, "Menu.Render.MenuTags", ex.ToString, 111000)
+                Events.Raise(EventTypes.Warning, "Menu.Render.MenuTags", ex.ToString, EventCodes.General)
                 Return String.Empty
             Finally
-                Events.Raise(EventTypes.Info, "Menu.Render.MenuTags", "MenuScriptEnded", 101000)
+                Events.Raise(EventTypes.Info, "Menu.Render.MenuTags", "MenuScriptEnded", EventCodes.Framework)
             End Try
         End Function
 
@@ -124,7 +124,7 @@ Namespace Render
                 sbHTML.AppendLine("</div>")
             End If
 
-            Monitoring.Events.Raise(Monitoring.EventTypes.Info, "RenderMenuULLI", "MenuScriptEnded", 101000)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Info, "RenderMenuULLI", "MenuScriptEnded", Monitoring.EventCodes.Framework)
             Return sbHTML.ToString
 
         End Function

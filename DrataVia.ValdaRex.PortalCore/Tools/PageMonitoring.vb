@@ -59,7 +59,7 @@ Public Class PageMonitoring
             End With
             ' The whole record travels as XML in the event message. TrackingProvider deserializes
             ' that message back into Tracking, so both sides must keep the same type and format.
-            Monitoring.Events.Raise(Monitoring.EventTypes.Critical, "Access Tracking", Library.Objects.ConvertObjectToString(PageAccess, System.Configuration.SettingsSerializeAs.Xml), 112000, PageAccess)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Critical, "Access Tracking", Library.Objects.ConvertObjectToString(PageAccess, System.Configuration.SettingsSerializeAs.Xml), Monitoring.EventCodes.Tracking, PageAccess)
             Library.Trace.Write("ValdaRex", "End AddAccessInfo")
         End If
     End Sub
@@ -101,7 +101,7 @@ Public Class TrackingProvider
                 Dim trackingItem As Tracking = CType(Library.Objects.GetObjectFromString(GetType(Tracking), System.Configuration.SettingsSerializeAs.Xml, ev.Message), Tracking)
                 DataMapper.DBContext.AddItem(trackingItem, session)
             Catch ex As Exception
-                Monitoring.Events.Raise(Monitoring.EventTypes.Error, "TrackingProvider", ex.ToString, 112000, ex)
+                Monitoring.Events.Raise(Monitoring.EventTypes.Error, "TrackingProvider", ex.ToString, Monitoring.EventCodes.Tracking, ex)
             End Try
 
         Next ev
