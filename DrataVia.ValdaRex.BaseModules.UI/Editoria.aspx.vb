@@ -49,11 +49,11 @@ Public Class Editoria
 
     Private Sub TrataRegionalization()
         ' Formatting with "" fills the {0} placeholder, and Trim drops the space it leaves behind.
-        lnkadd.Text = CStr(String.Format(DrataVia.Globalization.Glossary.GetText("add"), "")).Trim
-        lnkedit.Text = CStr(String.Format(DrataVia.Globalization.Glossary.GetText("edit"), "")).Trim
-        lnkdelete.Text = CStr(String.Format(DrataVia.Globalization.Glossary.GetText("delete"), "")).Trim
-        lnkrefresh.Text = (CStr(DrataVia.Globalization.Glossary.GetText("refresh"))).ToLower
-        lnkExport.Text = (CStr(DrataVia.Globalization.Glossary.GetText("export"))).ToLower
+        lnkadd.Text = String.Format(DrataVia.Globalization.Glossary.GetText("add"), "").Trim
+        lnkedit.Text = String.Format(DrataVia.Globalization.Glossary.GetText("edit"), "").Trim
+        lnkdelete.Text = String.Format(DrataVia.Globalization.Glossary.GetText("delete"), "").Trim
+        lnkrefresh.Text = DrataVia.Globalization.Glossary.GetText("refresh").ToLower
+        lnkExport.Text = DrataVia.Globalization.Glossary.GetText("export").ToLower
 
         ' Column indexes must match the column order in the markup.
         gridEditoria.Columns(0).HeaderText = MngGlossary.GetText("id")
@@ -101,7 +101,7 @@ Public Class Editoria
 
 
         ' Delete runs only after a row is selected and the user confirms it.
-        Dim myDeleteJS = "javascript: if (MySelectedItem != ''){ if (confirm('" & CStr(String.Format(DrataVia.Globalization.Glossary.GetText("msgsuref"), MngGlossary.GetText("editoria").ToLower)) & "')){postBackDelete('" & PostBackHidden.ClientID & "')}}else{alert('" & MngGlossary.GetText("selectitem") & "')};"
+        Dim myDeleteJS = "javascript: if (MySelectedItem != ''){ if (confirm('" & String.Format(DrataVia.Globalization.Glossary.GetText("msgsuref"), MngGlossary.GetText("editoria").ToLower) & "')){postBackDelete('" & PostBackHidden.ClientID & "')}}else{alert('" & MngGlossary.GetText("selectitem") & "')};"
         lnkdelete.NavigateUrl = myDeleteJS
 
         lnkadd.NavigateUrl = "javascript:ShowNewForm();"

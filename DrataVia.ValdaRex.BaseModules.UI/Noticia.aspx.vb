@@ -188,9 +188,9 @@ Partial Class Noticia
 
         ' The glossary text is a format string. Filling it with an empty argument and trimming
         ' removes the placeholder.
-        lnkadd.Text = String.Format(CStr(Glossary.GetText("add", Nothing)), String.Empty).Trim
-        lnkedit.Text = String.Format(CStr(Glossary.GetText("edit", Nothing)), String.Empty).Trim
-        lnkdelete.Text = String.Format(CStr(Glossary.GetText("delete", Nothing)), String.Empty).Trim
+        lnkadd.Text = String.Format(Glossary.GetText("add", Nothing), String.Empty).Trim
+        lnkedit.Text = String.Format(Glossary.GetText("edit", Nothing), String.Empty).Trim
+        lnkdelete.Text = String.Format(Glossary.GetText("delete", Nothing), String.Empty).Trim
         lnkrefresh.Text = Glossary.GetText("refresh", Nothing).ToLower
         lnkExport.Text = Glossary.GetText("export", Nothing).ToLower
         ' These column indexes must follow the column order in the markup.
@@ -251,7 +251,7 @@ Partial Class Noticia
 
         Dim scriptRefresh As String = "javascript: valor='';postBackHiddenField('" & PostBackHidden.ClientID & "');"
         Dim scriptDelete As String = "javascript: if (MySelectedItem != ''){ if (confirm('" &
-                            String.Format(CStr(Glossary.GetText("msgsuref", Nothing)), MngGlossary.GetText("noticia").ToLower) &
+                            String.Format(Glossary.GetText("msgsuref", Nothing), MngGlossary.GetText("noticia").ToLower) &
                             "')){postBackDelete('" & PostBackHidden.ClientID & "')}}else{alert('" & MngGlossary.GetText("selectitem") & "')};"
 
         lnkdelete.NavigateUrl = scriptDelete

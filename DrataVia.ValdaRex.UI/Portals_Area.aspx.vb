@@ -111,7 +111,7 @@ Public Class AreaEdit
             lstmenu.DataSource = DrataVia.Menu.Management.MenuConfig.List(DataMapper.Sort.CreateSortList("MenuAlias", True), DataMapper.Filter.CreateFilter(DataMapper.Expressions.CreateFilter("Owner", DataMapper.DMPAttributes.Interfaces.IListFilter.CompareType.equals, Me.PortalID, True)), 0, 0, Nothing)
             lstmenu.DataBind()
             ' The prompt item has the value 0, so a MenuId of 0 means no menu was chosen.
-            lstmenu.Items.Insert(0, New ListItem(Glossary.GetText("msgselect"), CInt(0)))
+            lstmenu.Items.Insert(0, New ListItem(Glossary.GetText("msgselect"), 0))
         End If
     End Sub
 
