@@ -633,21 +633,21 @@ Public Class Objects
                     Next
                 Case Objects.ArrayTypeDef.DataTable
                     'this don't seem to be working w/out a datatypes
-                    Dim returation As DataTable = New DataTable
+                    Dim table As DataTable = New DataTable
                     If (values.ChildNodes.Count > 0) Then
                         For i As Integer = 0 To values.ChildNodes.Item(0).ChildNodes.Count - 1
-                            returation.Columns.Add(New DataColumn(values.ChildNodes.Item(0).ChildNodes.Item(i).Name))
+                            table.Columns.Add(New DataColumn(values.ChildNodes.Item(0).ChildNodes.Item(i).Name))
                         Next
                         For i As Integer = 0 To values.ChildNodes.Count - 1
                             Dim dr As DataRow
-                            dr = returation.NewRow()
+                            dr = table.NewRow()
                             For j As Integer = 0 To values.ChildNodes.Item(i).ChildNodes.Count - 1
                                 dr(j) = values.ChildNodes.Item(i).ChildNodes.Item(j).InnerText
                             Next
-                            returation.Rows.Add(dr)
+                            table.Rows.Add(dr)
                         Next
                     End If
-                    DestinationObject = returation
+                    DestinationObject = table
 
                 Case Objects.ArrayTypeDef.GenericList
                     For i As Integer = 0 To values.ChildNodes.Count - 1

@@ -489,9 +489,9 @@ Public Class ModuleMetaData
                         Values.Add(Item.Replace("META_", ""), CType(TmpCtrl, DrataVia.ServerControls.ColorPicker).Text)
                      End If
                   Case "DrataVia.ServerControls.SelectList"
-                     Dim values12 = CType(TmpCtrl, DrataVia.ServerControls.SelectList).SelectedValues
-                     If values12 IsNot Nothing AndAlso values12.Count > 0 Then
-                        Values.Add(Item.Replace("META_", ""), String.Join(";", values12))
+                     Dim listValues = CType(TmpCtrl, DrataVia.ServerControls.SelectList).SelectedValues
+                     If listValues IsNot Nothing AndAlso listValues.Count > 0 Then
+                        Values.Add(Item.Replace("META_", ""), String.Join(";", listValues))
                      End If
 
                   Case "DrataVia.ServerControls.DatePicker"
