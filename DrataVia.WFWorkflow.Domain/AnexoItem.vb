@@ -142,7 +142,7 @@ Public Module AnexoItem
             If items.Count = 1 Then
                 resultItem = items.First
             Else
-                ' 140502: Added check for parent anexo
+                ' Added check for parent anexo
                 Dim matchItems = items.Where(Function(p) p.SubProcessId = subprocessId)
                 If matchItems.Select(Function(p) p).Any Then
                     resultItem = matchItems.Select(Function(p) p).First

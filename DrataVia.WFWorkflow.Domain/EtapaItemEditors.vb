@@ -40,7 +40,7 @@ Public Module EtapaItemEditors
     End Function
 
     ''' <summary>
-    ''' EtapaItemEditors can't be deleted #5658.
+    ''' EtapaItemEditors can't be deleted.
     ''' This method reassign the editor records from one user to another, so the old user can be deleted from AM Module.
     ''' </summary>
     Public Sub UpdateUser(etapaItemId As Integer, fromUser As Integer, toUser As Integer)

@@ -1219,7 +1219,7 @@ Public Module Execucao
             End If
 
             ' Previamente cancels the Running activities on the step
-            ' Fixing #1747 : Lorvavex: Step is not good at recovering from a "rollback" condition.
+            ' This lets the step recover from a "rollback" condition.
             HistoricoItem.EliminaAtivos(execParams.ItemInfo.ItemProcesso.Item.Id,
                                         onb_EtapaId,
                                         execParams.ItemInfo.EtapaItem.SubProcessId)

@@ -434,7 +434,7 @@ Namespace Markers
 
         End Function
 
-        'CRGC00001245 - o marcador de Processo pode receber valores 0 ou 1, para finalizados ou não.
+        'O marcador de Processo pode receber valores 0 ou 1, para finalizados ou não.
         'conforme solicitação do cliente, colocar os valores "Finalizado" ou "Não Finalizado" para 1 e 0 respectivamente
         'uma vez que o marcador foi definido com lista de escolha
         Private Function CloneConfig(ByVal markerConfig As Configuracao) As Configuracao

@@ -632,13 +632,13 @@ Namespace Markers
                 Return CDate(itemValue)
             ElseIf tipo = "NUM" Then
                 Return CDbl(itemValue)
-                ' BUG 563 checagem de tipo de dados dinamico 
+                ' Checagem de tipo de dados dinamico 
             ElseIf IsDate(itemValue) Then
                 ' For untyped values, date text becomes Date and numeric text other than exactly 0
                 ' or 1 becomes Double. Everything else, including 0 and 1, stays a string.
                 Return CDate(itemValue)
             ElseIf itemValue <> "0" AndAlso itemValue <> "1" AndAlso IsNumeric(itemValue) Then
-                ' BUG 563 temporariamente códigos numéricos são convertidos para float item 000067
+                ' Temporariamente códigos numéricos são convertidos para float
                 Return CDbl(itemValue)
             End If
 

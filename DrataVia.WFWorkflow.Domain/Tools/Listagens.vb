@@ -16,12 +16,6 @@ Namespace Tools
         ''' </summary>
         ''' <param name="etapaProcessoId">Identificador da etapa</param>
         ''' <returns>Dicionario de Decisões</returns>
-        ''' <remarks>
-        ''' Documentos Relacionados:
-        ''' <list type="bullet">
-        ''' <item>[25022408] </item>
-        ''' </list>
-        ''' </remarks>    
         Public Function GetDecisoes(ByVal etapaProcessoId As Integer) As Dictionary(Of Integer, String)
             ' Keys are decision Ids, so two decisions with the same Id make Dictionary.Add throw.
             Dim dict As New Dictionary(Of Integer, String)
