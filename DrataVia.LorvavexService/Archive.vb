@@ -94,7 +94,7 @@ Public Class Archive
                                         ' record, delete the live item, delete its folder. If any
                                         ' step throws, the item stays live and is retried on a
                                         ' later run.
-                                        Events.Raise(EventTypes.Archive, "WFWorkflow Archive", "Archived Item " & CInt(ItemInfo.Id) & " ended @" & ItemInfo.DataFim, EventCodes.ArchiveItem, Nothing)
+                                        Events.Raise(EventTypes.Archive, "WFWorkflow Archive", "Archived Item " & ItemInfo.Id & " ended @" & ItemInfo.DataFim, EventCodes.ArchiveItem, Nothing)
 
                                         ' Create the Archived ItemInfo
                                         Dim ItemArquivadoInfo As New ItemArquivado

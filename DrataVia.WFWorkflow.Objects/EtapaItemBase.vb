@@ -232,7 +232,7 @@ Public Class EtapaItemBase
     ''' so they share one hash, and two unsaved EtapaItem objects compare equal.
     ''' </summary>
     Public Overrides Function GetHashCode() As Integer
-        Return CType(Id, Integer)
+        Return Id
     End Function
 
     Private _Users As IList(Of EtapaItemEditors)

@@ -44,7 +44,7 @@ Friend MustInherit Class MarkerGPSProviderBase
                                   Select New StepInfo() With {
                             .Name = s.MarkerValue,
                             .Executed = (
-                            CInt(lastStepId) <> CInt(s.Id) OrElse
+                            lastStepId <> s.Id OrElse
                             lastStepSteps <> s.ItemSteps
                         ),
                             .ExecutionDate = s.ExecDate,

@@ -1054,7 +1054,7 @@ Partial Public Class LorvavexItem
             Return False
         End If
 
-        If MyManager.CurrentItem.ExecParams.ItemInfo.EtapaItem.UsuVinculado AndAlso CType(Portal.Management.Settings.CurrentUser.Id, Integer) <> MyManager.CurrentItem.ExecParams.ItemInfo.EtapaItem.UsuVinculado Then
+        If MyManager.CurrentItem.ExecParams.ItemInfo.EtapaItem.UsuVinculado AndAlso Portal.Management.Settings.CurrentUser.Id <> MyManager.CurrentItem.ExecParams.ItemInfo.EtapaItem.UsuVinculado Then
             CloseWindow(Services.MngGlossary.GetText("dupaction"))
             Return False
         End If

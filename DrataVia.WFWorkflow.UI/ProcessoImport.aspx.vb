@@ -371,7 +371,7 @@ Public Class ProcessoImport
             If Not String.IsNullOrWhiteSpace(rel.ItemName) Then
                 lbl.Text = Server.HtmlEncode(rel.ItemName)
             Else
-                lbl.Text = String.Format("SLA [{0}]", Server.HtmlEncode(CStr(rel.ItemValue)))
+                lbl.Text = String.Format("SLA [{0}]", Server.HtmlEncode(rel.ItemValue))
             End If
 
             Dim hidden As HiddenField = DirectCast(e.Item.FindControl("itemValue"), HiddenField)
@@ -521,7 +521,7 @@ Public Class ProcessoImport
             If Not String.IsNullOrWhiteSpace(rel.ItemName) Then
                 lbl.Text = Server.HtmlEncode(rel.ItemName)
             Else
-                lbl.Text = String.Format(Services.MngGlossary.GetText("genentry"), Server.HtmlEncode(CStr(rel.ItemValue)))
+                lbl.Text = String.Format(Services.MngGlossary.GetText("genentry"), Server.HtmlEncode(rel.ItemValue))
             End If
 
             Dim hidden As HiddenField = DirectCast(e.Item.FindControl("itemValue"), HiddenField)

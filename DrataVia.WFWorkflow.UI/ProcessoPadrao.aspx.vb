@@ -121,7 +121,7 @@ Public Class ProcessoPadrao
                 .Arquivamento = 0
             End If
 
-            .TituloItem = CStr(txttituloitem.Text)
+            .TituloItem = txttituloitem.Text
 
             .UsuAlterador = Settings.CurrentUser.Id
             ' Managers are reset to the saving user on every save; for example, user 7 gives

@@ -40,7 +40,7 @@ Public Class HierarquiaFilter1
         Dim arlListaTrans = Modules.Domain.Hierarquia.List(_Atividade.ProcessoId, _Atividade.Id)
 
         For Each objInnerHierarquia In arlListaTrans
-            Modules.Domain.Hierarquia.Delete(CInt(objInnerHierarquia.Codigo))
+            Modules.Domain.Hierarquia.Delete(objInnerHierarquia.Codigo)
         Next
         Return True
     End Function
@@ -97,7 +97,7 @@ Public Class HierarquiaFilter1
         If _ChildList Is Nothing Then _ChildList = New Dictionary(Of Integer, Integer)
 
         'iterar por ela
-        For contInt As Integer = 0 To CInt(arlListaTransacao.Count) - 1
+        For contInt As Integer = 0 To arlListaTransacao.Count - 1
             'create a new id for the entity, so it doesn't overlap with the id being imported
             arlListaTransacao(contInt).Codigo = 0
             arlListaTransacao(contInt).AtividadeId = atividadeId

@@ -646,12 +646,12 @@ Public Class WebService
             ElseIf Not item.PropertyType.IsArray AndAlso Type.GetType(item.PropertyType.FullName) Is Nothing Then
                 ' Types that Type.GetType cannot resolve from a bare full name, such as those from
                 ' other assemblies, are expanded property by property with no depth limit.
-                For Each subItem As Reflection.PropertyInfo In CType(itemValue, Object).[GetType]().GetProperties()
+                For Each subItem As Reflection.PropertyInfo In itemValue.[GetType]().GetProperties()
                     propertyElement.Add(GetPropertyElement(subItem, itemValue, subItem.Name))
                 Next
             ElseIf Type.GetType(item.PropertyType.FullName) IsNot Nothing Then
                 ' Resolvable types such as String and DateTime are written as text inside CDATA.
-                propertyElement = New XElement(item.Name, New XCData(CType(itemValue, Object).ToString))
+                propertyElement = New XElement(item.Name, New XCData(itemValue.ToString))
             End If
         End If
         Return propertyElement
