@@ -314,12 +314,12 @@ Public Module AnexoItem
     End Sub
 
     ' atualiza todos os items anteriores das mesma suposta atividade
-    Public Sub EliminaAtivosAtividade(ByVal itemWorkflowId As Integer, ByVal atividadeId As Integer, subProcessId As Integer, Optional skipId As Integer = 0, Optional tipoItem As Constantes.TipoAnexo = -1)
+    Public Sub EliminaAtivosAtividade(ByVal itemWorkflowId As Integer, ByVal atividadeId As Integer, subProcessId As Integer, Optional skipId As Integer = 0, Optional tipoItem As Constantes.TipoAnexo = Constantes.TipoAnexo.Nenhum)
         Dim mainFilter As FilterItem = Filter.CreateFilter(CreateFilter("Item.Id", IListFilter.CompareType.Equal, itemWorkflowId))
         mainFilter.AndFilter.Add(Filter.CreateFilter(CreateFilter("AtividadeId", IListFilter.CompareType.Equal, atividadeId)))
 
         mainFilter.AndFilter.Add(Filter.CreateFilter(CreateFilter("Ativo", IListFilter.CompareType.Equal, True)))
-        If tipoItem <> -1 Then
+        If tipoItem <> Constantes.TipoAnexo.Nenhum Then
             mainFilter.AndFilter.Add(Filter.CreateFilter(CreateFilter("TipoAnexoInt", IListFilter.CompareType.Equal, CInt(tipoItem))))
         End If
 

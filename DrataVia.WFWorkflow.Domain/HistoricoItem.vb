@@ -62,7 +62,7 @@ Public Module HistoricoItem
             .LogLevel = logLevel
             .ProcessoId = ProcessoId
             .Status = If(Status Is Nothing, String.Empty, Status)
-            .TipoAcao = 0
+            .TipoAcao = Constantes.ComponenteProcesso.Nenhum
             .UsrExecutor = executorId
             .EtapaId = 0
             .EtapaItemId = 0

@@ -324,7 +324,7 @@ Public Class Etapa
 
         With objItem
 
-            If .TipoEtapa <> 0 Then
+            If .TipoEtapa <> Constantes.TipoEtapa.NaoConfigurada Then
 
                 ' An Acesso that starts with AcessoExecEtapa holds the id of the step whose
                 ' executor gets access. btnok_Click saves it as that prefix plus
@@ -508,7 +508,7 @@ Public Class Etapa
 
         ' This must run before .Gestores is overwritten below. The comparison is on the raw
         ' string, so the same owners in a different order also count as a change.
-        If objItem.TipoEtapa <> 0 AndAlso objItem.Gestores <> newgestores Then
+        If objItem.TipoEtapa <> Constantes.TipoEtapa.NaoConfigurada AndAlso objItem.Gestores <> newgestores Then
 
             changeOwner = True
 

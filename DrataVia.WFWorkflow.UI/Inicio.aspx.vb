@@ -118,7 +118,7 @@ Public Class Inicio
         etapaAtual.Acesso = listaacesso.SelectedValues
         etapaAtual.AutoExec = chkautoexec.Checked
         etapaAtual.Hidden = chkhidden.Checked
-        etapaAtual.TipoGPS = 0
+        etapaAtual.TipoGPS = Constantes.ApresentacaoControle.Mostrar
         For Each sla As RepeaterItem In rptSLA.Items
             Dim slaId As HiddenField = sla.FindControl("slaID")
             Dim slaCombo As LorvavexContextList = sla.FindControl("ddlSLA")

@@ -163,7 +163,7 @@ Public Class ProcessoPadrao
                 .PartId = 1
                 .PerfilRestricao = 0
                 .ProcessoId = 1
-                .TipoEtapa = 1
+                .TipoEtapa = Constantes.TipoEtapa.Normal
                 .Gestores = String.Format("u{0};", Settings.CurrentUser.Id)
             End With
 
