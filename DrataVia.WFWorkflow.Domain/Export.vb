@@ -92,7 +92,7 @@ Public Module Export
 
             result = relativeExportFileName
         Catch ex As Exception
-            Events.Raise(EventTypes.Critical, "WFWorkflow.Export", ex.ToString, 107000, Nothing)
+            Events.Raise(EventTypes.Critical, "WFWorkflow.Export", ex.ToString, EventCodes.Workflow, Nothing)
             result = String.Empty
         Finally
             ' Runs on success and on failure. The guard covers failures before the folder path was
@@ -473,7 +473,7 @@ Public Module Export
                     End If
 
                 Catch ex As Exception
-                    Events.Raise(EventTypes.Error, "WFWorkflow.Export.Activity", $"Error Exporting {atividadeInfo.Nome} [{atividadeInfo.Id}]:{vbCrLf}{ex}", 107000, Nothing)
+                    Events.Raise(EventTypes.Error, "WFWorkflow.Export.Activity", $"Error Exporting {atividadeInfo.Nome} [{atividadeInfo.Id}]:{vbCrLf}{ex}", EventCodes.Workflow, Nothing)
                 End Try
             Next
         End If

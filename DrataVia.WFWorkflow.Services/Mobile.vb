@@ -150,7 +150,7 @@ Public Class Mobile
             End If
 
         Catch ex As Exception
-            Events.Raise(EventTypes.Critical, "LorvavexServicesController.TrataParametros", ex.ToString, CType(111000, EventCodes))
+            Events.Raise(EventTypes.Critical, "LorvavexServicesController.TrataParametros", ex.ToString, EventCodes.General)
         End Try
 
         Return If(result, String.Empty)

@@ -136,7 +136,7 @@ Partial Public Class AdicionaGrupo1
             Msg.AppendFormat("CounterID : {0} ", itemProcessoInfo.CounterId)
             Msg.AppendLine("")
             Msg.AppendLine(ex.ToString)
-            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "WFWorkflow AddRole Module", Msg.ToString, 107000, Nothing)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "WFWorkflow AddRole Module", Msg.ToString, Monitoring.EventCodes.Workflow, Nothing)
             Return False
         End Try
     End Function

@@ -285,7 +285,7 @@ Public Class LorvavexLoader
         Catch ex As Exception
 
             ' Failures are logged and not rethrown, so the page keeps rendering.
-            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "WFAreaTrabalho.LoadScripts", ex.Message.ToString, 111000, Nothing)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Error, "WFAreaTrabalho.LoadScripts", ex.Message.ToString, Monitoring.EventCodes.General, Nothing)
 
         End Try
     End Sub

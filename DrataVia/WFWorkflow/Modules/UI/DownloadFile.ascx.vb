@@ -136,7 +136,7 @@ Public Class DownloadFile
             Me.CloseAndRefresh()
         Catch ex As Exception
 
-            Monitoring.Events.Raise(Monitoring.EventTypes.Alert, "DownloadFile", ex.ToString, 107000)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Alert, "DownloadFile", ex.ToString, Monitoring.EventCodes.Workflow)
             Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" & String.Format(Globalization.Glossary.GetText("errupdatem"), Domain.MngGlossary.GetText("downloadfile")) & "');", True)
 
         End Try

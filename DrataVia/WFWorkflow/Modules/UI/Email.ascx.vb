@@ -338,7 +338,7 @@ Namespace WFWorkflow.Modules.UI
 
 						Exit Sub
 					Catch ex As Exception
-						Monitoring.Events.Raise(EventTypes.Error, "Email.btnOk_Click()", ex.ToString, 111000)
+						Monitoring.Events.Raise(EventTypes.Error, "Email.btnOk_Click()", ex.ToString, EventCodes.General)
 					End Try
 				End If
 				Page.ClientScript.RegisterStartupScript(Page.GetType(), "Error", "alert('" + String.Format(Glossary.GetText("errupdatem"), Glossary.GetText("email")) + "');", True)

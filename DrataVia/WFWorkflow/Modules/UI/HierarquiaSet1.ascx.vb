@@ -210,7 +210,7 @@ Partial Public Class HierarquiaSet1
             _sb.AppendFormat("CounterID : {0} ", ItemParams.ItemProcesso.CounterId)
             _sb.AppendLine("")
             _sb.AppendLine(ex.ToString)
-            Monitoring.Events.Raise(Monitoring.EventTypes.Alert, "WFWorkflow Set Hierarchy Module", _sb.ToString, 107000, Nothing)
+            Monitoring.Events.Raise(Monitoring.EventTypes.Alert, "WFWorkflow Set Hierarchy Module", _sb.ToString, Monitoring.EventCodes.Workflow, Nothing)
 
             RaiseEvent ReturnItem(Constantes.RetornoAtividade.Paralisar, New List(Of Integer))
 

@@ -264,7 +264,7 @@ Namespace WFWorkflow.Modules.UI
                 excMsg.AppendLine("")
                 excMsg.AppendLine(exc.ToString)
 
-                Monitoring.Events.Raise(Monitoring.EventTypes.ErrorEvent, "WFWorkflow Procedure Module", excMsg.ToString, 107000, Nothing)
+                Monitoring.Events.Raise(Monitoring.EventTypes.ErrorEvent, "WFWorkflow Procedure Module", excMsg.ToString, Monitoring.EventCodes.Workflow, Nothing)
                 Return False
             End Try
 
