@@ -16,8 +16,8 @@ Public Module MobileConfig
     Public Sub Save(config As DrataVia.WFWorkflow.Objects.MobileConfig)
         ' Nothing leaves the stored record unchanged.
         If config Is Nothing Then Return
-        Dim z = New DrataVia.WFWorkflow.Objects.LorvavexConfig With { .ConfigId = 0, .ConfigType = ITEMTYPE, .ConfigData = GetConfigData(config)}
-        LorvavexConfig.SaveInfo(z)
+        Dim configRecord = New DrataVia.WFWorkflow.Objects.LorvavexConfig With { .ConfigId = 0, .ConfigType = ITEMTYPE, .ConfigData = GetConfigData(config)}
+        LorvavexConfig.SaveInfo(configRecord)
     End Sub
 
     Private Sub ReadConfig(result As DrataVia.WFWorkflow.Objects.MobileConfig, config As String)

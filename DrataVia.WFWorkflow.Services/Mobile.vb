@@ -320,13 +320,13 @@ Public Class Mobile
     End Structure
 
     Private Shared Function GetFullDecisionMessage(etapaItemId As Integer, decisionMessage As String) As String
-        Dim tmp1 As DrataVia.WFWorkflow.Objects.EtapaItem = ItemProcesso.EtapaItem.GetInfo(etapaItemId)
-        Dim tmp2 As DrataVia.WFWorkflow.Objects.EtapaProcesso = Processo.Configuration.Etapa.GetInfo(tmp1.EtapaId)
-        Dim tmp3 As DrataVia.WFWorkflow.Objects.Interfaces.IWItemProcesso = ItemProcesso.GetInfo(tmp1.ItemProcessoId)
-        Dim tmp4 As DrataVia.WFWorkflow.Objects.Processo = Processo.GetInfo(tmp3.ProcessoId)
-        Dim tmp5 As New WFWorkflow.Objects.Execucao.ItemParametro(tmp3, tmp1, tmp4, tmp2)
+        Dim stepItem As DrataVia.WFWorkflow.Objects.EtapaItem = ItemProcesso.EtapaItem.GetInfo(etapaItemId)
+        Dim etapaInfo As DrataVia.WFWorkflow.Objects.EtapaProcesso = Processo.Configuration.Etapa.GetInfo(stepItem.EtapaId)
+        Dim itemProcessoInfo As DrataVia.WFWorkflow.Objects.Interfaces.IWItemProcesso = ItemProcesso.GetInfo(stepItem.ItemProcessoId)
+        Dim processoInfo As DrataVia.WFWorkflow.Objects.Processo = Processo.GetInfo(itemProcessoInfo.ProcessoId)
+        Dim itemParams As New WFWorkflow.Objects.Execucao.ItemParametro(itemProcessoInfo, stepItem, processoInfo, etapaInfo)
 
-        Return ClearHtml(Tools.TrataCamposDinamicos(decisionMessage, tmp5))
+        Return ClearHtml(Tools.TrataCamposDinamicos(decisionMessage, itemParams))
 
     End Function
 

@@ -67,59 +67,59 @@ Partial Public Class Arquivo1
     ''' <param name="atividadeId">Identificador da atividade ao qual o módulo deve ser consultado.</param>
     ''' <remarks>Usado para exportação dos itens</remarks>
     Public Function RelatedItems(atividadeId As Integer) As System.Collections.Generic.IEnumerable(Of DrataVia.WFWorkflow.Objects.RelatedItemsInfo) Implements IWFLModule.RelatedItems
-        Dim bva As Objects.Arquivo = Domain.Arquivo.GetInfo(atividadeId)
+        Dim arquivoConfig As Objects.Arquivo = Domain.Arquivo.GetInfo(atividadeId)
 
-        If bva Is Nothing Then
+        If arquivoConfig Is Nothing Then
             Return Nothing
         End If
 
         ' Returns Nothing, not an empty list, when there is no config or access list.
-        If String.IsNullOrWhiteSpace(bva.ListaAcesso) Then
+        If String.IsNullOrWhiteSpace(arquivoConfig.ListaAcesso) Then
             Return Nothing
         End If
 
-        Dim bvaLista As New List(Of String)
+        Dim acessos As New List(Of String)
         Dim retornolista As New List(Of DrataVia.WFWorkflow.Objects.RelatedItemsInfo)
 
         ' Entries are separated by ";" and blank ones are skipped, so "a;;b;" yields two
         ' permission items.
-        bvaLista.AddRange(bva.ListaAcesso.Split(";"))
+        acessos.AddRange(arquivoConfig.ListaAcesso.Split(";"))
 
-        For i As Integer = 0 To (bvaLista.Count - 1)
-            If String.IsNullOrWhiteSpace(bvaLista(i)) Then
+        For i As Integer = 0 To (acessos.Count - 1)
+            If String.IsNullOrWhiteSpace(acessos(i)) Then
                 Continue For
             End If
-            retornolista.Add(New DrataVia.WFWorkflow.Objects.RelatedItemsInfo(Constantes.Importacao.TipoMapeamento.Permissoes, bvaLista(i)))
+            retornolista.Add(New DrataVia.WFWorkflow.Objects.RelatedItemsInfo(Constantes.Importacao.TipoMapeamento.Permissoes, acessos(i)))
         Next
 
         Return retornolista
     End Function
 
     Public Sub GravaConfig(ByVal importIdentifier As String, ByVal processoId As Integer, ByVal atividadeId As Integer, ByVal configuracao As String, ByVal updateValue As Boolean) Implements IWFLModule.GravaConfig
-        Dim Bva As Objects.Arquivo = Library.Objects.GetObjectFromString(GetType(Objects.Arquivo), configuracao)
+        Dim arquivoConfig As Objects.Arquivo = Library.Objects.GetObjectFromString(GetType(Objects.Arquivo), configuracao)
         ' The stored config is always bound to the target activity, whatever id the serialized
         ' text holds.
-        Bva.AtividadeId = atividadeId
+        arquivoConfig.AtividadeId = atividadeId
 
         'trata listas de acesso
-        Bva.ListaAcesso = DrataVia.WFWorkflow.Services.Processo.Import.ReplaceAccessList(importIdentifier, Bva.ListaAcesso)
+        arquivoConfig.ListaAcesso = DrataVia.WFWorkflow.Services.Processo.Import.ReplaceAccessList(importIdentifier, arquivoConfig.ListaAcesso)
 
         ' Activity ids referenced inside the text are remapped for the import, like the access
         ' list above.
-        Bva.Texto = DrataVia.WFWorkflow.Services.Processo.Import.ReplaceActivityIds(importIdentifier, Bva.Texto)
+        arquivoConfig.Texto = DrataVia.WFWorkflow.Services.Processo.Import.ReplaceActivityIds(importIdentifier, arquivoConfig.Texto)
 
         ' Only an existing config with a positive AtividadeId is updated. Every other case,
         ' including updateValue False, creates a new one.
         If updateValue Then
-            Dim dva As Objects.Arquivo = Domain.Arquivo.GetInfo(atividadeId)
-            If Not (dva Is Nothing) Then
-                If dva.AtividadeId > 0 Then
-                    Domain.Arquivo.Update(Bva)
+            Dim configExistente As Objects.Arquivo = Domain.Arquivo.GetInfo(atividadeId)
+            If Not (configExistente Is Nothing) Then
+                If configExistente.AtividadeId > 0 Then
+                    Domain.Arquivo.Update(arquivoConfig)
                     Exit Sub
                 End If
             End If
         End If
-        Domain.Arquivo.Create(Bva)
+        Domain.Arquivo.Create(arquivoConfig)
     End Sub
 #End Region
 
@@ -323,7 +323,7 @@ Partial Public Class Arquivo1
 
     Public Function AttachFile(ByVal filename As String, ByVal filepath As String, ByVal deletesource As Boolean) As Boolean
         Try
-            Dim uba As Objects.Arquivo = Domain.Arquivo.GetInfo(ItemParams.AtividadeId)
+            Dim arquivoConfig As Objects.Arquivo = Domain.Arquivo.GetInfo(ItemParams.AtividadeId)
             Dim da As Atividade = Services.Processo.Configuration.Atividade.GetInfo(ItemParams.AtividadeId)
 
             'Cria registro de anexo para o aquivo
@@ -332,14 +332,14 @@ Partial Public Class Arquivo1
             Services.ItemWorkflow.Anexo.EliminaAtivosAtividade(ItemParams.ItemProcesso.Item.Id, ItemParams.AtividadeId, ItemParams.EtapaItem.SubProcessId, Anexo.Id)
 
             With Anexo
-                .AliasAtiv = uba.AliasAnexo
+                .AliasAtiv = arquivoConfig.AliasAnexo
                 .AtividadeId = ItemParams.AtividadeId
                 .Ativo = True
                 .Content = ""
                 .Descricao = String.Format(MngGlossary.GetText("fileuploaded"), da.Nome)
                 .Inclusao = Now
                 .Item = ItemParams.ItemProcesso.Item
-                .ListaAcesso = uba.ListaAcesso
+                .ListaAcesso = arquivoConfig.ListaAcesso
                 .Modulo = MngGlossary.GetText("file")
                 .Nome = filename
                 .NomeArquivo = filename
