@@ -341,7 +341,6 @@ Public Module UserCodePython
     ''' Keeps only letters, digits and underscores. For example, "Order Id_2!" becomes "OrderId_2".
     ''' </summary>
     Public Function RemoveSpecialCaracters(text As String) As String
-        Dim output As String = text
-        Return New String(output.Where(Function(x) Char.IsLetterOrDigit(x) OrElse x = "_"c).ToArray())
+        Return New String(text.Where(Function(x) Char.IsLetterOrDigit(x) OrElse x = "_"c).ToArray())
     End Function
 End Module
