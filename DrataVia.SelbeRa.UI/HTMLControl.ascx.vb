@@ -192,7 +192,6 @@ Public Class HTMLControl
                 Me.noscrollview.Visible = False
                 Me.HTMLContent.Visible = True
                 Me.Controls.Remove(Me.lblview)
-                'Dnn736
             End If
             If Me.HTMLContent.Visible AndAlso Me.HTMLContent.Enabled AndAlso Library.Settings.GetSetting(Of Boolean)("SelbeRa.EnableJavascriptControlValidation", False) Then
                 If Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/Obrigatorio") IsNot Nothing AndAlso CBool(Me.objXmlConfig.SelectSingleNode("*/Objetos/" & Me.ID & "/Obrigatorio").InnerText) AndAlso Not If(Me.divControl.Attributes("class"), String.Empty).Contains("wfRequiredHtm") Then
@@ -392,7 +391,6 @@ Public Class HTMLControl
         Return Nothing
     End Function
 
-    'FV71654
     Public Function GetControlValue() As Object Implements DrataVia.SelbeRa.Toolbox.Web.UI.IObserver.GetControlValue
         Return Me.ConcatValues
     End Function
@@ -447,9 +445,8 @@ Public Class HTMLControl
     Public Sub Update(ByVal Value As Object) Implements DrataVia.SelbeRa.Toolbox.Web.UI.IObserver.Update
         Me.HTMLContent.Content = Value.ToString
         If Me.HTMLContent.Content.Trim <> "" AndAlso HTMLContent.Enabled = True Then
-            Me.HTMLContent.Enabled = Not ControlPermission.DisableAfterEdit(Me) 'FV90095
+            Me.HTMLContent.Enabled = Not ControlPermission.DisableAfterEdit(Me)
         End If
-        'dnn790
         Me.lblview.Text = Me.HTMLContent.Content
     End Sub
 

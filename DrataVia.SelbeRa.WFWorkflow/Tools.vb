@@ -1097,7 +1097,7 @@ Public Module Tools
 
                 Root.AppendChild(objXmldocument.CreateElement(nNamecolumn))
 
-                '#1768 DBNULL Null reference
+                'DBNULL Null reference
                 If IsDBNull(children.Rows(nRowIndex).Item(children.Columns(nColumnIndex).Caption)) Then
                     Root.GetElementsByTagName(nNamecolumn).Item(0).InnerText = ""
                 Else

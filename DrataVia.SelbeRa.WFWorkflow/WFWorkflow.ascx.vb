@@ -452,7 +452,6 @@ Public Class SelbeRaModule
 
                     Dim SubprocessId As Integer = Services.ItemProcesso.SubProcess.GetSubProcessId(ItemParams)
 
-                    'INC-5553
                     'Inicio
                     Dim _itm = RecuperaIDExistente(ItemParams.ItemProcesso.Item, ApelidoForm, SubprocessId, ItemParams.ItemProcesso.ProcessoId)
 
@@ -721,7 +720,6 @@ Public Class SelbeRaModule
     Private Sub FormsModel_AfterSave(Container As Object, e As SubjectVOEventArgs)
         Try
 
-            'ITEM 31033 E 30528
             Container.IsFormsContext = False
 
             Dim objFC As IFormsModel = TryCast(Container, IFormsModel)
@@ -765,7 +763,6 @@ Public Class SelbeRaModule
     ''' </summary>
     Private Sub FormsModel_OnSaving(Container As Object, e As SubjectVOEventArgs)
         Try
-            'INC-5533
             'knowlodge deleta o cod automatico para workflow, ou seja entra aqui sempre como nova inserção
             Dim objINFO As DLFormularioItemProcesso = New DLFormularioItemProcesso()
             objINFO.Add(ItemParams.ItemProcesso.Item.Id, Integer.Parse(e.ValueObject.GetProperty("CodigoAutomatico")), ApelidoForm.ToString.ToUpper, e.ValueObject.GetProperty("GUID"), DataTools.CurrentUserId, ItemParams.ItemProperties.SubProcessId)

@@ -288,7 +288,6 @@ Namespace Compatibility
                     strXML &= "<OpenChildInline>False</OpenChildInline>"
                     strXML &= $"<Facade>{xnode.ChildNodes(8).InnerText}</Facade>"
 
-                    ' TICKET #7110
                     ' A Migração dos Fields do ChildForm está incorreta, está trocando o conteúdo pelo nome do Apelido
                     ' utilizado em sua configuração.
                     ' Por exemplo:
@@ -415,7 +414,6 @@ Namespace Compatibility
 
                 item.ModuleIdentifier = item.ModuleIdentifier.ToUpper
 
-                ' TICKET #7356
                 ' DateString1%% alterado para DateString.%%
                 If Not String.IsNullOrWhiteSpace(item.DefaultValue) AndAlso
                             item.DefaultValue.EndsWith("String%%") Then
@@ -513,7 +511,7 @@ Namespace Compatibility
 
             Dim fieldModules As IEnumerable(Of Providers.ControlProviderBase) = Management.FormModule.ListModules(True)
             Dim hiddenCounter As Integer = 1
-            ' TICKET #6994      (PROBLEMA NA MIGRAÇÃO DO CAMPO PROCEDURE)
+            ' PROBLEMA NA MIGRAÇÃO DO CAMPO PROCEDURE
             result.Configs = New List(Of ControlConfig)
             For Each nodeFields As XmlNode In objXmlConfig.SelectNodes("*/Objetos/*")
                 Dim objModuleIdentifier As String = "NONE"
@@ -700,7 +698,7 @@ Namespace Compatibility
         ''' nothing is set.
         ''' </summary>
         Private Shared Sub ProcessDataSource(ByRef newControl As ControlConfig, propertyNode As XmlNode, dataSourceConfigs As IEnumerable(Of DataSourceConfig))
-            ' TICKET #7110 - Está mudando o campoValue para o Valor de outro campo ao exportar
+            ' Está mudando o campoValue para o Valor de outro campo ao exportar
             ' Descrição: Carregava o valor do XMLNode de quanquer campo que possuísse a tag</ValorSaida>
             ' Ajuste: Foi incluído a pesquisa pelo valor correto dentro do path em conjunto com a tag.
             '           path "*/Objetos" -> Foi utilizado .cast(Of Object) para se poder realizar a query do Linq
@@ -1164,7 +1162,6 @@ Namespace Compatibility
                 Dim sbLayout As New StringBuilder
                 sbLayout.AppendLine("<PAGES>")
                 sbLayout.Append("     <PAGE0001><![CDATA[")
-                'Ticket #8817
                 'ao salvar um formulario no forms, o editor troca <br /> por <br/> e isso quebra o processo de migração
                 sbLayout.Append(XmlConvert.EncodeName(formConfig.FormLayout.Replace("<br xmlns=""http://www.w3.org/1999/xhtml"" />", "<br />")))
                 sbLayout.Append("]]></PAGE0001>")
