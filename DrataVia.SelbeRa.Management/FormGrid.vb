@@ -147,27 +147,27 @@ Friend Module FormGrid
         Dim config = xml?.Descendants(control)?.FirstOrDefault
 
         If config IsNot Nothing Then
-            Dim number As Integer = 0
-            Dim bool1 As Boolean = True
-            Dim bool2 As Boolean = True
-            Dim bool3 As Boolean = False
-            Dim str1 = config.Element("Facade")?.Value
-            Dim str2 = config.Element("FormId")?.Value
+            Dim childFormId As Integer = 0
+            Dim canInsert As Boolean = True
+            Dim canUpdate As Boolean = True
+            Dim canDelete As Boolean = False
+            Dim facade = config.Element("Facade")?.Value
+            Dim value = config.Element("FormId")?.Value
             ' TryParse sets its output to 0 or False when the text does not parse. The
             ' defaults (form 0, insert and update allowed, delete denied) therefore hold only
             ' when an element is missing or blank; a CanInsert that is present but unreadable
             ' becomes False.
-            If Not String.IsNullOrWhiteSpace(str2) Then Integer.TryParse(str2, number)
-            str2 = config.Element("CanInsert")?.Value
-            If Not String.IsNullOrWhiteSpace(str2) Then Boolean.TryParse(str2, bool1)
-            str2 = config.Element("CanUpdate")?.Value
-            If Not String.IsNullOrWhiteSpace(str2) Then Boolean.TryParse(str2, bool2)
-            str2 = config.Element("CanDelete")?.Value
-            If Not String.IsNullOrWhiteSpace(str2) Then Boolean.TryParse(str2, bool3)
+            If Not String.IsNullOrWhiteSpace(value) Then Integer.TryParse(value, childFormId)
+            value = config.Element("CanInsert")?.Value
+            If Not String.IsNullOrWhiteSpace(value) Then Boolean.TryParse(value, canInsert)
+            value = config.Element("CanUpdate")?.Value
+            If Not String.IsNullOrWhiteSpace(value) Then Boolean.TryParse(value, canUpdate)
+            value = config.Element("CanDelete")?.Value
+            If Not String.IsNullOrWhiteSpace(value) Then Boolean.TryParse(value, canDelete)
 
-            Dim str3 = config.Element("Fields")?.Value
+            Dim fields = config.Element("Fields")?.Value
 
-            Return New ConfiguredFormGridSettings With {.Name = control, .Facade = str1, .ChildFormId = number, .CanInsert = bool1, .CanUpdate = bool2, .CanDelete = bool3, .SerializedFields = str3}
+            Return New ConfiguredFormGridSettings With {.Name = control, .Facade = facade, .ChildFormId = childFormId, .CanInsert = canInsert, .CanUpdate = canUpdate, .CanDelete = canDelete, .SerializedFields = fields}
         End If
 
         Return Nothing
