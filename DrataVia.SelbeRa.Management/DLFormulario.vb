@@ -202,7 +202,7 @@ Public Class DLFormulario
             If mobjDataTable.Rows.Count > 0 Then
                 ' Id comes from the argument, not from the row, so it is set even if the
                 ' result lacks FOR_N_CODIGO.
-                objConfFormulario.Id = CType(pintFormId, Integer)
+                objConfFormulario.Id = pintFormId
                 objConfFormulario.PortalID = CType(mobjDataTable.Rows(0)("FOR_N_POR_N_CODIGO"), Integer)
                 objConfFormulario.AreaID = CType(mobjDataTable.Rows(0)("FOR_N_ARE_N_CODIGO"), Integer)
                 objConfFormulario.Titulo = CType(mobjDataTable.Rows(0)("FOR_C_TITULO"), String)

@@ -87,7 +87,7 @@ Public Class ControlPermission
     Private Shared Function GetParentControl(ByVal baseObject As Object, ByVal typeName As String) As Object
 
         Dim result As Object = Nothing
-        Dim parentObject As Object = CType(baseObject, Object)
+        Dim parentObject As Object = baseObject
         ' The control itself is tested first, then each Parent in turn. Full names are
         ' compared case-insensitively against the type and its immediate base type only, so
         ' deeper inheritance does not match.
@@ -105,7 +105,7 @@ Public Class ControlPermission
 
         Dim result As Object = Nothing
         baseObject.controls()
-        Dim parentObject As Object = CType(baseObject, Object)
+        Dim parentObject As Object = baseObject
         While parentObject IsNot Nothing AndAlso result Is Nothing
             If parentObject.GetType.FullName.Equals(typeName, StringComparison.InvariantCultureIgnoreCase) OrElse parentObject.GetType.BaseType.FullName.Equals(typeName, StringComparison.InvariantCultureIgnoreCase) Then
                 result = parentObject

@@ -327,7 +327,7 @@ Public Class LorvavexReport
                     If IsNumeric(value) Then
                         Return CInt(value)
                     Else
-                        Return CInt(0)
+                        Return 0
                     End If
                 Case "decimal"
                     If IsNumeric(value) Then

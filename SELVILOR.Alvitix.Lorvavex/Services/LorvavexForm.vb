@@ -363,7 +363,7 @@ Public Module LorvavexForm
                             ' A value that cannot be read as an upload object, such as a plain
                             ' string, throws JsonSerializationException. That value is kept as the
                             ' attachment name.
-                            Dim fileUploadedInfo As AlvitixFileUploadInfo = CType(fileUploaded, JToken).ToObject(Of AlvitixFileUploadInfo)()
+                            Dim fileUploadedInfo As AlvitixFileUploadInfo = fileUploaded.ToObject(Of AlvitixFileUploadInfo)()
                             If Not String.IsNullOrWhiteSpace(fileUploadedInfo?.Name) AndAlso Not String.IsNullOrWhiteSpace(fileUploadedInfo?.Content) Then
                                 Dim filename As String = AttachmentField.GetFileName(fileUploadedInfo.Name, field.KeepOriginalName, field.NewFileName, field.Name)
                                 Using filestream As IO.Stream = ReadUploadedFile(fileUploadedInfo)

@@ -58,7 +58,7 @@ Namespace Workflow.Configuration
             Dim currId As Integer = 0
             If anexosAlias.Contains(mainAtt.ToLower().Trim()) Then
                 Dim tst As AtividadeAnexo = (From a As AtividadeAnexo In anexos
-                                             Where DirectCast(a, AtividadeAnexo).AliasAnexo.Equals(mainAtt,
+                                             Where a.AliasAnexo.Equals(mainAtt,
                                                                                                    StringComparison.OrdinalIgnoreCase)).First()
                 ' Removing the alias here marks the existing attachment as matched, so the final
                 ' clean-up keeps it. Whatever stays in anexosAlias at the end belonged to an
@@ -107,7 +107,7 @@ Namespace Workflow.Configuration
                 'Check for and remove existing 'control' attachment
                 If anexosAlias.Contains(newAttach.AliasAnexo.ToLower.Trim()) Then
                     Dim tst As AtividadeAnexo = (From a As AtividadeAnexo In anexos
-                                                 Where DirectCast(a, AtividadeAnexo).AliasAnexo.Equals(newAttach.AliasAnexo,
+                                                 Where a.AliasAnexo.Equals(newAttach.AliasAnexo,
                                                                                                        StringComparison.OrdinalIgnoreCase)).First()
                     anexosAlias.Remove(newAttach.AliasAnexo.ToLower.Trim())
                     anexos.Remove(tst)
