@@ -192,7 +192,7 @@ Partial Class FormsSubForms
 
     Private Sub dtgFormChild_ItemDataBound(sender As Object, e As DataGridItemEventArgs) Handles dtgFormChild.ItemDataBound
         If e.Item.ItemType = ListItemType.Header Then
-            e.Item.Cells(1).Text = strCampoHeader
+            e.Item.Cells(Coluna.FieldName).Text = strCampoHeader
             CType(e.Item.FindControl("lblApelido"), Label).Text = strApelidoHeader
             CType(e.Item.FindControl("lblSelecao"), Label).Text = strSelecaoHeader
             CType(e.Item.FindControl("lblToolTip"), Label).Text = strToolTipHeader
@@ -242,15 +242,15 @@ Partial Class FormsSubForms
             ' Only checked rows are saved. Unchecked fields lose any stored alias, tooltip and
             ' flags.
             If Not chkItemChecked Is Nothing AndAlso chkItemChecked.Checked Then
-                Dim hidFieldFormat As HiddenField = CType(dtgFormChild.Items(i).Cells(2).FindControl("hidFieldFormat"), HiddenField)
-                Dim txtItemAlias As TextBox = CType(dtgFormChild.Items(i).Cells(2).FindControl("txtFieldAlias"), TextBox)
-                Dim txtItemTooltip As TextBox = CType(dtgFormChild.Items(i).Cells(3).FindControl("txtFieldTooltip"), TextBox)
-                Dim chkItemCount As CheckBox = CType(dtgFormChild.Items(i).Cells(4).FindControl("chkFieldCount"), CheckBox)
-                Dim chkItemSum As CheckBox = CType(dtgFormChild.Items(i).Cells(5).FindControl("chkFieldSum"), CheckBox)
-                Dim txtOrder As TextBox = CType(dtgFormChild.Items(i).Cells(6).FindControl("txtOrder"), TextBox)
-                Dim txtSort As TextBox = CType(dtgFormChild.Items(i).Cells(6).FindControl("txtSort"), TextBox)
+                Dim hidFieldFormat As HiddenField = CType(dtgFormChild.Items(i).Cells(Coluna.FieldAlias).FindControl("hidFieldFormat"), HiddenField)
+                Dim txtItemAlias As TextBox = CType(dtgFormChild.Items(i).Cells(Coluna.FieldAlias).FindControl("txtFieldAlias"), TextBox)
+                Dim txtItemTooltip As TextBox = CType(dtgFormChild.Items(i).Cells(Coluna.ToolTip).FindControl("txtFieldTooltip"), TextBox)
+                Dim chkItemCount As CheckBox = CType(dtgFormChild.Items(i).Cells(Coluna.Count).FindControl("chkFieldCount"), CheckBox)
+                Dim chkItemSum As CheckBox = CType(dtgFormChild.Items(i).Cells(Coluna.Sum).FindControl("chkFieldSum"), CheckBox)
+                Dim txtOrder As TextBox = CType(dtgFormChild.Items(i).Cells(Coluna.Order).FindControl("txtOrder"), TextBox)
+                Dim txtSort As TextBox = CType(dtgFormChild.Items(i).Cells(Coluna.Order).FindControl("txtSort"), TextBox)
 
-                Dim campo As String = dtgFormChild.Items(i).Cells(1).Text
+                Dim campo As String = dtgFormChild.Items(i).Cells(Coluna.FieldName).Text
 
                 Dim props As New Dictionary(Of String, String) From {
                     {"value", txtItemAlias.Text},

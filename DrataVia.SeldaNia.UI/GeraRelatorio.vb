@@ -226,7 +226,7 @@ Public Class GeraRelatorio
                     End If
 
                     rdbFormulario.Checked = Not rdbProcedure.Checked
-                    Me.navegacao.SelectedIndex = 0
+                    Me.navegacao.SelectedIndex = enmAbas.Configuracoes
                     Me.pnlConfiguracoes.Visible = True
                     Me.pnlCampos.Visible = False
                     Me.pnlFiltro.Visible = False
@@ -291,7 +291,7 @@ Public Class GeraRelatorio
 
     Private Sub navegacao_TabClick(sender As Object, e As Telerik.Web.UI.RadTabStripEventArgs) Handles navegacao.TabClick
         Try
-            If Me.navegacao.SelectedIndex = 0 Then
+            If Me.navegacao.SelectedIndex = enmAbas.Configuracoes Then
                 Me.pnlConfiguracoes.Visible = True
                 Me.pnlCampos.Visible = False
                 Me.pnlFiltro.Visible = False
@@ -304,7 +304,7 @@ Public Class GeraRelatorio
                     Me.pnlParametros.Visible = True
                 End If
 
-            ElseIf Me.navegacao.SelectedIndex = 1 Then
+            ElseIf Me.navegacao.SelectedIndex = enmAbas.ParametroFiltros Then
                 If ddlForm.SelectedIndex > 0 OrElse ddlProcedure.SelectedIndex >= 0 Then
                     Me.pnlConfiguracoes.Visible = False
                     Me.pnlCampos.Visible = False
@@ -329,7 +329,7 @@ Public Class GeraRelatorio
                     Me.lblErro.Text = MngGlossary.GetText("E6")
                     Me.lblErro.Visible = True
                 End If
-            ElseIf Me.navegacao.SelectedIndex = 2 Then
+            ElseIf Me.navegacao.SelectedIndex = enmAbas.Campos Then
                 If ddlForm.SelectedIndex > 0 OrElse ddlProcedure.SelectedIndex >= 0 Then
                     Me.lblErro.Visible = False
                     Me.pnlConfiguracoes.Visible = False
@@ -347,7 +347,7 @@ Public Class GeraRelatorio
                     Me.lblErro.Text = MngGlossary.GetText("E6")
                     Me.lblErro.Visible = True
                 End If
-            ElseIf Me.navegacao.SelectedIndex = 3 Then
+            ElseIf Me.navegacao.SelectedIndex = enmAbas.Gráficos Then
                 If ddlForm.SelectedIndex > 0 OrElse ddlProcedure.SelectedIndex >= 0 Then
                     Me.pnlConfiguracoes.Visible = False
                     Me.pnlCampos.Visible = False
@@ -384,8 +384,8 @@ Public Class GeraRelatorio
         Catch ex As Exception
             lblError.Text = MngGlossary.GetText("E8") & " - " & Me.ddlProcedure.SelectedValue
             lblErroDetalhes.Text = ex.ToString()
-            navegacao.SelectedIndex = 0
-            radMultiPage.SelectedIndex = 0
+            navegacao.SelectedIndex = enmAbas.Configuracoes
+            radMultiPage.SelectedIndex = enmAbas.Configuracoes
             pnlError.Visible = True
             Me.pnlConfiguracoes.Visible = False
             btnok.Enabled = False
@@ -461,7 +461,7 @@ Public Class GeraRelatorio
                 End If
             End If
 
-            If chrTipoRelatorio <> "P" OrElse Me.navegacao.SelectedIndex <> 1 OrElse isValidParameters Then
+            If chrTipoRelatorio <> "P" OrElse Me.navegacao.SelectedIndex <> enmAbas.ParametroFiltros OrElse isValidParameters Then
                 CloseAndRefresh()
             End If
         End If
