@@ -306,7 +306,7 @@ Public Class WFFormChildModule
                 .Nome = activity.Nome
                 .NomeArquivo = String.Empty
                 .ProcessoId = itemInfo.Processo.Id
-                .TipoAnexo = 3
+                .TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Dados
                 .TipoAnexoInt = 3
                 .UserId = DrataVia.ValdaRex.Management.Settings.CurrentUser.Id
                 .SubProcessId = DrataVia.WFWorkflow.Services.ItemProcesso.SubProcess.GetSubProcessId(itemInfo)
@@ -350,7 +350,7 @@ Public Class WFFormChildModule
                     .Nome = String.Format(fileName, codigoAutomatico)
                     .NomeArquivo = String.Empty
                     .ProcessoId = itemInfo.Processo.Id
-                    .TipoAnexo = 1
+                    .TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Arquivo
                     .TipoAnexoInt = 1
                     .UserId = DrataVia.ValdaRex.Management.Settings.CurrentUser.Id
                     .SubProcessId = DrataVia.WFWorkflow.Services.ItemProcesso.SubProcess.GetSubProcessId(itemInfo)

@@ -35,7 +35,7 @@ Friend Class AlvitixAttachmentSource
 			End If
 			' Only attachments of type 3 are kept, and only when their activity is one of the
 			' mobile form activities of this process.
-			Return allAttachments.Where(Function(a) a.TipoAnexo = 3 AndAlso mobileFormIds.Contains(a.AtividadeId)).Select(Function(a)
+			Return allAttachments.Where(Function(a) a.TipoAnexo = DrataVia.WFWorkflow.Objects.Constantes.TipoAnexo.Dados AndAlso mobileFormIds.Contains(a.AtividadeId)).Select(Function(a)
 																																' The viewer link carries the encrypted attachment
 																																' id and STATE, which is CLOSED when the item is
 																																' finished and ACTIVE otherwise.
