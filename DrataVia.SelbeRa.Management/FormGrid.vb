@@ -708,7 +708,7 @@ Friend Module FormGrid
                                                      Function(p) p = dbBoolean,
                                                      Function(p)
                                                          Select Case p
-                                                             Case dbByte, dbDouble, CType(8, DATypes), dbInteger, dbLong, CType(23, DATypes)
+                                                             Case dbByte, dbDouble, DATypes.Int16, dbInteger, dbLong, DATypes.VarNumeric
                                                                  Return True
                                                              Case Else
                                                                  Return False

@@ -18,12 +18,12 @@ Public Class FormManagement
 #Region " Public Functions "
 
     Public Shared Function GetInfo(ByVal formId As Integer) As Formulario
-        Return DBContext.GetItem(Of Formulario)(formId, Nothing, Nothing, CType(2, CacheType))
+        Return DBContext.GetItem(Of Formulario)(formId, Nothing, Nothing, CacheType.Static)
     End Function
 
     Public Shared Function GetByAlias(ByVal formAlias As String) As Formulario
         ' Looks the form up by its "Apelido" field, using the same cache setting as GetInfo.
-        Return DBContext.FindItem(Of Formulario)("Apelido", formAlias, Nothing, Nothing, CType(2, CacheType))
+        Return DBContext.FindItem(Of Formulario)("Apelido", formAlias, Nothing, Nothing, CacheType.Static)
     End Function
 
     ''' <summary>
@@ -105,7 +105,7 @@ Public Class FormManagement
 
         Dim formFilter As DMPAttributes.FilterItem = GetFilters(areaId, portalId, searchText, publishedOnly)
         ' ToArray runs the query here, so the caller gets a finished list.
-        Return DBContext.ListItems(Of Formulario)(sortList, formFilter, Nothing, maximumRows, startRowIndex, Nothing, True, CType(0, CacheType)).ToArray
+        Return DBContext.ListItems(Of Formulario)(sortList, formFilter, Nothing, maximumRows, startRowIndex, Nothing, True, CacheType.Standard).ToArray
     End Function
 
     ''' <summary>
@@ -119,7 +119,7 @@ Public Class FormManagement
     ''' <remarks></remarks>
     Public Shared Function Count(ByVal areaId As Integer, Optional ByVal portalId As Integer = 0, Optional ByVal searchText As String = Nothing, Optional ByVal publishedOnly As Boolean = False) As Integer
         Dim formFilter As DMPAttributes.FilterItem = GetFilters(areaId, portalId, searchText, publishedOnly)
-        Return DBContext.CountItems(Of Formulario)(formFilter, True, CType(2, CacheType))
+        Return DBContext.CountItems(Of Formulario)(formFilter, True, CacheType.Static)
     End Function
 
     Private Shared Function GetFilters(ByVal areaId As Integer, Optional ByVal portalId As Integer = 0, Optional ByVal searchText As String = Nothing,

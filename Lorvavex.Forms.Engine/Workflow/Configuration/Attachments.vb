@@ -338,7 +338,7 @@ Namespace Workflow.Configuration
 			If savePDF Then FormContentExport.ExportFormContenttoHTML(form.Apelido, formVersion, formData.Id, showSections, pdfFile)
 			If Not savePDF Then fileName = $"Form_{attAlias}_{formData.Id}_VIEWER"
 			With newAtt
-				.TipoAnexo = CType(2, TipoAnexo)
+				.TipoAnexo = TipoAnexo.Formulario
 				.NomeArquivo = fileName
 				.Content = $"REF[{refAttId}]"
 			End With
