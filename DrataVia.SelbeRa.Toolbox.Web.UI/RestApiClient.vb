@@ -42,12 +42,12 @@ Public Class RestApiClient
 
                 ' Splitting that XML on "<" gives "", "result>", "item>", and so on. Index 2
                 ' without its last character is the key "item".
-                Dim arrPlayers As String() = aux.Split("<"c)
+                Dim arrTags As String() = aux.Split("<"c)
                 aFormat = SetRootName(aux, rootName)
                 ' Four or fewer pieces means there is no usable child tag, so a new GUID keys
                 ' the entry instead.
-                If Not IsNothing(arrPlayers) AndAlso arrPlayers.Length > 3 Then
-                    elementRepresentanteAnexo = arrPlayers(2).Substring(0, arrPlayers(2).Length - 1)
+                If Not IsNothing(arrTags) AndAlso arrTags.Length > 3 Then
+                    elementRepresentanteAnexo = arrTags(2).Substring(0, arrTags(2).Length - 1)
                 Else
                     elementRepresentanteAnexo = Guid.NewGuid.ToString
                 End If
