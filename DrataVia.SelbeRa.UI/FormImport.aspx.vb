@@ -592,9 +592,9 @@ Partial Public Class FormImport
                     End If
                 Else
                     Dim objFormInfo = objDL.GetInfo_Apelido(objConfFormulario.Apelido, DataTools.CurrentUserId)
-                    objConfFormulario.Id = CInt(objFormInfo.Id)
-                    objConfFormulario.AreaID = CInt(objFormInfo.AreaID)
-                    objConfFormulario.PortalID = CInt(objFormInfo.PortalID)
+                    objConfFormulario.Id = objFormInfo.Id
+                    objConfFormulario.AreaID = objFormInfo.AreaID
+                    objConfFormulario.PortalID = objFormInfo.PortalID
                     intFormId = objConfFormulario.Id
 
                     objDL.Update(objConfFormulario, DataTools.CurrentUserId)

@@ -377,7 +377,7 @@ Partial Public Class FormsChild
                     If Request.Form("hndRemoveChild").IndexOf("@") <> -1 Then
                         If Split(Split(Request.Form("hndRemoveChild"), "@")(1), ",")(0) = ClientID AndAlso
                            Me.Enabled AndAlso
-                           Toolbox.Web.UI.ControlPermission.DeleteVerify(CType(Me, Object)) Then
+                           Toolbox.Web.UI.ControlPermission.DeleteVerify(Me) Then
                             DeleteListChild(Split(Request.Form("hndRemoveChild"), "@")(0))
                         End If
                     End If
@@ -550,7 +550,7 @@ Partial Public Class FormsChild
                     ' The column starts at 30 pixels and grows by 25 for the delete and edit
                     ' icons. With both it is 80; the view icon adds nothing.
                     Dim objColumnWidth As New Unit(30)
-                    If Toolbox.Web.UI.ControlPermission.DeleteVerify(CType(Me, Object)) AndAlso
+                    If Toolbox.Web.UI.ControlPermission.DeleteVerify(Me) AndAlso
                        Me.Enabled Then
                         objSaveParent = New TableCell
                         Dim objRemoveImage As HtmlImage = New HtmlImage
@@ -582,7 +582,7 @@ Partial Public Class FormsChild
                                                          $"'{If(Me.pnInlineChildForm?.ClientID, Me.btnInsert?.ClientID)}'")
 
                     'Verifica se tem permissão para alterar
-                    If Toolbox.Web.UI.ControlPermission.EnableVerify(CType(Me, Object)) AndAlso
+                    If Toolbox.Web.UI.ControlPermission.EnableVerify(Me) AndAlso
                        Me.Enabled = True Then
                         If objSaveParent Is Nothing Then
                             objSaveParent = New TableCell
@@ -618,7 +618,7 @@ Partial Public Class FormsChild
                     End If
 
                     'Verifica se tem permissão para ler
-                    If Toolbox.Web.UI.ControlPermission.AccessVerify(CType(Me, Object)) Then
+                    If Toolbox.Web.UI.ControlPermission.AccessVerify(Me) Then
                         ' The edit link has already copied the URL with Mode ED, so it is
                         ' unaffected. The view link starts again from the URL before Mode ED was
                         ' added, so it carries only Mode RO and the FormsContainer flag.
@@ -883,8 +883,8 @@ Partial Public Class FormsChild
     ''' left unchanged.
     ''' </summary>
     Private Sub CheckPermission()
-        Me.Visible = ControlPermission.AccessVerify(CType(Me, Object))
-        Dim blnCheckPermission As Boolean = ControlPermission.EnableVerify(CType(Me, Object))
+        Me.Visible = ControlPermission.AccessVerify(Me)
+        Dim blnCheckPermission As Boolean = ControlPermission.EnableVerify(Me)
 
         If Not Me.Attributes.Item("Enabled") Is Nothing Then
             If CType(Me.Attributes.Item("Enabled"), Boolean) = True Then
@@ -1299,7 +1299,7 @@ Partial Public Class FormsChild
         ' Enabled state and edit permission are checked again on the server before saving. This
         ' handler acts only in SaveParent mode.
         If Me.Enabled AndAlso
-           Toolbox.Web.UI.ControlPermission.EnableVerify(CType(Me, Object)) AndAlso
+           Toolbox.Web.UI.ControlPermission.EnableVerify(Me) AndAlso
            Me.SaveParent = True Then
             txtValidatorField.Text = CStr(1)
 
