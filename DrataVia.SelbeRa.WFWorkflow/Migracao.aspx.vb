@@ -183,7 +183,7 @@ Public Class Migracao
         If DrataVia.WFWorkflow.Services.Processo.Configuration.SubProcess.UpdateAntecessors() > 0 Then
             Me.phProcessos.Controls.Add(New LiteralControl("Antecessores de subprocesso atualizados com sucesso! <br />"))
         End If
-        'POG-8044 - Todos os Forms novos estão no UserForms!!!!!
+        'Todos os Forms novos estão no UserForms!!!!!
         Dim formList2 As IEnumerable(Of Structs.ValueObjects.Formulario) = DrataVia.SelbeRa.Management.ORMForm.List()
         'Na última atualização do commerce, todas as condições de encerramento do form foram para o modulo, mas precisam retornar para o forms!
         Dim userForms As List(Of DrataVia.ValdaRex.ValueObjects.Content) = DrataVia.ValdaRex.Management.Content.ListModules("31A9282E-0F44-4c94-AD38-3AC5280BC275", True)
@@ -393,7 +393,7 @@ Public Class Migracao
             End If
 
             If node("TipoCampo") Is Nothing OrElse node("TipoCampo").InnerText = "" Then
-                'ACRESCENTA DIV NA EXCEÇÃO - POG-3564
+                'ACRESCENTA DIV NA EXCEÇÃO
                 If node("Tipo").InnerText <> "FormChild" AndAlso node("Tipo").InnerText <> "Label" AndAlso node("Tipo").InnerText.ToUpper <> "DIV" Then
                     'falha objeto deve ter uma ação
                     Return False
