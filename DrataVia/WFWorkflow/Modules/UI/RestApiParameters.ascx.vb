@@ -98,7 +98,6 @@ Public Class RestApiParameters
     ''' </summary>
     Private Sub rptItems_ItemCommand(source As Object, e As RepeaterCommandEventArgs) Handles rptItems.ItemCommand
         If "remove".Equals(e.CommandName, StringComparison.OrdinalIgnoreCase) Then
-            Dim argument As Object = e.CommandArgument
             Dim items As List(Of Library.Services.ServiceParameter) = Me.Items.ToList
             Dim itemIndex = e.Item.ItemIndex
             If items.Count > itemIndex Then items.RemoveAt(e.Item.ItemIndex)
