@@ -369,10 +369,13 @@ Public MustInherit Class ServiceConfigurationBase
     If _Endpoint.StartsWith(Settings.BaseAppUrl, StringComparison.OrdinalIgnoreCase) Then
      _Endpoint = _Endpoint.Substring(Settings.BaseAppUrl.Length - 1)
     End If
-    Dim blockedEndpoint As String = Settings.GetSetting(Of String)("Lorvavex.Security.BlockedEndpoints", "10.0.0.0;172.16.0.0;192.168.0.0;169.254.169.254")
+    Dim blockedEndpoint As String = Settings.GetSetting(Of String)("Lorvavex.Security.BlockedEndpoints", "10.0.0.0/8;172.16.0.0/12;192.168.0.0/16;169.254.169.254")
     If Not String.IsNullOrWhiteSpace(blockedEndpoint) Then
+     Dim endpointUri As Uri = Nothing
+     Dim hostAddress As System.Net.IPAddress = Nothing
+     If Uri.TryCreate(_Endpoint, UriKind.Absolute, endpointUri) Then System.Net.IPAddress.TryParse(endpointUri.Host.Trim("["c, "]"c), hostAddress)
      For Each item In blockedEndpoint.Split(";"c)
-      If Not String.IsNullOrWhiteSpace(item) AndAlso Me.Endpoint.Contains(item) Then
+      If Not String.IsNullOrWhiteSpace(item) AndAlso (Me.Endpoint.Contains(item) OrElse InNetwork(hostAddress, item)) Then
        Events.Raise(EventTypes.Error, "Lorvavex Security", $"The endpoint {item} is not allowed for the integration!", EventCodes.RestError)
        Throw New Exception($"Endpoint not allowed [{item}]!!")
       End If
@@ -381,6 +384,20 @@ Public MustInherit Class ServiceConfigurationBase
    End If
   End Set
  End Property
+
+ ''' <summary>True when the address lies in the network that item names, as "address/prefix length" or as one address.</summary>
+ Private Shared Function InNetwork(address As System.Net.IPAddress, item As String) As Boolean
+  Dim parts = item.Trim.Split("/"c)
+  Dim network As System.Net.IPAddress = Nothing
+  If address Is Nothing OrElse Not System.Net.IPAddress.TryParse(parts(0), network) OrElse network.AddressFamily <> address.AddressFamily Then Return False
+  Dim addressBytes = address.GetAddressBytes, networkBytes = network.GetAddressBytes
+  Dim prefixLength As Integer = If(parts.Length > 1, CInt(parts(1)), addressBytes.Length * 8)
+  For i = 0 To addressBytes.Length - 1
+   Dim mask As Integer = &HFF00 >> Math.Min(8, Math.Max(0, prefixLength - i * 8)) And &HFF
+   If (addressBytes(i) And mask) <> (networkBytes(i) And mask) Then Return False
+  Next
+  Return True
+ End Function
 
  Public Sub SetCredentials(username As String, userPWD As String)
   If Not username Is Nothing AndAlso Not userPWD Is Nothing Then

@@ -194,6 +194,13 @@ Namespace Forms
         End Sub
 
         <Fact>
+        Public Sub RestEndpointOnAPrivateNetworkHostIsRefused()
+            NewRequest()
+            ' the blocked networks are 10.0.0.0/8, 172.16.0.0/12, 192.168.0.0/16 and 169.254.169.254, not only their first addresses
+            Assert.Throws(Of Exception)(Function() New RESTConfiguration With {.Endpoint = "http://10.1.2.3/cities"})
+        End Sub
+
+        <Fact>
         Public Sub OldFormProcedureSourceSendsItsIntegerValue()
             NewRequest()
             Dim areaId As Integer = NewArea("Jobs").Id
