@@ -41,12 +41,14 @@ Namespace Export
         ''' <summary>
         ''' Adds the menu held in Filename, under NewAlias when given and for OwnerId when not 0, and
         ''' returns its new Id (0 on failure). A taken alias becomes "Imported {alias} # n".
+        ''' The file is read as ExportToFile writes it; any type but the menu, its items and their list is refused.
         ''' </summary>
         Public Shared Function ImportFromFile(ByVal Filename As String, Optional ByVal NewAlias As String = "", Optional ByVal OwnerId As Integer = 0) As Integer
             Try
                 Dim content As String = Files.ReadFile(Filename)
                 If String.IsNullOrEmpty(content) Then Return 0
-                Dim imported As Objects.Menu = TryCast(Library.Objects.GetObjectFromString(GetType(Objects.Menu), SettingsSerializeAs.Binary, content), Objects.Menu)
+                Dim reader As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter With {.Binder = New ExportedTypesBinder()}
+                Dim imported As Objects.Menu = TryCast(reader.Deserialize(New IO.MemoryStream(Convert.FromBase64String(content))), Objects.Menu)
                 If imported Is Nothing Then Return 0
 
                 If Not String.IsNullOrWhiteSpace(NewAlias) Then imported.MenuAlias = NewAlias
@@ -78,6 +80,16 @@ Namespace Export
                 Return 0
             End Try
         End Function
+
+        ''' <summary>Lets the import make only the types that ExportToFile writes, and refuses any other.</summary>
+        Private Class ExportedTypesBinder
+            Inherits System.Runtime.Serialization.SerializationBinder
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                Dim found As Type = Type.GetType(typeName & ", " & assemblyName)
+                If found Is GetType(Objects.Menu) OrElse found Is GetType(Objects.MenuItem) OrElse found Is GetType(List(Of Objects.MenuItem)) Then Return found
+                Throw New System.Runtime.Serialization.SerializationException("Not a type of an exported menu: " & typeName)
+            End Function
+        End Class
 
     End Class
 
