@@ -377,7 +377,11 @@ Imports DrataVia.ValdaRex.PortalCore.Security
     End Function
 
     <WebMethod()>
-    Public Sub AddUserToRole(ByVal userID As Integer, ByVal roleId As Integer)
+    Public Sub AddUserToRole(managementKey As String, ByVal userID As Integer, ByVal roleId As Integer)
+        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
+        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+            Return
+        End If
         Dim roles As New List(Of Integer)
         roles.Add(roleId)
         RoleManager.RoleManagement.AppendRolestoUser(userID, roles)

@@ -193,6 +193,15 @@ Namespace Workflow
             Assert.Equal("null", read.Content)
         End Sub
 
+        <Fact>
+        Public Sub ToolboxGrantsNoRoleToACallWithoutTheManagementKey()
+            Dim userId As Integer = SignIn()
+
+            Call New LorvavexToolbox().AddUserToRole(String.Empty, userId, -1)
+
+            Assert.DoesNotContain(DrataVia.AccessManagement.RoleManager.RoleManagement.ListUserRoles(UserInfoManager.CurrentUser.Login), Function(r) r.Id = -1)
+        End Sub
+
         ''' <summary>
         ''' A mail server of one session on 127.0.0.1 (the port tests/app.config gives the program): greets, then hands each
         ''' line the client sends to answer, with a reader of the next lines and the writer, until QUIT; returns the lines read.
