@@ -67,7 +67,11 @@ Imports DrataVia.ValdaRex.PortalCore.Security
 
     <WebMethod()>
     <ScriptMethod(UseHttpGet:=True)>
-    Public Sub CreateTrainingUsers(ByVal numPortals As Integer)
+    Public Sub CreateTrainingUsers(managementKey As String, ByVal numPortals As Integer)
+        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
+        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+            Return
+        End If
         For i As Integer = 1 To numPortals
             Dim objPortal As New ValdaRex.ValueObjects.Portal
             With objPortal
@@ -199,16 +203,22 @@ Imports DrataVia.ValdaRex.PortalCore.Security
     End Function
 
     <WebMethod()>
-    Public Function AddUser(ByVal userName As String,
+    Public Function AddUser(ByVal managementKey As String,
+                            ByVal userName As String,
                             ByVal email As String,
                             ByVal login As String,
                             ByVal winlogon As String,
                             ByVal password As String) As Integer
+        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
+        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+            Return 0
+        End If
         Return AddUserInternal(userName, email, login, winlogon, password)
     End Function
 
     <WebMethod()>
-    Public Function AddUserComplete(ByVal userName As String,
+    Public Function AddUserComplete(ByVal managementKey As String,
+                            ByVal userName As String,
                             ByVal email As String,
                             ByVal login As String,
                             ByVal winlogon As String,
@@ -216,6 +226,10 @@ Imports DrataVia.ValdaRex.PortalCore.Security
                             ByVal locationId As Integer,
                             ByVal portalId As Integer,
                             ByVal company As String) As Integer
+        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
+        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+            Return 0
+        End If
         Return AddUserInternal(userName, email, login, winlogon, password, locationId, portalId, company)
     End Function
 

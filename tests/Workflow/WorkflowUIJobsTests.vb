@@ -202,6 +202,16 @@ Namespace Workflow
             Assert.DoesNotContain(DrataVia.AccessManagement.RoleManager.RoleManagement.ListUserRoles(UserInfoManager.CurrentUser.Login), Function(r) r.Id = -1)
         End Sub
 
+        <Fact>
+        Public Sub ToolboxAddsNoUserForACallWithoutTheManagementKey()
+            SignIn()
+            Dim login As String = "tb" & Guid.NewGuid().ToString("N").Substring(0, 10)
+
+            Assert.Equal(0, New LorvavexToolbox().AddUser(String.Empty, "Usuario Toolbox", login & "@example.test", login, "", "Secret#123"))
+
+            Assert.Null(Membership.GetUser(login))
+        End Sub
+
         ''' <summary>
         ''' A mail server of one session on 127.0.0.1 (the port tests/app.config gives the program): greets, then hands each
         ''' line the client sends to answer, with a reader of the next lines and the writer, until QUIT; returns the lines read.
