@@ -372,7 +372,11 @@ Imports DrataVia.ValdaRex.PortalCore.Security
     End Function
 
     <WebMethod()>
-    Public Function AddRole(ByVal name As String, ByVal portalId As Integer) As Integer
+    Public Function AddRole(managementKey As String, ByVal name As String, ByVal portalId As Integer) As Integer
+        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
+        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+            Return 0
+        End If
         If portalId = 0 Then portalId = -1
 
         Dim objRole As IRole = RoleManager.RoleManagement.GetObject

@@ -212,6 +212,14 @@ Namespace Workflow
             Assert.Null(Membership.GetUser(login))
         End Sub
 
+        <Fact>
+        Public Sub ToolboxAddsNoRoleForACallWithoutTheManagementKey()
+            SignIn()
+            Dim name As String = "Toolbox " & Guid.NewGuid().ToString("N").Substring(0, 8)
+
+            Assert.Equal(0, New LorvavexToolbox().AddRole(String.Empty, name, 0))
+        End Sub
+
         ''' <summary>
         ''' A mail server of one session on 127.0.0.1 (the port tests/app.config gives the program): greets, then hands each
         ''' line the client sends to answer, with a reader of the next lines and the writer, until QUIT; returns the lines read.
