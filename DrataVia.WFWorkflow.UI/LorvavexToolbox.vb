@@ -199,6 +199,8 @@ Imports DrataVia.ValdaRex.PortalCore.Security
     <WebMethod()>
     Public Function GetDownloadLink(itemWorkflowId As Integer, filePath As String) As String
         Dim path As String = Domain.Tools.Dados.GetItemPath(itemWorkflowId, False)
+        Dim folder As String = IO.Path.GetFullPath(path).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
+        If Not IO.Path.GetFullPath(path & filePath).StartsWith(folder) Then Return String.Empty
         Return DownloadHandler.GetLink(path & filePath, Services.ItemWorkflow.Anexo.GetDownloadExpireDate(), "")
     End Function
 

@@ -220,6 +220,16 @@ Namespace Workflow
             Assert.Equal(0, New LorvavexToolbox().AddRole(String.Empty, name, 0))
         End Sub
 
+        <Fact>
+        Public Sub ToolboxGivesNoDownloadLinkForAFileOutsideTheItemsFolder()
+            Dim userId As Integer = SignIn()
+            Dim itemId As Integer = StartItem(userId, DesignProcess())
+            Dim toolbox As New LorvavexToolbox()
+
+            Assert.NotEqual(String.Empty, toolbox.GetDownloadLink(itemId, "orcamento.txt"))
+            Assert.Equal(String.Empty, toolbox.GetDownloadLink(itemId, "../orcamento.txt"))
+        End Sub
+
         ''' <summary>
         ''' A mail server of one session on 127.0.0.1 (the port tests/app.config gives the program): greets, then hands each
         ''' line the client sends to answer, with a reader of the next lines and the writer, until QUIT; returns the lines read.
