@@ -73,8 +73,8 @@ Namespace UI
                 Dim allowed As Boolean = False
                 Dim currentPath As String = HttpContext.Current.Server.MapPath(path)
                 For Each viewPath In ViewPaths
-                    Dim rootPath As String = HttpContext.Current.Server.MapPath(viewPath)
-                    If currentPath.StartsWith(rootPath) Then
+                    Dim rootPath As String = HttpContext.Current.Server.MapPath(viewPath).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
+                    If (currentPath.TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar).StartsWith(rootPath) Then
                         allowed = True
                         Exit For
                     End If

@@ -230,6 +230,16 @@ Namespace Workflow
             Assert.Equal(String.Empty, toolbox.GetDownloadLink(itemId, "../orcamento.txt"))
         End Sub
 
+        <Fact>
+        Public Sub EditorFileDialogListsNoSiblingFolderOfItsOwn()
+            ' the editor's file dialogs over the folder /editorfiles, on a request of the site (MapPath answers as in the site)
+            HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest("default.aspx", "", New StringWriter()))
+            Dim files As New DrataVia.WFWorkflow.Services.UI.LorvavexHTMLEditor.RestrictedFileProvider(HttpContext.Current, Nothing, {"/editorfiles"}, {"/editorfiles"}, Nothing, "", "")
+
+            files.ResolveDirectory("/editorfiles/fotos")
+            Assert.Throws(Of Exception)(Function() files.ResolveDirectory("/editorfiles2"))
+        End Sub
+
         ''' <summary>
         ''' A mail server of one session on 127.0.0.1 (the port tests/app.config gives the program): greets, then hands each
         ''' line the client sends to answer, with a reader of the next lines and the writer, until QUIT; returns the lines read.
