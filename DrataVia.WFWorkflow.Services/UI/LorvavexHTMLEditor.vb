@@ -98,10 +98,10 @@ Namespace UI
             End Function
 
             Public Overrides Function StoreFile(file As UploadedFile, path As String, name As String, ParamArray arguments() As String) As String
-                ' The path must contain every upload path and no "..". The first failure returns
-                ' Nothing and the file is not stored.
+                ' The path must lie inside every upload path and contain no "..". The first failure
+                ' returns Nothing and the file is not stored.
                 For Each uploadPath In UploadPaths
-                    If Not path.Contains(uploadPath) OrElse path.Contains("..") Then
+                    If Not (HttpContext.Current.Server.MapPath(path).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar).StartsWith(HttpContext.Current.Server.MapPath(uploadPath).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar) OrElse path.Contains("..") Then
                         name = Nothing
                         Return name
                     End If

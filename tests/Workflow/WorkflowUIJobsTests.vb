@@ -240,6 +240,15 @@ Namespace Workflow
             Assert.Throws(Of Exception)(Function() files.ResolveDirectory("/editorfiles2"))
         End Sub
 
+        <Fact>
+        Public Sub EditorFileDialogStoresNoUploadInASiblingFolderOfItsOwn()
+            HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest("default.aspx", "", New StringWriter()))
+            Dim files As New DrataVia.WFWorkflow.Services.UI.LorvavexHTMLEditor.RestrictedFileProvider(HttpContext.Current, Nothing, {"/editorfiles"}, {"/editorfiles"}, Nothing, "", "")
+
+            ' refused before the upload is read, so no upload need be given
+            Assert.Null(files.StoreFile(Nothing, "/editorfiles2/", "nota.txt"))
+        End Sub
+
         ''' <summary>
         ''' A mail server of one session on 127.0.0.1 (the port tests/app.config gives the program): greets, then hands each
         ''' line the client sends to answer, with a reader of the next lines and the writer, until QUIT; returns the lines read.
