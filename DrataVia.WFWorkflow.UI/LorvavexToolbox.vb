@@ -130,6 +130,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
 
             Dim status As Web.Security.MembershipCreateStatus
             Global.System.Web.Security.Membership.CreateUser(objUserInfo.Login, password, objUserInfo.Email, "NOQUESTIONSET", "ValdaRex1234", approved, usuarioId, status)
+            If status <> Web.Security.MembershipCreateStatus.Success Then Throw New Exception(status.ToString())
 
             If Not String.IsNullOrWhiteSpace(grupos) Then
                 Dim a_grupos() As String = grupos.Split(";"c)

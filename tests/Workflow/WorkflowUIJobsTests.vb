@@ -221,6 +221,17 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub ToolboxCreatesNoUserWhosePasswordTheSiteRefuses()
+            SignIn()
+            Dim login As String = "tb" & Guid.NewGuid().ToString("N").Substring(0, 10)
+            Dim toolbox As New LorvavexToolbox()
+
+            ' a password shorter than the site's seven characters, then one it takes, with the key of tests/app.config
+            Assert.Equal(0, toolbox.CreateUser("tests-key", login, "Usuario Toolbox", "abc", login & "@example.test", "", True))
+            Assert.NotEqual(0, toolbox.CreateUser("tests-key", login, "Usuario Toolbox", "Secret#123", login & "@example.test", "", True))
+        End Sub
+
+        <Fact>
         Public Sub ToolboxGivesNoDownloadLinkForAFileOutsideTheItemsFolder()
             Dim userId As Integer = SignIn()
             Dim itemId As Integer = StartItem(userId, DesignProcess())
