@@ -90,8 +90,12 @@ Public Class ThumbHandler
 
         'Adjust the url if required
         If Not String.IsNullOrWhiteSpace(_Authentication) Then
-            _Url = String.Format("{0}/default.ashx?USERLOGIN={1}&returnurl={2}", Web.HttpContext.Current.Request.Url.Host.ToString, Library.Encryption.EncQueryStr(_Authentication), _Url)
+            _Url = String.Format("{0}/default.ashx?USERLOGIN={1}&returnurl={2}", Web.HttpContext.Current.Request.Url.Authority.ToString, Library.Encryption.EncQueryStr(_Authentication), _Url)
         End If
+
+        'only the portal's own pages (this host and port) are rendered
+        Dim target As Uri = Nothing
+        If Not Uri.TryCreate(_http & _Url, UriKind.Absolute, target) OrElse Not target.Authority.Equals(request.Url.Authority, StringComparison.OrdinalIgnoreCase) Then response.End()
 
         Library.Folders.Create(_ImagePath, Nothing)
 
