@@ -139,10 +139,10 @@ Public Class CustomLogin
                     sMessage = IO.File.ReadAllText(fullPathTemplate)
                     sMessage = sMessage.Replace("%%FULLNAME%%", user.FullName)
                     sMessage = sMessage.Replace("%%USERNAME%%", txtlogin.Text)
-                    If user.PwdType = "HSH" Then
+                    If user.PwdType = "HSH" OrElse Not Membership.EnablePasswordRetrieval Then
                         sMessage = sMessage.Replace("%%PASSWORD%%", ValdaRex.Management.MngGlossary.GetText("retrievenpossible"))
                     Else
-                        sMessage = sMessage.Replace("%%PASSWORD%%", Encryption.Decrypt(user.Password))
+                        sMessage = sMessage.Replace("%%PASSWORD%%", If(user.PwdType = "CLR", user.Password, Encryption.Decrypt(user.Password)))
                     End If
                     sMessage = sMessage.Replace("%%DATETIME%%", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"))
                     subject = Text.GetEnclosedContent(sMessage, "<title>", "</title>", 0, False)
