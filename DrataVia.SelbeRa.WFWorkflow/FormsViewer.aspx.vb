@@ -196,9 +196,11 @@ Public Partial Class FormsViewer
                 Throw New Exception("Cannot recover form alias !")
             End If
             Dim dlForm As New DLFormulario
-            ' This also fills FormConfig, so the FormConfig getter does not load it again by id.
+            ' This also fills FormConfig, so the FormConfig getter does not load it again by id. The
+            ' field is read back, not the getter: for an alias of no form (Id 0) the getter would
+            ' reload by FormId, which is still being resolved here, and call this again.
             FormConfig = dlForm.GetInfo_Apelido(formAlias, DataTools.CurrentUserId())
-            Return FormConfig.Id
+            Return _FormConfig.Id
         Catch ex As Exception
             Monitoring.Events.Raise(Monitoring.EventTypes.Warning_, "FormsViewer", ex.ToString(), Monitoring.EventCodes.UnSpecified, Nothing)
             Return 0

@@ -127,7 +127,7 @@ Namespace Forms
         End Function
 
         ''' <summary>The request a page serves, as the page handler gives it to the page.</summary>
-        Private Shared Function InRequest(Of T As {System.Web.UI.Page, New})(url As String, query As String, Optional userName As String = Nothing) As T
+        Friend Shared Function InRequest(Of T As {System.Web.UI.Page, New})(url As String, query As String, Optional userName As String = Nothing) As T
             HttpContext.Current = New HttpContext(New HttpRequest("", url, query), New HttpResponse(New StringWriter()))
             If userName IsNot Nothing Then HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity(userName), New String() {})
             Dim page = PageDriver.Build(Of T)()

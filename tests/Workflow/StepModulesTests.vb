@@ -174,6 +174,20 @@ Namespace Workflow
             End Try
         End Sub
 
+        <Fact>
+        Public Sub FormsViewerOfAnActivityWhoseFormIsGoneShowsNoForm()
+            NewRequest()
+            Dim activityId = NewActivityId()
+            Call New DrataVia.SelbeRa.Management.DLFormularioWorkFlow().Add(New DrataVia.SelbeRa.Structs.confFormularioWorkFlow With {.AtividadeId = activityId, .Apelido = "Apagado" & activityId}, 0)
+            Dim enc = Function(n As Integer) System.Web.HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(n))
+            Dim page = Forms.FormsJobsTests.InRequest(Of DrataVia.SelbeRa.WFWorkflow.FormsViewer)("http://localhost/FormsViewer.aspx", $"ATIVIDADEID={enc(activityId)}&ITEMID={enc(1)}&CODIGOID={enc(1)}")
+
+            PageDriver.Raise(page, "LoadAscx")
+
+            Assert.Equal(0, page.FormId)
+            Assert.Empty(PageDriver.Ctl(Of System.Web.UI.WebControls.PlaceHolder)(page, "PlhForms").Controls)
+        End Sub
+
     End Class
 
 End Namespace
