@@ -46,12 +46,11 @@ Public Class Log
         Return _LogManagement.DeleteLog(LogId)
     End Function
 
-    Public Shared Function DeleteLog(Optional ByVal startDate As Date = Nothing,
-                                     Optional ByVal endDate As Date = Nothing,
+    Public Shared Function DeleteLog(Optional ByVal startDate As Date? = Nothing,
+                                     Optional ByVal endDate As Date? = Nothing,
                                      Optional ByVal category As String = Nothing,
                                      Optional ByVal eventType As Integer = Nothing) As Integer
-        ' An omitted Date is Date.MinValue, and it arrives at LogManagement as a value, not as
-        ' missing. Both date conditions are therefore always added on this path.
+        ' An omitted date arrives at LogManagement as missing, so that side of the range is open.
         Return _LogManagement.DeleteLog(startDate, endDate, category, eventType)
     End Function
 

@@ -47,4 +47,13 @@ Public Class LogTests
         Assert.NotNull(Log.GetLog(otherId))
     End Sub
 
+    <Fact>
+    Public Sub DeleteByCategoryAloneTakesEveryDay()
+        Dim category As String = NewLogin("cat")
+        Dim id As Integer = Log.AddLog(NewEntry(category, Now.AddDays(-3)))
+
+        Assert.Equal(1, Log.DeleteLog(category:=category))
+        Assert.Null(Log.GetLog(id))
+    End Sub
+
 End Class
