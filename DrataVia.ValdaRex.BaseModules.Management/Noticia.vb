@@ -88,6 +88,7 @@ Public Class Noticia
 				resultSet = fullList.Where(Function(n As NoticiaViewModel) (n.Inicio = Date.MinValue OrElse n.Inicio <= Now) AndAlso
 																	 (n.Final = Date.MinValue OrElse n.Final > Now) AndAlso
 																	 VerifyEditoria(n, editoriaStrings) AndAlso
+																	 VerifyTags(n, tagResultSet) AndAlso
 																	 VerifyFilters(n, destaques, banners, withImages) AndAlso
 																	 VerifyReader(n, groups))
 				' The Where above is lazy. ToArray evaluates it once here, so Now is read during

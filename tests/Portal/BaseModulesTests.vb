@@ -95,6 +95,18 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub PortalListWithATagShowsOnlyTheTaggedItems()
+            Dim market As ValueObjects.Editoria = NewEditoria("Market")
+            Dim tagged As ValueObjects.Noticia = NewNoticia("Market day", market)
+            NewNoticia("Road works", market)
+            Dim tag As String = "fair" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            DrataVia.ValdaRex.Management.Tags.Create(New DrataVia.ValdaRex.ValueObjects.Tags With {.Name = tag, .Identifier = CStr(tagged.Id), .Qualifier = Management.Noticia.GetModuleGUID(), .ViewURL = "", .Readers = ""})
+
+            Dim ids As Integer() = Management.Noticia.ListNonPaged(Editorias:=New ArrayList From {market.Id}, TagFilter:=tag).Select(Function(n) n.Id).ToArray()
+            Assert.Equal({tagged.Id}, ids)
+        End Sub
+
+        <Fact>
         Public Sub ItemReadersComeBeforeSectionReaders()
             ' -2 is every registered user, -6 every anonymous visitor; this request is anonymous.
             Dim members As ValueObjects.Editoria = NewEditoria("Members")
