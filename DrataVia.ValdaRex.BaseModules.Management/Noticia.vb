@@ -89,6 +89,7 @@ Public Class Noticia
 																	 (n.Final = Date.MinValue OrElse n.Final > Now) AndAlso
 																	 VerifyEditoria(n, editoriaStrings) AndAlso
 																	 VerifyTags(n, tagResultSet) AndAlso
+																	 VerifyDates(n, startDate, endDate) AndAlso
 																	 VerifyFilters(n, destaques, banners, withImages) AndAlso
 																	 VerifyReader(n, groups))
 				' The Where above is lazy. ToArray evaluates it once here, so Now is read during

@@ -107,6 +107,18 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub PortalListFromAStartDateLeavesOutOlderItems()
+            Dim archive As ValueObjects.Editoria = NewEditoria("Archive")
+            Dim recent As ValueObjects.Noticia = NewNoticia("This week", archive)
+            Dim old As ValueObjects.Noticia = NewNoticia("Last month", archive)
+            old.Criacao = Now.AddDays(-30)
+            Management.Noticia.Save(old)
+
+            Dim ids As Integer() = Management.Noticia.ListNonPaged(Editorias:=New ArrayList From {archive.Id}, StartDate:=Today.AddDays(-7)).Select(Function(n) n.Id).ToArray()
+            Assert.Equal({recent.Id}, ids)
+        End Sub
+
+        <Fact>
         Public Sub ItemReadersComeBeforeSectionReaders()
             ' -2 is every registered user, -6 every anonymous visitor; this request is anonymous.
             Dim members As ValueObjects.Editoria = NewEditoria("Members")
