@@ -31,8 +31,8 @@ Public Class HeaderFooterConfig
     End Property
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Pages/HeaderFooter.aspx")
         If Not Page.IsPostBack Then
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Pages/HeaderFooter.aspx")
             If Not String.IsNullOrEmpty(Request("id")) Then
                 ' The query string is read only on the first request; later postbacks get both ids
                 ' from ViewState.

@@ -21,8 +21,8 @@ Public Class LocationEdit
         End Set
     End Property
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Locations.aspx")
         If Not IsPostBack Then
-            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Locations.aspx")
             ' The id arrives encrypted. Without it, LocID stays 0 and saving adds a new location.
             If Not String.IsNullOrEmpty(Request("id")) Then LocID = Encryption.DecNumber(Request("id"))
             TrataRegionalization()

@@ -9,12 +9,13 @@ Partial Class LogDelete
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        ' The access check and the labels and lists are set only on the first load. Later
-        ' postbacks keep the list items and dates through view state.
-        If Not IsPostBack Then
-            '[Control Layer] Verifica permissao
-            Security.User.CheckAdminItemAccess("/WFAdmin/Reports/Logs.aspx")
+        '[Control Layer] Verifica permissao
+        ' The access check runs on every request, postbacks (the delete below) included.
+        Security.User.CheckAdminItemAccess("/WFAdmin/Reports/Logs.aspx")
 
+        ' The labels and lists are set only on the first load. Later postbacks keep the list
+        ' items and dates through view state.
+        If Not IsPostBack Then
             TrataRegionalization()
         End If
 

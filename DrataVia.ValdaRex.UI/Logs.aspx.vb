@@ -10,10 +10,9 @@ Public Class Logs
     Inherits System.Web.UI.Page
 
 Protected Sub Page_Load(sender As Object, e As System.EventArgs) Handles Me.Load
+'check permissions, on every request: the list is read on postbacks
+Global.DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Reports/Logs.aspx")
 If Not IsPostBack Then
-    'check permissions
-    Global.DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Reports/Logs.aspx")
-
     'Regionalization fix for capable customers ;-)
     TrataRegionalization()
     InicializaScripts()

@@ -9,10 +9,9 @@ Partial Class LogsAudit
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
+        '[Control Layer] Verifica permissao, on every request: the list is read on postbacks
+        Security.User.CheckAdminItemAccess("/WFAdmin/Reports/Logs.aspx")
         If Not IsPostBack Then
-            '[Control Layer] Verifica permissao
-            Security.User.CheckAdminItemAccess("/WFAdmin/Reports/Logs.aspx")
-
             TrataRegionalization()
 
             InicializaScripts()

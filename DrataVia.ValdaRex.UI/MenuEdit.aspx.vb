@@ -552,10 +552,11 @@ Public Class MenuEdit
 #End Region
 
     Protected Sub Page_Load(sender As Object, e As System.EventArgs) Handles Me.Load
+        ' The access check runs on every request, before the ids from the query string are decoded
+        ' and loaded and before any postback changes the menu.
+        WFPE.Security.User.CheckAdminItemAccess("/WFAdmin/Menus/Menus.aspx")
         If Not IsPostBack Then
             TrataRegionalization()
-            ' The access check runs before the ids from the query string are decoded and loaded.
-            WFPE.Security.User.CheckAdminItemAccess("/WFAdmin/Menus/Menus.aspx")
             If Not String.IsNullOrEmpty(Request("portalid")) Then
                 ' portalid and id arrive encrypted and are turned back into numbers by DecNumber.
                 PortalID = DrataVia.Library.Encryption.DecNumber(Request("portalid"))

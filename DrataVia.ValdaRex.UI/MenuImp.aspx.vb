@@ -22,9 +22,8 @@ Partial Public Class MenuImp
     End Property
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Menus/Menus.aspx")
         If Not IsPostBack Then
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Menus/Menus.aspx")
-
             If Not String.IsNullOrEmpty(Request("portalid")) Then
                 PortalID = Encryption.DecNumber(Request("portalid"))
             End If

@@ -58,9 +58,9 @@ Public Partial Class PageConfig
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Pages/Pages.aspx")
         If Not IsPostBack Then
             copyoptions.Visible = False
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Pages/Pages.aspx")
 
             ' The id is read before copyid, so when both are given the copied values overwrite the
             ' loaded ones.

@@ -49,8 +49,8 @@ Public Class AreaEdit
     End Property
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Areas.aspx")
         If Not IsPostBack Then
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Areas.aspx")
             ' PortalID has to be set before AreaId, because RestoreValues loads the menu list
             ' filtered by PortalID. LoadCombo fills the list only once, so a list filtered with
             ' portal 0 would stay.

@@ -62,8 +62,8 @@ Partial Class RoleEdit
     End Property
 
     Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Roles.aspx")
         If Not IsPostBack Then
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Roles.aspx")
             ' Both query values are encrypted numbers. Missing ones keep the 0 defaults.
             If Not String.IsNullOrEmpty(Request.Item("portalid")) Then
                 Me.PortalID = Encryption.DecNumber(Request.Item("portalid"))

@@ -61,9 +61,8 @@ Partial Class RoleGroupEdit
                             ByVal e As System.EventArgs) _
                             Handles MyBase.Load
 
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/RoleGroups.aspx")
         If Not IsPostBack Then
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/RoleGroups.aspx")
-
             If (Not String.IsNullOrEmpty(Request.Item("portalid"))) Then
                 ' PortalID is set before RoleGroupId so that the portal label is filled before the
                 ' saved values are restored.

@@ -30,8 +30,8 @@ Partial Public Class SubPortalEdit
     End Property
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/SubPortals.aspx")
         If Not IsPostBack Then
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/SubPortals.aspx")
             ' RestoreValues replaces this owner with the portal ID when an existing portal is
             ' loaded.
             grpadmin.Owner = -1

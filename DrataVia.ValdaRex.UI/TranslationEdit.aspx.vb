@@ -22,9 +22,9 @@ Public Class TranslationEdit
 
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ''Comprobamos que el usuario tenga acceso a la zona
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Menus/Menus.aspx")
         If Not (IsPostBack) Then
-            ''Comprobamos que el usuario tenga acceso a la zona
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Menus/Menus.aspx")
             ' The id arrives encrypted in the query string from ShowEditForm.
             If Not String.IsNullOrEmpty(Request("id")) Then
                 TranslationID = Library.Encryption.DecNumber(Request("id"))

@@ -138,8 +138,8 @@ Partial Public Class UserEdit
 
     End Sub
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        CheckAccess()
         If Not IsPostBack Then
-            CheckAccess()
             txtlogin.Enabled = Not AppSettings.EmailLogin
 
 #Region "Portal ID"

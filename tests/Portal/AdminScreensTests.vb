@@ -35,6 +35,16 @@ Namespace Portal
         End Function
 
         ''' <summary>
+        ''' The user taken out of the site's administrators' role (-1), as another administrator does while the user's
+        ''' page stands open, and the site told (SyncCache): from then on the user is no administrator.
+        ''' </summary>
+        Friend Shared Sub NoLongerAdministrator(userId As Integer)
+            NewRequest()
+            RoleManagement.RemoveUsersFromRole(-1, New List(Of Integer) From {userId})
+            SyncCache()
+        End Sub
+
+        ''' <summary>
         ''' The site's caches cleared through its cache-sync handler (wfsynccache.axd), as the servers of a farm tell each
         ''' other that data changed: what the test's own domain wrote (logs, messages) reaches the site's lists.
         ''' </summary>
@@ -230,6 +240,22 @@ Namespace Portal
 
             Dim b = NewAdmin().Open("WFAdmin/Reports/Logs.aspx").Set("lstcategory", category).Click("btnbuscar")
             Assert.Contains("<td>Disk full</td><td>tester</td>", Assert.Single(Rows(b)))
+        End Sub
+
+        <Fact>
+        Public Sub LogDeleteDeletesNothingForAUserNoLongerAnAdministrator()
+            Dim category As String = NewLogin("Cat")
+            Dim logId As Integer = DrataVia.Logs.Log.AddLog(New DrataVia.Objects.LogMessage With {.EventCategory = category, .EventMessage = "Disk full", .EventTimeStamp = Now, .EventType = 3, .UserName = "tester", .Url = "", .UserAddress = "", .UserAuthType = "", .ServerName = ""})
+            SyncCache()
+            Dim userId As Integer
+            Dim b = NewAdmin(userId).Open("WFAdmin/Reports/LogDelete.aspx")
+            NoLongerAdministrator(userId)
+
+            ' the dialog, open since the user was an administrator, posts back today's errors of the category
+            b.Set("lstcategory", category).Set("lsttype", "3").Click("btnok")
+            Assert.Equal("/AccessDenied.htm", b.Answer.Location)
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Assert.NotNull(DrataVia.Logs.Log.GetLog(logId))
         End Sub
 
         <Fact>
