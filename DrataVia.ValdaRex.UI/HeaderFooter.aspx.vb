@@ -12,15 +12,16 @@ Public Class HeaderFooter
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not Page.IsPostBack Then
-            ' Response.Redirect ends the response here, so the access check and setup run only for
-            ' a licensed feature.
+            ' Response.Redirect ends the response here, so the setup runs only for a licensed
+            ' feature.
             If Not Manager.IsFeatureLicensed("F78CAF5A-2369-4a20-9E4A-F5B749B2EDFF") Then
                 Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=F78CAF5A-2369-4a20-9E4A-F5B749B2EDFF")
             End If
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Pages/HeaderFooter.aspx")
             TrataRegionalization()
             InicializaScripts()
         End If
+        ' The access check runs on every request, postbacks (the delete below) included.
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Pages/HeaderFooter.aspx")
 
         ' Any value starting with DEL is a delete request: the DELETE marker is stripped and the
         ' rest decrypted as the item id. Any other non-blank value only rebinds the grid. This

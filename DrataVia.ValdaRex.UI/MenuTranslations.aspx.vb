@@ -8,8 +8,9 @@ Public Class MenuTranslations
     Inherits System.Web.UI.Page
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        ' The licence and access checks, labels and client scripts are set up only on the first
-        ' request, not on postbacks.
+        ' The licence check, labels and client scripts are set up only on the first request, not
+        ' on postbacks. The access check runs on every request, postbacks (the delete below)
+        ' included.
         If Not (IsPostBack) Then
             ''En el caso de que no se haya licenciado el módulo, redireccionamos hacia la página de AccessDenied    
             If Not (SELVILOR.License.Manager.IsFeatureLicensed("F78CAF5A-2369-4a20-9E4A-F5B749B2EDFF")) Then
@@ -17,13 +18,13 @@ Public Class MenuTranslations
                 ' the feature is unlicensed.
                 Response.Redirect(DrataVia.ValdaRex.Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=F78CAF5A-2369-4a20-9E4A-F5B749B2EDFF")
             End If
-            ''Comprobamos que el usuario tenga acceso a la zona
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Menus/Menus.aspx")
             ''Tratamos la regionalización de la página
             TrataRegionalization()
             ''Inicializamos los objetos javascript de la página
             InicializaScripts()
         End If
+        ''Comprobamos que el usuario tenga acceso a la zona
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Menus/Menus.aspx")
         ' PostBackHidden carries the client command. A value starting with "DEL" deletes the
         ' encrypted id that follows the "DELETE" prefix. Any other non-empty value only rebinds
         ' the grid.

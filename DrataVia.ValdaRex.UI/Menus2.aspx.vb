@@ -17,10 +17,11 @@ Partial Public Class Menus2
                 ' Postbacks skip this check.
                 Response.Redirect(DrataVia.ValdaRex.Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=F78CAF5A-2369-4a20-9E4A-F5B749B2EDFF")
             End If
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Menus/Menus.aspx")
             'gestion internacionalizacion
             TrataRegionalization()
         End If
+        ' The access check runs on every request, postbacks (the delete below) included.
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Menus/Menus.aspx")
         'Establecemos los Scripts de la página
         InicializaScripts()
         ' This runs on every request, postbacks included. A value starting with "DEL" asks for

@@ -10,12 +10,13 @@ Public Class SubPortals
       If Not SELVILOR.License.Manager.IsFeatureLicensed("B2A67DE3-DC04-42b3-8401-FA3E0B9659A9") Then
         Response.Redirect(Management.Settings.AppSettings.Paths.Root & "AccessDenied.htm?FEATURENOTALLOWED=" & "B2A67DE3-DC04-42b3-8401-FA3E0B9659A9")
       End If
-      PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/SubPortals.aspx")
       'Trata la regionalizacion
       TrataRegionalization()
       'Inicializar Scripts
       Call InicializaScripts()
     End If
+    ' The access check runs on every request, postbacks (the delete below) included.
+    PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/SubPortals.aspx")
 
     ' The hidden field holds "DELETE" plus the encrypted id when the client script requests a
     ' delete. Any other non-empty value, such as a refresh, only rebinds the grid.

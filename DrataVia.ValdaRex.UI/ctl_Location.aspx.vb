@@ -5,10 +5,10 @@ Partial Public Class Location
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        ' The access check, glossary texts and client scripts are set up on the first request
-        ' only.
+        ' The access check runs on every request, postbacks (the delete below) included. The
+        ' glossary texts and client scripts are set up on the first request only.
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Locations.aspx")
         If Not IsPostBack Then
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/Registration/Locations.aspx")
             TrataRegionalization()
             InicializaScripts()
         End If

@@ -133,6 +133,23 @@ Namespace Portal
             Assert.Single(Rows(b), Function(r) r.Contains("<td>" & name & "</td><td>-3</td>"))
         End Sub
 
+        <Fact>
+        Public Sub LocationsDeletesNothingForAUserNoLongerAnAdministrator()
+            Dim userId As Integer
+            Dim b = NewAdmin(userId)
+            Dim name As String = NewLocation(b)
+            b.Open("WFAdmin/Registration/Locations.aspx")
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Dim id As Integer = DrataVia.AccessManagement.LocationManager.ListLocations().Single(Function(l) l.Name = name).Id
+            NoLongerAdministrator(userId)
+
+            ' the list, open since the user was an administrator, posts back the location's delete
+            b.Change("PostBackHidden", "DELETE" & Enc.EncNumber(id))
+            Assert.Equal("/AccessDenied.htm", b.Answer.Location)
+            Dim list = NewAdmin().Open("WFAdmin/Registration/Locations.aspx").Change("PostBackHidden", "REFRESH")
+            Assert.Single(Rows(list), Function(r) r.Contains("<td>" & name & "</td>"))
+        End Sub
+
         ''' <summary>
         ''' A published page of a new area, made the area's home page through Pages.aspx (its home-page link), which
         ''' also makes the site read the area's pages anew.
