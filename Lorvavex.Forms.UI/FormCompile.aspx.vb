@@ -19,8 +19,8 @@ Partial Public Class FormCompile
     End Property
 
     Private Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
+        DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/LorvavexForms/Formularios.aspx")
         If Not IsPostBack Then
-            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/LorvavexForms/Formularios.aspx")
             Page.Title = MngGlossary.GetText("frmpublish")
             btnPublish.Text = MngGlossary.GetText("frmpublish")
             btnClose.Text = MngGlossary.GetText("close")

@@ -70,8 +70,8 @@ Public Class FormImport
 
 #Region "Methods"
     Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/LorvavexForms/Formularios.aspx")
         If Not IsPostBack() Then
-            DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/LorvavexForms/Formularios.aspx")
             TrataRegionalization()
             PrepareAsyncUpload()
         End If

@@ -31,9 +31,9 @@ Partial Public Class FormSettings
 #Region "Events"
 
 	Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
+		DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/LorvavexForms/Formularios.aspx")
 		' Stored values load only on the first request, so postbacks keep the user's edits.
 		If (Not IsPostBack) Then
-			DrataVia.ValdaRex.PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/LorvavexForms/Formularios.aspx")
 			TrataRegionalization()
 			RestoreValues()
 		End If

@@ -32,10 +32,10 @@ Partial Public Class Formularios
         ' ************************************************************************************
         ' * Check user access
         ' ************************************************************************************
+        ' Admin access is checked on every request, postbacks (the delete and export below)
+        ' included.
+        PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/LorvavexForms/Formularios.aspx")
         If Not IsPostBack Then
-            ' Admin access is checked only on the first request, not on postbacks.
-            PortalCore.Security.User.CheckAdminItemAccess("/WFAdmin/LorvavexForms/Formularios.aspx")
-
             TrataRegionalization()
         End If
 

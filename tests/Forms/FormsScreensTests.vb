@@ -132,6 +132,22 @@ Namespace Forms
         End Sub
 
         <Fact>
+        Public Sub FormsListDeletesNothingForAUserNoLongerAnAdministrator()
+            Dim userId As Integer
+            Dim b As New Browser(NewAdministrator("frm", userId))
+            Dim subPortal = Portal.AdminScreensTests.NewPortal(b)
+            Dim form As FormularioConfig = NewForm(subPortal.RootAreaId, "Nome")
+            b.Open("WFAdmin/LorvavexForms/Formularios.aspx").Change("ddlPortal", subPortal.Id.ToString())
+            Portal.AdminScreensTests.NoLongerAdministrator(userId)
+
+            ' the list, open since the user was an administrator, posts back the form's delete
+            b.Change("PostBackHidden", "DELETE-" & DrataVia.Library.Encryption.EncNumber(form.Id))
+            Assert.Equal("/AccessDenied.htm", b.Answer.Location)
+            DrataVia.Library.CacheManagement.ClearAllCache()
+            Assert.NotNull(FormManagement.GetInfo(form.Id))
+        End Sub
+
+        <Fact>
         Public Sub ItemsDialogKeepsAListsItems()
             Dim form As FormularioConfig = NewForm(NewArea("Forms").Id, "Cidade")
             Dim b As New Browser(NewUser())
