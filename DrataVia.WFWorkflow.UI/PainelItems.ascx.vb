@@ -730,24 +730,28 @@ Public Class WFPainelItems
                 Dim itemWorkflowId As Integer = Encryption.DecNumber(hidValue.Replace("DEL_", String.Empty).Replace("CLOSE_", String.Empty))
                 Dim etiValue As String = DirectCast(row.FindControl("hiddenetiid"), HiddenField).Value.Replace("ETI_", String.Empty)
                 Dim etapaItemId As Integer = Encryption.DecNumber(etiValue)
+                ' The prefix comes back from the browser, so the item's own processes are checked
+                ' too, as the row's binding decides when it writes DEL_ or CLOSE_: management is on
+                ' and the user manages the process.
+                Dim permitido As Boolean = PanelControl.EnableManagement AndAlso itemWorkflowId > 0 AndAlso Services.ItemProcesso.List(itemWorkflowId).Any(Function(p) AccessManagement.Security.IsInRoles(Services.Processo.GetInfo(p.ProcessoId).Gestores))
 
                 If commandName = "DELETE" Then
-                    If hidValue.StartsWith("DEL_") Then
+                    If hidValue.StartsWith("DEL_") AndAlso permitido Then
                         Services.ItemWorkflow.Delete(itemWorkflowId)
                         counter += 1
                     End If
                 ElseIf commandName = "CLOSE" Then
-                    If hidValue.StartsWith("DEL_") OrElse hidValue.StartsWith("CLOSE_") Then
+                    If (hidValue.StartsWith("DEL_") OrElse hidValue.StartsWith("CLOSE_")) AndAlso permitido Then
                         FinalizaItem(itemWorkflowId)
                         counter += 1
                     End If
                 ElseIf commandName = "DETACH" Then
-                    If hidValue.StartsWith("DEL_") OrElse hidValue.StartsWith("CLOSE_") Then
+                    If (hidValue.StartsWith("DEL_") OrElse hidValue.StartsWith("CLOSE_")) AndAlso permitido Then
                         DesvinculaItem(itemWorkflowId)
                         counter += 1
                     End If
                 ElseIf commandName = "ATTACH" Then
-                    If Not String.IsNullOrWhiteSpace(attribUser.SelectedValue) AndAlso (hidValue.StartsWith("DEL_") OrElse hidValue.StartsWith("CLOSE_")) Then
+                    If Not String.IsNullOrWhiteSpace(attribUser.SelectedValue) AndAlso (hidValue.StartsWith("DEL_") OrElse hidValue.StartsWith("CLOSE_")) AndAlso permitido Then
                         AtribuiItem(etapaItemId)
                         counter += 1
                     End If

@@ -461,21 +461,25 @@ Partial Public Class WFAnalytics
                 Dim hiddenetiid As HiddenField = i.FindControl("hiddenetiid")
                 ' The hidden value carries a permission prefix that is stripped before
                 ' decoding. "DEL_" allows delete, close and detach. "CLOSE_" allows close and
-                ' detach only.
+                ' detach only. The prefix comes back from the browser, so the item itself is
+                ' checked too, as Requests_ItemDataBound decides when it writes DEL_: the current
+                ' user owns it and it is not read-only.
                 Dim itemWorkflowId As Integer = Library.Encryption.DecNumber(hiddenitemid.Value.Replace("DEL_", String.Empty).Replace("CLOSE_", String.Empty))
                 Dim etapaItemId As Integer = Library.Encryption.DecNumber(hiddenetiid.Value.Replace("ETI_", String.Empty))
+                Dim itemInfo As IWItemWorkflow = Services.ItemWorkflow.GetInfo(itemWorkflowId)
+                Dim permitido As Boolean = itemInfo IsNot Nothing AndAlso itemInfo.UsuOwner = AccessManagement.AdvancedManagement.UserInfoManager.CurrentUser.Id AndAlso Not itemInfo.ReadOnly
                 If commandName = "DELETE" Then
-                    If hiddenitemid.Value.StartsWith("DEL_") Then
+                    If hiddenitemid.Value.StartsWith("DEL_") AndAlso permitido Then
                         Services.ItemWorkflow.Delete(itemWorkflowId)
                         qt += 1
                     End If
                 ElseIf commandName = "CLOSE" Then
-                    If hiddenitemid.Value.StartsWith("DEL_") OrElse hiddenitemid.Value.StartsWith("CLOSE_") Then
+                    If (hiddenitemid.Value.StartsWith("DEL_") OrElse hiddenitemid.Value.StartsWith("CLOSE_")) AndAlso permitido Then
                         FinalizaItem(itemWorkflowId)
                         qt += 1
                     End If
                 ElseIf commandName = "DETACH" Then
-                    If hiddenitemid.Value.StartsWith("DEL_") OrElse hiddenitemid.Value.StartsWith("CLOSE_") Then
+                    If (hiddenitemid.Value.StartsWith("DEL_") OrElse hiddenitemid.Value.StartsWith("CLOSE_")) AndAlso permitido Then
                         DesvinculaItem(itemWorkflowId)
                         qt += 1
                     End If
