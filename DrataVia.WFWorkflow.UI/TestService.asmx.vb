@@ -12,11 +12,15 @@ Public Class TestService
 
     <WebMethod()>
     Public Function ExecService() As String
+        ' Only the workflow's administrators run the scheduled actions on demand; anyone else is
+        ' sent to the access-denied page, as the workflow's admin screens do.
+        Domain.Tools.Acesso.CheckAdminAccess()
         Try
             Manager.ExecutaAcoesAgendadas()
             Return "EXECOK"
         Catch ex As Exception
-            Return ex.ToString()
+            ' The message only, without the stack trace.
+            Return ex.Message
         End Try
     End Function
 End Class

@@ -70,6 +70,22 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub TheServiceThatRunsTheScheduledActionsOnDemandTurnsAVisitorAway()
+            ' TestService.asmx's method, as a visitor of the site calls it
+            Dim request = CType(Net.WebRequest.Create($"http://127.0.0.1:{SiteHost.Current.Listen()}/WFContent/Modules/WFWorkflow/TestService.asmx"), Net.HttpWebRequest)
+            request.Method = "POST"
+            request.ContentType = "text/xml; charset=utf-8"
+            request.Headers.Add("SOAPAction", """http://tempuri.org/ExecService""")
+            request.AllowAutoRedirect = False
+            Using body As New IO.StreamWriter(request.GetRequestStream())
+                body.Write("<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><ExecService xmlns=""http://tempuri.org/"" /></soap:Body></soap:Envelope>")
+            End Using
+            Using answer = request.GetResponse()
+                Assert.Equal("/AccessDenied.htm", answer.Headers("Location"))
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub MarkerUpdateListsTheStepsExecutorAmongTheMarkersExecutors()
             Dim userId As Integer = SignInNewUser("wft")
             Dim name As String = "Fase" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
