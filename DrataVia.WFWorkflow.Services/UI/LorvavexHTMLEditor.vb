@@ -73,8 +73,7 @@ Namespace UI
                 Dim allowed As Boolean = False
                 Dim currentPath As String = HttpContext.Current.Server.MapPath(path)
                 For Each viewPath In ViewPaths
-                    Dim rootPath As String = HttpContext.Current.Server.MapPath(viewPath).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
-                    If (currentPath.TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar).StartsWith(rootPath) Then
+                    If MappedFolder(path).StartsWith(MappedFolder(viewPath)) Then
                         allowed = True
                         Exit For
                     End If
@@ -101,12 +100,17 @@ Namespace UI
                 ' The path must lie inside every upload path and contain no "..". The first failure
                 ' returns Nothing and the file is not stored.
                 For Each uploadPath In UploadPaths
-                    If Not (HttpContext.Current.Server.MapPath(path).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar).StartsWith(HttpContext.Current.Server.MapPath(uploadPath).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar) OrElse path.Contains("..") Then
+                    If Not MappedFolder(path).StartsWith(MappedFolder(uploadPath)) OrElse path.Contains("..") Then
                         name = Nothing
                         Return name
                     End If
                 Next
                 Return MyBase.StoreFile(file, path, name, arguments)
+            End Function
+
+            ''' <summary>The physical folder of a virtual path, ending in a separator, so that a prefix test stops at whole folder names.</summary>
+            Private Shared Function MappedFolder(path As String) As String
+                Return HttpContext.Current.Server.MapPath(path).TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
             End Function
         End Class
 
