@@ -68,8 +68,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
     <WebMethod()>
     <ScriptMethod(UseHttpGet:=True)>
     Public Sub CreateTrainingUsers(managementKey As String, ByVal numPortals As Integer)
-        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
-        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+        If Not IsManagementKey(managementKey) Then
             Return
         End If
         For i As Integer = 1 To numPortals
@@ -107,8 +106,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
         <WebMethod()>
     Public Function CreateUser(managementKey As String, userLogin As String, userName As String, password As String, email As String, grupos As String, approved As Boolean) As Integer
 
-        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
-        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+        If Not IsManagementKey(managementKey) Then
             Return 0
         End If
 
@@ -162,8 +160,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
     <WebMethod()>
     Public Function ApproveUser(managementKey As String, userLogin As String) As String
         Dim execFailed As String = "EXEC_FAILED"
-        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
-        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+        If Not IsManagementKey(managementKey) Then
             Return execFailed
         End If
         Dim user = Global.System.Web.Security.Membership.GetUser(userLogin)
@@ -180,8 +177,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
     Public Function RemoveUser(managementKey As String, userLogin As String) As Integer
         Dim userId As Integer = 0
 
-        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
-        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+        If Not IsManagementKey(managementKey) Then
             Return userId
         End If
 
@@ -212,8 +208,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
                             ByVal login As String,
                             ByVal winlogon As String,
                             ByVal password As String) As Integer
-        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
-        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+        If Not IsManagementKey(managementKey) Then
             Return 0
         End If
         Return AddUserInternal(userName, email, login, winlogon, password)
@@ -229,8 +224,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
                             ByVal locationId As Integer,
                             ByVal portalId As Integer,
                             ByVal company As String) As Integer
-        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
-        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+        If Not IsManagementKey(managementKey) Then
             Return 0
         End If
         Return AddUserInternal(userName, email, login, winlogon, password, locationId, portalId, company)
@@ -376,8 +370,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
 
     <WebMethod()>
     Public Function AddRole(managementKey As String, ByVal name As String, ByVal portalId As Integer) As Integer
-        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
-        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+        If Not IsManagementKey(managementKey) Then
             Return 0
         End If
         If portalId = 0 Then portalId = -1
@@ -399,8 +392,7 @@ Imports DrataVia.ValdaRex.PortalCore.Security
 
     <WebMethod()>
     Public Sub AddUserToRole(managementKey As String, ByVal userID As Integer, ByVal roleId As Integer)
-        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
-        If String.IsNullOrEmpty(accessKey) OrElse Not managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase) Then
+        If Not IsManagementKey(managementKey) Then
             Return
         End If
         Dim roles As New List(Of Integer)
@@ -411,6 +403,12 @@ Imports DrataVia.ValdaRex.PortalCore.Security
     <WebMethod()>
     Public Function ReplaceString(ByVal value As String, ByVal stringFrom As String, ByVal stringTo As String) As String
         Return value.Replace(String.Format("{0}", stringFrom), String.Format("{0}", stringTo))
+    End Function
+
+    ''' <summary>True when managementKey is the site's Lorvavex.UserManagementKey setting (in any case); never when the setting is empty.</summary>
+    Private Shared Function IsManagementKey(managementKey As String) As Boolean
+        Dim accessKey = Library.Settings.GetSetting(Of String)("Lorvavex.UserManagementKey", String.Empty)
+        Return Not String.IsNullOrEmpty(accessKey) AndAlso managementKey.Equals(accessKey, StringComparison.InvariantCultureIgnoreCase)
     End Function
 
 End Class
