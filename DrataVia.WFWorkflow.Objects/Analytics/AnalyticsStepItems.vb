@@ -17,14 +17,14 @@ Namespace Analytics
     End Sub
 
     ''' <summary>
-    ''' Equality rests on ItemName alone. The TryCast makes Nothing, or an instance of any other
-    ''' type, compare unequal.
+    ''' Equality rests on Id (the step row's ANS_N_ID) alone, as GetHashCode does. The TryCast makes
+    ''' Nothing, or an instance of any other type, compare unequal.
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
       Dim other As AnalyticsStepItems = TryCast(obj, AnalyticsStepItems)
 
       Return other IsNot Nothing _
-            AndAlso other.ItemName = ItemName
+            AndAlso other.Id = Id
     End Function
 
 
@@ -43,7 +43,7 @@ Namespace Analytics
       Dim other As AnalyticsStepItemsClosed = TryCast(obj, AnalyticsStepItemsClosed)
 
       Return other IsNot Nothing _
-            AndAlso other.ItemName = ItemName
+            AndAlso other.Id = Id
     End Function
 
   End Class

@@ -118,6 +118,17 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub AnalyticsRowsOfOneItemAtTwoStepsAreTwoRows()
+            ' one item's step rows at two of its steps: the same item name, each row its own ANS_N_ID
+            Dim first As New WFO.Analytics.AnalyticsStepItems With {.Id = 1, .ItemName = "Compra 7", .StepId = 10}
+            Dim second As New WFO.Analytics.AnalyticsStepItems With {.Id = 2, .ItemName = "Compra 7", .StepId = 11}
+            Dim rows As New List(Of WFO.Analytics.AnalyticsStepItems) From {first, second}
+
+            rows.Remove(second)
+            Assert.Same(first, Assert.Single(rows))
+        End Sub
+
+        <Fact>
         Public Sub AnalyticsOpenedFromAProcessLinkOpensTheProcessesList()
             ' WFAnalytics.LoadItemConfig: the link's LISTTYPE (a process link: Processes) picks the start list, which
             ' WFAnalytics.GetFilterParams turns into a list type
