@@ -109,7 +109,6 @@ Namespace Adapter
 
         Public Function GetStatelessSession(ByVal PersistentClass As Type) As NHibernate.IStatelessSession
             Dim factory As NHibernate.ISessionFactory = NHibernateAdapter.GetSessionFactory(PersistentClass, True)
-            factory.Close()
             Return factory.OpenStatelessSession()
 
         End Function

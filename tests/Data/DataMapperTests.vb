@@ -89,6 +89,18 @@ Namespace Data
         End Sub
 
         <Fact>
+        Public Sub BulkUpdateLeavesTheSharedSessionFactoryOpen()
+            Dim name As String = NewName("bsf")
+            Dim location As New Location With {.Name = name, .TimeZone = 1}
+            DBContext.AddItem(location)
+
+            DBContext.BulkUpdate({New Location(location.Id, name) With {.TimeZone = 2}})
+            Assert.False(Adapter.NHibernateAdapter.GetSessionFactory(GetType(Location)).IsClosed)
+
+            DBContext.DeleteItem(location)
+        End Sub
+
+        <Fact>
         Public Sub UserKeepsItsMembershipColumnsInTheJoinedTable()
             Dim login As String = NewName("dmu")
             Dim user As New User With {.Login = login, .FullName = "Data Mapper", .Password = "pwd-" & login, .IsApproved = True}
