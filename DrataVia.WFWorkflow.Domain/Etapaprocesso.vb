@@ -40,11 +40,12 @@ Public Module EtapaProcesso
             Next
         End If
 
+        Dim processId As Integer = If(GetInfo(ItemId)?.ProcessoId, 0)
         DBContext.DeleteItem(Of WFWorkflow.Objects.EtapaProcesso)(ItemId.ToString(), String.Empty)
 
-        ' The cache is cleared only after the delete succeeds; the key is built from this step's
-        ' id.
-        ClearChainedCache(ItemId)
+        ' The cache is cleared only after the delete succeeds; the key is built from the step's
+        ' process id.
+        ClearChainedCache(processId)
 
     End Sub
 
@@ -93,9 +94,7 @@ Public Module EtapaProcesso
 
         DBContext.AddItem(Of WFWorkflow.Objects.EtapaProcesso)(ItemInfo)
 
-        ' Uses ItemInfo.Id after AddItem, so the cache key relies on the Id that the add leaves on
-        ' the ByRef ItemInfo.
-        ClearChainedCache(ItemInfo.Id)
+        ClearChainedCache(ItemInfo.ProcessoId)
 
         Return ItemInfo.Id
 
@@ -107,7 +106,7 @@ Public Module EtapaProcesso
 
         DBContext.UpdateItem(Of WFWorkflow.Objects.EtapaProcesso)(ItemInfo)
 
-        ClearChainedCache(ItemInfo.Id)
+        ClearChainedCache(ItemInfo.ProcessoId)
 
     End Sub
 

@@ -95,6 +95,19 @@ Namespace Workflow
             Assert.Equal("INACTIVE", Assert.ThrowsAny(Of Exception)(Sub() mgr.CreateItem(userId, proc.Id, 0)).Message)
         End Sub
 
+        <Fact>
+        Public Sub AStepMadeContinuousChainsItsProcess()
+            SignIn()
+            Dim proc As WFO.Processo = DesignProcess()
+            Assert.False(DrataVia.WFWorkflow.Domain.Processo.HasChainedSteps(proc.Id))
+
+            Dim request As EtapaProcesso = Services.Processo.Configuration.Etapa.List(proc.Id).Single(Function(s) s.Nome = "Pedido")
+            request.ContinuousExec = True
+            Services.Processo.Configuration.Etapa.Update(request)
+
+            Assert.True(DrataVia.WFWorkflow.Domain.Processo.HasChainedSteps(proc.Id))
+        End Sub
+
     End Class
 
 End Namespace
