@@ -148,7 +148,12 @@ Partial Public Module Import
 
                     'Create the activity
                     If (processComponent.Operation = OperationType.Insert) Then
+                        ' The outputs still carry the source ids, so they are left out of the
+                        ' save, which would update those rows, and are created one by one below.
+                        Dim saidas = activityInfo.Saidas
+                        activityInfo.Saidas = Nothing
                         activityInfo.Id = Atividade.Create(activityInfo)
+                        activityInfo.Saidas = saidas
 
                         ' Create returns the new id, and any value below 1 is treated as a failed
                         ' insert.
@@ -160,6 +165,9 @@ Partial Public Module Import
                         If Not (activityInfo.Saidas Is Nothing) Then
                             For Each item In activityInfo.Saidas
                                 oldId = item.Id
+                                ' A zero id makes Create insert a new record instead of reusing
+                                ' the source id.
+                                item.Id = 0
                                 item.Atividade = activityInfo
                                 'Validate identifier
                                 If String.IsNullOrWhiteSpace(item.Identifier) Then
@@ -182,8 +190,12 @@ Partial Public Module Import
                         'Update the activity
                         activityInfo.Id = processComponent.MappedId
                         ' MappedId is the id of the existing target activity that receives the
-                        ' imported data.
+                        ' imported data. Its outputs, still with the source ids, are left out of
+                        ' the save and matched in UpdateAtividadeSaidas.
+                        Dim saidas = activityInfo.Saidas
+                        activityInfo.Saidas = Nothing
                         Atividade.Update(activityInfo)
+                        activityInfo.Saidas = saidas
 
                         'UPDATE ACTIVITY EXIT INFO -----------------------------------------------------------------------------------------------------------------------
                         UpdateAtividadeSaidas(activityInfo.Id, activityInfo, mappingInfo)

@@ -289,6 +289,32 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub AnImportedActivityGetsOutputsOfItsOwn()
+            SignInNewUser("wfj")
+            Dim proc As WFO.Processo = DesignProcess()
+            AddNode(proc.Id, "A89369F6-55F7-4854-B216-79F394BAB6EE", "Consulta")
+            Dim source As WFO.Atividade = Services.Processo.Configuration.Atividade.List(proc.Id).Single(Function(a) a.Nome = "Consulta")
+            Dim sourceId As Integer = source.Id
+            Services.Processo.Configuration.Atividade.CreateSaida(New AtividadeSaida With {.Atividade = source, .Titulo = "Encontrado", .Valor = "ok"})
+            Dim sourceOutputs = Services.Processo.Configuration.Atividade.ListSaidas(sourceId).Select(Function(s) s.Id).ToArray()
+            Assert.NotEmpty(sourceOutputs)
+
+            Dim package As String = Services.Processo.Import.CreateRestorePoint(proc.Id, "IMPORT")
+            Dim parameters = Services.Processo.Import.CarregaParametros(package, proc.AreaId, 0)
+            parameters.FileName = package
+            parameters.RelatedMapping = Services.Processo.Import.PreparaImportacao(package).RelatedItems
+            parameters.ProcessName = proc.Nome & " B"
+            Dim result = Services.Processo.Import.ImportaProcesso(parameters)
+
+            ' the source activity keeps its outputs, the imported one has new ones
+            Assert.Equal(sourceOutputs, Services.Processo.Configuration.Atividade.ListSaidas(sourceId).Select(Function(s) s.Id).ToArray())
+            Dim importedId As Integer = Services.Processo.Configuration.Atividade.List(result.ProcessId).Single(Function(a) a.Nome = "Consulta").Id
+            Dim importedOutputs = Services.Processo.Configuration.Atividade.ListSaidas(importedId).Select(Function(s) s.Id).ToArray()
+            Assert.Equal(sourceOutputs.Length, importedOutputs.Length)
+            Assert.Empty(importedOutputs.Intersect(sourceOutputs))
+        End Sub
+
+        <Fact>
         Public Sub RestApiActivityIsExportedAndImportedWithItsRequest()
             SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
