@@ -128,7 +128,7 @@ Partial Public Module Import
 
             ' Configuracao holds a whole XML document as text. Each child element of it becomes
             ' one setting, keyed by the element name.
-            Dim sConfig = _xml.Elements().FirstOrDefault(Function(x) x.Name.ToString().EndsWith("Configuracao")).Value
+            Dim sConfig = _xml.Elements().FirstOrDefault(Function(x) x.Name.ToString().EndsWith("Configuracao"))?.Value
 
             If Not String.IsNullOrWhiteSpace(sConfig) Then
                 Dim xConfigs = XElement.Parse(sConfig)

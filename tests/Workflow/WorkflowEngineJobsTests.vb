@@ -315,6 +315,19 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub AnActivityElementWithoutSettingsIsReadFieldByField()
+            ' an element the serializer does not take is read element by element, here one with no Configuracao
+            Dim doc As New Xml.XmlDocument()
+            doc.LoadXml("<Activity><Nome>Chamar revisão</Nome><ModuloGUID>1D6755CE-6FDB-423F-9DB4-897662DA1BD5</ModuloGUID></Activity>")
+            Dim toActivity = GetType(DrataVia.WFWorkflow.Domain.Import).GetMethod("ToActivity", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+
+            Dim activity = CType(toActivity.Invoke(Nothing, {doc.DocumentElement}), WFO.Atividade)
+
+            Assert.Equal("Chamar revisão", activity.Nome)
+            Assert.Equal("1D6755CE-6FDB-423F-9DB4-897662DA1BD5", activity.ModuloGUID)
+        End Sub
+
+        <Fact>
         Public Sub RestApiActivityIsExportedAndImportedWithItsRequest()
             SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
