@@ -415,11 +415,12 @@ Namespace Listagens
 
             Dim cacheKey As New System.Text.StringBuilder()
 
-            cacheKey.Append("WFWorkflow.ControlPanel.ListDetItems")
-            ' Every argument, paging included, is part of the key, so each page and sort order is
-            ' cached separately; e.g. process 5, 20 rows from index 40, sorted by ItemName
+            cacheKey.AppendFormat("WFWorkflow.ControlPanel.ListDetItems.{0}", ValdaRex.Management.Settings.CurrentUser.Id)
+            ' The current user's id (the filter follows the user's processes) and every argument,
+            ' paging included, are part of the key, so each page and sort order is cached
+            ' separately; e.g. user 15, process 5, 20 rows from index 40, sorted by ItemName
             ' ascending gives
-            ' WFWorkflow.ControlPanel.ListDetItems.5.0.0.0.0.0.20.40.ORDER:ItemName:ASC.
+            ' WFWorkflow.ControlPanel.ListDetItems.15.5.0.0.0.0.0.20.40.ORDER:ItemName:ASC.
             cacheKey.AppendFormat(".{0}.{1}.{2}.{3}", processId, stepId, stepSLAId, itemSLAId)
             cacheKey.AppendFormat(".{0}.{1}.{2}.{3}", userId, itemId, maximumRows, startRowIndex)
 
@@ -607,10 +608,11 @@ Namespace Listagens
 
         Private Function GetItensList(processList As IEnumerable(Of Integer)) As IEnumerable(Of PainelSLA)
 
-            Dim cacheKey As New System.Text.StringBuilder("WFControlPanel.GetItensList")
+            Dim cacheKey As New System.Text.StringBuilder($"WFControlPanel.GetItensList.{ValdaRex.Management.Settings.CurrentUser.Id}")
 
-            ' The key is built from the ids as given, before the fallback below, and order counts:
-            ' {3, 7} gives WFControlPanel.GetItensList.3.7, a different entry from {7, 3}.
+            ' The key holds the current user's id, as the rows are filtered by the user's access,
+            ' then the ids as given, before the fallback below, and order counts: user 15 with
+            ' {3, 7} gives WFControlPanel.GetItensList.15.3.7, a different entry from {7, 3}.
             If processList IsNot Nothing Then
                 For Each procKey In processList
                     cacheKey.AppendFormat(".{0}", procKey)

@@ -9,17 +9,17 @@ Namespace Workflow
 
     ''' <summary>
     ''' The pending counters over the database (the setup script's wpr_CountPendingBySLA/OverTime): a started item is
-    ''' counted among the pendencies of its step's editors in the SLA level the engine gave its step. (The control panel's own lists ask the
-    ''' licence through the process managers' role check, so that job stops at the refusal.)
+    ''' counted among the pendencies of its step's editors in the SLA level the engine gave its step. The control panel's own lists ask the
+    ''' licence through the process managers' role check, so their case is handed a licence in force.
     ''' </summary>
     Public Class WorkflowPanelTests
         Inherits UsersTest
 
         ''' <summary>A process "Início" -> "Pedido" with an item started, after an SLA level that marks delay.</summary>
-        Private Shared Function StartItem(userId As Integer) As WFO.ItemProcesso
+        Private Shared Function StartItem(userId As Integer, Optional managers As String = Nothing) As WFO.ItemProcesso
             Services.Processo.Configuration.SLA.Create(New EtapaSla With {.Nome = "Atraso " & Guid.NewGuid().ToString("N").Substring(0, 6),
                                                                           .Cor = "#FF0000", .Ordem = 0, .GeraAtraso = True})
-            Dim proc As New WFO.Processo With {.Nome = "Painel " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1, .Ativo = True, .Alias = "painel"}
+            Dim proc As New WFO.Processo With {.Nome = "Painel " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = 1, .Ativo = True, .Alias = "painel", .Gestores = managers}
             Services.Processo.Create(proc)
             Dim nodes = {New Node With {.ProcessId = proc.Id, .ModuleGuid = Constantes.ClassIds.Inicio, .Title = "Início"},
                          New Node With {.ProcessId = proc.Id, .ModuleGuid = Constantes.ClassIds.Etapa, .Title = "Pedido"}}
@@ -55,6 +55,27 @@ Namespace Workflow
             Assert.Empty(Services.Pendencies.ListBySLA(userId))
             Assert.Equal(1, Services.Pendencies.CountOverTime(userId).Mine)
             Assert.Equal(0, Services.Pendencies.CountOverTime(adminId).Mine)
+        End Sub
+
+        <Fact>
+        Public Sub TwoManagersListTheItemsOfTheirOwnProcesses()
+            ' a licence in force for the managers' role check
+            Licence.HandIn({})
+            Try
+                Dim firstId As Integer = SignInNewUser("wfp")
+                Dim firstUser As HttpContext = HttpContext.Current
+                Dim secondId As Integer = SignInNewUser("wfp")
+                Dim secondUser As HttpContext = HttpContext.Current
+                Dim first As WFO.ItemProcesso = StartItem(firstId, "u" & firstId)
+                Dim second As WFO.ItemProcesso = StartItem(secondId, "u" & secondId)
+
+                HttpContext.Current = firstUser
+                Assert.Contains(Services.Listagens.PainelControle.ListItens(sortField:=Nothing), Function(i) i.ItemWorkflowId = first.Item.Id)
+                HttpContext.Current = secondUser
+                Assert.Contains(Services.Listagens.PainelControle.ListItens(sortField:=Nothing), Function(i) i.ItemWorkflowId = second.Item.Id)
+            Finally
+                SELVILOR.License.Manager.ResetLicense()
+            End Try
         End Sub
 
     End Class
