@@ -29,9 +29,9 @@ Namespace ServiceModules
         Private Const FORM_URLENCODED_CONTENTTYPE As String = "application/x-www-form-urlencoded"
         Private Const CONTENTTYPE As String = "Content-Type"
         ''' <summary>
-        ''' Module-level, so it is shared by every caller. Each entry adds one attachment whose
-        ''' alias is the main alias plus "_" and the entry key, in SaveConfig, SaveAttachment and
-        ''' SaveErrorAttachment alike.
+        ''' Module-level, so it is shared by every caller, and emptied at the start of each
+        ''' Execute. Each entry adds one attachment whose alias is the main alias plus "_" and the
+        ''' entry key, in SaveConfig, SaveAttachment and SaveErrorAttachment alike.
         ''' </summary>
         Private anexoArrays As New Dictionary(Of String, RestApiAdditionalAttachements)
 
@@ -311,6 +311,7 @@ Namespace ServiceModules
 
                 Dim request = New HttpRequestMessage()
                 Dim result As HttpResponseMessage = Nothing
+                anexoArrays = Nothing
 
                 Try
 

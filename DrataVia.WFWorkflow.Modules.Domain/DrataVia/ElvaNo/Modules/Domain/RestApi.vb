@@ -233,8 +233,9 @@ Public Module RestApi
     End Class
 
     ''' <summary>
-    ''' Module-level state shared by every caller. SaveConfig, both attachment writers and
-    ''' SetAttachmentConfiguration all read whatever set was stored last.
+    ''' Module-level state shared by every caller, emptied at the start of each Execute.
+    ''' SaveConfig, both attachment writers and SetAttachmentConfiguration all read whatever set
+    ''' was stored last.
     ''' </summary>
     Private anexoArrays As New Dictionary(Of String, RestApiAdditionalAttachements)
 
@@ -533,6 +534,7 @@ Public Module RestApi
             Dim client As New HttpClient
             Dim request As New HttpRequestMessage
             Dim response As HttpResponseMessage = Nothing
+            anexoArrays = Nothing
 
             Try
                 Dim url = ReadValue(config.Url, itemParams)
