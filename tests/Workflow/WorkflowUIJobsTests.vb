@@ -620,6 +620,28 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub WebServiceStepPreparedForADeadlineKeepsAValueWithAPipe()
+            Dim run = ActivityOnItem("E8588324-A835-408D-A85B-41803920A1E2", "Situacao")
+            Dim config As New DrataVia.WFWorkflow.Modules.Objects.ServiceModules.SOAPServiceConfig With {.ActivityId = run.ItemInfo.AtividadeId, .AttAlias = "situacao"}
+            config.SOAPCfg.MethodName = "Situacao"
+            config.SOAPCfg.Parameters = {New DrataVia.Library.Services.ServiceParameter With {.ParameterName = "codigo", .ParameterValue = "Entrega | urgente"}}
+            DrataVia.WFWorkflow.Modules.Domain.ServiceModules.Tools.SaveSOAPConfig(Services.Processo.Configuration.Atividade.GetInfo(run.ItemInfo.AtividadeId), config)
+            Dim step1 As New DrataVia.WFWorkflow.Modules.UI.WebService()
+
+            ' the values a deadline keeps (PrepareExec) are read back when it runs (LoadExecParams)
+            Dim prepared As String = step1.PrepareExec(run.ItemInfo)
+            Dim load = GetType(DrataVia.WFWorkflow.Modules.UI.WebService).GetMethod("LoadExecParams", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Dim execConfig = CType(load.Invoke(step1, {DrataVia.WFWorkflow.Modules.Domain.ServiceModules.Tools.GetSOAPConfig(Services.Processo.Configuration.Atividade.GetInfo(run.ItemInfo.AtividadeId)), prepared}),
+                                   DrataVia.WFWorkflow.Modules.Objects.ServiceModules.SOAPServiceConfig)
+
+            Assert.Equal("Entrega | urgente", execConfig.SOAPCfg.Parameters.Single().ParameterValue)
+            ' a deadline kept before values were written in Base64 is read as it was written
+            execConfig = CType(load.Invoke(step1, {DrataVia.WFWorkflow.Modules.Domain.ServiceModules.Tools.GetSOAPConfig(Services.Processo.Configuration.Atividade.GetInfo(run.ItemInfo.AtividadeId)), "SOAP|codigoþEntrega|"}),
+                               DrataVia.WFWorkflow.Modules.Objects.ServiceModules.SOAPServiceConfig)
+            Assert.Equal("Entrega", execConfig.SOAPCfg.Parameters.Single().ParameterValue)
+        End Sub
+
+        <Fact>
         Public Sub TextoStepPostsItsTextWithTheItemsFields()
             Dim run = ActivityOnItem("368BE043-E052-4e8e-A6A8-1B242960EEC8", "Aviso")
             DrataVia.WFWorkflow.Modules.Domain.Texto.Create(New DrataVia.WFWorkflow.Modules.Objects.Texto With {

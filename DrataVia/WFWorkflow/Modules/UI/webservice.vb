@@ -323,12 +323,13 @@ Public Class WebService
 
         Dim sb As New StringBuilder
         Dim soapConfig = GetExecConfig(serviceConfig, itemParams)
-        sb.Append("SOAP|")
+        sb.Append("SOAP64|")
         For Each recOutput As Library.Services.ServiceParameter In soapConfig.SOAPCfg.Parameters
-            ' LoadExecParams parses this format: "SOAP|" then "nameþvalue|" per parameter.
-            ' Example: A=1 and B=x give "SOAP|Aþ1|Bþx|". Names and values must not contain "|" or
+            ' LoadExecParams parses this format: "SOAP64|" then "nameþvalue|" per parameter, the
+            ' value as Base64 of its UTF-8 text, as RecuperaConfig writes, so it holds no "|" or
+            ' "þ". Example: A=1 and B=x give "SOAP64|AþMQ==|BþeA==|". Names must not contain "|" or
             ' "þ".
-            sb.Append($"{recOutput.ParameterName}þ{recOutput.ParameterValue}|")
+            sb.Append($"{recOutput.ParameterName}þ{Convert.ToBase64String(Encoding.UTF8.GetBytes(If(recOutput.ParameterValue, String.Empty)))}|")
         Next
         Return sb.ToString()
     End Function
@@ -375,13 +376,14 @@ Public Class WebService
             If Not String.IsNullOrWhiteSpace(strParams) Then
                 paramValues = New Dictionary(Of String, String)
 
-                If strParams.StartsWith("SOAP|") Then
+                If strParams.StartsWith("SOAP|") OrElse strParams.StartsWith("SOAP64|") Then
                     ' The trailing "|" leaves an empty last piece, which is skipped because it has
-                    ' no "þ". Only the text between the first and second "þ" becomes the value. A
-                    ' repeated name makes Dictionary.Add throw.
-                    For Each paramV In strParams.Substring(5).Split("|")
+                    ' no "þ". After "SOAP64|" the Base64 text after the "þ" is decoded back into
+                    ' the value; after "SOAP|", as actions scheduled earlier hold, the text between
+                    ' the first and second "þ" is the value. A repeated name makes Dictionary.Add throw.
+                    For Each paramV In strParams.Substring(strParams.IndexOf("|") + 1).Split("|")
                         If paramV.Contains("þ") Then
-                            paramValues.Add(paramV.Split("þ")(0), paramV.Split("þ")(1))
+                            paramValues.Add(paramV.Split("þ")(0), If(strParams.StartsWith("SOAP|"), paramV.Split("þ")(1), Encoding.UTF8.GetString(Convert.FromBase64String(paramV.Split("þ")(1)))))
                         End If
                     Next
                 Else
