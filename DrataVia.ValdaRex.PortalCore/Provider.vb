@@ -125,7 +125,7 @@ Public Class Provider
             ' GETUSERNAME.
             Return String.Empty
         ElseIf functionText.ToUpper.StartsWith("GETUSEREMAIL(") OrElse functionText.ToUpper.StartsWith("GETUSER(") Then
-            Dim userId As String = Library.Text.GetEnclosedContent(functionText, "GETUSEREMAIL(", ")", 0, False)
+            Dim userId As String = Library.Text.GetEnclosedContent(functionText, "(", ")", 0, False)
 
             ' The same id rules apply as in GETUSERNAME: blank or non-numeric text skips the
             ' lookup, and values outside the Int32 range make CInt throw.
@@ -141,7 +141,7 @@ Public Class Provider
             ' is invalid or no user is found.
             Return Nothing
         ElseIf functionText.ToUpper.StartsWith("GETDOWNLOADLINK(") OrElse functionText.ToUpper.StartsWith("GETLINK(") Then
-            Dim content As String = Library.Text.GetEnclosedContent(functionText, "GETDOWNLOADLINK(", ")", 0, False)
+            Dim content As String = Library.Text.GetEnclosedContent(functionText, "(", ")", 0, False)
 
             If Not String.IsNullOrWhiteSpace(content) Then
                 ' The arguments are url;minutes;accesslist, and only the url is required. With the

@@ -107,6 +107,14 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub GetUserFunctionGivesTheUsersEmail()
+            Dim login As String = NewUser()
+            NewRequest("http://localhost/site/Home/home.ashx")
+            Dim userId As Integer = CInt(Membership.GetUser(login).ProviderUserKey)
+            Assert.Equal(login & "@example.test", New DrataVia.ValdaRex.PortalCore.Provider().ExecuteFunction("GETUSER(" & userId & ")"))
+        End Sub
+
+        <Fact>
         Public Sub PublishPageWithoutApprovalGroup()
             ' Area 1 has no approval group, so the page is published at once (Manager.StartPublish).
             Dim publisher As String = NewUser()
