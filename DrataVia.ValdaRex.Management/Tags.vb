@@ -38,8 +38,8 @@ Public Class Tags
     Public Shared Function Delete(ByVal Identifier As String, ByVal Qualifier As String) As Boolean
         Try
             ' Passing an empty tag name leaves only the Identifier and Qualifier filters. If
-            ' both are also blank, List applies no filter and every tag is returned and
-            ' deleted.
+            ' both are also blank, List would apply no filter, so no tag is deleted.
+            If Identifier.Trim() = "" AndAlso Qualifier.Trim() = "" Then Return True
             Dim list As ArrayList = Tags.List("", Identifier, Qualifier, True)
             ' Tags are deleted one at a time. If one throws, the earlier ones stay deleted,
             ' the method returns False and no security event is written.

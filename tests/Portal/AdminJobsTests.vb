@@ -25,6 +25,20 @@ Namespace Portal
             Assert.Empty(service.GetTags("ta", 10))
         End Sub
 
+        <Fact>
+        Public Sub DeletingTagsOfABlankIdentifierAndQualifierDeletesNoTag()
+            HttpContext.Current = New HttpContext(New SiteWorkerRequest("WFAdmin/page.aspx", ""))
+            HttpContext.Current.User = New System.Security.Principal.GenericPrincipal(New System.Security.Principal.GenericIdentity("admin"), New String() {})
+            Dim tag As New DrataVia.ValdaRex.ValueObjects.Tags With {.Name = NewLogin("tag"), .Identifier = "1", .Qualifier = "PAGE", .ViewURL = "", .Readers = ""}
+            Management.Tags.Create(tag)
+            Try
+                Management.Tags.Delete("", "")
+                Assert.Single(Management.Tags.List(tag.Name))
+            Finally
+                Management.Tags.Delete(tag.Id)
+            End Try
+        End Sub
+
     End Class
 
     ''' <summary>A request as the host hands it: the application at "/" in the test's folder, site paths mapped under it.</summary>
