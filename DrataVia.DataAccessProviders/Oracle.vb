@@ -94,7 +94,7 @@ Public Class DBOracleCommand
         ' Runs before every execute, so every input parameter whose type compares equal to Clob is
         ' replaced by a freshly written temporary LOB on this connection.
         For i = 0 To Parameters.Count - 1
-            If Parameters(i).DbType = OracleType.Clob AndAlso Parameters(i).Direction = ParameterDirection.Input Then
+            If Parameters(i).OracleType = OracleType.Clob AndAlso Parameters(i).Direction = ParameterDirection.Input Then
                 ' The temporary LOB is created and filled inside its own transaction on the
                 ' command's connection, and that transaction is committed once the write ends.
                 txn = CType(Connection.BeginTransaction(), OracleTransaction)
