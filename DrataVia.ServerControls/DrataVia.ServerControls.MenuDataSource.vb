@@ -196,6 +196,7 @@ Public Class MenuDataSource
             Public Sub New(ByVal MenuItem As MenuItem, ByVal MenuItems As IEnumerable(Of MenuItem), ByVal MenuAlias As String)
                 _currentitem = MenuItem
                 _menuitems = MenuItems
+                _MenuAlias = MenuAlias
             End Sub
 
             Public Overrides Function ToString() As String
