@@ -17,7 +17,7 @@ namespace Lorvavex.Workflow.Rules
 
         /// <summary>
         /// Wraps a value in single quotes unless it already starts with one, so formatting twice
-        /// does not double-quote.
+        /// does not double-quote; backslashes and quotes inside are escaped as NCalc reads them.
         /// </summary>
         public static string FormatString(string value)
         {
@@ -27,7 +27,7 @@ namespace Lorvavex.Workflow.Rules
             }
             else
             {
-                return value.StartsWith("'") ? value : $"'{value}'";
+                return value.StartsWith("'") ? value : $"'{value.Replace("\\", "\\\\").Replace("'", "\\'")}'";
             }
         }
 

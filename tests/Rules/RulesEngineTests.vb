@@ -44,6 +44,13 @@ Namespace Rules
         End Sub
 
         <Fact>
+        Public Sub ExecuteRule_ComparesATextWithAnApostrophe()
+            Dim sameName = OnePart("==", "{surname}", "O'Brien", SchemaPropertyType.String)
+            Assert.True(RulesEngine.ExecuteRule(sameName, Values("surname", "O'Brien"), NoValues(), Nothing))
+            Assert.False(RulesEngine.ExecuteRule(sameName, Values("surname", "Brien"), NoValues(), Nothing))
+        End Sub
+
+        <Fact>
         Public Sub ExecuteRule_WithoutAValueTakesTheDefault()
             Assert.True(RulesEngine.ExecuteRule(AdultRule(), NoValues(), Values("age", 30), Nothing))
             Assert.False(RulesEngine.ExecuteRule(AdultRule(), NoValues(), Values("age", 12), Nothing))
