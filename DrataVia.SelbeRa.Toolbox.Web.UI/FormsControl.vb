@@ -279,8 +279,8 @@ Partial Public Class FormsControl
 
     Public Sub LoadValidators()
         ' Every failure inside the loop lands in the single Catch below. A missing TipoCampo
-        ' element, a control that is not a TextBox, or a Range without ';' stops the loop, so
-        ' later nodes get no masks or validators.
+        ' element or a control that is not a TextBox stops the loop, so later nodes get no
+        ' masks or validators.
         Try
 
             Dim objValidation As ControlValidation
@@ -465,7 +465,7 @@ Partial Public Class FormsControl
                         ' Range is "min;max". Each part is taken only if it parses as a date
                         ' or is %%TODAY%%, which becomes the time the page is built. Any other
                         ' part, numbers included, leaves the bound empty, so the per-type
-                        ' defaults below apply. Text without ';' throws at index 1.
+                        ' defaults below apply. Text without ';' gives only the minimum.
                         If Not objNode("Range") Is Nothing AndAlso objNode("Range").InnerText <> "" Then
                             If Not objNode("Range").InnerText.Split(";"c)(0) Is Nothing Then
                                 If IsDate(objNode("Range").InnerText.Split(";"c)(0)) Then
@@ -474,7 +474,7 @@ Partial Public Class FormsControl
                                     objValidation.RangeMinimum = Date.Now()
                                 End If
                             End If
-                            If Not objNode("Range").InnerText.Split(";"c)(1) Is Nothing Then
+                            If objNode("Range").InnerText.Split(";"c).Length > 1 Then
                                 If IsDate(objNode("Range").InnerText.Split(";"c)(1)) Then
                                     objValidation.RangeMaximum = objNode("Range").InnerText.Split(";"c)(1)
                                 ElseIf objNode("Range").InnerText.Split(";"c)(1) = "%%TODAY%%" Then

@@ -91,6 +91,24 @@ Namespace SelbeRa
         End Sub
 
         <Fact>
+        Public Sub FieldAfterADateWithOnlyAMinimumStillGetsItsMask()
+            ' "Inicio" takes dates from 1 January 2020 on (its Range without a maximum), "Idade" whole numbers
+            Dim host As New System.Web.UI.UserControl()
+            Dim idade As New DrataVia.SelbeRa.Toolbox.Web.UI.TextBox With {.ID = "Idade"}
+            Dim form As New DrataVia.SelbeRa.Toolbox.Web.UI.FormsControl()
+            host.Controls.Add(New DrataVia.SelbeRa.Toolbox.Web.UI.TextBox With {.ID = "Inicio"})
+            host.Controls.Add(idade)
+            host.Controls.Add(form)
+            form.XmlConfig = "<ControlConfig><Objetos>" &
+                             "<Inicio><Apelido>Inicio</Apelido><TipoCampo>datetime</TipoCampo><Range>2020/01/01</Range></Inicio>" &
+                             "<Idade><Apelido>Idade</Apelido><TipoCampo>int</TipoCampo></Idade></Objetos></ControlConfig>"
+
+            form.LoadValidators()
+
+            Assert.Equal("return MaskNumber(this, GetKeyCode(event));", idade.Attributes("onKeyPress"))
+        End Sub
+
+        <Fact>
         Public Sub DeletedFormIsGone()
             Dim form As confFormulario = NewForm()
             Dim dl As New DLFormulario()
