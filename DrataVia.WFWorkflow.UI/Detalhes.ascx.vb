@@ -563,9 +563,9 @@ Partial Public Class Detalhes
     Private Sub lstetapas_SelectedIndexChanged(sender As Object, e As System.EventArgs) Handles lstetapas.SelectedIndexChanged
         If lstetapas.AutoPostBack Then
             '' Verifica o sub processo correto para etapas de subprocesso
-            Dim myStep = (From s In Processo.Configuration.Etapa.ListScoped(CurrentProcess.Id) Where s.Id = CInt(lstetapas.SelectedValue) Select s).First
+            Dim myStep = (From s In Processo.Configuration.Etapa.ListScoped(CurrentProcess.Id) Where s.Id = CInt(lstetapas.SelectedValue) Select s).FirstOrDefault
 
-            If myStep.Scope = "main" Then
+            If myStep Is Nothing OrElse myStep.Scope = "main" Then
                 lstSubprocessos.Items.Clear()
                 lstSubprocessos.Items.Add(New ListItem(MngGlossary.GetText("mainprocess"), "0"))
                 lstSubprocessos.Visible = False
