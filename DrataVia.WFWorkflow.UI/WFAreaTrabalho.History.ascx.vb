@@ -191,17 +191,16 @@ Partial Public Class WFAreaTrabalho
         Select Case CurrentItemType
             Case "INBOX"
                 SelectTile(inboxTile)
-                ' The script function name ends with this control's ID, so several instances of
-                ' the module on one page each call their own function. The shared key lets only
-                ' one toggle script register per request.
-                ScriptManager.RegisterStartupScript(pnlAreaTrabalho, GetType(String), "TOGGLEFINISHED", $"HideFinished{ Me.ID}();", True)
+                ' The script function name and key end with this control's ID, so several
+                ' instances of the module on one page each register and call their own function.
+                ScriptManager.RegisterStartupScript(pnlAreaTrabalho, GetType(String), "TOGGLEFINISHED" & Me.ID, $"HideFinished{ Me.ID}();", True)
 
             Case "MYITEMS"
                 SelectTile(myItemsTile)
-                ScriptManager.RegisterStartupScript(pnlAreaTrabalho, GetType(String), "TOGGLEFINISHED", $"ShowFinished{ Me.ID}();", True)
+                ScriptManager.RegisterStartupScript(pnlAreaTrabalho, GetType(String), "TOGGLEFINISHED" & Me.ID, $"ShowFinished{ Me.ID}();", True)
             Case "OBSERVERS"
                 SelectTile(outlookTile)
-                ScriptManager.RegisterStartupScript(pnlAreaTrabalho, GetType(String), "TOGGLEFINISHED", $"ShowFinished{ Me.ID}();", True)
+                ScriptManager.RegisterStartupScript(pnlAreaTrabalho, GetType(String), "TOGGLEFINISHED" & Me.ID, $"ShowFinished{ Me.ID}();", True)
         End Select
 
         ' All three counters are filled even when their tiles are hidden by configuration.

@@ -151,6 +151,27 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub TwoWorkAreasOnAPageEachToggleTheirFinishedItems()
+            Using Licence.Grant(Features.Workflow, Features.Administration, WorkArea)
+                Dim adminLogin As String = Nothing
+                Dim admin = Portal.AdminScreensTests.NewAdmin(login:=adminLogin)
+                ' an item of a user of the site at a step of the administrators
+                Dim procId As Integer = NewProcess(admin, NewLogin("Urgent "))
+                Dim requesterId As Integer = CInt(CreateUser(NewLogin("req"), "Secret#123").ProviderUserKey)
+                Dim mgr As New Services.Manager(requesterId, Constantes.InterfaceType.API)
+                mgr.CreateItem(requesterId, procId, 0, 1, "Pedido", 1)
+                mgr.ExecWorkflow()
+                Using page As New ModulePage(admin, "zworkspace", "zworkspace")
+                    page.Publish()
+                    ' both inboxes hide their finished-items switch
+                    Dim html As String = page.Visit(adminLogin).Html
+                    Assert.Contains("HideFinished" & page.ContentIds(0) & "();", html)
+                    Assert.Contains("HideFinished" & page.ContentIds(1) & "();", html)
+                End Using
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub PendenciesCountTheUsersItemsBySLALevelAndOverTime()
             Using Licence.Grant(Features.Workflow, Features.Administration, Pendencies, PendenciesOverTime)
                 Dim adminLogin As String = Nothing
