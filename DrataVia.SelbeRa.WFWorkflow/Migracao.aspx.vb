@@ -248,6 +248,7 @@ Public Class Migracao
         Dim msCookies As New System.Net.CookieContainer
         httpRequest.CookieContainer = msCookies
         Dim httpResponse As System.Net.HttpWebResponse = httpRequest.GetResponse
+        httpResponse.Close()
         Dim resultPublish As Boolean = False
         For Each p As DrataVia.ValdaRex.ValueObjects.PortalPage In pageList.Cast(Of Object).Select(Function(o) DirectCast(o, DrataVia.ValdaRex.ValueObjects.PortalPage))
             If p.Published Then
@@ -258,6 +259,7 @@ Public Class Migracao
                     Dim httpExecute As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(pageURL)
                     httpExecute.CookieContainer = msCookies
                     Dim httpResponsePublish As System.Net.HttpWebResponse = httpExecute.GetResponse
+                    httpResponsePublish.Close()
                     resultPublish = True
                 Catch ex As Exception
                     DrataVia.Monitoring.Events.Raise(DrataVia.Monitoring.EventTypes.Error, "Lorvavex Migration", ex.ToString, DrataVia.Monitoring.EventCodes.Error_Lorvavex_Migration, Nothing)
