@@ -51,6 +51,7 @@ Public Class Redirect
     Public Overrides Sub Initialize(formCfg As ContentModuleConfig)
         If formCfg.Actions IsNot Nothing Then
             Dim cfg = (From c In formCfg.Actions
+                       Where c.ModuleIdentifier.Equals(Identifier)
                        Select c).FirstOrDefault
 
             WFPagePicker.AddSelect = True

@@ -290,6 +290,17 @@ Namespace Forms
         End Sub
 
         <Fact>
+        Public Sub RedirectLoadsItsOwnActionNotTheOneBeforeIt()
+            NewRequest()
+            Dim redirect = PageDriver.Build(Of Lorvavex.Forms.UI.Redirect)()
+            Dim target As String = DrataVia.ValdaRex.Management.Settings.ClearSiteUrl(DrataVia.ValdaRex.Management.PortalPage.GetURL(1), DrataVia.ValdaRex.Management.Settings.Request.SiteURL)
+            redirect.Initialize(New ContentModuleConfig With {.Actions = New List(Of ActionConfig) From {
+                New ActionConfig With {.ModuleIdentifier = "CLOSETEXT", .Configuration = System.Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("<p>Obrigado!</p>"))},
+                New ActionConfig With {.ModuleIdentifier = "REDIRECT", .Configuration = target}}})
+            Assert.Equal(target, redirect.GetConfiguration())
+        End Sub
+
+        <Fact>
         Public Sub SetupInstallsMigratesAnOldFormAndRollsItBack()
             ' install: the script runs on MariaDB, then the page modules are registered
             Assert.Contains("Script executado com sucesso!", InstallForms())
