@@ -239,10 +239,12 @@ Public Module HTMLTools
                     End If
 
 
-                    ' The new style goes just before the last "/>" of the tag.
+                    ' The new style goes just before the tag's closing "/>", or its ">" when it
+                    ' is not self-closed.
                     If have Then
-                        myStyle = " style=""" & myStyle & """ />"
-                        currentTag = currentTag.Substring(0, currentTag.LastIndexOf("/>")) & myStyle
+                        Dim tagEnd As String = If(currentTag.LastIndexOf("/>") > -1, "/>", ">")
+                        myStyle = " style=""" & myStyle & """" & If(tagEnd = "/>", " />", ">")
+                        currentTag = currentTag.Substring(0, currentTag.LastIndexOf(tagEnd)) & myStyle
                     End If
 
                 End If

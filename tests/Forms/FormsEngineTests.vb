@@ -120,6 +120,12 @@ Namespace Forms
             Assert.Null(New DataSourceManager().GetDataSourceValue("name", result))
         End Sub
 
+        <Fact>
+        Public Sub LayoutDivWithContentGetsItsWidthAsStyle()
+            Dim html As String = Lorvavex.Forms.Engine.FormsCompiler.HTMLTools.FixHTMLContent("<div id=""DIV1"" width=""100""><span>Nome</span></div>")
+            Assert.Contains("<div id=""DIV1"" style=""width:100px;""><span>Nome</span></div>", html)
+        End Sub
+
         ' --- the editor's API (its saves through the designer: FormsScreensTests) and the .fex package of a form ---
 
         Private Shared Function NewForm(areaId As Integer) As FormularioConfig
