@@ -1076,12 +1076,12 @@ Namespace FormControl
 
                 Dim execResult As New IFormModule.SaveResult With {
                     .ExecResult = IFormModule.ResultValue.OK,
-                    .PKValue = pkProperty.GetValue(objData),
-                    .GUIDValue = guidProperty.GetValue(objData),
+                    .PKValue = pkProperty?.GetValue(objData),
+                    .GUIDValue = guidProperty?.GetValue(objData),
                     .DataValues = objData}
 
-                pkField.ControlValue = execResult.PKValue
-                guidField.ControlValue = execResult.GUIDValue
+                If pkField IsNot Nothing Then pkField.ControlValue = execResult.PKValue
+                If guidField IsNot Nothing Then guidField.ControlValue = execResult.GUIDValue
 
                 Return execResult
             Catch ex As Exception
