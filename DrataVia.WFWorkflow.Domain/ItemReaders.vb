@@ -186,7 +186,10 @@ Module ItemReaders
                     Threading.Thread.Sleep(1000)
 
                     Dim resultadoExec = CacheManagement.GetFromCache(GetCacheTag(cfg.ExecIdentifier))
-                    If (resultadoExec IsNot Nothing) Then
+                    If TypeOf resultadoExec Is Exception Then
+                        r.ExecutionStatus = ItemReassignResult.ExecStatus.Error
+                        Exit For
+                    ElseIf (resultadoExec IsNot Nothing) Then
                         r.Items = CType(resultadoExec, IEnumerable(Of DrataVia.WFWorkflow.Objects.ItemReadersModified))
                         r.ExecutionStatus = ItemReassignResult.ExecStatus.Completed
                         Exit For
@@ -219,6 +222,8 @@ Module ItemReaders
             ' expired entry also reads as EmProcessamento.
             If (resultadoExec Is Nothing) Then
                 r.ExecutionStatus = ItemReassignResult.ExecStatus.Pending
+            ElseIf TypeOf resultadoExec Is Exception Then
+                r.ExecutionStatus = ItemReassignResult.ExecStatus.Error
             Else
                 r.ExecutionStatus = ItemReassignResult.ExecStatus.Completed
                 r.Items = CType(resultadoExec, IEnumerable(Of DrataVia.WFWorkflow.Objects.ItemReadersModified))
@@ -242,14 +247,15 @@ Module ItemReaders
         End If
 
         If Not String.IsNullOrWhiteSpace(execCfg?.ExecIdentifier) Then
-            Dim items As IEnumerable(Of DrataVia.WFWorkflow.Objects.ItemReadersModified)
+            Dim items As Object
 
-            ' A failure caches an empty list, so pollers still see Concluido, with no items.
+            ' A failure is logged and its exception is cached, so pollers see Erro, not Concluido.
             Try
                 items = ExecReassign(execCfg.ProcessId, execCfg.AccessList, execCfg.IncludeFinished, execCfg.StartDate, execCfg.EndDate)
             Catch ex As Exception
                 'Erro ao processar?
-                items = New List(Of DrataVia.WFWorkflow.Objects.ItemReadersModified)
+                Events.Raise(EventTypes.Fatal, "ItemReaders.ReassignItems", ex.ToString, EventCodes.ObserverReassignError, Nothing)
+                items = ex
             End Try
 
             HttpContext.Current = execCfg.Context

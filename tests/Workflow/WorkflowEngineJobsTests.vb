@@ -464,6 +464,27 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub BackgroundReassignToAnAccessListWithoutUsersEndsInError()
+            Try
+                Dim userId As Integer = SignInNewUser("wfj")
+                Setting("Lorvavex.Observers.BatchReassignWait", "1")
+                Dim proc As WFO.Processo = DesignProcess()
+                StartItem(userId, proc)
+
+                Dim result = Services.Configuration.Readers.ReassignObservers(proc.Id, "987654321", False, Date.MinValue, Date.MaxValue)
+                For i As Integer = 1 To 20
+                    If result.ExecutionStatus <> ItemReassignResult.ExecStatus.Pending Then Exit For
+                    Threading.Thread.Sleep(500)
+                    result = Services.Configuration.Readers.GetReassignResult(result.ExecIdentifier)
+                Next
+
+                Assert.Equal(ItemReassignResult.ExecStatus.Error, result.ExecutionStatus)
+            Finally
+                RestoreSettings()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub ArchiveTaskArchivesAnItemFinishedBeforeTheProcessesPeriod()
             Try
                 Dim userId As Integer = SignInNewUser("wfj")
