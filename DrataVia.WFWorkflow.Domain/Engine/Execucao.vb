@@ -2808,7 +2808,7 @@ Public Module Execucao
 
 
         ' Entries without an executor are ignored, and the executor of the latest remaining entry
-        ' by Gravacao is returned. No history gives 0.
+        ' by Gravacao is returned. No history, or none with an executor, gives 0.
         Dim histList = HistoricoItem.List(itemId, etapaId, -1, -1, -1, False, Constantes.HistoryLogLevel.Important)
 
         If histList IsNot Nothing AndAlso histList.Any Then
@@ -2816,7 +2816,7 @@ Public Module Execucao
             Dim _filteredList = From x In histList
                                 Where x.UsrExecutor > 0
 
-            Return (From x In _filteredList Select x Order By x.Gravacao).Last.UsrExecutor
+            Return If((From x In _filteredList Select x Order By x.Gravacao).LastOrDefault()?.UsrExecutor, 0)
 
         Else
             Return 0

@@ -464,6 +464,19 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub AStepWhoseHistoryHasNoExecutorHasNoExecutor()
+            Dim userId As Integer = SignInNewUser("wfj")
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim item As WFO.ItemProcesso = StartItem(userId, proc)
+            Dim approval As EtapaProcesso = StepOf(proc, "Aprovação")
+            ' an entry of the step recorded without an executor, as the engine's own entries are
+            DrataVia.WFWorkflow.Domain.HistoricoItem.Create(New WFO.EtapaItem With {.EtapaId = approval.Id, .ItemProcessoId = item.Id}, item, "Etapa iniciada", Constantes.HistoryLogLevel.Important)
+            Dim getExecutor = GetType(DrataVia.WFWorkflow.Domain.Engine.Execucao).GetMethod("GetExecutor", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+
+            Assert.Equal(0, CInt(getExecutor.Invoke(Nothing, {item.Item.Id, approval.Id})))
+        End Sub
+
+        <Fact>
         Public Sub BackgroundReassignToAnAccessListWithoutUsersEndsInError()
             Try
                 Dim userId As Integer = SignInNewUser("wfj")
