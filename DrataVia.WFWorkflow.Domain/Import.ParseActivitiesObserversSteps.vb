@@ -68,8 +68,8 @@ Partial Public Module Import
             Dim _xAnexos As XElement = Nothing
 
             ' Elements are matched by name suffix, so namespace prefixes do not matter. The first
-            ' child in document order wins. A ModuloId, PartId or ProcessoId that comes before Id
-            ' is taken by the "Id" lookup.
+            ' child in document order wins. The "Id" lookup takes only Id or _Id, so a ModuloId,
+            ' PartId or ProcessoId that comes before it is not taken.
             Dim _xElem As XElement = _xml.Elements().FirstOrDefault(Function(x) x.Name.ToString().EndsWith("AliasAnexo"))
 
             If _xElem IsNot Nothing Then
@@ -82,7 +82,7 @@ Partial Public Module Import
                 oActivity.Nome = _xElem.Value
             End If
 
-            _xElem = _xml.Elements().FirstOrDefault(Function(x) x.Name.ToString().EndsWith("Id"))
+            _xElem = _xml.Elements().FirstOrDefault(Function(x) x.Name.LocalName.TrimStart("_"c) = "Id")
 
             If _xElem IsNot Nothing Then
                 ' A non-numeric value throws from inside the Catch block, so the exception escapes

@@ -328,6 +328,19 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub AnActivityReadFieldByFieldKeepsItsIdWhenTheModuleIdComesFirst()
+            Dim doc As New Xml.XmlDocument()
+            doc.LoadXml("<Activity><Nome>Chamar revisão</Nome><ModuloId>7</ModuloId><PartId>8</PartId><Id>12</Id></Activity>")
+            Dim toActivity = GetType(DrataVia.WFWorkflow.Domain.Import).GetMethod("ToActivity", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+
+            Dim activity = CType(toActivity.Invoke(Nothing, {doc.DocumentElement}), WFO.Atividade)
+
+            Assert.Equal(12, activity.Id)
+            Assert.Equal(7, activity.ModuloId)
+            Assert.Equal(8, activity.PartId)
+        End Sub
+
+        <Fact>
         Public Sub RestApiActivityIsExportedAndImportedWithItsRequest()
             SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
