@@ -313,15 +313,15 @@ Namespace Markers
                     Case MarkerListRequests.ListTypes.Finished
                         If markerReq.OnlyLastValues Then
                             If markerReq.HasCounter Then
-                                colCount = CountListItems(Of FinishedMarkersCount)(markerConfig, listFilters)
-                            Else
-                                colCount = CountListItems(Of FinishedMarkers)(markerConfig, listFilters)
-                            End If
-                        Else
-                            If markerReq.HasCounter Then
                                 colCount = CountListItems(Of FinishedMarkersLastCount)(markerConfig, listFilters)
                             Else
                                 colCount = CountListItems(Of FinishedMarkersLast)(markerConfig, listFilters)
+                            End If
+                        Else
+                            If markerReq.HasCounter Then
+                                colCount = CountListItems(Of FinishedMarkersCount)(markerConfig, listFilters)
+                            Else
+                                colCount = CountListItems(Of FinishedMarkers)(markerConfig, listFilters)
                             End If
                         End If
                 End Select

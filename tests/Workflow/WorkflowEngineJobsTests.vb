@@ -417,6 +417,39 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub FinishedListOfAUniqueMarkerCountsOnlyItsLastValue()
+            Try
+                Dim userId As Integer = SignInNewUser("wfj")
+                Setting("Lorvavex.Workflow.CloseItemInBatchMode", "True")
+                Dim proc As WFO.Processo = DesignProcess()
+                proc.Arquivamento = 1
+                Services.Processo.Update(proc)
+                For Each stepName As String In {"Pedido", "Aprovação"}
+                    Dim node As Node = Services.Processo.Configuration.Node.List(proc.Id).Single(Function(n) n.Title = stepName)
+                    Services.Configuration.Marker.Create(New WFO.Marker With {.NodeId = node.Id, .Nome = "Fase", .Valor = "Em " & stepName, .ProcessId = proc.Id,
+                                                                              .Componente = Constantes.ComponenteProcesso.Etapa, .IdComponente = StepOf(proc, stepName).Id})
+                Next
+                ' the item takes the marker at both steps, then is finished
+                Dim item As WFO.ItemProcesso = StartItem(userId, proc)
+                Services.ItemProcesso.MoveItemParaEtapa(item, StepOf(proc, "Aprovação").Id, 0, userId)
+                Call New DrataVia.WFWorkflow.UI.LorvavexControls().FinalizaItem(item.Item.Id, userId)
+                For run As Integer = 1 To 20
+                    Call New Services.MoveFinishedItems().Execute()
+                    If Services.ItemWorkflow.ListFinished(proc.Id, Now.AddDays(1)).Any() Then Exit For
+                Next
+                Dim config As New MarkerList.Configuracao With {.ContentId = New Random().Next(100000, 900000), .Processos = New List(Of Integer) From {proc.Id},
+                    .Filtros = New List(Of MarkerList.FiltroListagem), .SortField = "", .IncludeFinished = True,
+                    .Campos = New List(Of MarkerList.CampoListagem) From {New MarkerList.CampoListagem With {.Identificador = "MKR:FASEVALUE", .MarcadorPrincipal = True, .Unico = True, .MarkerName = "FASE", .Ordem = 1}}}
+                Dim finishedOnly As New List(Of MarkerList.FiltroListagem) From {
+                    New MarkerList.FiltroListagem With {.Identificador = "ITEM:FINALIZADO", .Operacao = "EQUAL", .Operador1 = "True"}}
+
+                Assert.Equal(1, Services.Listagens.Markers.Count(config, finishedOnly))
+            Finally
+                RestoreSettings()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub StepDeadlineSkipsTheWeekendAndTheLocationsHoliday()
             Dim userId As Integer = SignInNewUser("wfj")
             Dim proc As WFO.Processo = DesignProcess()
