@@ -218,7 +218,7 @@ Imports Oracle.ManagedDataAccess.Client
 
         Select Case type
             Case DATypes.balBigInt
-                Return OracleDbType.Byte
+                Return OracleDbType.Int64
             Case DATypes.balBinary
                 Return OracleDbType.Byte
             Case DATypes.balVarBinary
