@@ -192,12 +192,15 @@ Public Class Log
 
     Private Class LogManagement
 
+        Private ReadOnly _ConnectionAlias As String = "WFFramework"
+
         Public Sub New()
             Dim ConnectionAlias As String = Settings.GetSetting("WFFramework.ConnectionAlias", String.Empty)
             If Not String.IsNullOrWhiteSpace(ConnectionAlias) Then
                 ' Only when an alias is configured do LogMessage operations through DBContext
                 ' use it.
                 DBContext.AddConnStringMapping(GetType(LogMessage).FullName, ConnectionAlias)
+                _ConnectionAlias = ConnectionAlias
             End If
         End Sub
 
@@ -282,9 +285,9 @@ Public Class Log
 
                 cmd.CommandText = sb.ToString()
 
-                ' This raw command runs against the "WFFramework" alias, not the mapping
-                ' registered in the constructor.
-                Dim rowCount As Integer = DAContext.ExecuteNonQuery("WFFramework", cmd, "")
+                ' This raw command runs against the same alias as the mapping registered in the
+                ' constructor.
+                Dim rowCount As Integer = DAContext.ExecuteNonQuery(_ConnectionAlias, cmd, "")
                 ' The delete bypasses DBContext, so cached LogMessage lists are cleared even
                 ' when no rows matched.
                 DBContext.ClearListCache(GetType(LogMessage))

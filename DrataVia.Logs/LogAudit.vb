@@ -13,10 +13,13 @@ Imports DrataVia.DataMapper.DMPAttributes.Interfaces
 ''' </summary>
 Public Class LogAudit
 
+    Private Shared _ConnectionAlias As String = "WFFramework"
+
     Shared Sub New()
         Dim ConnectionAlias As String = Library.Settings.GetSetting("WFFramework.ConnectionAlias", String.Empty)
         If Not String.IsNullOrWhiteSpace(ConnectionAlias) Then
             DBContext.AddConnStringMapping(GetType(AuditMessage).FullName, ConnectionAlias)
+            _ConnectionAlias = ConnectionAlias
         End If
     End Sub
 
@@ -107,7 +110,7 @@ Public Class LogAudit
             End If
             cmd.CommandText = sb.ToString()
 
-            Dim rowCount As Integer = DAContext.ExecuteNonQuery("WFFramework", cmd, "")
+            Dim rowCount As Integer = DAContext.ExecuteNonQuery(_ConnectionAlias, cmd, "")
             DBContext.ClearListCache(GetType(AuditMessage))
             Return Math.Max(rowCount, 0)
         Catch ex As Exception
