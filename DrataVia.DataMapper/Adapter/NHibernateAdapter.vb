@@ -767,7 +767,7 @@ Namespace Adapter
 
                     Case DrataVia.Providers.ConnectionStringProvider.ProviderTypes.OleDb
                         config.SetProperty("dialect", "NHibernate.Dialect.GenericDialect")
-                        config.SetProperty("driver_class", "NHibernate.Driver.OleDbDriver")
+                        config.SetProperty("connection.driver_class", "NHibernate.Driver.OleDbDriver")
 
                     Case DrataVia.Providers.ConnectionStringProvider.ProviderTypes.OracleClient, DrataVia.Providers.ConnectionStringProvider.ProviderTypes.OracleODP
                         config.SetProperty("dialect", "NHibernate.Dialect.Oracle10gDialect")
