@@ -335,10 +335,10 @@ Public Class WFFAccessControlProvider
     ''' <param name="UserName">UserName as String</param>
     ''' <param name="RoleName">Role Name as String</param>
     Private Function TestUserAccess(ByVal UserName As String, ByVal RoleName As String) As Boolean
-        ' With the custom role manager, an empty role name falls to the single-argument
+        ' With the custom role manager, an empty user name falls to the single-argument
         ' Roles.IsUserInRole, which tests the current user.
         If Settings.GetSetting(Of Boolean)("WFFramework.CustomRoleManager", False) Then
-            If Not String.IsNullOrEmpty(RoleName) Then Return Roles.IsUserInRole(UserName, RoleName)
+            If Not String.IsNullOrEmpty(UserName) Then Return Roles.IsUserInRole(UserName, RoleName)
 
             Return Roles.IsUserInRole(RoleName)
         End If

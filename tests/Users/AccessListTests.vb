@@ -82,6 +82,27 @@ Public Class AccessListTests
     End Sub
 
     <Fact>
+    Public Sub CustomRoleManagerTestsTheSignedInUserForABlankName()
+        Dim login As String = NewLogin("crm")
+        CreateUser(login, "Secret#123")
+        Dim role As IRole = NewRole(NewLogin("CrmRole"))
+        NewRequest()
+        Roles.AddUserToRole(login, role.Name)
+
+        ' with the custom role manager on, a blank user name stands for the signed-in user
+        Dim settings = System.Configuration.ConfigurationManager.AppSettings
+        GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(settings, False)
+        settings.Set("WFFramework.CustomRoleManager", "true")
+        Try
+            Dim provider As New DrataVia.BaseProviders.WFFAccessControlProvider()
+            NewRequest(login)
+            Assert.True(provider.IsUserInAllRoles(String.Empty, role.Id.ToString()))
+        Finally
+            settings.Remove("WFFramework.CustomRoleManager")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MissingRoleGroupGrantsNobody()
         Dim login As String = NewLogin("nog")
         CreateUser(login, "Secret#123")
