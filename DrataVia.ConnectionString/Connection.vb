@@ -15,19 +15,19 @@ Public Class Connection
 
     Public ReadOnly Property ProviderType() As ConnectionStringProvider.ProviderTypes
         Get
-            Return _provider.ProviderType
+            Return _ProviderType
         End Get
     End Property
 
     Public ReadOnly Property ConnectionString() As String
         Get
-            Return _provider.ConnectionString
+            Return _ConnectionString
         End Get
     End Property
 
     Public ReadOnly Property ConnectionStringAlias() As String
         Get
-            Return _provider.Alias
+            Return _Alias
         End Get
     End Property
 
@@ -40,7 +40,7 @@ Public Class Connection
     ''' </summary>
     Public Sub New(ByVal ConnectionAlias As String)
         LoadProviders()
-        _provider.GetConnectionString(ConnectionAlias)
+        GetConnectionString(ConnectionAlias)
     End Sub
 
     Public Sub New()
@@ -53,7 +53,12 @@ Public Class Connection
 
 
     Public Sub GetConnectionString(ByVal ConnectionAlias As String)
-        _provider.GetConnectionString(ConnectionAlias)
+        SyncLock (_lock)
+            _provider.GetConnectionString(ConnectionAlias)
+            _ProviderType = _provider.ProviderType
+            _ConnectionString = _provider.ConnectionString
+            _Alias = _provider.Alias
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -70,11 +75,15 @@ Public Class Connection
 
 #Region " Private Members "
     ''' <summary>
-    ''' Shared, so every Connection uses the same provider, and GetConnectionString on one
-    ''' instance changes what the properties of all instances return.
+    ''' Shared, so every Connection uses the same provider. Each instance keeps its own copy of
+    ''' what the provider resolved for it, so the properties of one instance never change when
+    ''' another resolves an alias.
     ''' </summary>
     Private Shared _provider As ConnectionStringProvider = Nothing
     Private Shared _lock As New Object
+    Private _ProviderType As ConnectionStringProvider.ProviderTypes
+    Private _ConnectionString As String
+    Private _Alias As String
 
 
     Private Sub LoadProviders()

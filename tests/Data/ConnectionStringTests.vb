@@ -2,8 +2,8 @@ Imports DrataVia.ConnectionString
 Imports DrataVia.Providers
 Imports Xunit
 
-' Connection keeps one provider for the whole process, and resolving an alias changes what every
-' Connection reads, so tests that resolve aliases (all that reach a database) run one at a time.
+' Connection keeps one provider for the whole process, and tests that resolve aliases (all that
+' reach a database) run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Namespace Data
@@ -20,6 +20,17 @@ Namespace Data
 
             Assert.Equal(ConnectionStringProvider.ProviderTypes.MySQL, connection.ProviderType)
             Assert.Equal("Server=127.0.0.1;Database=dvtest;User ID=dv;Password=pw", connection.ConnectionString)
+        End Sub
+
+        <Fact>
+        Public Sub EachConnectionKeepsItsOwnAlias()
+            Dim mysql As New Connection("DVTestMySql")
+            Dim typed As New Connection("DVTestTyped")
+
+            Assert.Equal("DVTestMySql", mysql.ConnectionStringAlias)
+            Assert.Equal(ConnectionStringProvider.ProviderTypes.MySQL, mysql.ProviderType)
+            Assert.Equal("Server=127.0.0.1;Database=dvtest;User ID=dv;Password=pw", mysql.ConnectionString)
+            Assert.Equal("Data Source=orcl;User Id=dv", typed.ConnectionString)
         End Sub
 
         <Fact>
