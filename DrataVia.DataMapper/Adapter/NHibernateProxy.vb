@@ -1071,6 +1071,7 @@ Namespace Adapter
                 For Each o As Object In ObjectList
                     session.Save(o)
                 Next
+                session.Flush()
 
                 If identityInsert Then
                     session.CreateSQLQuery(String.Format("SET IDENTITY_INSERT {0} OFF", TableName)).ExecuteUpdate()
@@ -1114,6 +1115,7 @@ Namespace Adapter
                 For Each o As Object In ObjectList
                     session.Update(o)
                 Next
+                session.Flush()
             End Using
         End Sub
 
@@ -1148,6 +1150,7 @@ Namespace Adapter
                 For Each o As Object In ObjectList
                     session.Delete(o)
                 Next
+                session.Flush()
 
             End Using
         End Sub

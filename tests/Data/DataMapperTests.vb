@@ -101,6 +101,27 @@ Namespace Data
         End Sub
 
         <Fact>
+        Public Sub BulkVariantsOnAnOrdinarySessionReachTheDatabase()
+            ' The variants DBContext falls back to under remoting.
+            Dim proxy As New Adapter.NHibernateProxy()
+            Dim name As String = NewName("bsr")
+            Dim location As New Location With {.Name = name, .TimeZone = 1}
+            DBContext.AddItem(location)
+
+            proxy.BulkUpdateR({New Location(location.Id, name) With {.TimeZone = 5}})
+            Assert.Equal(5, DBContext.GetItem(Of Location)(location.Id, Cache:=CacheType.NoCache).TimeZone)
+
+            proxy.BulkDeleteR({DBContext.GetItem(Of Location)(location.Id, Cache:=CacheType.NoCache)})
+            Assert.Null(DBContext.GetItem(Of Location)(location.Id, Cache:=CacheType.NoCache))
+
+            Dim ownerId As Integer = New Random().Next(100000000, Integer.MaxValue)
+            proxy.BulkInsertR({New Owner(ownerId, name)}, False)
+            Dim owner As Owner = DBContext.GetItem(Of Owner)(ownerId, Cache:=CacheType.NoCache)
+            Assert.NotNull(owner)
+            DBContext.DeleteItem(owner)
+        End Sub
+
+        <Fact>
         Public Sub UserKeepsItsMembershipColumnsInTheJoinedTable()
             Dim login As String = NewName("dmu")
             Dim user As New User With {.Login = login, .FullName = "Data Mapper", .Password = "pwd-" & login, .IsApproved = True}
