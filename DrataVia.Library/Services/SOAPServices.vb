@@ -648,7 +648,7 @@ Public Class SOAPServices
                 'and they were suplied in the call
                 Dim p As Integer
                 For Each currParam In allParameters
-                    executionParameterList.Add(currParam.Name, execParams(p))
+                    executionParameterList.Add($"{execNameOnly}.{currParam.Name}", execParams(p))
                     p += 1
                 Next
             Else
@@ -755,7 +755,7 @@ Public Class SOAPServices
 
 
         For Each item In soapItens.Skip(1).Where(Function(x) x.Pai <> nomePaiAnterior AndAlso x.Valor IsNot Nothing)
-            sb.AppendLine(String.Format("<{0}{1}>", prefix, item.Nome))
+            sb.Append(String.Format("<{0}{1}>{2}", prefix, item.Nome, System.Security.SecurityElement.Escape(item.Valor)))
 
             For Each subItem In soapItens.Where(Function(p) p.Pai = item.Nome)
                 If soapItens.Any(Function(p) p.Pai = subItem.Nome) Then

@@ -194,6 +194,23 @@ Namespace Forms
         End Sub
 
         <Fact>
+        Public Sub WsseSoapDataSourceSendsItsParameterValue()
+            NewRequest()
+            Using service As New LocalService(
+                Function(request, body)
+                    If request.Url.Query.ToUpper().Contains("WSDL") Then Return CityWsdl.Replace("{URL}", service.Url & "city.asmx")
+                    Return "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><GetCityResponse xmlns=""http://tempuri.org/""><GetCityResult>Porto</GetCityResult></GetCityResponse></soap:Body></soap:Envelope>"
+                End Function)
+                ' WS-Security: the envelope is written by SOAPServices itself, the method's element holding its parameters
+                Dim config As New SOAPConfiguration With {.Endpoint = service.Url & "city.asmx", .MethodName = "GetCity", .AuthenticationType = ServiceAuthenticationType.WSSE,
+                    .Parameters = {New ServiceParameter With {.ParameterName = "code", .ParameterValue = "P"}}}
+                config.SetCredentials("user", "secret")
+                Call New DrataVia.Library.Services.SOAPServices(config).ExecuteService()
+                Assert.Contains(service.Requests, Function(r) r.StartsWith("POST /city.asmx") AndAlso r.Contains("<ns:GetCity>") AndAlso r.Contains("<ns:code>P</ns:code>"))
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub RestEndpointOnAPrivateNetworkHostIsRefused()
             NewRequest()
             ' the blocked networks are 10.0.0.0/8, 172.16.0.0/12, 192.168.0.0/16 and 169.254.169.254, not only their first addresses
