@@ -918,7 +918,7 @@ Public Class WebServices
         xml.AppendLine(String.Format("<{0}{1}>", prefix, mainNode.Nome))
         ' lastParentValue skips items already written as children of the previous item.
         For Each item As ItemXml In itens.Skip(1).Where(Function(x) x.Pai <> lastParentValue AndAlso x.Valor IsNot Nothing)
-            xml.AppendLine(String.Format("<{0}{1}>", prefix, item.Nome))
+            xml.Append(String.Format("<{0}{1}>{2}", prefix, item.Nome, item.Valor))
             For Each subItem As ItemXml In itens.Where(Function(x) x.Pai = item.Nome)
                 If itens.Any(Function(x) x.Pai = subItem.Nome) Then
                     xml.AppendLine(String.Format("<{0}{1}>", prefix, subItem.Nome))

@@ -211,6 +211,16 @@ Namespace Forms
         End Sub
 
         <Fact>
+        Public Sub WsseBodyOfAnObjectParameterHoldsItsPropertyValues()
+            NewRequest()
+            Using service As New LocalService(Function(request, body) CityWsdl.Replace("{URL}", service.Url & "city.asmx"))
+                Dim ws As New DrataVia.Library.WebServices(service.Url & "city.asmx", "user", "secret", DrataVia.Library.WebServices.WebServiceAuthenticationType.WSE3)
+                ' an object parameter "request" with a property "code", flattened as the WSSE call flattens it
+                Assert.Contains("<ns:code>P</ns:code>", ws.CreateSoapBodyString("ns:", New Dictionary(Of String, Object) From {{"request.code", "P"}}))
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub RestEndpointOnAPrivateNetworkHostIsRefused()
             NewRequest()
             ' the blocked networks are 10.0.0.0/8, 172.16.0.0/12, 192.168.0.0/16 and 169.254.169.254, not only their first addresses
