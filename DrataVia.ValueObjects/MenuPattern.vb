@@ -539,10 +539,9 @@ Public Class MenuPattern
 
     ''' <summary>
     ''' Combines the three lists into one: root first, then sub, then selected, skipping any
-    ''' style already present with the same Id. The merge adds into the root list itself (or the
-    ''' sub list when root is empty) rather than a copy, so after a read RootStyles also holds
-    ''' the sub and selected entries. Example: root {1}, sub {2, 1} and selected {3} give {1, 2,
-    ''' 3}, and RootStyles is now that same list.
+    ''' style already present with the same Id. The merge adds into a copy of the root list (or
+    ''' of the sub list when root is empty), so RootStyles and SubStyles keep their own entries.
+    ''' Example: root {1}, sub {2, 1} and selected {3} give {1, 2, 3}, and RootStyles stays {1}.
     ''' </summary>
     Public Overridable ReadOnly Property Styles() As IList(Of MenuStyle)
         Get
@@ -555,10 +554,10 @@ Public Class MenuPattern
             ' Empty lists count as absent. When root and sub are both empty or Nothing,
             ' SelStyles is returned as is, which may be Nothing.
             If _RootStyles IsNot Nothing AndAlso _RootStyles.Count > 0 Then
-                ls = _RootStyles
+                ls = New List(Of MenuStyle)(_RootStyles)
                 ris = True
             ElseIf _SubStyles IsNot Nothing AndAlso _SubStyles.Count > 0 Then
-                ls = _SubStyles
+                ls = New List(Of MenuStyle)(_SubStyles)
             Else
                 Return _SelStyles
             End If
@@ -584,8 +583,8 @@ Public Class MenuPattern
                 Next
             End If
 
-            ' Callers get the live list, so adding to the result also changes RootStyles or
-            ' SubStyles.
+            ' Callers get a copy, so adding to the result leaves RootStyles and SubStyles as they
+            ' are.
             Return ls
 
         End Get

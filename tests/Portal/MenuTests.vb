@@ -56,6 +56,17 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub ReadingAPatternsStylesLeavesItsRootStylesAsTheyWere()
+            Dim pattern As New DrataVia.ValueObjects.MenuPattern With {
+                .RootStyles = New List(Of DrataVia.ValueObjects.MenuStyle) From {New DrataVia.ValueObjects.MenuStyle With {.Id = 1}},
+                .SubStyles = New List(Of DrataVia.ValueObjects.MenuStyle) From {New DrataVia.ValueObjects.MenuStyle With {.Id = 2}}}
+
+            Assert.Equal({1, 2}, pattern.Styles.Select(Function(s) s.Id))
+            ' the styles whose root is the pattern are still only the one
+            Assert.Equal(1, Assert.Single(pattern.RootStyles).Id)
+        End Sub
+
+        <Fact>
         Public Sub TheSameMenuUnderAnotherDivNameCarriesThatName()
             HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/site/Home/home.ashx", ""), New HttpResponse(New StringWriter()))
             Dim menuAlias As String = "mnu" & Guid.NewGuid().ToString("N").Substring(0, 8)
