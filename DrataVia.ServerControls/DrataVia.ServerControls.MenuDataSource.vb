@@ -123,11 +123,11 @@ Public Class MenuDataSource
             For Each m In _MenuItems
 
                 ' With no path, only top-level items are taken. Int of Length / 3 is 1 for
-                ' lengths 3 to 5, e.g. "001" gives 1. With a path, every descendant at any
-                ' depth is taken, but not the item equal to the path itself.
+                ' lengths 3 to 5, e.g. "001" gives 1. With a path, only its direct children are
+                ' taken: "001" takes "001002" but not "001002003".
                 If String.IsNullOrWhiteSpace(_ViewPath) And Int(m.Hierarchy.Length / 3) = 1 Then
                     ldmc.Add(New MenuHierarchyData(m, _MenuItems, _MenuAlias))
-                ElseIf Not String.IsNullOrWhiteSpace(_ViewPath) And m.Hierarchy.StartsWith(_ViewPath) AndAlso m.Hierarchy <> _ViewPath Then
+                ElseIf Not String.IsNullOrWhiteSpace(_ViewPath) And m.Hierarchy.StartsWith(_ViewPath) AndAlso m.Hierarchy <> _ViewPath AndAlso m.Hierarchy.Length = _ViewPath.Length + 3 Then
                     ldmc.Add(New MenuHierarchyData(m, _MenuItems, _MenuAlias))
                 End If
 

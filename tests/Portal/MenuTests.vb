@@ -56,6 +56,33 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub MenuDataSourceGivesAPathsChildrenOnly()
+            HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/site/Home/home.ashx", ""), New HttpResponse(New StringWriter()))
+            Dim menuAlias As String = "mnu" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Dim menu As New Menu With {.MenuAlias = menuAlias, .Readers = "", .Editors = "", .Languages = ""}
+            menu.Id = DrataVia.Menu.Management.MenuConfig.Add(menu)
+            Dim items As New List(Of MenuItem) From {
+                New MenuItem With {.ParentMenu = menu, .Hierarchy = "001", .Name = "News", .Url = "/site/Home/news.ashx", .Readers = ""},
+                New MenuItem With {.ParentMenu = menu, .Hierarchy = "001001", .Name = "Sports", .Url = "/site/Home/sports.ashx", .Readers = ""},
+                New MenuItem With {.ParentMenu = menu, .Hierarchy = "001001001", .Name = "Football", .Url = "/site/Home/football.ashx", .Readers = ""}}
+            Try
+                For Each item In items
+                    item.Id = DrataVia.Menu.Management.MenuItem.Add(item)
+                Next
+
+                ' a bound control asks the subtree of News by its node's path
+                Dim source As System.Web.UI.IHierarchicalDataSource = New DrataVia.ServerControls.MenuDataSource With {.MenuAlias = menuAlias}
+                Dim children = source.GetHierarchicalView("001").Select().Cast(Of System.Web.UI.IHierarchyData)().Select(Function(h) h.Path)
+                Assert.Equal({"001001"}, children)
+            Finally
+                For Each item In items
+                    DrataVia.Menu.Management.MenuItem.Delete(item.Id)
+                Next
+                DrataVia.Menu.Management.MenuConfig.Delete(menu.Id)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub ReadingAPatternsStylesLeavesItsRootStylesAsTheyWere()
             Dim pattern As New DrataVia.ValueObjects.MenuPattern With {
                 .RootStyles = New List(Of DrataVia.ValueObjects.MenuStyle) From {New DrataVia.ValueObjects.MenuStyle With {.Id = 1}},
