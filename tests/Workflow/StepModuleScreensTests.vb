@@ -110,6 +110,24 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub DeadlineStepTakesADeadlineWithoutAContextValueAsUserDefined()
+            Dim node = StepNode("B84B5761-79EC-4773-AF92-9D00E2843DE1", "Prazos")
+            ' a deadline of the step "Pedido", as the deadline editor saves it
+            Dim request = Services.Processo.Configuration.Etapa.List(node.ProcessId).Single(Function(s) s.Nome = "Pedido")
+            Dim prazo As New WFO.Prazo With {.Etapa = request, .Nome = "Resposta", .PrioridadeId = -1, .Tipo = Constantes.TipoPrazo.HorasCorridas, .Valor = "2",
+                                             .Acao = Constantes.TipoAcao.Email, .ParamAcao = "", .Intervalo = ""}
+            Services.Processo.Configuration.Prazo.Create(prazo)
+
+            Dim b = Configure(Admin(), "Modules/Deadline.aspx", node)
+            ' the deadline chosen in its step's list, no context value: the user gives its date when the step runs
+            b.Set("lstetapa", request.Id.ToString()).Set("lstprazo", prazo.Id.ToString()).Click("btnadd")
+
+            Dim added = Assert.Single(DrataVia.WFWorkflow.Modules.Domain.Deadline.List(node.ActivityId))
+            Assert.Equal(prazo.Id, added.PrazoId)
+            Assert.True(String.IsNullOrEmpty(added.ValorDinamico))
+        End Sub
+
+        <Fact>
         Public Sub SubProcessStepCallsASubProcessWithItsParameters()
             Dim node = StepNode("1D6755CE-6FDB-423F-9DB4-897662DA1BD5", "Chamar compras")
             ' the sub-process "Compras" of the process, whose start takes an id

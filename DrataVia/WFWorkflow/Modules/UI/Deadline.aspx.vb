@@ -111,12 +111,10 @@ Public Class Deadline
                     .ValorDinamico = ddlContextValue.GetSelectedValue
                 End With
                 If dead.PrazoId Then
-                    ' A deadline is only created when a context value is chosen; otherwise the
-                    ' click is ignored.
-                    If Not String.IsNullOrWhiteSpace(dead.ValorDinamico) Then
-                        DrataVia.WFWorkflow.Modules.Domain.Deadline.Create(dead)
-                        BindList()
-                    End If
+                    ' Without a context value the deadline is user-defined: the step asks for its
+                    ' date when it runs.
+                    DrataVia.WFWorkflow.Modules.Domain.Deadline.Create(dead)
+                    BindList()
                 End If
             End If
         End If
