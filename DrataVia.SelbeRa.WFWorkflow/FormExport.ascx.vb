@@ -258,10 +258,10 @@ Public Class FormExport
                     messagecontent.AppendLine(String.Format("{0}""base64"": ""{1}"",", blank2, ConvertFileToBase64(fullfilename)))
 
                 Else
-                    ' Quotes are first unescaped and then all escaped again, so a value already
-                    ' holding \" is not escaped twice. For example, a\"b becomes a"b and then a\"b
-                    ' again.
-                    messagecontent.AppendLine(String.Format("{0}""fieldValue"": ""{1}"",", blank2, itemrows(Column.ColumnName).ToString().Replace("\""", """").Replace("""", "\""")))
+                    ' Quotes are first unescaped and then the value is escaped for JSON, so a value
+                    ' already holding \" is not escaped twice. For example, a\"b becomes a"b and
+                    ' then a\"b again.
+                    messagecontent.AppendLine(String.Format("{0}""fieldValue"": ""{1}"",", blank2, HttpUtility.JavaScriptStringEncode(itemrows(Column.ColumnName).ToString().Replace("\""", """"))))
 
                     messagecontent.AppendLine(String.Format("{0}""base64"": """",", blank2))
 
@@ -375,7 +375,7 @@ Public Class FormExport
                     messagecontent.AppendLine(String.Format("{0}""base64"": ""{1}"",", blankOpen, ConvertFileToBase64(fullfilename)))
 
                 Else
-                    messagecontent.AppendLine(String.Format("{0}""fieldValue"": ""{1}"",", blankOpen, itemrows(Column.ColumnName)))
+                    messagecontent.AppendLine(String.Format("{0}""fieldValue"": ""{1}"",", blankOpen, HttpUtility.JavaScriptStringEncode(itemrows(Column.ColumnName).ToString())))
                     messagecontent.AppendLine(String.Format("{0}""base64"": """",", blankOpen))
 
                 End If

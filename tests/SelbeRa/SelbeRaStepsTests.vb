@@ -48,6 +48,30 @@ Namespace SelbeRa
             Assert.Contains("alert('" & MngGlossary.GetText("emptyselect") & "')", b.Html)
         End Sub
 
+        ''' <summary>
+        ''' The form export step (FormExport) writes the record's fields and its grid's rows as JSON: a value with a line
+        ''' break, quotes and a backslash reads back as it is stored.
+        ''' </summary>
+        <Fact>
+        Public Sub FormExportWritesValuesOfTheRecordAndItsGridRowsAsJson()
+            Dim formAlias As String = "S" & Guid.NewGuid().ToString("N").Substring(0, 12)
+            Dim text As String = "linha 1" & vbLf & "diz ""oi"" em c:\temp"
+            Dim run = Sub(sql As String) DrataVia.DataAccess.DAContext.ExecuteNonQuery("SelbeRa", New DrataVia.DataAccess.Controls.DACommand(sql), "")
+            run($"CREATE PROCEDURE fd_Get_{formAlias}(IN CodigoAutomatico INT) SELECT 'linha 1\ndiz ""oi"" em c:\\temp' AS Obs")
+            run($"CREATE PROCEDURE fd_GetByParent_{formAlias}(IN ParentGUID VARCHAR(50)) SELECT 'linha 1\ndiz ""oi"" em c:\\temp' AS Obs")
+            Try
+                Dim export As New DrataVia.SelbeRa.WFWorkflow.FormExport()
+                Dim record As New System.Text.StringBuilder()
+                export.GetFormAttachment(record, New DrataVia.SelbeRa.Structs.confFormulario With {.Apelido = formAlias}, 1)
+                Assert.Equal(text, CStr(Newtonsoft.Json.Linq.JArray.Parse("[" & record.ToString() & "]")(0)("fieldValue")))
+                Dim rows As String = export.LoadChildren(formAlias, Guid.NewGuid().ToString(), 3)
+                Assert.Equal(text, CStr(Newtonsoft.Json.Linq.JArray.Parse(rows)(0)("fieldValue")))
+            Finally
+                run($"DROP PROCEDURE fd_Get_{formAlias}")
+                run($"DROP PROCEDURE fd_GetByParent_{formAlias}")
+            End Try
+        End Sub
+
     End Class
 
 End Namespace
