@@ -111,7 +111,7 @@ Partial Class ConfigDataSources
                 If Not String.IsNullOrWhiteSpace(formConfig.FormFields) Then
 
                     Dim fields = formConfig.FormFields.Split(","c)
-                    If (fields.Count > 1) Then
+                    If (fields.Count > 0) Then
                         dataFieldsForms.SelectedValues = fields.Select(Function(f) f.Trim())
                     End If
                 End If
