@@ -1039,7 +1039,7 @@ Public Class ControlState
     Public Shadows Function Equals(ByVal obj As ControlState) As Boolean
         If Not obj Is Nothing AndAlso Not Me Is Nothing Then
             ' When both names are blank the result is False, even if the flags match.
-            If Not String.IsNullOrWhiteSpace(obj.Control) OrElse Not String.IsNullOrWhiteSpace(Me.Control) Then
+            If Not String.IsNullOrWhiteSpace(obj.Control) AndAlso Not String.IsNullOrWhiteSpace(Me.Control) Then
                 If Me.Control.Equals(obj.Control, StringComparison.InvariantCultureIgnoreCase) _
                     AndAlso Me.IsPriority = obj.IsPriority _
                     AndAlso Me.Visible = obj.Visible Then
@@ -1055,7 +1055,7 @@ Public Class ControlState
     ''' considered.
     ''' </summary>
     Public Shadows Function Equals(ByVal Control As String) As Boolean
-        If Not String.IsNullOrWhiteSpace(Control) OrElse Not String.IsNullOrWhiteSpace(Me.Control) Then
+        If Not String.IsNullOrWhiteSpace(Control) AndAlso Not String.IsNullOrWhiteSpace(Me.Control) Then
             If Me.Control.Equals(Control, StringComparison.InvariantCultureIgnoreCase) Then
                 Return True
             End If

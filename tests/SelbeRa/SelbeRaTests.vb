@@ -109,6 +109,14 @@ Namespace SelbeRa
         End Sub
 
         <Fact>
+        Public Sub ControlStateWithoutANameDiffersFromANamedOne()
+            Dim named As New ControlState("DIV1p1", True, False)
+            Assert.False(New ControlState().Equals(named))
+            Assert.False(New ControlState().Equals("DIV1p1"))
+            Assert.True(New ControlState("div1p1", True, False).Equals(named))
+        End Sub
+
+        <Fact>
         Public Sub DeletedFormIsGone()
             Dim form As confFormulario = NewForm()
             Dim dl As New DLFormulario()
