@@ -429,7 +429,7 @@ Public Class FormField
   ''' <summary>
   ''' Blank input gives an empty string. A value that is not a reference, or that points to
   ''' another data source, is returned unchanged. A matching reference with no rows gives Nothing;
-  ''' otherwise the result is the named column of the first row.
+  ''' otherwise the result is the named column of the first row, empty when it is null.
   ''' </summary>
   Friend Function ApplyDataSourcetoField(ByVal fieldValue As String, ByVal datasourceId As Integer, ByVal dataSourceValues As DataTable) As String
     If String.IsNullOrWhiteSpace(fieldValue) Then
@@ -446,7 +446,7 @@ Public Class FormField
     If dataSourceValues Is Nothing OrElse dataSourceValues.Rows.Count = 0 Then
       Return Nothing
     End If
-    Return CStr(dataSourceValues.Rows(0).Item(testDS.DataSourceReturnValueName))
+    Return If(dataSourceValues.Rows(0).IsNull(testDS.DataSourceReturnValueName), String.Empty, CStr(dataSourceValues.Rows(0).Item(testDS.DataSourceReturnValueName)))
   End Function
 
   Public Overridable Sub PrepareInterface()

@@ -85,6 +85,25 @@ Public Class AlvitixJobsTests
     End Sub
 
     ''' <summary>
+    ''' A source whose first row has no value in the column a field names (a null) leaves the field empty.
+    ''' </summary>
+    <Fact>
+    Public Sub SourceRowWithoutTheNamedValueLeavesTheFieldEmpty()
+        Dim form As Objects.Form = NewForm("Empty")
+        Dim xmlFile As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N") & ".xml")
+        File.WriteAllText(xmlFile, "<places><place><CODE>OPO</CODE></place><place><CODE>LIS</CODE><NAME>Lisboa</NAME></place></places>")
+        Dim places As New XMLFileDS With {.FormId = form.Id, .Title = "Places", .FileName = xmlFile}
+        Management.DataSource.Create(places)
+        NewField(form, "Place", New DataSourceValue(places.Id, "Places", "NAME").Value)
+
+        Dim fields As IEnumerable(Of Objects.FormField) = Management.FormField.List(form.Id)
+        Services.Execution.LoadDataSources(fields)
+
+        Assert.Equal("", fields.Single(Function(f) f.Name = "PLACE").DefaultValue)
+        File.Delete(xmlFile)
+    End Sub
+
+    ''' <summary>
     ''' A web service source asks the service for its description, builds a proxy from it and calls the
     ''' method; a single value comes back as a one-column table (VALUE).
     ''' </summary>
