@@ -540,8 +540,7 @@ Public Partial Class FormsViewer
 
     Private Sub FormsViewer_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
         Dim objFormControl As FormsBase = Nothing
-        objFormControl = DirectCast(LoadControl(FullPathModuleLoad), FormsBase)
-        objFormControl.ID = FileNameModule.Replace(".", "_")
+        objFormControl = DirectCast(PlhForms.FindControl(FileNameModule.Replace(".", "_")), FormsBase)
         CheckVisibleDivs(objFormControl)
     End Sub
 

@@ -188,6 +188,36 @@ Namespace Workflow
             Assert.Empty(PageDriver.Ctl(Of System.Web.UI.WebControls.PlaceHolder)(page, "PlhForms").Controls)
         End Sub
 
+        ''' <summary>
+        ''' The viewer of a form's record hides the DIVs that the step's settings leave out, on the form it shows: a
+        ''' form's control and its fields' settings (XMLConfig.xml) in the form's folder, as the generator leaves them.
+        ''' </summary>
+        <Fact>
+        Public Sub FormsViewerHidesTheDivsTheStepLeavesOut()
+            Dim login As String = NewAdministrator("fvw")
+            NewRequest(login)
+            Dim area = NewArea("Viewer")
+            Dim form As New DrataVia.SelbeRa.Structs.confFormulario With {.PortalID = area.Portal.Id, .AreaID = area.Id, .Titulo = "Pedido", .Apelido = "S" & Guid.NewGuid().ToString("N").Substring(0, 12)}
+            form.Id = New DrataVia.SelbeRa.Management.DLFormulario().Add(form, 0)
+            Dim folder As String = IO.Path.Combine(SiteHost.WebFolder, "WFContent", "AppData", area.Portal.Folder, area.Folder)
+            IO.Directory.CreateDirectory(IO.Path.Combine(folder, "Formulario", form.Id.ToString()))
+            IO.File.WriteAllText(IO.Path.Combine(folder, "Formulario", form.Id.ToString(), form.Apelido & ".ascx"),
+                "<%@ Control Language=""C#"" Inherits=""DrataVia.SelbeRa.UI.FormsBase"" %>" &
+                "<%@ Register TagPrefix=""sb"" Namespace=""DrataVia.SelbeRa.Toolbox.Web.UI"" Assembly=""DrataVia.SelbeRa.Toolbox.Web.UI"" %>" &
+                "<asp:Panel ID=""updateFormAuto"" runat=""server"" /><sb:DIV ID=""DIV1p1"" runat=""server"">Parte A</sb:DIV><sb:DIV ID=""DIV2p1"" runat=""server"">Parte B</sb:DIV>")
+            ' (the viewer reads the settings at the form's folder as the area's data path names it, "Formulario\id\")
+            IO.File.WriteAllText(folder & "Formulario\" & form.Id & "\XMLConfig.xml",
+                "<ControlConfig><Objetos><DIV1p1><Apelido>ParteA</Apelido></DIV1p1><DIV2p1><Apelido>ParteB</Apelido></DIV2p1></Objetos></ControlConfig>")
+            Dim activityId = NewActivityId()
+            Call New DrataVia.SelbeRa.Management.DLFormularioWorkFlow().Add(New DrataVia.SelbeRa.Structs.confFormularioWorkFlow With {.AtividadeId = activityId, .Apelido = form.Apelido, .Multiplo = 1, .DIV = "ParteA"}, 0)
+            Dim enc = Function(n As Integer) System.Web.HttpUtility.UrlEncode(DrataVia.Library.Encryption.EncNumber(n))
+
+            Dim b = New Browser(login).Open("WFContent/Modules/WFWorkflow/Modules/FormsViewer.aspx", $"ATIVIDADEID={enc(activityId)}&ITEMID={enc(1)}&CODIGOID={enc(1)}")
+
+            Assert.Contains("Parte A", b.Text)
+            Assert.DoesNotContain("Parte B", b.Text)
+        End Sub
+
     End Class
 
 End Namespace
