@@ -90,15 +90,13 @@ Public Class AccessListTests
         Roles.AddUserToRole(login, role.Name)
 
         ' with the custom role manager on, a blank user name stands for the signed-in user
-        Dim settings = System.Configuration.ConfigurationManager.AppSettings
-        GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(settings, False)
-        settings.Set("WFFramework.CustomRoleManager", "true")
+        Setting("WFFramework.CustomRoleManager", "true")
         Try
             Dim provider As New DrataVia.BaseProviders.WFFAccessControlProvider()
             NewRequest(login)
             Assert.True(provider.IsUserInAllRoles(String.Empty, role.Id.ToString()))
         Finally
-            settings.Remove("WFFramework.CustomRoleManager")
+            RestoreSettings()
         End Try
     End Sub
 

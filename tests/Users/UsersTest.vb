@@ -23,6 +23,24 @@ Public MustInherit Class UsersTest
         End If
     End Sub
 
+    Private Shared ReadOnly _undo As New List(Of Action)
+
+    ''' <summary>Sets an application setting, as web.config would, until RestoreSettings (the settings read within a request and outside one differ).</summary>
+    Protected Shared Sub Setting(key As String, value As String)
+        Dim settings = System.Configuration.ConfigurationManager.AppSettings
+        Dim old As String = settings(key)
+        GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(settings, False)
+        settings.Set(key, value)
+        _undo.Add(Sub() If old Is Nothing Then settings.Remove(key) Else settings.Set(key, old))
+    End Sub
+
+    Protected Shared Sub RestoreSettings()
+        For Each undo In _undo.AsEnumerable().Reverse()
+            undo()
+        Next
+        _undo.Clear()
+    End Sub
+
     Private licence As Licence
 
     ''' <summary>The test begins behind the program's licence check, by its own call: a licence in force with the features until it ends.</summary>

@@ -18,24 +18,6 @@ Namespace Workflow
     Public Class WorkflowEngineJobsTests
         Inherits UsersTest
 
-        Private Shared ReadOnly _undo As New List(Of Action)
-
-        ''' <summary>Sets an application setting, as web.config would, until RestoreSettings (the settings read within a request and outside one differ).</summary>
-        Private Shared Sub Setting(key As String, value As String)
-            Dim settings = ConfigurationManager.AppSettings
-            Dim old As String = settings(key)
-            GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(settings, False)
-            settings.Set(key, value)
-            _undo.Add(Sub() If old Is Nothing Then settings.Remove(key) Else settings.Set(key, old))
-        End Sub
-
-        Private Shared Sub RestoreSettings()
-            For Each undo In _undo.AsEnumerable().Reverse()
-                undo()
-            Next
-            _undo.Clear()
-        End Sub
-
         Private Shared _areaId As Integer
 
         ''' <summary>An area of the tests' own, whose data folder (exports, items' files) lies under the site's root.</summary>
