@@ -188,6 +188,8 @@ Namespace Portal
                 Dim poll As New ModuleValues.Poll With {.AreaId = 1, .Question = NewLogin("Coffee or tea? "), .Published = True, .GraphType = 1, .Image = "", .Message = "", .Voted = ""}
                 poll.Answers = New List(Of ModuleValues.PollAnswer) From {New ModuleValues.PollAnswer With {.Answer = "Coffee", .Poll = poll, .Image = "", .AltText = "", .Message = ""}}
                 Modules.Poll.Create(poll)
+                ' the site's lists learn of the poll saved in the test's own domain
+                AdminScreensTests.SyncCache()
                 Dim page As PortalValues.PortalPage = Nothing
                 Dim b = NewEditor(page)
                 Dim frame = Insert(b, page, "poll", "Poll")
