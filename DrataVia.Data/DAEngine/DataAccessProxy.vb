@@ -401,8 +401,6 @@ Namespace DAEngine
                     providerCommand.CommandTimeout = CInt(Settings.GetSetting("WFFramework.DBExecute.Timeout", "0"))
                 End If
                 adapter.SelectCommand = providerCommand
-                ' On a later non-deadlock error, output is not reset, so the caller receives
-                ' whatever Fill loaded.
                 adapter.Fill(output)
 
                 If config.provider = Providers.ConnectionStringProvider.ProviderTypes.Oraclenative Or config.provider = Providers.ConnectionStringProvider.ProviderTypes.OracleODP Then
@@ -431,6 +429,8 @@ Namespace DAEngine
                     Return ExecuteDataSet(command, SessionId, retryCounter + 1)
                 Else
                     Events.Raise(EventTypes.FatalError, command.CommandText, ex.Message, EventCodes.Application, ex)
+                    ' Any error other than a deadlock returns an empty DataSet, not what Fill loaded.
+                    output = New DataSet
                 End If
             Finally
                 DAConfigCollection.Update(SessionId, config)

@@ -112,6 +112,8 @@ Namespace DataAccess
                 Assert.True(CInt(add.Parameters("DAC_N_ID").Value) > 0)
                 ' The old layer reports a failing command as -1 instead of throwing.
                 Assert.Equal(-1, da.ExecuteNonQuery(New DACommand("DELETE FROM WFDAC_NO_SUCH_TABLE"), session))
+                ' A batch that fails after its first result gives an empty DataSet, not that first table.
+                Assert.Equal(0, da.ExecuteDataSet(New DACommand("SELECT 1 AS FIRST_TABLE; SELECT * FROM WFDAC_NO_SUCH_TABLE"), session).Tables.Count)
             Finally
                 da.Close(session)
             End Try
