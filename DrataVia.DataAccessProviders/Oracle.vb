@@ -95,9 +95,11 @@ Public Class DBOracleCommand
         ' replaced by a freshly written temporary LOB on this connection.
         For i = 0 To Parameters.Count - 1
             If Parameters(i).OracleType = OracleType.Clob AndAlso Parameters(i).Direction = ParameterDirection.Input Then
-                ' The temporary LOB is created and filled inside its own transaction on the
-                ' command's connection, and that transaction is committed once the write ends.
-                txn = CType(Connection.BeginTransaction(), OracleTransaction)
+                ' The temporary LOB is created and filled inside the command's transaction when it
+                ' has one; else inside its own transaction on the command's connection, and that
+                ' transaction is committed once the write ends.
+                txn = CType(Transaction, OracleTransaction)
+                If txn Is Nothing Then txn = CType(Connection.BeginTransaction(), OracleTransaction)
                 cmd = New OracleCommand
                 cmd.Connection = txn.Connection
                 cmd.Transaction = txn
@@ -121,7 +123,7 @@ Public Class DBOracleCommand
                 l.BeginBatch(OracleLobOpenMode.ReadWrite)
                 l.Write(Buffer, 0, Buffer.Length)
                 l.EndBatch()
-                txn.Commit()
+                If txn IsNot Transaction Then txn.Commit()
 
                 ' From here on the parameter holds the OracleLob, not the original string.
                 Parameters(i).Value = l
