@@ -92,9 +92,8 @@ namespace DrataVia.DataAccess.Providers
 				// expects a SPACE, so pass a space instead
 				if (command.Parameters[i].DbType == DATypes.Char | command.Parameters[i].DbType == DATypes.NChar | command.Parameters[i].DbType == DATypes.NVarchar | command.Parameters[i].DbType == DATypes.Varchar)
 				{
-					// Null converts to an empty string here too, so a null string value is also
-					// sent as a single space.
-					if (Convert.ToString(command.Parameters[i].Value) == "")
+					// Only a real "" string is swapped; null and DBNull are sent as null.
+					if ("".Equals(command.Parameters[i].Value))
 					{
 						// This writes the space back into the caller's parameter. PrepareOutput
 						// turns a returned " " back into "".

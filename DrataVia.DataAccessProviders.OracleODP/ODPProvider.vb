@@ -58,10 +58,9 @@ Imports Oracle.ManagedDataAccess.Client
 
             'Convert text datatypes to " " if they are set to "", oracle treats "" as null. this is a patch, not perpetual.
             If Command.Parameters.Item(CountParameters).DbType = DATypes.balVarChar OrElse Command.Parameters.Item(CountParameters).DbType = DATypes.balChar OrElse Command.Parameters.Item(CountParameters).DbType = DATypes.balNativeOracleChar OrElse Command.Parameters.Item(CountParameters).DbType = DATypes.balNativeOracleNChar Then
-                If Convert.ToString(Command.Parameters.Item(CountParameters).Value) = "" Then
-                    ' Convert.ToString returns "" for Nothing and for DBNull too, so a text
-                    ' parameter left unset is also sent as " " rather than as null. The value
-                    ' is written back into the caller's DACommand, which keeps " " afterwards.
+                If "".Equals(Command.Parameters.Item(CountParameters).Value) Then
+                    ' Only a real "" string is swapped; Nothing and DBNull are sent as null. The
+                    ' value is written back into the caller's DACommand, which keeps " " afterwards.
                     Command.Parameters.Item(CountParameters).Value = " "
                 End If
             End If

@@ -92,9 +92,9 @@ Public Class DBOracleCommand
         Dim txn As OracleTransaction = Nothing
 
         ' Runs before every execute, so every input parameter whose type compares equal to Clob is
-        ' replaced by a freshly written temporary LOB on this connection.
+        ' replaced by a freshly written temporary LOB on this connection; a DBNull one stays null.
         For i = 0 To Parameters.Count - 1
-            If Parameters(i).OracleType = OracleType.Clob AndAlso Parameters(i).Direction = ParameterDirection.Input Then
+            If Parameters(i).OracleType = OracleType.Clob AndAlso Parameters(i).Direction = ParameterDirection.Input AndAlso Not IsDBNull(Parameters(i).Value) Then
                 ' The temporary LOB is created and filled inside the command's transaction when it
                 ' has one; else inside its own transaction on the command's connection, and that
                 ' transaction is committed once the write ends.
@@ -204,10 +204,10 @@ Public Class Oracle
 
             If Command.Parameters(i).DbType = DATypes.Varchar OrElse Command.Parameters(i).DbType = DATypes.String OrElse _
                      Command.Parameters(i).DbType = DATypes.Char OrElse Command.Parameters(i).DbType = DATypes.NChar Then
-                ' Oracle treats an empty string as NULL, so empty or null text becomes a single
-                ' space. This also rewrites the caller's parameter value. PrepareOutput turns " "
-                ' back into "".
-                If System.Convert.ToString(Command.Parameters(i).Value) = "" Then Command.Parameters(i).Value = " "
+                ' Oracle treats an empty string as NULL, so an empty string becomes a single
+                ' space; Nothing and DBNull stay null. This also rewrites the caller's parameter
+                ' value. PrepareOutput turns " " back into "".
+                If "".Equals(Command.Parameters(i).Value) Then Command.Parameters(i).Value = " "
             End If
 
             NewData.OracleType = ConvertDbTypeToOracleDbType(Command.Parameters(i).DbType)
