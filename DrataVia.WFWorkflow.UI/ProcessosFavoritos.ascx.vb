@@ -85,7 +85,8 @@ Public Class ProcessosFavoritos
             End If
             PageSetup()
             CheckProfileProperty()
-            BindList()
+            ' Without the profile property there is nothing to read, so nothing is bound.
+            If ProfilePropertyOK Then BindList()
         End If
         ' Runs on every request, postbacks included, because client script blocks and
         ' OnClientClose are not kept between requests.

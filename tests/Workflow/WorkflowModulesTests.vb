@@ -81,9 +81,9 @@ Namespace Workflow
                 editor.Open(path, "ACTION=" & frame.Groups(1).Value)
             End Sub
 
-            ''' <summary>The page as a user of the site (by login) opens it.</summary>
-            Public Function Visit(login As String) As Browser
-                Return New Browser(login).Open(path)
+            ''' <summary>The page as a user of the site (by login) opens it, on the site given (the site's, if none).</summary>
+            Public Function Visit(login As String, Optional site As SiteHost = Nothing) As Browser
+                Return New Browser(login, site).Open(path)
             End Function
 
             Public Sub Dispose() Implements IDisposable.Dispose
@@ -287,6 +287,30 @@ Namespace Workflow
                     favs.Set(row.Groups(1).Value & "chkFavorito", "on").Click("btnsalvar")
                     visit.Click("lnkRefresh")
                     Assert.Contains(procName & " Start", Containers(visit)(2))
+                End Using
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub FavouritesModuleOfASiteWithoutItsProfilePropertyHidesAndThePageStillOpens()
+            Using Licence.Grant(Features.Workflow, Features.Administration, Favourites)
+                Dim admin = Portal.AdminScreensTests.NewAdmin()
+                Dim userLogin As String = NewLogin("usr")
+                CreateUser(userLogin, "Secret#123")
+                Using page As New ModulePage(admin, "wfprfav")
+                    page.Publish()
+                    ' a site whose web.config adds no profile property WFWFavoritos (the module's warning asks for it)
+                    Dim copy As String = SiteHost.CopyOfWeb("nofav-site", False, "dratavia")
+                    Dim config As String = IO.Path.Combine(copy, "web.config")
+                    IO.File.WriteAllText(config, Regex.Replace(IO.File.ReadAllText(config), "<add name=""WFWFavoritos""[^>]*/>", ""))
+                    Dim site As SiteHost = SiteHost.Over(copy)
+                    Using Licence.GrantOn({site}, Features.Workflow, Features.Administration, Favourites)
+                        ' the page shows, without sending the browser on to itself with the module's load error (ERRITEM), and
+                        ' without the module
+                        Dim visit = page.Visit(userLogin, site)
+                        Assert.True(visit.Answer.Location Is Nothing, "the page sent the browser on to " & visit.Answer.Location)
+                        Assert.Empty(Containers(visit))
+                    End Using
                 End Using
             End Using
         End Sub
