@@ -788,14 +788,15 @@ Public Class SubProcess
         End Function
 
         ''' <summary>
-        ''' Parameters hold "name þ value" entries separated by ";". Names are compared after
+        ''' Parameters hold "name þ value" entries separated by ";"; a ";" that is not followed by
+        ''' the next "nameþ" or the end belongs to the value. Names are compared after
         ''' ClearStr and case-insensitively, and the first match wins. Empty Parameters gives
         ''' String.Empty; no match gives Nothing.
         ''' </summary>
         Private Function GetSPField(ByVal fieldName As String) As String
             If String.IsNullOrWhiteSpace(SubProcessConfig.Parameters) Then Return String.Empty
             Dim params As List(Of String) = New List(Of String)()
-            params.AddRange(SubProcessConfig.Parameters.Split(";"))
+            params.AddRange(System.Text.RegularExpressions.Regex.Split(SubProcessConfig.Parameters, ";(?=[^;þ]*þ|$)"))
             Return params.Where(Function(p) Not String.IsNullOrWhiteSpace(p) AndAlso
                                  ClearStr(p.Split("þ"c)(0)).Equals(fieldName, StringComparison.InvariantCultureIgnoreCase)).
                              Select(Function(p) p.Split("þ"c)(1)).FirstOrDefault
@@ -845,7 +846,8 @@ Public Class SubProcess
             Content.AppendLine("<ITEM>")
             Content.AppendFormat("<SPID><![CDATA[{0}]]></SPID>", SubProcessId.ToString)
             Dim params As List(Of String) = New List(Of String)()
-            params.AddRange(SubProcessConfig.Parameters.Split(";"))
+            ' Split as in GetSPField, so a ";" in a value stays in it.
+            params.AddRange(System.Text.RegularExpressions.Regex.Split(SubProcessConfig.Parameters, ";(?=[^;þ]*þ|$)"))
             For spidx = 0 To params.Count - 1
                 If Not String.IsNullOrWhiteSpace(params(spidx)) Then
                     Dim fieldName As String = ClearStr(params(spidx).Split("þ"c)(0))

@@ -147,6 +147,25 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub SubProcessStepKeepsATitleWithASemicolon()
+            Dim node = StepNode("1D6755CE-6FDB-423F-9DB4-897662DA1BD5", "Chamar compras")
+            Dim start As New Node With {.ProcessId = node.ProcessId, .ModuleGuid = "E673CA71-CA02-48F4-9FAF-701B880E39E2", .Title = "Compras",
+                                        .Ports = {New NodePort With {.IsInputPort = False, .Title = "out"}}}
+            Services.Processo.Configuration.Node.Create(start)
+            Services.Processo.Configuration.SubProcess.Create(New WFO.SubProcess With {.AtividadeId = start.ActivityId, .ProcessoId = node.ProcessId, .Titulo = "Compras", .Parameters = "IDTEXT;id;"})
+
+            Dim b = Configure(Admin(), "Components/SubProcess.aspx", node)
+            b.Change("lstSubProcess", start.ActivityId.ToString())
+            b.Set("txtTitle", "Compra; urgente").Set("ddlParValue$Input", "%%WFLParams.ItemProcesso.Item.Id%%").Click("btnok")
+            AssertSaved(b, node)
+
+            ' the dialog opened again shows the whole title, and the sub-process the step calls takes it whole
+            Assert.Equal("Compra; urgente", Configure(Admin(), "Components/SubProcess.aspx", node).Field("txtTitle"))
+            Dim config As New DrataVia.WFWorkflow.UI.SubProcess.SubProcessConfigurator(Services.Processo.Configuration.SubProcess.GetInfo(node.ActivityId), Nothing, 0) With {.SubProcessId = 1}
+            Assert.Equal("Compra; urgente", config.GetSubProcessTitle())
+        End Sub
+
+        <Fact>
         Public Sub SubProcessStartTakesNoSecondIdTextParameter()
             Dim node = StepNode("E673CA71-CA02-48F4-9FAF-701B880E39E2", "Compras")
             Dim b = Configure(Admin(), "Components/SubProcessStart.aspx", node)
