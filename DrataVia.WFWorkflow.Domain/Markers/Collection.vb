@@ -676,7 +676,15 @@ Namespace Markers
             'esse OBJETO é usado somente para informar que chamada está sendo executada em modo assíncrono; caso
             'chamada original carregue o conteúdo da tela antes do final da execução, o sistema recupera DESSE OBJETO
             'a mensagem que deve retornar informando que o resultado ainda não está disponível
-            Dim respList As IEnumerable(Of MarkerItem) = CollectionLoading.LoadCollection(config.MarkerConfig, config.Filters, config.MaximumRows, config.StartRowIndex)
+            Dim respList As Object
+            ' A failure is logged and its exception replaces the waiting placeholder, which List reads
+            ' as no list (Nothing), so the list no longer reports that it is loading.
+            Try
+                respList = CollectionLoading.LoadCollection(config.MarkerConfig, config.Filters, config.MaximumRows, config.StartRowIndex)
+            Catch ex As Exception
+                Monitoring.Events.Raise(Monitoring.EventTypes.Exception, "MarkersCollection.ListAsync", ex.ToString, CType(111000, Monitoring.EventCodes), Nothing)
+                respList = ex
+            End Try
 
             ' Same as in CountAsync: the captured request context is restored before the cache
             ' write.

@@ -399,6 +399,22 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub MarkerListWhoseLoadFailsStopsReportingItIsLoading()
+            SignInNewUser("wfj")
+            Dim proc As WFO.Processo = DesignProcess()
+            Dim config As New MarkerList.Configuracao With {.ContentId = New Random().Next(100000, 900000), .Processos = New List(Of Integer) From {proc.Id},
+                .Filtros = New List(Of MarkerList.FiltroListagem), .SortField = "", .IncludeFinished = True,
+                .Campos = New List(Of MarkerList.CampoListagem) From {
+                    New MarkerList.CampoListagem With {.Identificador = "MKR:FASEVALUE", .MarcadorPrincipal = True, .MarkerName = "FASE", .Ordem = 1},
+                    New MarkerList.CampoListagem With {.Identificador = "DATA:%%[pedido]VALOR%%", .Ordem = 2}}}
+            ' a filter on the data column with a number past a whole number's range, which fails the list's load in the background
+            Dim listed = Services.Listagens.Markers.List(config, New List(Of MarkerList.FiltroListagem) From {
+                New MarkerList.FiltroListagem With {.Identificador = "DATA:%%[pedido]VALOR%%", .Operacao = "GT", .Operador1 = "99999999999"}}, 0, 0)
+
+            Assert.False(TypeOf listed Is DrataVia.WFWorkflow.Domain.Markers.WaitingResults(Of Listagem.MarkerItem), "the list still reports it is loading")
+        End Sub
+
+        <Fact>
         Public Sub FinishedListOfAUniqueMarkerCountsOnlyItsLastValue()
             Try
                 Dim userId As Integer = SignInNewUser("wfj")
