@@ -114,9 +114,14 @@ Public Class ProcessoPadrao
             .SkipDuplicate = chkskipdup.Checked
 
             If txtarquivamento.Text <> "" Then
-                ' Empty text stores 0. Any other text must convert to Short, or CShort throws; for
-                ' example, "40000" overflows.
-                .Arquivamento = CShort(txtarquivamento.Text)
+                ' Empty text stores 0. Any other text must convert to Short; text that does not, for
+                ' example "40000", which overflows, saves nothing and shows the number error.
+                Try
+                    .Arquivamento = CShort(txtarquivamento.Text)
+                Catch ex As Exception
+                    Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Error", "alert('" + Glossary.GetText("errnumber", Nothing) + "');", True)
+                    Exit Sub
+                End Try
             Else
                 .Arquivamento = 0
             End If

@@ -58,6 +58,16 @@ Namespace Workflow
         End Sub
 
         <Fact>
+        Public Sub TheDefaultProcessRefusesAnArchivingPeriodBeyondItsRange()
+            Licensed(Features.Administration, Features.Processes)
+            ' a period of digits that is too large for the period's whole number (a browser whose script doesn't check it)
+            Dim b = Portal.AdminScreensTests.NewAdmin().Open("WFAdmin/WFWorkflow/ProcessoPadrao.aspx")
+            b.Set("txtarquivamento", "40000").Click("btnok")
+            Assert.True(b.Answer.Error Is Nothing, "the page failed: " & b.Answer.Error)
+            Assert.Contains("alert('" & DrataVia.Globalization.Glossary.GetText("errnumber", Nothing) & "');", b.Html)
+        End Sub
+
+        <Fact>
         Public Sub AProcessExportedThroughItsDialogImportsBackAsANewProcess()
             Licensed(Features.Administration, Features.Processes)
             Dim login As String = Nothing
