@@ -179,11 +179,11 @@ Public Class CustomLogin
     Private Sub ChangeUserPassword()
         Dim login As String = txtlogin.Text
         Dim pwd As String = Nothing
+        If ValdaRex.Management.Settings.CurrentUser IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(ValdaRex.Management.Settings.CurrentUser.Login) Then
+            login = ValdaRex.Management.Settings.CurrentUser.Login
+        End If
         If CBool(GetMetaValue("reqoldpwd")) OrElse ValdaRex.Management.Settings.CurrentUser Is Nothing Then
             Try
-                If ValdaRex.Management.Settings.CurrentUser IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(ValdaRex.Management.Settings.CurrentUser.Login) Then
-                    login = ValdaRex.Management.Settings.CurrentUser.Login
-                End If
                 login = If(login, String.Empty)
                 pwd = txtpwd.Text
                 If String.IsNullOrWhiteSpace(txtpwd.Text) Then

@@ -220,6 +220,24 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub LoginModuleChangesTheSignedInVisitorsPasswordWithoutAskingTheOldOne()
+            Licensed(Features.Administration, LoginModule)
+            Dim page As New EditedPage("password")
+            Dim login As Integer = page.Insert("Login")
+            page.OpenSettings(login).Set("META_pwdchange", "True").Set("META_reqoldpwd", "False").Click("btnok")
+            EditedPage.WithPageExport(page.Editor,
+                Sub()
+                    page.Publish()
+                    ' a signed-in visitor sees no login box, only the new password and its confirmation
+                    Dim visitor As String = NewVisitor("chg", "Changing")
+                    page.Visit(visitor).Set("txtpwdchg", "Changed#456").Set("txtpwdconf", "Changed#456").Click("btnok")
+                    ' the new password signs the visitor in
+                    Dim b As Browser = page.Visit().Set("txtlogin", visitor).Set("txtpwd", "Changed#456").Click("btnok")
+                    Assert.EndsWith("/default.ashx", b.Answer.Location)
+                End Sub)
+        End Sub
+
+        <Fact>
         Public Sub GalleryEditAddsAnImageThatTheSlideShowShowsToAVisitor()
             Licensed(Features.Administration, Features.Gallery, SlideShowModule)
             Dim page As New EditedPage("gallery")
