@@ -390,7 +390,7 @@ Partial Public Class WFMembershipProvider
 		Try
 			'This gets all of the matching UserBase records
 			Dim iusers As IEnumerable(Of Interfaces.IUserBase) = UserBaseManager.ListUsers(Sort.CreateSortList(fieldToMatch, True), Filter.CreateFilter(Expressions.CreateFilter(fieldToMatch, DMPAttributes.Interfaces.IListFilter.CompareType.IsLike, fieldValueToMatch, True)), pageSize, pageSize * pageIndex, Nothing)
-			'Use this to return totalRecords - based on number selected from UserBase
+			'The membership records of this page's users
 			Dim allMembership As New List(Of Membership)
 			'now, iterate through the users list and get their membership records
 
@@ -400,7 +400,7 @@ Partial Public Class WFMembershipProvider
 					allMembership.Add(tmpMembership)
 				End If
 			Next
-			totalRecords = allMembership.Count
+			totalRecords = DBContext.CountItems(Of DrataVia.Objects.UserBase)(Filter.CreateFilter(Expressions.CreateFilter(fieldToMatch, DMPAttributes.Interfaces.IListFilter.CompareType.IsLike, fieldValueToMatch, True)), True, CacheManagement.CacheType.Both)
 			toReturn = GetMembersFromVO(allMembership)
 		Catch ex As Exception
 			Events.Raise(EventTypes.Error, "WFMembershipProvider", ex.ToString, EventCodes.MembershipProvider, Nothing)

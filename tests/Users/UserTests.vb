@@ -92,6 +92,21 @@ Public Class UserTests
     End Sub
 
     <Fact>
+    Public Sub FindUsersByNameOrEmailCountsEveryMatchNotOnlyThePage()
+        Dim prefix As String = NewLogin("fnd")
+        For i As Integer = 1 To 3
+            CreateUser(prefix & i, "Secret#123")
+        Next
+        Dim total As Integer
+        NewRequest()
+        Assert.Equal(2, Membership.FindUsersByName(prefix & "%", 0, 2, total).Count)
+        Assert.Equal(3, total)
+        NewRequest()
+        Assert.Equal(1, Membership.FindUsersByEmail(prefix & "%", 1, 2, total).Count)
+        Assert.Equal(3, total)
+    End Sub
+
+    <Fact>
     Public Sub UnknownOrUnapprovedUserIsNotValid()
         NewRequest()
         Assert.False(Membership.ValidateUser(NewLogin("nobody"), "Secret#123"))
