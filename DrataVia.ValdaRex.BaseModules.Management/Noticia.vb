@@ -271,8 +271,8 @@ Public Class Noticia
 	''' <param name="banners"></param>
 	''' <returns></returns>
 	Private Shared Function VerifyFilters(ByVal item As NoticiaViewModel, ByVal destaques As Integer, ByVal banners As Integer, ByVal withImages As Integer) As Boolean
-		If Not destaques = 0 AndAlso Not item.Destaque Then Return False
-		If banners > 0 AndAlso String.IsNullOrWhiteSpace(item.ImgBanner) Then Return False
+		If destaques = 1 AndAlso Not item.Destaque Then Return False
+		If banners = 1 AndAlso String.IsNullOrWhiteSpace(item.ImgBanner) Then Return False
 		If destaques = 1 Then
 			If Not item.Destaque Then Return False
 		ElseIf destaques = 2 Then

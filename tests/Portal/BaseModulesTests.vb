@@ -119,6 +119,19 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub PortalListWithTheHighlightOrBannerFilterAtTwoShowsTheItemsWithout()
+            Dim board As ValueObjects.Editoria = NewEditoria("Board")
+            Dim plain As ValueObjects.Noticia = NewNoticia("Minutes", board)
+            Dim marked As New ValueObjects.Noticia With {.Titulo = "Election", .Conteudo = "x", .Criacao = Now, .Destaque = True, .ImgBanner = "vote.png"}
+            marked.Editorias.Add(board)
+            Management.Noticia.Save(marked)
+
+            ' 2: only the items not highlighted; only the items without a banner
+            Assert.Equal({plain.Id}, Management.Noticia.ListNonPaged(Destaques:=2, Editorias:=New ArrayList From {board.Id}).Select(Function(n) n.Id).ToArray())
+            Assert.Equal({plain.Id}, Management.Noticia.ListNonPaged(Banners:=2, Editorias:=New ArrayList From {board.Id}).Select(Function(n) n.Id).ToArray())
+        End Sub
+
+        <Fact>
         Public Sub ItemReadersComeBeforeSectionReaders()
             ' -2 is every registered user, -6 every anonymous visitor; this request is anonymous.
             Dim members As ValueObjects.Editoria = NewEditoria("Members")
