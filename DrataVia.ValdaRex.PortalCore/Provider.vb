@@ -341,7 +341,7 @@ Public Class Provider
                 Case "currentpageurl", "page.currentpageurl"
                     ' With no request, GetURL is called with page id 0.
                     Return PortalPage.GetURL(If(Settings.Request?.CurrentPage.Id, 0))
-                Case "currentrawurl", "page.currentrawurl", "rawurl"
+                Case "currentrawurl", "page.currentrawurl", "rawurl", "page.currentfullurl"
                     ' The full request URL, including host and query string. It is an empty string
                     ' when there is no current request.
                     Return If(HttpContext.Current?.Request?.Url.ToString, String.Empty)

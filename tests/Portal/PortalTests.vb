@@ -115,6 +115,14 @@ Namespace Portal
         End Sub
 
         <Fact>
+        Public Sub FullUrlOfferedByTheCatalogueGivesTheRequestsUrl()
+            NewRequest("http://localhost/site/Home/home.ashx")
+            Dim provider As New DrataVia.ValdaRex.PortalCore.Provider()
+            Dim entry = provider.ListContextVariables().Single(Function(v) v.Name = "Page.CurrentFullURL")
+            Assert.Equal("http://localhost/site/Home/home.ashx", provider.GetContextValue(entry.Path.Trim("%"c)))
+        End Sub
+
+        <Fact>
         Public Sub PublishPageWithoutApprovalGroup()
             ' Area 1 has no approval group, so the page is published at once (Manager.StartPublish).
             Dim publisher As String = NewUser()
