@@ -122,8 +122,7 @@ Public Class CodeGeneration
     ''' <summary>
     ''' The dll is named after the form alias and placed in the bin folder. E.g. base
     ''' "C:\site\", search path "bin" and alias "Cad" give "C:\site\bin\Cad.dll". Any non-empty
-    ''' compiler message becomes E26. An exception is only logged and returns the value held so
-    ''' far.
+    ''' compiler message becomes E26, and so does an exception, once it is logged.
     ''' </summary>
     Public Function MakeAssemblyAscx() As String
 
@@ -156,6 +155,7 @@ Public Class CodeGeneration
 
         Catch ex As Exception
             Monitoring.Events.Raise(Monitoring.EventTypes.Error, "SelbeRa.Engine.CodeGeneration.MakeAssemblyAscx", ex.ToString())
+            Return SelbeRa.Management.MngGlossary.GetText("E26")
         End Try
 
         Return strReturn
