@@ -109,8 +109,8 @@ Public Class Migracao
                                     Dim ts As TimeSpan = New TimeSpan(0, deadline, 0)
                                     Dim tsRev As TimeSpan = New TimeSpan(0, deadline * 0.7, 0) 'atraso parcial com relação ao prazo Master
                                     If deadLineType = 1 Then
-                                        deadlineText = ts.ToString("hh:mm")
-                                        deadlineTextRevisao = tsRev.ToString("hh:mm")
+                                        deadlineText = ts.ToString("hh\:mm")
+                                        deadlineTextRevisao = tsRev.ToString("hh\:mm")
                                     Else
                                         deadlineText = ts.ToString("dd")
                                         deadlineTextRevisao = tsRev.ToString("dd")
