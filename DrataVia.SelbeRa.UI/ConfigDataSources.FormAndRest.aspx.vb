@@ -570,8 +570,10 @@ Partial Class ConfigDataSources
             If rptItems.Items.Count > 0 Then
                 For rows = 0 To rptItems.Items.Count - 1
                     Dim context = CType(rptItems.Items(rows).FindControl("txtKey"), TextBox).Text
-                    ' Each row adds its default value, test value and context joined by "þ". The
-                    ' key is not written into this attribute.
+                    ' Each row adds its default value, test value and context joined by "þ", and
+                    ' rows are separated by ";", as the readers of PARAMETERS split them. The key
+                    ' is not written into this attribute.
+                    If rows > 0 Then value += ";"
                     value += CType(rptItems.Items(rows).FindControl("txtValue"), TextBox).Text & "þ" &
                         CType(rptItems.Items(rows).FindControl("txtTest"), TextBox).Text & "þ" &
                         CType(rptItems.Items(rows).FindControl("lstContext"), DropDownList).SelectedValue

@@ -108,6 +108,7 @@ Namespace DrataVia.SelbeRa.UI
                     For Each param As XAttribute In elementValue.Attributes
                         nodePath = GetFullName(node) & "/@" & param.Name.LocalName
                         val = param.Value
+                        tpedef = "A"
                         name = Regex.Replace(nodePath, "/@{0,1}", "__")
                         If Not String.IsNullOrWhiteSpace(val) AndAlso IsNumeric(val) Then
                             tpedef = "N"

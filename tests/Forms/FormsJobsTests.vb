@@ -26,7 +26,7 @@ Namespace Forms
 
         ' --- a small HTTP service and an SMTP catcher on 127.0.0.1 ---
 
-        Private Class LocalService
+        Friend Class LocalService
             Implements IDisposable
             Public ReadOnly Listener As New HttpListener()
             Public ReadOnly Requests As New List(Of String)

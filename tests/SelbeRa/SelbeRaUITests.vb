@@ -27,8 +27,8 @@ Namespace SelbeRa
             Return New Browser(login)
         End Function
 
-        Private Shared Function NewForm(title As String) As confFormulario
-            Dim area = NewArea("SelbeRa")
+        Private Shared Function NewForm(title As String, Optional ByRef area As DrataVia.ValdaRex.ValueObjects.Area = Nothing) As confFormulario
+            area = NewArea("SelbeRa")
             Dim form As New confFormulario With {.PortalID = area.Portal.Id, .AreaID = area.Id, .Titulo = title,
                                                  .Apelido = "S" & Guid.NewGuid().ToString("N").Substring(0, 12)}
             form.Id = New DLFormulario().Add(form, 0)
@@ -213,6 +213,33 @@ Namespace SelbeRa
             b.Click(parameters(0).Replace("txtKey", "btnRemove"))
             parameters = RowFields(b, "txtKey").Where(Function(n) Not n.Contains("restHeaders")).ToArray()
             Assert.Equal({"pedido"}, parameters.Select(Function(n) b.Field(n)))
+        End Sub
+
+        ''' <summary>
+        ''' A REST source tested on a local service and saved: its parameter rows separated by ";" in PARAMETERS, as its
+        ''' readers split them, and each attribute of the answer typed by its own value (a number, then a text).
+        ''' </summary>
+        <Fact>
+        Public Sub RestDataSourceIsSavedWithItsParameterRowsAndTheTypesOfItsFields()
+            Dim area As DrataVia.ValdaRex.ValueObjects.Area = Nothing
+            Dim form = NewForm("Servico", area)
+            Using service As New Forms.FormsJobsTests.LocalService(Function(request, body) "{""pedido"":{""@numero"":""5"",""@cliente"":""Ana""}}")
+                Dim b = NewBrowser().Open("WFAdmin/SelbeRa/Editor/ConfigDataSources.aspx", "FormId=" & form.Id)
+                b.Click("btnInserirRest").Click("btnAdd").Click("btnAdd")
+                Dim parameters = RowFields(b, "txtKey").Where(Function(n) Not n.Contains("restHeaders")).ToArray()
+                b.Set(parameters(0), "cliente").Set(parameters(0).Replace("txtKey", "txtValue"), "Ana")
+                b.Set(parameters(1), "pedido").Set(parameters(1).Replace("txtKey", "txtValue"), "5")
+                b.Set("txtName", "Pedido").Set("txtUrlRest", service.Url & "pedido").Set("ddlResultType", "application/json")
+                b.Click("btnTestRest").Click("btnOKRest")
+                Assert.Contains("CloseAndRebind(false);", b.Html)
+            End Using
+
+            Dim saved As New Xml.XmlDocument()
+            saved.Load(IO.Path.Combine(SiteHost.WebFolder, "WFContent", "AppData", area.Portal.Folder, area.Folder) & "Formulario\" & form.Id & "\XMLDatasources.xml")
+            Dim source As Xml.XmlNode = saved.SelectSingleNode("DATASOURCES/DATASOURCE[@TYPE='REST']")
+            Assert.Equal({"Ana", "5"}, source.Attributes("PARAMETERS").Value.Split(";"c).Select(Function(row) row.Split("þ"c)(0)))
+            Dim fields = XElement.Parse(XElement.Parse(source("CONFIG").InnerXml).Element("AttachmentFormat").Value).Elements()
+            Assert.Equal({"pedido__numero N", "pedido__cliente A"}, fields.Select(Function(f) f.Name.LocalName & " " & f.Attribute("type").Value))
         End Sub
 
         <Fact>
