@@ -202,8 +202,8 @@ Public Class FormsItems : Inherits System.Web.UI.Page
 
             Dim oItem As ListItem
             ' List text is always "Title (Value)", so title "Yes" with value "1" shows "Yes (1)".
-            ' Title and value are later recovered by splitting the text at "(", so every place
-            ' that builds an item must keep this format.
+            ' The title is later recovered as the text before " (Value)", so every place that
+            ' builds an item must keep this format.
             oItem = New ListItem(txtTituloItem.Text & " (" & txtValorItem.Text & ")", txtValorItem.Text)
 
             If Controle.StartsWith("check", StringComparison.OrdinalIgnoreCase) OrElse Controle.StartsWith("radio", StringComparison.OrdinalIgnoreCase) OrElse Controle.StartsWith("combo", StringComparison.OrdinalIgnoreCase) Then
@@ -293,21 +293,22 @@ Public Class FormsItems : Inherits System.Web.UI.Page
         If lstBoxSelect.SelectedIndex >= 0 Then
             txtTituloItem.Text = ""
             txtValorItem.Text = ""
-            txtTituloItem.Text = lstBoxSelect.SelectedItem.Text.Split("("c)(0).Trim
-            txtValorItem.Text = lstBoxSelect.SelectedItem.Text.Split("("c)(1).Replace(")", "").Trim
+            txtTituloItem.Text = lstBoxSelect.SelectedItem.Text.Remove(lstBoxSelect.SelectedItem.Text.Length - lstBoxSelect.SelectedItem.Value.Length - 3).Trim
+            txtValorItem.Text = lstBoxSelect.SelectedItem.Value
             Me.OldListItem = String.Empty
             ' OldListItem holds "value;full list text", e.g. "1;Yes (1)". btnOKItem finds the rows
             ' to overwrite by the full text after ";", so this must be set before btnOKItem runs.
-            Me.OldListItem = String.Format("{0};{1}", lstBoxSelect.SelectedItem.Text.Split("("c)(1).Replace(")", "").Trim, lstBoxSelect.SelectedItem.Text)
+            Me.OldListItem = String.Format("{0};{1}", lstBoxSelect.SelectedItem.Value, lstBoxSelect.SelectedItem.Text)
             If Not String.IsNullOrWhiteSpace(Me.Dependency) Then
                 phCreateDependency.Visible = True
                 Dim ListDependencies() As String = Me.Dependency.Split("&"c)
                 For i As Integer = 0 To ListDependencies.Length - 1 Step 1
                     Dim OldDependent As String = ListDependencies(i).Split("|"c)(0)
                     If Controle.StartsWith("radio", StringComparison.OrdinalIgnoreCase) OrElse Controle.StartsWith("check", StringComparison.OrdinalIgnoreCase) OrElse Controle.StartsWith("combo", StringComparison.OrdinalIgnoreCase) Then
-                        ' Entries are matched on "value;title" rebuilt from OldListItem. btnOK
-                        ' uses the same key to attach the dependency attributes.
-                        If OldDependent.Equals(String.Format("{0};{1}", Me.OldListItem.Split(";"c)(0), Me.OldListItem.Split(";"c)(1).Split("("c)(0).Trim)) Then
+                        ' Entries are matched on "value;title", the value from OldListItem and the
+                        ' title shown above. btnOK uses the same key to attach the dependency
+                        ' attributes.
+                        If OldDependent.Equals(String.Format("{0};{1}", Me.OldListItem.Split(";"c)(0), txtTituloItem.Text)) Then
                             Me.OldDependent = ListDependencies(i).Split("|"c)(0)
                             Me.OldDependency = String.Format("{0}|{1}", ListDependencies(i).Split("|"c)(1), ListDependencies(i).Split("|"c)(2))
                             ddlDependency.ClearSelection()
@@ -617,7 +618,7 @@ Public Class FormsItems : Inherits System.Web.UI.Page
                                 If lstBoxSelect.Items.Count > 0 Then
                                     For k As Integer = 0 To lstBoxSelect.Items.Count - 1 Step 1
                                         Dim xmlAttributeValue As XmlAttribute = oXML.CreateAttribute("Value")
-                                        xmlAttributeValue.Value = lstBoxSelect.Items(k).Text.Split("("c)(1).Replace(")", "").Trim
+                                        xmlAttributeValue.Value = lstBoxSelect.Items(k).Value
 
                                         Dim xmlItem As XmlElement = oXML.CreateElement("Item")
                                         For Each dependencyEntry As String In Me.Dependency.Split("&"c)
@@ -625,7 +626,7 @@ Public Class FormsItems : Inherits System.Web.UI.Page
                                             ' whose key "value;title" matches this row. Value is
                                             ' appended after them, and the title becomes the inner
                                             ' text.
-                                            If dependencyEntry.Split("|"c)(0) = String.Format("{0};{1}", lstBoxSelect.Items(k).Value, lstBoxSelect.Items(k).Text.Split("("c)(0)).Trim Then
+                                            If dependencyEntry.Split("|"c)(0) = String.Format("{0};{1}", lstBoxSelect.Items(k).Value, lstBoxSelect.Items(k).Text.Remove(lstBoxSelect.Items(k).Text.Length - lstBoxSelect.Items(k).Value.Length - 3)).Trim Then
                                                 Dim xmlAttributeDependencyValue As XmlAttribute = oXML.CreateAttribute("DependencyValue")
                                                 xmlAttributeDependencyValue.Value = dependencyEntry.Split("|"c)(1).Split(";"c)(0)
 
@@ -641,7 +642,7 @@ Public Class FormsItems : Inherits System.Web.UI.Page
                                             End If
                                         Next
                                         xmlItem.Attributes.Append(xmlAttributeValue)
-                                        xmlItem.InnerText = lstBoxSelect.Items(k).Text.Split("("c)(0).Trim
+                                        xmlItem.InnerText = lstBoxSelect.Items(k).Text.Remove(lstBoxSelect.Items(k).Text.Length - lstBoxSelect.Items(k).Value.Length - 3).Trim
                                         itemsControl.AppendChild(xmlItem)
                                     Next
 

@@ -138,6 +138,19 @@ Namespace SelbeRa
         End Sub
 
         <Fact>
+        Public Sub ListFieldKeepsTheValueOfAnItemWhoseTitleHasParentheses()
+            Dim login As String = Nothing
+            Dim b = NewBrowser(login)
+            Dim form = DesignNewForm(b)
+            AddField(b, "Combo", "Combo1p1")
+            Dim items = OpenDialog(New Browser(login), "FormsItems.aspx", form, "Combo1p1")
+            items.Set("txtTituloItem", "Sim (com taxa)").Set("txtValorItem", "S").Click("btnAddItem").Click("btnOK")
+
+            OpenDialog(items, "FormsItems.aspx", form, "Combo1p1")
+            Assert.Contains("<option value=""S"">Sim (com taxa) (S)</option>", items.Html)
+        End Sub
+
+        <Fact>
         Public Sub TextFieldKeepsTheTypeItsValidationDialogGivesIt()
             Dim login As String = Nothing
             Dim b = NewBrowser(login)
