@@ -415,11 +415,9 @@ Public Class MainEditor
             End If
             outStr = outStr & ctrlStr
             pos = inStr.IndexOf("<")
-            ' Trailing text is appended only inside the loop, so input containing no "<" returns
-            ' an empty string.
-            If pos < 0 Then outStr = outStr & inStr
         End While
-        Return outStr
+        ' The text after the last tag, or all of it when there is no "<", follows.
+        Return outStr & inStr
     End Function
 
     ''' <summary>

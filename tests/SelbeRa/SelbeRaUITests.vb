@@ -150,6 +150,19 @@ Namespace SelbeRa
             Assert.Contains("<option value=""S"">Sim (com taxa) (S)</option>", items.Html)
         End Sub
 
+        ''' <summary>
+        ''' A page of plain text, no tag in it, that the editor cannot publish (it holds no field) stays in the editor
+        ''' with the message.
+        ''' </summary>
+        <Fact>
+        Public Sub EditorKeepsAPageOfPlainTextThatItCannotPublish()
+            Dim b = NewBrowser()
+            DesignNewForm(b)
+            b.Set("HTMLContent", Uri.EscapeDataString("Texto simples")).Click("lnkGenerate")
+            Assert.Contains("alert('" & MngGlossary.GetText("E21") & "');", b.Html)
+            Assert.Equal("Texto simples", Uri.UnescapeDataString(b.Field("HTMLContent")))
+        End Sub
+
         <Fact>
         Public Sub TextFieldKeepsTheTypeItsValidationDialogGivesIt()
             Dim login As String = Nothing
