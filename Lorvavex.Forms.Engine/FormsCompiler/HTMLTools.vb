@@ -195,22 +195,22 @@ Public Module HTMLTools
 
                 ' Normaliza style
                 Dim myStyle As String = String.Empty
-                ' An existing style wins. Attribute values are added only when the style text
-                ' lacks "WIDTH" or "HEIGHT", so "max-width" counts as a width.
+                ' An existing style wins. Attribute values are added only when the style has no
+                ' width or height property of its own; "max-width" or "line-height" do not count.
                 If currentTag.ToUpper.IndexOf("STYLE=""") > -1 Then
                     ' Com style
                     myStyle = currentTag.Substring(currentTag.ToUpper.IndexOf("STYLE=""") + 7)
                     myStyle = myStyle.Substring(0, myStyle.ToUpper.IndexOf(""""))
 
                     ' Verifica existência do atributo width (no style)
-                    If Not myStyle.ToUpper.Contains("WIDTH") Then
+                    If Not Regex.IsMatch(myStyle, "(^|;)\s*width\s*:", RegexOptions.IgnoreCase) Then
                         ' width não consta no style
                         ' Verifica a propriedade width=""
                         WriteWidthHeightStyle("width", currentTag, myStyle)
                     End If
 
                     ' Verifica existência do atributo height (no style)
-                    If Not myStyle.ToUpper.Contains("HEIGHT") Then
+                    If Not Regex.IsMatch(myStyle, "(^|;)\s*height\s*:", RegexOptions.IgnoreCase) Then
                         ' height não consta no style
                         ' Verifica a propriedade height=""
                         WriteWidthHeightStyle("height", currentTag, myStyle)
@@ -228,7 +228,7 @@ Public Module HTMLTools
                     ' Sem style
                     Dim have As Boolean = False
                     ' Width is written first and height second. Each is prepended, so height ends
-                    ' up first. have is True when either attribute exists.
+                    ' up first. have is True when either attribute is written.
                     have = WriteWidthHeightStyle("width", currentTag, myStyle)
                     If have Then
                         ' Verifica style->height
@@ -271,8 +271,8 @@ Public Module HTMLTools
     ''' <summary>
     ''' propertyValue is the whole tag. The method reads the first NAME= (any case) as a
     ''' double-quoted value. A "%" keeps a percent unit; anything else gets px. The result is
-    ''' prepended, so width="40%" with "color:red;" gives "width:40%;color:red;". Integer.Parse
-    ''' throws FormatException on values such as "auto" or "10px".
+    ''' prepended, so width="40%" with "color:red;" gives "width:40%;color:red;". A value that is
+    ''' not a plain integer, such as "auto" or "10px", is not written and gives False.
     ''' </summary>
     Private Function WriteWidthHeightStyle(propertyName As String, propertyValue As String, ByRef originalStyle As String) As Boolean
         Dim result As Boolean
@@ -287,9 +287,10 @@ Public Module HTMLTools
                 measurement = "%;"
                 value = value.Replace("%", String.Empty)
             End If
-            iWidthOrHeight = Integer.Parse(value)
-            originalStyle = $"{propertyName.ToLower}:{iWidthOrHeight.ToString}{measurement}{originalStyle}"
-            result = True
+            If Integer.TryParse(value, iWidthOrHeight) Then
+                originalStyle = $"{propertyName.ToLower}:{iWidthOrHeight.ToString}{measurement}{originalStyle}"
+                result = True
+            End If
         Else
             result = False
         End If

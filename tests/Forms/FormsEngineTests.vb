@@ -126,6 +126,15 @@ Namespace Forms
             Assert.Contains("<div id=""DIV1"" style=""width:100px;""><span>Nome</span></div>", html)
         End Sub
 
+        <Theory>
+        <InlineData("<div id=""DIV1"" width=""auto"" height=""10px""><span>Nome</span></div>", "<div id=""DIV1"" width=""auto"" height=""10px""><span>Nome</span></div>")>
+        <InlineData("<div id=""DIV1"" width=""100"" style=""max-width: 50%;""><span>Nome</span></div>", "<div id=""DIV1"" style=""width:100px;max-width: 50%;""><span>Nome</span></div>")>
+        <InlineData("<div id=""DIV1"" height=""20"" style=""line-height: 2;""><span>Nome</span></div>", "<div id=""DIV1"" style=""height:20px;line-height: 2;""><span>Nome</span></div>")>
+        Public Sub LayoutSizeThatIsNoPlainNumberOrBesideAMaxWidthIsKept(layout As String, expected As String)
+            ' a size in other units stays as written; a numeric one joins a style of max-width or line-height
+            Assert.Contains(expected, Lorvavex.Forms.Engine.FormsCompiler.HTMLTools.FixHTMLContent(layout))
+        End Sub
+
         ' --- the editor's API (its saves through the designer: FormsScreensTests) and the .fex package of a form ---
 
         Private Shared Function NewForm(areaId As Integer) As FormularioConfig
