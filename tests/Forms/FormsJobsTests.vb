@@ -317,6 +317,38 @@ Namespace Forms
         End Sub
 
         <Fact>
+        Public Sub RecordFilledBeforeTheFormGainedAFieldIsSavedAsTheItemsAttachment()
+            Dim areaId As Integer = NewArea("Jobs").Id
+            Dim form As FormularioConfig = NewForm(areaId, "Nome")
+            ' a record filled on the form's version 1 ...
+            Dim first As Lorvavex.Forms.Objects.PublishedForm = Publish(form)
+            Dim data As New DataManager(form.Id, first.Version)
+            Dim record = CType(Activator.CreateInstance(data.DataCRUDClass.GetType().Assembly.GetType("OBJ_" & data.ClassName)), Lorvavex.Forms.Interfaces.IFormsDataObject)
+            record.GetType().GetProperty("Nome").SetValue(record, "Ana")
+            ' ... is saved after version 2 added the field Cidade (its column made beforehand as MariaDB writes it)
+            FormItems.ExecutaScript($"ALTER TABLE `{form.Apelido}` ADD Cidade VARCHAR(255)")
+            Dim fields = JsonConvert.DeserializeObject(Of List(Of ControlConfig))(form.Configuration)
+            fields.Add(New ControlConfig With {.Identifier = "TextBox2", .Apelido = "Cidade", .Titulo = "Cidade", .DBType = "nVarChar", .ModuleIdentifier = TextBoxModule, .Order = 1})
+            form.Configuration = JsonConvert.SerializeObject(fields)
+            FormConfigManager.Save(form)
+            Assert.True(CompilerTools.Publish(form, Nothing).IsSuccess)
+
+            ' to an item of a process, as the form fill step saves a partial fill (the record alone)
+            Dim userId As Integer = SignInNewUser("frm")
+            Dim proc As New DrataVia.WFWorkflow.Objects.Processo With {.Nome = "Pedido " & Guid.NewGuid().ToString("N").Substring(0, 6), .AreaId = areaId, .Ativo = True}
+            DrataVia.WFWorkflow.Services.Processo.Create(proc)
+            Dim start As New DrataVia.WFWorkflow.Objects.Node With {.ProcessId = proc.Id, .ModuleGuid = DrataVia.WFWorkflow.Objects.Constantes.ClassIds.Inicio, .Title = "Início",
+                .Ports = {New DrataVia.WFWorkflow.Objects.NodePort With {.IsInputPort = False, .Title = "out"}}}
+            DrataVia.WFWorkflow.Services.Processo.Configuration.Node.Create(start)
+            Dim manager As New DrataVia.WFWorkflow.Services.Manager(userId, DrataVia.WFWorkflow.Objects.Constantes.InterfaceType.API)
+            manager.CreateItem(userId, proc.Id, 0, areaId, "Pedido", 1)
+            Dim itemId As Integer = manager.CurrentItem.ExecParams.ItemInfo.ItemProcesso.Item.Id
+            Lorvavex.Forms.Engine.Workflow.Configuration.Attachments.SaveAttachments(New FormWorkflowConfig With {.FormAlias = form.Apelido}, first.Version, record, True, itemId, 0, proc.Id, 0)
+            Dim saved = Assert.Single(DrataVia.WFWorkflow.Services.ItemWorkflow.Anexo.List(itemId, -1, True, True), Function(a) a.AliasAtiv = form.Apelido)
+            Assert.Contains("<Nome><![CDATA[Ana]]></Nome>", saved.Content)
+        End Sub
+
+        <Fact>
         Public Sub RedirectLoadsItsOwnActionNotTheOneBeforeIt()
             NewRequest()
             Dim redirect = PageDriver.Build(Of Lorvavex.Forms.UI.Redirect)()

@@ -196,7 +196,7 @@ Namespace Workflow.Configuration
 				End If
 
 				If itemProperty Is Nothing Then
-					Return 0
+					Continue For
 				Else
 					' Get cell value
 					Dim cellInfo As String = String.Empty
@@ -283,7 +283,7 @@ Namespace Workflow.Configuration
 					End If
 
 					If itemProperty Is Nothing Then
-						Return
+						Continue For
 					Else
 						' Get cell value
 						Dim cellInfo As String = String.Empty
