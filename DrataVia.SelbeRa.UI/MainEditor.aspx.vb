@@ -384,8 +384,8 @@ Public Class MainEditor
                 If ctrlStr.ToUpper().IndexOf("STYLE=""") > -1 Then
                     styleValue = ctrlStr.Substring(ctrlStr.ToUpper.IndexOf("STYLE=""") + 7)
                     styleValue = styleValue.Substring(0, styleValue.ToUpper().IndexOf(""""))
-                    If Not styleValue.ToUpper.Contains("WIDTH") Then WriteWidthHeightStyle("width", ctrlStr, styleValue)
-                    If Not styleValue.ToUpper.Contains("HEIGHT") Then WriteWidthHeightStyle("height", ctrlStr, styleValue)
+                    If Not Regex.IsMatch(styleValue, "(^|;)\s*width\s*:", RegexOptions.IgnoreCase) Then WriteWidthHeightStyle("width", ctrlStr, styleValue)
+                    If Not Regex.IsMatch(styleValue, "(^|;)\s*height\s*:", RegexOptions.IgnoreCase) Then WriteWidthHeightStyle("height", ctrlStr, styleValue)
                     styleValue = "style=""" + styleValue + """"
                     ctrlStr = Regex.Replace(ctrlStr, "([s*S*]+[t*T*]+[y*Y*]+[l*L*]+[e*E*]+="".*?(?=\"")"")", styleValue)
                 Else
@@ -442,11 +442,12 @@ Public Class MainEditor
                 unitType = "%;"
                 buffer = buffer.Replace("%", String.Empty)
             End If
-            ' The value must be digits with an optional %, otherwise Integer.Parse throws. For
+            ' Only digits with an optional % are written; "auto" or "10px" stay as they are. For
             ' example, "50%" gives "width:50%;".
-            propertyNumber = Integer.Parse(buffer)
-            originalStyle = propertyName.ToLower() + ":" + propertyNumber.ToString() + unitType + originalStyle
-            Return True
+            If Integer.TryParse(buffer, propertyNumber) Then
+                originalStyle = propertyName.ToLower() + ":" + propertyNumber.ToString() + unitType + originalStyle
+                Return True
+            End If
         End If
         Return False
     End Function

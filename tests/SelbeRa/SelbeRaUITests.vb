@@ -164,6 +164,16 @@ Namespace SelbeRa
         End Sub
 
         <Fact>
+        Public Sub EditorKeepsSizesThatItCannotMoveIntoTheStyle()
+            Dim b = NewBrowser()
+            DesignNewForm(b)
+            b.Set("HTMLContent", Uri.EscapeDataString("<div id=""DIV1"" style=""max-width: 50%;"" width=""300"">a</div><div id=""DIV2"" width=""auto"">b</div>")).Click("lnkGenerate")
+            Dim html = Uri.UnescapeDataString(b.Field("HTMLContent"))
+            Assert.Contains("width:300px;max-width: 50%;", html)
+            Assert.Contains("width=""auto""", html)
+        End Sub
+
+        <Fact>
         Public Sub TextFieldKeepsTheTypeItsValidationDialogGivesIt()
             Dim login As String = Nothing
             Dim b = NewBrowser(login)
