@@ -25,6 +25,12 @@ Public Class SubProcess
     Inherits LorvavexComponentFactory
     Implements Objects.Interfaces.IWFLModule, IWFLBlindExec, IWFLDocumentation, IWFLDueExec
 
+    ''' <summary>
+    ''' Where an entry of the ";"-separated parameters ends: at a ";" followed by the next "nameþ" or
+    ''' by the end, so a ";" typed in a value, such as the title "A; B", stays in it.
+    ''' </summary>
+    Friend Const ParameterEntryEnd As String = ";(?=[^;þ]*þ|$)"
+
 
 #Region "Attributes"
 
@@ -796,7 +802,7 @@ Public Class SubProcess
         Private Function GetSPField(ByVal fieldName As String) As String
             If String.IsNullOrWhiteSpace(SubProcessConfig.Parameters) Then Return String.Empty
             Dim params As List(Of String) = New List(Of String)()
-            params.AddRange(System.Text.RegularExpressions.Regex.Split(SubProcessConfig.Parameters, ";(?=[^;þ]*þ|$)"))
+            params.AddRange(System.Text.RegularExpressions.Regex.Split(SubProcessConfig.Parameters, ParameterEntryEnd))
             Return params.Where(Function(p) Not String.IsNullOrWhiteSpace(p) AndAlso
                                  ClearStr(p.Split("þ"c)(0)).Equals(fieldName, StringComparison.InvariantCultureIgnoreCase)).
                              Select(Function(p) p.Split("þ"c)(1)).FirstOrDefault
@@ -847,7 +853,7 @@ Public Class SubProcess
             Content.AppendFormat("<SPID><![CDATA[{0}]]></SPID>", SubProcessId.ToString)
             Dim params As List(Of String) = New List(Of String)()
             ' Split as in GetSPField, so a ";" in a value stays in it.
-            params.AddRange(System.Text.RegularExpressions.Regex.Split(SubProcessConfig.Parameters, ";(?=[^;þ]*þ|$)"))
+            params.AddRange(System.Text.RegularExpressions.Regex.Split(SubProcessConfig.Parameters, ParameterEntryEnd))
             For spidx = 0 To params.Count - 1
                 If Not String.IsNullOrWhiteSpace(params(spidx)) Then
                     Dim fieldName As String = ClearStr(params(spidx).Split("þ"c)(0))

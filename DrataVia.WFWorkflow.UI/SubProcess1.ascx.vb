@@ -191,9 +191,7 @@ Partial Public Class SubProcess1
         If String.IsNullOrWhiteSpace(paramValues) Then Exit Sub
 
         Dim lstPlValues As New List(Of String)
-        ' An entry ends at a ";" that is followed by the next "nameþ" or by the end, so a ";" typed
-        ' in a value, such as the title "A; B", stays in it.
-        lstPlValues.AddRange(Text.RegularExpressions.Regex.Split(paramValues, ";(?=[^;þ]*þ|$)"))
+        lstPlValues.AddRange(Text.RegularExpressions.Regex.Split(paramValues, SubProcess.ParameterEntryEnd))
         Dim htParams As New Dictionary(Of String, String)
         For Each item In lstPlValues
             If String.IsNullOrWhiteSpace(item) Then Continue For
