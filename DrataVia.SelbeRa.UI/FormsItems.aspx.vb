@@ -255,6 +255,14 @@ Public Class FormsItems : Inherits System.Web.UI.Page
     End Sub
 
 
+    ''' <summary>
+    ''' The title of an option, its text before " (Value)": "Sim (com taxa) (S)" with value "S" gives
+    ''' "Sim (com taxa)".
+    ''' </summary>
+    Private Shared Function ItemTitle(ByVal item As ListItem) As String
+        Return item.Text.Remove(item.Text.Length - item.Value.Length - 3)
+    End Function
+
     Private Sub btnCancelItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelItem.Click
         txtTituloItem.Text = ""
         txtValorItem.Text = ""
@@ -293,7 +301,7 @@ Public Class FormsItems : Inherits System.Web.UI.Page
         If lstBoxSelect.SelectedIndex >= 0 Then
             txtTituloItem.Text = ""
             txtValorItem.Text = ""
-            txtTituloItem.Text = lstBoxSelect.SelectedItem.Text.Remove(lstBoxSelect.SelectedItem.Text.Length - lstBoxSelect.SelectedItem.Value.Length - 3).Trim
+            txtTituloItem.Text = ItemTitle(lstBoxSelect.SelectedItem).Trim
             txtValorItem.Text = lstBoxSelect.SelectedItem.Value
             Me.OldListItem = String.Empty
             ' OldListItem holds "value;full list text", e.g. "1;Yes (1)". btnOKItem finds the rows
@@ -626,7 +634,7 @@ Public Class FormsItems : Inherits System.Web.UI.Page
                                             ' whose key "value;title" matches this row. Value is
                                             ' appended after them, and the title becomes the inner
                                             ' text.
-                                            If dependencyEntry.Split("|"c)(0) = String.Format("{0};{1}", lstBoxSelect.Items(k).Value, lstBoxSelect.Items(k).Text.Remove(lstBoxSelect.Items(k).Text.Length - lstBoxSelect.Items(k).Value.Length - 3)).Trim Then
+                                            If dependencyEntry.Split("|"c)(0) = String.Format("{0};{1}", lstBoxSelect.Items(k).Value, ItemTitle(lstBoxSelect.Items(k))).Trim Then
                                                 Dim xmlAttributeDependencyValue As XmlAttribute = oXML.CreateAttribute("DependencyValue")
                                                 xmlAttributeDependencyValue.Value = dependencyEntry.Split("|"c)(1).Split(";"c)(0)
 
@@ -642,7 +650,7 @@ Public Class FormsItems : Inherits System.Web.UI.Page
                                             End If
                                         Next
                                         xmlItem.Attributes.Append(xmlAttributeValue)
-                                        xmlItem.InnerText = lstBoxSelect.Items(k).Text.Remove(lstBoxSelect.Items(k).Text.Length - lstBoxSelect.Items(k).Value.Length - 3).Trim
+                                        xmlItem.InnerText = ItemTitle(lstBoxSelect.Items(k)).Trim
                                         itemsControl.AppendChild(xmlItem)
                                     Next
 
