@@ -388,8 +388,9 @@ Partial Public Class WFMembershipProvider
 	Private Function FindUsersBySomething(ByVal fieldToMatch As String, ByVal fieldValueToMatch As String, ByVal pageIndex As Integer, ByVal pageSize As Integer, ByRef totalRecords As Integer) As MembershipUserCollection
 		Dim toReturn As New MembershipUserCollection
 		Try
+			Dim matching = Filter.CreateFilter(Expressions.CreateFilter(fieldToMatch, DMPAttributes.Interfaces.IListFilter.CompareType.IsLike, fieldValueToMatch, True))
 			'This gets all of the matching UserBase records
-			Dim iusers As IEnumerable(Of Interfaces.IUserBase) = UserBaseManager.ListUsers(Sort.CreateSortList(fieldToMatch, True), Filter.CreateFilter(Expressions.CreateFilter(fieldToMatch, DMPAttributes.Interfaces.IListFilter.CompareType.IsLike, fieldValueToMatch, True)), pageSize, pageSize * pageIndex, Nothing)
+			Dim iusers As IEnumerable(Of Interfaces.IUserBase) = UserBaseManager.ListUsers(Sort.CreateSortList(fieldToMatch, True), matching, pageSize, pageSize * pageIndex, Nothing)
 			'The membership records of this page's users
 			Dim allMembership As New List(Of Membership)
 			'now, iterate through the users list and get their membership records
@@ -400,7 +401,7 @@ Partial Public Class WFMembershipProvider
 					allMembership.Add(tmpMembership)
 				End If
 			Next
-			totalRecords = DBContext.CountItems(Of DrataVia.Objects.UserBase)(Filter.CreateFilter(Expressions.CreateFilter(fieldToMatch, DMPAttributes.Interfaces.IListFilter.CompareType.IsLike, fieldValueToMatch, True)), True, CacheManagement.CacheType.Both)
+			totalRecords = DBContext.CountItems(Of DrataVia.Objects.UserBase)(matching, True, CacheManagement.CacheType.Both)
 			toReturn = GetMembersFromVO(allMembership)
 		Catch ex As Exception
 			Events.Raise(EventTypes.Error, "WFMembershipProvider", ex.ToString, EventCodes.MembershipProvider, Nothing)
